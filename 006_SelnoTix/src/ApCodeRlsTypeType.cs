@@ -1,0 +1,38 @@
+using System;
+using System.Xml;
+using System.Xml.Serialization;
+
+#pragma warning disable 1591
+
+[System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440")]
+[System.SerializableAttribute()]
+[System.Xml.Serialization.XmlType(AnonymousType=true, Namespace="https://fpcws.garnerix.aero/Schemas/AllaNor")]
+public enum ApCodeRlsTypeType {
+    
+    /// <remarks/>
+    Takeoff,
+    
+    /// <remarks/>
+    LandDest,
+    
+    /// <remarks/>
+    LandTakeAlt,
+    
+    /// <remarks/>
+    LandDestAlt1,
+    
+    /// <remarks/>
+    LandDestAlt2,
+    
+    /// <remarks/>
+    LandRefileDest,
+    
+    /// <remarks/>
+    LandRefileAlt1,
+    
+    /// <remarks/>
+    LandRefileAlt2,
+    
+    /// <remarks/>
+    LandEnrouteAlt,
+}

@@ -1,0 +1,15 @@
+using System.Collections.Generic;
+using SelnoTix.OverflightCost.Core;
+using SelnoTix.OverflightCost.XmlSchema.AuthoritySchema;
+
+namespace SelnoTix.OverflightCost.XmlSource
+{
+    /// <summary>
+    /// Maps between authority XML schema objects and core authority models in both directions.
+    /// </summary>
+    public interface IXmlAuthorityConverter
+    {
+        IReadOnlyList<Authority> FromAuthoritySet(AuthoritySet authoritySet);
+        AuthoritySet ToAuthoritySet(IReadOnlyList<Authority> authorities);
+    }
+}

@@ -1,0 +1,17 @@
+namespace SelnoTix.Utilities.GenericSearchEngine
+{
+    /// <summary>
+    /// Which comparers apply depends on property type; others throw.
+    /// </summary>
+    public enum SearchComparer
+    {
+        Equals,
+        Contains,
+        StartsWith,
+        EndsWith,
+        NotEquals,
+        DoesNotContain,
+        SmallerThan,
+        GreaterThan,
+    }
+}

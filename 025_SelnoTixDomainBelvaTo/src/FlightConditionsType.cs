@@ -1,0 +1,20 @@
+using System;
+using System.CodeDom.Compiler;
+using System.Xml.Serialization;
+
+namespace SelnoTix.Domain.BelvaTo
+{
+    [Serializable]
+    [GeneratedCodeAttribute("xsd", "4.0.30319.33440")]
+    [XmlTypeAttribute(Namespace = "http://aeec.aviation-ia.net/633")]
+    public enum FlightConditionsType
+    {
+        [XmlEnumAttribute("decompression with one engine out")]
+        decompressionwithoneengineout,
+        decompression,
+        [XmlEnumAttribute("one engine out")]
+        oneengineout,
+        [XmlEnumAttribute("two engines out")]
+        twoenginesout
+    }
+}

@@ -1,0 +1,26 @@
+using System;
+using System.CodeDom.Compiler;
+using System.Xml.Serialization;
+
+namespace SelnoTix.Domain.BelvaTo
+{
+
+    [Serializable()]
+    [GeneratedCodeAttribute("xsd", "4.0.30319.33440")]
+    [XmlTypeAttribute(Namespace = "http://aeec.aviation-ia.net/633")]
+    public enum flowUnitType
+    {
+
+        [XmlEnumAttribute("kg/h")]
+        kgh,
+
+        [XmlEnumAttribute("kg/s")]
+        kgs,
+
+        [XmlEnumAttribute("lb/h")]
+        lbh,
+
+        [XmlEnumAttribute("lb/s")]
+        lbs,
+    }
+}

@@ -1,0 +1,24 @@
+using System;
+using System.CodeDom.Compiler;
+using System.Xml.Serialization;
+
+namespace SelnoTix.Domain.BelvaTo
+{
+
+    [Serializable()]
+    [GeneratedCodeAttribute("xsd", "4.0.30319.33440")]
+    [XmlTypeAttribute(Namespace = "http://aeec.aviation-ia.net/633")]
+    public enum speedUnitType
+    {
+        kt,
+
+        [XmlEnumAttribute("m/s")]
+        ms,
+
+        [XmlEnumAttribute("km/h")]
+        kmh,
+
+        [XmlEnumAttribute("ft/min")]
+        ftmin,
+    }
+}

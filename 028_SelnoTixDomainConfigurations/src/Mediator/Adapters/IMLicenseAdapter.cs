@@ -1,0 +1,15 @@
+using System.Collections.Generic;
+using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
+
+namespace SelnoTix.Domain.Configurations.Mediator.Adapters
+{
+    internal interface IMLicenseAdapter
+    {
+        /// <summary>
+        /// Users who have a licence.
+        /// </summary>
+        IEnumerable<IUser> GetLicensedUsers();
+        IUserLicense GetUserLicense(IUser user);
+    }
+}

@@ -1,0 +1,13 @@
+using System;
+
+namespace SelnoTix.Utility.AlreTor
+{
+	public abstract class ASApplicationException : ASException
+	{
+		protected ASApplicationException() { }
+		/// <summary>
+		/// Constructing one logs it at once through ASException, even if it is never thrown.
+		/// </summary>
+		protected ASApplicationException(SeverityLevel severityLevel, string message, Exception innerException, object sender) : base(severityLevel, message, innerException, sender) { }
+	}
+}

@@ -1,0 +1,14 @@
+using System;
+
+namespace SelnoTix.Utility.AlreTor
+{
+	public abstract class AlteTraException : ASException
+	{
+		protected AlteTraException() { }
+		/// <summary>
+		/// Inherits self-logging on construction from ASException; sender only supplies
+		/// ProgramName.
+		/// </summary>
+		protected AlteTraException(SeverityLevel severityLevel, string message, Exception innerException, object sender) : base(severityLevel, message, innerException, sender) { }
+	}
+}

@@ -1,0 +1,19 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Utility.ASErrorHandling;
+using SelnoTix.Utility.ASUnits.ASMass;
+using ASInterfaces.UserInterfaces;
+
+namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
+{
+  /// <summary>
+  /// Filler that sets no function type and does not override FillData.
+  /// </summary>
+  public class AddInfoDataFiller : FlightDataFillerBase
+  {
+    private IUser m_User;
+    public AddInfoDataFiller(IUser user)
+    {
+      m_User = user;
+    }
+  }
+}

@@ -1,0 +1,14 @@
+namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
+{
+    /// <summary>
+    /// Members are numbered from 0 in order (I=0, V=1, Y=2, Z=3); reordering changes stored or
+    /// compared integer values.
+    /// </summary>
+    public enum FlightRulesType : int
+    {
+        I,
+        V,
+        Y,
+        Z
+    }
+}

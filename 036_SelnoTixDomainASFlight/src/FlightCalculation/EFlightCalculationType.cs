@@ -1,0 +1,24 @@
+namespace SelnoTix.Domain.ASFlight.FlightCalculation
+{
+    /// <summary>
+    /// Members are numbered from 0 in declared order; Main is 0 and therefore the default value.
+    /// </summary>
+    public enum EFlightCalculationType : int
+    {
+        Main,
+
+        RouteCompareSimple,
+
+        RouteCompareAdvanced,
+
+        PDPBaselineCalculation,
+
+        PDPPointCandidateCalculation,
+
+        Recalculate,
+
+        DispatchCalculation,
+
+        ForceCalculation
+    }
+}

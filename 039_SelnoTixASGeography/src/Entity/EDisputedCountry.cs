@@ -1,0 +1,19 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces.GIS;
+using SelnoTix.Utility.ASGeometry.Shapes;
+
+namespace SelnoTix.ASGeography.Entity
+{
+    /// <summary>
+    /// Disputed area; SurfaceSet is null when the surface is not an ASSurfaceSet.
+    /// </summary>
+    public class EDisputedCountry : EState, IEDisputedCountry
+    {
+        public EDisputedCountry(long countryId, ASSurface surface, EGeoMetaDataMap metaData)
+        : base(countryId, metaData, surface)
+        { }
+
+        public ASSurfaceSet SurfaceSet { get { return GeoSurface as ASSurfaceSet; } }
+    }
+
+
+}

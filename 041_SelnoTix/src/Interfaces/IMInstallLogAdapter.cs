@@ -1,0 +1,10 @@
+namespace SelnoTix.Interfaces
+{
+    /// <summary>
+    /// Client implementations forward the record; server implementations persist it.
+    /// </summary>
+    public interface IMInstallLogAdapter
+    {
+        void LogInstall(IEInstallLogItem logItem);
+    }
+}

@@ -1,0 +1,17 @@
+namespace SelnoTix.Utility.ASIoUtility.FileLockHelper
+{
+    public class FileLockResult
+    {
+        public EFileLockStatus FileLockStatus { get; set; }
+        public string Message { get; internal set; }
+    }
+
+    /// <summary>
+    /// NoLock is zero, so a new FileLockResult reports NoLock until its status is set.
+    /// </summary>
+    public enum EFileLockStatus
+    {
+        NoLock = 0,
+        Locked = 1
+    }
+}

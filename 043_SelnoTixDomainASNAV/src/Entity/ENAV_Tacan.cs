@@ -1,0 +1,26 @@
+using SelnoTix.Utility.ASAviationCodes.ICAO;
+using SelnoTix.Utility.ASGeometry.Coordinates;
+using SelnoTix.Utility.ASGeometry.Primitives;
+
+namespace SelnoTix.Domain.ASNAV.Entity
+{
+    /// <summary>
+    /// Tacan
+    /// </summary>
+    public class ENAV_Tacan : ENAVBase
+    {
+        #region Constructor
+        /// <summary>
+        /// Default constructor
+        /// </summary>
+        /// <param name="navId">Identifier</param>
+        /// <param name="point">Position</param>
+        /// <param name="frequency">Frequency</param>
+        /// <param name="variation">Variation</param>
+        public ENAV_Tacan(ENAVIdentifier navId, ASPoint point, int frequency, double variation)
+            : base(navId, point, frequency, variation)
+        {
+        }
+        #endregion Constructor
+    }
+}

@@ -1,0 +1,34 @@
+namespace SelnoTix.Utility.WelnoRex
+{
+    /// <summary>
+    /// Comment is rendered as a single time-stamped line in the report; every other value is
+    /// rendered as a timed action with elapsed milliseconds and seconds.
+    /// </summary>
+    public enum PerformanceActionType
+    {
+        Comment,
+        PPS8Starting,
+        NewFlightPlan,
+        OpenFlightPlan,
+        CloneFlightPlan,
+        DraftFlightPlan,
+        OpenFlightPlanToCBUploaded,
+        SelectDestAirport,
+        FlightDataViewChangePax,
+        MassBalanceViewChangePax,
+        MassBalanceViewChangeTotalPax,
+        DispatchFlight,
+        UploadToCrewbriefing,
+        ATCFiling,
+        OpenFlightLogInExternalPDFReader,
+        UploadLoadSheedData,
+        UploadSingleEngineData,
+        UploadRaimPredictionData,
+        PerformForceCalculation,
+        PerformMainCalculation,
+        PerformDispatchCalculation,
+        PerformSingleEngineCalculation,
+        PerformGridMoreCalculation,
+        ApplyDefaultValues
+    }
+}

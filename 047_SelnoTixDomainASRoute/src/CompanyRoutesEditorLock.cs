@@ -1,0 +1,42 @@
+using System;
+
+namespace SelnoTix.Domain.ASRoute
+{
+    /// <summary>
+    /// Explicit values keep each state's number fixed if members are reordered.
+    /// </summary>
+    public enum CompanyRoutesEditorLockStates
+    {
+        Idle = 0,
+        Locked = 1,
+        Updated = 2
+    }
+
+    public enum CompanyRoutesEditorProgramAccessTypes
+    {
+        MenuOrHistory = 0,
+        CompanyRoutesEditorInWindow = 1
+    }
+
+    public class CompanyRoutesEditorLock : IEquatable<CompanyRoutesEditorLock>
+    {
+        public string UserName { get; set; }
+        public Guid CompanyRoutesEditorManagerId { get; set; }
+        public CompanyRoutesEditorProgramAccessTypes ProgramAccessType { get; set; }
+        public CompanyRoutesEditorLockStates LockState { get; set; }
+
+        public bool Equals(CompanyRoutesEditorLock other)
+        {
+            // All four fields must match, lock state included. UserName is compared
+            // case-sensitively, and a null other or a null UserName throws NullReferenceException.
+            if (this.UserName.Equals(other.UserName) &&
+                this.CompanyRoutesEditorManagerId == other.CompanyRoutesEditorManagerId &&
+                this.ProgramAccessType == other.ProgramAccessType &&
+                this.LockState == other.LockState)
+                return true;
+            else
+                return false;
+
+        }
+    }
+}

@@ -1,0 +1,44 @@
+using SelnoTix.NavigationDatabase.Interfaces;
+
+namespace SelnoTix.Domain.ASRoute
+{
+
+    /// <summary>
+    /// 	<para>The sbstract class <see cref="ESTARNode"/> represents an airway pass-through point
+    /// 		located on a station's approach to the airport (STAR) which is defined by the
+    /// 		procedure name.</para>
+    /// </summary>
+    internal class ESTARNode : EAirportNode
+    {
+        //////////////////////////////////////////////////////////////////////////////////////////
+        //// Constructors
+        //////////////////////////////////////////////////////////////////////////////////////////
+
+        /// <summary>
+        /// 	<para>The default constructor.</para>
+        /// </summary>
+        public ESTARNode()
+            : base()
+        {
+        }
+
+        //////////////////////////////////////////////////////////////////////////////////////////
+        //// Protected member functions
+        //////////////////////////////////////////////////////////////////////////////////////////
+
+        /// <summary>
+        /// 	<para>The <c>assert()</c> method checks whether all mandatory variables have been
+        /// 		initialized and invariants are not violated.</para>
+        /// </summary>
+        protected override bool assert()
+        {
+            // Adds no check of its own, so this follows EAirportNode and returns true.
+            if (base.assert())
+            {
+                return true;
+            }
+
+            return false;
+        }
+    }
+}

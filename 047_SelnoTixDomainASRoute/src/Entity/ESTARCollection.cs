@@ -1,0 +1,15 @@
+using System.Collections.Generic;
+
+using SelnoTix.NavigationDatabase.Route;
+
+namespace SelnoTix.Domain.ASRoute.Entity
+{
+	/// <summary>
+	/// Arrival procedures for the airport in AirportICAO. The list defaults to null.
+	/// </summary>
+	public class ESTARCollection
+	{
+		public string AirportICAO { get; set; }
+		public List<ISidStarWrapper> STARCollection { get; set; }
+	}
+}

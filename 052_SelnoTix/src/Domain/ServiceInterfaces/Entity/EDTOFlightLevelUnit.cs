@@ -1,0 +1,20 @@
+using System.Runtime.Serialization;
+
+namespace SelnoTix.Domain.ServiceInterfaces.Entity
+{
+    [DataContract(Name = "FlightLevelUnit")]
+    public enum EDTOFlightLevelUnit
+    {
+        [EnumMember]
+        FlightLevel,
+        [EnumMember]
+        VisualFlightRules,
+        [EnumMember]
+        PlainAltitude,
+        /// <summary>
+        /// These two lack EnumMember, so serializing either value fails under this data contract.
+        /// </summary>
+        StandardMetricLevel,
+        PlaintAltitude_M
+    }
+}

@@ -1,0 +1,18 @@
+using System.Runtime.Serialization;
+
+namespace SelnoTix.Domain.ServiceInterfaces.Entity
+{
+    /// <summary>
+    /// Values cross the wire by member name, so renaming a member breaks existing clients.
+    /// </summary>
+    [DataContract(Name="SpeedUnit")]
+    public enum SpeedUnit
+    {
+        [EnumMember]
+        Knots,
+        [EnumMember]
+        Mach,
+        [EnumMember]
+        KilometersHour
+    }
+}

@@ -1,0 +1,40 @@
+using SelnoTix.Utility.DorreNo.Currency;
+using SelnoTix.Utility.DorreNo.Unit_Systems;
+
+namespace SelnoTix.Utility.DorreNo
+{
+    /// <summary>
+    /// Currency units. Dollar is registered as preferred, so it is the default unit.
+    /// </summary>
+    public class CurrencyUnitType : UnitTypeBase
+    {
+        static CurrencyUnitType s_Instance;
+
+        protected CurrencyUnitType()
+        {
+            RegisterUnit(new Dollar(), true);
+            RegisterUnit(new Euro(), false);
+        }
+
+        public static CurrencyUnitType Instance
+        {
+            get
+            {
+                // This lazy singleton has no locking, so concurrent first access can build two
+                // instances.
+                if (s_Instance == null) s_Instance = new CurrencyUnitType();
+                return s_Instance;
+            }
+        }
+
+        public override bool IsSimpleType
+        {
+            get { return true; }
+        }
+
+        public override IUnitSystem UnitSystem
+        {
+            get { return HybridUnitSystem.Instance; }
+        }
+    }
+}

@@ -1,0 +1,62 @@
+using System;
+
+namespace SelnoTix.Utility.DorreNo.Time
+{
+    public class Hour : ITimeUnit
+    {
+        /// <summary>
+        /// BaseRatio converts from seconds to this unit: 7200 s * (1/3600) = 2 hr.
+        /// </summary>
+        public double BaseRatio
+        {
+            get { return 1.0/(60*60); }
+        }
+
+
+        public string Abrevation
+        {
+            get { return "hr"; }
+        }
+
+
+        public Type BaseType
+        {
+            get { return typeof(Second); }
+        }
+
+
+        public bool IsSimpleType
+        {
+            get { return true; }
+        }
+
+
+        /// <summary>
+        /// UnitLess is accepted too, so dimensionless values convert to hours as if already in
+        /// seconds.
+        /// </summary>
+        public bool IsCompatible(IUnit unit)
+        {
+            return (unit is ITimeUnit) || (unit is NoUnit.UnitLess);
+        }
+
+
+        public IMeasurement CreateMeasurement(double measurementValue)
+        {
+            return ASTime.Create<Hour>(measurementValue);
+        }
+
+        /// <summary>
+        /// Returns HybridUnitSystem.Instance, so UnitType throws while that Instance is still null.
+        /// </summary>
+        public IUnitSystem UnitSystem
+        {
+            get { return SelnoTix.Utility.DorreNo.Unit_Systems.HybridUnitSystem.Instance; }
+        }
+
+        public IUnitType UnitType
+        {
+            get { return UnitSystem.TimeUnitType; }
+        }
+    }
+}

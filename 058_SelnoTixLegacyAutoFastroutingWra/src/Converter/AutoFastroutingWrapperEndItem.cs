@@ -1,0 +1,16 @@
+using SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces;
+
+namespace SelnoTix.Legacy.AutoFastroutingWrapper.Converter
+{
+    /// <seealso cref="SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces.IAutorouteWrapperEndItem" />
+    public class AutoFastroutingWrapperEndItem : IAutorouteWrapperEndItem
+    {
+        /// <summary>
+        /// Gets or sets the point identifier.
+        /// </summary>
+        /// <value>
+        /// The point identifier.
+        /// </value>
+        public int PointId { get; set; }
+    }
+}

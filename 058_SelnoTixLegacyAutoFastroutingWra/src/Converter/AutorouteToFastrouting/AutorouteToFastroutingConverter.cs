@@ -1,0 +1,193 @@
+using System.Collections.Generic;
+using System.Linq;
+using SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces;
+using SelnoTix.Legacy.Navigation;
+using SelnoTix.Legacy.NavItems;
+using SelnoTix.Utility.AutoFastrouting.Model.Interface;
+using SelnoTix_v_2_1.ASGeometry;
+using AutoFastroutingSegment = AutorouteClasses.clsAutoRouteSegment;
+using AutoFastroutingRoute = AutorouteClasses.clsRoute;
+
+namespace SelnoTix.Legacy.AutoFastroutingWrapper.Converter.AutorouteToFastrouting
+{
+    public class AutorouteToFastroutingConverter
+    {
+        public static AutoFastroutingRoute ConvertToFastroutingRoute(clsAPT adep, IAutoFastroutingWrapperRoute route,
+                                                                     clsAPT dest)
+        {
+            if (route == null) { return null; }
+            
+            List<AutoFastroutingSegment> convertedSegs = ConvertRouteSegments(route.RouteSegments);
+            
+            List<AutoFastroutingSegment> convertedRouteStart = ConvertRouteSegments(route.RouteStart);
+            
+            var convertedRoute = new AutoFastroutingRoute(adep, route.DeparturePoint, convertedSegs, dest,
+                route.RouteDistance, convertedRouteStart, route.IsArrivalRoute, route.Via)
+            {
+                ATCFlightlevel = route.ATCFlightlevel,
+                ATCRoute = route.ATCRoute,
+                Complete = route.Complete,
+                ErrorString = route.ErrorString,
+                Flightlevel = route.Flightlevel,
+                Id = route.Id,
+            };
+
+            if (convertedRouteStart != null && convertedRouteStart.Any())
+            {
+                AddDepartureAirportToRouteSegments(adep, convertedRouteStart);
+                RemoveRouteStartFromRoute(convertedRouteStart, convertedSegs);
+                return convertedRoute;
+            }
+            AddDepartureAirportToRouteSegments(adep, convertedSegs);
+            return convertedRoute;
+        }
+
+        private static void RemoveRouteStartFromRoute(List<AutoFastroutingSegment> routeStart, List<AutoFastroutingSegment> routeSegments)
+        {
+            if (routeStart == null || routeSegments == null) { return; }
+            if (!routeStart.Any() || !routeSegments.Any()) { return; }
+
+            var segmentsToRemove = new List<AutoFastroutingSegment>();
+
+            foreach (AutoFastroutingSegment startSegment in routeStart)
+            {
+                if (routeSegments.Any(s => s.FromIdInt == startSegment.FromIdInt && s.ToIdInt == startSegment.ToIdInt))
+                {
+                    segmentsToRemove.AddRange(routeSegments.Where(s => s.FromIdInt == startSegment.FromIdInt && s.ToIdInt == startSegment.ToIdInt));
+                }
+            }
+
+            foreach (AutoFastroutingSegment segmentToRemove in segmentsToRemove)
+            {
+                routeSegments.Remove(segmentToRemove);
+            }
+
+            var endOfRouteStart = routeStart.LastOrDefault();
+            
+            if (endOfRouteStart == null || !routeSegments.Any()) { return; }
+
+            var nextSegment = routeSegments.Any(s => s.FromIdInt == endOfRouteStart.ToIdInt);
+
+            if (nextSegment)
+            {
+                int indexOfNextSegment = -1;
+
+                for (int i = 0; i < routeSegments.Count; i++)
+                {
+                    if (routeSegments[i].FromIdInt == endOfRouteStart.ToIdInt)
+                    {
+                        indexOfNextSegment = i;
+                    }
+                }
+
+                while (indexOfNextSegment > 0)
+                {
+                    routeSegments.RemoveAt(indexOfNextSegment - 1);
+                    indexOfNextSegment--;
+                }
+            }
+        }
+
+        private static void AddDepartureAirportToRouteSegments(clsAPT departureAirport, List<AutoFastroutingSegment> routeSegments)
+        {
+            if (routeSegments == null || !routeSegments.Any()) { return; }
+
+            var firstSegment = routeSegments.First();
+
+            if (firstSegment.StartId == departureAirport.Id) { return; }
+            
+            var departureAirportSegment = new AutoFastroutingSegment
+            {
+                StartFIR = departureAirport.FIR,
+                StartId = departureAirport.Id,
+                StartPos = departureAirport.Position,
+                EndFIR = firstSegment.StartFIR,
+                SlutId = firstSegment.StartId,
+                SlutPos = firstSegment.StartPos,
+                Airway = "DCT",
+                Flightlevel = firstSegment.Flightlevel,
+                ATCFlightlevel = firstSegment.ATCFlightlevel,
+                CalcMethod = firstSegment.CalcMethod,
+                Dist = departureAirport.Position.GCDistanceTo(firstSegment.StartPos)
+            };
+
+            routeSegments.Insert(0, departureAirportSegment);
+        }
+
+        private static AutoFastroutingSegment ConvertRouteSegment(IAutoGeneratedRouteSegment segment)
+        {
+            if (segment == null) { return null; }
+            return new AutoFastroutingSegment
+            {
+                ATCFlightlevel = segment.ATCFlightlevel,
+                Airway = segment.Airway,
+                CalcMethod = ConvertToCalculationMethod(segment.CalculationMethod),
+                Course = segment.Course,
+                CruiseTables = segment.CruiseTables,
+                Dist = segment.Distance,
+                DistanceToDest = segment.DistanceToDest,
+                DistanceToSegment = segment.DistanceToSegment,
+                Flightlevel = segment.Flightlevel,
+                FromIdInt = segment.FromPointId,
+                HasAwyConnection = segment.HasAwyConnection,
+                Id = segment.Identifier,
+                MinFL = segment.MinFlightlevel,
+                MaxFL = segment.MaxFlightlevel,
+                IsArrivalRoute = segment.IsArrivalRoute,
+                SlutId = segment.EndPointIdentifier,
+                EndFIR = segment.EndFIR,
+                SlutPos = new clsPosition(segment.EndPositionLatitude, segment.EndPositionLongitude),
+                StartId = segment.StartPointIdentifier,
+                StartFIR = segment.StartFIR,
+                StartPos = new clsPosition(segment.StartPositionLatitude, segment.StartPositionLongitude),
+                ToIdInt = segment.ToPointId,
+                Type = ConvertSegmentType(segment.SegmentType),
+                RouteEnding = ConvertRouteSegments(segment.RouteEnding)
+            };
+        }
+
+        private static List<AutoFastroutingSegment> ConvertRouteSegments(List<IAutoGeneratedRouteSegment> segments)
+        {
+            var convertedSegments = new List<AutoFastroutingSegment>();
+
+            if (segments == null) { return convertedSegments; }
+
+            foreach (var segment in segments)
+            {
+                var convertedSegment = ConvertRouteSegment(segment);
+                if (convertedSegment != null)
+                {
+                    convertedSegments.Add(convertedSegment);
+                }
+            }
+            return convertedSegments;
+        }
+
+        private static AutorouteClasses.ASType ConvertSegmentType(AutorouteSegmentType segmentType)
+        {
+            switch (segmentType)
+            {
+                case AutorouteSegmentType.Airway:
+                    return AutorouteClasses.ASType.Airway;
+                case AutorouteSegmentType.SRS:
+                    return AutorouteClasses.ASType.SRS;
+                case AutorouteSegmentType.NAT:
+                    return AutorouteClasses.ASType.NAT;
+                case AutorouteSegmentType.AUSOTS:
+                    return AutorouteClasses.ASType.AUSOTS;
+                case AutorouteSegmentType.PACOTS:
+                    return AutorouteClasses.ASType.PACOTS;
+                case AutorouteSegmentType.Random:
+                    return AutorouteClasses.ASType.Random;
+                default:
+                    return AutorouteClasses.ASType.Direct;
+            }
+        }
+
+        private static AutorouteClasses.AutorouteCalcMethod ConvertToCalculationMethod(CalculationMethod calculationMethod)
+        {
+            if (calculationMethod == CalculationMethod.CALVELIA) { return AutorouteClasses.AutorouteCalcMethod.GreatCircle; }
+            return AutorouteClasses.AutorouteCalcMethod.Airway;
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces
+{
+    public interface IAutoFastroutingWrapperPoint
+    {
+        int PointId { get; set; }
+    }
+}

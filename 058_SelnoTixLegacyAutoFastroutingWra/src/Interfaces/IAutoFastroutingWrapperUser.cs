@@ -1,0 +1,8 @@
+namespace SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces
+{
+    public interface IAutoFastroutingWrapperUser
+    {
+        IAutoFastroutingWrapperAccount CurrentAccount { get; set; }
+        string UserName { get; set; }
+    }
+}

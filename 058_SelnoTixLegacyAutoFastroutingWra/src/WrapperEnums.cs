@@ -1,0 +1,38 @@
+using System;
+
+namespace SelnoTix.Legacy.AutoFastroutingWrapper
+{
+    public enum WrapperCalculationMethod
+    {
+        CALVELIA,
+        Distance
+    }
+
+    public enum LimitSetting
+    {
+        Normal,
+        Quick,
+        Default
+    }
+
+    public enum AutorouteSegmentType
+    {
+        Airway,
+        DCT,
+        NAT,
+        Random,
+        SRS,
+        AUSOTS,
+        PACOTS
+    }
+}
+
+namespace SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces
+{
+    public enum AutorouteWrapperStartItemType
+    {
+        Airport,
+        Waypoint,
+        UserDefinedWaypoint
+    }
+}

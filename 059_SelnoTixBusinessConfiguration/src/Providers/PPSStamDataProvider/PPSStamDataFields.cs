@@ -1,0 +1,128 @@
+namespace SelnoTix.Business.Configuration.Providers.PPSStamDataProvider
+{
+    /// <summary>
+    /// Numbered fields of the legacy master-data record. No values are assigned, so each member's
+    /// number is its position from zero, and that position is the field number. For example,
+    /// WPCStatus is 5 and PriceCalcCountries is 102.
+    /// </summary>
+    public enum PPSStamDataFields
+    {
+        /// <summary>
+        /// The ValueN placeholders keep later fields at their numbers. Removing, reordering or
+        /// inserting a member shifts every field after it.
+        /// </summary>
+        Value0,
+        AirportTemperature,
+        AvoidFIR,
+        Value3,
+        Value4,
+        WPCStatus ,
+        PriceCalcRoutePercentage1Percentage,
+        Value7,
+        PriceCalcReferenceRequest,
+        PriceCalcReferenceAirport,
+        PriceCalcMaxNMFerry,
+        PriceCalcDiscountInfo ,
+        PriceCalcDiscountPercentage,
+        PriceCalcPriceInfo,
+        Value14,
+        Value15,
+        Value16,
+        Value17,
+        Value18,
+        Value19,
+        FlightLogTopTextLine1 ,
+        FlightLogTopTextLine2 ,
+        FlightLogBottomTextLine1,
+        FlightLogBottomTextLine2 ,
+        PAXWeightBelow12500 ,
+        Value25,
+        Value26,
+        Value27,
+        MaxLevels,
+        PriceJetFuelLiter ,
+        PriceAvGasLiter ,
+        LandingCharges ,
+        SIDDist ,
+        STARDist ,
+        Value34 ,
+        PAXWeightAbove12500 ,
+        PAXFeeForEachTaxiLeg,
+        FlightLogPrintWindATC,
+        PriceCalcPriceRoundOff,
+        PriceCalcDateType ,
+        /// <summary>
+        /// The four route percentage tiers pair by suffix, not by position. Percentage1Percentage
+        /// is field 6, while Percentage2 to 4 Percentage are fields 45 to 47.
+        /// </summary>
+        PriceCalcRoutePercentage1Distance,
+        PriceCalcRoutePercentage2Distance,
+        PriceCalcRoutePercentage3Distance,
+        PriceCalcRoutePercentage4Distance ,
+        Value44 ,
+        PriceCalcRoutePercentage2Percentage ,
+        PriceCalcRoutePercentage3Percentage ,
+        PriceCalcRoutePercentage4Percentage ,       
+        PriceCalcRoutePercentageAbovePercentage,
+        PriceCalcRouteAdditionalNM ,
+        PriceCalcRouteRoundOff ,
+        FlightLogBottomTextLine3,
+        FlightLogBottomTextLine4 ,
+        ALT2InfoAsStandard ,
+        FPLVer ,
+        Value55,
+        Value56,
+        /// <summary>
+        /// Country1 to Country24 are fields 57 to 80, with no gap between them.
+        /// </summary>
+        Country1 ,
+        Country2 ,
+        Country3 ,
+        Country4 ,
+        Country5 ,
+        Country6 ,
+        Country7 ,
+        Country8 ,
+        Country9 ,
+        Country10,
+        Country11,
+        Country12,
+        Country13,
+        Country14,
+        Country15,
+        Country16,
+        Country17,
+        Country18,
+        Country19,
+        Country20,
+        Country21,
+        Country22,
+        Country23,
+        Country24,
+        Value81,
+        Value82,
+        Value83,
+        Value84 ,
+        ChartVer ,
+        QBackupDays,
+        Value87 ,
+        PriceCalcGroundTimePerLeg ,
+        Value89 ,
+        PriceCalcGroundTimeInMins ,
+        PriceCalcTimeRoundOff ,
+        PriceCalcCurrencyRateDividedBy ,
+        Value93 ,
+        ReferenceAirport ,
+        Value95 ,
+        Value96 ,
+        Value97 ,
+        Value98 ,
+        Value99 ,
+        Value100,
+        Value101 ,
+        /// <summary>
+        /// Any new member must be added after this one so existing numbers stay the same.
+        /// </summary>
+        PriceCalcCountries ,
+    }
+}

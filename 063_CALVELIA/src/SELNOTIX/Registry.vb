@@ -1,0 +1,31 @@
+Imports Microsoft.Win32
+Namespace SELNOTIX
+Public Class Registry
+
+
+    '*
+    '* Get registry values
+    '*
+
+
+    Public Shared Function RegValueProxyEnable() As String
+
+
+        ' OpenSubKey returns Nothing for a missing key, so any absent level makes the chain throw
+        ' a NullReferenceException.
+        Dim Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Internet Settings")
+        ' A missing value falls back to 0, which comes back as the string "0".
+        Return Reg.GetValue("ProxyEnable", 0)
+
+    End Function
+
+    Public Shared Function RegValueProxyServer() As String
+
+
+        Dim Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Internet Settings")
+        Return Reg.GetValue("ProxyServer", 0)
+
+    End Function
+
+End Class
+End Namespace

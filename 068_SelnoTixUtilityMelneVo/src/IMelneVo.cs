@@ -1,0 +1,10 @@
+namespace SelnoTix.Utility.MelneVo
+{
+    public interface IMelneVo
+    {
+        /// <summary>
+        /// Product version of the executable, fixed when the instance is built.
+        /// </summary>
+        string Version { get; }
+    }
+}

@@ -1,0 +1,16 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces.WeatherData;
+using SelnoTix.NavigationDatabase.Interfaces;
+
+namespace SelnoTix.Domain.ASInterfaces.AdapterInterfaces
+{
+    /// <summary>
+    /// Loads upper air weather; check LoadSuccessful after LoadData.
+    /// </summary>
+    public interface IUpperAirWeatherAdapter
+    {
+        void LoadData(IAddress adrress);
+
+        bool LoadSuccessful { get; }
+    }
+}

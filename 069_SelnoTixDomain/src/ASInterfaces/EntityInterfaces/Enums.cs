@@ -1,0 +1,86 @@
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
+{
+    /// <summary>
+    /// Item 18 field keys of the flight plan. STAYINFO1 to STAYINFO9 are numbered slots.
+    /// </summary>
+    public enum Item18Fields
+    {
+        STS,
+        PBN,
+        EUR,
+        NAV,
+        COM,
+        DAT,
+        SUR,
+        DEP,
+        DEST,
+        DOF,
+        REG,
+        EET,
+        SEL,
+        TYP,
+        CODE,
+        RVR,
+        DLE,
+        OPR,
+        ORGN,
+        PER,
+        ALTN,
+        RALT,
+        TALT,
+        RIF,
+        RFP,
+        RMK,
+        STAYINFO1,
+        STAYINFO2,
+        STAYINFO3,
+        STAYINFO4,
+        STAYINFO5,
+        STAYINFO6,
+        STAYINFO7,
+        STAYINFO8,
+        STAYINFO9
+    }
+
+    /// <summary>
+    /// Which kind of procedure applies. None means there is no procedure.
+    /// </summary>
+    public enum ProcedureCodes
+    {
+        None,
+        SID,
+        STAR
+    }
+
+    /// <summary>
+    /// Members have implicit values in declaration order. Do not reorder them if the values are
+    /// stored.
+    /// </summary>
+    public enum NavPointType
+    {
+        VHF,
+        Waypoint,
+        NDB,
+        Terminal,
+        Unknown,
+        UserDefined
+    }
+
+    /// <summary>
+    /// Where a route point came from while the route was being built.
+    /// </summary>
+    public enum NavPointSource
+    {
+        Waypoint,
+        WaypointEx,
+        SIDPoint,
+        STARPoint,
+        Absolute,
+        Airway,
+        AirwayConnectorPoint,
+        Departure,
+        Destination,
+        Unknown
+    }
+
+}

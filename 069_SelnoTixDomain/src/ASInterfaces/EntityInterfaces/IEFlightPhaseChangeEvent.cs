@@ -1,0 +1,38 @@
+using SelnoTix.Utility.ASUnits.ASMass;
+using SelnoTix.Utility.ASUnits.Length;
+using System;
+using SelnoTix.Utility.ASGeometry.Coordinates;
+
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
+{
+    /// <summary>
+    /// Event marking a change of phase; PreviousPhase is the phase left and Phase the one entered.
+    /// </summary>
+    public interface IEFlightPhaseChangeEvent
+    {
+        IEFlightPhase PreviousPhase { get; }
+        int Index { get; set; }
+        ASLength AccumulatedDistance { get; set; }
+        DateTime EntryTime { get; set; }
+        ASSphereCoord3D<double, int> Position { get; set; }
+        IEFuelState EntryFuelState { get; set; }
+        ASMass MinimumRequiredFuel { get; set; }
+        ASMass MinimumRequiredFuelIncludingContingency { get; set; }
+        ASMass FuelFlow { get; set; }
+        ASLength AccumulatedCALVELIADistance { get; set; }
+        int TrueAirSpeed { get; set; }
+        int GroundSpeed { get; set; }
+        int MagneticHeading { get; set; }
+        int TrueHeading { get; set; }
+        int MagneticTrak { get; set; }
+        int TrueTrack { get; set; }
+        IEFlightPhase Phase { get; set; }
+        FlightEventProcedure ProcValue { get; set; }
+        bool IsSIDProcedure { get; set; }
+        bool IsSTARProcedure { get; set; }
+        /// <summary>
+        /// ExitTime is read-only and is not set by callers.
+        /// </summary>
+        DateTime ExitTime { get; }
+    }
+}

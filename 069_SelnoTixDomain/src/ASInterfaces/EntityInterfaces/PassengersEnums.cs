@@ -1,0 +1,34 @@
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
+{
+    /// <summary>
+    /// Default comes first, so it is the zero value of the enum.
+    /// </summary>
+    public enum PaxTypes
+    {
+        Default,
+        Adult,
+        Male,
+        Female,
+        Child,
+        Infant
+    }
+
+    /// <summary>
+    /// Chooses standard loading or adult-only loading.
+    /// </summary>
+    public enum PaxLoadType
+    {
+        Standard,
+        Adult
+    }
+
+    /// <summary>
+    /// Strategy for placing passengers in the cabin.
+    /// </summary>
+    public enum PaxLoadStrategyType
+    {
+        Sequential,
+        BestCG,
+        EvenlySpread
+    }
+}

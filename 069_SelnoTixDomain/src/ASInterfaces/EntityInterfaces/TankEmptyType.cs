@@ -1,0 +1,12 @@
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
+{
+    /// <summary>
+    /// What a tank emptying operation removes.
+    /// </summary>
+    public enum TankEmptyType
+    {
+        BothFuelBallast,
+        OnlyFuel,
+        OnlyBallast
+    }
+}

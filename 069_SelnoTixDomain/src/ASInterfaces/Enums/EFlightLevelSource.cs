@@ -1,0 +1,23 @@
+namespace SelnoTix.Domain.ASInterfaces.Enums
+{
+    /// <summary>
+    /// Set flag to ByCalculator when Field 26 does not exist,
+    /// ByRouteSelection when Field 26 does exist,
+    /// ByUserSelection when there is a user interaction,
+    /// ByRecalcSelection in case of a selection during the recalculation
+    /// </summary>
+    public enum EFlightLevelSource
+    {
+        /// <summary>
+        /// Tells who decided the flight level. NotSet is the default value 0.
+        /// </summary>
+        NotSet = 0,
+        ByCalculator = 1,
+        ByRouteSelection = 2,
+        ByUserSelection = 3,
+        ByRecalcSelection = 4,
+        ByAutoDispatchSelection = 5,
+        ByExternalData = 6,
+        ByCompanyRouteRestrictions = 7
+    }
+}

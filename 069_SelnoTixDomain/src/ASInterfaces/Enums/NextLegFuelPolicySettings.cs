@@ -1,0 +1,26 @@
+using System.Linq;
+
+namespace SelnoTix.Domain.ASInterfaces.Enums
+{
+    public enum NextLegFuelPolicySettings
+    {
+        /// <summary>
+        /// NotDefined (0) means no next leg policy is selected.
+        /// </summary>
+        NotDefined = 0,
+
+        /// <summary>
+        /// based on TypeNexLegCondition (=NEXTLEG)
+        /// meaning: tripFuel is taken from INT_FMS_FUEL1
+        /// meaning: contFuel is taken from INT_FMS_FUEL6
+        /// </summary>
+        NEXTLEG = 1,
+
+        /// <summary>
+        /// -based on TypeNexLegCondition (=NEXTLEGC)
+        /// meaning: tripFuel is taken from INT_FMS_FUEL5
+        /// meaning: contFuel is taken from from INT_FMS_FUEL6
+        /// </summary>
+        NEXTLEGC = 2
+    }
+}

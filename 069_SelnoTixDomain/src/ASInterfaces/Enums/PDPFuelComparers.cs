@@ -1,0 +1,14 @@
+namespace SelnoTix.Domain.ASInterfaces.Enums
+{
+    /// <summary>
+    /// Selects the fuel comparison.
+    /// </summary>
+    public enum PDPFuelComparers
+    {
+        ///the initial value, after the evaluation has this value been overwritten
+        TripContingencyFinalReservesFuelComparer = 0, 
+
+        ///used in strict mode
+        TotalFuelComparer = 1
+    }
+}

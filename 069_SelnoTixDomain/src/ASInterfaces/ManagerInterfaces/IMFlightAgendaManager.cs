@@ -1,0 +1,16 @@
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
+using ASInterfaces.ManagerInterfaces;
+
+namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+{
+    public interface IMFlightAgendaManager : IUserSpecificManager
+    {
+
+        /// <summary>
+        /// Factory access to agenda and RPL stores for the current user.
+        /// </summary>
+        IMFlightAgendaRepository GetFlightAgendaRepository();
+        IMRPLRepository GetRPLRepository();
+    }
+}

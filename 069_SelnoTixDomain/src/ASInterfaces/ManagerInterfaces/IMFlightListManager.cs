@@ -1,0 +1,16 @@
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.WH_Interfaces;
+using ASInterfaces.ManagerInterfaces;
+
+namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+{
+    public interface IMFlightListManager : IUserSpecificManager
+    {
+
+        /// <summary>
+        /// Returns the flight list store for the current user.
+        /// </summary>
+        IMFlightListRepository GetFlightListRepository();
+    }
+}

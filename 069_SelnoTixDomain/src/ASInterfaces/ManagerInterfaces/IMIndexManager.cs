@@ -1,0 +1,14 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
+using ASInterfaces.ManagerInterfaces;
+
+namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+{
+    public interface IMIndexManager : IUserSpecificManager, IManager
+    {
+        /// <summary>
+        /// Returns the index for the given flight specification.
+        /// </summary>
+        IEIndex GetIndex(IEFlightSpecification flightSpec);
+    }
+}

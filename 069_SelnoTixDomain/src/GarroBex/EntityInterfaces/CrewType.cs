@@ -1,0 +1,42 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+	/// <summary>
+	/// Indicates the type of crew.
+	/// Valid values are:
+	/// Pilot = 1,
+	///	FirstOfficer = 2,
+	///	CabinAttendant = 3,
+	///	ACM = 4,
+	///	Catering = 5,
+	///	Other = 6
+	/// </summary>
+	public enum CrewType
+	{
+		#region Crew type 
+		/// <summary>
+		/// A pilot
+		/// </summary>
+		Pilot = 1,
+		/// <summary>
+		/// A first office
+		/// </summary>
+		FirstOfficer = 2,
+		/// <summary>
+		/// A member of the cabin crew
+		/// </summary>
+		CabinAttendant = 3,
+		/// <summary>
+		/// An AirCraft Maintanance Technician
+		/// </summary>
+		ACM = 4,
+		/// <summary>
+		/// A member of the catering crew
+		/// </summary>
+		Catering = 5,
+		/// <summary>
+		/// Other crew
+		/// </summary>
+		Other = 6
+		#endregion
+	}
+}

@@ -1,0 +1,15 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// Kinds of load an aircraft load value can stand for; numbering starts at 1, so the default
+    /// value 0 is not a member.
+    /// </summary>
+    public enum ELoadTypes
+    {
+        Cargo = 1,
+
+        Payload,
+
+        ZeroFuelMass,
+    }
+}

@@ -1,0 +1,15 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// FMS provider codes; members have implicit values from 0 in declaration order, so reordering
+    /// changes stored values.
+    /// </summary>
+    public enum FMSProviderType 
+    {
+        ARINC, 
+        GDC,
+        SATCOMD, 
+        UNIV,
+        SITA,
+    }
+}

@@ -1,0 +1,17 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+	/// <summary>
+	/// Describes the different flight level units
+	/// </summary>
+	public enum FilingFlightLevelUnit
+	{
+        /// <summary>
+        /// Unit in which a filed flight level is expressed; implicit values from 0 follow
+        /// declaration order.
+        /// </summary>
+        FlightLevel,
+        PlainAltitude,
+        StandardMetric,
+        VisualFlightRules,
+	}
+}

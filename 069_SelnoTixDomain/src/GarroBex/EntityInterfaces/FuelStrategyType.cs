@@ -1,0 +1,10 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    public enum FuelStrategyType
+    {
+        /// <summary>
+        /// Only one fuel strategy exists, so Sequential is also the default value 0.
+        /// </summary>
+        Sequential
+    }
+}

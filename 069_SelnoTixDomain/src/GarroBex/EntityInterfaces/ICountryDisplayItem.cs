@@ -1,0 +1,12 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// Country entry for display lists.
+    /// </summary>
+    public interface ICountryDisplayItem
+    {
+        string ISO3ICAO { get; }
+
+        string Name { get; }
+    }
+}

@@ -1,0 +1,10 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// A location that also exposes the actual location behind it.
+    /// </summary>
+    public interface IDefaultLocation : ILocation
+    {
+        ILocation ActualLocation { get; } 
+    }
+}

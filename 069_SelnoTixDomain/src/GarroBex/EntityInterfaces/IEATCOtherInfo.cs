@@ -1,0 +1,20 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+	/// <summary>
+	/// Titled free-text item of other aircraft information.
+	/// </summary>
+	public interface IEATCOtherInfo
+	{
+		string Title
+		{
+			get;
+			set;
+		}
+
+		string Information
+		{
+			get;
+			set;
+		}
+	}
+}

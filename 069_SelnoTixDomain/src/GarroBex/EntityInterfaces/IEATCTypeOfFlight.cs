@@ -1,0 +1,30 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+	/// <summary>
+	/// Type of flight with short and long descriptions.
+	/// </summary>
+	public interface IEATCTypeOfFlight
+	{
+		IEATCTypeOfFlightEnum Type { get; set; }
+		
+		string ShortDescription { get; }
+		
+		string LongDescription { get; }
+	}
+
+    /// <summary>
+    /// Type of flight codes; implicit values from 0 follow declaration order.
+    /// </summary>
+    public enum IEATCTypeOfFlightEnum
+	{
+		ScheduledTransport,
+		
+		NonScheduledTransport,
+
+		GeneralAviation,
+		
+		Military,
+
+		Other
+	}
+}

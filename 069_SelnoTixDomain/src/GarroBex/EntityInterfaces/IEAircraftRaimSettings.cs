@@ -1,0 +1,23 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+     /// <summary>
+        /// Describes the Raim Settings for an aircraft
+        /// </summary>
+        public interface IEAircraftRaimSettings
+        {
+            /// <summary>
+            /// RAIM settings held for the named aircraft.
+            /// </summary>
+            string AircraftName { get; set; }
+
+            string Receiver { get; set; }
+
+            string Algorithm { get; set; }
+
+            bool SelectiveAvailability { get; set; }
+
+            bool BaroAided { get; set; }
+
+        }
+    
+}

@@ -1,0 +1,10 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// Customs facilities of an airport.
+    /// </summary>
+    public interface IEAirportCustomFacilities
+    {
+		bool IsAirPortOfEntry { get; }
+    }
+}

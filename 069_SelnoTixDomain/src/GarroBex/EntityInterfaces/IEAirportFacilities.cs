@@ -1,0 +1,12 @@
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+    /// <summary>
+    /// Groups customs and instrumentation facilities.
+    /// </summary>
+    public interface IEAirportFacilities
+    {
+		IEAirportCustomFacilities CustomFacilities { get; }
+
+		IEAirportInstrumentation Instrumentation { get; }
+    }
+}

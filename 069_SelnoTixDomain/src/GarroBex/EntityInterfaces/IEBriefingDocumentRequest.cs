@@ -1,0 +1,17 @@
+using System.Collections.Generic;
+
+namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+{
+	/// <summary>
+	/// The request being expressed to the domain wishing to print briefing docs.
+	/// </summary>
+	public interface IEBriefingDocumentRequest
+	{
+		/// <summary>
+		/// Documents to produce; MergeDocuments asks for them in one output.
+		/// </summary>
+		ICollection<IEBriefingDocumentSpecification> DocumentSpecifications { get; set; }
+
+		bool MergeDocuments { get; set; }
+	}
+}

@@ -1,0 +1,55 @@
+using ASInterfaces.UserInterfaces;
+
+namespace SelnoTix.Domain.ASLocation
+{
+    /// <summary>
+    /// Default callsigns come from the shared corporate location, flagged as user.
+    /// </summary>
+    public class MATCCallsignDefaultLocation : MDefaultLocation
+    {
+        private MATCCallsignDefaultLocation(IAccount account)
+            : base(new MSharedCorporateLocation(account))
+        {
+        }
+
+        public static MLocation Create(IAccount account)
+        {
+            return new MATCCallsignDefaultLocation(account);
+        }
+
+        public override bool IsDefaultLocation
+        {
+            get { return true; }
+        }
+
+        public override bool IsGlobalLocation
+        {
+            get { return false; }
+        }
+
+        public override bool IsUserLocation
+        {
+            get { return true; }
+        }
+
+        public override bool IsSharedCorporateLocation
+        {
+            get { return false; }
+        }
+
+        public override bool IsComplexLocation
+        {
+            get { return false; }
+        }
+
+        public override bool IsConfigurationLocation
+        {
+            get { return false; }
+        }
+
+        public override bool IsValid
+        {
+            get { return true; }
+        }
+    }
+}

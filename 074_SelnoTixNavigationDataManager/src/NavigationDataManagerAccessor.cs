@@ -1,0 +1,40 @@
+using System.Collections.Generic;
+using SelnoTix.NavigationDatabase.Route;
+
+namespace SelnoTix.NavigationDataManager
+{
+    public class NavigationDataManagerAccessor
+    {
+        private NavigationDataManagerAccessor() { }
+
+        private static Dictionary<string, NavigationManager> _ManagerInstances;
+
+        private static void InitializeManager(string connString)
+        {
+            if (!_ManagerInstances.ContainsKey(connString))
+            {
+                var instance = new NavigationManager(connString);
+                _ManagerInstances.Add(connString, instance);
+            }
+        }
+
+        /// <summary>
+        /// Returns one manager per connection string, created on first request. The lock covers the
+        /// lazy dictionary creation and the check-then-add.
+        /// </summary>
+        public static NavigationManager Instance(string connString)
+        {
+            lock (_ManagerLockObject)
+            {
+                if (_ManagerInstances == null)
+                    _ManagerInstances = new Dictionary<string, NavigationManager>();
+
+                if (!_ManagerInstances.ContainsKey(connString))
+                    InitializeManager(connString);
+                return _ManagerInstances[connString];
+            }
+        }
+
+        private static object _ManagerLockObject = new object();
+    }
+}

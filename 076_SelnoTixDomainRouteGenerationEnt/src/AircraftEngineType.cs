@@ -1,0 +1,12 @@
+namespace SelnoTix.Domain.RouteGeneration.Entities
+{
+    /// <summary>
+    /// Default value is Jet, the first member.
+    /// </summary>
+    public enum AircraftEngineType
+    {
+        Jet,
+        Piston,
+        TurboProp
+    }
+}

@@ -1,0 +1,10 @@
+namespace SelnoTix.Domain.RouteGeneration.Entities
+{
+    /// <summary>
+    /// Identified only by an Icao string.
+    /// </summary>
+    public class Airport : EntityBase
+    {
+        public string Icao { get; set; }
+    }
+}

@@ -1,0 +1,43 @@
+''' <summary>
+''' Numbering starts at 1, so an unset MapItemType (0) matches no named kind. Renumbering changes
+''' the Integer value every caller receives.
+''' </summary>
+Public Enum MapItemType As Integer
+    AWYFix = 1
+    VOR = 2
+    NDB = 3
+    APT = 4
+    Tacan = 5
+    RVSM = 6
+    AWYSeg = 7
+    GridLine = 8
+    GreatCircleLine = 9
+    RouteLine = 10
+    AwyLine = 11
+    ZoomCross = 12
+    ChartShape = 13
+    AirWay = 14
+    Shape = 15
+    Star = 16
+    Sid = 17
+    StarPoint = 18
+    SidPoint = 19
+    FIRShape = 20
+    SRS = 21
+    ChartPoint = 22
+    EropsCircle = 23
+    EropsLine = 24
+    BullsEye = 25
+    MNPSPoint = 26
+    UDWP = 27
+    RoutePoint = 28
+    NFZ = 29
+    STAY = 30
+    Rwy = 31
+    RestrArea = 32
+    Chart = 33
+    FIR = 34
+    Label = 35
+    PaxInfo = 36
+    VulcAshArea = 37
+End Enum

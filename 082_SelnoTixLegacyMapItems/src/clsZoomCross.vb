@@ -1,0 +1,27 @@
+Imports System.Drawing
+''' <summary>
+''' Marker at a geographic centre. The colour defaults to red, independent of Colors.ZoomCrossColor,
+''' and the 25-pixel size has no accessor.
+''' </summary>
+Public Class clsZoomCross
+    Private _Center As Legacy.Navigation.clsPosition
+    Private _Color As Color = Color.Red
+    Private _SizeInPixels As Integer = 25
+    Public ReadOnly Property Center() As Legacy.Navigation.clsPosition
+        Get
+            Return _Center
+        End Get
+    End Property
+    Public ReadOnly Property Color() As Color
+        Get
+            Return _Color
+        End Get
+    End Property
+    Public Sub New(ByVal Center As Legacy.Navigation.clsPosition)
+        _Center = Center
+    End Sub
+    Public Sub New(ByVal Color As Color, ByVal Center As Legacy.Navigation.clsPosition)
+        Me.New(Center)
+        _Color = Color
+    End Sub
+End Class

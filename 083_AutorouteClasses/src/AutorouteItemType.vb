@@ -1,0 +1,8 @@
+Public Enum AutorouteItemType
+    ''' <summary>
+    ''' Values start at 0, so an unset AutorouteItemType field reads as Airport.
+    ''' </summary>
+    Airport = 0
+    Waypoint = 1
+    UserDefinedWaypoint = 2
+End Enum

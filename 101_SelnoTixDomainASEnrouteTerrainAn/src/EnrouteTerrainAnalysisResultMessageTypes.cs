@@ -1,0 +1,12 @@
+namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
+{
+    /// <summary>
+    /// Keys for the messages stored on a result, separating the result's own messages from those
+    /// passed on from the service.
+    /// </summary>
+    public enum EnrouteTerrainAnalysisResultMessageTypes
+    {
+        EnrouteTerrainAnalysisResultMessage,
+        EnrouteTerrainAnalysisServiceMessage
+    }
+}

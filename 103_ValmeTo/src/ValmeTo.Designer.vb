@@ -1,0 +1,56 @@
+Partial Class ValmeTo
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents LabelLongAck As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents SplitContainer2 As System.Windows.Forms.SplitContainer
+    Friend WithEvents lblMessages As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents AboutAMEXSYFPLVieweToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FPLGridMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents DLAToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CNLToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeviderToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents FindFPLToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PboxMagenta As System.Windows.Forms.PictureBox
+    Friend WithEvents PboxGreen As System.Windows.Forms.PictureBox
+    Friend WithEvents PboxYellow As System.Windows.Forms.PictureBox
+    Friend WithEvents PboxRed As System.Windows.Forms.PictureBox
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents btnRefresh As System.Windows.Forms.Button
+    Friend WithEvents LnkPrev2Next6Hrs As System.Windows.Forms.LinkLabel
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents LnkAnyPeriod As System.Windows.Forms.LinkLabel
+    Friend WithEvents LnkRecent As System.Windows.Forms.LinkLabel
+    Friend WithEvents LnkNext24Hrs As System.Windows.Forms.LinkLabel
+    Friend WithEvents LnkToday As System.Windows.Forms.LinkLabel
+    Friend WithEvents FPLGrid As Janus.Windows.GridEX.GridEX
+    Friend WithEvents MessageGrid As Janus.Windows.GridEX.GridEX
+    Friend WithEvents PboxPurple As System.Windows.Forms.PictureBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents LnkTomorrow As System.Windows.Forms.LinkLabel
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents tabLive As System.Windows.Forms.TabPage
+    Friend WithEvents tabTest As System.Windows.Forms.TabPage
+    Friend WithEvents MsgGridMenuStrip2 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents CopyRouteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnPrintPreview As System.Windows.Forms.Button
+    Friend WithEvents GreenBlinkTimer As System.Windows.Forms.Timer
+    Friend WithEvents Separator1ToolStripMenuItem As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents WhatsThisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CompleteMsgListToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ErrorProvider1 As System.Windows.Forms.ErrorProvider
+    Friend WithEvents lnkFlightsNotFiled As System.Windows.Forms.LinkLabel
+    Friend WithEvents CNLRefileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Separator2ToolStripMenuItem As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PrintPreviewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PboxOrange As System.Windows.Forms.PictureBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents ResendFPLToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NewPPSFlightToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CHGToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,22 @@
+using SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference;
+using System;
+
+namespace SelnoTix.FlightList.RouteOptimization {
+  public class FuelKPIFormatConverter : KPIValueFormatConverter {
+
+    /// <summary>
+    /// No sign here; the figure is original minus new, rounded to two decimals, e.g. 120 and
+    /// 100.456 give 19.54.
+    /// </summary>
+    public override string FormatPrimary(RouteOptimizationKPIType kpiType, double value, RouteOptimizationUnit unit, double originalValue) {
+      return string.Format("{0} saving: {1} {2}", kpiType.Description, Math.Round(originalValue - value, 2), unit.Name);
+    }
+
+    public override string FormatAdditional(RouteOptimizationKPIType kpiType, double value, RouteOptimizationUnit unit, double originalValue) {
+      // The sign comes from GetSign, e.g. original 100, value 92.5 gives "-7.5".
+      return string.Format("{0}: {1}{2} {3}", kpiType.Description, GetSign(originalValue, value), Math.Round(originalValue - value, 2), unit.Name);
+    }
+
+    
+  }
+}

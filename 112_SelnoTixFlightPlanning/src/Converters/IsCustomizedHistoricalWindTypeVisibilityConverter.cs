@@ -1,0 +1,32 @@
+using SelnoTix.Domain.ASFlight.FlightSpecification;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using System;
+using System.Globalization;
+using System.Windows;
+using System.Windows.Data;
+
+namespace SelnoTix.FlightPlanning.Converters
+{
+    /// <summary>
+    /// Values that are not wind types are ignored and leave the target unchanged.
+    /// </summary>
+    public class IsCustomizedHistoricalWindTypeVisibilityConverter : IValueConverter
+    {
+        #region IValueConverter Members                
+        public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            if (!(value is IEWindType))
+                return Binding.DoNothing;
+
+            // Visible only for the customized historical wind type. Every other wind type is
+            // collapsed.
+            return value is CustomizedHistoricalWindType ? Visibility.Visible : Visibility.Collapsed;
+        }
+
+        public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
+        {
+            throw new NotImplementedException();
+        }
+        #endregion
+    }
+}

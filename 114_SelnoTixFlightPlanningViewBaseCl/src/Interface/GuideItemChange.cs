@@ -1,0 +1,11 @@
+namespace SelnoTix.FlightPlanningViewBaseClasses.Interface
+{
+    /// <summary>
+    /// Direction of a requested move between guide steps.
+    /// </summary>
+    public enum GuideItemChange
+    {
+        Next,
+        Previous,
+    }
+}

@@ -1,0 +1,14 @@
+namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
+{
+    /// <summary>
+    /// NotSet comes first, so it is the default value of an uninitialized field.
+    /// </summary>
+    public enum ValidationState
+    {
+        NotSet,
+        AwatingInput,
+        Ok,
+
+        Error
+    }
+}

@@ -1,0 +1,12 @@
+using System.Windows.Controls;
+
+namespace Infrastructure.Ribbon
+{
+    /// <summary>
+    /// No members.
+    /// </summary>
+    public class ASRibbonSlider
+    {
+       
+    }
+}

@@ -1,0 +1,76 @@
+namespace SelnoTix.Setup.MigrationTool
+{
+    using System;
+    using System.IO;
+    using System.Xml.Serialization;
+
+    /// <summary>
+    /// class representing create directory
+    /// </summary>
+    public class FActionCreateDirectory : FAction
+    {
+        /// <summary>
+        /// Creates a directory
+        /// </summary>
+        /// <param name="directoryName">the directoryname</param>
+        public FActionCreateDirectory(string directoryName)
+            : base("", directoryName)
+        {
+        }
+
+        #region IFAction-Members
+
+        /// <summary>
+        /// Stub
+        /// </summary>
+        public FActionCreateDirectory()
+        {
+            //stub
+        }
+
+        /// <summary>
+        /// Gets the backupname
+        /// </summary>
+        /// <param name="guid">the migration guid</param>
+        /// <returns>the backup name</returns>
+        public override string GetBackupName(System.Guid guid)
+        {
+            return "";
+        }
+
+        /// <summary>
+        /// Executes the action code
+        /// </summary>
+        /// <param name="parent">the migrationhandler</param>
+        protected override void ExecuteActionCode(FMigrationHandler parent)
+        {
+            // CreateDirectory also creates missing parent folders and does not fail if the folder
+            // already exists.
+            Directory.CreateDirectory(this.DestinationName);
+        }
+
+        /// <summary>
+        /// Makes a rollback to before the action was completed
+        /// </summary>
+        public override void RollBack()
+        {
+            // Directory.Delete without recursion throws if the folder is no longer empty at
+            // rollback time.
+            Directory.Delete(this.DestinationName);
+        }
+
+        /// <summary>
+        /// Gives information about the action
+        /// </summary>
+        /// <returns></returns>
+        public override string ToString()
+        {
+            // This assumes the path contains a backslash; with none, LastIndexOf returns -1 and
+            // Substring throws. Example: C:\a\b gives name 'b' in 'C:\a'.
+            string[] Path = this.DestinationName.Split(Convert.ToChar(@"\"));
+            return string.Format("Directory '{0}' created in '{1}'", Path[Path.Length - 1], this.DestinationName.Substring(0, this.DestinationName.LastIndexOf('\\')));
+        }
+
+        #endregion
+    }
+}

@@ -1,0 +1,13 @@
+namespace SelnoTix.Business.Logic.Aviation.Route
+{
+    /// <summary>
+    /// How an ATC route string is to be changed.
+    /// </summary>
+    public enum AtcStringUpdateAction
+    {
+        DoNothing,
+        Append,
+        ReplaceLast,
+        ReplaceAll
+    }
+}

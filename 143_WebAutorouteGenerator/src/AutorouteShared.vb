@@ -1,0 +1,3 @@
+Public Class AutorouteShared
+    Public Shared RaiseActionEvents As Boolean = True
+End Class
