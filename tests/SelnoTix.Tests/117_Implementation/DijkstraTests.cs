@@ -1,0 +1,75 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Contracts;
+using GraphAdjacencyList;
+using Implementation;
+using PriorityQueue;
+using Xunit;
+
+namespace SelnoTix.Tests.Dijkstra
+{
+    public class DijkstraTests
+    {
+        // s=0 t=1 x=2 y=3 z=4, a textbook network; 5 is unreachable
+        static (Graph graph, Vertex[] v) Network()
+        {
+            var graph = new Graph();
+            var v = Enumerable.Range(0, 6).Select(i => (Vertex)graph.AddVertex(new Vertex(i))).ToArray();
+            graph.AddEdge(v[0], v[1], 10).AddEdge(v[0], v[3], 5).AddEdge(v[1], v[2], 1).AddEdge(v[1], v[3], 2)
+                 .AddEdge(v[3], v[1], 3).AddEdge(v[3], v[2], 9).AddEdge(v[3], v[4], 2).AddEdge(v[2], v[4], 4)
+                 .AddEdge(v[4], v[2], 6).AddEdge(v[4], v[0], 7).AddEdge(v[5], v[0], 1);
+            return (graph, v);
+        }
+
+        [Fact]
+        public void FindsShortestDistancesFromSource()
+        {
+            var (graph, v) = Network();
+            var dijkstra = new Implementation.Dijkstra(graph).Run(v[0]);
+
+            Assert.Equal(new double[] { 0, 8, 9, 5, 7, int.MaxValue }, v.Select(dijkstra.GetShortestPathTo));
+        }
+
+        [Fact]
+        public void ListsPathFromSourceOrJustTheUnreachableVertex()
+        {
+            var (graph, v) = Network();
+            var dijkstra = new Implementation.Dijkstra(graph).Run(v[0]);
+
+            Assert.Equal(new IVertex[] { v[0], v[3], v[1], v[2] }, dijkstra.GetShortestPathListTo(v[2]));
+            Assert.Equal(new IVertex[] { v[5] }, dijkstra.GetShortestPathListTo(v[5]));
+        }
+
+        [Fact]
+        public void NegativeWeightStopsTheRun()
+        {
+            var graph = new Graph();
+            var a = graph.AddVertex(new Vertex(1));
+            var b = graph.AddVertex(new Vertex(2));
+            graph.AddEdge(a, b, -2);
+
+            Assert.Throws<InvalidOperationException>(() => new Implementation.Dijkstra(graph).Run(a));
+        }
+
+        [Fact]
+        public void QueueReordersElementAfterItsEstimateIsLowered()
+        {
+            var estimates = new Dictionary<IVertex, double>();
+            var elements = Enumerable.Range(0, 5).Select(i => new PriorityElement { Vertex = new Vertex(i) }).ToList();
+            for (int i = 0; i < 5; i++)
+                estimates[elements[i].Vertex] = 10 + i;
+            PriorityElement.SetShortestPathEstimate(estimates);
+            var queue = new PriorityQueue<PriorityElement>();
+            elements.ForEach(queue.Enqueue);
+
+            estimates[elements[4].Vertex] = 1;
+            queue.DecreaseKey(elements[4]);
+
+            var order = new List<int>();
+            while (queue.Count() > 0)
+                order.Add(queue.Dequeue().Vertex.Identifier);
+            Assert.Equal(new[] { 4, 0, 1, 2, 3 }, order);
+        }
+    }
+}
