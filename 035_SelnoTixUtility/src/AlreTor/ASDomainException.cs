@@ -1,6 +1,6 @@
 using System;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 
 	public abstract class ASDomainException : ASException

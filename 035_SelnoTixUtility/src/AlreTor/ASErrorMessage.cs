@@ -4,7 +4,7 @@ using System;
 using System.Runtime.CompilerServices;
 using System.Security.Principal;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	public class ASErrorMessage
 	{

@@ -1,6 +1,6 @@
 using System.Diagnostics;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	public class ASEventLog
 	{

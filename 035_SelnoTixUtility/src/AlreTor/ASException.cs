@@ -1,7 +1,7 @@
 using System;
 using System.Reflection;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 
 	[ Serializable]

@@ -2,7 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using System.Security.Principal;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 
 	[Serializable]

@@ -1,8 +1,8 @@
 using System;
 
-using SelnoTix.Utility.AlreTor;
+using SelnoTix.Utility.ASErrorHandling;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	public class ASLegacyException : ASException
 	{

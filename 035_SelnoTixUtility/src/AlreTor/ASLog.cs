@@ -1,8 +1,8 @@
 using System;
-using SelnoTix.Utility.AlreTor.Log;
+using SelnoTix.Utility.ASErrorHandling.Log;
 using log4net;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 
 	public class ASLog : IASLog

@@ -4,16 +4,16 @@ using System.Diagnostics;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.CompilerServices;
-using SelnoTix.Utility.AlreTor.Log;
-using SelnoTix.Utility.AlreTor.Log.Log_Configuration;
-using SelnoTix.Utility.AlreTor.Log.Log_Creator;
+using SelnoTix.Utility.ASErrorHandling.Log;
+using SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration;
+using SelnoTix.Utility.ASErrorHandling.Log.Log_Creator;
 using log4net;
 using log4net.Appender;
 using log4net.Core;
 using log4net.Layout;
 using log4net.Repository.Hierarchy;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	/// <summary>
 	/// Process-wide singleton; loggers are cached by name for the process lifetime and never

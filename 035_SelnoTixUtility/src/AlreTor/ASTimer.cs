@@ -1,7 +1,7 @@
 using System;
-using SelnoTix.Utility.AlreTor.Log;
+using SelnoTix.Utility.ASErrorHandling.Log;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	public class ASTimer: IASTimer, IDisposable
 	{

@@ -2,7 +2,7 @@ using System;
 using Microsoft.Extensions.Logging;
 using LogLevel = Microsoft.Extensions.Logging.LogLevel;
 
-namespace SelnoTix.Utility.AlreTor
+namespace SelnoTix.Utility.ASErrorHandling
 {
 	/// <summary>
 	/// Every category writes to the single logger named after ASLogManager.

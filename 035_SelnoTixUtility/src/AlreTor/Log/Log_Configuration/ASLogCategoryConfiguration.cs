@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-namespace SelnoTix.Utility.AlreTor.Log.Log_Configuration
+namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
 {
 	public class ASLogCategoryConfiguration
 	{

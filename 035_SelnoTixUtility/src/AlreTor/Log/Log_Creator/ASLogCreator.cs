@@ -2,13 +2,13 @@ using System;
 using System.IO;
 using System.Xml;
 
-using SelnoTix.Utility.AlreTor.Log.Log_Configuration;
+using SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration;
 using log4net;
 using log4net.Config;
 using log4net.Core;
 using log4net.Repository.Hierarchy;
 
-namespace SelnoTix.Utility.AlreTor.Log.Log_Creator
+namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Creator
 {
 
 	public class ASLogCreator
