@@ -53,9 +53,7 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
             else
                 streamName = "Console.Error";
 
-            // elementName is only checked for emptiness; the value is written as a "Target"
-            // attribute on the appender element itself.
-            return CreateSimpleElementValue(element, "Target", "Target", streamName);
+            return CreateSimpleElementValue(element, "target", "value", streamName);
         }
         public override IEnumerable<string> ExtractAppenderNames()
         {

@@ -75,13 +75,9 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
             s_DefaultDebug = new ASLogCategoryConfiguration(debugTarget);
         }
 
-        /// <summary>
-        /// This checks for "Logger", but parseXMLConfiguration only accepts "Logging", so an
-        /// element that passes here is rejected there.
-        /// </summary>
         public static ASLogConfiguration Create(XmlElement element)
         {
-            if (element.Name != "Logger")
+            if (element.Name != "Logging")
                 return (DefaultConfiguration);
 
             return (new ASLogConfiguration(element));

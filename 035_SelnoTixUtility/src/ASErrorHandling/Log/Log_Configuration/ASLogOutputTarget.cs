@@ -54,15 +54,17 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
         }
 
         /// <summary>
-        /// Returns null when element or either name is null or empty. Otherwise it sets an
-        /// attribute on element and creates no child element.
+        /// Returns null when element or either name is null or empty. Otherwise it adds a child
+        /// element elementName with attribute attribName set to value, and returns element.
         /// </summary>
         protected virtual XmlElement CreateSimpleElementValue(XmlElement element, string elementName, string attribName, string value)
         {
             if (element == null || string.IsNullOrEmpty(elementName) || string.IsNullOrEmpty(attribName))
                 return null;
 
-            element.SetAttribute(attribName, value);
+            XmlElement child = element.OwnerDocument.CreateElement(elementName);
+            child.SetAttribute(attribName, value);
+            element.AppendChild(child);
             return element;
         }
     }
