@@ -15,8 +15,8 @@ namespace SelnoTix.Tests.ASDataOperationTool
             };
             using (var p = Process.Start(psi))
             {
-                p.StandardInput.Write(stdin);
-                p.StandardInput.Close();
+                try { p.StandardInput.Write(stdin); p.StandardInput.Close(); }
+                catch (IOException) { } // the program may end before it reads its input
                 var output = p.StandardOutput.ReadToEnd() + p.StandardError.ReadToEnd();
                 Assert.True(p.WaitForExit(30000));
                 return output;
