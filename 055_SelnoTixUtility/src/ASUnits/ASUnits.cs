@@ -13,7 +13,7 @@ using System.Globalization;
 using System.Reflection;
 using System.Resources;
 
-namespace ASUnits
+namespace SelnoTix.Utility.ASUnits
 {
   public static class Extensions
   {
@@ -89,7 +89,7 @@ namespace ASUnits
       return dNauticalMiles;
     }
 
-    public static double InPounds(this ASMass mass)
+    public static double InPounds(this ASMass.ASMass mass)
     {
       if (mass == null)
         return 0.0;
@@ -132,7 +132,7 @@ namespace ASUnits
   }
 }
 
-namespace ASUnits
+namespace SelnoTix.Utility.ASUnits
 {
   [GeneratedCode("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0"), DebuggerNonUserCode]
   internal class TextResources

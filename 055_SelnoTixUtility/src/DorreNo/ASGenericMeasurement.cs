@@ -1,4 +1,4 @@
-namespace SelnoTix.Utility.DorreNo
+namespace SelnoTix.Utility.ASUnits
 {
     using System;
     using NoUnit;

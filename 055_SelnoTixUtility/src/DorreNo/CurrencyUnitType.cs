@@ -1,7 +1,7 @@
-using SelnoTix.Utility.DorreNo.Currency;
-using SelnoTix.Utility.DorreNo.Unit_Systems;
+using SelnoTix.Utility.ASUnits.Currency;
+using SelnoTix.Utility.ASUnits.Unit_Systems;
 
-namespace SelnoTix.Utility.DorreNo
+namespace SelnoTix.Utility.ASUnits
 {
     /// <summary>
     /// Currency units. Dollar is registered as preferred, so it is the default unit.

@@ -1,9 +1,8 @@
-namespace SelnoTix.Utility.DorreNo
+namespace SelnoTix.Utility.ASUnits
 {
     using System;
     using System.Globalization;
     using System.Text.RegularExpressions;
-    using TextResources = global::DorreNo.TextResources;
 
     /// <summary>
     /// Base for measurements whose unit is constrained to UnitType. The value is held in the
@@ -108,7 +107,7 @@ namespace SelnoTix.Utility.DorreNo
 
         // ------- Operators ----------------
 
-        public static Measurement<SelnoTix.Utility.DorreNo.Composite.ICompositeUnit> Multiply<UnitType1, UnitType2>(Measurement<UnitType1> m1,
+        public static Measurement<SelnoTix.Utility.ASUnits.Composite.ICompositeUnit> Multiply<UnitType1, UnitType2>(Measurement<UnitType1> m1,
                                                                                                                        Measurement<UnitType2> m2)
             where UnitType1 : IUnit
             where UnitType2 : IUnit
@@ -121,15 +120,15 @@ namespace SelnoTix.Utility.DorreNo
             // The unit casts throw InvalidCastException if a Unit was set to a type outside
             // UnitType1 or UnitType2.
             var theUnit =
-                new SelnoTix.Utility.DorreNo.Composite.ASCompositeUnit<UnitType1, UnitType2>((UnitType1) m1.Unit, (UnitType2) m2.Unit,
-                                                                                               SelnoTix.Utility.DorreNo.Composite.UnitCompositionType.Multiplication);
+                new SelnoTix.Utility.ASUnits.Composite.ASCompositeUnit<UnitType1, UnitType2>((UnitType1) m1.Unit, (UnitType2) m2.Unit,
+                                                                                               SelnoTix.Utility.ASUnits.Composite.UnitCompositionType.Multiplication);
             theUnit.Reduce();
             var newMeasurement = new Composite.ASCompositeMeasurement<UnitType1, UnitType2>(m1.m_Value*m2.m_Value, theUnit);
             return newMeasurement;
         }
 
 
-        public static Measurement<SelnoTix.Utility.DorreNo.Composite.ICompositeUnit> Divide<UnitType1, UnitType2>(Measurement<UnitType1> m1,
+        public static Measurement<SelnoTix.Utility.ASUnits.Composite.ICompositeUnit> Divide<UnitType1, UnitType2>(Measurement<UnitType1> m1,
                                                                                                                      Measurement<UnitType2> m2)
             where UnitType1 : IUnit
             where UnitType2 : IUnit
@@ -137,8 +136,8 @@ namespace SelnoTix.Utility.DorreNo
             if (m1 == null) throw new ArgumentNullException("m1", "Null measurement specified");
             if (m2 == null) throw new ArgumentNullException("m2", "Null measurement specified");
             var theUnit =
-                new SelnoTix.Utility.DorreNo.Composite.ASCompositeUnit<UnitType1, UnitType2>((UnitType1) m1.Unit, (UnitType2) m2.Unit,
-                                                                                               SelnoTix.Utility.DorreNo.Composite.UnitCompositionType.Division);
+                new SelnoTix.Utility.ASUnits.Composite.ASCompositeUnit<UnitType1, UnitType2>((UnitType1) m1.Unit, (UnitType2) m2.Unit,
+                                                                                               SelnoTix.Utility.ASUnits.Composite.UnitCompositionType.Division);
             theUnit.Reduce();
             // Division by a zero value follows double rules and yields infinity or NaN, not an
             // exception.
@@ -147,29 +146,29 @@ namespace SelnoTix.Utility.DorreNo
         }
 
 
-        public static Measurement<SelnoTix.Utility.DorreNo.Composite.ICompositeUnit> operator *(Measurement<UnitType> m1, Measurement<UnitType> m2)
+        public static Measurement<SelnoTix.Utility.ASUnits.Composite.ICompositeUnit> operator *(Measurement<UnitType> m1, Measurement<UnitType> m2)
         {
             if (m1 == null) throw new ArgumentNullException("m1", "Null measurement specified");
             if (m2 == null) throw new ArgumentNullException("m2", "Null measurement specified");
 
 
             var theUnit =
-                new SelnoTix.Utility.DorreNo.Composite.ASCompositeUnit<UnitType, UnitType>((UnitType) m1.Unit, (UnitType) m2.Unit,
-                                                                                             SelnoTix.Utility.DorreNo.Composite.UnitCompositionType.Multiplication);
+                new SelnoTix.Utility.ASUnits.Composite.ASCompositeUnit<UnitType, UnitType>((UnitType) m1.Unit, (UnitType) m2.Unit,
+                                                                                             SelnoTix.Utility.ASUnits.Composite.UnitCompositionType.Multiplication);
             theUnit.Reduce();
             var newMeasurement = new Composite.ASCompositeMeasurement<UnitType, UnitType>(m1.m_Value*m2.m_Value, theUnit);
             return newMeasurement;
         }
 
 
-        public static Measurement<SelnoTix.Utility.DorreNo.Composite.ICompositeUnit> operator /(Measurement<UnitType> m1, Measurement<UnitType> m2)
+        public static Measurement<SelnoTix.Utility.ASUnits.Composite.ICompositeUnit> operator /(Measurement<UnitType> m1, Measurement<UnitType> m2)
         {
             if (m1 == null) throw new ArgumentNullException("m1", "Null measurement specified");
             if (m2 == null) throw new ArgumentNullException("m2", "Null measurement specified");
 
             var theUnit =
-                new SelnoTix.Utility.DorreNo.Composite.ASCompositeUnit<UnitType, UnitType>((UnitType) m1.Unit, (UnitType) m2.Unit,
-                                                                                             SelnoTix.Utility.DorreNo.Composite.UnitCompositionType.Division);
+                new SelnoTix.Utility.ASUnits.Composite.ASCompositeUnit<UnitType, UnitType>((UnitType) m1.Unit, (UnitType) m2.Unit,
+                                                                                             SelnoTix.Utility.ASUnits.Composite.UnitCompositionType.Division);
             theUnit.Reduce();
             var newMeasurement = new Composite.ASCompositeMeasurement<UnitType, UnitType>(m1.m_Value/m2.m_Value, theUnit);
             return newMeasurement;

@@ -1,6 +1,6 @@
 using System;
 using System.Text.RegularExpressions;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 
 using SelnoTix.Utility.ASUnits.Length;
 

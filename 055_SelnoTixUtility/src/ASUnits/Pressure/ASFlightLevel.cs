@@ -1,5 +1,5 @@
 using System;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 
 using SelnoTix.Utility.ASUnits.Length;
 

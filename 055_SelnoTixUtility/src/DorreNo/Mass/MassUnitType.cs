@@ -1,4 +1,4 @@
-namespace SelnoTix.Utility.DorreNo.Mass
+namespace SelnoTix.Utility.ASUnits.Mass
 {
     using ASMass;
 

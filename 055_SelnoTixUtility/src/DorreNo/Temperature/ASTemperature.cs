@@ -1,6 +1,6 @@
 using System;
 
-namespace SelnoTix.Utility.DorreNo.Temperature
+namespace SelnoTix.Utility.ASUnits.Temperature
 {
     /// <summary>
     /// Temperature with Kelvin as base. Only Kelvin is registered for parsing, and the tolerance is

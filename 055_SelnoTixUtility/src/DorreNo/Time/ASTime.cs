@@ -1,6 +1,6 @@
 using System;
 
-namespace SelnoTix.Utility.DorreNo.Time
+namespace SelnoTix.Utility.ASUnits.Time
 {
     /// <summary>
     /// Time measurement with Second as its base unit and a comparison tolerance of 1e-4 in base

@@ -1,6 +1,6 @@
 using System;
 
-namespace SelnoTix.Utility.DorreNo.Time
+namespace SelnoTix.Utility.ASUnits.Time
 {
     public class Millisecond : ITimeUnit
     {
@@ -50,7 +50,7 @@ namespace SelnoTix.Utility.DorreNo.Time
         /// </summary>
         public IUnitSystem UnitSystem
         {
-            get { return SelnoTix.Utility.DorreNo.Unit_Systems.HybridUnitSystem.Instance; }
+            get { return SelnoTix.Utility.ASUnits.Unit_Systems.HybridUnitSystem.Instance; }
         }
 
         public IUnitType UnitType

@@ -1,6 +1,6 @@
-using SelnoTix.Utility.DorreNo.Unit_Systems;
+using SelnoTix.Utility.ASUnits.Unit_Systems;
 
-namespace SelnoTix.Utility.DorreNo.Time
+namespace SelnoTix.Utility.ASUnits.Time
 {
     public class TimeUnitType : UnitTypeBase
     {

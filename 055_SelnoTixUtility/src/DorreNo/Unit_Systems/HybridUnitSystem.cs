@@ -1,4 +1,4 @@
-namespace SelnoTix.Utility.DorreNo.Unit_Systems
+namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     /// <summary>
     /// Instance is a settable static with no default. It stays null until assigned, and units whose

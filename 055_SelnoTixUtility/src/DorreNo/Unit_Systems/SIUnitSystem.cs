@@ -1,8 +1,8 @@
-using SelnoTix.Utility.DorreNo.Mass;
-using SelnoTix.Utility.DorreNo.Length;
-using SelnoTix.Utility.DorreNo.Time;
+using SelnoTix.Utility.ASUnits.Mass;
+using SelnoTix.Utility.ASUnits.Length;
+using SelnoTix.Utility.ASUnits.Time;
 
-namespace SelnoTix.Utility.DorreNo.Unit_Systems
+namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     /// <summary>
     /// Singleton for the SI system. Its unit types are read from their own singletons when it is
@@ -25,7 +25,7 @@ namespace SelnoTix.Utility.DorreNo.Unit_Systems
             r_Name = "SI";
             r_LengthUnit = LengthSIUnitType.Instance;
             r_MassUnit = MassSIUnitType.Instance;
-            r_TimeUnit = TimeUnitType.Instance;
+            r_TimeUnit = Time.TimeUnitType.Instance;
 
             // Pressure and speed have no SI unit type, so callers get null for them.
             r_PressureUnit = null;

@@ -1,6 +1,6 @@
-using SelnoTix.Utility.DorreNo.Length;
+using SelnoTix.Utility.ASUnits.Length;
 
-namespace SelnoTix.Utility.DorreNo.Unit_Systems
+namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     /// <summary>
     /// Singleton for the US system. Only length is populated, and the other quantity getters return

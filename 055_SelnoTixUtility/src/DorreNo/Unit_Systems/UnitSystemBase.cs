@@ -1,4 +1,4 @@
-namespace SelnoTix.Utility.DorreNo.Unit_Systems
+namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     using System;
 

@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.ASMass
+{
+    public interface IMassUnit : IUnit
+    {
+    }
+}

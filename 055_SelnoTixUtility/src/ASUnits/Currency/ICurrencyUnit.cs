@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.Currency
+{
+    public interface ICurrencyUnit : IUnit
+    {
+    }
+}

@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.Length
+{
+    public interface ILengthUnit : IUnit
+    {
+    }
+}

@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.Pressure
+{
+    public interface IPressureUnit : IUnit
+    {
+    }
+}

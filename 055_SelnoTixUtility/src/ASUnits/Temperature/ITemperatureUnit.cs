@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.Temperature
+{
+    public interface ITemperatureUnit : IUnit
+    {
+    }
+}

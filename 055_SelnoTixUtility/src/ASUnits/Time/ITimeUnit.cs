@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.ASUnits.Time
+{
+    public interface ITimeUnit : IUnit
+    {
+    }
+}
