@@ -280,10 +280,8 @@ namespace SelnoTix.Utility.ASUnits
         {
             if (stringValue == null) throw new ArgumentNullException("stringValue", "Illegal stringValue passed to 'Parse' method");
 
-            // The result of Trim is discarded, so surrounding whitespace stays in trimmedValue and
-            // reaches the regex.
             string trimmedValue = stringValue;
-            trimmedValue.Trim();
+            trimmedValue = trimmedValue.Trim();
 
             Regex measureRegex = createMeasureRegex(bIsRelative, culture);
             double measureVal;
