@@ -423,7 +423,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         /// <param name="angle"></param>
         /// <param name="bModulus"></param>
-        public static double ConvertDegree2Radian(double angle, bool bModulus)
+        public static double ConvertDegree2Radian(double angle, bool bModulus = false)
         {
             if (bModulus)
             {
@@ -442,7 +442,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         /// <param name="angle"></param>
         /// <param name="bModulus"></param>
-        public static double ConvertRadian2Degree(double angle, bool bModulus)
+        public static double ConvertRadian2Degree(double angle, bool bModulus = false)
         {
             if (bModulus)
             {

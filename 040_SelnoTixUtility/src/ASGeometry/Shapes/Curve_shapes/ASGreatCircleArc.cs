@@ -98,7 +98,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes
                     {
                         // The height is cast from double to int, so any fractional part is
                         // dropped.
-                        intersectionPoint = new ASPoint(new ASSphereCoord3D<double>((double)intersection.Lat, (double)intersection.Long, (int)(double)intersection.Z));
+                        intersectionPoint = new ASPoint(new ASSphereCoord3D((double)intersection.Lat, (double)intersection.Long, (int)(double)intersection.Z));
                     }
                     return true;
                 }
@@ -127,7 +127,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes
                     }
                     else
                     {
-                        intersectionPoint = new ASPoint(new ASSphereCoord3D<double>((double)intersection.Lat, (double)intersection.Long, (int)(double)intersection.Z));
+                        intersectionPoint = new ASPoint(new ASSphereCoord3D((double)intersection.Lat, (double)intersection.Long, (int)(double)intersection.Z));
                     }
                     return true;
                 }

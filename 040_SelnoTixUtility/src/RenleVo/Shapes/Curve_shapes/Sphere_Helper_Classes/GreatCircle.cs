@@ -1,7 +1,7 @@
-using SelnoTix.Utility.RenleVo.Primitives.Angles;
+using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 using System;
 using System.Linq;
-namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
+namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
 {
     /// <summary>
     /// Great circle through two points on a sphere, held as the plane normal (a, b, c) through the
@@ -78,7 +78,7 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
             init();
         }
 
-        public GreatCircle(RenleVo.Coordinates.ASSphereCoord2D<double> start, RenleVo.Coordinates.ASSphereCoord2D<double> end)
+        public GreatCircle(ASGeometry.Coordinates.ASSphereCoord2D<double> start, ASGeometry.Coordinates.ASSphereCoord2D<double> end)
         {
             this.arc_point[0] = new Point(start.Latitude, start.Longitude, this.Radius);
             this.arc_point[1] = new Point(end.Latitude, end.Longitude, this.Radius);
@@ -210,11 +210,11 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
         /// Coordinates are rounded to two decimals, e.g. 12.345 becomes 12.35 (or 12.34 under
         /// binary rounding).
         /// </summary>
-        public RenleVo.Coordinates.ASSphereCoord2D<double> IntersectionPoint
+        public ASGeometry.Coordinates.ASSphereCoord2D<double> IntersectionPoint
         {
             get
             {
-                return new RenleVo.Coordinates.ASSphereCoord2D<double>(
+                return new ASGeometry.Coordinates.ASSphereCoord2D<double>(
                     Math.Round( (double) (intersect_point[0].Lat * 100) ) / 100,
                     Math.Round( (double) (intersect_point[0].Lon * 100) ) / 100);
             }

@@ -1,10 +1,10 @@
 using System;
 using System.Linq;
 
-namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
+namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
 {
-    using SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes;
-    using RenleVo.Primitives.Angles;
+    using SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes;
+    using SelnoTix.Utility.ASGeometry.Primitives.Angles;
     /// <summary>
     /// Arc between two endpoints of a great circle, with its longitude and latitude spans and its
     /// length.
@@ -34,7 +34,7 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
             init();
         }
 
-        public GreatCircleArc(RenleVo.Coordinates.ASSphereCoord2D<double> start, RenleVo.Coordinates.ASSphereCoord2D<double> end) 
+        public GreatCircleArc(ASGeometry.Coordinates.ASSphereCoord2D<double> start, ASGeometry.Coordinates.ASSphereCoord2D<double> end) 
         {
             this.arc_point[0] = new Point(start.Latitude, start.Longitude, this.Radius);
             this.arc_point[1] = new Point(end.Latitude, end.Longitude, this.Radius);
@@ -179,18 +179,18 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
             }
         }
 
-        public RenleVo.Coordinates.ASSphereCoord2D StartPos
+        public ASGeometry.Coordinates.ASSphereCoord2D StartPos
         {
             get 
             {
-                return new RenleVo.Coordinates.ASSphereCoord2D(arc_point[0].Lat , arc_point[0].Lon);
+                return new ASGeometry.Coordinates.ASSphereCoord2D(arc_point[0].Lat , arc_point[0].Lon);
             }
         }
-        public RenleVo.Coordinates.ASSphereCoord2D EndPos
+        public ASGeometry.Coordinates.ASSphereCoord2D EndPos
         {
             get
             {
-                return new RenleVo.Coordinates.ASSphereCoord2D(arc_point[1].Lat, arc_point[1].Lon);
+                return new ASGeometry.Coordinates.ASSphereCoord2D(arc_point[1].Lat, arc_point[1].Lon);
             }
         }
         /// <summary>
@@ -250,14 +250,14 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
                 if (Math.Min(this.arc_point[0].Lat, this.arc_point[1].Lat) <= intersect_point[0].Lat &&
                     Math.Max(this.arc_point[0].Lat, this.arc_point[1].Lat) >= intersect_point[0].Lat)
                 {
-                    RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
+                    ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
                     return true;
                 }
                 else
                 if (Math.Min(this.arc_point[0].Lat, this.arc_point[1].Lat) <= intersect_point[1].Lat &&
                     Math.Max(this.arc_point[0].Lat, this.arc_point[1].Lat) >= intersect_point[1].Lat)
                 {
-                    RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
+                    ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
                     return true;
                 }
                 else
@@ -272,14 +272,14 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
                 if (Math.Min(other.arc_point[0].Lat, other.arc_point[1].Lat) <= intersect_point[0].Lat &&
                     Math.Max(other.arc_point[0].Lat, other.arc_point[1].Lat) >= intersect_point[0].Lat)
                 {
-                    RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
+                    ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
                     return true;
                 }
                 else
                 if (Math.Min(other.arc_point[0].Lat, other.arc_point[1].Lat) <= intersect_point[1].Lat &&
                     Math.Max(other.arc_point[0].Lat, other.arc_point[1].Lat) >= intersect_point[1].Lat)
                 {
-                    RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
+                    ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
                     return true;
                 }
             }
@@ -296,13 +296,13 @@ namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
             if (lon_range.Contains(intersect_point[0].Lon) &&
                 other.lon_range.Contains(intersect_point[0].Lon))
             {
-                RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
+                ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[0].Lat, intersect_point[0].Lon);
                 return true;
             }
             if (lon_range.Contains(intersect_point[1].Lon) &&
                 other.lon_range.Contains(intersect_point[1].Lon))
             {
-                RenleVo.Coordinates.ASSphereCoord2D<double> tmp = new RenleVo.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
+                ASGeometry.Coordinates.ASSphereCoord2D<double> tmp = new ASGeometry.Coordinates.ASSphereCoord2D<double>(intersect_point[1].Lat, intersect_point[1].Lon);
                 return true;
             }
             return false;

@@ -1,4 +1,4 @@
-namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
+namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
 {
     /// <summary>
     /// Longitude span where max &gt;= min and max may exceed 180 to cover wrapping, e.g. (170,

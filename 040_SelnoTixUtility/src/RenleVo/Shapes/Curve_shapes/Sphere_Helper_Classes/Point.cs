@@ -1,8 +1,8 @@
 using System;
-using SelnoTix.Utility.RenleVo.Primitives.Angles;
+using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 
 
-namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes {
+namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes {
     public class Point:IEquatable<Point>
         {
             private double lat, lon, x, y, z, m_Radius;

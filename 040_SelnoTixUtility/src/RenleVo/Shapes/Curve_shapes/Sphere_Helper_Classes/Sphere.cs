@@ -1,8 +1,8 @@
 using System;
 
-namespace SelnoTix.Utility.RenleVo.Shapes.Curve_shapes.Sphere_Helper_Classes
+namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
 {
-    using SelnoTix.Utility.RenleVo.Primitives.Angles;
+    using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 
     /// <summary>
     /// Base for the sphere helpers: holds the radius and the shared longitude helpers.
