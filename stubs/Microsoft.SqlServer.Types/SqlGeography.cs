@@ -279,7 +279,7 @@ namespace Microsoft.SqlServer.Types
                 Geometry part = a.Intersection(s);
                 union = union == null ? part : union.Union(part);
             }
-            return result(union);
+            return result(union ?? s_Factory.CreateGeometryCollection());
         }
 
         public SqlGeography STUnion(SqlGeography other)

@@ -65,6 +65,17 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(10.151, arc.CalculateIntermediatePoint(0.5).SpherePos2D.Latitude, 3);
         }
 
+        [Fact] // J4 arc shape
+        public void GreatCircleArcShapeMeasuresAndCrossesOnTheSphere()
+        {
+            var arc = new SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.ASGreatCircleArc(new ASSphereCoord2D(10, -10), new ASSphereCoord2D(10, 10));
+            ASPoint hit = null;
+            Assert.True(arc.Intersects(new ASSegment(Geo(0, 0), Geo(20, 0)), ref hit));
+            Assert.Equal(10.151, hit.SpherePos2D.Latitude, 3);
+            Assert.False(arc.Intersects(new ASSegment(Geo(-20, 0), Geo(0, 0))));
+            Assert.Equal(2189.8, arc.Length / 1000, 1); // 19.693° of arc on the mean earth radius
+        }
+
         [Fact] // J4 planar
         public void PlanarSegmentsCrossAtTheirParametricIntersection()
         {
