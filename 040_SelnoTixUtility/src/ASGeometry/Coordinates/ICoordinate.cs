@@ -61,6 +61,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         double LongitudeSeconds { get; }
 
         string ToIcaoString();
+        string ToDMSString(bool omitSeconds = false);
         string ToGradString(GradientFormat format, string decimalFormat = "", System.IFormatProvider formatProvider = null);
         string LatitudeToFormatedString(ECoordinateFormat format);
         string LongitudeToFormatedString(ECoordinateFormat format);
