@@ -1,6 +1,6 @@
 using System;
 using System.Linq;
-using SelnoTix.Utility;
+using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives;
 using SelnoTix.Utility.ASGeometry.Primitives.Angles;

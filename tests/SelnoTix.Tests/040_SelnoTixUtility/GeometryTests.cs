@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Data.SqlTypes;
 using System.Linq;
 using Microsoft.SqlServer.Types;
-using SelnoTix.Utility;
+using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Utility.ASGeometry.Algorithms;
 using SelnoTix.Utility.ASGeometry.Algorithms.Intersection_Algorithms;
 using SelnoTix.Utility.ASGeometry.Angle;

@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.Utility.ASErrorHandling;
 
-namespace SelnoTix.Utility
+namespace SelnoTix.Utility.ASGeometry
 {
     /// <summary>
     /// Error raised by the geometry library; like every ASException it is logged when created.

@@ -46,11 +46,11 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
         }
 
         /// <summary>
-        /// The shape as a WGS 84 (SRID 4326) geography, read from its WKT text.
+        /// The shape as a WGS 84 (SRID 4326, the default of Parse) geography, read from its WKT text.
         /// </summary>
         public virtual SqlGeography GetGeography
         {
-            get { return SqlGeography.STGeomFromText(new System.Data.SqlTypes.SqlChars(ToWKTString()), GeoUtils.GeoUtils.Srid); }
+            get { return SqlGeography.Parse(ToWKTString()); }
         }
     }
 

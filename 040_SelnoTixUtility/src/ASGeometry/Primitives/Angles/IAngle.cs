@@ -15,9 +15,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
     public interface IAngle
     {
         AngleSystemType AngleType { get; }
-        double Radian { get; set; }
-        double Degree { get; set; }
-        double RadianRev { get; set; }
+        double Radian { get; }
+        double Degree { get; }
+        double RadianRev { get; }
         double GetAngleValue(AngleSystemType type);
     }
 }
