@@ -446,7 +446,7 @@ namespace SelnoTix.Utility.GeoTools
 
                 // Intersection points where the area does not actually change are dropped. Route
                 // points are always kept.
-                if (newPoint.Type != PointType.Intersection || !newPoint.FromArea.Equals(newPoint.ToArea))
+                if (newPoint.Type != PointType.Intersectionpoint || !newPoint.FromArea.Equals(newPoint.ToArea))
                 {
                     if (result.Any())
                     {
@@ -543,7 +543,7 @@ namespace SelnoTix.Utility.GeoTools
                     // A leg's last crossing can coincide with the next route point. In that case
                     // the route point takes over its enters and exits and replaces it, so the
                     // point appears once with type Routepoint.
-                    if (finalList.Last().point.Type == PointType.Intersection
+                    if (finalList.Last().point.Type == PointType.Intersectionpoint
                         && this.Distance(finalList.Last().point, route[index]) < delta)
                     {
                         // this route point is the same as the last intersection point -> hence merge
@@ -606,7 +606,7 @@ namespace SelnoTix.Utility.GeoTools
 
                     if (finalList.Count > 0)
                     {
-                        if (finalList.Last().point.Type == PointType.Intersection
+                        if (finalList.Last().point.Type == PointType.Intersectionpoint
                             && this.Distance(finalList.Last().point, route[index + 1]) < delta)
                         {
                             // this route point is the same as the last intersection point
