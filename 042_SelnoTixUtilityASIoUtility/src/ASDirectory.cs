@@ -101,7 +101,7 @@ namespace SelnoTix.Utility.ASIoUtility
             return new ASDirectory(directory, name, false);
         }
 
-        public static explicit operator ASDirectory(string path)
+        public static implicit operator ASDirectory(string path)
         {
             return new ASDirectory(path);
         }
