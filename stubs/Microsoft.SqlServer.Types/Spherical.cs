@@ -96,13 +96,15 @@ namespace Microsoft.SqlServer.Types
 
         /// <summary>
         /// The shape in a lon/lat plane: each edge densified along its great circle and the
-        /// longitudes of every line or ring made continuous.
+        /// longitudes of every line or ring made continuous. The points added on the edges are
+        /// put into <paramref name="inserted"/> when it is given.
         /// </summary>
-        internal static Geometry ToPlane(Geometry g)
+        internal static Geometry ToPlane(Geometry g, ISet<Coordinate> inserted = null)
         {
             return Transform(g, coords =>
             {
                 var result = new List<Coordinate>();
+                var added = new List<Coordinate>();
                 for (int i = 0; i < coords.Length; ++i)
                 {
                     if (i > 0)
@@ -110,7 +112,10 @@ namespace Microsoft.SqlServer.Types
                         Coordinate a = coords[i - 1], b = coords[i];
                         int steps = (int)Math.Ceiling(Angle(ToVector(a), ToVector(b)) * 180 / Math.PI / MaxStepDegrees);
                         for (int s = 1; s < steps; ++s)
+                        {
                             result.Add(Interpolate(a, b, (double)s / steps));
+                            added.Add(result[result.Count - 1]);
+                        }
                     }
                     result.Add(coords[i].Copy());
                 }
@@ -118,8 +123,21 @@ namespace Microsoft.SqlServer.Types
                     result[i].X = Unwrap(result[i].X, result[i - 1].X);
                 if (result.Count > 1 && coords[0].Equals2D(coords[coords.Length - 1]))
                     result[result.Count - 1] = result[0].Copy();
+                if (inserted != null)
+                    inserted.UnionWith(added);
                 return result.ToArray();
             });
+        }
+
+        /// <summary>The lines without the inner points that <see cref="ToPlane"/> added, as the engine keeps only real vertices.</summary>
+        internal static Geometry DropInserted(Geometry g, ISet<Coordinate> inserted)
+        {
+            if (g is GeometryCollection c && !(g is MultiPolygon))
+                return g.Factory.BuildGeometry(Enumerable.Range(0, c.NumGeometries).Select(i => DropInserted(c.GetGeometryN(i), inserted)).ToList());
+            if (!(g is LineString) || g is LinearRing)
+                return g;
+            Coordinate[] coords = g.Coordinates;
+            return g.Factory.CreateLineString(coords.Where((p, i) => i == 0 || i == coords.Length - 1 || !inserted.Contains(p)).ToArray());
         }
 
         /// <summary>The shape moved east by dx degrees.</summary>

@@ -272,14 +272,15 @@ namespace Microsoft.SqlServer.Types
                     return point(crossings[0]);
                 return new SqlGeography(s_Factory.CreateMultiPointFromCoords(crossings.ToArray()), STSrid.Value);
             }
-            Geometry a = Spherical.ToPlane(m_Geometry), b = Spherical.ToPlane(other.m_Geometry);
+            var inserted = new HashSet<Coordinate>();
+            Geometry a = Spherical.ToPlane(m_Geometry, inserted), b = Spherical.ToPlane(other.m_Geometry, inserted);
             Geometry union = null;
             foreach (Geometry s in shifts(a, b))
             {
                 Geometry part = a.Intersection(s);
                 union = union == null ? part : union.Union(part);
             }
-            return result(union ?? s_Factory.CreateGeometryCollection());
+            return lineResult(union ?? s_Factory.CreateGeometryCollection(), inserted);
         }
 
         public SqlGeography STUnion(SqlGeography other)
@@ -296,10 +297,11 @@ namespace Microsoft.SqlServer.Types
         {
             if (IsNull || other == null || other.IsNull)
                 return Null;
-            Geometry a = Spherical.ToPlane(m_Geometry), b = Spherical.ToPlane(other.m_Geometry);
+            var inserted = new HashSet<Coordinate>();
+            Geometry a = Spherical.ToPlane(m_Geometry, inserted), b = Spherical.ToPlane(other.m_Geometry, inserted);
             foreach (Geometry s in shifts(a, b))
                 a = a.Difference(s);
-            return result(a);
+            return lineResult(a, inserted);
         }
 
         /// <summary>The area within the given distance in metres.</summary>
@@ -344,6 +346,9 @@ namespace Microsoft.SqlServer.Types
         private SqlGeography point(Coordinate c) => new SqlGeography(s_Factory.CreatePoint(c.Copy()), STSrid.IsNull ? 4326 : STSrid.Value);
 
         private SqlGeography result(Geometry planeGeometry) => new SqlGeography(Spherical.FromPlane(planeGeometry), STSrid.Value);
+
+        private SqlGeography lineResult(Geometry planeGeometry, ISet<Coordinate> inserted) =>
+            result(Spherical.DropInserted(planeGeometry, inserted));
 
         private Coordinate pointCoordinate() => !IsNull && m_Geometry is NetTopologySuite.Geometries.Point p && !p.IsEmpty ? p.Coordinate : null;
 
