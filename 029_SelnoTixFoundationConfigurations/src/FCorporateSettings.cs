@@ -2,8 +2,8 @@ using System;
 using System.IO;
 using System.Xml;
 using System.Xml.Serialization;
-using SelnoTix.Utility.CyriTo;
-using SelnoTix.Utility.CyriTo.FileLockHelper;
+using SelnoTix.Utility.ASIoUtility;
+using SelnoTix.Utility.ASIoUtility.FileLockHelper;
 
 namespace SelnoTix.Foundation.ConfigurationsFoundation
 {

@@ -1,4 +1,3 @@
-using SelnoTix.Foundation.ErrorHandling ;
 
 namespace SelnoTix.Foundation.ConfigurationsFoundation
 {

@@ -2,7 +2,6 @@ using System;
 using System.Text;
 using System.Xml.Serialization ;
 
-using SelnoTix.Foundation.ErrorHandling ;
 
 namespace SelnoTix.Foundation.ConfigurationsFoundation
 {

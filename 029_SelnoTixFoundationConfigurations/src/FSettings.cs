@@ -1,6 +1,5 @@
 using SelnoTix.Foundation.ConfigurationsFoundation.Exceptions;
 using SelnoTix.Utility.ASIoUtility;
-using SelnoTix.Utility.ASIoUtility.Watcher;
 using Microsoft.Win32;
 using System;
 
