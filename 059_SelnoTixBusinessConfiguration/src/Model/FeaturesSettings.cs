@@ -1,4 +1,4 @@
-using SelnoTix.Utilities.EnumUtilities;
+using EnumUtilities;
 using System.Linq;
 
 namespace SelnoTix.Business.Configuration.Model

@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
-using SelnoTix.Providers;
+using SelnoTix.Business.Configuration.Providers;
 
 namespace SelnoTix.Business.Configuration.Providers.CorporateDataProvider
 {

@@ -3,7 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using SelnoTix.Business.Configuration.Model;
-using SelnoTix.Providers;
+using SelnoTix.Business.Configuration.Providers;
 using SelnoTix.Utility.TextFieldParser;
 
 namespace SelnoTix.Business.Configuration.Providers.PPSStamDataProvider
