@@ -1,4 +1,4 @@
-namespace ASInterfaces
+namespace SelnoTix.Domain.ASInterfaces
 {
     /// <summary>
     /// Waypoint exposing its position untyped; callers must know the concrete type to use it.

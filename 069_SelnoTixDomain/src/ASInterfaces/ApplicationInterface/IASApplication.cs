@@ -1,5 +1,5 @@
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 
 namespace SelnoTix.Domain.ASInterfaces.ApplicationInterface

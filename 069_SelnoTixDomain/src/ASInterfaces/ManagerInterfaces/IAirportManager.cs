@@ -1,7 +1,7 @@
 using SelnoTix.NavigationDatabase.Interfaces;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     public interface IAirportManager
     {

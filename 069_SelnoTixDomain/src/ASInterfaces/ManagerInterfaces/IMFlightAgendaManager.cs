@@ -2,7 +2,7 @@ using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
 using ASInterfaces.ManagerInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     public interface IMFlightAgendaManager : IUserSpecificManager
     {

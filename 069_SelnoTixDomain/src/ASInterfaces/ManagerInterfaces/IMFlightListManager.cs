@@ -3,7 +3,7 @@ using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.WH_Interfaces;
 using ASInterfaces.ManagerInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     public interface IMFlightListManager : IUserSpecificManager
     {

@@ -1,6 +1,6 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.LogicInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using System.Collections.Generic;
 
 namespace ASInterfaces.ManagerInterfaces

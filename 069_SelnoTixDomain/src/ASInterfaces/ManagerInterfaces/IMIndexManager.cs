@@ -2,7 +2,7 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
 using ASInterfaces.ManagerInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     public interface IMIndexManager : IUserSpecificManager, IManager
     {

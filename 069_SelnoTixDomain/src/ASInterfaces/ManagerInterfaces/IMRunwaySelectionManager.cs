@@ -3,7 +3,7 @@ using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
 using ASInterfaces.ManagerInterfaces;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     /// <summary>
     /// Runway choice per flight specification.

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.WeatherEntities.Calculators;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     public interface IMUpperAirWeatherManager : IGenericManager
     {

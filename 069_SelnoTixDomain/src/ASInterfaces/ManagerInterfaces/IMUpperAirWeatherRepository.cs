@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     /// <summary>
     /// Props class encapsulating access to upper air weather database

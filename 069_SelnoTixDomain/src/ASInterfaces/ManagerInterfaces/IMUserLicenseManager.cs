@@ -1,9 +1,8 @@
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     /// <summary>
     /// Licensing contract that decides which users of an account hold a license and which license

@@ -2,7 +2,7 @@ using System;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using ASInterfaces.ManagerInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {
     /// <summary>
     /// Builds managers on demand for a repository that has no manager registered yet for an entity

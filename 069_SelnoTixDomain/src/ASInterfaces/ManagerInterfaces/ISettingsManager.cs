@@ -2,7 +2,7 @@ using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 
-namespace SelnoTix.Domain.ASInterfaces.ManagerInterfaces
+namespace ASInterfaces.ManagerInterfaces
 {   
     /// <summary>
     /// Splits settings into one domain-wide set and one set per user.

@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASIoUtility;

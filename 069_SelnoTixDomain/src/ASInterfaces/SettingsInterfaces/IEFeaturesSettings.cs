@@ -1,4 +1,4 @@
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using System.ComponentModel;
 
 namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces

@@ -1,5 +1,5 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASUnits.Currency;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASIoUtility;

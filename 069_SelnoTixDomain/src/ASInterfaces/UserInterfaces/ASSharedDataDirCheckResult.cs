@@ -1,7 +1,7 @@
 using SelnoTix.Utility.ASIoUtility.Translations;
 using Resources;
 
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Outcome of a check on the shared data directory; ErrorMessage is only meaningful when the

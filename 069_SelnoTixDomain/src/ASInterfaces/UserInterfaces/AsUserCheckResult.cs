@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASIoUtility.Translations;
 
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Outcome of a user check; OfflineCheckPerformed tells callers the result came without a live

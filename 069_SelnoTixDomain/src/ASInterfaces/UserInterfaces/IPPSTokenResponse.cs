@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Carries the access token returned by a token request; nothing else is exposed.

@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Outcome of checking the shared data folder, with a message when it fails.

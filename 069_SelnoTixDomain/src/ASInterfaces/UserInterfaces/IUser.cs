@@ -1,5 +1,4 @@
 using SelnoTix.Utility.ASIoUtility;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using System;
 using System.Security;
 

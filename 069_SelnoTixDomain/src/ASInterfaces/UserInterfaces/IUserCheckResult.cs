@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Outcome of a user check; also records whether it ran offline.

@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 
-namespace SelnoTix.Domain.ASInterfaces.UserInterfaces
+namespace ASInterfaces.UserInterfaces
 {
     /// <summary>
     /// Read-only view of a licence: owner, modules, price module and limits.

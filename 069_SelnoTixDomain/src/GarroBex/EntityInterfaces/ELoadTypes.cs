@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Kinds of load an aircraft load value can stand for; numbering starts at 1, so the default

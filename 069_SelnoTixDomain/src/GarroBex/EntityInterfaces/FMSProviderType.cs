@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// FMS provider codes; members have implicit values from 0 in declaration order, so reordering

@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// The coded value of a FlightPhase.

@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Fuel policy decision for controlling the fuel uplift on a flight

@@ -3,7 +3,7 @@ using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using SelnoTix.Utility.ASAviationCodes.ICAO;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Collection of AFTN addresses that raises CollectionChanged when its content changes.

@@ -1,7 +1,7 @@
 using System;
-using SelnoTix.Domain.GarroBex.Enums;
+using SelnoTix.Domain.ASInterfaces.Enums;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Describes an ATC Item18 entry

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
-using SelnoTix.Domain.GarroBex.NavLookup;
+using SelnoTix.Domain.ASInterfaces.NavLookup;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// An airway given as an ordered chain of route points.

@@ -1,6 +1,6 @@
 using System;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface defining a border data set.

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using SelnoTix.NavigationDatabase.Interfaces;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Maps a commercial flight number to an ATC callsign; null FromTime or ToTime leaves that side

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using SelnoTix.NavigationDatabase.Interfaces;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Interface describing Remarks for AIP Supplements

@@ -1,7 +1,7 @@
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface describing additional airport information

@@ -1,4 +1,4 @@
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Frequency and text pairs like the airport frequency information, keyed here by the airport

@@ -3,7 +3,7 @@ using SelnoTix.Utility.ASUnits.ASMass;
 using System;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Describes an aircraft

@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Describes the ATC info for an aircraft

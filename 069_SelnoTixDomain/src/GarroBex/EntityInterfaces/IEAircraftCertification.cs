@@ -1,7 +1,7 @@
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Time;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface defining the certification necessary for an aircraft

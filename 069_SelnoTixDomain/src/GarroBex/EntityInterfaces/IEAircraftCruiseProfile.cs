@@ -3,7 +3,7 @@ using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Pressure;
 using System;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
     /// Defines a cruise profile, which are all performance parameters for a single cruise flight level. 

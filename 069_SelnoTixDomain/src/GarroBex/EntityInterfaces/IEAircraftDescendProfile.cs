@@ -1,7 +1,7 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Pressure;
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Interface describing an aircraft descend profile

@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// One load figure; Type states which quantity Value measures.

@@ -2,9 +2,9 @@ using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.Time;
-using SelnoTix.Domain.GarroBex.EntityInterfaces.Aircraft;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Interface describing an aircraft type

@@ -1,7 +1,7 @@
 using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 using SelnoTix.Utility.ASUnits.Pressure;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Container for metcodition information extracted from a TAF or METAR

@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASUnits.Pressure;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Weather texts for one airport; WXText is read-only, the METAR, TAF and LTA texts are

@@ -1,6 +1,6 @@
 using SelnoTix.NavigationDatabase.Interfaces;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Defines an Airway

@@ -2,7 +2,7 @@ using SelnoTix.Utility.ASAviationCodes.ICAO;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.Pressure;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Airway node with identity, FIR, position and allowed level band, usable on a map.

@@ -3,7 +3,7 @@ using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 using SelnoTix.Utility.ASUnits.Length;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface describing an analysis enabled runway

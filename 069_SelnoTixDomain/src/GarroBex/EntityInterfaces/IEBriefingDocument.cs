@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface describing a briefing document

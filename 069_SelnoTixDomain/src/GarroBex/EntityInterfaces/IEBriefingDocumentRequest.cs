@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// The request being expressed to the domain wishing to print briefing docs.

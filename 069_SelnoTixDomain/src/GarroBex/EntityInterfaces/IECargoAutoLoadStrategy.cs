@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Interface for a strategy pattern object for controlling the load of cargo and luggage weights

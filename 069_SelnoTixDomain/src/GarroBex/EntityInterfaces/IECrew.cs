@@ -1,6 +1,6 @@
 using SelnoTix.Domain.Crew.Entity;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// A crew member paired with the role it fills.

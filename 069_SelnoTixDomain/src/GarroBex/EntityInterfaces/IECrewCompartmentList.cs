@@ -2,7 +2,7 @@ using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Utility.ASUnits.ASMass;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Interface describing a list of crew compartments

@@ -1,7 +1,7 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 using System.Collections.Generic;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Crew roles a compartment takes and its weight; a set, so a role appears once.

@@ -1,6 +1,6 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
 	/// <summary>
 	/// Role with a crew type and standard weight; equality is redeclared for set use.

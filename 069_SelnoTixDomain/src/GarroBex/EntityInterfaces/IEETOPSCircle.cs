@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.Utility.ASUnits.Length;
 
-namespace SelnoTix.Domain.GarroBex.EntityInterfaces
+namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {
     /// <summary>
     /// Circles calculated/drawn due to the user request of using ETOPS along this leg.

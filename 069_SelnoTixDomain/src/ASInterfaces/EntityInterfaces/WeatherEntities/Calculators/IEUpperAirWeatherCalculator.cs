@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 
 namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces.WeatherEntities.Calculators
 {
