@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.NavigationDatabase.Implementation;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.ASMass;
 using System;

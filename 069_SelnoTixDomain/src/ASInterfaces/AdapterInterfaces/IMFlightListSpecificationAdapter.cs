@@ -1,6 +1,5 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using System.Collections.Generic;
-using System.Data.Entity.Infrastructure;
 
 namespace SelnoTix.Domain.ASInterfaces.AdapterInterfaces
 {

@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.WeatherData;
 using SelnoTix.NavigationDatabase.Interfaces;
 
 namespace SelnoTix.Domain.ASInterfaces.AdapterInterfaces

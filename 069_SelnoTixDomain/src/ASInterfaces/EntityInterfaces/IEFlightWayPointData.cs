@@ -1,4 +1,3 @@
-using SelnoTix.Utility.PelroVo;
 
 namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 {

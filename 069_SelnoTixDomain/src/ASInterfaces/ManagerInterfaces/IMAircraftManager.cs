@@ -1,10 +1,7 @@
-using SelnoTix.Domain.ASEntity.Aircrafts;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
-using CalmeNia.ASData.DataRepository.Interfaces;
-using CalmeNia.ASData.DataSet.Aircraft;
 
 namespace ASInterfaces.ManagerInterfaces
 {

@@ -1,6 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.WH_Interfaces;
 using ASInterfaces.ManagerInterfaces;
 
 namespace ASInterfaces.ManagerInterfaces

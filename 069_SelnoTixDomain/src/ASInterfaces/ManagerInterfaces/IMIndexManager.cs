@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.UserInitializationStages;
 using ASInterfaces.ManagerInterfaces;
 
 namespace ASInterfaces.ManagerInterfaces

@@ -1,5 +1,3 @@
-using SelnoTix.Utility.ASIoUtility.Translations;
-using Resources;
 
 namespace ASInterfaces.UserInterfaces
 {

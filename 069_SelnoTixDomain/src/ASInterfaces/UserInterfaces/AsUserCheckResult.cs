@@ -1,4 +1,3 @@
-using SelnoTix.Utility.ASIoUtility.Translations;
 
 namespace ASInterfaces.UserInterfaces
 {

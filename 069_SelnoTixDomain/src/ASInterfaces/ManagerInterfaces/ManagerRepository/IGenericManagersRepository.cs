@@ -1,3 +1,4 @@
+using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;

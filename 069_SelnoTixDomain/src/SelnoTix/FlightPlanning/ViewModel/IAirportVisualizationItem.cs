@@ -1,7 +1,7 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.AviationCodes;
-using SelnoTix.Utility.Geometry;
+using SelnoTix.Utility.ASAviationCodes;
+using SelnoTix.Utility.ASGeometry;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

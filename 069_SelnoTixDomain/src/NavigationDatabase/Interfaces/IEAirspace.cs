@@ -1,0 +1,10 @@
+namespace SelnoTix.NavigationDatabase.Interfaces
+{
+    /// <summary>
+    /// Airspace (FIR) of the navigation database, named by its ICAO identifier.
+    /// </summary>
+    public interface IEAirspace
+    {
+        string AirspaceIdentifier { get; }
+    }
+}
