@@ -52,7 +52,7 @@ namespace SelnoTix.Tests.ServiceScheduler
                 try
                 {
                     Assert.True(WaitFor(() => File.Exists(runs) && File.ReadAllLines(runs).Length >= 3), "helper was not started again after it exited");
-                    Run("kill", "-TERM " + File.ReadAllText(lockFile).Trim());
+                    Run("sh", "-c \"kill -TERM " + File.ReadAllText(lockFile).Trim() + "\"");
                     Assert.True(service.WaitForExit(20000), "service did not stop");
                 }
                 finally
