@@ -163,6 +163,14 @@ namespace SelnoTix.Domain.ManagerRepository
             return m_UserLicenseManager;
         }
 
+        /// <summary>
+        /// With no particular user in scope, managers are resolved from this generic repository.
+        /// </summary>
+        public IManagersRepository GetDefaultUserManagerRepository()
+        {
+            return this;
+        }
+
         #endregion
 
         #region Member methods

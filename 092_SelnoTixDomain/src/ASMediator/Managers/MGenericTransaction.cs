@@ -67,15 +67,15 @@ namespace SelnoTix.Domain.ASMediator.Managers
                 {
                     switch (operation.Operation)
                     {
-                        case TransactionOperation.INSERT:
+                        case TransactionOperation.Insert:
                             Insert(operation.Identifier, operation.Data);
                             break;
 
-                        case TransactionOperation.UPDATE:
+                        case TransactionOperation.Update:
                             Update(operation.Identifier, operation.Data);
                             break;
 
-                        case TransactionOperation.DELETE:
+                        case TransactionOperation.Delete:
                             Delete(operation.Identifier, operation.Data);
                             break;
 
