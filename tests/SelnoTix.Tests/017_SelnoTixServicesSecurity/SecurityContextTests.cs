@@ -1,36 +1,23 @@
 using System;
 using System.IO;
-using System.Reflection;
 using System.Runtime.Serialization;
+using System.ServiceModel;
+using System.ServiceModel.Description;
 using SelnoTix.Services.Security;
 using Xunit;
 
 namespace SelnoTix.Tests.ServicesSecurity
 {
-    // The test project has no System.ServiceModel reference, so WCF is reached through reflection/dynamic;
-    // the channel is a real client channel of a WCF contract that ships with the framework.
     public class SecurityContextTests
     {
-        static readonly Assembly Wcf = Assembly.Load("System.ServiceModel, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089");
+        static IClientChannel Channel() =>
+            (IClientChannel)new ChannelFactory<IMetadataExchange>(new BasicHttpBinding(), "http://localhost:9/mex").CreateChannel();
 
-        static object Channel()
+        static SelnoTixCredentials ExternalHeader(Func<IClientChannel, string, string, string, SelnoTixSecurityContext> factory)
         {
-            dynamic factory = Activator.CreateInstance(
-                Wcf.GetType("System.ServiceModel.ChannelFactory`1").MakeGenericType(Wcf.GetType("System.ServiceModel.Description.IMetadataExchange")),
-                Activator.CreateInstance(Wcf.GetType("System.ServiceModel.BasicHttpBinding")), "http://localhost:9/mex");
-            return factory.CreateChannel();
-        }
-
-        static IDisposable Open(string factory, params object[] args) =>
-            (IDisposable)typeof(SelnoTixSecurityContext).GetMethod(factory).Invoke(null, args);
-
-        static dynamic Current => Wcf.GetType("System.ServiceModel.OperationContext").GetProperty("Current").GetValue(null);
-
-        static SelnoTixCredentials ExternalHeader(string factory)
-        {
-            using (Open(factory, Channel(), "crew1", "secret", "PPS-A"))
+            using (factory(Channel(), "crew1", "secret", "PPS-A"))
             {
-                var headers = Current.OutgoingMessageHeaders;
+                var headers = OperationContext.Current.OutgoingMessageHeaders;
                 int i = headers.FindHeader("SelnoTixCredentials", NS.SECURITY);
                 Assert.True(headers[i].MustUnderstand);
                 return headers.GetHeader<SelnoTixCredentials>(i);
@@ -40,7 +27,7 @@ namespace SelnoTix.Tests.ServicesSecurity
         [Fact]
         public void UserCallCarriesUserCredentialsHeader()
         {
-            var c = ExternalHeader("User");
+            var c = ExternalHeader(SelnoTixSecurityContext.User);
             Assert.Equal(CredentialType.User, c.Type);
             Assert.Equal("crew1", c.Username);
             Assert.Equal("secret", c.Password);
@@ -50,15 +37,15 @@ namespace SelnoTix.Tests.ServicesSecurity
         [Fact]
         public void PartnerCallCarriesPartnerType()
         {
-            Assert.Equal(CredentialType.Partner, ExternalHeader("Partner").Type);
+            Assert.Equal(CredentialType.Partner, ExternalHeader(SelnoTixSecurityContext.Partner).Type);
         }
 
         [Fact]
         public void InternalCallCarriesApplicationKeyAndRelayInfo()
         {
-            using (Open("Internal", Channel(), "app-key", "PPS-A", "crew1", null))
+            using (SelnoTixSecurityContext.Internal(Channel(), "app-key", "PPS-A", "crew1", null))
             {
-                var headers = Current.OutgoingMessageHeaders;
+                var headers = OperationContext.Current.OutgoingMessageHeaders;
                 int i = headers.FindHeader("SelnoTixApplicationCredentials", NS.SECURITY);
                 SelnoTixApplicationCredentials c = headers.GetHeader<SelnoTixApplicationCredentials>(i);
                 Assert.Equal("app-key", c.ApplicationKey);
@@ -70,22 +57,21 @@ namespace SelnoTix.Tests.ServicesSecurity
         [Fact]
         public void InternalCallWithoutKeyIsRefusedBeforeAnyScope()
         {
-            var e = Assert.Throws<TargetInvocationException>(() => Open("Internal", Channel(), "", null, null, null));
-            Assert.IsType<ArgumentException>(e.InnerException);
-            Assert.Null(Current);
+            Assert.Throws<ArgumentException>(() => SelnoTixSecurityContext.Internal(Channel(), "", null, null, null));
+            Assert.Null(OperationContext.Current);
         }
 
         [Fact]
         public void DisposeRestoresThePreviousContext()
         {
-            Assert.Null(Current);
-            var outer = Open("User", Channel(), "a", "b", null);
-            var outerContext = Current;
-            using (Open("Partner", Channel(), "c", "d", null))
-                Assert.NotSame(outerContext, Current);
-            Assert.Same(outerContext, Current);
+            Assert.Null(OperationContext.Current);
+            var outer = SelnoTixSecurityContext.User(Channel(), "a", "b", null);
+            var outerContext = OperationContext.Current;
+            using (SelnoTixSecurityContext.Partner(Channel(), "c", "d", null))
+                Assert.NotSame(outerContext, OperationContext.Current);
+            Assert.Same(outerContext, OperationContext.Current);
             outer.Dispose();
-            Assert.Null(Current);
+            Assert.Null(OperationContext.Current);
         }
 
         [Fact]

@@ -4,8 +4,9 @@ using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
-using System.Reflection;
 using System.Runtime.Serialization;
+using System.ServiceModel;
+using System.ServiceModel.Description;
 using SelnoTix.Domain.InstallLogItems.Entity;
 using SelnoTix.Domain.InstallLogItems.Mediator;
 using SelnoTix.Interfaces;
@@ -16,15 +17,12 @@ namespace SelnoTix.Tests.InstallLog
     public class InstallLogTests
     {
         // The install-logger host is not in the repo: this test opens one on this machine that
-        // implements the part's own service contract. The test project does not reference
-        // System.ServiceModel, so WCF types are reached late-bound.
+        // implements the part's own service contract.
         public class RecordingLoggerService : IASInstallLoggerService
         {
             public static readonly List<IEInstallLogItem> Received = new List<IEInstallLogItem>();
             public void LogInstall(IEInstallLogItem logItem) { lock (Received) Received.Add(logItem); }
         }
-
-        static readonly Assembly ServiceModel = Assembly.Load("System.ServiceModel, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089");
 
         static EInstallLogItem Item(string version) => new EInstallLogItem
         {
@@ -49,9 +47,8 @@ namespace SelnoTix.Tests.InstallLog
         public void ClientManagerDeliversTheCallToTheLoggerService()
         {
             var address = $"http://127.0.0.1:{FreePort()}/InstallLogger";
-            dynamic host = Activator.CreateInstance(ServiceModel.GetType("System.ServiceModel.ServiceHost"), typeof(RecordingLoggerService), new Uri[0]);
-            dynamic binding = Activator.CreateInstance(ServiceModel.GetType("System.ServiceModel.BasicHttpBinding"));
-            host.AddServiceEndpoint(typeof(IASInstallLoggerService), binding, address);
+            var host = new ServiceHost(typeof(RecordingLoggerService));
+            host.AddServiceEndpoint(typeof(IASInstallLoggerService), new BasicHttpBinding(), address);
             host.Open();
             try
             {
@@ -71,12 +68,10 @@ namespace SelnoTix.Tests.InstallLog
         [Fact]
         public void ContractCarriesTheRecordAsItsKnownType()
         {
-            var getContract = ServiceModel.GetType("System.ServiceModel.Description.ContractDescription").GetMethod("GetContract", new[] { typeof(Type) });
-            dynamic contract = getContract.Invoke(null, new object[] { typeof(IASInstallLoggerServiceChannel) });
-            dynamic operation = contract.Operations[0];
-            Assert.Equal("LogInstall", (string)operation.Name);
+            var operation = ContractDescription.GetContract(typeof(IASInstallLoggerServiceChannel)).Operations[0];
+            Assert.Equal("LogInstall", operation.Name);
 
-            var serializer = new DataContractSerializer(typeof(IEInstallLogItem), (IEnumerable<Type>)operation.KnownTypes);
+            var serializer = new DataContractSerializer(typeof(IEInstallLogItem), operation.KnownTypes);
             var stream = new MemoryStream();
             serializer.WriteObject(stream, Item("8.1"));
             stream.Position = 0;
@@ -90,8 +85,7 @@ namespace SelnoTix.Tests.InstallLog
         public void ClientReportsAnUnreachableService()
         {
             var client = new MInstallLogAdapterClient($"http://127.0.0.1:{FreePort()}/InstallLogger");
-            var e = Assert.ThrowsAny<Exception>(() => client.LogInstall(null));
-            Assert.Equal("System.ServiceModel.EndpointNotFoundException", e.GetType().FullName);
+            Assert.Throws<EndpointNotFoundException>(() => client.LogInstall(null));
         }
 
         [Fact]
