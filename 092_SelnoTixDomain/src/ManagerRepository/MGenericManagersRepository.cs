@@ -2,7 +2,6 @@ using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Domain.ASMediator;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using System;

@@ -1,5 +1,4 @@
 using ASInterfaces.ManagerInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using System;
 using System.Collections.Generic;

@@ -1,6 +1,5 @@
 using System;
 using SelnoTix.Domain.ASMediator;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;

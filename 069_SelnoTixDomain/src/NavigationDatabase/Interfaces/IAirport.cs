@@ -16,6 +16,9 @@ namespace SelnoTix.NavigationDatabase.Interfaces
         ISphericalCoordinate Position { get; }
         double MagneticVariation { get; }
         bool IFR { get; }
+        double AirportElevation { get; }
+        /// <summary>Longest runway in hundreds of feet, as stored.</summary>
+        double LongestRunwayLength { get; }
         List<IRunway> Runways { get; }
     }
 }
