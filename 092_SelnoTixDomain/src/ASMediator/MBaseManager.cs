@@ -20,6 +20,12 @@ namespace SelnoTix.Domain.ASMediator
             = new Dictionary<ILocation, IMGenericRepository<IdentifierType, DataType>>();
         private readonly object m_Lock = new object();
 
+        /// <summary>
+        /// The entity type this manager manages.
+        /// </summary>
+        public virtual Type EntityType
+            => typeof(DataType);
+
         protected virtual MGenericCompositeRepository<IdentifierType, DataType> GetCompositeRepoType()
             => throw new NotSupportedException(GetType().Name + " has no composite repository.");
 

@@ -19,7 +19,11 @@ namespace SelnoTix.Domain.ASMediator
     {
         private readonly List<IMGenericRepository<IdentifierType, DataType>> m_Repositories = new List<IMGenericRepository<IdentifierType, DataType>>();
 
-        protected abstract bool HasPrimaryKeyPrecedence(DataType dataObj);
+        /// <summary>
+        /// No item takes precedence unless a subclass says so; the first repository's item wins.
+        /// </summary>
+        protected virtual bool HasPrimaryKeyPrecedence(DataType dataObj)
+            => false;
 
         public void AddRepository(IMGenericRepository<IdentifierType, DataType> repository)
             => m_Repositories.Add(repository);
