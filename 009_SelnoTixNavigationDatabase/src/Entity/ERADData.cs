@@ -1,6 +1,6 @@
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.ASErrorhandling;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives.Angles;
 using SelnoTix.Utility.ASUnits.Length;

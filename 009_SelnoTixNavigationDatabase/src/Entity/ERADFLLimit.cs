@@ -1,6 +1,6 @@
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.ASErrorhandling;
+using SelnoTix.Utility.ASErrorHandling;
 using System;
 
 namespace SelnoTix.NavigationDatabase.Entity

@@ -1,5 +1,5 @@
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.ASErrorhandling;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using Microsoft.SqlServer.Types;
 using System.Data.SqlTypes;

@@ -1,7 +1,6 @@
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives.Angles;
-using SelnoTix.Utility.ASGeometry.Primitives.Tools;
 using SelnoTix.Utility.ASUnits.Length;
 using System;
 
@@ -226,11 +225,11 @@ namespace SelnoTix.NavigationDatabase.Entity
             Id = idCounter++;
             m_Point = point;
             Airport = airport;
-            Bearing = new ASAngle(bearing, AngleSystemType.Magnetic);
+            Bearing = new ASAngle(bearing, AngleSystemType.Degree);
             // True bearing is magnetic bearing plus variation. For example, 270 with a variation
             // of 2 gives 272. The variation is read through the point, so point must be non-null
             // here.
-            TrueBearing = new ASAngle(bearing + MagneticVariation, AngleSystemType.Magnetic);
+            TrueBearing = new ASAngle(bearing + MagneticVariation, AngleSystemType.Degree);
             // The length argument is taken as feet.
             Length = ASLength.Create<Feet>(length);
             // Registration happens last, so the airport receives a fully set-up runway. A null

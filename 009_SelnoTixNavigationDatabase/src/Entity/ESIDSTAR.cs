@@ -24,6 +24,11 @@ namespace SelnoTix.NavigationDatabase.Entity
             MultiArrival, MultiDeparture, SimpleDeparture, SimpleArrival, Approach
         }
 
+        public enum RNAVType
+        {
+            Unknown = 0
+        }
+
         #endregion
         #region fields
 

@@ -2,9 +2,6 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using UnitCoordinates.UnitCoordinates;
-using UnitUnits.UnitAngles;
-using UnitUnits.UnitDistances;
 
 namespace SelnoTix.NavigationDatabase.Entity;
 

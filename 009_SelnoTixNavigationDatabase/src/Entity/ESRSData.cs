@@ -1,9 +1,6 @@
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
-using UnitCoordinates.UnitCoordinates;
-using UnitUnits.UnitAngles;
-using UnitUnits.UnitDistances;
 
 namespace SelnoTix.NavigationDatabase.Entity;
 

@@ -1,7 +1,4 @@
 using SelnoTix.NavigationDatabase.Interfaces;
-using UnitCoordinates.UnitCoordinates;
-using UnitUnits.UnitAngles;
-using UnitUnits.UnitDistances;
 
 namespace SelnoTix.NavigationDatabase.Entity;
 

@@ -2,7 +2,7 @@ using System.ComponentModel;
 using System.Runtime.CompilerServices;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using NavigationDatabase.Annotations;
+using SelnoTix.NavigationDatabase.Annotations;
 
 namespace SelnoTix.NavigationDatabase.Entity
 {

@@ -1,5 +1,4 @@
 using SelnoTix.NavigationDatabase.Interfaces;
-using UnitCoordinates.UnitCoordinates;
 
 namespace SelnoTix.NavigationDatabase.Entity;
 

@@ -3,7 +3,7 @@ using System.Diagnostics.CodeAnalysis;
 using System.Linq;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using NavigationDatabase.Annotations;
+using SelnoTix.NavigationDatabase.Annotations;
 using System.Runtime.CompilerServices;
 
 namespace SelnoTix.NavigationDatabase.Entity

@@ -4,7 +4,6 @@ using System.Data.SqlClient;
 using System.Linq;
 using System.Data.SqlTypes;
 using Microsoft.SqlServer.Types;
-using SelnoTix.NavigationDatabase.Utilities;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.Utility.ASErrorHandling;
@@ -554,12 +553,21 @@ namespace SelnoTix.NavigationDatabase.Foundation
 
             // check to see hat the last Airway segment To Point ID that is NOT 0 in airway 1
             // connects to the first Airway segment Form Point ID in airway 2
-            var precededBy = a1.Segments.Last().To.Id == a2.Segments.First().From.Id,
+            bool precededBy = a1.Segments.Last().To.Id == a2.Segments.First().From.Id,
                 // and check if airway 1 segment From Point ID that is NOT 0 in airway 1 connects
                 // to the last Airway segment To Point ID in airway 2
                 succeededBy = a1.Segments.First().From.Id == a2.Segments.Last().To.Id;
 
             return precededBy || succeededBy;
+        }
+
+        /// <summary>
+        /// An airway that no other airway of its identifier connects to is complete as it stands:
+        /// it is kept beside the airways that the merge joins.
+        /// </summary>
+        private static bool IsAirwayMergedWithAnother(EAirway airway, Dictionary<EAirway, List<EAirway>> connectedAirways)
+        {
+            return !connectedAirways.ContainsKey(airway);
         }
 
         #region Insert or Update

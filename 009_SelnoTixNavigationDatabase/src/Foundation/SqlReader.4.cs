@@ -777,6 +777,72 @@ namespace SelnoTix.NavigationDatabase.Foundation
 				throw;
 			}
 		}
+
+		/// <summary>
+		/// Reads the route items (table SRS_RouteItems, joined to Point) of the given SRS records
+		/// in route order and links each to its record, like the RAD route items. The record ids
+		/// go in as parameters; the repository hands them over in chunks of at most 1000.
+		/// </summary>
+		public void LoadSRSRouteItems(IEnumerable<ESRSData> srsDataCollection)
+		{
+			var srsById = srsDataCollection.ToDictionary(s => s.Id, s => s);
+			if (!srsById.Any())
+			{
+				return;
+			}
+			using (SqlConnection connection = new SqlConnection(ConnectionString))
+			{
+				connection.Open();
+				using (SqlCommand command = new SqlCommand())
+				{
+					command.Connection = connection;
+					var idParameters = new List<string>();
+					foreach (var id in srsById.Keys)
+					{
+						var name = "@SRSId" + idParameters.Count;
+						idParameters.Add(name);
+						command.Parameters.AddWithValue(name, id);
+					}
+					command.CommandText = "SELECT SRS_RI.Id, SRS_RI.SRSId, SRS_RI.Number, SRS_RI.PointId, ";
+					command.CommandText += " Point.Latitude, Point.Longitude, Point.FIR, Point.UIR, Point.Identifier, Point.ICAO, Point.MagneticVariation, Point.Frequency, Point.Name ";
+					command.CommandText += " FROM SRS_RouteItems SRS_RI ";
+					command.CommandText += " INNER JOIN Point ON SRS_RI.PointId = Point.Id ";
+					command.CommandText += " WHERE SRS_RI.SRSId IN (" + string.Join(", ", idParameters) + ") ";
+					command.CommandText += " ORDER BY SRS_RI.SRSId, SRS_RI.Number ";
+					using (var reader = command.ExecuteReader())
+					{
+						int colId = reader.GetOrdinal("Id");
+						int colSRSId = reader.GetOrdinal("SRSId");
+						int colNumber = reader.GetOrdinal("Number");
+						int colPointId = reader.GetOrdinal("PointId");
+						int colLatitude = reader.GetOrdinal("Latitude");
+						int colLongitude = reader.GetOrdinal("Longitude");
+						int colFIR = reader.GetOrdinal("FIR");
+						int colUIR = reader.GetOrdinal("UIR");
+						int colIdentifier = reader.GetOrdinal("Identifier");
+						int colICAO = reader.GetOrdinal("ICAO");
+						int colMagneticVariation = reader.GetOrdinal("MagneticVariation");
+						int colFrequency = reader.GetOrdinal("Frequency");
+						int colName = reader.GetOrdinal("Name");
+						while (reader.Read())
+						{
+							var point = new EPoint(reader.GetInt32(colPointId), reader.GetDouble(colLatitude), reader.GetDouble(colLongitude),
+								String.Intern(reader.GetString(colFIR)), String.Intern(reader.GetString(colUIR)), String.Intern(reader.GetString(colIdentifier)),
+								String.Intern(reader.GetString(colICAO)), String.Intern(reader.GetString(colMagneticVariation)),
+								String.Intern(reader.GetString(colFrequency)), String.Intern(reader.GetString(colName)));
+							var item = new ESRSRouteItem
+							{
+								Id = reader.GetInt32(colId),
+								SRSId = reader.GetInt32(colSRSId),
+								Number = reader.IsDBNull(colNumber) ? 0 : reader.GetInt32(colNumber),
+								Point = point
+							};
+							item.SetSRSData(srsById[item.SRSId]);
+						}
+					}
+				}
+			}
+		}
 	}
 
 }

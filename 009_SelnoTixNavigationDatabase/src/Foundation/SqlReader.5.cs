@@ -46,6 +46,26 @@ namespace SelnoTix.NavigationDatabase.Foundation
          }
       }
 
+      /// <summary>
+      /// The version of the tool that produced this database (SystemParameters'
+      /// ProductionToolVersion); empty when the database does not record it.
+      /// </summary>
+      public string GetProductionToolVersion()
+      {
+         if (!DoesTableExist("SystemParameters") || !DoesTableContainColumn("SystemParameters", "ProductionToolVersion"))
+         {
+            return string.Empty;
+         }
+         using (var sqlConnection = new SqlConnection(ConnectionString))
+         {
+            sqlConnection.Open();
+            using (var sqlCommand = new SqlCommand("SELECT TOP 1 ProductionToolVersion FROM SystemParameters ORDER BY ValidFrom DESC ", sqlConnection))
+            {
+               return sqlCommand.ExecuteScalar() as string ?? string.Empty;
+            }
+         }
+      }
+
       public DateTime ValidToDate
       {
          get

@@ -42,6 +42,7 @@ namespace SelnoTix.NavigationDatabase.Foundation
         /// getter query again.
         /// </summary>
         private int m_PositionFactor = -1;
+        private static readonly ASLog m_Log = ASLogManager.Instance.GetLogger(typeof(SqlReader));
 
         #endregion
 

@@ -1,7 +1,7 @@
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Length;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.NavigationDatabase.Route
 {

@@ -6,7 +6,7 @@ using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.NavigationDatabase.Route
 {

@@ -1,11 +1,11 @@
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using System;
 using System.Collections.Generic;
-using NavigationDatabase;
+using SelnoTix.NavigationDatabase;
 
-using ASErrorhandling;
-using ASGeometry;
-using ASUnits;
+using SelnoTix.Utility.ASErrorHandling;
+using SelnoTix.Utility.ASGeometry;
+using SelnoTix.Utility.ASUnits;
 
 using Microsoft.SqlServer.Types;
 using SelnoTix.NavigationDatabase.Entity;

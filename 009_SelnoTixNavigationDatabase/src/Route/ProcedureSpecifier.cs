@@ -7,7 +7,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 
 namespace SelnoTix.NavigationDatabase.Route
 {
-    using global::NavigationDatabase.Route;
+    using global::SelnoTix.NavigationDatabase.Route;
     /// <summary>
     /// Matches a filed ATC route against the loaded SID, STAR, approach and missed-approach
     /// collections for one airport and runway. The SID and STAR collections must be supplied
@@ -38,7 +38,7 @@ namespace SelnoTix.NavigationDatabase.Route
 
         #region Public Interface
 
-        public IEnumerable<ISidStarWrapper> AvailableStars(Route route, string destinationRunwayIdentifier, Dictionary<string, List<string>> noUseStars, bool shouldIncludeByATCOnlyProcedures)
+        public IEnumerable<ISidStarWrapper> AvailableStars(Route route, string destinationRunwayIdentifier, Dictionary<string, List<string>> noUseStars, bool shouldIncludeByATCOnlyProcedures = false)
         {
             var tempAvailableStars = new List<ISidStarWrapper>();
             if (route == null)
@@ -68,7 +68,7 @@ namespace SelnoTix.NavigationDatabase.Route
             else // does not contain star
             {
                 // Without a STAR, the last route point is taken as where a STAR must begin.
-                tempAvailableStars = PossibleStars(DestinationAirport, destinationRunwayIdentifier, parts.Last()).Where(s => {
+                tempAvailableStars = PossibleStars(DestinationAirport, destinationRunwayIdentifier, parts.Last(), false).Where(s => {
                     return noUseStars != null &&
                     !DoesNoUseStarListContainStarIdentifier(s.Identifier, noUseStars, destinationRunwayIdentifier);
                 }).ToList();
@@ -213,7 +213,7 @@ namespace SelnoTix.NavigationDatabase.Route
         /// </summary>
         /// <param name="route"></param>
 		/// <param name="noUseSids">A dictionary containing departing runways as keys and as values a list of sid identifiers.</param>
-        public IEnumerable<ISidStarWrapper> AvailableSids(Route route, string departureRunwayIdentifier, Dictionary<string, List<string>> noUseSids, bool shouldIncludeByATCOnlyProcedures)
+        public IEnumerable<ISidStarWrapper> AvailableSids(Route route, string departureRunwayIdentifier, Dictionary<string, List<string>> noUseSids, bool shouldIncludeByATCOnlyProcedures = false)
         {
             var availableSids = new List<ISidStarWrapper>();
             if (route == null)
@@ -446,7 +446,7 @@ namespace SelnoTix.NavigationDatabase.Route
             {
                 var first = result[i];
                 var second = result[i + 1];
-                if (first.IsEqualTo(second))
+                if (first.Equals(second))
                 {
                     // The earlier index of each equal pair is recorded, so the last copy in a run
                     // is the one kept. For a run A A A, indexes 0 and 1 go and index 2 stays.

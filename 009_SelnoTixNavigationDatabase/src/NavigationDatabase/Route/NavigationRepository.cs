@@ -5,7 +5,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
 
-namespace NavigationDatabase.Route
+namespace SelnoTix.NavigationDatabase.Route
 {
     public class NavigationRepository
     {

@@ -1,0 +1,18 @@
+using System.Collections.Generic;
+
+namespace SelnoTix.NavigationDatabase.Interfaces
+{
+    /// <summary>
+    /// An airport of the navigation database, with its runways.
+    /// </summary>
+    public interface IAirport : IPoint
+    {
+        string IATA { get; }
+        bool IFR { get; }
+        bool AirportOfEntry { get; }
+        int LongestRunwayLength { get; }
+        int AirportElevation { get; }
+        AirportTypeEnum AirportType { get; }
+        List<IRunway> Runways { get; }
+    }
+}

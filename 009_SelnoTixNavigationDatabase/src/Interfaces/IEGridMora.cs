@@ -1,0 +1,16 @@
+using Microsoft.SqlServer.Types;
+
+namespace SelnoTix.NavigationDatabase.Interfaces
+{
+    /// <summary>
+    /// A one-degree grid cell with its minimum off-route altitude.
+    /// </summary>
+    public interface IEGridMora
+    {
+        int Latitude { get; set; }
+        int Longitude { get; set; }
+        string Height { get; set; }
+        int Index { get; }
+        SqlGeography GetSpatialShape();
+    }
+}
