@@ -79,6 +79,19 @@ namespace SelnoTix.NavigationDatabase.Entity
             Runways.Add(runway);
         }
 
+        public string GetIdentifier()
+        {
+            return Identifier;
+        }
+
+        /// <summary>
+        /// Airports are the same when their identifiers (ICAO codes) are.
+        /// </summary>
+        public bool Equals(IAirport other)
+        {
+            return other != null && Identifier == other.Identifier;
+        }
+
         public void SetPosition(ISphericalCoordinate position)
         {
             m_Point.SetPosition(position);

@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 
 namespace SelnoTix.NavigationDatabase.Interfaces
@@ -5,7 +6,7 @@ namespace SelnoTix.NavigationDatabase.Interfaces
     /// <summary>
     /// An airport of the navigation database, with its runways.
     /// </summary>
-    public interface IAirport : IPoint
+    public interface IAirport : IPoint, Identifiable<string>, IEquatable<IAirport>
     {
         string IATA { get; }
         bool IFR { get; }
