@@ -6,14 +6,13 @@ namespace SelnoTix.NavigationDatabase.Entity
     /// <summary>
     /// An airspace (FIR/UIR or restricted area) with its level band in flight levels, its AFTN
     /// address and its shape; the smaller and buffered shapes are the outline shrunk and grown.
+    /// Callers look it up by its four-letter identifier (Id) or by the two-letter prefix shared
+    /// by a country's FIRs (FIRId). The table's numeric id keys the reader's dictionaries.
     /// </summary>
     public class EAirspace : IEAirspace
     {
-        private static int idCounter;
-
         public EAirspace(string identifier, string name, string upperLimit, string lowerLimit, string address, SqlGeography shape)
         {
-            Id = --idCounter;
             AirspaceIdentifier = identifier;
             Name = name;
             // The limits are flight levels as text; text that does not parse reads as 0.
@@ -27,7 +26,6 @@ namespace SelnoTix.NavigationDatabase.Entity
 
         public EAirspace(int id, string identifier, string name, int upperLimit, int lowerLimit, string address, SqlGeography shape, SqlGeography smallerShape, SqlGeography bufferedShape)
         {
-            Id = id;
             AirspaceIdentifier = identifier;
             Name = name;
             UpperLimit = upperLimit;
@@ -38,7 +36,8 @@ namespace SelnoTix.NavigationDatabase.Entity
             BufferedShape = bufferedShape;
         }
 
-        public int Id { get; private set; }
+        public string Id => AirspaceIdentifier;
+        public string FIRId => AirspaceIdentifier != null && AirspaceIdentifier.Length > 2 ? AirspaceIdentifier.Substring(0, 2) : AirspaceIdentifier;
         public string AirspaceIdentifier { get; set; }
         public string Name { get; set; }
         public int UpperLimit { get; set; }

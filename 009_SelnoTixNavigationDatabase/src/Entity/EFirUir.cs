@@ -26,15 +26,9 @@ namespace SelnoTix.NavigationDatabase.Entity
                 type == FirUirType.UIR ? uirLowerLimitFl : 0,
                 address, shape, smallerShape, bufferedShape)
         {
-            FirUpperLimitFl = firUpperLimitFl;
-            UirLowerLimitFl = uirLowerLimitFl;
-            UirUpperLimitFl = uirUpperLimitFl;
             Type = type;
         }
 
-        public int FirUpperLimitFl { get; private set; }
-        public int UirLowerLimitFl { get; private set; }
-        public int UirUpperLimitFl { get; private set; }
         public FirUirType Type { get; private set; }
     }
 }

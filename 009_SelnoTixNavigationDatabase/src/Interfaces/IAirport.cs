@@ -10,10 +10,8 @@ namespace SelnoTix.NavigationDatabase.Interfaces
     {
         string IATA { get; }
         bool IFR { get; }
-        bool AirportOfEntry { get; }
         int LongestRunwayLength { get; }
         int AirportElevation { get; }
-        AirportTypeEnum AirportType { get; }
         List<IRunway> Runways { get; }
     }
 }

@@ -7,10 +7,9 @@ namespace SelnoTix.NavigationDatabase.Interfaces
     /// </summary>
     public interface IEGridMora
     {
-        int Latitude { get; set; }
-        int Longitude { get; set; }
-        string Height { get; set; }
-        int Index { get; }
+        int Latitude { get; }
+        int Longitude { get; }
+        string Height { get; }
         SqlGeography GetSpatialShape();
     }
 }

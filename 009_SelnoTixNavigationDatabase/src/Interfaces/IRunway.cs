@@ -9,9 +9,7 @@ namespace SelnoTix.NavigationDatabase.Interfaces
     public interface IRunway : IPoint
     {
         IAirport Airport { get; set; }
-        ASAngle Bearing { get; set; }
-        ASAngle TrueBearing { get; set; }
-        ASAngle MagneticBearing { get; }
+        ASAngle Bearing { get; }
         ASLength Length { get; set; }
     }
 }
