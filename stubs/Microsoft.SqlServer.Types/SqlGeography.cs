@@ -49,7 +49,7 @@ namespace Microsoft.SqlServer.Types
             return s.IsNull ? Null : STGeomFromText(new SqlChars(s), 4326);
         }
 
-        public static SqlGeography STGeomFromText(SqlChars geographyTaggedText, int srid)
+        internal static SqlGeography STGeomFromText(SqlChars geographyTaggedText, int srid)
         {
             if (geographyTaggedText == null || geographyTaggedText.IsNull)
                 return Null;
@@ -279,7 +279,7 @@ namespace Microsoft.SqlServer.Types
                 Geometry part = a.Intersection(s);
                 union = union == null ? part : union.Union(part);
             }
-            return result(union);
+            return result(union ?? s_Factory.CreateGeometryCollection());
         }
 
         public SqlGeography STUnion(SqlGeography other)
