@@ -20,6 +20,5 @@ namespace SelnoTix.NavigationDatabase.Interfaces
         double MagneticVariation { get; }
         string MagneticVariationString { get; }
         void SetPosition(ISphericalCoordinate position);
-        IPoint ClonePoint();
     }
 }
