@@ -1,0 +1,10 @@
+namespace SelnoTix.Foundation.ASWebServices.Interfaces
+{
+    public interface IWebServiceSpecification : GarneRixWebService.Interfaces.IWebServiceSpecification
+    {
+    }
+
+    public interface IWebServiceProxySpecification : GarneRixWebService.Interfaces.IWebServiceProxySpecification
+    {
+    }
+}

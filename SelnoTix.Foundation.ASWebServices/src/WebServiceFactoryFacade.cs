@@ -1,0 +1,102 @@
+using System;
+using System.Configuration;
+using SelnoTix.Foundation.ASWebServices.Interfaces;
+using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
+using Unity;
+using Unity.Injection;
+
+namespace SelnoTix.Foundation.ASWebServices
+{
+    /// <summary>
+    /// The suite's way to its back-end services: RegisterXxxService registers the factory of a
+    /// service for an endpoint (the given URL, else the app setting XxxServiceEndpointAddress), and
+    /// GetXxxService returns a ready client of the registered service. Get throws if Register has
+    /// not run.
+    /// </summary>
+    public static class WebServiceFactoryFacade
+    {
+        // The binding reads TimeOut as milliseconds.
+        private const double DefaultTimeOutInMilliseconds = 60000;
+
+        private static void Register<TFactoryInterface, TFactory>(string url, string appSettingKey, string serviceName)
+            where TFactory : TFactoryInterface
+        {
+            var urlToUse = url;
+            if (string.IsNullOrEmpty(urlToUse))
+            {
+                urlToUse = ConfigurationManager.AppSettings[appSettingKey];
+                if (string.IsNullOrEmpty(urlToUse))
+                    throw new Exception(string.Format("The URL for the {0} Service is missing", serviceName));
+            }
+
+            var serviceSpecification = new WebServiceSpecification.WebServiceSpecification { Url = urlToUse, TimeOut = DefaultTimeOutInMilliseconds };
+
+            WebServiceFactoryContainer.WebServiceFactories.RegisterType<TFactoryInterface, TFactory>(new InjectionConstructor(serviceSpecification));
+        }
+
+        private static TFactoryInterface Factory<TFactoryInterface>()
+        {
+            return WebServiceFactoryContainer.WebServiceFactories.Resolve<TFactoryInterface>();
+        }
+
+        public static bool RegisterRunwayAnalysisGarneRixService(string iUrl = null)
+        {
+            return GarneRixWebService.WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService(iUrl);
+        }
+
+        public static GarneRixWebService.Interfaces.IRunwayAnalysisGarneRixService GetRunwayAnalysisGarneRixService(string userName, string passWord)
+        {
+            return GarneRixWebService.WebServiceFactoryFacade.GetRunwayAnalysisGarneRixService(userName, passWord);
+        }
+
+        public static void RegisterControlPanelService(string url = null)
+        {
+            Register<IControlPanelServiceFactory, ControlPanelServiceFactory>(url, "ControlPanelServiceEndpointAddress", "ControlPanel");
+        }
+
+        public static IControlPanelService GetControlPanelService()
+        {
+            return Factory<IControlPanelServiceFactory>().GetControlPanelService();
+        }
+
+        public static void RegisterCrewBriefingUserService(string url = null)
+        {
+            Register<ICrewBriefingUserServiceFactory, CrewBriefingUserServiceFactory>(url, "CrewBriefingUserServiceEndpointAddress", "CrewBriefingUser");
+        }
+
+        public static ICrewBriefingUserService GetCrewBriefingUserService()
+        {
+            return Factory<ICrewBriefingUserServiceFactory>().GetCrewBriefingUserService();
+        }
+
+        public static void RegisterCustomerCodeService(string url = null)
+        {
+            Register<ICustomerCodeServiceFactory, CustomerCodeServiceFactory>(url, "CustomerCodeServiceEndpointAddress", "CustomerCode");
+        }
+
+        public static ICustomerCodeService GetCustomerCodeService()
+        {
+            return Factory<ICustomerCodeServiceFactory>().GetCustomerCodeService();
+        }
+
+        public static void RegisterTokenService(string url = null)
+        {
+            Register<ITokenServiceFactory, TokenServiceFactory>(url, "TokenServiceEndpointAddress", "Token");
+        }
+
+        public static ITokenService GetTokenService()
+        {
+            return Factory<ITokenServiceFactory>().GetTokenService();
+        }
+
+        public static void RegisterErrorFeedbackService(string url = null)
+        {
+            Register<IErrorFeedbackServiceFactory, ErrorFeedbackServiceFactory>(url, "ErrorFeedbackServiceEndpointAddress", "ErrorFeedback");
+        }
+
+        public static IErrorFeedbackService GetErrorFeedbackService()
+        {
+            return Factory<IErrorFeedbackServiceFactory>().GetErrorFeedbackService();
+        }
+    }
+}
