@@ -1,6 +1,7 @@
 using System;
 using System.Configuration;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
+using SelnoTix.Foundation.ASWebServices.Interfaces.WebConfigurations;
 using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using Unity;
 using Unity.Injection;
@@ -97,6 +98,16 @@ namespace SelnoTix.Foundation.ASWebServices
         public static IErrorFeedbackService GetErrorFeedbackService()
         {
             return Factory<IErrorFeedbackServiceFactory>().GetErrorFeedbackService();
+        }
+
+        public static void RegisterWebConfigurationsService(string url = null)
+        {
+            Register<IWebConfigurationsServiceFactory, WebConfigurationsServiceFactory>(url, "WebConfigurationsEndpointAddress", "Web configurations");
+        }
+
+        public static IWebConfigurationsService GetWebConfigurationsService()
+        {
+            return Factory<IWebConfigurationsServiceFactory>().GetWebConfigurationsService();
         }
     }
 }

@@ -1,0 +1,54 @@
+// Stand-in for the suite's back-end web services, which can't be had here: the control panel,
+// crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
+// GarneRix runway-analysis services (SOAP over BasicHttpBinding, the contracts of
+// SelnoTix.Foundation.ASWebServices and GarneRixWebService), and the web configurations API
+// (plain HTTP). It answers from the request and from the data files in data/; what callers send
+// is kept in data/records/. The licence server always refuses, the sign-in service gives any
+// named user a token.
+//
+// Start: mono ASWebServicesStandIn.exe [port] [data folder]   (defaults: 8740, data/ beside the exe)
+using System;
+using System.IO;
+using System.ServiceModel;
+using System.Threading;
+using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
+using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
+using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
+using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
+using SelnoTix.Foundation.ASWebServices.ErrorFeedbackServiceReference;
+using SelnoTix.Foundation.ASWebServices.TelemetryServiceReference;
+using SelnoTix.Foundation.ASWebServices.TokenServiceReference;
+
+namespace ASWebServicesStandIn
+{
+    public static class Program
+    {
+        public static void Main(string[] args)
+        {
+            int port = args.Length > 0 ? int.Parse(args[0]) : 8740;
+            string dataFolder = args.Length > 1 ? args[1] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data");
+            var data = new DataFiles(dataFolder);
+            string baseAddress = "http://127.0.0.1:" + port + "/";
+
+            Host<IControlPanel>(new ControlPanelStandIn(data), baseAddress + "ControlPanelService");
+            Host<ICrewBriefingUser>(new CrewBriefingUserStandIn(data), baseAddress + "CrewBriefingUserService");
+            Host<ICustomerCode>(new CustomerCodeStandIn(), baseAddress + "CustomerCodeService");
+            Host<IToken>(new TokenStandIn(), baseAddress + "TokenService");
+            Host<IErrorFeedback>(new ErrorFeedbackStandIn(data), baseAddress + "ErrorFeedbackService");
+            Host<ITelemetry>(new TelemetryStandIn(data), baseAddress + "TelemetryService");
+            Host<IRWAService>(new RunwayAnalysisStandIn(data), baseAddress + "RunwayAnalysisGarneRixService");
+            new WebConfigurationsStandIn(data, "http://*:" + port + "/WebConfigurations/").Start();
+
+            Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
+            Thread.Sleep(Timeout.Infinite);
+        }
+
+        private static void Host<TContract>(object singleton, string address)
+        {
+            var binding = new BasicHttpBinding { MaxReceivedMessageSize = int.MaxValue };
+            var host = new ServiceHost(singleton);
+            host.AddServiceEndpoint(typeof(TContract), binding, address);
+            host.Open();
+        }
+    }
+}
