@@ -1,4 +1,3 @@
-using GarneRixWebService.Interfaces;
 using Unity;
 
 namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
@@ -13,11 +12,6 @@ namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
         {
             get { return GarneRixWebService.WebServiceFactory.WebServiceFactoryContainer.WebServiceFactories; }
             set { GarneRixWebService.WebServiceFactory.WebServiceFactoryContainer.WebServiceFactories = value; }
-        }
-
-        public static IWebServiceFactory<TChannel> GetFactory<TChannel>() where TChannel : class
-        {
-            return GarneRixWebService.WebServiceFactory.WebServiceFactoryContainer.GetFactory<TChannel>();
         }
     }
 }
