@@ -1,8 +1,8 @@
 using System;
 using System.ServiceModel.Description;
-using SelnoTix.Interfaces.Errorhandling;
 using SelnoTix.Utility.ASErrorHandling;
 using Topshelf;
+using Topshelf.ServiceConfigurators;
 
 namespace SelnoTix.Foundation.ASServices
 {
