@@ -32,6 +32,12 @@ namespace SelnoTix.Tests.ASWebServices
 
         public static string Url(string service)
         {
+            Start();
+            return "http://127.0.0.1:" + Port + "/" + service;
+        }
+
+        public static void Start()
+        {
             lock (s_Lock)
             {
                 if (!Listening())
@@ -44,7 +50,6 @@ namespace SelnoTix.Tests.ASWebServices
                         Thread.Sleep(100);
                 }
             }
-            return "http://127.0.0.1:" + Port + "/" + service;
         }
 
         /// <summary>

@@ -116,6 +116,38 @@ namespace SelnoTix.Tests.ASWebServices
             Assert.ThrowsAny<Exception>(() => WebServiceFactoryFacade.GetCrewBriefingUserService());
         }
 
+        [Fact]
+        public void ProgramSettingsFromTheStandInsFragmentReachEveryService()
+        {
+            StandIn.Start();
+            string config = Path.Combine(Path.GetTempPath(), "aswebservices-" + Guid.NewGuid().ToString("N") + ".config");
+            File.WriteAllText(config, "<configuration><appSettings file=\"" + Path.Combine(StandIn.RepoRoot, "stubs", "ASWebServicesStandIn", "appSettings.config") + "\" /></configuration>");
+            var program = AppDomain.CreateDomain("Program", null, new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config });
+            try
+            {
+                program.DoCallBack(RegisterFromSettings);
+                Assert.StartsWith("Connected", (string)program.GetData("reply"));
+            }
+            finally
+            {
+                AppDomain.Unload(program);
+                File.Delete(config);
+            }
+        }
+
+        private static void RegisterFromSettings()
+        {
+            WebServiceFactoryFacade.RegisterCrewBriefingUserService();
+            WebServiceFactoryFacade.RegisterCustomerCodeService();
+            WebServiceFactoryFacade.RegisterTokenService();
+            WebServiceFactoryFacade.RegisterErrorFeedbackService();
+            WebServiceFactoryFacade.RegisterWebConfigurationsService();
+            WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService();
+            WebServiceFactoryFacade.RegisterControlPanelService();
+            using (var service = WebServiceFactoryFacade.GetControlPanelService())
+                AppDomain.CurrentDomain.SetData("reply", service.TestConnect());
+        }
+
         private class PrinterContext : IWebConfigurationsContext
         {
             public string ChangesSubPath => "/api/updated-since";
