@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.ASDataOperationTool
     {
         static string Run(string stdin, params string[] args)
         {
-            var exe = Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "SelnoTixASDataOperationTool.exe");
+            var exe = Path.Combine(Path.GetDirectoryName(typeof(DataOperationToolTests).Assembly.Location), "SelnoTixASDataOperationTool.exe");
             var psi = new ProcessStartInfo("mono", "\"" + exe + "\" " + string.Join(" ", args))
             {
                 UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true, RedirectStandardError = true

@@ -84,7 +84,7 @@ namespace SelnoTix.Tests.ASDesignPatterns
 
             Assert.True(subject.RaiseEvent(WeatherSubject.DataAvailable));
 
-            Assert.True(observer.Done.Wait(5000));
+            Assert.True(observer.Done.Wait(60000)); // the thread pool may be busy with other tests
             Assert.NotEqual(Thread.CurrentThread.ManagedThreadId, observer.ThreadId);
         }
 

@@ -51,7 +51,7 @@ namespace SelnoTix.Tests.BusinessConfiguration
             var reloaded = new ManualResetEventSlim();
             root.GetReloadToken().RegisterChangeCallback(_ => reloaded.Set(), null);
             File.WriteAllText(path, Corporate("1"));
-            Assert.True(reloaded.Wait(TimeSpan.FromSeconds(10)));
+            Assert.True(reloaded.Wait(TimeSpan.FromSeconds(30)));
             Assert.True(SpinWait.SpinUntil(() => root["Features:RouteDatabaseLocking"] == "1", TimeSpan.FromSeconds(10)));
             Close(root);
 

@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.MelneVoVersion
                 (performanceReport == null ? "" : "<add key=\"PerformanceReport\" value=\"" + performanceReport + "\" />") +
                 "</appSettings></configuration>");
             var domain = AppDomain.CreateDomain("PPS8Host", null,
-                new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config });
+                new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(HostDomain).Assembly.Location), ConfigurationFile = config });
             domain.ExecuteAssembly(Path.Combine(dir, "PPS8Host.exe"));
             return domain;
         }

@@ -20,9 +20,18 @@ namespace SelnoTix.Tests.MelneVoVersion
         [Fact]
         public void WithoutAnEntryProgramConstructionFails()
         {
-            // The test runner's domain, like any domain no program was started in, has no entry assembly.
-            var e = Assert.Throws<Exception>(() => new MelneVo());
-            Assert.Equal("Couldn't find entry assembly", e.Message);
+            // A domain that no program was started in has no entry assembly.
+            var domain = AppDomain.CreateDomain("NoProgram", null,
+                new AppDomainSetup { ApplicationBase = System.IO.Path.GetDirectoryName(typeof(MelneVoTests).Assembly.Location) });
+            domain.DoCallBack(TryConstruct);
+            Assert.Equal("Couldn't find entry assembly", domain.GetData("error"));
+            AppDomain.Unload(domain);
+        }
+
+        static void TryConstruct()
+        {
+            try { new MelneVo(); }
+            catch (Exception e) { AppDomain.CurrentDomain.SetData("error", e.Message); }
         }
     }
 }

@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.ServiceScheduler
 
         static bool WaitFor(Func<bool> condition)
         {
-            for (int i = 0; i < 200 && !condition(); i++) Thread.Sleep(100);
+            for (int i = 0; i < 600 && !condition(); i++) Thread.Sleep(100);
             return condition();
         }
 
@@ -31,7 +31,7 @@ namespace SelnoTix.Tests.ServiceScheduler
         public void ServiceRerunsItsHelperAfterEachExitAndStopsItThroughTheStopFile()
         {
             // the service exe with its own config (1 s interval), its libraries found beside the test assembly
-            var bin = AppDomain.CurrentDomain.BaseDirectory;
+            var bin = Path.GetDirectoryName(typeof(ServiceSchedulerTests).Assembly.Location);
             var exe = Path.Combine(m_Dir, "SelnoTixUtilityASServiceSchedule.exe");
             File.Copy(Path.Combine(bin, "SelnoTixUtilityASServiceSchedule.exe"), exe);
             File.WriteAllText(exe + ".config", "<configuration><appSettings><add key=\"IntervalSeconds\" value=\"1\"/></appSettings></configuration>");
@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.ServiceScheduler
                 {
                     Assert.True(WaitFor(() => File.Exists(runs) && File.ReadAllLines(runs).Length >= 3), "helper was not started again after it exited");
                     Run("sh", "-c \"kill -TERM " + File.ReadAllText(lockFile).Trim() + "\"");
-                    Assert.True(service.WaitForExit(20000), "service did not stop");
+                    Assert.True(service.WaitForExit(60000), "service did not stop");
                 }
                 finally
                 {

@@ -21,7 +21,7 @@ namespace SelnoTix.Tests.ASWebServices
         {
             get
             {
-                var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
+                var dir = new DirectoryInfo(Path.GetDirectoryName(typeof(StandIn).Assembly.Location));
                 while (!File.Exists(Path.Combine(dir.FullName, "SelnoTix.sln")))
                     dir = dir.Parent;
                 return dir.FullName;

@@ -122,7 +122,7 @@ namespace SelnoTix.Tests.ASWebServices
             StandIn.Start();
             string config = Path.Combine(Path.GetTempPath(), "aswebservices-" + Guid.NewGuid().ToString("N") + ".config");
             File.WriteAllText(config, "<configuration><appSettings file=\"" + Path.Combine(StandIn.RepoRoot, "stubs", "ASWebServicesStandIn", "appSettings.config") + "\" /></configuration>");
-            var program = AppDomain.CreateDomain("Program", null, new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config });
+            var program = AppDomain.CreateDomain("Program", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(WebServiceFactoryFacadeTests).Assembly.Location), ConfigurationFile = config });
             try
             {
                 program.DoCallBack(RegisterFromSettings);
