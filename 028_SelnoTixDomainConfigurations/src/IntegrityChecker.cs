@@ -1,6 +1,5 @@
 using SelnoTix.Domain.Configurations.Entity;
 using SelnoTix.Domain.Configurations.Entity.Settings.CSVAdapterSettings;
-using SelnoTix.Domain.Configurations.Settings;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
@@ -352,7 +351,7 @@ namespace SelnoTix.Domain.Configurations
 
             // The account is registered only when every file is OK. A single non-OK file makes the
             // next call check all files again.
-            if (result.All(x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.OK))
+            if (result.All(x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.NoErrors))
             {
                 RegisterAccountIntegrityCheck(user);
             }

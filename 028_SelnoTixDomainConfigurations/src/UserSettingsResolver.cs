@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using SelnoTix.Domain.SolroTec.Exceptions;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Configurations.Entity;
 using SelnoTix.Domain.Configurations.Exceptions;

@@ -11,7 +11,6 @@ using SelnoTix.Foundation.ConfigurationsFoundation.Exceptions;
 using System.Collections.Generic;
 using SelnoTix.Domain.Configurations.Entity.Settings;
 using SelnoTix.Domain.DataReloadStrategies;
-using SelnoTix.Foundation.ASUnits;
 using System;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 
@@ -390,6 +389,37 @@ namespace SelnoTix.Domain.Configurations.Adapters
             { 
                 return m_PPSPrinterSettings[PPSPrinterSettingsCodes.PriceOfferPrinterLeftMargin]; 
             } 
+        }
+
+        /// <summary>
+        /// Writes the three layouts back to ppsprt.pps, one "width,length,fontSize,leftMargin" line
+        /// each (portrait, landscape, price offer), and keeps them as the current settings.
+        /// </summary>
+        public void UpdateSettings(Dictionary<PPSPrinterSettingsCodes, int> printerSettings)
+        {
+            lock (s_SettingsCreatorMutex)
+            {
+                GetPPSPrinterSettings(m_DomainSettings, m_User);
+                var lines = new List<string>();
+                for (int first = 0; first < 12; first += 4)
+                {
+                    var values = new List<int>();
+                    for (int code = first; code < first + 4; code++)
+                        values.Add(printerSettings[(PPSPrinterSettingsCodes)code]);
+                    lines.Add(string.Join(",", values));
+                }
+                File.WriteAllText(((ASPath)m_PPSPrinterSettingsFileName).Name, string.Join(Environment.NewLine, lines));
+                m_PPSPrinterSettings = new Dictionary<PPSPrinterSettingsCodes, int>(printerSettings);
+            }
+        }
+
+        public void Clean()
+        {
+            if (ReloadStrategy != null)
+            {
+                ReloadStrategy.DataChanged -= ReloadStrategy_DataChanged;
+                ReloadStrategy.Clean();
+            }
         }
 
         // interface implementation

@@ -1,5 +1,4 @@
 using ASInterfaces.UserInterfaces;
-using SelnoTix.Domain.ASInterfaces.ConfigurationsInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data;

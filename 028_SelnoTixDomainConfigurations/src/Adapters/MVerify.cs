@@ -1,4 +1,4 @@
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 
 namespace SelnoTix.Domain.Configurations.Adapters {
     public class MVerify {

@@ -16,7 +16,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
             // The value is stored as given, with no check, so zero or negative values pass through
             // to the poller.
             PollingIntervalMinutes = pollingIntervalMinutes;
-            WebServiceContext = printerSettingsContext;
+            WebServiceContext = (IWebServiceContext)printerSettingsContext;
         }
 
         public IUser User { get; }

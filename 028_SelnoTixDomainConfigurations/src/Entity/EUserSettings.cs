@@ -1,13 +1,12 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utility.ASIoUtility;
 using System;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using System.Collections.Generic;
 using SelnoTix.Business.Configuration.Model;
 using System.Linq;
-using SelnoTix.Domain.ASInterfaces.StandardDataComparsionInterfaces;
 using SelnoTix.Business.Configuration;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Currency;

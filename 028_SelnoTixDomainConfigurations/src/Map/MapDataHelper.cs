@@ -27,39 +27,39 @@ namespace SelnoTix.Domain.Configurations.Map
             };
             switch (mapType)
             {
-                case MiniMapTypeSettings.maptype_Default_withFIR:
+                case MiniMapTypeSettings.DefaultFIR:
                     mapUrlSettings.DefaultShowFIRMap = true;
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Default");
                     break;
-                case MiniMapTypeSettings.maptype_Outdoors_withFIR:
+                case MiniMapTypeSettings.OutdoorsFir:
                     mapUrlSettings.DefaultShowFIRMap = true;
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Outdoors");
                     break;
-                case MiniMapTypeSettings.maptype_Satellite_withFIR:
+                case MiniMapTypeSettings.SatelliteFir:
                     mapUrlSettings.DefaultShowFIRMap = true;
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Satellite");
                     break;
-                case MiniMapTypeSettings.maptype_Streets_withFIR:
+                case MiniMapTypeSettings.StreetsFir:
                     mapUrlSettings.DefaultShowFIRMap = true;
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Streets");
                     break;
-                case MiniMapTypeSettings.maptype_Territories_withFIR:
+                case MiniMapTypeSettings.TerritoriesFIR:
                     mapUrlSettings.DefaultShowFIRMap = true;
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Territories");
                     break;
-                case MiniMapTypeSettings.maptype_Defalut:
+                case MiniMapTypeSettings.Default:
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Default");
                     break;
-                case MiniMapTypeSettings.maptype_Outdoors:
+                case MiniMapTypeSettings.Outdoors:
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Outdoors");
                     break;
-                case MiniMapTypeSettings.maptype_Satellite:
+                case MiniMapTypeSettings.Satellite:
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Satellite");
                     break;
-                case MiniMapTypeSettings.maptype_Streets:
+                case MiniMapTypeSettings.Streets:
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Streets");
                     break;
-                case MiniMapTypeSettings.maptype_Territories:
+                case MiniMapTypeSettings.Territories:
                     mapUrlSettings.MapUIrl = GetMapServiceURL("MiniMapTypeSettings_Territories");
                     break;
                 // Enum values not listed here fall back to a fixed tile url. The caller fills its

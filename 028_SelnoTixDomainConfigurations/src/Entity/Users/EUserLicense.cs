@@ -1,5 +1,5 @@
 using System;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASUnits.ASMass;
 using ASInterfaces.UserInterfaces;
 

@@ -2,7 +2,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Users
 {
     using System.ComponentModel;
 
-    using ASInterfaces.UserInterfaces;
+    using global::ASInterfaces.UserInterfaces;
 
     public class EUserName : IUserName, INotifyPropertyChanged
     {

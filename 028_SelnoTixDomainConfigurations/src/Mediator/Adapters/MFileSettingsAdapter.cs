@@ -1,4 +1,3 @@
-using SelnoTix.Domain.SolroTec.Exceptions;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Configurations.Entity;
 

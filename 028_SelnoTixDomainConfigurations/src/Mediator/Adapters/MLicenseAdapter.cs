@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using ASInterfaces.UserInterfaces;
 using System.IO;
 using System.Xml.Serialization;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.Domain.Configurations.Adapters.User;

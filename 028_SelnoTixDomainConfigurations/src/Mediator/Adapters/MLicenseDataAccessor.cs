@@ -31,7 +31,7 @@ namespace SelnoTix.Domain.Configurations.Mediator.Adapters
 
         public abstract bool IsReadable { get; }
         public abstract System.Collections.Generic.IEnumerable<string> GetValidPPSUsers();
-        public abstract SelnoTix.Domain.ASInterfaces.UserInterfaces.IUserLicense GetPPSUserLicense(IUser ppsUser);
+        public abstract global::ASInterfaces.UserInterfaces.IUserLicense GetPPSUserLicense(IUser ppsUser);
         public abstract void GetAllLicenses();
     }
 }

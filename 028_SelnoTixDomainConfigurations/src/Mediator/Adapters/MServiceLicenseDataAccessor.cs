@@ -27,7 +27,7 @@ namespace SelnoTix.Domain.Configurations.Mediator.Adapters
             return null;
         }
 
-        public override SelnoTix.Domain.ASInterfaces.UserInterfaces.IUserLicense GetPPSUserLicense(IUser ppsUser)
+        public override global::ASInterfaces.UserInterfaces.IUserLicense GetPPSUserLicense(IUser ppsUser)
         {
             // The verifier is fetched through the virtual hook, so a subclass can swap in its own
             // source.

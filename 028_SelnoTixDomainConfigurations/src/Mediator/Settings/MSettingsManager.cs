@@ -8,7 +8,6 @@ using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility;
 using System;
-using PPSCodeVerify;
 
 namespace SelnoTix.Domain.Configurations.Mediator.Settings
 {
@@ -110,7 +109,7 @@ namespace SelnoTix.Domain.Configurations.Mediator.Settings
         {
             get
             {
-                return typeof(ASInterfaces.ManagerInterfaces.ISettingsManager);
+                return typeof(global::ASInterfaces.ManagerInterfaces.ISettingsManager);
             }
         }
         #endregion

@@ -144,6 +144,8 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Non valid route")] NonValidRoute,
 
         [Description("First valid route")] FirstValidRoute,
+        [Description("Strict")] Strict,
+        [Description("Standard")] Standard,
     }
     
     /// <summary>
@@ -205,6 +207,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Company")] Company,
         [Description("Dynamic if no Company")] DynamicIfNoCompany,
         [Description("Dynamic and Company")] DynamicAndCompany,
+        [Description("Previous")] Previous,
     }
 
     /// <summary>

@@ -40,6 +40,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         PPSDefaultConfig,
         AutoDispatch,
         ValmeTo,
+        PPS_Default_Config,
     }
 
     /// <summary>
@@ -60,5 +61,9 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         Perspectives,
         Manuals,
         Default,
+        PPS,
+        SETTINGS,
+        Nav,
+        Xml,
     }
 }

@@ -49,5 +49,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         None,
         DWInternational,
         Volpe,
+        ASPrediction,
     }
 }

@@ -1,6 +1,6 @@
 using System.Linq;
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.Configurations.Mediator.Adapters;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.Configurations.Exceptions;

@@ -1,0 +1,11 @@
+using ASInterfaces.ManagerInterfaces;
+
+namespace SelnoTix.Domain.Configurations.Adapters.User
+{
+    /// <summary>
+    /// The manager of the installed users (MUserManager).
+    /// </summary>
+    public interface IUserManager : IManager
+    {
+    }
+}
