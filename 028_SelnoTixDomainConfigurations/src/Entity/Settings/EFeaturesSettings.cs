@@ -7,14 +7,15 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
     /// <summary>
     /// The company's feature settings (the "Features" division of the corporate settings, or the
     /// configuration service's features group), with the data editor's per-file CSV switches.
+    /// Texts start empty, as the corporate settings file keeps no missing values.
     /// </summary>
     public class EFeaturesSettings : IEFeaturesSettings
     {
         private readonly Dictionary<string, bool> m_CsvVisible = new Dictionary<string, bool>(StringComparer.OrdinalIgnoreCase);
         private readonly Dictionary<string, bool> m_CsvEditable = new Dictionary<string, bool>(StringComparer.OrdinalIgnoreCase);
 
-        public string AvoidFIRCommaSeparated { get; set; }
-        public string AvoidCountryCommaSeparated { get; set; }
+        public string AvoidFIRCommaSeparated { get; set; } = "";
+        public string AvoidCountryCommaSeparated { get; set; } = "";
         public int PPSConsoleTimeoutSeconds { get; set; }
         public bool OptimumFlDefaultOn { get; set; }
         public SignatureSettings SignatureSetting { get; set; }
@@ -26,11 +27,11 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
         public bool LocalTimeOn { get; set; }
         public bool CompanyFuelVisible { get; set; }
         public bool CompanyFuelEditable { get; set; }
-        public string CompanyFuelAlias { get; set; }
+        public string CompanyFuelAlias { get; set; } = "";
         public bool HoldingFuelVisible { get; set; }
         public bool HoldingFuelEditable { get; set; }
-        public string HoldingFuelAlias { get; set; }
-        public string ExtraFuelAlias { get; set; }
+        public string HoldingFuelAlias { get; set; } = "";
+        public string ExtraFuelAlias { get; set; } = "";
         public bool DisableAutomaticETOPSAddFuel { get; set; }
         public TypeOfOperationSettings TypeOfOperation { get; set; }
         public bool IncludeContingencyFuelInRcfHeader { get; set; }
@@ -53,7 +54,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
         public int MaxNumberOfRouteServiceRoutes { get; set; }
         public int MaxNumberOfCustomAutoRoutes { get; set; }
         public bool CanSelectRouteDuringRouteCompare { get; set; }
-        public string SelectedRouteViewColumnName { get; set; }
+        public string SelectedRouteViewColumnName { get; set; } = "";
         public bool ShouldAddETOPSAirportsAsAdequates { get; set; }
         public bool ShouldAddADEPAirportAsAdequate { get; set; }
         public bool ShouldAddDESTAirportAsAdequate { get; set; }
@@ -62,11 +63,11 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
         public bool ShouldIncludeTaxiInAtcFpl { get; set; }
         public bool ShouldIncludeTOWInAtcFpl { get; set; }
         public AutoLogInSettings AutoLogInSettings { get; set; }
-        public string CustomTypeOfFlightS { get; set; }
-        public string CustomTypeOfFlightN { get; set; }
-        public string CustomTypeOfFlightM { get; set; }
-        public string CustomTypeOfFlightG { get; set; }
-        public string CustomTypeOfFlightX { get; set; }
+        public string CustomTypeOfFlightS { get; set; } = "";
+        public string CustomTypeOfFlightN { get; set; } = "";
+        public string CustomTypeOfFlightM { get; set; } = "";
+        public string CustomTypeOfFlightG { get; set; } = "";
+        public string CustomTypeOfFlightX { get; set; } = "";
         public bool DisableETOPS_EENT_EEXT { get; set; }
         public bool DisableETPPoints { get; set; }
         public TypeOfFuelCheckSettings TypeOfFuelCheck { get; set; }
@@ -93,7 +94,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
         public bool URFMilitaryIdEditable { get; set; }
         public bool URFIdVisible { get; set; }
         public bool URFIdEditable { get; set; }
-        public string URFIdFieldName { get; set; }
+        public string URFIdFieldName { get; set; } = "";
         public bool EnableAutomaticRouteCompareCalculations { get; set; }
         public bool SaveSIDIdentInRouteDatabase { get; set; }
         public bool SaveSTARIdentInRouteDatabase { get; set; }

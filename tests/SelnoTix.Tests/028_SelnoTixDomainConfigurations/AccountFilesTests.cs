@@ -1,0 +1,127 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using ASInterfaces.UserInterfaces;
+using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
+using SelnoTix.Domain.Configurations;
+using SelnoTix.Domain.Configurations.Adapters;
+using SelnoTix.Domain.Configurations.Entity.Settings;
+using SelnoTix.Domain.Configurations.Entity.Users;
+using SelnoTix.Domain.Configurations.Exceptions;
+using SelnoTix.Domain.Configurations.UserRights;
+using SelnoTix.Domain.Users;
+using SelnoTix.Foundation.ASWebServices;
+using SelnoTix.Foundation.ConfigurationsFoundation;
+using SelnoTix.Utility.ASIoUtility;
+using SelnoTix.Utility.ASUnits.Currency;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainConfigurations
+{
+    /// <summary>
+    /// The files of an account below the shared data path: CorporateSettings.xml in SETTINGS and
+    /// ppsprt.pps in PPS.
+    /// </summary>
+    public class AccountFilesTests : IDisposable
+    {
+        private readonly string shared = Path.Combine(Path.GetTempPath(), "p028", Guid.NewGuid().ToString("N"));
+        private readonly EDomainSettings settings;
+        private readonly EAccount account;
+        private readonly EUser user;
+
+        public AccountFilesTests()
+        {
+            settings = new EDomainSettings("SELNOTIX", new MRegistrySettingsAdapter()) { SharedDataPath = new ASDirectory(shared) };
+            account = new EAccount(1, "EDDF", "Frankfurt Air", new ASDirectory(Path.Combine(shared, "EDDF")), false);
+            user = new EUser(1, new EUserName("FRAanna"), "s3cret", account);
+            Directory.CreateDirectory(settings.GetSharedDataDir(PPSDataType.SETTINGS, account).Path);
+            Directory.CreateDirectory(settings.GetSharedDataDir(PPSDataType.PPS, account).Path);
+        }
+
+        public void Dispose()
+        {
+            Directory.Delete(shared, true);
+        }
+
+        // J7: company settings are saved by division into the account's CorporateSettings.xml (the
+        // first change keeps a .bck of the file as it was) and read back by the division adapters.
+        [Fact]
+        public void CorporateSettingsDivisionsAreSavedAndReadBack()
+        {
+            ICorporateSettings corporate = new MCorporateSettingsAdapter(settings, user).CreateCorporateSettings();
+            var features = new EFeaturesSettings { LocalTimeOn = true, CompanyFuelAlias = "Reserve", PPSConsoleTimeoutSeconds = 90 };
+            features.SetDataEditorCsvVisible("crew.csv", true);
+            corporate.SaveFeaturesSettings(account, features);
+            corporate.SaveCurrencySettings(account, new ECurrencySettings { EuroRate = ASMoney.Create<Dollar>(1.25) });
+
+            string file = Path.Combine(shared, "EDDF", "SETTINGS", "CorporateSettings.xml");
+            Assert.True(File.Exists(file + ".bck"));
+            var tree = (FSettingsTree)FSettingsController.Instance().CorporateSettings(file, true);
+            FSettingsTree division = tree.FindNode("Features");
+            Assert.Equal("1", division.GetValue("LocalTime", null));
+            Assert.Equal("Reserve", division.GetValue("CompanyFuelAlias", null));
+            Assert.Equal("90", division.GetValue("PPSConsoleTimeoutSecondsVer2", null));
+            Assert.Equal("1", division.GetValue("IsCrewCsvVisible", null));
+            Assert.Equal(1.25, new MCurrencySettingsAdapter(tree).GetSettings().EuroRate.In<Dollar>(), 6);
+        }
+
+        // J8: the three printer layouts of ppsprt.pps, and written back by UpdateSettings.
+        [Fact]
+        public void PrinterLayoutsAreReadAndWrittenBack()
+        {
+            string file = Path.Combine(shared, "EDDF", "PPS", "ppsprt.pps");
+            File.WriteAllText(file, "80,66,10,2\n132,45,8,1\n96,60,9,3\n");
+            var adapter = new MPPSPrinterSettingsAdapter(settings, user);
+            IEPPSPrinterSettings printer = adapter.CreatePPSPrinterSettings();
+            Assert.Equal(66, printer.FlightlogPrinterPortraitPageLengthLines);
+            Assert.Equal(132, printer.FlightlogPrinterLandscapePageWidthCharacters);
+            Assert.Equal(3, printer.PriceOfferPrinterLeftMargin);
+
+            var changed = new Dictionary<PPSPrinterSettingsCodes, int>();
+            for (int code = 0; code < 12; code++)
+                changed[(PPSPrinterSettingsCodes)code] = code + 1;
+            adapter.UpdateSettings(changed);
+            Assert.Equal(new[] { "1,2,3,4", "5,6,7,8", "9,10,11,12" }, File.ReadAllLines(file));
+            Assert.Equal(12, new MPPSPrinterSettingsAdapter(settings, user).CreatePPSPrinterSettings().PriceOfferPrinterLeftMargin);
+            adapter.Clean();
+        }
+
+        // A layout line needs four numbers; a missing file is named.
+        [Fact]
+        public void BadOrMissingPrinterFilesAreRefused()
+        {
+            Assert.Throws<ASConfigurationsException>(() => new MPPSPrinterSettingsAdapter(settings, user).CreatePPSPrinterSettings());
+
+            File.WriteAllText(Path.Combine(shared, "EDDF", "PPS", "ppsprt.pps"), "80,66,10\n");
+            var error = Assert.Throws<ASConfigurationsException>(() => new MPPSPrinterSettingsAdapter(settings, user).CreatePPSPrinterSettings());
+            Assert.Contains("expected number of values", error.Message);
+        }
+
+        // J10: rights come from the crew briefing user service; a service that cannot be reached
+        // gives no rights.
+        [Fact]
+        public void UserRightsAreRefusedWhenTheServiceCannotBeReached()
+        {
+            WebServiceFactoryFacade.RegisterCrewBriefingUserService("http://127.0.0.1:9/CrewBriefingUser");
+            string name = "FRA" + Guid.NewGuid().ToString("N");
+            Assert.False(MUserRightsManager.Instance.IsRight(name, "pw", EUserRightType.AdminRights));
+            Assert.False(MUserRightsManager.Instance.IsRight(name, "pw", EUserRightType.CompanySettingsAdminRights));
+            Assert.Throws<ArgumentNullException>(() => MUserRightsManager.Instance.IsRight(null, "pw", EUserRightType.AdminRights));
+        }
+
+        // J14: user names split after the account prefix; users are valid with a name part and an
+        // account, and keep their password "#"+Base64 in the registry.
+        [Fact]
+        public void UserNamesAndUsers()
+        {
+            EUserName name = "FRAanna";
+            Assert.Equal("FRA", name.AccountPrefix);
+            Assert.Equal("anna", name.NamePart);
+            Assert.Equal("ABC", new EUserName("ABC").AccountPrefix);
+            Assert.Equal("#czNjcmV0", user.EncodedPassword);
+            Assert.True(user.IsValid);
+            Assert.False(new EUser(2, new EUserName("FRA"), "x", account).IsValid);
+            Assert.False(new EUser(2, name, "x", null).IsValid);
+        }
+    }
+}
