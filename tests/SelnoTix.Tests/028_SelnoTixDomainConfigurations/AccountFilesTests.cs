@@ -1,6 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
+using ConfigurationUtilities;
+using SelnoTix.Business.Configuration;
+using PPSStamDataFields = SelnoTix.Business.Configuration.Providers.PPSStamDataProvider.PPSStamDataFields;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Configurations;
@@ -41,6 +45,33 @@ namespace SelnoTix.Tests.DomainConfigurations
         public void Dispose()
         {
             Directory.Delete(shared, true);
+        }
+
+        // J2 (and 060's J2): a user's settings join the domain folders, the company's
+        // CorporateSettings.xml and ppsstam.dat and the defaults; the configuration service cannot
+        // be reached here, so nothing comes from it.
+        [Fact]
+        public void UserSettingsJoinFoldersCompanyFilesAndDefaults()
+        {
+            WebServiceFactoryFacade.RegisterTokenService("http://127.0.0.1:9/Token");
+            Config.Initialize(new ConfigurationPrerequisites(new DirectoryInfo(shared), "http://127.0.0.1:9", new DirectoryInfo(Path.Combine(shared, "cache"))));
+            string corporate = Path.Combine(shared, "EDDF", @"Configuration\CorporateSettings.xml");
+            Directory.CreateDirectory(Path.GetDirectoryName(corporate));
+            File.WriteAllText(corporate, "<CorporateSettings><SettingsDivision Name=\"Features\"><Setting Key=\"LocalTime\" Value=\"0\"/></SettingsDivision></CorporateSettings>");
+            var fields = Enumerable.Repeat("0", (int)PPSStamDataFields.ReferenceAirport + 1).ToArray();
+            fields[(int)PPSStamDataFields.AvoidFIR] = "\"LFFF,EDGG\"";
+            File.WriteAllText(Path.Combine(shared, "EDDF", @"Configuration\ppsstam.dat"),
+                string.Join("\r\n", fields.Select((f, i) => (f, i)).GroupBy(x => x.i / 10).Select(g => string.Join(",", g.Select(x => x.f)))));
+            var anna = new EUser(7, new EUserName("FRA" + Guid.NewGuid().ToString("N")), "s3cret", account);
+
+            IUserSettings userSettings = settings.SettingsInstance(anna);
+            Assert.Same(userSettings, settings.SettingsInstance(anna));
+            Assert.Equal(settings.GetLocalProfileDataDir(PPSDataType.Nav, account).Path, userSettings.GetUserDataDir(PPSDataType.Nav).Path);
+            Assert.Equal("LFFF,EDGG", userSettings.AvoidFIR);
+            var configuration = ConfigurationHelper.GetConfiguration(anna);
+            Assert.False(configuration.Features.LocalTimeOnBool);
+            Assert.Equal(400, configuration.Features.PPSConsoleTimeoutSecondsVer2);
+            Assert.Null(settings.SettingsInstance(new EUser(8, new EUserName("FRA"), "x", account)));
         }
 
         // J7: company settings are saved by division into the account's CorporateSettings.xml (the

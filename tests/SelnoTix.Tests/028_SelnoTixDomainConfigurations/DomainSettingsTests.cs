@@ -93,6 +93,16 @@ namespace SelnoTix.Tests.DomainConfigurations
             }
         }
 
+        /// <summary>
+        /// The program's start. The running application keeps the settings it built; started
+        /// anew, it reads this test's installation.
+        /// </summary>
+        private static void StartApplication()
+        {
+            EApplication.StartApplication(new MManagerFactory());
+            EApplication.StartApplication(MManagerFactory.Instance);
+        }
+
         public void Dispose()
         {
             Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
@@ -106,7 +116,7 @@ namespace SelnoTix.Tests.DomainConfigurations
         [Fact]
         public void ApplicationSettingsComeFromTheRegistryAndSavedUsersComeBack()
         {
-            EApplication.StartApplication(MManagerFactory.Instance);
+            StartApplication();
             IGenericManagersRepository repository = EApplication.GenericInstance;
             IDomainSettings settings = repository.ApplicationSettings;
 
@@ -172,12 +182,31 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal("FRAanna", settings.CurrentUser.UserNameString);
         }
 
+        // 060 J1 and J3: the configuration system needs an existing shared data path and the web
+        // configurations address; an account's configuration borrows an installed user of it.
+        [Fact]
+        public void ConfigurationSetupNeedsTheSharedPathTheEndpointAndAnInstalledUser()
+        {
+            StartApplication();
+            var error = Assert.Throws<Exception>(() => ConfigurationUtilities.ConfigurationHelper.ConfigInitialize());
+            Assert.Equal("The URL for the Web configurations is missing", error.Message);
+
+            var stranger = new EAccount(5, "LOWW", "Vienna Air", new SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(shared, "LOWW")), false);
+            error = Assert.Throws<Exception>(() => ConfigurationUtilities.ConfigurationHelper.GetConfiguration(stranger));
+            Assert.Equal("Error getting user from account: Vienna Air", error.Message);
+
+            Directory.Delete(shared, true);
+            error = Assert.Throws<Exception>(() => ConfigurationUtilities.ConfigurationHelper.ConfigInitialize());
+            Assert.Contains("does not exist", error.Message);
+            Directory.CreateDirectory(shared);
+        }
+
         // J11: the group download settings are written to and read from the program data's
         // "Group Download" folder; a user's account downloads when "All" or its own entry lists it.
         [Fact]
         public void GroupDownloadSettingsAreSavedReadAndDecideTheDownload()
         {
-            EApplication.StartApplication(MManagerFactory.Instance);
+            StartApplication();
             IDomainSettings settings = EApplication.GenericInstance.ApplicationSettings;
             string folder = Path.Combine(settings.GetProgramDataDir(PPSDataType.PPS).Path, "Group Download");
             string file = Path.Combine(folder, "GroupDownloadSettings.xml");
