@@ -201,6 +201,36 @@ namespace SelnoTix.Tests.DomainConfigurations
             Directory.CreateDirectory(shared);
         }
 
+        // J12: the account's CSV files are checked against the column headers (.csc) in the
+        // program data's Configuration folder; a missing file needs repair.
+        [Fact]
+        public void AccountCsvFilesAreCheckedAgainstTheirColumnHeaders()
+        {
+            StartApplication();
+            IDomainSettings settings = EApplication.GenericInstance.ApplicationSettings;
+            string configuration = settings.GetProgramDataDir(PPSDataType.Configuration).Path;
+            bool existed = Directory.Exists(configuration);
+            Directory.CreateDirectory(configuration);
+            Directory.CreateDirectory(Path.Combine(shared, "EDDF", "Configuration"));
+            File.WriteAllText(Path.Combine(configuration, "crew.csc"), "ID;NAME;RANK;BASE;PHONE");
+            File.WriteAllText(Path.Combine(shared, "EDDF", "Configuration", "crew.csv"), "ID;NAME;RANK;BASE;PHONE\n1;Anna;CPT;FRA;0691\n");
+            try
+            {
+                var results = settings.ExecuteCSVIntegrityCheck(settings.CurrentUser);
+                Assert.Equal(25, results.Count);
+                Assert.Equal(SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.NoErrors, results[8].Severity);
+                Assert.Equal(SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.ErrorsAutoRepairable, results[0].Severity);
+                Assert.Contains("stdfuel.csv", results[0].Message);
+                Assert.Equal(25, settings.ExecuteCSVIntegrityCheck(settings.CurrentUser).Count);
+            }
+            finally
+            {
+                File.Delete(Path.Combine(configuration, "crew.csc"));
+                for (var dir = new DirectoryInfo(configuration); !existed && dir != null && !dir.EnumerateFileSystemInfos().Any(); dir = dir.Parent)
+                    dir.Delete();
+            }
+        }
+
         // J11: the group download settings are written to and read from the program data's
         // "Group Download" folder; a user's account downloads when "All" or its own entry lists it.
         [Fact]
