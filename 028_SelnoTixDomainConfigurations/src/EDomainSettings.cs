@@ -153,7 +153,7 @@ namespace SelnoTix.Domain.Configurations
         /// </summary>
         public ASDirectory GetProgramFilesDir(PPSPrograms Program)
         {
-            if (Program == PPSPrograms.PPS_Default_Config)
+            if (Program == PPSPrograms.PPSDefaultConfig)
                 return new ASDirectory(new ASDirectory(ProgramFilesPath, PPSPrograms.System.ToString()), "PPS Default Config");
             return new ASDirectory(ProgramFilesPath, Program.ToString());
         }

@@ -52,7 +52,7 @@ namespace SelnoTix.Domain.Configurations
             // a new instance is built.
             m_Users = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetAllInstalledUsers();
 
-            m_TemplateDir = new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PPS_Default_Config));
+            m_TemplateDir = new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PPSDefaultConfig));
             m_ConfigurationDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSDataType.Configuration);
 
             #region Define locations only for development

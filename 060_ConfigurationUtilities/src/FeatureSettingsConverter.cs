@@ -20,7 +20,7 @@ namespace ConfigurationUtilities
                 return null;
             }
             // Enum-valued settings go through the ConfigurationHelper converters, so unknown
-            // values get those methods' defaults (None, Nothing or BlankSignature) instead of
+            // values get those methods' defaults (Default, Classic or Off) instead of
             // failing.
             var retval = new EFeaturesSettings
             {

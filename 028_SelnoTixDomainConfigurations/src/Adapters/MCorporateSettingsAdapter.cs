@@ -108,12 +108,12 @@ namespace SelnoTix.Domain.Configurations.Adapters
 
         private ASFileName GetCorporateFileName(EDomainSettings domainSettings, global::ASInterfaces.UserInterfaces.IAccount account)
         {
-            return new ASFileName(Path.Combine(domainSettings.GetSharedDataDir(PPSDataType.SETTINGS, account).Path, "CorporateSettings.xml"));
+            return new ASFileName(Path.Combine(domainSettings.GetSharedDataDir(PPSDataType.Configuration, account).Path, "CorporateSettings.xml"));
         }
 
         private ASFileName GetBackupCorporateFileName(EDomainSettings domainSettings, global::ASInterfaces.UserInterfaces.IAccount account)
         {
-            return new ASFileName(Path.Combine(m_DomainSettings.GetSharedDataDir(PPSDataType.SETTINGS, account).Path, "CorporateSettings.xml.bck"));
+            return new ASFileName(Path.Combine(m_DomainSettings.GetSharedDataDir(PPSDataType.Configuration, account).Path, "CorporateSettings.xml.bck"));
         }
 
         private MRaimPredictionSettingsAdapter GetRaimAdapter(global::ASInterfaces.UserInterfaces.IAccount account, bool createIfNotExists = false)

@@ -15,7 +15,7 @@ namespace SelnoTix.Domain.Configurations.Map
      public class MapDataHelper
     {
         /// <summary>
-        /// The FIR url is always looked up. The _withFIR types also set DefaultShowFIRMap, while
+        /// The FIR url is always looked up. The types with FIR also set DefaultShowFIRMap, while
         /// the plain types leave it at its default. Each lookup reads the config file again, so one
         /// call reads it twice.
         /// </summary>

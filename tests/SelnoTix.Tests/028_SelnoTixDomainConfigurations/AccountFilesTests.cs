@@ -23,7 +23,7 @@ using Xunit;
 namespace SelnoTix.Tests.DomainConfigurations
 {
     /// <summary>
-    /// The files of an account below the shared data path: CorporateSettings.xml in SETTINGS and
+    /// The files of an account below the shared data path: CorporateSettings.xml in Configuration and
     /// ppsprt.pps in PPS.
     /// </summary>
     public class AccountFilesTests : IDisposable
@@ -38,7 +38,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             settings = new EDomainSettings("SELNOTIX", new MRegistrySettingsAdapter()) { SharedDataPath = new ASDirectory(shared) };
             account = new EAccount(1, "EDDF", "Frankfurt Air", new ASDirectory(Path.Combine(shared, "EDDF")), false);
             user = new EUser(1, new EUserName("FRAanna"), "s3cret", account);
-            Directory.CreateDirectory(settings.GetSharedDataDir(PPSDataType.SETTINGS, account).Path);
+            Directory.CreateDirectory(settings.GetSharedDataDir(PPSDataType.Configuration, account).Path);
             Directory.CreateDirectory(settings.GetSharedDataDir(PPSDataType.PPS, account).Path);
         }
 
@@ -85,7 +85,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             corporate.SaveFeaturesSettings(account, features);
             corporate.SaveCurrencySettings(account, new ECurrencySettings { EuroRate = ASMoney.Create<Dollar>(1.25) });
 
-            string file = Path.Combine(shared, "EDDF", "SETTINGS", "CorporateSettings.xml");
+            string file = Path.Combine(shared, "EDDF", "Configuration", "CorporateSettings.xml");
             Assert.True(File.Exists(file + ".bck"));
             var tree = (FSettingsTree)FSettingsController.Instance().CorporateSettings(file, true);
             FSettingsTree division = tree.FindNode("Features");

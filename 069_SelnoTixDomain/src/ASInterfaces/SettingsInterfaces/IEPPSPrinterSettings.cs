@@ -40,7 +40,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         PPSDefaultConfig,
         AutoDispatch,
         ValmeTo,
-        PPS_Default_Config,
     }
 
     /// <summary>
@@ -62,7 +61,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         Manuals,
         Default,
         PPS,
-        SETTINGS,
         Nav,
         Xml,
     }
