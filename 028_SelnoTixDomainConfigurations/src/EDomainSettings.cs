@@ -6,6 +6,7 @@ using SelnoTix.Domain.Configurations.Adapters;
 using SelnoTix.Domain.Configurations.Entity;
 using SelnoTix.Domain.Configurations.Entity.Settings;
 using SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data;
+using SelnoTix.Domain.Users;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Utility.ASUnits.Time;
 using System;
@@ -382,7 +383,7 @@ namespace SelnoTix.Domain.Configurations
         #region Licences and user checks
         public IDictionary<IUser, IUserLicense> GetUserLicenses(IAccount account)
         {
-            return EApplication.GenericInstance.GetUserLicenseManager().GetUserLicenses(account);
+            return EUser.LicenseManager().GetUserLicenses(account);
         }
 
         /// <summary>

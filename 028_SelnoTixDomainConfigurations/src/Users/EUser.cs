@@ -1,5 +1,7 @@
 using ASConfiguration;
+using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
+using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
@@ -50,11 +52,20 @@ namespace SelnoTix.Domain.Users
         }
 
         /// <summary>
-        /// The user's licence, from the application's licence manager.
+        /// The user's licence, from the application's licence manager; without one no licence is
+        /// given.
         /// </summary>
         public virtual IUserLicense UserLicense
         {
-            get { return EApplication.GenericInstance.GetUserLicenseManager().GetUserLicense(this); }
+            get { return LicenseManager().GetUserLicense(this); }
+        }
+
+        internal static IMUserLicenseManager LicenseManager()
+        {
+            IMUserLicenseManager manager = EApplication.GenericInstance == null ? null : EApplication.GenericInstance.GetUserLicenseManager();
+            if (manager == null)
+                throw new ASLicenseException("No licence manager is available.");
+            return manager;
         }
 
         /// <summary>

@@ -11,6 +11,7 @@ using SelnoTix.Domain.Configurations;
 using SelnoTix.Domain.Configurations.Adapters;
 using SelnoTix.Domain.Configurations.Entity.Settings;
 using SelnoTix.Domain.Configurations.Entity.Users;
+using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Mediator.Settings;
 using SelnoTix.Domain.ManagerFactory;
 using SelnoTix.Domain.Users;
@@ -146,6 +147,23 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.NotSame(settings, reread);
             Assert.Equal(new[] { "FRAanna", "FRAbert" }, reread.GetInstalledUsers(reread.GetAccountFromICAOName("eddf")).Select(u => u.UserNameString));
             Assert.Equal("FRAanna", reread.CurrentUser.UserNameString);
+
+            IUser bert = reread.GetInstalledUser("FRABERT").Single();
+            var adapter = new MRegistrySettingsAdapter();
+            adapter.WriteCurrentUserToRegistry(bert);
+            Assert.Equal(2, adapter.ReadCurrentUserId());
+        }
+
+        // J9 up to the refusal: the licence check (072) is not in the build, so no licence manager
+        // is found and a user's licence is refused.
+        [Fact]
+        public void LicencesAreRefusedWithoutTheLicenceCheck()
+        {
+            StartApplication();
+            IDomainSettings settings = EApplication.GenericInstance.ApplicationSettings;
+            Assert.Null(EApplication.GenericInstance.GetUserLicenseManager());
+            Assert.Throws<ASLicenseException>(() => settings.CurrentUser.UserLicense);
+            Assert.Throws<ASLicenseException>(() => settings.GetUserLicenses(settings.CurrentUser.CurrentAccount));
         }
 
         // The installation must name its version, and the version its border data.
