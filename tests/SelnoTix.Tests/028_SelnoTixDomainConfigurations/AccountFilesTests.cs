@@ -24,8 +24,10 @@ namespace SelnoTix.Tests.DomainConfigurations
 {
     /// <summary>
     /// The files of an account below the shared data path: CorporateSettings.xml in Configuration and
-    /// ppsprt.pps in PPS.
+    /// ppsprt.pps in PPS. The services are those of the stand-in back-end, registered in the
+    /// collection that shares the web service factories.
     /// </summary>
+    [Collection("WebServiceFactories")]
     public class AccountFilesTests : IDisposable
     {
         private readonly string shared = Path.Combine(Path.GetTempPath(), "p028", Guid.NewGuid().ToString("N"));
@@ -49,11 +51,11 @@ namespace SelnoTix.Tests.DomainConfigurations
 
         // J2 (and 060's J2): a user's settings join the domain folders, the company's
         // CorporateSettings.xml and ppsstam.dat and the defaults; the configuration service cannot
-        // be reached here, so nothing comes from it.
+        // be reached here (the token service is), so nothing comes from it.
         [Fact]
         public void UserSettingsJoinFoldersCompanyFilesAndDefaults()
         {
-            WebServiceFactoryFacade.RegisterTokenService("http://127.0.0.1:9/Token");
+            WebServiceFactoryFacade.RegisterTokenService(ASWebServices.StandIn.Url("TokenService"));
             Config.Initialize(new ConfigurationPrerequisites(new DirectoryInfo(shared), "http://127.0.0.1:9", new DirectoryInfo(Path.Combine(shared, "cache"))));
             string corporate = Path.Combine(shared, "EDDF", @"Configuration\CorporateSettings.xml");
             Directory.CreateDirectory(Path.GetDirectoryName(corporate));
@@ -128,15 +130,14 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Contains("expected number of values", error.Message);
         }
 
-        // J10: rights come from the crew briefing user service; a service that cannot be reached
-        // gives no rights.
+        // J10: rights come from the crew briefing user service; a user it does not know gets none.
         [Fact]
-        public void UserRightsAreRefusedWhenTheServiceCannotBeReached()
+        public void UserRightsComeFromTheCrewBriefingUserService()
         {
-            WebServiceFactoryFacade.RegisterCrewBriefingUserService("http://127.0.0.1:9/CrewBriefingUser");
-            string name = "FRA" + Guid.NewGuid().ToString("N");
-            Assert.False(MUserRightsManager.Instance.IsRight(name, "pw", EUserRightType.AdminRights));
-            Assert.False(MUserRightsManager.Instance.IsRight(name, "pw", EUserRightType.CompanySettingsAdminRights));
+            WebServiceFactoryFacade.RegisterCrewBriefingUserService(ASWebServices.StandIn.Url("CrewBriefingUserService"));
+            Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.AdminRights));
+            Assert.True(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.CompanySettingsAdminRights));
+            Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "wrong", EUserRightType.CompanySettingsAdminRights));
             Assert.Throws<ArgumentNullException>(() => MUserRightsManager.Instance.IsRight(null, "pw", EUserRightType.AdminRights));
         }
 
