@@ -1,6 +1,5 @@
 using SelnoTix.Domain.Configurations.Entity;
 using SelnoTix.Domain.Configurations.Entity.Settings.CSVAdapterSettings;
-using SelnoTix.Domain.Configurations.Settings;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
@@ -53,7 +52,7 @@ namespace SelnoTix.Domain.Configurations
             // a new instance is built.
             m_Users = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetAllInstalledUsers();
 
-            m_TemplateDir = new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PPS_Default_Config));
+            m_TemplateDir = new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PPSDefaultConfig));
             m_ConfigurationDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSDataType.Configuration);
 
             #region Define locations only for development
@@ -352,7 +351,7 @@ namespace SelnoTix.Domain.Configurations
 
             // The account is registered only when every file is OK. A single non-OK file makes the
             // next call check all files again.
-            if (result.All(x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.OK))
+            if (result.All(x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.NoErrors))
             {
                 RegisterAccountIntegrityCheck(user);
             }

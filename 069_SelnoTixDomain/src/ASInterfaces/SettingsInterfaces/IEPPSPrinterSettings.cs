@@ -60,5 +60,8 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         Perspectives,
         Manuals,
         Default,
+        PPS,
+        Nav,
+        Xml,
     }
 }
