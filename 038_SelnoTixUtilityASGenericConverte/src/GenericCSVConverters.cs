@@ -192,10 +192,8 @@ namespace SelnoTix.Utility.ASGenericConverters
                                 airportList.AddRange(airports.ToList());
                             }
 
-                            // Returns as soon as the first wildcard code is handled, so any codes
-                            // after it in the same text are never looked up; codes before it stay
-                            // in the list.
-                            return airportList;
+                            // The wildcard code is handled; the codes after it are looked up too.
+                            continue;
                         }
 
                         // Three letters are looked up as IATA and four as ICAO; any other length

@@ -19,7 +19,12 @@ namespace CErrorController
         {
             Information,
             Warning,
-            Critical
+            Critical,
+
+            // The other names the callers post under.
+            Info = Information, INFO = Information, information = Information, Inform = Information, Message = Information, Normal = Information, NONE = Information,
+            WARNING = Warning, warning = Warning, WARN = Warning, UserWarning = Warning, eWarning = Warning, eWarningMessage = Warning,
+            Error = Critical, ERROR = Critical, High = Critical, HIGH = Critical, Grave = Critical, CriticalException = Critical, CRITICAL = Critical, critical = Critical, CEFATAL = Critical
         };
 
         /// <summary>

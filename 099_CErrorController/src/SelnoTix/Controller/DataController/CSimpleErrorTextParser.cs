@@ -17,8 +17,8 @@ namespace SelnoTix.Controller.DataController
             // up by that name only.
             return new Dictionary<string, string>()
             {
-                { "ASAirportInvalidUserDataException", "Could not load userairports due to an invalid or malformed user airport file. All user airports have been ignored"},
-                { "ASAirportUserAirportFileNotFound", "Could not find an user airport file. A new empty file has been created"},
+                { "AirportInvalidUserDataException", "Could not load userairports due to an invalid or malformed user airport file. All user airports have been ignored"},
+                { "AirportUserAirportFileNotFoundException", "Could not find an user airport file. A new empty file has been created"},
 
                 { "ASCrewInvalidCrewFileException", "Could not load crew data because the crew data file is malformed" },
             };
