@@ -1,5 +1,5 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -192,10 +192,8 @@ namespace SelnoTix.Utility.ASGenericConverters
                                 airportList.AddRange(airports.ToList());
                             }
 
-                            // Returns as soon as the first wildcard code is handled, so any codes
-                            // after it in the same text are never looked up; codes before it stay
-                            // in the list.
-                            return airportList;
+                            // The wildcard code is handled; the codes after it are looked up too.
+                            continue;
                         }
 
                         // Three letters are looked up as IATA and four as ICAO; any other length
