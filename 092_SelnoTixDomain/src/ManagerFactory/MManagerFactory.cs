@@ -25,7 +25,7 @@ namespace SelnoTix.Domain.ManagerFactory
         protected static MManagerFactory s_Instance;
 
         /// <summary>
-        /// The CreateManagerInstance found per manager type (null: none found).
+        /// The CreateManagerInstance found per manager type.
         /// </summary>
         private static readonly Dictionary<Type, MethodInfo> s_ManagerCreators = new Dictionary<Type, MethodInfo>();
         #endregion
@@ -99,7 +99,9 @@ namespace SelnoTix.Domain.ManagerFactory
                 {
                     creator = findManagerCreator(entityType, AppDomain.CurrentDomain.GetAssemblies())
                         ?? findManagerCreator(entityType, referencedAssemblies());
-                    s_ManagerCreators[entityType] = creator;
+                    // A miss is not kept: an assembly loaded later may hold the manager.
+                    if (creator != null)
+                        s_ManagerCreators[entityType] = creator;
                 }
                 return creator;
             }

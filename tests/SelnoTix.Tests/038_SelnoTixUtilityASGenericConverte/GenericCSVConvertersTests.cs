@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using ASInterfaces.ManagerInterfaces;
+using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASGenericConverters;
 using SelnoTix.Utility.ASGeometry.Coordinates;
@@ -10,22 +11,10 @@ namespace SelnoTix.Tests.GenericConverters
 {
     public class GenericCSVConvertersTests
     {
-        // The navigation data the callers hand in (008's airport manager over 009's airports).
-        class Airport : IAirport
-        {
-            public Airport(string icao, string iata) { Identifier = icao; IATA = iata; }
-            public string Identifier { get; }
-            public string IATA { get; }
-            public string Name => Identifier;
-            public string FIR => null;
-            public ISphericalCoordinate Position => null;
-            public double MagneticVariation => 0;
-            public bool IFR => true;
-            public List<IRunway> Runways => new List<IRunway>();
-            public string GetIdentifier() => Identifier;
-            public bool Equals(IAirport other) => other?.Identifier == Identifier;
-        }
+        static IAirport Airport(string icao, string iata) =>
+            new EAirport(new EPoint(0, 0, 0, "", "", icao, icao, "", "", icao), true, "", AirportTypeEnum.AIRPORT, "", false, iata);
 
+        // The airport manager the callers hand in (008's, not built yet) over 009's airports.
         class Airports : List<IAirport>, IAirportManager
         {
             public IEnumerable<IAirport> GetAllAirports() => this;
@@ -36,7 +25,7 @@ namespace SelnoTix.Tests.GenericConverters
 
         static readonly Airports s_Airports = new Airports
         {
-            new Airport("EDDF", "FRA"), new Airport("EGLL", "LHR"), new Airport("KJFK", "JFK"), new Airport("KLAX", "LAX"), new Airport("EKCH", "CPH")
+            Airport("EDDF", "FRA"), Airport("EGLL", "LHR"), Airport("KJFK", "JFK"), Airport("KLAX", "LAX"), Airport("EKCH", "CPH")
         };
 
         [Fact]
