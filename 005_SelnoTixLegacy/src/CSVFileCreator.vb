@@ -51,7 +51,7 @@ Public Class CSVFileCreator
     End Function
 
     Protected Function GetCscDirectory() As SelnoTix.Utility.ASIoUtility.ASDirectory
-        Return EApplicationAccessor.GenericInstance.ApplicationSettings.GetProgramDataDir(PPSDataType.Configurations)
+        Return EApplicationAccessor.GenericInstance.ApplicationSettings.GetProgramDataDir(PPSDataType.Configuration)
     End Function
 
     ''' <summary>

@@ -27,6 +27,7 @@ Public Interface IFileLocationsAdapter
     ''' assignment takes the same argument forms.
     ''' </summary>
     Property AssetsDir(Optional ByVal Account As IAccount = Nothing) As String
+    Property PPSDir(ByVal Account As IAccount) As String
 
     ''' <summary>
     ''' CompanyDataDir is settable, while CompanyGISDir and CompanyConfigurationDir below are

@@ -76,6 +76,7 @@ Public Interface ISettingsAdapter
     ''' Parameterized properties: each read or write needs the account, so there is one value per
     ''' account, not a single value.
     ''' </summary>
+    Default Property Username(ByVal Account As IAccount) As String
     Property Password(ByVal Account As IAccount) As String
     Property PPSName(ByVal Account As IAccount) As String
     Property PPSDir(ByVal Account As IAccount) As String

@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports SelnoTix.Domain
-Imports SelnoTix.Domain.ASInterfaces.UserInterfaces
+Imports ASInterfaces.UserInterfaces
 Imports SelnoTix.Utility
 
 ''' <summary>

@@ -23,7 +23,7 @@ Public Class PPS8FileLocationsAdapter
     ''' Returns the shared data directory with no data type and no account.
     ''' </summary>
     Private Function GetPPSShareDirBase() As String
-        Dim ASPath As ASDirectory = EApplicationAccessor.ApplicationInstance.GenericManagerRepository.ApplicationSettings.GetSharedDataDir()
+        Dim ASPath As ASDirectory = EApplicationAccessor.ApplicationInstance.GenericManagerRepository.ApplicationSettings.SharedDataPath
         Return ASPath.Path
     End Function
     Private m_Settings As Domain.ASInterfaces.SettingsInterfaces.IDomainSettings
@@ -41,7 +41,7 @@ Public Class PPS8FileLocationsAdapter
     '  the Control Panel writes usercode.xml to).
     ' String account is either Default, Second, Third, Fourth, Fifth, 
     '   Sixth, Seventh, Eighth (should be used as the default when user code is not there), Ninth, or Tenth
-    Public Property PPSDir(account As IAccount) As String
+    Public Property PPSDir(account As IAccount) As String Implements IFileLocationsAdapter.PPSDir
         Get
             Throw New NotImplementedException()
         End Get
@@ -69,7 +69,7 @@ Public Class PPS8FileLocationsAdapter
         End If
         Dim GenericManagerRepo = EApplicationAccessor.ApplicationInstance.GenericManagerRepository
         Dim SettingsManager = GenericManagerRepo.ApplicationSettings
-        Return SettingsManager.GetSharedDataDir(PPSDataType.AssetsGeneralAppArea, Account).Path
+        Return SettingsManager.GetSharedDataDir(PPSDataType.Assets, Account).Path
     End Function
 
     Public Property CompanyDataDir(Optional Account As IAccount = Nothing) As String Implements IFileLocationsAdapter.CompanyDataDir
@@ -87,7 +87,7 @@ Public Class PPS8FileLocationsAdapter
         End If
         Dim GenericManagerRepo = EApplicationAccessor.ApplicationInstance.GenericManagerRepository
         Dim SettingsManager = GenericManagerRepo.ApplicationSettings
-        Return SettingsManager.GetSharedDataDir(PPSDataType.SelnoTixDirs, Account).Path
+        Return SettingsManager.GetSharedDataDir(Account).Path
     End Function
 
     ''' <summary>
@@ -180,15 +180,15 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function CompanyGISDir(Optional ByVal Account As IAccount = Nothing) As String Implements IFileLocationsAdapter.CompanyGISDir
-        Return m_Settings.GetSharedDataDir(PPSDataType.GISFiles, Account).Path
+        Return m_Settings.GetSharedDataDir(PPSDataType.GIS, Account).Path
     End Function
 
     Public Function ProgramDataDir() As String Implements IFileLocationsAdapter.ProgramDataDir
-        Return m_Settings.GetProgramDataDir(PPSDataType.SelnoTixDirs).Path
+        Return m_Settings.ProgramDataPath.Path
     End Function
 
     Public Function ProgramDataConfigurationDir() As String Implements IFileLocationsAdapter.ProgramDataConfigurationDir
-        Return m_Settings.GetProgramDataDir(PPSDataType.Configurations).Path
+        Return m_Settings.GetProgramDataDir(PPSDataType.Configuration).Path
     End Function
 
     Public Function ProgramDataSignaturesDir() As String Implements IFileLocationsAdapter.ProgramDataSignaturesDir
@@ -196,15 +196,15 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function ProgramDataLogoDir() As String Implements IFileLocationsAdapter.ProgramDataLogoDir
-        Return m_Settings.GetProgramDataDir(PPSDataType.Logos).Path
+        Return m_Settings.GetProgramDataDir(PPSDataType.Logo).Path
     End Function
 
     Public Function ProgramDataGISDir() As String Implements IFileLocationsAdapter.ProgramDataGISDir
-        Return m_Settings.GetProgramDataDir(PPSDataType.GISFiles).Path
+        Return m_Settings.GetProgramDataDir(PPSDataType.GIS).Path
     End Function
 
     Public Function CompanyConfigurationDir(Optional ByVal Account As IAccount = Nothing) As String Implements IFileLocationsAdapter.CompanyConfigurationDir
-        Return m_Settings.GetSharedDataDir(PPSDataType.Configurations, Account).Path
+        Return m_Settings.GetSharedDataDir(PPSDataType.Configuration, Account).Path
     End Function
 
     Public Function EROPSCommDir(UniqueFlightId As Guid) As String Implements IFileLocationsAdapter.EROPSCommDir
@@ -271,7 +271,7 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function GetPPS8WizardExeFilePath() As String Implements IFileLocationsAdapter.GetPPS8WizardExeFilePath
-        Return Path.Combine(EApplicationAccessor.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.Wizard).Path, "PPS8Wizards.exe")
+        Return Path.Combine(EApplicationAccessor.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.Wizards).Path, "PPS8Wizards.exe")
     End Function
 
     Public Function PPSLogFilePath() As String Implements IFileLocationsAdapter.PPSLogFilePath
@@ -382,14 +382,14 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function UserCodeCO6FilePath(Account As IAccount) As String Implements IFileLocationsAdapter.UserCodeCO6FilePath
-        ' Getting the path also creates the UserCodes directory.
-        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(PPSDataType.UserCodes, Account).Path)
+        ' Getting the path also creates the local profile directory.
+        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(Account).Path)
         If (Not userDir.Exists()) Then userDir.Create()
         Return System.IO.Path.Combine(userDir.FullName, "UserCode.CO6")
     End Function
 
     Public Function UserCodeXMLFilePath(Account As IAccount) As String Implements IFileLocationsAdapter.UserCodeXMLFilePath
-        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(PPSDataType.UserCodes, Account).Path)
+        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(Account).Path)
         If (Not userDir.Exists()) Then userDir.Create()
         Return System.IO.Path.Combine(userDir.FullName, "USERCODE.xml")
     End Function

@@ -11,7 +11,7 @@ Public Class PPS8NAVLocalSQLConnectionAdapter
     ''' <summary>
     ''' Gets a border sql connection for a border data set.
     ''' </summary>
-    Public Function GetBorderSQLConnection(BorderDataSet As ASInterfaces.EntityInterfaces.IBorderDataSet) As clsSQLConnection Implements INAVSQLConnectionAdapter.GetBorderSQLConnection
+    Public Function GetBorderSQLConnection(BorderDataSet As Domain.ASInterfaces.EntityInterfaces.IBorderDataSet) As clsSQLConnection Implements INAVSQLConnectionAdapter.GetBorderSQLConnection
         ' This overload always passes 0 as the timeout.
         Return Me.GetBorderSQLConnection(BorderDataSet, 0)
     End Function
@@ -19,7 +19,7 @@ Public Class PPS8NAVLocalSQLConnectionAdapter
     ''' <summary>
     '''Gets a border sql connection with a specified timeout for a border data set.
     ''' </summary>
-    Public Function GetBorderSQLConnection(BorderDataSet As ASInterfaces.EntityInterfaces.IBorderDataSet, ConnectionTimeOut As Integer) As clsSQLConnection Implements INAVSQLConnectionAdapter.GetBorderSQLConnection
+    Public Function GetBorderSQLConnection(BorderDataSet As Domain.ASInterfaces.EntityInterfaces.IBorderDataSet, ConnectionTimeOut As Integer) As clsSQLConnection Implements INAVSQLConnectionAdapter.GetBorderSQLConnection
         ' The connection string is looked up again on every call, so changes in the settings
         ' manager take effect on the next connection.
         Return New clsSQLConnection(MSettingsManager.Instance().GetBorderConnectionString(BorderDataSet), ConnectionTimeOut)
@@ -35,7 +35,7 @@ Public Class PPS8SQLDatabaseAdapter
 
     Public Event DatabaseNotify As ISQLDatabaseAdapter.DatabaseNotifyEventHandler Implements ISQLDatabaseAdapter.DatabaseNotify
 
-    Public Function GetBorderDataSetFromDate(DateValue As DateTime) As ASInterfaces.EntityInterfaces.IBorderDataSet Implements ISQLDatabaseAdapter.GetBorderDataSetFromDate
+    Public Function GetBorderDataSetFromDate(DateValue As DateTime) As Domain.ASInterfaces.EntityInterfaces.IBorderDataSet Implements ISQLDatabaseAdapter.GetBorderDataSetFromDate
         ' This depends on EApplicationAccessor having an application instance set; otherwise the
         ' lookup throws before any data set is searched.
         Return EApplicationAccessor.GenericInstance.ApplicationSettings.GetInstalledBorderData().GetMostRecentValidBorderDataSet(DateValue, False)
@@ -63,7 +63,7 @@ Public Class MSQLConnectionManager
         Return New PPS8NAVLocalSQLConnectionAdapter
     End Function
 
-    Public Function GetBorderSQLConnection(BorderDataSet As ASInterfaces.EntityInterfaces.IBorderDataSet) As clsSQLConnection
+    Public Function GetBorderSQLConnection(BorderDataSet As Domain.ASInterfaces.EntityInterfaces.IBorderDataSet) As clsSQLConnection
         ' Always uses the adapter's default-timeout overload.
         Return m_Adapter.GetBorderSQLConnection(BorderDataSet)
     End Function
