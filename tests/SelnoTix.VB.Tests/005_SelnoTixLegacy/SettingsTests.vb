@@ -43,6 +43,7 @@ Namespace LegacySettings
                 Assert.DoesNotContain("secret", stored)
                 Assert.Equal("secret pw", PPS2CBSettings.SMTPPassword)
             Finally
+                key = Registry.CurrentUser.CreateSubKey(Base & "PPS\PPS2CB")
                 If oldServer Is Nothing Then key.DeleteValue("SMTPServer", False) Else key.SetValue("SMTPServer", oldServer)
                 If oldPassword Is Nothing Then key.DeleteValue("SMTPPassword", False) Else key.SetValue("SMTPPassword", oldPassword)
             End Try
