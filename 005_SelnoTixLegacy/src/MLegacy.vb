@@ -141,7 +141,7 @@ Public Class LegacyPPSUser
     Public Function CompareTo(other As IUser) As Integer Implements IUser.CompareTo
 
         If (other Is Nothing) Then
-            Return CompareTo(other)
+            Return 1
         End If
         ' If either side has no account or no user name, the two users compare as equal.
         If ((m_CurrentAccount Is Nothing OrElse m_UserName Is Nothing) OrElse (other.CurrentAccount Is Nothing OrElse other.UserName Is Nothing)) Then
