@@ -29,10 +29,11 @@ namespace SelnoTix.Tests.GarneRixWebService
         [Fact]
         public void RegisteredEndpointGivesAClientForIt()
         {
-            Assert.True(WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService("http://127.0.0.1:8740/RunwayAnalysisGarneRixService"));
+            string url = StandIn.Url("RunwayAnalysisGarneRixService");
+            Assert.True(WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService(url));
 
             using (var service = WebServiceFactoryFacade.GetRunwayAnalysisGarneRixService("pilot1", "secret1"))
-                Assert.Equal("http://127.0.0.1:8740/RunwayAnalysisGarneRixService", service.RunwayAnalysisGarneRixServiceEndpoint);
+                Assert.Equal(url, service.RunwayAnalysisGarneRixServiceEndpoint);
         }
 
         [Fact]
@@ -103,7 +104,7 @@ namespace SelnoTix.Tests.GarneRixWebService
             IWebProxy before = WebRequest.DefaultWebProxy;
             try
             {
-                var specification = new WebServiceSpecification { Url = "http://127.0.0.1:8740/x", TimeOut = 1000, WebServiceProxySpecification = proxy };
+                var specification = new WebServiceSpecification { Url = StandIn.Url("x"), TimeOut = 1000, WebServiceProxySpecification = proxy };
                 new RunwayAnalysisGarneRixServiceFactory(specification).CreateWebServiceClient();
 
                 var used = Assert.IsType<WebProxy>(WebRequest.DefaultWebProxy);

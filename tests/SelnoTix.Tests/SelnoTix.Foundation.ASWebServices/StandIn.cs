@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
 using System.Net.Sockets;
 using System.Threading;
 using Xunit;
@@ -8,14 +9,23 @@ using Xunit;
 namespace SelnoTix.Tests.ASWebServices
 {
     /// <summary>
-    /// The stand-in back-end on 127.0.0.1:8740 (stubs/ASWebServicesStandIn): used if running,
-    /// else started from its built exe for the test run.
+    /// The stand-in back-end (stubs/ASWebServicesStandIn), started from its built exe for the test run
+    /// on a free loopback port of its own, so that test runs of other checkouts don't share it.
     /// </summary>
     internal static class StandIn
     {
-        public const int Port = 8740;
         private static readonly object s_Lock = new object();
         private static Process s_Process;
+        private static int s_Port;
+
+        public static int Port
+        {
+            get
+            {
+                Start();
+                return s_Port;
+            }
+        }
 
         public static string RepoRoot
         {
@@ -40,9 +50,13 @@ namespace SelnoTix.Tests.ASWebServices
         {
             lock (s_Lock)
             {
-                if (!Listening())
+                if (s_Process == null)
                 {
-                    s_Process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Folder, "ASWebServicesStandIn.exe") + "\" " + Port) { UseShellExecute = false });
+                    var free = new TcpListener(IPAddress.Loopback, 0);
+                    free.Start();
+                    s_Port = ((IPEndPoint)free.LocalEndpoint).Port;
+                    free.Stop();
+                    s_Process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Folder, "ASWebServicesStandIn.exe") + "\" " + s_Port) { UseShellExecute = false });
                     EventHandler stop = (s, e) => { if (!s_Process.HasExited) s_Process.Kill(); };
                     AppDomain.CurrentDomain.DomainUnload += stop;
                     AppDomain.CurrentDomain.ProcessExit += stop;
@@ -67,7 +81,7 @@ namespace SelnoTix.Tests.ASWebServices
             {
                 using (var client = new TcpClient())
                 {
-                    client.Connect("127.0.0.1", Port);
+                    client.Connect("127.0.0.1", s_Port);
                     return true;
                 }
             }

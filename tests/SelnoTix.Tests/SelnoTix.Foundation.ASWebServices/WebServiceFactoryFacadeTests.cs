@@ -119,9 +119,10 @@ namespace SelnoTix.Tests.ASWebServices
         [Fact]
         public void ProgramSettingsFromTheStandInsFragmentReachEveryService()
         {
-            StandIn.Start();
             string config = Path.Combine(Path.GetTempPath(), "aswebservices-" + Guid.NewGuid().ToString("N") + ".config");
-            File.WriteAllText(config, "<configuration><appSettings file=\"" + Path.Combine(StandIn.RepoRoot, "stubs", "ASWebServicesStandIn", "appSettings.config") + "\" /></configuration>");
+            string settings = config + ".appSettings.config";
+            File.WriteAllText(settings, File.ReadAllText(Path.Combine(StandIn.RepoRoot, "stubs", "ASWebServicesStandIn", "appSettings.config")).Replace("127.0.0.1:8740/", "127.0.0.1:" + StandIn.Port + "/"));
+            File.WriteAllText(config, "<configuration><appSettings file=\"" + settings + "\" /></configuration>");
             var program = AppDomain.CreateDomain("Program", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(WebServiceFactoryFacadeTests).Assembly.Location), ConfigurationFile = config });
             try
             {
@@ -132,6 +133,7 @@ namespace SelnoTix.Tests.ASWebServices
             {
                 AppDomain.Unload(program);
                 File.Delete(config);
+                File.Delete(settings);
             }
         }
 
