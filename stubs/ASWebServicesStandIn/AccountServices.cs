@@ -1,6 +1,7 @@
 // Stand-in back-end (see Program.cs): the control panel, crew briefing user, customer code
 // (licence: always refuses) and token (sign-in: plain) services.
 using System;
+using System.Collections.Concurrent;
 using System.Data;
 using System.IO;
 using System.Linq;
@@ -120,18 +121,27 @@ namespace ASWebServicesStandIn
     }
 
     /// <summary>
-    /// The sign-in service: any named user gets a token, good for an hour.
+    /// The sign-in service: any named user gets a token, good for an hour. It keeps the tokens it
+    /// issued, so that the web configurations API takes only those.
     /// </summary>
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
     public class TokenStandIn : IToken
     {
+        private readonly ConcurrentDictionary<string, string> m_Issued = new ConcurrentDictionary<string, string>();
+
         public TokenResponse GetToken(string userName, string password)
         {
             if (string.IsNullOrEmpty(userName))
                 return null;
 
             string token = Convert.ToBase64String(Encoding.UTF8.GetBytes(userName + ":" + Guid.NewGuid()));
+            m_Issued[token] = userName;
             return new TokenResponse { AccessToken = token, ExpiresIn = 3600 };
         }
+
+        /// <summary>
+        /// The user the token was issued to, or null for a token this service never issued.
+        /// </summary>
+        public string UserOf(string token) => m_Issued.TryGetValue(token, out string userName) ? userName : null;
     }
 }

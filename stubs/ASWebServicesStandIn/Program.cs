@@ -2,9 +2,9 @@
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
 // GarneRix runway-analysis services (SOAP over BasicHttpBinding, the contracts of
 // SelnoTix.Foundation.ASWebServices and GarneRixWebService), and the web configurations API
-// (plain HTTP). It answers from the request and from the data files in data/; what callers send
-// is kept in data/records/. The licence server always refuses, the sign-in service gives any
-// named user a token.
+// (plain HTTP, with the settings providers' configuration API). It answers from the request and
+// from the data files in data/; what callers send is kept in data/records/. The licence server
+// always refuses, the sign-in service gives any named user a token.
 //
 // Start: mono ASWebServicesStandIn.exe [port] [data folder]   (defaults: 8740, data/ beside the exe)
 using System;
@@ -33,11 +33,12 @@ namespace ASWebServicesStandIn
             Host<IControlPanel>(new ControlPanelStandIn(data), baseAddress + "ControlPanelService");
             Host<ICrewBriefingUser>(new CrewBriefingUserStandIn(data), baseAddress + "CrewBriefingUserService");
             Host<ICustomerCode>(new CustomerCodeStandIn(), baseAddress + "CustomerCodeService");
-            Host<IToken>(new TokenStandIn(), baseAddress + "TokenService");
+            var tokens = new TokenStandIn();
+            Host<IToken>(tokens, baseAddress + "TokenService");
             Host<IErrorFeedback>(new ErrorFeedbackStandIn(data), baseAddress + "ErrorFeedbackService");
             Host<ITelemetry>(new TelemetryStandIn(data), baseAddress + "TelemetryService");
             Host<IRWAService>(new RunwayAnalysisStandIn(data), baseAddress + "RunwayAnalysisGarneRixService");
-            new WebConfigurationsStandIn(data, "http://*:" + port + "/WebConfigurations/").Start();
+            new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);

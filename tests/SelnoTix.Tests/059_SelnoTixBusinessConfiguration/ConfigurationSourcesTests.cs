@@ -60,7 +60,7 @@ namespace SelnoTix.Tests.BusinessConfiguration
             Assert.Empty(missing.AsEnumerable());
         }
 
-        static string[] StamFields()
+        internal static string[] StamFields()
         {
             var fields = Enumerable.Repeat("0", (int)PPSStamDataFields.ReferenceAirport + 1).ToArray();
             fields[(int)PPSStamDataFields.AvoidFIR] = "\"EDDF,EDDM\"";
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.BusinessConfiguration
         }
 
         // ppsstam.dat is written ten fields a line: the field number counts across lines.
-        static string StamFile(string[] fields) =>
+        internal static string StamFile(string[] fields) =>
             string.Join("\r\n", fields.Select((f, i) => (f, i)).GroupBy(x => x.i / 10).Select(g => string.Join(",", g.Select(x => x.f))));
 
         [Fact]
