@@ -105,7 +105,7 @@ Public Class Verify
         End Get
     End Property
 
-    Public ReadOnly Property CountryBorderIntersection As Boolean Implements ASInterfaces.UserInterfaces.ILicensedModules.CountryBorderIntersections
+    Public ReadOnly Property CountryBorderIntersection As Boolean Implements ASInterfaces.UserInterfaces.ILicensedModules.CountryBorderIntersection
         Get
             Return Codes.CountryBorderIntersections
         End Get

@@ -154,16 +154,36 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal(2, adapter.ReadCurrentUserId());
         }
 
-        // J9 up to the refusal: the licence check (072) is not in the build, so no licence manager
-        // is found and a user's licence is refused.
+        // J9 up to the refusal: the licence manager is found and asks the licence check (072) for
+        // the account's module codes; the licence server refuses, so the user's licence comes back
+        // with no module, no price calculation and no weight.
         [Fact]
-        public void LicencesAreRefusedWithoutTheLicenceCheck()
+        public void LicenceServerRefusalLeavesTheUserNoModules()
         {
             StartApplication();
+            SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(EApplication.Instance);
+            SelnoTix.Legacy.Connectivity.Network.IsConnected = true;
+            SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterCustomerCodeService(SelnoTix.Tests.ASWebServices.StandIn.Url("CustomerCodeService"));
             IDomainSettings settings = EApplication.GenericInstance.ApplicationSettings;
-            Assert.Null(EApplication.GenericInstance.GetUserLicenseManager());
-            Assert.Throws<ASLicenseException>(() => settings.CurrentUser.UserLicense);
-            Assert.Throws<ASLicenseException>(() => settings.GetUserLicenses(settings.CurrentUser.CurrentAccount));
+            Assert.NotNull(EApplication.GenericInstance.GetUserLicenseManager());
+
+            IUserLicense licence;
+            try
+            {
+                licence = settings.CurrentUser.UserLicense;
+            }
+            finally
+            {
+                SelnoTix.Legacy.Connectivity.Network.IsConnected = false;
+            }
+
+            var codes = (PPSCodeVerify.Verify)licence.LicensedModules;
+            Assert.False(codes.NOTAM || codes.Crewbriefing || codes.RiskAssessment || licence.PriceModule);
+            Assert.Equal(0, licence.MaxAircraftWeight.In<SelnoTix.Utility.ASUnits.ASMass.Pound>());
+            Assert.Equal("", licence.AreaCodes);
+            Assert.False(codes.Succeded);
+            Assert.NotEmpty(codes.ErrorMessage);
+            Assert.True(codes.UseOldCustomerCodes);
         }
 
         // The installation must name its version, and the version its border data.

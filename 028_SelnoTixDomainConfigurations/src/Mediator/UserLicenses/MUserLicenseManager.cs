@@ -49,7 +49,7 @@ namespace SelnoTix.Domain.Configurations.Mediator.UserLicenses
         #region IManager Members...
         public Type EntityType
         {
-            get { return typeof(ASInterfaces.ManagerInterfaces.IMUserLicenseManager);}
+            get { return typeof(global::ASInterfaces.ManagerInterfaces.IMUserLicenseManager);}
         }
         #endregion
 
