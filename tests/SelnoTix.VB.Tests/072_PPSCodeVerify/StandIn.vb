@@ -3,20 +3,21 @@ Imports System.Net.Sockets
 
 Namespace CodeVerify
     ' The stand-in back-end on 127.0.0.1:8740 (stubs/ASWebServicesStandIn): used if running, else
-    ' started from its built exe for the test run.
-    Friend Module StandIn
-        Private ReadOnly s_Lock As New Object()
+    ' started from its built exe for the tests of a class and stopped after them.
+    Public Class StandIn
+        Implements IDisposable
+
+        Private m_Process As Process
 
         Public Function Url(ByVal service As String) As String
-            SyncLock s_Lock
+            SyncLock Me
                 If Not Listening() Then
                     Dim dir As New DirectoryInfo(Path.GetDirectoryName(GetType(StandIn).Assembly.Location))
                     While Not File.Exists(Path.Combine(dir.FullName, "SelnoTix.sln"))
                         dir = dir.Parent
                     End While
                     Dim exe = Path.Combine(dir.FullName, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48", "ASWebServicesStandIn.exe")
-                    Dim p = Process.Start(New ProcessStartInfo("mono", """" & exe & """ 8740") With {.UseShellExecute = False})
-                    AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not p.HasExited Then p.Kill()
+                    m_Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """ 8740") With {.UseShellExecute = False})
                     For i = 1 To 100
                         If Listening() Then Exit For
                         Threading.Thread.Sleep(100)
@@ -26,7 +27,7 @@ Namespace CodeVerify
             Return "http://127.0.0.1:8740/" & service
         End Function
 
-        Private Function Listening() As Boolean
+        Private Shared Function Listening() As Boolean
             Try
                 Using client As New TcpClient()
                     client.Connect("127.0.0.1", 8740)
@@ -36,5 +37,9 @@ Namespace CodeVerify
                 Return False
             End Try
         End Function
-    End Module
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If m_Process IsNot Nothing AndAlso Not m_Process.HasExited Then m_Process.Kill()
+        End Sub
+    End Class
 End Namespace

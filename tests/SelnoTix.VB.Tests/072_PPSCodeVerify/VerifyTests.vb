@@ -10,10 +10,15 @@ Namespace CodeVerify
     ' The installation and its user are written to HKLM/HKCU SOFTWARE\SELNOTIX as the installer
     ' leaves them, and removed afterwards.
     Public Class VerifyTests
-        Implements IDisposable
+        Implements IClassFixture(Of StandIn), IDisposable
 
         Private Const Vendor As String = "SOFTWARE\SELNOTIX"
         Private ReadOnly m_Shared As String = Path.Combine(Path.GetTempPath(), "p072", Guid.NewGuid().ToString("N"))
+        Private ReadOnly StandIn As StandIn
+
+        Public Sub New(ByVal backEnd As StandIn)
+            StandIn = backEnd
+        End Sub
 
         ' J1 up to the refusal: the account's codes are asked for anew; the licence server refuses,
         ' so no module is granted and no code file is written.
