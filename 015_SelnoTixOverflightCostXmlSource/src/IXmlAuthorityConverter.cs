@@ -1,6 +1,7 @@
 using System.Collections.Generic;
 using SelnoTix.OverflightCost.Core;
 using SelnoTix.OverflightCost.XmlSchema.AuthoritySchema;
+using Authority = SelnoTix.OverflightCost.Core.Authority;
 
 namespace SelnoTix.OverflightCost.XmlSource
 {

@@ -28,6 +28,14 @@ namespace SelnoTix.OverflightCost.XmlSource
             this.unitDefinitionSet = unitDefinitionSet;
         }
 
+        /// <summary>
+        /// Provider of the parameter configuration alone, as XmlParameterRepository.Create uses it.
+        /// </summary>
+        public StaticXmlSourceProvider(ParameterConfiguration parameterConfiguration)
+            : this(parameterConfiguration, null, null, null, null)
+        {
+        }
+
         public AuthoritySet GetAuthoritySet()
         {
             return authoritySet;
