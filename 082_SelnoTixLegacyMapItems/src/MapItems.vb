@@ -56,7 +56,7 @@ Public Class MapItems
                     Maestro.RVSMEnEx = RVSMEnEx
                     Maestro.MNPSEnEx = MNPSEnEx
                     Maestro.Number = Nummer
-                    result = New clsMapItem(Maestro)
+                    result = New clsMapItem(DirectCast(Maestro, clsAWYFix))
                     ' Only airway, intersection and oceanic codes can become MNPSPoint. An MNPS
                     ' flag on a navaid does not change its type.
                     If Type = "O" Or MNPSEnEx <> "0" Then
@@ -73,7 +73,7 @@ Public Class MapItems
                     Maestro.RVSMEnEx = RVSMEnEx
                     Maestro.MNPSEnEx = MNPSEnEx
                     Maestro.Number = Nummer
-                    result = New clsMapItem(Maestro)
+                    result = New clsMapItem(DirectCast(Maestro, clsNDB))
                 Case "T"
                     Maestro = New clsTACAN(Position, Id)
                     Maestro.Icao = Icao
@@ -85,7 +85,7 @@ Public Class MapItems
                     Maestro.RVSMEnEx = RVSMEnEx
                     Maestro.MNPSEnEx = MNPSEnEx
                     Maestro.Number = Nummer
-                    result = New clsMapItem(Maestro)
+                    result = New clsMapItem(DirectCast(Maestro, clsTACAN))
                 Case "R"
                     Maestro = New clsRVSM(Position, Id)
                     Maestro.Icao = Icao
@@ -97,7 +97,7 @@ Public Class MapItems
                     Maestro.RVSMEnEx = RVSMEnEx
                     Maestro.MNPSEnEx = MNPSEnEx
                     Maestro.Number = Nummer
-                    result = New clsMapItem(Maestro)
+                    result = New clsMapItem(DirectCast(Maestro, clsRVSM))
                 ' DME fixes are drawn with the VOR class.
                 Case "V", "D" 'DME fix
                     Maestro = New clsVOR(Position, Id)
@@ -110,7 +110,7 @@ Public Class MapItems
                     Maestro.RVSMEnEx = RVSMEnEx
                     Maestro.MNPSEnEx = MNPSEnEx
                     Maestro.Number = Nummer
-                    result = New clsMapItem(Maestro)
+                    result = New clsMapItem(DirectCast(Maestro, clsVOR))
             End Select
             If Not result Is Nothing Then
                 result.Number = Nummer

@@ -81,14 +81,14 @@ Public Class clsMapPoint
 
     ''' <summary>
     ''' Gives the screen coordinates, a dash, then the position text, e.g. "120, 45-" followed by
-    ''' the position. The unqualified ToString below calls the parameterless overload.
+    ''' the position.
     ''' </summary>
     Public Overloads Function ToString(ByVal ShowMapCoord As Boolean) As String
         Dim sbOutput As New StringBuilder
         Try
             sbOutput.Append(MyBase.ToString)
             sbOutput.Append("-")
-            sbOutput.Append(ToString)
+            sbOutput.Append(Me.ToString())
 
             Return sbOutput.ToString
 

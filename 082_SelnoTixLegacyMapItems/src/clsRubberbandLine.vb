@@ -68,7 +68,7 @@ Public Class clsRubberbandLine
         Me.EndPosition = EndPosition
         ' The palette is read once here, so later changes to GreatCircleColor do not recolour
         ' existing lines.
-        Me.Color = MapItems.Colors.GreatCircleColor
+        Me.Color = Colors.GreatCircleColor
     End Sub
     Public Sub New(ByVal StartPosition As Legacy.Navigation.clsPosition, ByVal EndPosition As Legacy.Navigation.clsPosition, ByVal Id As String, ByVal Color As Color)
         Me.New(Id)

@@ -416,7 +416,7 @@ Public Class clsAcftConfiguration
                     ' can have gaps. The list stays in record order, and the fuel fill uses that
                     ' order.
                     If StationArm > 0 Then
-                        Station = New clsAcftStation(StationNb, StationName, StationMaxWeight, AcftStationType.Fuel, 0.0, StationArm)
+                        Station = New clsAcftStation(StationNb, StationName, StationArm, AcftStationType.Fuel, 0.0, StationMaxWeight)
                         ' Subscribed once per station, because the list is only built while it is
                         ' empty.
                         AddHandler Station.FuelChanged, AddressOf HandleFuelChanged

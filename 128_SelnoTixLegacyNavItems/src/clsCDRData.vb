@@ -26,13 +26,13 @@ Public Class clsCDRData
         Set(ByVal Value As String)
             pCDR_Cat = Value
             ' CDR_Cat is text, but it is compared with numbers, so VB converts it to a number
-            ' first. "1" and "1.0" both give Open, and text that is not a number throws.
+            ' first. "1" and "1.0" both give CDR1, and text that is not a number throws.
             ' Setting CDR_Cat always overwrites DefaultAvail.
             Select Case pCDR_Cat
-                Case 1 : DefaultAvail = AvailType.Open
-                Case 2 : DefaultAvail = AvailType.Permanent
-                Case 3 : DefaultAvail = AvailType.Available
-                Case Else : DefaultAvail = AvailType.Undefined
+                Case 1 : DefaultAvail = AvailType.CDR1
+                Case 2 : DefaultAvail = AvailType.CDR2
+                Case 3 : DefaultAvail = AvailType.CDR3
+                Case Else : DefaultAvail = AvailType.NOTCDR
             End Select
         End Set
     End Property
@@ -320,8 +320,8 @@ NextDay:
             End If
 
             ' For any other AirRouteType, Avail keeps the AvailType default, value 0.
-            If CRAM.AirRouteType = CRAMAvailabilityType.LACDR.ToString Then Avail = AvailType.Caution
-            If CRAM.AirRouteType = CRAMAvailabilityType.LCATSRTE.ToString Then Avail = AvailType.Closed
+            If CRAM.AirRouteType = CRAMAvailabilityType.LACDR.ToString Then Avail = AvailType.CDR2OPENED
+            If CRAM.AirRouteType = CRAMAvailabilityType.LCATSRTE.ToString Then Avail = AvailType.CDR1CLOSED
 
             ActiveDay.SetAvailability(ActiveFrom, ActiveUntil, Avail)
 
