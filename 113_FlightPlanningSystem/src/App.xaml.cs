@@ -200,6 +200,7 @@ namespace FlightPlanningSystem
 
                 //DO NOT move or remove. This has to be called before InitLogging()
                 ASConfiguration.EApplication.StartApplication(FlightPlanningSystemManagerFactory.Instance);
+                SelnoTix.Legacy.Connectivity.Network.IsConnected = System.Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable();
 
                 //Do this as fast as possible. If something wrong means PPS will stop.
                 ConfigurationHelper.ConfigInitialize();

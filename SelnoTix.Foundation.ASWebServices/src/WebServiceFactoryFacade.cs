@@ -109,5 +109,35 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IWebConfigurationsServiceFactory>().GetWebConfigurationsService();
         }
+
+        public static void RegisterPPSToCrewBriefingService(string url = null)
+        {
+            Register<IPPSToCrewBriefingServiceFactory, PPSToCrewBriefingServiceFactory>(url, "PPSToCrewBriefingServiceEndpointAddress", "PPSToCrewBriefing");
+        }
+
+        public static IPPSToCrewBriefingService GetPPSToCrewBriefingService()
+        {
+            return Factory<IPPSToCrewBriefingServiceFactory>().GetPPSToCrewBriefingService();
+        }
+
+        public static void RegisterRSChartsService(string url = null)
+        {
+            Register<IRSChartsServiceFactory, RSChartsServiceFactory>(url, "RSChartsServiceEndpointAddress", "RSCharts");
+        }
+
+        public static IRSChartsService GetRSChartsService()
+        {
+            return Factory<IRSChartsServiceFactory>().GetRSChartsService();
+        }
+
+        public static void RegisterFlightInfoPDFService(string url = null)
+        {
+            Register<IFlightInfoPDFServiceFactory, FlightInfoPDFServiceFactory>(url, "FlightInfoPDFServiceEndpointAddress", "FlightInfoPDF");
+        }
+
+        public static IFlightInfoPDFService GetFlightInfoPDFService()
+        {
+            return Factory<IFlightInfoPDFServiceFactory>().GetFlightInfoPDFService();
+        }
     }
 }

@@ -1,7 +1,8 @@
 // Stand-in for the suite's back-end web services, which can't be had here: the control panel,
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
-// GarneRix runway-analysis services (SOAP over BasicHttpBinding, the contracts of
-// SelnoTix.Foundation.ASWebServices and GarneRixWebService), and the web configurations API
+// GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF and
+// RAIM reporting services (SOAP over BasicHttpBinding, the contracts of
+// SelnoTix.Foundation.ASWebServices, GarneRixWebService and 045's ReportingService), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
 // always refuses, the sign-in service gives any named user a token.
@@ -11,11 +12,15 @@ using System;
 using System.IO;
 using System.ServiceModel;
 using System.Threading;
+using ASRaimPrediction.ReportingService;
 using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
 using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
 using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
 using SelnoTix.Foundation.ASWebServices.ErrorFeedbackServiceReference;
+using SelnoTix.Foundation.ASWebServices.FlightInfoPDFServiceReference;
+using SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference;
+using SelnoTix.Foundation.ASWebServices.RSChartsServiceReference;
 using SelnoTix.Foundation.ASWebServices.TelemetryServiceReference;
 using SelnoTix.Foundation.ASWebServices.TokenServiceReference;
 
@@ -38,6 +43,10 @@ namespace ASWebServicesStandIn
             Host<IErrorFeedback>(new ErrorFeedbackStandIn(data), baseAddress + "ErrorFeedbackService");
             Host<ITelemetry>(new TelemetryStandIn(data), baseAddress + "TelemetryService");
             Host<IRWAService>(new RunwayAnalysisStandIn(data), baseAddress + "RunwayAnalysisGarneRixService");
+            Host<IPPSToCrewBriefing>(new PPSToCrewBriefingStandIn(data), baseAddress + "PPSToCrewBriefingService");
+            Host<IRSCharts>(new RSChartsStandIn(data), baseAddress + "RSChartsService");
+            Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
+            Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using ASConfigurations.Configurations;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Utility.ASErrorHandling;

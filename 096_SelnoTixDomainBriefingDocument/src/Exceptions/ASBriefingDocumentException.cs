@@ -13,5 +13,10 @@ namespace SelnoTix.Domain.BriefingDocument.Exceptions
             : base(severityLevel, message, innerException, sender)
         {
         }
+
+        public ASBriefingDocumentException(SeverityLevel severityLevel, string message)
+            : this(severityLevel, message, null, null)
+        {
+        }
     }
 }
