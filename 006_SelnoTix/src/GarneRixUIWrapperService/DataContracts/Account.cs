@@ -1,6 +1,6 @@
 using System.Runtime.Serialization;
 
-namespace GarneRixUIWrapperService.DataContracts
+namespace SelnoTix.UIWrapperService.DataContracts
 {
     [DataContract(Name = "Account")]
     public class Account

@@ -13,6 +13,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         Mach,
         [EnumMember]
-        KilometersHour
+        KilometersHour,
+        // Knot is the name the callers use; not an [EnumMember], so the wire keeps "Knots".
+        Knot = Knots
     }
 }

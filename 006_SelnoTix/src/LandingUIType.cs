@@ -1,0 +1,26 @@
+using System;
+using System.Xml;
+using System.Xml.Serialization;
+
+#pragma warning disable 1591
+
+/// <remarks/>
+[System.SerializableAttribute()]
+[System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.33440")]
+[System.Diagnostics.DebuggerStepThroughAttribute()]
+[System.ComponentModel.DesignerCategoryAttribute("code")]
+[System.Xml.Serialization.XmlTypeAttribute(Namespace="https://perfws.vendor.example/Schemas/AllaNor")]
+public class LandingUIType {
+    private ApTypeUIRequestType[] apCodesUIField;
+    
+    /// <remarks/>
+    [System.Xml.Serialization.XmlArrayItemAttribute("ApCodeUI", IsNullable=false)]
+    public ApTypeUIRequestType[] ApCodesUI {
+        get {
+            return this.apCodesUIField;
+        }
+        set {
+            this.apCodesUIField = value;
+        }
+    }
+}
