@@ -20,31 +20,31 @@ Public Class DataBase
 		Dim strReturn As String = ""
 		Select Case DataBase
 			Case DataBases.selnotix
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_SQLUSER", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_SQLUSER", ""), String)
 			Case DataBases.crewbriefing
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_CB", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_CB", ""), String)
 			Case DataBases.files
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_FILES", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_FILES", ""), String)
 			Case DataBases.hotline
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_HOTLINE", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_HOTLINE", ""), String)
 			Case DataBases.sms
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_SMS", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_SMS", ""), String)
 			Case DataBases.wx
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_WX", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_WX", ""), String)
 			Case DataBases.ftplog
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_FTPLOG", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_FTPLOG", ""), String)
 			Case DataBases.fax
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_FAX", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_FAX", ""), String)
 			Case DataBases.aftn
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_AFTN", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_AFTN", ""), String)
 			Case DataBases.CB_CrewBriefingMaxPcktSz
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CB_CNCT_CB_MaxPcktSz", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CB_CNCT_CB_MaxPcktSz", ""), String)
 			Case DataBases.acukwik
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_ACUKWIK", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_ACUKWIK", ""), String)
 			Case DataBases.apg
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_APG", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_APG", ""), String)
 			Case DataBases.FPL
-				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_FPL", ""), String)
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_FPL", ""), String)
 		End Select
 		Return strReturn
 	End Function

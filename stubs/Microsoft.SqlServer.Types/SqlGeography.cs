@@ -20,10 +20,10 @@ using NetTopologySuite.Operation.Valid;
 namespace Microsoft.SqlServer.Types
 {
     [Serializable]
-    public class SqlGeography
+    public partial class SqlGeography
     {
         private static readonly GeometryFactory s_Factory = new GeometryFactory();
-        private readonly Geometry m_Geometry;
+        private Geometry m_Geometry;
 
         /// <summary>A Null instance, as the real type gives for its default constructor.</summary>
         public SqlGeography()

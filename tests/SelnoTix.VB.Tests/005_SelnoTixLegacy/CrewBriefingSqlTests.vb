@@ -1,0 +1,142 @@
+Imports System.Data
+Imports ASConfiguration
+Imports Microsoft.Win32
+Imports SelnoTix.Domain.ManagerFactory
+Imports SelnoTix.VB.Tests.SqlServerStandIn
+
+Namespace CrewBriefingSql
+    ' J10-J12 against the SQL Server stand-in: a crew-briefing database made from 005's schema script with its
+    ' procedures, a few companies, users and flights. The back-end connection strings are the machine's
+    ' ServerStrings (HKLM SOFTWARE\SELNOTIX\ServerStrings), pointed at the stand-in.
+    Public Class CrewBriefingSqlTests
+        Private Const Vendor As String = "SOFTWARE\SELNOTIX"
+        Private Shared ReadOnly s_Database As New Lazy(Of String)(AddressOf CreateDatabase)
+
+        Private Shared Function CreateDatabase() As String
+            Dim db = SqlServer.NewDatabase("CrewBriefing", "005_SelnoTixLegacy/database/CrewBriefing.sql")
+            Dim company = "INSERT INTO Company (PPSName, ThreeLetterICAOIdentifier, CompanyVirtDirRedirection, CBAccountValidity) VALUES (@PPSName, @ICAO, @Dir, @Validity)"
+            SqlServer.Execute(db, company, "@PPSName", "LONDON AIR", "@ICAO", "LON", "@Dir", "/london", "@Validity", "999999999999")
+            SqlServer.Execute(db, company, "@PPSName", "OLD AIR", "@ICAO", "OLD", "@Dir", "/old", "@Validity", "000000000000")
+            SqlServer.Execute(db, company, "@PPSName", "LATE AIR", "@ICAO", "LAT", "@Dir", "/late", "@Validity", "202001010000")
+            SqlServer.Execute(db, company, "@PPSName", "NEXT AIR", "@ICAO", "NXT", "@Dir", "/next", "@Validity", Now.AddYears(1).ToString("yyyyMMddHHmm"))
+            Dim user = "INSERT INTO CBUser (UserName, PPSName, Password, Code, AdminRights, Active, FirstName, SearchRights, WriteMsgRights) VALUES (@UserName, @PPSName, @Password, @Code, @Admin, @Active, @FirstName, @Search, @Write)"
+            SqlServer.Execute(db, user, "@UserName", "ANNA", "@PPSName", "LONDON AIR", "@Password", "Pw1", "@Code", "A1B2", "@Admin", True, "@Active", True, "@FirstName", "Anna", "@Search", Nothing, "@Write", False)
+            SqlServer.Execute(db, user, "@UserName", "BOB", "@PPSName", "LONDON AIR", "@Password", "pw2", "@Code", "C3", "@Admin", False, "@Active", False, "@FirstName", "Bob", "@Search", True, "@Write", True)
+            SqlServer.Execute(db, user, "@UserName", "CARL", "@PPSName", "OLD AIR", "@Password", "pw3", "@Code", "D4", "@Admin", False, "@Active", True, "@FirstName", "Carl", "@Search", True, "@Write", True)
+            SqlServer.Execute(db, user, "@UserName", "DORA", "@PPSName", "LATE AIR", "@Password", "pw4", "@Code", "E5", "@Admin", False, "@Active", True, "@FirstName", "Dora", "@Search", True, "@Write", True)
+            SqlServer.Execute(db, user, "@UserName", "EMIL", "@PPSName", "NEXT AIR", "@Password", "pw5", "@Code", "F6", "@Admin", False, "@Active", True, "@FirstName", "Emil", "@Search", True, "@Write", True)
+            For Each id In {101, 102}
+                SqlServer.Execute(db, "INSERT INTO Flight (IDInt, FlightID, PPSName) VALUES (@Id, @FlightID, 'LONDON AIR')", "@Id", id, "@FlightID", "LON" & id)
+            Next
+            For Each crew In {"JD", "AB"}
+                SqlServer.Execute(db, "INSERT INTO FlightCrew (FlightIDInt, CrewCode) VALUES (@Id, @Crew)", "@Id", 101, "@Crew", crew)
+            Next
+            Return db
+        End Function
+
+        ' The crew-briefing connection string as the back-end server keeps it.
+        Private Shared Function UseCrewBriefing() As String
+            Dim connection = SqlServer.ConnectionString(s_Database.Value)
+            Registry.LocalMachine.CreateSubKey(Vendor & "\ServerStrings").SetValue("CONNECT_CB", connection)
+            Return connection
+        End Function
+
+        ' J10: the connection string comes from the machine's server strings; the crew codes of a flight come
+        ' from as_WebCB_GetCrewCodesForFlight.
+        <Fact>
+        Public Sub CrewCodesOfAFlightComeFromTheCrewBriefingDatabase()
+            Dim connection = UseCrewBriefing()
+            Assert.Equal(connection, DataBase.SqlConnStr(DataBases.crewbriefing))
+
+            Assert.Equal(New Object() {"AB", "JD"}, DataBase.GetCrewCodesForFlight(101).ToArray())
+            Assert.Empty(DataBase.GetCrewCodesForFlight(999))
+        End Sub
+
+        ' J11: a user's login data are loaded by as_CBUser_GetData and the password is checked without case.
+        <Fact>
+        Public Sub UserIsLoadedAndValidated()
+            UseCrewBriefing()
+            Dim user As New CBUser("anna")
+
+            Assert.Equal("ANNA", user.UserName)
+            Assert.Equal("LONDON AIR", user.PPSName)
+            Assert.Equal("LON", user.ThreeLetterICAOCode)
+            Assert.True(user.UserAdminRights)
+            Assert.True(user.SearchRights)
+            Assert.False(user.WriteMsgRights)
+            Assert.Equal(CBUser.UserStatus.VALID, user.Validate("PW1"))
+            Assert.Equal(CBUser.UserStatus.USER_PASSWORD_INVALID, user.Validate("pw2"))
+        End Sub
+
+        ' J11: the account and company rules of Validate, and an unknown user.
+        <Fact>
+        Public Sub ValidateRefusesInactiveUsersAndClosedOrTimedOutCompanies()
+            UseCrewBriefing()
+            Assert.Equal(CBUser.UserStatus.USER_ACCOUNT_INACTIVE, New CBUser("bob").Validate("pw2"))
+            Assert.Equal(CBUser.UserStatus.COMPANY_ACCOUNT_CLOSED, New CBUser("carl").Validate("pw3"))
+            Assert.Equal(CBUser.UserStatus.COMPANY_ACCOUNT_TIMEOUT, New CBUser("dora").Validate("pw4"))
+            Assert.Equal(CBUser.UserStatus.VALID, New CBUser("emil").Validate("pw5"))
+            Dim unknown = Assert.Throws(Of Exception)(Function() New CBUser("nobody"))
+            Assert.Contains("NOBODY", unknown.Message)
+        End Sub
+
+        ' J11: codes are handed out for name and password and checked against the name.
+        <Fact>
+        Public Sub CodesAreHandedOutAndChecked()
+            UseCrewBriefing()
+            Assert.Equal("A1B2", CBUser.GetCode("anna", "Pw1"))
+            Assert.Equal("A1B2", Validation.GetCode("ANNA", "Pw1"))
+            Assert.Null(Validation.GetCode("anna", "wrong"))
+            Assert.Equal("LONDON AIR", Validation.CheckCode("anna", "A1B2"))
+            Assert.Null(Validation.CheckCode("anna", "C3"))
+        End Sub
+
+        ' J11: a validation id is written once and accepted once; flights are alive only when all ids are found.
+        <Fact>
+        Public Sub ValidationIdsAreGoodOnceAndFlightRecordsAreChecked()
+            UseCrewBriefing()
+            Dim id = Guid.NewGuid()
+            Assert.True(Validation.WriteIDToDb(id, "anna"))
+            Assert.True(Validation.ValidateURLRequest(id.ToString()))
+            Assert.False(Validation.ValidateURLRequest(id.ToString()))
+            Assert.False(Validation.ValidateURLRequest("short"))
+
+            Assert.True(Validation.FlightRecordsStillAliveCheck("101-102"))
+            Assert.False(Validation.FlightRecordsStillAliveCheck("101-999"))
+        End Sub
+
+        ' J12: the border connection of the installed border data set opens on the stand-in, and
+        ' clsSQLConnection runs parameterised SQL on it.
+        <Fact>
+        Public Sub BorderConnectionComesFromTheInstalledBorderDataSet()
+            Dim border = SqlServer.NewDatabase("Border")
+            SqlServer.Execute(border, "CREATE TABLE BorderCheck (Name nvarchar(20), Width int)")
+            Dim sharedData = Path.Combine(Path.GetTempPath(), "p005", Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(sharedData)
+            Try
+                Using root = Registry.LocalMachine.CreateSubKey(Vendor)
+                    root.SetValue("CurrentVersion", "8.0")
+                    root.CreateSubKey("8.0\InstallRoot").SetValue("SharedDataPath", sharedData)
+                    Dim key = root.CreateSubKey("8.0\Common\Border\1")
+                    key.SetValue("Name", "World")
+                    key.SetValue("ConnectionString", SqlServer.ConnectionString(border))
+                    key.SetValue("ValidFrom", "2020-01-01")
+                End Using
+                EApplication.StartApplication(New MManagerFactory())
+                EApplicationAccessor.SetApplicationInstance(EApplication.Instance)
+                Dim dataSet = EApplication.GenericInstance.ApplicationSettings.GetInstalledBorderData().GetMostRecentValidBorderDataSet(Now)
+
+                Using connection = MSQLConnectionManager.Instance().GetBorderSQLConnection(dataSet)
+                    Assert.Equal(ConnectionState.Open, connection.SQLConn.State)
+                    connection.AddParameter(ParameterDirection.Input, "@Name", "World")
+                    connection.AddParameter(ParameterDirection.Input, "@Width", SqlDbType.Int, 360)
+                    Assert.Equal(1, connection.ExecuteNonQuery("INSERT INTO BorderCheck (Name, Width) VALUES (@Name, @Width)"))
+                    Assert.Equal(360, connection.ExecuteScalar("SELECT Width FROM BorderCheck WHERE Name = @Name"))
+                End Using
+            Finally
+                Registry.LocalMachine.DeleteSubKeyTree(Vendor & "\8.0", False)
+                Directory.Delete(sharedData, True)
+            End Try
+        End Sub
+    End Class
+End Namespace
