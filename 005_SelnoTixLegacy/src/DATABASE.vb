@@ -45,6 +45,16 @@ Public Class DataBase
 				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_APG", ""), String)
 			Case DataBases.FPL
 				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_FPL", ""), String)
+			Case DataBases.ASDataTrans
+				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_ASDATATRANS", ""), String)
+			Case DataBases.AS_DB
+				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_AS_DB", ""), String)
+			Case DataBases.DrasaVia
+				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_DRASAVIA", ""), String)
+			Case DataBases.PLANNINGAPP
+				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_PLANNINGAPP", ""), String)
+			Case DataBases.SELNOTIX_WEB
+				strReturn = CType(MSettingsManager.Instance.GetLocalMachineAppVarSetting("CONNECT_SELNOTIX_WEB", ""), String)
 		End Select
 		Return strReturn
 	End Function

@@ -16,4 +16,9 @@ Public Enum DataBases
     ''' TempWX_2 is 12, so 13 has no member, and FPL is 14.
     ''' </summary>
     FPL = 14
+    ASDataTrans
+    AS_DB
+    DrasaVia
+    PLANNINGAPP
+    SELNOTIX_WEB
 End Enum

@@ -351,12 +351,12 @@ Public Class AS_FltInfoPdf
     End Function
 
     ' Expose the g_oFlightInfoDoc which contains the DynamicPDF document 
-    Default Public Property OutputDynPdfDoc(Optional ByVal boDocPagesHalfSized As Boolean = False) As ceTe.DynamicPDF.Document
+    Public Property OutputDynPdfDoc(Optional ByVal boDocPagesHalfSized As Boolean = False) As ceTe.DynamicPDF.Document
         Get
-            Return Me.g_oFlightInfoDoc(boDocPagesHalfSized, Me.g_sBookmark)
+            Return Me.g_oFlightInfoDoc.DynPdfDoc(boDocPagesHalfSized, Me.g_sBookmark)
         End Get
         Set(ByVal value As ceTe.DynamicPDF.Document)
-            Me.g_oFlightInfoDoc(False, "") = value
+            Me.g_oFlightInfoDoc.DynPdfDoc(False, "") = value
         End Set
     End Property
 
@@ -382,11 +382,11 @@ Public Class AS_FltInfoPdf
             For Each oDR As DataRow In g_dtFlightsData.Rows
                 If Not IsDBNull(oDR("FlightLogID")) Then sLogID = CType(oDR("FlightLogID"), String)
                 If Not IsDBNull(oDR("ATCID")) Then sATCID = CType(oDR("ATCID"), String)
-                sTelrerexFLightLogID = TextFxs.GetTelrerexFlightLogIDFromCBFlightNameAndATCID(sATCID, sLogID)
+                sTelrerexFLightLogID = TextFxs.GetAmexsyFlightLogIDFromCBFlightNameAndATCID(sATCID, sLogID)
 
                 g_slTelrerexFPLMsgs.Add( _
                     sLogID, _
-                    Flight.GetAnyTelrerexFplMsgs_SingleFlt( _
+                    Flight.GetAnyAmexsyFplMsgs_SingleFlt( _
                         sTelrerexFLightLogID, _
                         CStr(oDR("SchTimeDep")), _
                         g_sPPSName, _

@@ -223,7 +223,7 @@ Partial Public Class AS_PdfDoc
     ''' <param name="sBookMark">The Airport ICAO code to be used as Bookmark on the first page of the half-sized document.</param>
     ''' <value> Standard or half-sized Dynamic PDF document to be stored or presented.</value>
     ''' <returns> Access to the Doc object in this AS_PdfDoc encapsulation. </returns>
-    Public Default Property DynPdfDoc(Optional ByVal boDocPagesHalfSized As Boolean = False, Optional ByVal sBookMark As String = "") As Document
+    Public Property DynPdfDoc(Optional ByVal boDocPagesHalfSized As Boolean = False, Optional ByVal sBookMark As String = "") As Document
         Get
             ' Has the same side effect as Pages: the open page is closed and queued pages move
             ' into the document before it is returned.
@@ -2465,6 +2465,21 @@ Partial Public Class AS_PdfDoc
         sText, oFont, sgFontSize, oTextColor, False, 0, oAlign)
 
         Return sRest
+
+    End Function
+
+    ''' <summary>
+    ''' AddNoteTextArea with a left indent in pt and a right indent in cm.
+    ''' </summary>
+    Private Function AddIndentedNoteTextArea(ByVal sText As String, ByVal oAlign As TextAlign, ByVal oFont As Font, ByVal oTextColor As CmykColor, ByVal sgIndentation As Single, ByVal sgFontSize As Single, ByVal sgRightIndentCm As Single) As String
+
+        If oPageToAdd Is Nothing Then
+            oPageToAdd = CreateNewPage()
+        End If
+
+        StartNewLn()
+
+        Return FitIndentedTextAreaOnPg(sText, oFont, sgFontSize, oTextColor, sgIndentation, False, 0, oAlign, sgRightIndentCm)
 
     End Function
 

@@ -114,7 +114,7 @@ Public Class ZALDEDORToPdf : Implements IDisposable
         sPdfFName = sTrgtTmpDir & "PPS_To_PDF" & DateTime.Now.ToString("_yyyyMMddHHmmss") & ".pdf"
 
         ' Draw and save pdf
-        g_oPdfDoc.Draw(sPdfFName)
+        g_oPdfDoc.OutputDynPdfDoc.Draw(sPdfFName)
 
         Return sPdfFName
     End Function
@@ -162,7 +162,7 @@ Public Class ZALDEDORToPdf : Implements IDisposable
         sPdfFName = sTrgtTmpDir & htAllParams("sPdfFileName").ToString()
 
         ' Draw and save pdf
-        g_oPdfDoc.Draw(sPdfFName)
+        g_oPdfDoc.OutputDynPdfDoc.Draw(sPdfFName)
 
         Return sPdfFName
     End Function

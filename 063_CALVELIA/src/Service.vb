@@ -224,9 +224,9 @@ Public Class Service
         Return isValid
     End Function
     ''' <summary>
-    ''' Keyed by byte position only, not by file name, and entries are never removed.
+    ''' Keyed by file and byte position; entries are never removed.
     ''' </summary>
-    Private Shared _ByteCache As New Dictionary(Of Integer, Byte)
+    Private Shared _ByteCache As New Dictionary(Of String, Byte)
     ''' <summary>
     ''' Reads a byte from a binary file at a given record number position ( used by the file header )
     ''' </summary>
@@ -235,12 +235,13 @@ Public Class Service
     ''' <remarks></remarks>
     Public Shared Function ReadByteFromFile(ByVal RecordNumber As Long, ByVal FileName As String) As Byte
         ' gribfiles has no initialiser here, so it must be assigned before the first call.
-        ' FileName is relative to grbDirectory. A position above Int32.MaxValue throws
-        ' OverflowException when it is used as the Integer cache key.
+        ' FileName is relative to grbDirectory.
         Dim result As Byte
+        ' The cache key names the file as well as the position, since every file has the same layout.
+        Dim cacheKey As String = grbDirectory & FileName & ":" & RecordNumber
         Try
-            If _ByteCache.ContainsKey(RecordNumber) Then 'existing file = use existing stream 
-                Return _ByteCache(RecordNumber)
+            If _ByteCache.ContainsKey(cacheKey) Then 'existing file = use existing stream 
+                Return _ByteCache(cacheKey)
             Else
                 'Open the file for readonly access
                 If Not gribfiles.ContainsKey(FileName) Then 'existing file = use existing stream
@@ -265,7 +266,7 @@ Public Class Service
                 result = br.ReadByte
 
                 'return the result and save it in the bytecache dictionary for reuse.
-                _ByteCache.Add(RecordNumber, result)
+                _ByteCache.Add(cacheKey, result)
                 Return result
             End If
         Catch ex As Exception
@@ -278,7 +279,7 @@ Public Class Service
     ''' </summary>
     ''' <remarks></remarks>
     Public Shared Sub CloseFS()
-        ' Closes each stream but leaves the entries in gribfiles and the byte cache as they are.
+        ' Closes each stream and empties gribfiles; the byte cache stays.
         For Each fs In gribfiles.Values
             Try
                 fs.Close()
@@ -288,6 +289,7 @@ Public Class Service
             End Try
 
         Next
+        gribfiles.Clear()
     End Sub
 
 #End Region

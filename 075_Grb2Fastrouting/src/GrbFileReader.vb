@@ -290,6 +290,8 @@ Public Class GrbFileReader
                 MsgBox("Grb2Fastrouting - Error closing DMI-file  " & ex.Message)
             End Try
         Next fs
+        ' Closed streams leave the cache, so the next read opens the file again.
+        _gribfiles.Clear()
     End Sub
 
 

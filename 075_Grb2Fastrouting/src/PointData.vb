@@ -203,12 +203,13 @@ Public Class PointData
 
 #Region "Public Methods"
     ''' <summary>
-    ''' Builds two more PointData at fl + 20 and fl − 20, each reading its files in full, so fl must
-    ''' lie within 70 ≤ fl &lt; 510.
+    ''' Builds two more PointData at fl + 20 and fl − 20 (at least FL50), each reading its files in
+    ''' full, so fl must be below 510.
     ''' </summary>
     Public Sub FindEllrodIndex()
+        ' The lower neighbour stays at or above FL50, the lowest level of the files.
         Dim WPAboveFL = New PointData(_lat, _lon, _fl + 20, _currentDT, pFileNames, _grbReader)
-        Dim WPBelowFL = New PointData(_lat, _lon, _fl - 20, _currentDT, pFileNames, _grbReader)
+        Dim WPBelowFL = New PointData(_lat, _lon, Math.Max(_fl - 20, 50), _currentDT, pFileNames, _grbReader)
         Dim WP = New GrbPackage(_windDir, _windSpeed, _temperature)
         Dim WPAbove As New GrbPackage(WPAboveFL.WindDirection, WPAboveFL.WindSpeed, WPAboveFL.Temperature)
         Dim WPBelow As New GrbPackage(WPBelowFL.WindDirection, WPBelowFL.WindSpeed, WPBelowFL.Temperature)
@@ -238,6 +239,7 @@ Public Class PointData
 
         Dim ellrod As Double
         ellrod = Dm * VwindShear * (Vfl / 45)
+        _ellrodIndex = ellrod
         Console.WriteLine("LAT=" & _lat & " LON= " & _lon)
         Console.WriteLine("FL= " & _fl)
 

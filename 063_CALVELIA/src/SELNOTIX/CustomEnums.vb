@@ -22,6 +22,13 @@ Public Enum ErrorMediaType
     LogAndMail ' send an email to selected recipients and log it
     LogAndSMS '  send an sms to selected recipients and log it
     LogMailSMS
+    localOnly
+    mailOnly
+    smsOnly
+    taskBarOnly
+    both_SmsMail
+    both_LocalOnSMS
+    both_LocalOnMail
 End Enum
 
 End Namespace

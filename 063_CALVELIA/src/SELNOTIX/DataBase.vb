@@ -69,21 +69,21 @@ Public Class DataBase
 
         Select Case DataBase
             Case DataBases.selnotix
-                cn.ConnectionString = "server=203.0.113.10;database=SELNOTIX;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SELNOTIX;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.crewbriefing
-                cn.ConnectionString = "server=203.0.113.10;database=CREWBRIEFING;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=CREWBRIEFING;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.files
-                cn.ConnectionString = "server=203.0.113.10;database=FILES;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FILES;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.hotline
-                cn.ConnectionString = "server=203.0.113.10;database=HOTLINE;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=HOTLINE;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.sms
-                cn.ConnectionString = "server=203.0.113.10;database=SMS;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SMS;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.wx
-                cn.ConnectionString = "server=203.0.113.10;database=WX;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=WX;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.ftplog
-                cn.ConnectionString = "server=203.0.113.10;database=FTPLOG;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FTPLOG;uid=SQLUSER;pwd=<db-password>"
             Case DataBases.Fax
-                cn.ConnectionString = "server=203.0.113.10;database=FAX;uid=FAXUSER;pwd=<fax-db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FAX;uid=FAXUSER;pwd=<fax-db-password>"
         End Select
 
         cn.Open()
@@ -103,25 +103,25 @@ Public Class DataBase
 
         Select Case DataBase
             Case DataBases.selnotix
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "SELNOTIX"
             Case DataBases.crewbriefing
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "CREWBRIEFING"
             Case DataBases.files
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "FILES"
             Case DataBases.hotline
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "HOTLINE"
             Case DataBases.sms
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "SMS"
             Case DataBases.wx
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "WX"
             Case DataBases.ftplog
-                cn.Properties("Data Source").Value = "203.0.113.10"
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "FTPLOG"
         End Select
 
