@@ -45,6 +45,16 @@ Public Class DataBase
 				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_APG", ""), String)
 			Case DataBases.FPL
 				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_FPL", ""), String)
+			Case DataBases.ASDataTrans
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_ASDATATRANS", ""), String)
+			Case DataBases.AS_DB
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_AS_DB", ""), String)
+			Case DataBases.DrasaVia
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_DRASAVIA", ""), String)
+			Case DataBases.PLANNINGAPP
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_PLANNINGAPP", ""), String)
+			Case DataBases.SELNOTIX_WEB
+				strReturn = CType(BackEndServerSettings.GetLocalMachineAppVarSetting("CONNECT_SELNOTIX_WEB", ""), String)
 		End Select
 		Return strReturn
 	End Function
