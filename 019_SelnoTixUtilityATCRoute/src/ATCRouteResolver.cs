@@ -1059,9 +1059,7 @@ namespace SelnoTix.Utility.ATCRoute
         }
         public ATCRoute ResolveATCRoute(string dep, string dest, string atcRoute, string initialFlightlevel, SidStarInfo sidstar)
         {
-            // The sidstar argument is not passed on; the default SidStarInfo is used in its place.
-            SidStarInfo sidstar_default = new SidStarInfo();
-            return ResolveATCRoute(dep, dest, atcRoute, initialFlightlevel, "", sidstar_default);
+            return ResolveATCRoute(dep, dest, atcRoute, initialFlightlevel, "", sidstar);
         }
 
         public ATCRoute ResolveATCRoute(string dep, string dest, string atcRoute, string initialFlightlevel, string initialSpeed, SidStarInfo sidstar)

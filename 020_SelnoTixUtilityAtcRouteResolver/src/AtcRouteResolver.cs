@@ -285,7 +285,7 @@ namespace SelnoTix.Utility.AtcRouteResolver
             var finalGraph = navGraph.ShortestPath();
 
             // construct final route
-            var composed = finalRouteHandler.ComposeFinalRoute(finalGraph, initialSpeed, initialFlightlevel);
+            var composed = profileChecker.CheckProfile(finalRouteHandler.ComposeFinalRoute(finalGraph, initialSpeed, initialFlightlevel)).ToList();
 
             // construct filed route
             var simpleAtcRoute = finalRouteHandler.AddMissingDirects(atcElements);

@@ -5,11 +5,11 @@ using SelnoTix.Utility.AtcRouteResolver.Models;
 namespace SelnoTix.Utility.AtcRouteResolver
 {
     /// <summary>
-    /// Outcome of handling one route element; Skipped means the handler did not apply.
+    /// Outcome of handling one route element; Unprocessed means the handler did not apply.
     /// </summary>
     enum HandlingStatus
     {
-        Skipped,
+        Unprocessed,
         FullySuccessful,
         PartiallySuccessful,
         Failed

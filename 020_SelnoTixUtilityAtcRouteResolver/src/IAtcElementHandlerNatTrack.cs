@@ -1,0 +1,6 @@
+namespace SelnoTix.Utility.AtcRouteResolver
+{
+    interface IAtcElementHandlerNatTrack : IAtcElementHandlerCommon
+    {
+    }
+}
