@@ -17,7 +17,7 @@ namespace SelnoTix.Domain.Airport
     /// Loads extra radio frequencies per airport from addinfo.csv in the given directory and
     /// reloads them when the file changes.
     /// </summary>
-    public class MAdditionalAirportFrequencyInfoCSVAdapter : IMAdditionalAirportFrequencyInfoCSVAdapter
+    public class MAdditionalAirportFrequencyInfoCSVAdapter : IMAdditionalAirportFrequencyInfoCSVAdapter, IMUserDataAdapter
     {
         private ASFileName csvPath;
         private List<IEAdditionalAirportInfo> m_AdditionalAirportInfo;

@@ -16,7 +16,7 @@ namespace SelnoTix.Domain.Airport
     /// Loads remarks per airport from AirportInfos.xml and reloads on file change; unlike the CSV
     /// adapter, a missing file is only logged and yields an empty list.
     /// </summary>
-    public class MAdditionalAirportInfoXmlAdapter : IMAdditionalAirportInfoXmlAdapter
+    public class MAdditionalAirportInfoXmlAdapter : IMAdditionalAirportInfoXmlAdapter, IMUserDataAdapter
     {
         private static ASLog s_Log = ASLogManager.Instance.GetLogger(typeof(MAdditionalAirportInfoXmlAdapter));
 

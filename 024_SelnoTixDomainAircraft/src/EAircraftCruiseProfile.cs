@@ -57,6 +57,23 @@ namespace SelnoTix.Domain.Aircraft
 			return wishedCruisePerformance;
         }
 
+		/// <summary>
+		/// Interpolates speed and fuel burn between two weights at one point, working in pounds.
+		/// </summary>
+		protected override ACCruisePerformance PerformInterpolation(KeyValuePair<ASISAPoint, ACCruisePerformance> lowValue, ASMass lowWeight, KeyValuePair<ASISAPoint, ACCruisePerformance> highValue, ASMass highWeight, ASMass wishedWeight)
+		{
+			double lowMass = lowWeight.In<Pound>();
+			double highMass = highWeight.In<Pound>();
+			double wishedMass = wishedWeight.In<Pound>();
+
+			ACCruisePerformance wishedCruisePerformance = new ACCruisePerformance();
+			wishedCruisePerformance.Speed = ASLength.Create<NauticalMile>(LinearInterpolation(wishedMass, lowMass, highMass,
+				lowValue.Value.Speed.In<NauticalMile>(), highValue.Value.Speed.In<NauticalMile>()));
+			wishedCruisePerformance.FuelBurnPrHour = ASMass.Create<Pound>(LinearInterpolation(wishedMass, lowMass, highMass,
+				lowValue.Value.FuelBurnPrHour.In<Pound>(), highValue.Value.FuelBurnPrHour.In<Pound>()));
+			return wishedCruisePerformance;
+		}
+
 		public new IECruisePerformance GetPerformanceData(ASISAPoint isapoint)
 		{
 			return  base.GetPerformanceData(isapoint);

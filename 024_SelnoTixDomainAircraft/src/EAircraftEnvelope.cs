@@ -235,9 +235,10 @@ namespace SelnoTix.Domain.Aircraft
             var unitWeight = weight.In(weight.Unit);
 
             // A horizontal line at the given weight, extended one unit past the bounding box on
-            // each side so it spans the whole envelope.
-            var pt1 = new ASPoint(boundingBox.Left - 1, unitWeight);
-            var pt2 = new ASPoint(boundingBox.Right + 1, unitWeight);
+            // each side so it spans the whole envelope. The CG is the X of the points; the box's
+            // Left and Right are its Y values, so its corners give the X range.
+            var pt1 = new ASPoint(boundingBox.LowLeft.Pos2D.X - 1, unitWeight);
+            var pt2 = new ASPoint(boundingBox.UpperRight.Pos2D.X + 1, unitWeight);
             var segment = new ASSegment(pt1, pt2);
 
             List<ASShape> lineIntersections = polyEnv.ComputeIntersections(segment).ToList();

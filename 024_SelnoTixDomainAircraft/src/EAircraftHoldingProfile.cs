@@ -27,6 +27,30 @@ namespace SelnoTix.Domain.Aircraft
         public EAircraftHoldingProfile(Dictionary<ASMass, Dictionary<ASISAPoint, EHoldingPerformanceData>> data) : base(data)
         {
         }
+
+        /// <summary>
+        /// Interpolates the fuel flow between two flight levels of one weight.
+        /// </summary>
+        protected override EHoldingPerformanceData PerformInterpolation(KeyValuePair<ASISAPoint, EHoldingPerformanceData> lowValue, KeyValuePair<ASISAPoint, EHoldingPerformanceData> highValue, ASISAPoint wishedPoint)
+        {
+            return new EHoldingPerformanceData()
+            {
+                FuelFlow = ASMass.Create<Pound>(LinearInterpolation(wishedPoint.FlightLevel.Level, lowValue.Key.FlightLevel.Level, highValue.Key.FlightLevel.Level,
+                    lowValue.Value.FuelFlow.In<Pound>(), highValue.Value.FuelFlow.In<Pound>()))
+            };
+        }
+
+        /// <summary>
+        /// Interpolates the fuel flow between two weights at one point, working in pounds.
+        /// </summary>
+        protected override EHoldingPerformanceData PerformInterpolation(KeyValuePair<ASISAPoint, EHoldingPerformanceData> lowValue, ASMass lowWeight, KeyValuePair<ASISAPoint, EHoldingPerformanceData> highValue, ASMass highWeight, ASMass wishedWeight)
+        {
+            return new EHoldingPerformanceData()
+            {
+                FuelFlow = ASMass.Create<Pound>(LinearInterpolation(wishedWeight.In<Pound>(), lowWeight.In<Pound>(), highWeight.In<Pound>(),
+                    lowValue.Value.FuelFlow.In<Pound>(), highValue.Value.FuelFlow.In<Pound>()))
+            };
+        }
     }
 
     /// <summary>Represents data for specific holding flight performance.</summary>

@@ -150,7 +150,7 @@ namespace SelnoTix.Domain.Aircraft
             }
             weightError += ">";
             str = String.Format(str, weight, weightError);
-            throw new ASAircraftConstraintException(SeverityLevel.Critical, str, null);
+            throw new ASAircraftConstraintException(SeverityLevel.Critical, str, null, this);
         }
 
         /// <summary>
@@ -299,7 +299,7 @@ namespace SelnoTix.Domain.Aircraft
                     "Requested performance data it not within aircraft capatabilities. " +
                     "Max defined FL is: {0}, " +
                     "min defined FL is {1}", this.GetMaxDefinedFlightLevel(weight), this.GetMinimumDefinedFlightLevel(weight));
-                throw new ASAircraftConstraintException(SeverityLevel.Critical, message, null);
+                throw new ASAircraftConstraintException(SeverityLevel.Critical, message, null, this);
             }
         }
 

@@ -200,10 +200,10 @@ namespace SelnoTix.Domain.Aircraft
                                 paxType = PaxTypes.Female;
                                 Structure.PaxCompartmentList.SetPax(oldStructure.PaxCompartmentList.TotalNumberOf(paxType), paxType, false);
 
-                                paxType = PaxTypes.child;
+                                paxType = PaxTypes.Child;
                                 Structure.PaxCompartmentList.SetPax(oldStructure.PaxCompartmentList.TotalNumberOf(paxType), paxType, false);
 
-                                paxType = PaxTypes.infant;
+                                paxType = PaxTypes.Infant;
                                 Structure.PaxCompartmentList.SetPax(oldStructure.PaxCompartmentList.TotalNumberOf(paxType), paxType, false);
 
                             }
@@ -497,7 +497,7 @@ namespace SelnoTix.Domain.Aircraft
 
             // Remove all payload
             emptyOperationState.Structure.PaxCompartmentList.EmptyPaxCompartments();
-            emptyOperationState.Structure.FuelTankList.emptyTanks(Domain.ASInterfaces.EntityInterfaces.TankEmptyType.Full);
+            emptyOperationState.Structure.FuelTankList.emptyTanks(Domain.ASInterfaces.EntityInterfaces.TankEmptyType.BothFuelBallast);
 
             emptyOperationState.Structure.CargoCompartmentList.RemoveAllCargo();
             emptyOperationState.Structure.CargoCompartmentList.RemoveAllLuggage();
@@ -678,7 +678,7 @@ namespace SelnoTix.Domain.Aircraft
 
             if (newState.Structure != null)
             {
-                newState.Structure.FuelTankList.emptyTanks(TankEmptyType.FullBallast);
+                newState.Structure.FuelTankList.emptyTanks(TankEmptyType.BothFuelBallast);
                 newState.Structure.FuelTankList.AddFuel(remainingFuel);
             }
 

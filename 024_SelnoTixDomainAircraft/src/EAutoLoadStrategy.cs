@@ -37,16 +37,16 @@ namespace SelnoTix.Domain.Aircraft
         {
             switch (newType)
             {
-                case PaxTypes.Standard:
+                case PaxTypes.Default:
                     break;
                 case PaxTypes.Adult:
-                    if (this.compartmentList.Where((c) => c is EPaxCompartment && ((EPaxCompartment)c).PaxLoad is EStandardPaxLoad).Count() > 0)
+                    if (this.compartmentList.Where((c) => c is EPaxCompartment && (c as EPaxCompartment).PaxLoad is EStandardPaxLoad).Count() > 0)
                     {
                         this.ChangeAllPaxLoadTypesToAdult();
                     }
                     break;
                 default:
-                    if (this.compartmentList.Where((c) => c is EPaxCompartment && ((EPaxCompartment)c).PaxLoad is EAdultPaxLoad).Count() > 0)
+                    if (this.compartmentList.Where((c) => c is EPaxCompartment && (c as EPaxCompartment).PaxLoad is EAdultPaxLoad).Count() > 0)
                     {
                         this.ChangeAllPaxLoadTypesToStandard();
                     }

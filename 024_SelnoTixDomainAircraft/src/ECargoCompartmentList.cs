@@ -28,9 +28,9 @@ namespace SelnoTix.Domain.Aircraft
         {
             if(strat == CargoStrategyType.Sequential)
             {
-                this.cargoStrategy = new Entity.Autoload.Cargo.ESequentialCargoStrategy(acState, this);
+                this.cargoStrategy = new ESequentialCargoStrategy(acState, this);
             }
-            else if(strat == CargoStrategyType.BestCenterOfGravity)
+            else if(strat == CargoStrategyType.BestCG)
             {
                 this.cargoStrategy = new ECargoBestCGStrategy(acState, this);
             }

@@ -123,18 +123,18 @@ namespace SelnoTix.Domain.Aircraft
         /// <summary>
         /// The flags are checked independently, so All clears both fuel and ballast in one pass.
         /// </summary>
-        public void emptyTanks(TankEmptyType type = TankEmptyType.All)
+        public void emptyTanks(TankEmptyType type = TankEmptyType.BothFuelBallast)
         {
             using (ASAutoOperationTransaction transaction = new ASAutoOperationTransaction(this, "Emptieng fuel tanks"))
             {
                 foreach (EFuelTank ft in this)
                 {
-                    if (type == TankEmptyType.All || type == TankEmptyType.FuelTankOnly)
+                    if (type == TankEmptyType.BothFuelBallast || type == TankEmptyType.OnlyFuel)
                     {
 
                         ft.CurrentFuelAmount = ASMass.Create();
                     }
-                    if (type == TankEmptyType.All || type == TankEmptyType.ballastTankOnly)
+                    if (type == TankEmptyType.BothFuelBallast || type == TankEmptyType.OnlyBallast)
                     {
 
                         ft.CurrentBallastAmount = ASMass.Create();
@@ -160,7 +160,7 @@ namespace SelnoTix.Domain.Aircraft
             {
                 // Only fuel is cleared, so ballast already in the tanks keeps its space and the
                 // new fuel fills around it.
-                emptyTanks(TankEmptyType.FuelTankOnly);
+                emptyTanks(TankEmptyType.OnlyFuel);
 
                 // Its result is ignored, so fuel that does not fit is dropped silently.
                 this.fuelStrategy.TryAddFuel(actualFuel);

@@ -212,7 +212,7 @@ namespace SelnoTix.Domain.Aircraft
                     this.PaxLoad = new EStandardPaxLoad(this);
                     // fillCompartment true means the return value is the overflow only; passengers
                     // that do not fit are lost.
-                    this.PaxLoad.tryPaxAdd(i, PaxTypes.Undefined, true);
+                    this.PaxLoad.tryPaxAdd(i, PaxTypes.Adult, true);
                 }
                 else
                     this.PaxLoad = new EStandardPaxLoad(this);
@@ -229,7 +229,7 @@ namespace SelnoTix.Domain.Aircraft
                 {
                     int i = this.m_PaxLoad.TotalPax();
                     this.PaxLoad = new EAdultPaxLoad(this);
-                    this.PaxLoad.tryPaxAdd(i, PaxTypes.Undefined, true);
+                    this.PaxLoad.tryPaxAdd(i, PaxTypes.Adult, true);
                 }
                 else
                     this.PaxLoad = new EAdultPaxLoad(this);

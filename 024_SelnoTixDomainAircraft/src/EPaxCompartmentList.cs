@@ -1,6 +1,5 @@
 using SelnoTix.Domain.Aircraft.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.Entities.Exceptions;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
 using SelnoTix.Utility.ASUnits.ASMass;
 
@@ -13,7 +12,7 @@ namespace SelnoTix.Domain.Aircraft
     public class EPaxCompartmentList : EStructuralItemList<EPaxCompartment>, IEPaxCompartmentList
     {
         private bool m_StanardLuggageEnabled = true;
-        private PaxLoadType m_PaxCompartmentLoadType = PaxLoadType.ADULT_LOAD;
+        private PaxLoadType m_PaxCompartmentLoadType = PaxLoadType.Adult;
 
         private IEPaxAutoLoadStrategy paxLoadStrategy;
 
@@ -47,10 +46,10 @@ namespace SelnoTix.Domain.Aircraft
         {
             using (ASAutoOperationTransaction.BeginTransaction(this, "ChangedPaxLoadTypes"))
             {
-                this.m_PaxCompartmentLoadType = PaxLoadType.ADULT_LOAD;
+                this.m_PaxCompartmentLoadType = PaxLoadType.Adult;
                 foreach (EPaxCompartment compartment in this)
                 {
-                    compartment.SetPaxLoadType(PaxLoadType.ADULT_LOAD, transferPax: transferPax);
+                    compartment.SetPaxLoadType(PaxLoadType.Adult, transferPassengers: transferPax);
                 }
             }
         }
@@ -59,10 +58,10 @@ namespace SelnoTix.Domain.Aircraft
         {
             using (ASAutoOperationTransaction.BeginTransaction(this, "ChangedPaxLoadTypes"))
             {
-                this.m_PaxCompartmentLoadType = PaxLoadType.STANDARD_LOAD;
+                this.m_PaxCompartmentLoadType = PaxLoadType.Standard;
                 foreach (EPaxCompartment compartment in this)
                 {
-                    compartment.SetPaxLoadType(PaxLoadType.STANDARD_LOAD, transferPax: transferPax);
+                    compartment.SetPaxLoadType(PaxLoadType.Standard, transferPassengers: transferPax);
                 }
             }
         }
@@ -218,12 +217,12 @@ namespace SelnoTix.Domain.Aircraft
             get
             {
                 // By default, every part of the aircraft is in adult load mode
-                this.m_PaxCompartmentLoadType = PaxLoadType.ADULT_LOAD;
+                this.m_PaxCompartmentLoadType = PaxLoadType.Adult;
                 int totalNumbPax = this.TotalNumberOfPax();
                 // As soon as one PaxCompartment does not match the total pax/ total adult pax compartment, the load type must be a standard load
-                if (this.TotalNumberOf(PaxTypes.ADULT) != totalNumbPax)
+                if (this.TotalNumberOf(PaxTypes.Adult) != totalNumbPax)
                 {
-                    this.m_PaxCompartmentLoadType = PaxLoadType.STANDARD_LOAD;
+                    this.m_PaxCompartmentLoadType = PaxLoadType.Standard;
                 }
                 return this.m_PaxCompartmentLoadType;
             }
@@ -251,7 +250,7 @@ namespace SelnoTix.Domain.Aircraft
 
             }
             CargoCompartmentList.RemoveAllLuggage();
-            CargoCompartmentList.AddWeight(standardLuggageMass, CargoType.AIRCRAFT_CARGO);        
+            CargoCompartmentList.AddWeight(standardLuggageMass, CargoType.Luggage);        
         }
 
         public int TotalNumberOfSeats()

@@ -4,7 +4,6 @@ using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.Aircraft.Ressources;
 using System.ComponentModel;
-using SelnoTix.Utilities.ASDesignPatterns.Observer;
 using YAXLib;
 
 namespace SelnoTix.Domain.Aircraft

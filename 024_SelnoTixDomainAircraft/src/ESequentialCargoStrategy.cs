@@ -26,9 +26,9 @@ namespace SelnoTix.Domain.Aircraft
                 if (compartment == null)
                     return false;
 
-                // Only CargoType.Default uses the cargo path. Every other type goes through
+                // Only CargoType.Cargo uses the cargo path. Every other type goes through
                 // TryLogageAdd.
-                if (type == CargoType.Default)
+                if (type == CargoType.Cargo)
                     backLogweight = compartment.TryCargoAdd(backLogweight);
                 else
                     backLogweight = compartment.TryLogageAdd(backLogweight);

@@ -41,14 +41,14 @@ namespace SelnoTix.Domain.Aircraft
                 // pass.
                 if ((type == PaxTypes.Default || type == PaxTypes.Adult) && compartment.PaxLoad is EAdultPaxLoad)
                 {
-                    paxToAdd = compartment.PaxLoad.tryPaxAdd(paxToAdd, type);
+                    paxToAdd = compartment.PaxLoad.tryPaxAdd(paxToAdd, type, true);
                 }
                 else if(type != PaxTypes.Adult && !(compartment.PaxLoad is EAdultPaxLoad))
                 {
-                    paxToAdd = compartment.PaxLoad.tryPaxAdd(paxToAdd, type);
+                    paxToAdd = compartment.PaxLoad.tryPaxAdd(paxToAdd, type, true);
                 }
             }
-            return false;
+            return true;
         }
 
         public override string StrategyName

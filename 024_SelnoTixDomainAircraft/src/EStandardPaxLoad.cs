@@ -180,13 +180,13 @@ namespace SelnoTix.Domain.Aircraft
         public override void Empty(PaxTypes type)
         {
             // ADULT matches none of these, so Empty(ADULT) clears nothing in a standard load.
-            if (type == PaxTypes.FEMALE)
+            if (type == PaxTypes.Female)
                 this.FemalePax = 0;
-            if (type == PaxTypes.MALE)
+            if (type == PaxTypes.Male)
                 this.MalePax = 0;
-            if (type == PaxTypes.CHILD)
+            if (type == PaxTypes.Child)
                 this.ChildPax = 0;
-            if (type == PaxTypes.INFANT)
+            if (type == PaxTypes.Infant)
                 this.InfantPax = 0;
                 
         }
@@ -202,22 +202,22 @@ namespace SelnoTix.Domain.Aircraft
 
             // Infants never enter this branch. Only the free seats are filled and the overflow is
             // returned: 4 free seats and 6 pax add 4 and return 2.
-            if (numberOfPax > paxCompartment.NumberOfFreeSeats && type != PaxTypes.INFANT)
+            if (numberOfPax > paxCompartment.NumberOfFreeSeats && type != PaxTypes.Infant)
             {
                 int numberOfPaxLost = numberOfPax - paxCompartment.NumberOfFreeSeats;
 
                 switch (type)
                 {
-                    case PaxTypes.ADULT:
+                    case PaxTypes.Adult:
                         // A standard load has no adult count, so adults are booked as male.
                         this.MalePax += this.paxCompartment.NumberOfFreeSeats; break;
-                    case PaxTypes.MALE:
+                    case PaxTypes.Male:
                         this.MalePax += this.paxCompartment.NumberOfFreeSeats; break;
-                    case PaxTypes.FEMALE:
+                    case PaxTypes.Female:
                         this.FemalePax += this.paxCompartment.NumberOfFreeSeats; break;
-                    case PaxTypes.CHILD:
+                    case PaxTypes.Child:
                         this.ChildPax += this.paxCompartment.NumberOfFreeSeats; break;
-                    case PaxTypes.INFANT:
+                    case PaxTypes.Infant:
                         this.InfantPax += this.paxCompartment.NumberOfFreeSeats; break;
                     default:
                         throw new ASAircraftException(SeverityLevel.ERROR, StringRessource.ERR_PAX_TYPE_NOT_RECOGNIZED, new ArgumentException(), this);
@@ -231,22 +231,22 @@ namespace SelnoTix.Domain.Aircraft
             // In this path the return value means free seats left, taken before adding; the
             // overflow path returns pax lost instead. For example, 10 free and 4 pax return 6.
             // With fillCompartment, or for infants, it returns 0.
-            if (!fillCompartment && type != PaxTypes.INFANT)
+            if (!fillCompartment && type != PaxTypes.Infant)
                 remainingSeats = paxCompartment.NumberOfFreeSeats - numberOfPax;
 
             switch (type)
             {
-                case PaxTypes.ADULT:
+                case PaxTypes.Adult:
                     // Adults are booked as male, as in the overflow branch.
                     this.MalePax += numberOfPax;
                     break;
-                case PaxTypes.MALE:
+                case PaxTypes.Male:
                     this.MalePax += numberOfPax; break;
-                case PaxTypes.FEMALE:
+                case PaxTypes.Female:
                     this.FemalePax += numberOfPax; break;
-                case PaxTypes.CHILD:
+                case PaxTypes.Child:
                     this.ChildPax += numberOfPax; break;
-                case PaxTypes.INFANT:
+                case PaxTypes.Infant:
                     this.InfantPax += numberOfPax; break;
                 default:
                     throw new ASAircraftException(SeverityLevel.ERROR, StringRessource.ERR_PAX_TYPE_NOT_RECOGNIZED, new ArgumentException(), this);
@@ -264,13 +264,13 @@ namespace SelnoTix.Domain.Aircraft
         {
             // ADULT and any unlisted type return 0. PaxCompartmentLoadType therefore reads
             // STANDARD_LOAD as soon as a standard load holds pax.
-            if (type == PaxTypes.CHILD)
+            if (type == PaxTypes.Child)
                 return this.childPax;
-            else if (type == PaxTypes.MALE)
+            else if (type == PaxTypes.Male)
                 return this.malePax;
-            else if (type == PaxTypes.FEMALE)
+            else if (type == PaxTypes.Female)
                 return this.femalePax;
-            else if (type == PaxTypes.INFANT)
+            else if (type == PaxTypes.Infant)
                 return this.infantPax;
             return 0;
         }

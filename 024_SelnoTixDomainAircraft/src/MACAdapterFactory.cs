@@ -44,7 +44,7 @@ namespace SelnoTix.Domain.Aircraft
                 return new MAircraftAC6Adapter((adress as MDirectoryAddress).Path);
             }
             else
-                throw new ASAircraftException(SeverityLevel.Critical, Ressources.StringRessource.ERR_DATA_LOCATION_NOT_SUPPORTED, new NotImplementedException());
+                throw new ASAircraftException(SeverityLevel.Critical, Ressources.StringRessource.ERR_DATA_LOCATION_NOT_SUPPORTED, new NotImplementedException(), this);
         }
     }
 }

@@ -1,9 +1,9 @@
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.Aircraft.Entity;
-using ASAircraftV._0_5.Entity;
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using System.Data.SqlClient;
 using YAXLib;
 
@@ -42,7 +42,8 @@ namespace SelnoTix.Domain.Aircraft
         /// </summary>
         public IEAircraft GetAircraftByID(int id)
         {
-            using (SqlConnection connection = new SqlConnection(@"Data Source=.\SQLEXPRESS;AttachDbFilename=C:\Udvikling\Tests\AircraftSyncrnoization\AircraftData.mdf;Integrated Security=True;Connect Timeout=30;User Instance=True"))
+            // The connection string is the program's setting AircraftData (its .config file).
+            using (SqlConnection connection = new SqlConnection(ConfigurationManager.ConnectionStrings["AircraftData"].ConnectionString))
             {
                 connection.Open();
                 SqlCommand command = new SqlCommand("SELECT * FROM Aircraft WHERE ID = @ID", connection);

@@ -1,4 +1,3 @@
-using ASAircraftV._0_5;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;

@@ -1,4 +1,3 @@
-using ASAircraftV._0_5;
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -38,9 +38,9 @@ namespace SelnoTix.Domain.ASLocation
             if (location is MNAVLocation)
             {
                 MNAVLocation navlocation = (MNAVLocation)location;
-                // With no strategy, or with NoValidationStrategy, the set is picked by the
+                // With no strategy, or with the automatic strategy, the set is picked by the
                 // departure time. Any other strategy uses the current time.
-                if (navlocation.Strategy == null || navlocation.Strategy.Strategy == SelnoTix.Domain.ASInterfaces.DataInterfaces.ENavDataStrategy.NoValidationStrategy)
+                if (navlocation.Strategy == null || navlocation.Strategy.Strategy == Location.MNavigationDatabaseLocationStrategy.StrategyType.Automatic)
                 { return new MDatabaseServiceAddress(installedNav2Data.GetMostRecentValidNAVDataSet(navlocation.DepartureTime, false)); }
                 return new MDatabaseServiceAddress(installedNav2Data.GetMostRecentValidNAVDataSet(DateTime.Now, false)); 
             }

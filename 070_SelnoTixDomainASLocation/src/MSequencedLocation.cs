@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using System.Xml.Serialization;
-using ASErrorhandling;
+using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.Domain.ASLocation
 {

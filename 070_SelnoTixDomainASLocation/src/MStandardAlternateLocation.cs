@@ -4,7 +4,6 @@ using SelnoTix.Domain.ASLocation.Address;
 using SelnoTix.Domain.ASLocation.Location;
 using SelnoTix.Domain.ASLocation.Locator;
 using SelnoTix.Legacy;
-using SelnoTix.Utility.CustomExceptions;
 using SelnoTix.Utility.ASIoUtility;
 
 namespace SelnoTix.Domain.ASLocation

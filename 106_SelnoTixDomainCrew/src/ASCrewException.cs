@@ -18,12 +18,12 @@ namespace SelnoTix.Domain.Crew
         }
 
         public ASCrewException(string message) : 
-            base(SeverityLevel.HIGH, message){}
+            base(SeverityLevel.HIGH, message, null, null){}
 
         public ASCrewException(Exception innnerEx) : 
-            base(SeverityLevel.HIGH, null, innnerEx){}
+            base(SeverityLevel.HIGH, null, innnerEx, null){}
 
         public ASCrewException(string msg, Exception innnerEx) : 
-            base(SeverityLevel.HIGH, msg, innnerEx){}
+            base(SeverityLevel.HIGH, msg, innnerEx, null){}
     }
 }

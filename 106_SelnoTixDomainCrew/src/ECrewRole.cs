@@ -147,16 +147,16 @@ namespace SelnoTix.Domain.Crew
         {
             switch (this.Type)
             {
-                case CrewType.PILOT:
+                case CrewType.Pilot:
                     return Strings.CREWTYPE_PILOT_NAME;
 
-                case CrewType.FIRSTOFFICER:
+                case CrewType.FirstOfficer:
                     return Strings.CREWTYPE_FIRSTOFFICER_NAME;
 
-                case CrewType.CABINATTENDANT:
+                case CrewType.CabinAttendant:
                     return Strings.CREWTYPE_CABINATTENDANT_NAME;
 
-                case CrewType.DUMMY:
+                case CrewType.Dummy:
                     return Strings.DUMMY_CREW_NAME;
 
                 default:

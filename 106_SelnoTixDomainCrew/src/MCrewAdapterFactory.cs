@@ -1,6 +1,7 @@
 using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
+using SelnoTix.Domain.ASLocation;
 
 namespace SelnoTix.Domain.Crew
 {
@@ -28,5 +29,14 @@ namespace SelnoTix.Domain.Crew
         /// this name.
         /// </summary>
         public static string FileName = "crew.csv";
+
+        /// <summary>
+        /// A directory address gives the adapter of the crew file in that directory.
+        /// </summary>
+        public IMGenericAdapter<string, ICrewMember> GetAdapter(IAddress address)
+        {
+            MDirectoryAddress directory = (MDirectoryAddress)address;
+            return new MCrewCSVAdapter(System.IO.Path.Combine(directory.Path, FileName));
+        }
     }
 }

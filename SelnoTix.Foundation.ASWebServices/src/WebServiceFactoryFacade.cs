@@ -109,5 +109,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IWebConfigurationsServiceFactory>().GetWebConfigurationsService();
         }
+
+        public static void RegisterEROPSAltsSpecifierService(string url = null)
+        {
+            Register<IEROPSAltsSpecifierServiceFactory, EROPSAltsSpecifierServiceFactory>(url, "EROPSAltsSpecifierServiceEndpointAddress", "EROPS alternates");
+        }
+
+        public static IEROPSAltsSpecifierService GetEROPSAltsSpecifierService()
+        {
+            return Factory<IEROPSAltsSpecifierServiceFactory>().GetEROPSAltsSpecifierService();
+        }
     }
 }

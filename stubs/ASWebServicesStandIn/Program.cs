@@ -1,6 +1,6 @@
 // Stand-in for the suite's back-end web services, which can't be had here: the control panel,
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
-// GarneRix runway-analysis services (SOAP over BasicHttpBinding, the contracts of
+// GarneRix runway-analysis and EROPS alternates services (SOAP over BasicHttpBinding, the contracts of
 // SelnoTix.Foundation.ASWebServices and GarneRixWebService), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
@@ -15,6 +15,7 @@ using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
 using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
 using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
+using SelnoTix.Foundation.ASWebServices.EROPSAltsSpecifierServiceReference;
 using SelnoTix.Foundation.ASWebServices.ErrorFeedbackServiceReference;
 using SelnoTix.Foundation.ASWebServices.TelemetryServiceReference;
 using SelnoTix.Foundation.ASWebServices.TokenServiceReference;
@@ -38,6 +39,7 @@ namespace ASWebServicesStandIn
             Host<IErrorFeedback>(new ErrorFeedbackStandIn(data), baseAddress + "ErrorFeedbackService");
             Host<ITelemetry>(new TelemetryStandIn(data), baseAddress + "TelemetryService");
             Host<IRWAService>(new RunwayAnalysisStandIn(data), baseAddress + "RunwayAnalysisGarneRixService");
+            Host<IEROPSAltsSpecifier>(new EROPSAltsSpecifierStandIn(data), baseAddress + "EROPSAltsSpecifierService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

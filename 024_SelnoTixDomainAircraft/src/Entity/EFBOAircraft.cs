@@ -52,7 +52,7 @@ namespace SelnoTix.Domain.Aircraft.Entity
 
             ECrewCompartmentSpecification compartmentSpecification = new ECrewCompartmentSpecification();
             // A captain is the only crew role defined.
-            compartmentSpecification.CrewRoles.Add(new SelnoTix.Domain.Crew.ECrewRole() { Type = CrewType.Captain });
+            compartmentSpecification.CrewRoles.Add(new SelnoTix.Domain.Crew.ECrewRole() { Type = CrewType.Pilot });
             structureSpecification.CrewCompartmentSpecifications.Add(compartmentSpecification);
                 
 

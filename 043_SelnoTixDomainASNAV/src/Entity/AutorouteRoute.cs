@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.NavigationDatabase.Interfaces.DataAccess;
 using SelnoTix.Utility.ASUnits.Length;
 
 namespace SelnoTix.Domain.ASNAV.Entity
@@ -70,9 +69,8 @@ namespace SelnoTix.Domain.ASNAV.Entity
             // treated as redundant.
             if (startPath.Last().ToPoint.Equals(routePath.First().FromPoint))
             {
-                // This removes the segment from the RoutePath list itself, so every read of
-                // FullPath can drop one more segment.
-                routePath.RemoveAt(0);
+                // A copy without it is joined, so RoutePath itself keeps the segment.
+                routePath = routePath.Skip(1).ToList();
             }
 
             // If the route path held only that redundant segment, the start path alone is
@@ -105,8 +103,7 @@ namespace SelnoTix.Domain.ASNAV.Entity
         {
             get
             {
-                // Combine never returns null, so this check always passes; note that each read of
-                // FullPath can shorten RoutePath.
+                // Combine never returns null, so this check always passes.
                 if (FullPath != null)
                 {
                     return FullPath.Any(s => s.ConnectionType == RouteConnectionType.SRSConnection);

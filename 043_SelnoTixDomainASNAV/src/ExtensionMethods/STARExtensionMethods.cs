@@ -1,6 +1,5 @@
 using SelnoTix.Domain.ASNAV.Entity.AirportProcedure.Arrival;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.NavigationDatabase.Interfaces.DataAccess;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
 

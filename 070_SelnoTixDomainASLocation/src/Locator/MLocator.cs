@@ -124,15 +124,15 @@ namespace SelnoTix.Domain.ASLocation.Locator
                 {
                     return resolveGlobalLocation((MGlobalLocation)location);
                 }
+                else if (location is MSpecificLocation)
+                {
+                    // Specific locations are matched by type, ahead of the user flag that they also
+                    // report, and return their stored address.
+                    return resolveSpecificLocation((MSpecificLocation)location);
+                }
                 else if (location.IsUserLocation)
                 {
                     return resolveUserLocation((MCurrentUserLocation)location);
-                }
-                else if (location is MSpecificLocation)
-                {
-                    // Specific locations are matched by type, not by a flag, and return their
-                    // stored address.
-                    return resolveSpecificLocation((MSpecificLocation)location);
                 }
                 else if (location.IsConfigurationLocation)
                 {

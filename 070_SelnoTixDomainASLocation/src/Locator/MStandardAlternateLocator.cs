@@ -37,13 +37,13 @@ namespace SelnoTix.Domain.ASLocation.Locator
                 // the default user's current account is used instead.
                 if (! (SharedCorporateLocation.Account is null))
                 {
-                    MLocalDirectoryAddress SharedAddress = new MLocalDirectoryAddress(((ASPath)Domain.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(SharedCorporateLocation.Account)).Name);
+                    MLocalDirectoryAddress SharedAddress = new MLocalDirectoryAddress(((ASPath)global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(SharedCorporateLocation.Account)).Name);
 
                     return SharedAddress;
                 }
                 // in the case of no supplied account, we want to default to the local user account
-                var account = Domain.ASConfiguration.EApplication.DefaultUserInstance.User.CurrentAccount;
-                string sharedAccountFilePath = ((ASPath)Domain.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(account)).Path;
+                var account = global::ASConfiguration.EApplication.DefaultUserInstance.User.CurrentAccount;
+                string sharedAccountFilePath = ((ASPath)global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(account)).Path;
 
                 MLocalDirectoryAddress AlternateAddress = new MLocalDirectoryAddress(sharedAccountFilePath);
 

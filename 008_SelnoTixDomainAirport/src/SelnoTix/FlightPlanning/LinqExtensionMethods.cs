@@ -1,8 +1,5 @@
 using System;
-using ASMediator.MediatorArgs;
-using ASMediator.Mediator;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASServiceInterfaces.LocationService;
 using ASInterfaces.UserInterfaces;
 namespace SelnoTix.FlightPlanning
 {

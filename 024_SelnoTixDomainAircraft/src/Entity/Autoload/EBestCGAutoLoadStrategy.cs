@@ -28,7 +28,7 @@ namespace SelnoTix.Domain.Aircraft.Entity.Autoload
         {
             double   cG = AircraftState.CalculateCenterOfGravity().BaseValue;
 
-            double  acBaseWeight = AircraftState.CurrentConfiguration.DryArm;
+            double  acBaseWeight = AircraftState.CurrentConfiguration.DryArm.BaseValue;
             // The best CG and envelope width are looked up at the weight including the load about
             // to be added, not the current weight.
             ASMass currentWeight = AircraftState.CalculateTotalWeight() + weightToAdd;

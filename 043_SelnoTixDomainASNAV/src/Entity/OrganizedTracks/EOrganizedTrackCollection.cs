@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using SelnoTix.Domain.ASInterfaces.Entity_Interfaces;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.NavigationDatabase.Exceptions;
 using SelnoTix.NavigationDatabase.Interfaces;
 
 namespace SelnoTix.Domain.ASNAV.Entity.OrganizedTracks

@@ -4,19 +4,12 @@ using System.Linq;
 using SelnoTix.Domain.ASNAV.Entity;
 using SelnoTix.Domain.ASNAV.Entity.OrganizedTracks;
 using SelnoTix.Domain.ASNAV.Entity.OrganizedTracks.NATTrack;
-using SelnoTix.Domain.ASNAV.Exceptions.Parser;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.ASAviationCodes.Conversions;
 using SelnoTix.Utility.ASAviationCodes.ICAO;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.NavigationDatabase.Interfaces.DataAccess;
-using SelnoTix.Utility.ASUnits.Altitude;
-using SelnoTix.NavigationDatabase.DataAccess;
-using SelnoTix.Domain.ASNAV.Mediator.DataAccess;
-using SelnoTix.NavigationDatabase.Exceptions.DataAccess;
 
 
 namespace SelnoTix.Domain.ASNAV.Mediator.Parsers

@@ -10,7 +10,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Male,
         Female,
         Child,
-        Infant
+        Infant,
+        HalfAdult
     }
 
     /// <summary>

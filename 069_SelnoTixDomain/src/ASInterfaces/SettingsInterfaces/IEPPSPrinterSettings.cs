@@ -63,5 +63,12 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         PPS,
         Nav,
         Xml,
+        AirportData,
+        FlightPlanDataset,
+        CompanyRouteDataset,
+        FuelStatistics,
+        EmailTemplates,
+        ASNotepad,
+        CREW,
     }
 }

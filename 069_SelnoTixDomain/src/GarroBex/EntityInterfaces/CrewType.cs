@@ -36,7 +36,11 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		/// <summary>
 		/// Other crew
 		/// </summary>
-		Other = 6
+		Other = 6,
+		/// <summary>
+		/// A placeholder crew member
+		/// </summary>
+		Dummy = 7
 		#endregion
 	}
 }

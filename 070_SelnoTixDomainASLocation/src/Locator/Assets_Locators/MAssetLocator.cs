@@ -2,7 +2,6 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.ASLocation.Address;
 using SelnoTix.Domain.ASLocation.Location;
-using SelnoTix.Utility.CustomExceptions;
 using SelnoTix.Utility.ASIoUtility;
 using System;
 

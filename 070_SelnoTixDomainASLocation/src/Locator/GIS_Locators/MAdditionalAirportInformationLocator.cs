@@ -36,13 +36,13 @@ namespace SelnoTix.Domain.ASLocation.Locator.GIS_Locators
         protected override IAddress resolveSharedCorporateLocation(MSharedCorporateLocation location)
         {
             // Uses the AirportData shared folder of the location's own account.
-            return new MLocalDirectoryAddress(((ASPath)Domain.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.AirportData, location.Account)).Name);
+            return new MLocalDirectoryAddress(((ASPath)global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.AirportData, location.Account)).Name);
         }
 
         protected override IAddress resolveUserLocation(MCurrentUserLocation location)
         {
             // Always the default user's AirportData folder. The location's contents are not used.
-            return new MLocalDirectoryAddress(((ASPath)Domain.ASConfiguration.EApplication.DefaultUserInstance.UserSettings.GetUserDataDir(PPSDataType.AirportData)).Name);
+            return new MLocalDirectoryAddress(((ASPath)global::ASConfiguration.EApplication.DefaultUserInstance.UserSettings.GetUserDataDir(PPSDataType.AirportData)).Name);
         }
 
         /// <summary>

@@ -32,7 +32,7 @@ namespace SelnoTix.Domain.ASLocation.Locator.GIS_Locators
         /// </summary>
         protected override IAddress resolveGlobalLocation(MGlobalLocation location)
         {
-            MLocalDirectoryAddress address = new MLocalDirectoryAddress(Domain.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.MET2DataPath.ToString());
+            MLocalDirectoryAddress address = new MLocalDirectoryAddress(global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.MET2DataPath.ToString());
             return address;
         }
 

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
-namespace SelnoTix.Domain.PELTEZA.Entity.OrganizedTracks
+namespace SelnoTix.Domain.ASNAV.Entity.OrganizedTracks
 {
     /// <summary>
     /// An interface for a collection of organized track route points.

@@ -1,0 +1,66 @@
+using System;
+using System.Collections.Generic;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+
+namespace SelnoTix.Domain.ASNAV
+{
+    /// <summary>
+    /// The navigation data (NAV2) sets installed with the application: which one is valid at a
+    /// time and its connection string, and one helper per data set for the look-ups made in it.
+    /// </summary>
+    public class NAVDataHelper
+    {
+        private static readonly Dictionary<string, NAVDataHelper> s_Instances = new Dictionary<string, NAVDataHelper>();
+        private static readonly object s_Lock = new object();
+
+        private NAVDataHelper(INAVDataSet navDataSet)
+        {
+            NAVDataSet = navDataSet;
+        }
+
+        /// <summary>
+        /// The helper of the data set, made on the first call for that set.
+        /// </summary>
+        public static NAVDataHelper Instance(INAVDataSet navDataSet)
+        {
+            if (navDataSet == null)
+            {
+                throw new ArgumentNullException(nameof(navDataSet));
+            }
+            lock (s_Lock)
+            {
+                NAVDataHelper helper;
+                if (!s_Instances.TryGetValue(navDataSet.ConnectionString, out helper))
+                {
+                    helper = new NAVDataHelper(navDataSet);
+                    s_Instances.Add(navDataSet.ConnectionString, helper);
+                }
+                return helper;
+            }
+        }
+
+        public INAVDataSet NAVDataSet { get; private set; }
+
+        public string ConnectionString
+        {
+            get { return NAVDataSet.ConnectionString; }
+        }
+
+        /// <summary>
+        /// The newest installed data set valid at the time; with failIfNoneExists false, null when
+        /// there is none.
+        /// </summary>
+        public static INAVDataSet GetLatestValidNAV2DataSet(DateTime dateTime, bool failIfNoneExists)
+        {
+            return global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetMostRecentValidNAVDataSet(dateTime, failIfNoneExists);
+        }
+
+        /// <summary>
+        /// The connection string of the newest data set valid at the time.
+        /// </summary>
+        public static string GetLatestValidNAV2ConnectionString(DateTime dateTime, bool failIfNoneExists)
+        {
+            return global::ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetNAV2ConnectionString(null, dateTime, failIfNoneExists);
+        }
+    }
+}

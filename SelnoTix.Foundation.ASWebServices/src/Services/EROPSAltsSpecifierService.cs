@@ -1,0 +1,22 @@
+using System.Data;
+using ASInterfaces.UserInterfaces;
+using SelnoTix.Foundation.ASWebServices.EROPSAltsSpecifierServiceReference;
+using SelnoTix.Foundation.ASWebServices.Interfaces;
+
+namespace SelnoTix.Foundation.ASWebServices.Services
+{
+    public class EROPSAltsSpecifierService : WebServiceClientOwner<EROPSAltsSpecifierClient>, IEROPSAltsSpecifierService
+    {
+        public EROPSAltsSpecifierService(EROPSAltsSpecifierClient client) : base(client)
+        {
+        }
+
+        public DataSet GetEROPSAreaNamesFromDB(bool boForm_SpecifyApts, IUser user) => Client.GetEROPSAreaNamesFromDB(boForm_SpecifyApts, user.UserNameString, user.Password);
+        public void InsertAreaNameInDB(string areaName, IUser user) => Client.InsertAreaNameInDB(areaName, user.UserNameString, user.Password);
+        public void UpdateAreaNameInDB(string oldAreaName, string newAreaName, IUser user) => Client.UpdateAreaNameInDB(oldAreaName, newAreaName, user.UserNameString, user.Password);
+        public void DeleteAreaNameInDB(string areaName, IUser user) => Client.DeleteAreaNameInDB(areaName, user.UserNameString, user.Password);
+        public void UpdateAreaNameAptsInDB(string areaName, string aptICAOsDelimited, IUser user) => Client.UpdateAreaNameAptsInDB(areaName, aptICAOsDelimited, user.UserNameString, user.Password);
+        public string GetEROPSAreaAptICAOsFromDB(string areaName, IUser user) => Client.GetEROPSAreaAptICAOsFromDB(areaName, user.UserNameString, user.Password);
+        public DataSet LoadAreaAptsCodesAndNames(string aptICAOsDelimited, bool boForm_SpecifyApts, IUser user) => Client.LoadAreaAptsCodesAndNames(aptICAOsDelimited, boForm_SpecifyApts, user.UserNameString, user.Password);
+    }
+}

@@ -1,0 +1,106 @@
+using System;
+using System.IO;
+using ASConfiguration;
+using ASInterfaces.UserInterfaces;
+using Microsoft.Win32;
+using SelnoTix.Domain.ManagerFactory;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainASLocation
+{
+    /// <summary>
+    /// An installation as the installer and the wizards leave it: HKLM\SOFTWARE\SELNOTIX with one
+    /// account (EDDF, shared data in a temporary folder) and two NAV2 data sets, HKCU with its user;
+    /// the application is started anew on it. Removed again on Dispose. Test classes that use it
+    /// join the collection of the other registry tests.
+    /// </summary>
+    public sealed class Installation : IDisposable
+    {
+        public const string Collection = "Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests";
+        private const string Vendor = @"SOFTWARE\SELNOTIX";
+        private readonly bool userVendorKeyExisted;
+
+        public Installation()
+        {
+            SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Path.Combine(SharedPath, "EDDF"));
+            using (RegistryKey key = Registry.CurrentUser.OpenSubKey(Vendor))
+                userVendorKeyExisted = key != null;
+            using (RegistryKey root = Registry.LocalMachine.CreateSubKey(Vendor))
+            {
+                root.SetValue("CurrentVersion", "8.0");
+                using (RegistryKey install = root.CreateSubKey(@"8.0\InstallRoot"))
+                {
+                    install.SetValue("AppName", "FlightPlanning");
+                    install.SetValue("SharedDataPath", SharedPath);
+                    install.SetValue("SqlServerName", "localhost");
+                }
+                addNav(root, 1, "2401", "2024-01-25", "2024-02-21");
+                addNav(root, 2, "2402", "2024-02-22", "2024-03-20");
+                using (RegistryKey border = root.CreateSubKey(@"8.0\Common\Border\1"))
+                {
+                    border.SetValue("Name", "World");
+                    border.SetValue("ConnectionString", "Data Source=127.0.0.1;Initial Catalog=Border");
+                    border.SetValue("ValidFrom", "2020-01-01");
+                }
+                using (RegistryKey account = root.CreateSubKey(@"Accounts\1"))
+                {
+                    account.SetValue("Name", "Frankfurt Air");
+                    account.SetValue("ICAO_ID", "EDDF");
+                }
+            }
+            using (RegistryKey users = Registry.CurrentUser.CreateSubKey(Vendor + @"\Users"))
+            {
+                users.SetValue("CurrentUser", "1");
+                using (RegistryKey user = users.CreateSubKey("1"))
+                {
+                    user.SetValue("UserName", "pilot1");
+                    user.SetValue("Password", "secret1");
+                    user.SetValue("CurrentAccount", "1");
+                }
+            }
+            // A program references the settings manager's assembly (028), so the manager factory
+            // finds it loaded; so does this.
+            Assert.NotNull(typeof(SelnoTix.Domain.Configurations.EDomainSettings).Assembly);
+            // The running application keeps the settings it built; started anew, it reads these.
+            EApplication.StartApplication(new MManagerFactory());
+            EApplication.StartApplication(MManagerFactory.Instance);
+        }
+
+        private static void addNav(RegistryKey root, int id, string name, string validFrom, string validTo)
+        {
+            using (RegistryKey nav = root.CreateSubKey(@"8.0\Common\NAV2\" + id))
+            {
+                nav.SetValue("Name", name);
+                nav.SetValue("ConnectionString", "Data Source=127.0.0.1;Initial Catalog=NAV" + name);
+                nav.SetValue("ValidFrom", validFrom);
+                nav.SetValue("ValidTo", validTo);
+                nav.SetValue("Created", validFrom);
+            }
+        }
+
+        public string SharedPath { get; private set; }
+
+        public string AccountPath
+        {
+            get { return Path.Combine(SharedPath, "EDDF"); }
+        }
+
+        public IUser User
+        {
+            get { return EApplication.GenericInstance.ApplicationSettings.CurrentUser; }
+        }
+
+        public IAccount Account
+        {
+            get { return User.CurrentAccount; }
+        }
+
+        public void Dispose()
+        {
+            Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
+            Registry.CurrentUser.DeleteSubKeyTree(userVendorKeyExisted ? Vendor + @"\Users" : Vendor, false);
+            Directory.Delete(SharedPath, true);
+        }
+    }
+}
