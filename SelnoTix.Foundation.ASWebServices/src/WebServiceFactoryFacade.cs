@@ -139,5 +139,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IFlightInfoPDFServiceFactory>().GetFlightInfoPDFService();
         }
+
+        public static void RegisterEROPSAltsSpecifierService(string url = null)
+        {
+            Register<IEROPSAltsSpecifierServiceFactory, EROPSAltsSpecifierServiceFactory>(url, "EROPSAltsSpecifierServiceEndpointAddress", "EROPS alternates");
+        }
+
+        public static IEROPSAltsSpecifierService GetEROPSAltsSpecifierService()
+        {
+            return Factory<IEROPSAltsSpecifierServiceFactory>().GetEROPSAltsSpecifierService();
+        }
     }
 }
