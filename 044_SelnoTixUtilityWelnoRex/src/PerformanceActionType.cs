@@ -29,6 +29,7 @@ namespace SelnoTix.Utility.WelnoRex
         PerformDispatchCalculation,
         PerformSingleEngineCalculation,
         PerformGridMoreCalculation,
-        ApplyDefaultValues
+        ApplyDefaultValues,
+        BootStrapping
     }
 }

@@ -58,4 +58,6 @@ namespace SelnoTix.UIUtilities
         /// </summary>
         public string NewValue { get; set; }
     }
+
+    public delegate void IntegerUpDownTextChangedEventHandler(object sender, IntegerUpDownTextChangedEventArgs e);
 }

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Configuration;
 using System.Linq;
 using System.Windows.Threading;
-using SelnoTix.UIInfrastructure.Commands;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;

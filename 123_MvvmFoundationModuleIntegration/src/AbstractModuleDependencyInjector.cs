@@ -1,7 +1,7 @@
 using SelnoTix.UIInfrastructure.Interfaces;
-using GarroBex.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using MvvmFoundation.ModuleIntegration.InterModuleCommunicationHandling;
-using MvvmFoundation.Wpf;
+using MvvmFoundation;
 using SimpleInjector;
 using System;
 using System.Windows.Controls;

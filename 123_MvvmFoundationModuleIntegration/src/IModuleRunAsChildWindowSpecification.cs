@@ -1,5 +1,5 @@
 using SelnoTix.UIInfrastructure.Interfaces;
-using GarroBex.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 
 namespace MvvmFoundation.ModuleIntegration
 {

@@ -1,4 +1,4 @@
-using MvvmFoundation.Wpf;
+using MvvmFoundation;
 using System.Windows;
 using System.Windows.Controls;
 

@@ -2,7 +2,7 @@ using System.Windows;
 using System.Windows.Controls;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.FlightPlanningViewBaseClasses;
-using MvvmFoundation.Wpf;
+using MvvmFoundation;
 
 
 namespace MvvmFoundation.ModuleIntegration

@@ -1,6 +1,6 @@
 using SelnoTix.FlightPlanningViewBaseClasses;
 using SelnoTix.UIInfrastructure.Interfaces;
-using MvvmFoundation.Wpf;
+using MvvmFoundation;
 using System.Windows.Controls;
 
 namespace MvvmFoundation.ModuleIntegration

@@ -1,8 +1,6 @@
 using SelnoTix.Domain.Configurations.Mediator.User;
 using SelnoTix.UIInfrastructure.ViewModels;
-using ASConfigurations;
 using ASInterfaces.UserInterfaces;
-using Configuration;
 using ConfigurationUtilities;
 using GalaSoft.MvvmLight.Command;
 using System;
@@ -143,7 +141,7 @@ namespace SelnoTix.UIUtilities.LogIn
             // With once-per-session auto login, remember the user so PerformLogIn can skip the
             // dialog next time. The ContainsKey check avoids the exception Add throws on a
             // duplicate key.
-            if(ConfigurationHelper.GetConfiguration(installedCurrentUser).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AutoLogInOncePerSession
+            if(ConfigurationHelper.GetConfiguration(installedCurrentUser).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AfterFirstLogIn
                 && !MLoginManager.Instance().LoggedInUsers.ContainsKey(installedCurrentUser))
             {
                 MLoginManager.Instance().LoggedInUsers.Add(installedCurrentUser, installedCurrentUser);
@@ -213,8 +211,8 @@ namespace SelnoTix.UIUtilities.LogIn
             if (user != null)
             {
                 // just check if auto login is set and user has already been logged in
-                if (ConfigurationHelper.GetConfiguration(user).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AutoLogInAlways
-                    || (ConfigurationHelper.GetConfiguration(user).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AutoLogInOncePerSession
+                if (ConfigurationHelper.GetConfiguration(user).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AllowAutoLogIn
+                    || (ConfigurationHelper.GetConfiguration(user).Features.AutoLogInSettings == Business.Configuration.Model.AutoLogInSettings.AfterFirstLogIn
                     && MLoginManager.Instance().LoggedInUsers.ContainsKey(user)))
                 {
                     ShowLogIn = false;

@@ -14,7 +14,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
     using System.Windows.Controls.Primitives;
     using System.Windows.Data;
     using System.Windows.Input;
-    using static SelnoTix.NavigationDatabase.Route;
+    using SelnoTix.NavigationDatabase.Route;
 
 
     /// <summary>

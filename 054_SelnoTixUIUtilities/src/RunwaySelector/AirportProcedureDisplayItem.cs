@@ -1,5 +1,6 @@
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.UIUtilities.Annotations;
+using SelnoTix.NavigationDatabase.Annotations;
 using System;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;

@@ -7,6 +7,7 @@ using SelnoTix.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.UIUtilities.Annotations;
+using SelnoTix.NavigationDatabase.Annotations;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.UIUtilities.RunwaySelector

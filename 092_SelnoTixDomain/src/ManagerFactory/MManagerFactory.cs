@@ -107,6 +107,25 @@ namespace SelnoTix.Domain.ManagerFactory
             }
         }
 
+        /// <summary>
+        /// A class whose base or field types can't be loaded here (a WPF part under Mono) is no manager.
+        /// </summary>
+        private static bool isManagerClass(Type t, Type entityType)
+        {
+            try
+            {
+                return t.IsClass && !t.IsAbstract && entityType.IsAssignableFrom(t);
+            }
+            catch (TypeLoadException)
+            {
+                return false;
+            }
+            catch (System.IO.FileNotFoundException)
+            {
+                return false;
+            }
+        }
+
         private static MethodInfo findManagerCreator(Type entityType, IEnumerable<Assembly> assemblies)
         {
             foreach (Assembly assembly in assemblies.Where(a => !a.IsDynamic))
@@ -121,7 +140,7 @@ namespace SelnoTix.Domain.ManagerFactory
                     continue;
                 }
                 MethodInfo creator = types
-                    .Where(t => t.IsClass && !t.IsAbstract && entityType.IsAssignableFrom(t))
+                    .Where(t => isManagerClass(t, entityType))
                     .Select(t => t.GetMethod("CreateManagerInstance", BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly,
                         null, new[] { typeof(IUserSpecificManagersRepository) }, null)
                         ?? t.GetMethod("CreateManagerInstance", BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly,

@@ -1,4 +1,4 @@
-using GarroBex.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 
 namespace MvvmFoundation.ModuleIntegration.InterModuleCommunicationHandling
 {

@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASInterfaces.Entities;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
 using ASInterfaces.UserInterfaces;

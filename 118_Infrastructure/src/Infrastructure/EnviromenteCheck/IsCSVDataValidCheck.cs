@@ -1,5 +1,3 @@
-using SelnoTix.Domain.ASInterfaces.Entities;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
@@ -54,8 +52,8 @@ namespace Infrastructure.EnviromenteCheck
         //If the CSVData Contain an error we cannot start.
         List< CSVIntegrityResult > csvDataIntegrityResult = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.ExecuteCSVIntegrityCheck( User );
 
-        CSVIntegrityResult[] errorResults = csvDataIntegrityResult.Where( x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.Error ).ToArray();
-        CSVIntegrityResult[] recoverableErrorResults = csvDataIntegrityResult.Where( x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.RecoverableError ).ToArray();
+        CSVIntegrityResult[] errorResults = csvDataIntegrityResult.Where( x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.ErrorsManualRepairable ).ToArray();
+        CSVIntegrityResult[] recoverableErrorResults = csvDataIntegrityResult.Where( x => x.Severity == SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.ErrorsAutoRepairable ).ToArray();
 
         // Hard errors take precedence: when both kinds are present, only the manual-repair message
         // is reported and no repair is offered.

@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.UserInterfaces;
 using Infrastructure.Interfaces;

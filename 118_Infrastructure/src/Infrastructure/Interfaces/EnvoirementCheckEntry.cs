@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASInterfaces.Entities;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 

@@ -7,6 +7,11 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
     public enum ImageCategory
     {
         /// <summary>
+        /// Images directly in the Images folder.
+        /// </summary>
+        Default,
+
+        /// <summary>
         /// Generell image size og type. Typisk BackGround, bilder
         /// </summary>
         GeneralImage,

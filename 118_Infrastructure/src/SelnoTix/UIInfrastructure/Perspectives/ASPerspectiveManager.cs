@@ -267,7 +267,7 @@ namespace SelnoTix.UIInfrastructure.Perspectives
 
             // Files are named after the perspective, so two names where one starts with the other
             // can match the wrong file on read.
-            string externalLocation = (string)ASConfiguration.EApplication.UserInstance(user).UserSettings.GetUserDataDir(PPSDataType.USER_DATA_ROOT).Path + @"\" + PERSPECTIVE_STATE_FOLDER_NAME + @"\" + parrent.ApplicationModuleName + @"\";
+            string externalLocation = (string)ASConfiguration.EApplication.UserInstance(user).UserSettings.GetUserDataDir(PPSDataType.Default).Path + @"\" + PERSPECTIVE_STATE_FOLDER_NAME + @"\" + parrent.ApplicationModuleName + @"\";
             string externalFile = string.Format(PERSPECTIVE_STATE_FILE_NAME_TEMPLATE, parrent.Name);
 
             createFolderIfNotExists(externalLocation);
@@ -465,7 +465,7 @@ namespace SelnoTix.UIInfrastructure.Perspectives
         /// </summary>
         private static DirectoryInfo GetPerspectiveDirectory(IUser user, string applicatioName = null)
         {
-            string externalPerspectiveFolder = (string)EApplication.UserInstance(user).UserSettings.GetUserDataDir(PPSDataType.USER_DATA_ROOT).Path + @"\" + PERSPECTIVE_STATE_FOLDER_NAME + @"\";
+            string externalPerspectiveFolder = (string)EApplication.UserInstance(user).UserSettings.GetUserDataDir(PPSDataType.Default).Path + @"\" + PERSPECTIVE_STATE_FOLDER_NAME + @"\";
 
             if (!string.IsNullOrEmpty(applicatioName))
             {

@@ -1,0 +1,23 @@
+namespace MvvmFoundation.PopupHandling.Enums
+{
+    /// <summary>
+    /// What a popup was opened for.
+    /// </summary>
+    public enum EPopupMode
+    {
+        None,
+        Add,
+        Edit,
+        Delete
+    }
+
+    /// <summary>
+    /// How the user left a popup.
+    /// </summary>
+    public enum EPopupResult
+    {
+        None,
+        Ok,
+        Cancel
+    }
+}

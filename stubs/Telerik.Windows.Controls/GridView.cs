@@ -1,0 +1,156 @@
+// Stand-in for Telerik UI for WPF's grid (RadGridView), a commercial library that can't be had here:
+// the members that the suite uses. The grid is a WPF DataGrid; its Telerik columns are DataGrid
+// columns, and its sort descriptors sort the grid's items.
+using System.Collections.ObjectModel;
+using System.Collections.Specialized;
+using System.ComponentModel;
+using System.Linq;
+using System.Windows;
+using System.Windows.Controls;
+using Telerik.Windows.Controls.GridView;
+using Telerik.Windows.Data;
+
+namespace Telerik.Windows.Controls
+{
+    public struct GridViewLength
+    {
+        public GridViewLength(double value)
+        {
+            Value = value;
+        }
+
+        public double Value { get; }
+    }
+
+    public class GridViewColumn : DataGridTemplateColumn
+    {
+        public string UniqueName { get; set; }
+
+        public new GridViewLength Width
+        {
+            get { return new GridViewLength(base.Width.Value); }
+            set { base.Width = new DataGridLength(value.Value); }
+        }
+
+        public bool IsVisible
+        {
+            get { return Visibility == Visibility.Visible; }
+            set { Visibility = value ? Visibility.Visible : Visibility.Collapsed; }
+        }
+
+        /// <summary>
+        /// Place of the column among the grid's sort descriptors, -1 when it does not sort.
+        /// </summary>
+        public int SortingIndex { get; internal set; } = -1;
+    }
+
+    public class SelectionChangingEventArgs : CancelEventArgs
+    {
+    }
+
+    public class RadGridView : DataGrid
+    {
+        private bool _reverting;
+
+        public RadGridView()
+        {
+            Columns = new ObservableCollection<GridViewColumn>();
+            Columns.CollectionChanged += (s, e) => SyncColumns();
+            SortDescriptors = new SortDescriptorCollection();
+            SortDescriptors.CollectionChanged += (s, e) => ApplySort();
+        }
+
+        public new ObservableCollection<GridViewColumn> Columns { get; private set; }
+
+        public SortDescriptorCollection SortDescriptors { get; private set; }
+
+        public bool CanUserSelect { get; set; } = true;
+
+        protected virtual void OnSelectionChanging(SelectionChangingEventArgs args)
+        {
+        }
+
+        protected override void OnSelectionChanged(SelectionChangedEventArgs e)
+        {
+            if (_reverting)
+            {
+                return;
+            }
+            var args = new SelectionChangingEventArgs();
+            OnSelectionChanging(args);
+            if (args.Cancel)
+            {
+                _reverting = true;
+                SelectedItem = e.RemovedItems.Count > 0 ? e.RemovedItems[0] : null;
+                _reverting = false;
+                return;
+            }
+            base.OnSelectionChanged(e);
+        }
+
+        private void SyncColumns()
+        {
+            base.Columns.Clear();
+            foreach (var column in Columns)
+            {
+                base.Columns.Add(column);
+            }
+        }
+
+        private void ApplySort()
+        {
+            foreach (var column in Columns)
+            {
+                column.SortingIndex = -1;
+            }
+            Items.SortDescriptions.Clear();
+            int index = 0;
+            foreach (var descriptor in SortDescriptors.OfType<ColumnSortDescriptor>())
+            {
+                descriptor.Column.SortingIndex = index++;
+                descriptor.Column.SortDirection = descriptor.SortDirection;
+                Items.SortDescriptions.Add(new SortDescription(descriptor.Column.SortMemberPath ?? descriptor.Column.UniqueName, descriptor.SortDirection));
+            }
+        }
+    }
+}
+
+namespace Telerik.Windows.Controls.GridView
+{
+    public class GridViewRow : DataGridRow
+    {
+    }
+
+    public class DetailsPresenter : System.Windows.Controls.Primitives.DataGridDetailsPresenter
+    {
+    }
+
+    public class ColumnSortDescriptor : ISortDescriptor
+    {
+        public GridViewColumn Column { get; set; }
+
+        public ListSortDirection SortDirection { get; set; }
+    }
+}
+
+namespace Telerik.Windows.Data
+{
+    public interface ISortDescriptor
+    {
+        ListSortDirection SortDirection { get; }
+    }
+
+    public class SortDescriptorCollection : ObservableCollection<ISortDescriptor>
+    {
+    }
+
+    public enum FilterOperator
+    {
+        IsEqualTo,
+        Contains
+    }
+
+    public class FilterDescriptor
+    {
+    }
+}
