@@ -87,7 +87,7 @@ Public Class PPS8FileLocationsAdapter
         End If
         Dim GenericManagerRepo = EApplicationAccessor.ApplicationInstance.GenericManagerRepository
         Dim SettingsManager = GenericManagerRepo.ApplicationSettings
-        Return SettingsManager.GetSharedDataDir(Account).Path
+        Return SettingsManager.GetSharedDataDir(PPSDataType.SelnoTixDirs, Account).Path
     End Function
 
     ''' <summary>
@@ -184,7 +184,7 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function ProgramDataDir() As String Implements IFileLocationsAdapter.ProgramDataDir
-        Return m_Settings.ProgramDataPath.Path
+        Return m_Settings.GetProgramDataDir(PPSDataType.SelnoTixDirs).Path
     End Function
 
     Public Function ProgramDataConfigurationDir() As String Implements IFileLocationsAdapter.ProgramDataConfigurationDir
@@ -382,14 +382,14 @@ Public Class PPS8FileLocationsAdapter
     End Function
 
     Public Function UserCodeCO6FilePath(Account As IAccount) As String Implements IFileLocationsAdapter.UserCodeCO6FilePath
-        ' Getting the path also creates the local profile directory.
-        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(Account).Path)
+        ' Getting the path also creates the UserCodes directory.
+        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(PPSDataType.UserCodes, Account).Path)
         If (Not userDir.Exists()) Then userDir.Create()
         Return System.IO.Path.Combine(userDir.FullName, "UserCode.CO6")
     End Function
 
     Public Function UserCodeXMLFilePath(Account As IAccount) As String Implements IFileLocationsAdapter.UserCodeXMLFilePath
-        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(Account).Path)
+        Dim userDir = New DirectoryInfo(m_Settings.GetLocalProfileDataDir(PPSDataType.UserCodes, Account).Path)
         If (Not userDir.Exists()) Then userDir.Create()
         Return System.IO.Path.Combine(userDir.FullName, "USERCODE.xml")
     End Function

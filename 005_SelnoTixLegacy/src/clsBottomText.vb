@@ -1,5 +1,3 @@
-Imports System.ComponentModel
-
 ''' <summary>
 ''' The up to four bottom text lines of a flight log, shown in property editors through
 ''' BottomTextConverter.

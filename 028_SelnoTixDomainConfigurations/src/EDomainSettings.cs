@@ -120,17 +120,17 @@ namespace SelnoTix.Domain.Configurations
 
         public ASDirectory GetProgramDataDir(PPSDataType dataType)
         {
-            return new ASDirectory(ProgramDataPath, dataType.ToString());
+            return dataType == PPSDataType.SelnoTixDirs ? ProgramDataPath : new ASDirectory(ProgramDataPath, dataType.ToString());
         }
 
         /// <summary>
         /// The account's folder (SharedDataPath\ICAO) or, with no account, the shared data path;
-        /// the data type's folder below it. Default is the folder itself.
+        /// the data type's folder below it. Default and SelnoTixDirs are the folder itself.
         /// </summary>
         public ASDirectory GetSharedDataDir(PPSDataType dataType, IAccount account = null)
         {
             ASDirectory root = account != null ? account.Path : SharedDataPath;
-            return dataType == PPSDataType.Default ? root : new ASDirectory(root, dataType.ToString());
+            return dataType == PPSDataType.Default || dataType == PPSDataType.SelnoTixDirs ? root : new ASDirectory(root, dataType.ToString());
         }
 
         public ASDirectory GetSharedDataDir(IAccount account)
@@ -602,11 +602,11 @@ namespace SelnoTix.Domain.Configurations
         }
 
         /// <summary>
-        /// Icing allowance, in percent of the fuel burnt in icing conditions.
+        /// Icing allowance, in percent of the fuel burnt in icing conditions (InstallRoot values).
         /// </summary>
-        public int DefaultIcingPercentage { get { return 0; } }
-        public int MinIcingPercentage { get { return 0; } }
-        public int MaxIcingPercentage { get { return 100; } }
+        public int DefaultIcingPercentage { get; set; }
+        public int MinIcingPercentage { get; set; }
+        public int MaxIcingPercentage { get; set; } = 100;
 
         public string CurrentAppVersionNumber { get { return r_Adapter.GetCurrentAppVersionNumber(); } }
         public string CurrentAppName { get { return r_Adapter.GetCurrentAppName(); } }
@@ -636,12 +636,12 @@ namespace SelnoTix.Domain.Configurations
         }
 
         /// <summary>
-        /// Conversion factors and fuel densities (US gallon, pound).
+        /// Conversion factors and fuel densities (US gallon, pound); the densities are InstallRoot values.
         /// </summary>
         public double GallonLiterFactor { get { return 3.785411784; } }
         public double KgLbsFactor { get { return 2.20462262185; } }
-        public double AvGasDensityLbsPerUsGallon { get { return 6.0; } }
-        public double JetFuelDensityLbsPerUsGallon { get { return 6.7; } }
+        public double AvGasDensityLbsPerUsGallon { get; set; } = 6.0;
+        public double JetFuelDensityLbsPerUsGallon { get; set; } = 6.7;
         #endregion
 
         #region IManager

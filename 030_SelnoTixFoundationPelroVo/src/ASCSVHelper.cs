@@ -634,10 +634,10 @@ namespace SelnoTix.Foundation.PelroVo
 
                         if (result != null)
                         {
-                            string resultString = result.ToString();
+                            string resultString = mapper.shouldUseConverter(mappedIndexes[i]) ? mapper.GetConverter(mappedIndexes[i]).ConvertBack(result) : result.ToString();
 
-                            // Every value is followed by the delimiter and written through
-                            // ToString, not through the mapper's converters. Values containing the
+                            // Every value is followed by the delimiter and written through the
+                            // column's converter where it has one. Values containing the
                             // delimiter are not quoted.
                             writer.Write(resultString + delimiter);
                         }

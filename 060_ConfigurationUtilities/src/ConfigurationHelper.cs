@@ -124,109 +124,95 @@ namespace ConfigurationUtilities
         }
 
         /// <summary>
-        /// Maps the model enum to the settings enum member by member. A value without a case, such as one
-        /// added to the model later, becomes Default, so a new map type must get a case here.
+        /// Maps the model enum to the settings enum member by member. Any value without a case,
+        /// including one added to the model later, becomes None, so a new map type must get a case
+        /// here.
         /// </summary>
         public static MiniMapTypeSettings ConvertMiniMapType(SelnoTix.Business.Configuration.Model.MiniMapTypeSettings miniMapType)
         {
             switch (miniMapType)
             {
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Fir:
-                    return MiniMapTypeSettings.Fir;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.DefaultFIR:
-                    return MiniMapTypeSettings.DefaultFIR;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Default:
-                    return MiniMapTypeSettings.Default;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.TerritoriesFIR:
-                    return MiniMapTypeSettings.TerritoriesFIR;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Territories:
-                    return MiniMapTypeSettings.Territories;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.OutdoorsFir:
-                    return MiniMapTypeSettings.OutdoorsFir;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Outdoors:
-                    return MiniMapTypeSettings.Outdoors;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SatelliteFir:
-                    return MiniMapTypeSettings.SatelliteFir;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Satellite:
-                    return MiniMapTypeSettings.Satellite;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.StreetsFir:
-                    return MiniMapTypeSettings.StreetsFir;
-                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Streets:
-                    return MiniMapTypeSettings.Streets;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDefaultV2_unicode:
+                    return MiniMapTypeSettings.SelnoTixDefaultV2_unicode;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDefaultV2_ascii:
+                    return MiniMapTypeSettings.SelnoTixDefaultV2_ascii;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixSimplifiedV2_unicode:
+                    return MiniMapTypeSettings.SelnoTixSimplifiedV2_unicode;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixSimplifiedV2_ascii:
+                    return MiniMapTypeSettings.SelnoTixSimplifiedV2_ascii;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDetailedV2_unicode:
+                    return MiniMapTypeSettings.SelnoTixDetailedV2_unicode;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDetailedV2_ascii:
+                    return MiniMapTypeSettings.SelnoTixDetailedV2_ascii;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixOceanicV2_unicode:
+                    return MiniMapTypeSettings.SelnoTixOceanicV2_unicode;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixOceanicV2_ascii:
+                    return MiniMapTypeSettings.SelnoTixOceanicV2_ascii;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.DegreesV2:
+                    return MiniMapTypeSettings.DegreesV2;
                 default:
-                    return MiniMapTypeSettings.Default;
+                    return MiniMapTypeSettings.None;
             }
         }
 
         /// <summary>
-        /// Unmapped operation types fall back to Classic rather than throwing.
+        /// Unmapped operation types fall back to Nothing rather than throwing.
         /// </summary>
         public static TypeOfOperationSettings ConvertTypeOfOperation(SelnoTix.Business.Configuration.Model.TypeOfOperationSettings typeOfOperation)
         {
             switch (typeOfOperation)
             {
-                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.Classic:
-                    return TypeOfOperationSettings.Classic;
-                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.FaaBasic:
-                    return TypeOfOperationSettings.FaaBasic;
-                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.FaaVariant1:
-                    return TypeOfOperationSettings.FaaVariant1;
+                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.CommercialOperation:
+                    return TypeOfOperationSettings.CommercialOperation;
+                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.DeadHeadFlight:
+                    return TypeOfOperationSettings.DeadHeadFlight;
                 default:
-                    return TypeOfOperationSettings.Classic;
+                    return TypeOfOperationSettings.Nothing;
             }
         }
 
         /// <summary>
-        /// Unmapped values fall back to Off.
+        /// Unmapped values fall back to BlankSignature.
         /// </summary>
         public static SignatureSettings ConvertSignatureSetting(SelnoTix.Business.Configuration.Model.SignatureSettings signatureSetting)
         {
             switch (signatureSetting)
             {
-                case SelnoTix.Business.Configuration.Model.SignatureSettings.Off:
-                    return SignatureSettings.Off;
-                case SelnoTix.Business.Configuration.Model.SignatureSettings.Automatic:
-                    return SignatureSettings.Automatic;
-                case SelnoTix.Business.Configuration.Model.SignatureSettings.Manual:
-                    return SignatureSettings.Manual;
+                case SelnoTix.Business.Configuration.Model.SignatureSettings.Callsign:
+                    return SignatureSettings.Callsign;
+                case SelnoTix.Business.Configuration.Model.SignatureSettings.Registration:
+                    return SignatureSettings.Registration;
                 default:
-                    return SignatureSettings.Off;
+                    return SignatureSettings.BlankSignature;
             }
         }
 
         /// <summary>
-        /// Unmapped values fall back to NoAutoLogIn.
+        /// Unmapped values fall back to None, which is what the default branch returns.
         /// </summary>
         public static AutoLogInSettings ConvertAutoLogInSettings(SelnoTix.Business.Configuration.Model.AutoLogInSettings autoLogInSettings)
         {
             switch (autoLogInSettings)
             {
-                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.AllowAutoLogIn:
-                    return AutoLogInSettings.AllowAutoLogIn;
-                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.NoAutoLogIn:
-                    return AutoLogInSettings.NoAutoLogIn;
-                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.AfterFirstLogIn:
-                    return AutoLogInSettings.AfterFirstLogIn;
+                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.Fastfuel:
+                    return AutoLogInSettings.Fastfuel;
+                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.ASSelect:
+                    return AutoLogInSettings.ASSelect;
                 default:
-                    return AutoLogInSettings.NoAutoLogIn;
+                    return AutoLogInSettings.None;
             }
         }
 
         /// <summary>
-        /// Unmapped values fall back to DisabledFuelCheck.
+        /// Values other than Optional and Mandatory become None.
         /// </summary>
         public static TypeOfFuelCheckSettings ConvertTypeOfFuelCheck(SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings typeOfFuelCheck)
         {
             switch (typeOfFuelCheck)
             {
-                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.DisabledFuelCheck:
-                    return TypeOfFuelCheckSettings.DisabledFuelCheck;
-                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.FuelCheckNM:
-                    return TypeOfFuelCheckSettings.FuelCheckNM;
-                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.FuelCheckMinutes:
-                    return TypeOfFuelCheckSettings.FuelCheckMinutes;
-                default:
-                    return TypeOfFuelCheckSettings.DisabledFuelCheck;
+                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.Optional: return TypeOfFuelCheckSettings.Optional;
+                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.Mandatory: return TypeOfFuelCheckSettings.Mandatory;
+                default: return TypeOfFuelCheckSettings.None;
             }
         }
     }

@@ -285,7 +285,7 @@ Public Class Verify
             If isConnected() Then
                 Try
                     log.Debug("Download customer codes data - Account: " & acc.Name)
-                    Codes = New Codes()
+                    Codes = New Codes() With {.CreatedDate = Date.UtcNow}
                     Dim cc As CustomerCodeServiceReference.CustomerCodes = WebServiceFactoryFacade.GetCustomerCodeService().GetCustomerCodes(PPSName)
                     If Codes.TreeLetterCode.Length = 0 Then
                         If cc.TreeLetterCode Is Nothing Then

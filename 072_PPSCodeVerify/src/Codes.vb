@@ -1,8 +1,9 @@
 ' The code set of a PPS account that Verify and VerifyWeb fill from the customer-code service
-' and keep as XML (MFileLocationsManager.UserCodeXMLFilePath); CreatedDate tells the day it was fetched.
+' and keep as XML (MFileLocationsManager.UserCodeXMLFilePath); CreatedDate tells the day it was fetched,
+' and a file without it counts as never fetched.
 <Serializable()>
 Public Class Codes
-    Public Property CreatedDate As Date = Date.UtcNow
+    Public Property CreatedDate As Date
     Public Property CustomerID As Integer
     Public Property List As New List(Of Integer)
     Public Property TreeLetterCode As String = String.Empty

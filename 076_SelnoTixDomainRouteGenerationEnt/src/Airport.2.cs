@@ -3,7 +3,7 @@ namespace SelnoTix.Domain.RouteGeneration.Entities
     /// <summary>
     /// Identified only by an Icao string.
     /// </summary>
-    public class Airport : EntityBase
+    public partial class Airport : EntityBase
     {
         public string Icao { get; set; }
     }

@@ -6,7 +6,7 @@ namespace SelnoTix.Domain.RouteGeneration.Entities
     /// Core airport record; the richer Acukwik data hangs off ExtendedAcukwikAirportData, which may
     /// be absent.
     /// </summary>
-    public class Airport : EntityBase
+    public partial class Airport : EntityBase
     {
         public IEnumerable<AirportFrequency> AirportFrequencies { get; set; }
 

@@ -146,7 +146,7 @@ namespace SelnoTix.Utility.MainLog.Reader
                // The section is the text between the start code and its end code, trimmed of
                // line-break characters and spaces.
                var section = text.Substring(codeEndIndex, endIndex - codeEndIndex);
-               section = section.Trim(Environment.NewLine.ToCharArray()).Trim(' ');
+               section = section.Trim("\r\n".ToCharArray()).Trim(' ');
                // The first occurrence of a code wins, and later duplicates are ignored. The same
                // holds for values.
                if (!_sections.ContainsKey(code))
@@ -157,14 +157,14 @@ namespace SelnoTix.Utility.MainLog.Reader
             }
             else
             {
-               var lineEndIndex = text.IndexOf(Environment.NewLine, codeEndIndex, StringComparison.InvariantCultureIgnoreCase);
+               var lineEndIndex = text.IndexOf("\n", codeEndIndex, StringComparison.InvariantCultureIgnoreCase);
                var codeMarkerIndex = text.IndexOf("@@", codeEndIndex, StringComparison.InvariantCultureIgnoreCase);
                // A value ends at the next @@ on the same line or at the line end, whichever comes
                // first. For example, "@@A 1 @@B 2" gives @@A = "1".
                var endIndex = (codeMarkerIndex > 0 && (lineEndIndex < 0 || codeMarkerIndex < lineEndIndex)) ? codeMarkerIndex : lineEndIndex;
 
                var content = endIndex > 0 ? text.Substring(codeEndIndex, endIndex - codeEndIndex) : text.Substring(codeEndIndex);
-               content = content.Trim(Environment.NewLine.ToCharArray()).Trim(' ');
+               content = content.Trim("\r\n".ToCharArray()).Trim(' ');
                if (!_values.ContainsKey(code))
                   _values.Add(code, content);
                // With neither a marker nor a line end left, the value runs to the end of the text

@@ -85,6 +85,41 @@ namespace Microsoft.SqlServer.Types
             return ToCoordinate(new[] { sa * va[0] + sb * vb[0], sa * va[1] + sb * vb[1], sa * va[2] + sb * vb[2] });
         }
 
+        /// <summary>Initial bearing in radians (clockwise from north) from a towards b.</summary>
+        internal static double Bearing(Coordinate a, Coordinate b)
+        {
+            double la = a.Y * Math.PI / 180, lb = b.Y * Math.PI / 180, dl = (b.X - a.X) * Math.PI / 180;
+            return Math.Atan2(Math.Sin(dl) * Math.Cos(lb), Math.Cos(la) * Math.Sin(lb) - Math.Sin(la) * Math.Cos(lb) * Math.Cos(dl));
+        }
+
+        /// <summary>The point reached from c after distance metres along the bearing; its longitude stays next to c's.</summary>
+        internal static Coordinate Destination(Coordinate c, double bearing, double distance)
+        {
+            double lat = c.Y * Math.PI / 180, lon = c.X * Math.PI / 180, d = distance / EarthRadius;
+            double lat2 = Math.Asin(Math.Sin(lat) * Math.Cos(d) + Math.Cos(lat) * Math.Sin(d) * Math.Cos(bearing));
+            double lon2 = lon + Math.Atan2(Math.Sin(bearing) * Math.Sin(d) * Math.Cos(lat), Math.Cos(d) - Math.Sin(lat) * Math.Sin(lat2));
+            return new Coordinate(lon2 * 180 / Math.PI, lat2 * 180 / Math.PI);
+        }
+
+        /// <summary>
+        /// Signed area of a ring of great-circle edges on the unit sphere: the sum of the spherical
+        /// triangles that each edge makes with the centre of the ring's vertices.
+        /// </summary>
+        internal static double RingExcess(Coordinate[] ring)
+        {
+            double[] o = new double[3];
+            foreach (double[] v in ring.Select(ToVector))
+                o = o.Zip(v, (x, y) => x + y).ToArray();
+            o = Norm(o) < AngleTolerance ? ToVector(ring[0]) : Normalize(o);
+            double sum = 0;
+            for (int i = 1; i < ring.Length; ++i)
+            {
+                double[] a = ToVector(ring[i - 1]), b = ToVector(ring[i]);
+                sum += 2 * Math.Atan2(Dot(o, Cross(a, b)), 1 + Dot(o, a) + Dot(a, b) + Dot(b, o));
+            }
+            return sum;
+        }
+
         internal static double Unwrap(double lon, double reference)
         {
             while (lon - reference > 180) lon -= 360;

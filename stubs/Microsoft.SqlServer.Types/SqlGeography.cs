@@ -309,22 +309,30 @@ namespace Microsoft.SqlServer.Types
         {
             if (IsNull)
                 return Null;
-            if (m_Geometry is NetTopologySuite.Geometries.Point p && distance > 0)
+            if (distance > 0)
             {
-                // A circle of 72 points at the given great-circle distance around the point.
-                double[] center = Spherical.ToVector(p.Coordinate);
-                var ring = new List<Coordinate>();
-                double lat = p.Y * Math.PI / 180, lon = p.X * Math.PI / 180, d = distance / Spherical.EarthRadius;
-                for (int i = 0; i < 72; ++i)
+                // Circles of 72 points at the great-circle distance around every vertex, and
+                // corridors of that width on both sides of every edge, joined with the shape.
+                Geometry plane = Spherical.ToPlane(m_Geometry);
+                var parts = Enumerable.Range(0, plane.NumGeometries).Select(plane.GetGeometryN).OfType<Polygon>().Cast<Geometry>().ToList();
+                var paths = lines(plane).DefaultIfEmpty(plane.Coordinates);
+                foreach (Coordinate[] path in paths)
                 {
-                    double bearing = 2 * Math.PI * i / 72;
-                    double lat2 = Math.Asin(Math.Sin(lat) * Math.Cos(d) + Math.Cos(lat) * Math.Sin(d) * Math.Cos(bearing));
-                    double lon2 = lon + Math.Atan2(Math.Sin(bearing) * Math.Sin(d) * Math.Cos(lat), Math.Cos(d) - Math.Sin(lat) * Math.Sin(lat2));
-                    ring.Add(new Coordinate(Spherical.NormalizeLongitude(lon2 * 180 / Math.PI), lat2 * 180 / Math.PI));
+                    for (int i = 0; i < path.Length; ++i)
+                    {
+                        var ring = Enumerable.Range(0, 72).Select(k => Spherical.Destination(path[i], 2 * Math.PI * (72 - k) / 72, distance)).ToList();
+                        ring.Add(ring[0].Copy());
+                        parts.Add(s_Factory.CreatePolygon(ring.ToArray()));
+                        if (i == 0)
+                            continue;
+                        double start = Spherical.Bearing(path[i - 1], path[i]), end = Spherical.Bearing(path[i], path[i - 1]) + Math.PI;
+                        Coordinate a = Spherical.Destination(path[i - 1], start - Math.PI / 2, distance);
+                        parts.Add(s_Factory.CreatePolygon(new[] { a, Spherical.Destination(path[i], end - Math.PI / 2, distance),
+                            Spherical.Destination(path[i], end + Math.PI / 2, distance), Spherical.Destination(path[i - 1], start + Math.PI / 2, distance), a.Copy() }));
+                    }
                 }
-                ring.Reverse();
-                ring.Add(ring[0].Copy());
-                return new SqlGeography(s_Factory.CreatePolygon(ring.ToArray()), STSrid.Value);
+                Geometry union = NetTopologySuite.Operation.Union.UnaryUnionOp.Union(parts);
+                return result(Spherical.Transform(union, c => Orientation.IsCCW(c) ? c : Enumerable.Reverse(c).ToArray()));
             }
             double degrees = distance / Spherical.EarthRadius * 180 / Math.PI;
             return result(Spherical.ToPlane(m_Geometry).Buffer(degrees));
@@ -433,13 +441,7 @@ namespace Microsoft.SqlServer.Types
         /// <summary>Area of a ring on the sphere (the smaller of both sides).</summary>
         private static double ringArea(Coordinate[] ring)
         {
-            double sum = 0;
-            for (int i = 1; i < ring.Length; ++i)
-            {
-                double dLon = Spherical.Unwrap(ring[i].X, ring[i - 1].X) - ring[i - 1].X;
-                sum += dLon * Math.PI / 180 * (2 + Math.Sin(ring[i - 1].Y * Math.PI / 180) + Math.Sin(ring[i].Y * Math.PI / 180));
-            }
-            double area = Math.Abs(sum) * Spherical.EarthRadius * Spherical.EarthRadius / 2;
+            double area = Math.Abs(Spherical.RingExcess(ring)) * Spherical.EarthRadius * Spherical.EarthRadius;
             double globe = 4 * Math.PI * Spherical.EarthRadius * Spherical.EarthRadius;
             return Math.Min(area, globe - area);
         }

@@ -13,7 +13,6 @@ namespace SelnoTix.NavigationDatabase.Entity
             From = from;
             To = to;
             LowerFl = lowerFl;
-            UpperFl = upperFl;
             DCTType = dctType;
             FromAirport = fromAirport;
             ToAirport = toAirport;
@@ -22,7 +21,6 @@ namespace SelnoTix.NavigationDatabase.Entity
         public IPoint From { get; private set; }
         public IPoint To { get; private set; }
         public int LowerFl { get; private set; }
-        public int UpperFl { get; private set; }
         public DCTSegmentType DCTType { get; private set; }
         public EAirport FromAirport { get; private set; }
         public EAirport ToAirport { get; private set; }

@@ -68,38 +68,10 @@ namespace SelnoTix.NavigationDatabase.Entity
         public string CruiseTable { get; set; }
         public EAirway Airway { get; set; }
 
-        public bool MatchesPointIdentifier(string pointIdentifier)
-        {
-            return FromIdentifier == pointIdentifier || ToIdentifier == pointIdentifier;
-        }
-
-        public bool MatchesPoint(IPoint point)
-        {
-            return point != null && (From?.PointId == point.PointId || To?.PointId == point.PointId);
-        }
-
-        /// <summary>
-        /// True when the flight level (e.g. 350) lies within the segment's band, both ends
-        /// included; an empty minimum is 0 and an empty or UNLTD maximum has no limit.
-        /// </summary>
-        public bool IsUsableInFlightlevel(int flightlevel)
-        {
-            return flightlevel >= ToFlightlevel(MinFlightLevel, 0) && flightlevel <= ToFlightlevel(MaxFlightLevel, 999);
-        }
-
         public EAirwaySegment Clone()
         {
             // Shallow copy: shares the points and the airway, and is not added to the airway.
             return (EAirwaySegment)MemberwiseClone();
-        }
-
-        private static int ToFlightlevel(string levelInFeet, int whenOpen)
-        {
-            if (string.IsNullOrEmpty(levelInFeet) || levelInFeet == "UNLTD" || !int.TryParse(levelInFeet, out var feet))
-            {
-                return whenOpen;
-            }
-            return feet / 100;
         }
     }
 }

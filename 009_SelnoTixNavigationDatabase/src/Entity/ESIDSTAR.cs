@@ -497,9 +497,9 @@ namespace SelnoTix.NavigationDatabase.Entity
             {
                 foreach (ESIDSTARPoint point in approachPart.Path.Points)
                 {
-                    // The flag is true when the part is Not_ATC_Only, which is the inverse of what
-                    // the names suggest. Points after the break keep whatever value they had.
-                    point.ByAtcOnly = (approachPart.ByATCOnly == ByATCType.Not_ATC_Only);
+                    // The flag is true when the part is flown by ATC only. Points after the break
+                    // keep whatever value they had.
+                    point.ByAtcOnly = (approachPart.ByATCOnly == ByATCType.ByATCOnly);
                     if (!shouldIncludeMissedApproach)
                     {
                         if (point.IsRunwayAsWaypoint || point.IsMissedApproachPoint)

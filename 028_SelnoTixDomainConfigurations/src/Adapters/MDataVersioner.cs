@@ -11,13 +11,11 @@ namespace SelnoTix.Domain.Configurations.Adapters
     public class MDataVersioner
     {
         private readonly FSettingsLeaf r_ActiveNode;
-        private readonly FSettingsLeaf r_ReadyNode;
         private readonly string r_MutexName;
 
         public MDataVersioner(FSettingsLeaf activeNode, FSettingsLeaf readyNode, string mutexName)
         {
             r_ActiveNode = activeNode;
-            r_ReadyNode = readyNode;
             r_MutexName = mutexName;
         }
 
@@ -28,14 +26,6 @@ namespace SelnoTix.Domain.Configurations.Adapters
         public DataVersion GetActiveVersion()
         {
             return read(r_ActiveNode);
-        }
-
-        /// <summary>
-        /// The version of the folder that holds data ready to become active.
-        /// </summary>
-        public DataVersion GetReadyVersion()
-        {
-            return read(r_ReadyNode);
         }
 
         private DataVersion read(FSettingsLeaf node)

@@ -421,6 +421,11 @@ namespace SelnoTix.Domain.Configurations.Adapters
 			}
 
 			settings.AppName = installRootItem.GetValue("AppName", "FlightPlanning");
+			settings.DefaultIcingPercentage = installRootItem.GetValue("DefaultIcingPercentage", settings.DefaultIcingPercentage);
+			settings.MinIcingPercentage = installRootItem.GetValue("MinIcingPercentage", settings.MinIcingPercentage);
+			settings.MaxIcingPercentage = installRootItem.GetValue("MaxIcingPercentage", settings.MaxIcingPercentage);
+			settings.AvGasDensityLbsPerUsGallon = installRootItem.GetValue("AvGasDensityLbsPerUsGallon", settings.AvGasDensityLbsPerUsGallon);
+			settings.JetFuelDensityLbsPerUsGallon = installRootItem.GetValue("JetFuelDensityLbsPerUsGallon", settings.JetFuelDensityLbsPerUsGallon);
 			// A missing SharedDataPath gives a directory built from an empty string. Account paths
 			// then become just the ICAO code.
 			settings.SharedDataPath = new ASDirectory(installRootItem.GetValue("SharedDataPath", ""));
@@ -1834,7 +1839,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
 		/// <returns></returns>
 		private FSettingsTree GetCurrentVersionSettings() {
 			var localMachineRegistrySettings = getLocalMachineRegistrySettings();
-			var Node = localMachineRegistrySettings.FindNode("CurrentVersion", true);
+			var Node = localMachineRegistrySettings.FindNode(localMachineRegistrySettings.GetValue("CurrentVersion", ""), false);
 			if (Node == null)
 				throw new TalraNorException(SeverityLevel.High, "CurrentVersion settings missing", null);
 			return Node;
@@ -1877,9 +1882,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
 
 			}
 
-			// Saved as a binary value, while reads go through GetNumericValue, which only
-			// understands DWORD or string values.
-			var rwaNode = new FSettingsLeaf("RWAIsEnabled", bIsEnabled, RegistryValueKind.Binary, runwayAnalysisTree);
+			var rwaNode = new FSettingsLeaf("RWAIsEnabled", bIsEnabled ? 1 : 0, RegistryValueKind.DWord, runwayAnalysisTree);
 			rwaNode.PersistValue();
 		}
 		private FSettingsTree GetAccountSettingsTree(EAccount account) {

@@ -10,8 +10,8 @@ namespace SelnoTix.Foundation.PelroVo.Exceptions
     public class PelroVoException : ASException
     {
         public PelroVoException() : base() { } 
-        public PelroVoException(Exception ex, string msg) : base(SeverityLevel.Warning, msg, ex, null) { } 
-        public PelroVoException(Exception ex) : base(SeverityLevel.Warning, null, ex, null) { } 
-        public PelroVoException(string msg) : base(SeverityLevel.Warning, msg, null, null) { }
+        public PelroVoException(Exception ex, string msg) : base(SeverityLevel.Medium, msg, ex, null) { } 
+        public PelroVoException(Exception ex) : base(SeverityLevel.Medium, null, ex, null) { } 
+        public PelroVoException(string msg) : base(SeverityLevel.Medium, msg, null, null) { }
     }
 }

@@ -22,7 +22,7 @@ namespace SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern
         {
             if(newEvent == null)
             {
-                throw new ASObserverException(SeverityLevel.Fatal, "Null event arg specified for composite event constructor.",
+                throw new ASObserverException(SeverityLevel.Critical, "Null event arg specified for composite event constructor.",
                     new NullReferenceException(), this);
             }
             m_Events = new List<Tuple<IEvent, EventArgs>>();

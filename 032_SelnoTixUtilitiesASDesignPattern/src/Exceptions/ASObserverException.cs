@@ -18,7 +18,7 @@ namespace SelnoTix.Utilities.ASDesignPatterns.Exceptions
         }
 
         public ASObserverException(string message)
-            : base(SeverityLevel.Error, message, null, null)
+            : base(SeverityLevel.HIGH, message, null, null)
         {
         }
 
@@ -26,12 +26,12 @@ namespace SelnoTix.Utilities.ASDesignPatterns.Exceptions
         /// ex must not be null, because its Message is read in the base call.
         /// </summary>
         public ASObserverException(Exception ex)
-            : base(SeverityLevel.Error, ex.Message, ex, null)
+            : base(SeverityLevel.HIGH, ex.Message, ex, null)
         {
         }
 
         public ASObserverException(string message, Exception innerException)
-            : base(SeverityLevel.Error, message, innerException, null)
+            : base(SeverityLevel.HIGH, message, innerException, null)
         {
         }
     }

@@ -12,7 +12,8 @@ namespace SelnoTix.Business.Configuration.Model
         NoAutoLogIn,
 
         [Description("After First Login")]
-        AfterFirstLogIn
+        AfterFirstLogIn,
+        Fastfuel, ASSelect, None
     }
 
     /// <summary>
@@ -111,7 +112,8 @@ namespace SelnoTix.Business.Configuration.Model
         Automatic,
 
         [Description("Prompt for options")]
-        Manual
+        Manual,
+        Callsign, Registration, BlankSignature
     }
 
     public enum MiniMapTypeSettings
@@ -147,7 +149,8 @@ namespace SelnoTix.Business.Configuration.Model
         StreetsFir,
 
         [Description("Streets")]
-        Streets
+        Streets,
+        SelnoTixDefaultV2_unicode, SelnoTixDefaultV2_ascii, SelnoTixSimplifiedV2_unicode, SelnoTixSimplifiedV2_ascii, SelnoTixDetailedV2_unicode, SelnoTixDetailedV2_ascii, SelnoTixOceanicV2_unicode, SelnoTixOceanicV2_ascii, DegreesV2, None
     }
 
     /// <summary>
@@ -226,7 +229,8 @@ namespace SelnoTix.Business.Configuration.Model
         FuelCheckNM,
 
         [Description("Minutes")]
-        FuelCheckMinutes
+        FuelCheckMinutes,
+        Optional, Mandatory, None
     }
 
     /// <summary>

@@ -23,7 +23,8 @@ namespace SelnoTix.Business.Configuration.Model
         /// Fuel type 2
         /// </summary>
         [Description("Fuel type 2")]
-        FaaVariant1
+        FaaVariant1,
+        CommercialOperation, DeadHeadFlight, Nothing
     }
 
     /// <summary>

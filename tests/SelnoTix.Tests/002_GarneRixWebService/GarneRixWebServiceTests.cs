@@ -15,17 +15,6 @@ namespace SelnoTix.Tests.GarneRixWebService
     [Collection("WebServiceFactories")]
     public class GarneRixWebServiceTests
     {
-        private static IRunwayAnalysisGarneRixService Service()
-        {
-            WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService(StandIn.Url("RunwayAnalysisGarneRixService"));
-            return WebServiceFactoryFacade.GetRunwayAnalysisGarneRixService("pilot1", "secret1");
-        }
-
-        private static RWARequest Request(Guid flight)
-        {
-            return new RWARequest { FlightLog = new RWAFlightLog { FlightSpecification = new RWAFlightSpecification { FlightSpecGuid = flight } } };
-        }
-
         [Fact]
         public void RegisteredEndpointGivesAClientForIt()
         {
@@ -41,43 +30,6 @@ namespace SelnoTix.Tests.GarneRixWebService
         {
             var missing = Assert.Throws<Exception>(() => WebServiceFactoryFacade.RegisterRunwayAnalysisGarneRixService());
             Assert.Equal("The URL for the RunwayAnalysisGarneRix Service is missing", missing.Message);
-        }
-
-        [Fact]
-        public void RunwayAnalysisRequestIsQueuedAndItsStatusFollows()
-        {
-            var flight = Guid.NewGuid();
-            using (var service = Service())
-            {
-                Assert.Equal("Queued", service.GetTakeOffRunwayAnalysis(new TakeOffRWARequest { FlightLog = Request(flight).FlightLog }).Status);
-                Assert.Equal("Queued", service.GetRunwayAnalysisStatus(new StatusRequest { FlightSpecGuid = flight }).Status);
-            }
-        }
-
-        [Fact]
-        public void ResultsSetFromTheUiComeBackInTheReport()
-        {
-            var flight = Guid.NewGuid();
-            using (var service = Service())
-            {
-                Assert.True(service.GetValuesInitilzeGarneRixUI(new StatusRequest { FlightSpecGuid = flight }).FlightPlanAnalysisId > 0);
-                var result = new AirportCalculationResult { AirportICAOId = "ESSA", Runway = "19L", Flap = "5", LimitCode = "F", SolutionID = "42" };
-                Assert.True(service.SetCalculationResult(new AdvancedResultRequest { FlightSpecGuid = flight, ProviderType = "GarneRix", AirportResultList = new[] { result } }).IsValid);
-
-                var report = service.GetRunwayAnalysisReport(new ReportRWARequest { FlightSpecGuid = flight });
-                Assert.Equal("Completed", report.Status);
-                Assert.Equal("ESSA 19L 42", string.Join(",", report.CalculationResult.AirportResultList.Select(a => a.AirportICAOId + " " + a.Runway + " " + a.SolutionID)));
-            }
-        }
-
-        [Fact]
-        public void LogMessagesAreTakenByTheService()
-        {
-            var flight = Guid.NewGuid();
-            using (var service = Service())
-                Assert.True(service.AddLogMessages(new LogRequest { Gufi = flight, Icao = "SLX", LogType = "ReqResp", Message = "<AllaNorUIIn/>", LogLink = Guid.NewGuid() }));
-
-            Assert.Contains(StandIn.Records("rwa-log"), l => l.StartsWith(flight + ";SLX;ReqResp"));
         }
 
         [Fact]

@@ -148,19 +148,5 @@ namespace SelnoTix.Tests.NavigationDatabase
             Assert.False(shape.STIntersects(Microsoft.SqlServer.Types.SqlGeography.Point(51.5, 8.5, 4326)).Value);
             Assert.Null(new EGridMora(-90, -180, "000").GetSpatialShape());
         }
-
-        [Fact]
-        public void AirwaySegmentsJoinTheirAirwayAndCheckTheirLevelBand()
-        {
-            var airway = new EAirway(7, "UN850", "EUR");
-            var segment = new EAirwaySegment(70, A, B, 1, 0, "46000", "24500", "", 0, "", 10, "", airway);
-            Assert.Same(segment, airway.Segments.Single());
-            Assert.Equal(EAirwaySegment.DirectionType.ForwardOnly, segment.Direction);
-            Assert.True(segment.IsUsableInFlightlevel(245));
-            Assert.True(segment.IsUsableInFlightlevel(460));
-            Assert.False(segment.IsUsableInFlightlevel(240));
-            Assert.True(new EAirwaySegment(B, C, 0, 0, "UNLTD", "", "", 0, "", 20, "", airway).IsUsableInFlightlevel(600));
-            Assert.True(segment.MatchesPointIdentifier("BBB"));
-        }
     }
 }

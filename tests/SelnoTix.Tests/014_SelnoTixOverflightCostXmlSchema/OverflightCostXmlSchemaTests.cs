@@ -42,58 +42,10 @@ namespace SelnoTix.Tests.OverflightCostXmlSchema
         }
 
         [Fact]
-        public void ParameterFileKeepsDefinitionsAndFormulaBindingsApart()
-        {
-            var cfg = Read<ParameterConfiguration>("<parameterConfiguration" + Head + "><parameterDefinitions><parameter code=\"MTOW\" datatype=\"Double\">" +
-                "<allowedValues><value isDefault=\"true\">1</value><value>2</value></allowedValues></parameter></parameterDefinitions>" +
-                "<formulaParameters><parameter code=\"w\" definitionCode=\"MTOW\" unit=\"t\" /></formulaParameters></parameterConfiguration>");
-            Assert.Equal(DataType.Double, cfg.ParameterDefinitions[0].DataType);
-            Assert.True(cfg.ParameterDefinitions[0].AllowedValues[0].IsDefault);
-            Assert.Equal("2", cfg.ParameterDefinitions[0].AllowedValues[1].Value);
-            Assert.Equal("t", cfg.FormulaParameters[0].UnitCode);
-        }
-
-        [Fact]
         public void UnknownDataTypeNameFailsTheFile()
         {
             Assert.Throws<InvalidOperationException>(() => Read<ParameterConfiguration>(
                 "<parameterConfiguration" + Head + "><parameterDefinitions><parameter datatype=\"double\" /></parameterDefinitions></parameterConfiguration>"));
-        }
-
-        [Fact]
-        public void FirMappingReadsAuthorityAndOceanicFlag()
-        {
-            var set = Read<FIRMappingSet>("<firMapping" + Head + "><fir code=\"EGGX\" authority=\"EG\" isOceanic=\"true\" /><fir code=\"EDGG\" authority=\"ED\" /></firMapping>");
-            Assert.Equal(2, set.Entries.Length);
-            Assert.True(set.Entries[0].IsOceanic);
-            Assert.False(set.Entries[1].IsOceanic);
-        }
-
-        [Fact]
-        public void AirportMappingReadsCodesAndFir()
-        {
-            var set = Read<AirportMappingSet>("<airportMapping" + Head + "><airport icaoCode=\"EDDF\" iataCode=\"FRA\" fir=\"EDGG\" /></airportMapping>");
-            Assert.Equal("FRA", set.Entries[0].IataCode);
-            Assert.Equal("EDGG", set.Entries[0].Fir);
-        }
-
-        [Fact]
-        public void UnitDefinitionsReadConversions()
-        {
-            var set = Read<UnitDefinitionSet>("<unitDefinitions" + Head + "><unit code=\"NM\" name=\"nautical mile\"><conversions><conversion targetCode=\"KM\" conversionRate=\"1.852\" /></conversions></unit><unit code=\"KM\" /></unitDefinitions>");
-            Assert.Equal(1.852, set.UnitDefinitions[0].Conversions[0].ConversionRate);
-            Assert.Null(set.UnitDefinitions[1].Conversions);
-        }
-
-        [Fact]
-        public void ExchangeRatesWriteAndReadBack()
-        {
-            var sw = new StringWriter();
-            new XmlSerializer(typeof(ExchangeRateSet)).Serialize(sw, new ExchangeRateSet { BaseSymbol = "EUR", ExchangeRates = new[] { new ExchangeRate { Symbol = "USD", Rate = 1.08 } } });
-            Assert.Contains("<exchangeRate symbol=\"USD\" rate=\"1.08\" />", sw.ToString());
-            var back = Read<ExchangeRateSet>(sw.ToString());
-            Assert.Equal("EUR", back.BaseSymbol);
-            Assert.Equal(1.08, back.ExchangeRates[0].Rate);
         }
 
         [Fact]

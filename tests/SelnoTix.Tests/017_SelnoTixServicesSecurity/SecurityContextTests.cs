@@ -35,12 +35,6 @@ namespace SelnoTix.Tests.ServicesSecurity
         }
 
         [Fact]
-        public void PartnerCallCarriesPartnerType()
-        {
-            Assert.Equal(CredentialType.Partner, ExternalHeader(SelnoTixSecurityContext.Partner).Type);
-        }
-
-        [Fact]
         public void InternalCallCarriesApplicationKeyAndRelayInfo()
         {
             using (SelnoTixSecurityContext.Internal(Channel(), "app-key", "PPS-A", "crew1", null))

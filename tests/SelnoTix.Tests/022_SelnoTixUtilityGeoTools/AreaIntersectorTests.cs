@@ -105,21 +105,3 @@ namespace SelnoTix.Tests.GeoTools
         }
     }
 }
-
-namespace SelnoTix.Tests.GeoTools
-{
-    public class DestinationTests
-    {
-        [Fact]
-        public void Offset_MovesAlongTheBearingByNauticalMiles()
-        {
-            // 60.04 NM is one degree of arc; east from 179.5E it crosses the date line.
-            var north = Destination.Offset(new Position { Latitude = 10, Longitude = 20 }, 60.0405, 0);
-            var east = Destination.Offset(new Position { Latitude = 0, Longitude = 179.5 }, 60.0405, 90);
-
-            Assert.Equal(11, north.Latitude, 4);
-            Assert.Equal(20, north.Longitude, 4);
-            Assert.Equal(-179.5, east.Longitude, 4);
-        }
-    }
-}

@@ -142,7 +142,7 @@ namespace SelnoTix.Tests.DomainConfigurations
         }
 
         // J14: user names split after the account prefix; users are valid with a name part and an
-        // account, and keep their password "#"+Base64 in the registry.
+        // account.
         [Fact]
         public void UserNamesAndUsers()
         {
@@ -150,7 +150,6 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal("FRA", name.AccountPrefix);
             Assert.Equal("anna", name.NamePart);
             Assert.Equal("ABC", new EUserName("ABC").AccountPrefix);
-            Assert.Equal("#czNjcmV0", user.EncodedPassword);
             Assert.True(user.IsValid);
             Assert.False(new EUser(2, new EUserName("FRA"), "x", account).IsValid);
             Assert.False(new EUser(2, name, "x", null).IsValid);

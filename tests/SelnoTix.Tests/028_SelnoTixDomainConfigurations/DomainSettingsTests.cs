@@ -40,11 +40,14 @@ namespace SelnoTix.Tests.DomainConfigurations
             using (RegistryKey root = Registry.LocalMachine.CreateSubKey(Vendor))
             {
                 root.SetValue("CurrentVersion", "8.0");
+                root.CreateSubKey(@"8.0\Install").SetValue("AppVersion", "8.1.2");
                 using (RegistryKey install = root.CreateSubKey(@"8.0\InstallRoot"))
                 {
                     install.SetValue("AppName", "FlightPlanning");
                     install.SetValue("SharedDataPath", shared);
                     install.SetValue("SqlServerName", "localhost");
+                    install.SetValue("MaxIcingPercentage", 40, RegistryValueKind.DWord);
+                    install.SetValue("JetFuelDensityLbsPerUsGallon", "6.75");
                 }
                 using (RegistryKey nav = root.CreateSubKey(@"8.0\Common\NAV2\1"))
                 {
@@ -107,6 +110,8 @@ namespace SelnoTix.Tests.DomainConfigurations
         public void Dispose()
         {
             Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
+            Registry.CurrentUser.DeleteSubKeyTree(Vendor + @"\Modules", false);
+            Registry.CurrentUser.DeleteSubKeyTree(Vendor + @"\Legacy", false);
             Registry.CurrentUser.DeleteSubKeyTree(userVendorKeyExisted ? Vendor + @"\Users" : Vendor, false);
             Directory.Delete(shared, true);
         }
@@ -120,6 +125,8 @@ namespace SelnoTix.Tests.DomainConfigurations
             StartApplication();
             IGenericManagersRepository repository = EApplication.GenericInstance;
             IDomainSettings settings = repository.ApplicationSettings;
+            SelnoTix.Domain.Configurations.Mediator.User.MUserManager.CreateManagerInstance(repository);
+            Assert.IsType<SelnoTix.Domain.Configurations.Mediator.User.MUserManager>(repository.ResolveManager(typeof(SelnoTix.Domain.Configurations.Adapters.User.IUserManager)));
 
             Assert.IsType<EDomainSettings>(settings);
             Assert.Equal(shared, settings.SharedDataPath.Path);
@@ -154,36 +161,25 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal(2, adapter.ReadCurrentUserId());
         }
 
-        // J9 up to the refusal: the licence manager is found and asks the licence check (072) for
-        // the account's module codes; the licence server refuses, so the user's licence comes back
-        // with no module, no price calculation and no weight.
+        // The install info stands below the key that CurrentVersion names; the runway analysis
+        // switch is written and read back as a number.
         [Fact]
-        public void LicenceServerRefusalLeavesTheUserNoModules()
+        public void InstallInfoAndRunwayAnalysisSwitchAreRead()
         {
-            StartApplication();
-            SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(EApplication.Instance);
-            SelnoTix.Legacy.Connectivity.Network.IsConnected = true;
-            SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterCustomerCodeService(SelnoTix.Tests.ASWebServices.StandIn.Url("CustomerCodeService"));
-            IDomainSettings settings = EApplication.GenericInstance.ApplicationSettings;
-            Assert.NotNull(EApplication.GenericInstance.GetUserLicenseManager());
+            Registry.CurrentUser.CreateSubKey(Vendor + @"\Legacy").SetValue("UseNewRouteGenerator", "True");
+            var adapter = new MRegistrySettingsAdapter();
+            EDomainSettings settings = adapter.CreateDomainSettings();
+            Assert.Equal(40, settings.MaxIcingPercentage);
+            Assert.Equal(6.75, settings.JetFuelDensityLbsPerUsGallon);
+            Assert.Equal("FlightPlanning", adapter.GetCurrentAppName());
+            Assert.Equal("8.1.2", adapter.GetCurrentAppVersionNumber());
+            Assert.True(adapter.GetShouldUseNewRouteGenerator());
+            Assert.True(adapter.ReadRWAIsEnabled());
+            adapter.WriteRWAIsEnabled(false);
 
-            IUserLicense licence;
-            try
-            {
-                licence = settings.CurrentUser.UserLicense;
-            }
-            finally
-            {
-                SelnoTix.Legacy.Connectivity.Network.IsConnected = false;
-            }
-
-            var codes = (PPSCodeVerify.Verify)licence.LicensedModules;
-            Assert.False(codes.NOTAM || codes.Crewbriefing || codes.RiskAssessment || licence.PriceModule);
-            Assert.Equal(0, licence.MaxAircraftWeight.In<SelnoTix.Utility.ASUnits.ASMass.Pound>());
-            Assert.Equal("", licence.AreaCodes);
-            Assert.False(codes.Succeded);
-            Assert.NotEmpty(codes.ErrorMessage);
-            Assert.True(codes.UseOldCustomerCodes);
+            adapter = new MRegistrySettingsAdapter();
+            adapter.CreateDomainSettings();
+            Assert.False(adapter.ReadRWAIsEnabled());
         }
 
         // The installation must name its version, and the version its border data.

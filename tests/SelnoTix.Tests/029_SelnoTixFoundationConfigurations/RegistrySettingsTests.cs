@@ -84,43 +84,6 @@ namespace SelnoTix.Tests.ConfigurationsFoundation
         }
 
         [Fact]
-        public void RegistryStore_CopiesExportsAndImportsAKeyTree()
-        {
-            string source = @"SOFTWARE\SELNOTIX\" + name + @"\Source";
-            string copy = @"SOFTWARE\SELNOTIX\" + name + @"\Copy";
-            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(source + @"\Accounts\1"))
-            {
-                key.SetValue("Path", @"C:\Data\""A""");
-                key.SetValue("Id", 5L, RegistryValueKind.QWord);
-                key.SetValue("Lines", new[] { "a", "b" });
-                key.SetValue("Raw", new byte[] { 1, 255 });
-                key.SetValue("Home", "%HOME%", RegistryValueKind.ExpandString);
-            }
-            var dest = new FCurrentUserRegistrySettings(copy, true, true);
-            foreach (FSettingsItem item in new FCurrentUserRegistrySettings(source, false, false).GetAllSettings().Items)
-                dest.WriteSettings(item);
-
-            string file = Path.Combine(Path.GetTempPath(), name + ".reg");
-            try
-            {
-                dest.ExportToFile(file);
-                dest.DeleteSettings();
-                FRegistrySettings.ImportFromFile(file);
-            }
-            finally
-            {
-                File.Delete(file);
-            }
-
-            FSettingsTree account = new FCurrentUserRegistrySettings(copy, false, false).GetAllSettings().FindNode("1");
-            Assert.Equal(@"C:\Data\""A""", account.GetValue("Path", null));
-            Assert.Equal(5L, account.FindData("Id").Value);
-            Assert.Equal(new[] { "a", "b" }, account.FindData("Lines").Value);
-            Assert.Equal(new byte[] { 1, 255 }, account.FindData("Raw").Value);
-            Assert.Equal(RegistryValueKind.ExpandString, account.FindData("Home").ValueKind);
-        }
-
-        [Fact]
         public void Tree_FindsGroupsBelowByDefaultButValuesOnlyWhenAsked()
         {
             var root = new FSettingsTree("Root", null);

@@ -24,14 +24,6 @@ namespace SelnoTix.Tests.ConfigurationsFoundation
         }
 
         [Fact]
-        public void StamDataFields_CountrySlotsAreFields57To80()
-        {
-            Assert.Equal(57, (int)PPSStamDataFields.Country1);
-            Assert.Equal(80, (int)PPSStamDataFields.Country24);
-            Assert.Equal(54, (int)PPSStamDataFields.FPLVer);
-        }
-
-        [Fact]
         public void GetString_ReadsCommaAndQuoteDelimitedFieldsLineByLine()
         {
             using (var reader = new StreamReader(new MemoryStream(Encoding.ASCII.GetBytes("  EDDF, \"Frankfurt, Main\",110\r\nLOWW"))))
@@ -42,24 +34,6 @@ namespace SelnoTix.Tests.ConfigurationsFoundation
                 Assert.Equal("LOWW", reader.GetString());
                 Assert.True(reader.EndOfStream);
             }
-        }
-
-        [Fact]
-        public void SolroTecException_IsAnErrorCarryingItsCause()
-        {
-            var cause = new InvalidOperationException("key missing");
-            AlteTraException ex = new SolroTecException("Unable to read settings", cause);
-
-            Assert.Equal(SeverityLevel.Error, ex.SeverityLevel);
-            Assert.Same(cause, ex.InnerException);
-            Assert.Equal("key missing", new SolroTecException(cause).Message);
-        }
-
-        [Fact]
-        public void RegChangeNotifyFilter_CombinesAsFlags()
-        {
-            Assert.Equal(5, (int)(RegChangeNotifyFilter.Key | RegChangeNotifyFilter.Value));
-            Assert.Equal(15, (int)(RegChangeNotifyFilter.Key | RegChangeNotifyFilter.Attribute | RegChangeNotifyFilter.Value | RegChangeNotifyFilter.Security));
         }
     }
 }

@@ -18,6 +18,7 @@ namespace SelnoTix.Tests.PelroVo
             public int Duty { get; set; }
             public double Hours { get; set; }
             public bool Active { get; set; }
+            public List<DayOfWeek> Days { get; set; }
         }
 
         readonly string m_Dir = Path.Combine(Path.GetTempPath(), "pelrovo-" + Guid.NewGuid().ToString("N"));
@@ -48,12 +49,15 @@ namespace SelnoTix.Tests.PelroVo
         {
             var path = File("crew.csv");
             var mapper = Mapper();
+            mapper.SetMapping(4, x => x.Days, "Days");
+            mapper.setConverter(4, ASCSVHelper.WeekDaysConverter);
+            var days = new List<DayOfWeek> { DayOfWeek.Monday, DayOfWeek.Sunday };
             ASCSVHelper.createCsvFile(path, mapper, new List<CrewRecord>
             {
-                new CrewRecord { Name = "Hansen", Duty = 3, Hours = 8, Active = true },
-                new CrewRecord { Name = "Moreau", Duty = 1, Hours = 0, Active = false }
+                new CrewRecord { Name = "Hansen", Duty = 3, Hours = 8, Active = true, Days = days },
+                new CrewRecord { Name = "Moreau", Duty = 1, Hours = 0, Active = false, Days = days }
             });
-            ASCSVHelper.appendToCsvFile(path, mapper, new CrewRecord { Name = "Silva", Duty = 2, Hours = 12 });
+            ASCSVHelper.appendToCsvFile(path, mapper, new CrewRecord { Name = "Silva", Duty = 2, Hours = 12, Days = days });
 
             var read = ASCSVHelper.readCsvFile(path, mapper);
 
@@ -62,6 +66,7 @@ namespace SelnoTix.Tests.PelroVo
             Assert.Equal(new[] { 3, 1, 2 }, read.Select(r => r.Duty));
             Assert.Equal(new[] { 8.0, 0, 12 }, read.Select(r => r.Hours));
             Assert.Equal(new[] { true, false, false }, read.Select(r => r.Active));
+            Assert.All(read, r => Assert.Equal(days, r.Days));
         }
 
         [Fact]

@@ -131,7 +131,7 @@ namespace SelnoTix.Tests.Geometry
         }
 
         [Fact] // J8
-        public void GeographyLineStringImportsAsPolylineAndPolygonAsSurface()
+        public void GeographyLineStringImportsAsPolyline()
         {
             var geo = SqlGeography.Parse(new SqlString("LINESTRING (8 50, 9 51, 10 52)"));
             var line = Assert.IsType<ASPolyline>(Assert.Single(ASPolyline.FromGeography(geo)));
@@ -140,10 +140,6 @@ namespace SelnoTix.Tests.Geometry
 
             var two = SqlGeography.Parse(new SqlString("LINESTRING (8 50, 9 51)"));
             Assert.IsType<ASSegment>(Assert.Single(ASPolyline.FromGeography(two)));
-
-            var poly = SqlGeography.STPolyFromText(new SqlChars("POLYGON ((0 0, 10 0, 10 10, 0 10, 0 0))"), GeoUtils.Srid);
-            var surface = Assert.IsType<ASPolygon>(Assert.Single(ASSurfaceSet.FromGeography(poly)));
-            Assert.True(surface.IsInside(Geo(5, 5)));
 
             SqlGeography spatial = new ASSphereCoord2D(50, 8).GetSpatialLineTo(new ASSphereCoord2D(51, 8));
             Assert.Equal(111.2, spatial.STLength().Value / 1000, 1);

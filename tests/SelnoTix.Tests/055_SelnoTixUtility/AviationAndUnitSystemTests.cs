@@ -6,6 +6,7 @@ using SelnoTix.Utility.ASUnits.Currency;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.Speed;
+using SelnoTix.Utility.ASUnits.Temperature;
 using SelnoTix.Utility.ASUnits.Time;
 using SelnoTix.Utility.ASUnits.Unit_Systems;
 using Xunit;
@@ -25,6 +26,16 @@ namespace SelnoTix.Tests.Units
             Assert.Equal(500 / 666.738661, speed.InMach(), 9);
             Assert.Equal(463000, ASLength.Create<NauticalMile>(250).InFeet() * 0.3048, 6);
             Assert.Equal(35000, new ASFeetFlightLevel(350).InAltitudeFeet().In<Feet>(), 9);
+        }
+
+        [Fact]
+        public void MetricFlightLevelAndMachConvert()
+        {
+            var level = new ASMetricFlightLevel(1010);
+            Assert.Equal(331, level.Level);
+            Assert.Equal(1010, level.MetricLevel);
+            Assert.Equal(10100, level.CalculateStandardAltitude().In<Meter>(), 6);
+            Assert.Equal(340.43 * 3600 / 1852, ASSpeed.Create(1, new MachUnit()).InKnots(), 6);
         }
 
         [Fact]
@@ -52,7 +63,11 @@ namespace SelnoTix.Tests.Units
 
             var us = USUnitSystem.Instance;
             Assert.IsType<Feet>(new Feet().UnitType.GetDefaultUnit());
-            Assert.Null(us.MassUnitType);
+            Assert.IsType<Pound>(us.MassUnitType.GetDefaultUnit());
+            Assert.Same(si, new Tonne().UnitSystem);
+            Assert.IsType<Kelvin>(new Kelvin().UnitType.GetDefaultUnit());
+            Assert.Same(si.TimeUnitType, new Hour().UnitType);
+            Assert.Same(si.TimeUnitType, new Second().UnitType);
 
             Assert.Equal(new[] { "USD", "EUR" }, CurrencyUnitType.Instance.GetUnits().Select(u => u.Abrevation));
             Assert.Same(CurrencyUnitType.Instance, new Euro().UnitType);

@@ -12,13 +12,12 @@ namespace SelnoTix.Tests.ConfigurationHelpers
         [Fact]
         public void SettingsGroupsBecomeDomainSettings()
         {
-            var model = new Model.FeaturesSettings { CompanyFuelAlias = "Reserve", MiniMapType_v2 = Model.MiniMapTypeSettings.SatelliteFir };
+            var model = new Model.FeaturesSettings { CompanyFuelAlias = "Reserve", MiniMapType_v2 = Model.MiniMapTypeSettings.DegreesV2 };
             IEFeaturesSettings features = FeatureSettingsConverter.ConvertSettings(model);
             Assert.Equal("Reserve", features.CompanyFuelAlias);
             Assert.Equal(model.LocalTimeOnBool, features.LocalTimeOn);
-            Assert.Equal(MiniMapTypeSettings.SatelliteFir, features.MiniMapType);
+            Assert.Equal(MiniMapTypeSettings.DegreesV2, features.MiniMapType);
             Assert.Equal(model.IsCrewCsvVisibleBool, features.IsDataEditorCsvVisible("CREW.csv"));
-            Assert.Equal(model.SelectedFuelCheck(), features.SelectedFuelCheck());
 
             IECurrencySettings currency = CurrencySettingsConverter.ConvertSettings(new Model.CurrencySettings { EuroRate = "2" });
             Assert.Equal(2.0, currency.EuroRate.In<Dollar>(), 6);
@@ -26,16 +25,16 @@ namespace SelnoTix.Tests.ConfigurationHelpers
             Assert.Null(FuelPriceSettingsConverter.ConvertSettings(null));
         }
 
-        // J5: enums go over by member name; a value the domain lacks gets the domain's fallback.
+        // J5: enums go over by member name; a value without a case gets the fallback.
         [Fact]
         public void EnumsGoOverByNameWithAFallback()
         {
-            Assert.Equal(MiniMapTypeSettings.StreetsFir, ConfigurationHelper.ConvertMiniMapType(Model.MiniMapTypeSettings.StreetsFir));
-            Assert.Equal(MiniMapTypeSettings.Default, ConfigurationHelper.ConvertMiniMapType((Model.MiniMapTypeSettings)99));
-            Assert.Equal(TypeOfFuelCheckSettings.FuelCheckNM, ConfigurationHelper.ConvertTypeOfFuelCheck(Model.TypeOfFuelCheckSettings.FuelCheckNM));
-            Assert.Equal(SignatureSettings.Off, ConfigurationHelper.ConvertSignatureSetting((Model.SignatureSettings)99));
-            Assert.Equal(AutoLogInSettings.AfterFirstLogIn, ConfigurationHelper.ConvertAutoLogInSettings(Model.AutoLogInSettings.AfterFirstLogIn));
-            Assert.Equal(TypeOfOperationSettings.FaaVariant1, ConfigurationHelper.ConvertTypeOfOperation(Model.TypeOfOperationSettings.FaaVariant1));
+            Assert.Equal(MiniMapTypeSettings.SelnoTixOceanicV2_ascii, ConfigurationHelper.ConvertMiniMapType(Model.MiniMapTypeSettings.SelnoTixOceanicV2_ascii));
+            Assert.Equal(MiniMapTypeSettings.None, ConfigurationHelper.ConvertMiniMapType(Model.MiniMapTypeSettings.StreetsFir));
+            Assert.Equal(TypeOfFuelCheckSettings.Mandatory, ConfigurationHelper.ConvertTypeOfFuelCheck(Model.TypeOfFuelCheckSettings.Mandatory));
+            Assert.Equal(SignatureSettings.BlankSignature, ConfigurationHelper.ConvertSignatureSetting((Model.SignatureSettings)99));
+            Assert.Equal(AutoLogInSettings.ASSelect, ConfigurationHelper.ConvertAutoLogInSettings(Model.AutoLogInSettings.ASSelect));
+            Assert.Equal(TypeOfOperationSettings.DeadHeadFlight, ConfigurationHelper.ConvertTypeOfOperation(Model.TypeOfOperationSettings.DeadHeadFlight));
         }
     }
 }

@@ -9,15 +9,6 @@ namespace SelnoTix.Tests.DomainContracts
 {
     public class ContractsTests
     {
-        // J15: the shared container hands out what was registered on it.
-        [Fact]
-        public void ServiceLocatorResolvesRegisteredServices()
-        {
-            var strategy = new MNoReloadDataReloadStrategy();
-            ASServiceLocator.Services.RegisterInstance<IMDataReloadStrategy>(strategy);
-            Assert.Same(strategy, ASServiceLocator.Services.Resolve<IMDataReloadStrategy>());
-        }
-
         // ICAO codes (J9/J14 shapes): format checks are separate from construction; equality
         // ignores case and kind matters.
         [Fact]

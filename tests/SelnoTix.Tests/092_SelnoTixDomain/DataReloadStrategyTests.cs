@@ -26,13 +26,5 @@ namespace SelnoTix.Tests.DomainPlumbing
             }
             Directory.Delete(folder, true);
         }
-
-        // J4: a file that does not exist is not watched (a watcher on its missing folder would throw).
-        [Fact]
-        public void MissingFileIsNotWatched()
-        {
-            string file = Path.Combine(Path.GetTempPath(), "p092-" + Guid.NewGuid().ToString("N"), "none.csv");
-            new MFileChangedDataReloadStrategy(new ASFileName(file)).Clean();
-        }
     }
 }

@@ -7,6 +7,8 @@ using Xunit;
 
 namespace SelnoTix.Tests.ApplicationStart
 {
+    // The application is static; the tests that start it with the registry's settings share this collection.
+    [Collection("Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests")]
     public class EApplicationTests
     {
         // The start every program runs first: the factory goes into the one generic repository,

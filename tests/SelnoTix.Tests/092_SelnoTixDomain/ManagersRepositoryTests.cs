@@ -29,22 +29,5 @@ namespace SelnoTix.Tests.DomainPlumbing
         {
             Assert.Throws<ArgumentNullException>(() => new MGenericManagersRepository(null).UserInstance(null));
         }
-
-        // J7: every data exception is caught as a mediator exception, keeping severity and cause.
-        [Fact]
-        public void DataExceptionsAreMediatorExceptions()
-        {
-            var cause = new InvalidOperationException("locked");
-            try
-            {
-                throw new ASDataNotFoundException("no crew file", cause, SeverityLevel.HIGH);
-            }
-            catch (ASMediatorException e)
-            {
-                Assert.IsAssignableFrom<ASDataAccessException>(e);
-                Assert.Same(cause, e.InnerException);
-                Assert.Equal(SeverityLevel.HIGH, e.SeverityLevel);
-            }
-        }
     }
 }

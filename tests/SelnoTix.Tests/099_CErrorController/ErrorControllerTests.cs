@@ -25,11 +25,12 @@ namespace SelnoTix.Tests.ErrorController
         public void HandledExceptionReachesTheViewWithItsText()
         {
             var view = new View();
+            // Added before anybody observes, the exception waits for the first subscriber.
+            var ex = new ASInvalidDataException("The aircraft file is damaged");
+            ErrorHub.Instance.AddException(ex);
             ErrorHub.Instance.Subscribe(view, ErrorHub.HandledExceptionoccurred);
             try
             {
-                var ex = new ASInvalidDataException("The aircraft file is damaged");
-                ErrorHub.Instance.AddException(ex);
 
                 var shown = Assert.IsType<ASExceptionEventArgs>(Assert.Single(view.Shown));
                 Assert.Same(ex, shown.Exception);

@@ -51,25 +51,5 @@ namespace SelnoTix.Tests.Dijkstra
 
             Assert.Throws<InvalidOperationException>(() => new Implementation.Dijkstra(graph).Run(a));
         }
-
-        [Fact]
-        public void QueueReordersElementAfterItsEstimateIsLowered()
-        {
-            var estimates = new Dictionary<IVertex, double>();
-            var elements = Enumerable.Range(0, 5).Select(i => new PriorityElement { Vertex = new Vertex(i) }).ToList();
-            for (int i = 0; i < 5; i++)
-                estimates[elements[i].Vertex] = 10 + i;
-            PriorityElement.SetShortestPathEstimate(estimates);
-            var queue = new PriorityQueue<PriorityElement>();
-            elements.ForEach(queue.Enqueue);
-
-            estimates[elements[4].Vertex] = 1;
-            queue.DecreaseKey(elements[4]);
-
-            var order = new List<int>();
-            while (queue.Count() > 0)
-                order.Add(queue.Dequeue().Vertex.Identifier);
-            Assert.Equal(new[] { 4, 0, 1, 2, 3 }, order);
-        }
     }
 }

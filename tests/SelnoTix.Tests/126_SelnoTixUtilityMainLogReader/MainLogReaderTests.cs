@@ -8,7 +8,8 @@ namespace SelnoTix.Tests.MainLogReader
 {
     public class MainLogReaderTests
     {
-        static readonly string NL = Environment.NewLine;
+        // Main logs written on Windows end their lines with CRLF, whatever the platform reading them.
+        static readonly string NL = "\r\n";
 
         static SelnoTix.Utility.MainLog.Reader.MainLogReader FromText(params string[] lines)
             => SelnoTix.Utility.MainLog.Reader.MainLogReader.CreateFromText(string.Join(NL, lines) + NL, NullLogger.Instance);

@@ -2,6 +2,7 @@ Imports Microsoft.Win32
 
 Namespace LegacySettings
     ' J1/J2: settings kept under HKCU Software\SELNOTIX\Legacy (Mono's file-backed registry here).
+    <Collection("HKCU SELNOTIX")>
     Public Class SettingsTests
         Private Const Base As String = "Software\SELNOTIX\Legacy\"
 

@@ -1,39 +1,41 @@
-Imports System.Diagnostics
-Imports System.Net.Sockets
-
 Namespace CodeVerify
-    ' The stand-in back-end on 127.0.0.1:8740 (stubs/ASWebServicesStandIn): used if running, else
-    ' started from its built exe for the tests of a class and stopped after them.
+    ' The stand-in back-end (stubs/ASWebServicesStandIn), started from its built exe on a free
+    ' loopback port of its own for the tests of a class and stopped after them.
     Public Class StandIn
         Implements IDisposable
 
-        Private m_Process As Process
+        Private m_Process As Diagnostics.Process
+        Private m_Port As Integer
 
         Public Function Url(ByVal service As String) As String
             SyncLock Me
-                If Not Listening() Then
+                If m_Process Is Nothing Then
+                    Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+                    free.Start()
+                    m_Port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+                    free.Stop()
                     Dim dir As New DirectoryInfo(Path.GetDirectoryName(GetType(StandIn).Assembly.Location))
                     While Not File.Exists(Path.Combine(dir.FullName, "SelnoTix.sln"))
                         dir = dir.Parent
                     End While
                     Dim exe = Path.Combine(dir.FullName, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48", "ASWebServicesStandIn.exe")
-                    m_Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """ 8740") With {.UseShellExecute = False})
+                    m_Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & m_Port) With {.UseShellExecute = False})
                     For i = 1 To 100
                         If Listening() Then Exit For
                         Threading.Thread.Sleep(100)
                     Next
                 End If
             End SyncLock
-            Return "http://127.0.0.1:8740/" & service
+            Return "http://127.0.0.1:" & m_Port & "/" & service
         End Function
 
-        Private Shared Function Listening() As Boolean
+        Private Function Listening() As Boolean
             Try
-                Using client As New TcpClient()
-                    client.Connect("127.0.0.1", 8740)
+                Using client As New Net.Sockets.TcpClient()
+                    client.Connect("127.0.0.1", m_Port)
                     Return True
                 End Using
-            Catch ex As SocketException
+            Catch ex As Net.Sockets.SocketException
                 Return False
             End Try
         End Function

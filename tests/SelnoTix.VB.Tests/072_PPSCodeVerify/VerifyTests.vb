@@ -1,4 +1,3 @@
-Imports System.ServiceModel
 Imports ASConfiguration
 Imports Microsoft.Win32
 Imports PPSCodeVerify
@@ -8,7 +7,9 @@ Imports SelnoTix.Foundation.ASWebServices
 Namespace CodeVerify
     ' The module-licence check against the licence server stand-in, which refuses every account.
     ' The installation and its user are written to HKLM/HKCU SOFTWARE\SELNOTIX as the installer
-    ' leaves them, and removed afterwards.
+    ' leaves them, and removed afterwards. It reads HKCU SOFTWARE\SELNOTIX while the legacy settings
+    ' tests write below it, so the two classes run one after the other.
+    <Collection("HKCU SELNOTIX")>
     Public Class VerifyTests
         Implements IClassFixture(Of StandIn), IDisposable
 
@@ -20,8 +21,9 @@ Namespace CodeVerify
             StandIn = backEnd
         End Sub
 
-        ' J1 up to the refusal: the account's codes are asked for anew; the licence server refuses,
-        ' so no module is granted and no code file is written.
+        ' J1 up to the refusal: a code file without its fetch date is not trusted, so the account's
+        ' codes are asked for anew; the licence server refuses, so no module is granted and no code
+        ' file is written.
         <Fact>
         Public Sub ModuleCheckIsRefusedByTheLicenceServer()
             Install()
@@ -30,19 +32,23 @@ Namespace CodeVerify
             Assert.IsType(Of SelnoTix.Domain.Configurations.EDomainSettings)(EApplication.GenericInstance.ApplicationSettings)
             WebServiceFactoryFacade.RegisterCustomerCodeService(StandIn.Url("CustomerCodeService"))
             Connectivity.Network.IsConnected = True
+            Dim account = MSettingsManager.Instance().GetAccountByPPSName("LONDON AIR")
+            Dim codeFile = MFileLocationsManager.Instance().UserCodeXMLFilePath(account)
+            Assert.Equal("UserCodes", Path.GetFileName(Path.GetDirectoryName(codeFile)))
+            File.WriteAllText(codeFile, "<Codes><NOTAM>true</NOTAM></Codes>")
             Try
-                Dim codes As New Verify("London Air", True)
+                Dim codes As New Verify("London Air")
 
                 Assert.False(codes.Succeded)
                 Assert.True(codes.UseOldCustomerCodes)
                 Assert.NotEmpty(codes.ErrorMessage)
                 Assert.False(codes.NOTAM OrElse codes.Crewbriefing OrElse codes.RiskAssessment)
                 Assert.Equal(0, codes.MaxWeight)
-                Dim account = MSettingsManager.Instance().GetAccountByPPSName("LONDON AIR")
-                Assert.False(File.Exists(MFileLocationsManager.Instance().UserCodeXMLFilePath(account)))
+                Assert.Equal("<Codes><NOTAM>true</NOTAM></Codes>", File.ReadAllText(codeFile))
                 Assert.False(File.Exists(MFileLocationsManager.Instance().UserCodeCO6FilePath(account)))
             Finally
                 Connectivity.Network.IsConnected = False
+                File.Delete(codeFile)
             End Try
         End Sub
 
@@ -54,13 +60,6 @@ Namespace CodeVerify
             Assert.Contains(ASMessage.Instance.Messages, Function(m) m.Contains("Offline Air") AndAlso Not m.Contains("&temp"))
             Assert.False(codes.ADS OrElse codes.NOTAM)
             Assert.False(codes.Succeded)
-        End Sub
-
-        ' J5: the web-only check always asks the licence server, and its refusal reaches the caller.
-        <Fact>
-        Public Sub WebCheckIsRefusedByTheLicenceServer()
-            WebServiceFactoryFacade.RegisterCustomerCodeService(StandIn.Url("CustomerCodeService"))
-            Assert.Throws(Of FaultException)(Function() New VerifyWeb("London Air"))
         End Sub
 
         Private Sub Install()

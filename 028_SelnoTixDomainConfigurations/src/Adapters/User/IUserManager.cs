@@ -5,7 +5,7 @@ namespace SelnoTix.Domain.Configurations.Adapters.User
     /// <summary>
     /// The manager of the installed users (MUserManager).
     /// </summary>
-    public interface IUserManager : IManager
+    public interface IUserManager : IGenericManager
     {
     }
 }

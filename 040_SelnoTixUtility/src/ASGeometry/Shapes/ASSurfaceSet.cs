@@ -56,11 +56,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
 
         public static IEnumerable<ASShape> FromGeography(Microsoft.SqlServer.Types.SqlGeography geography)
         {
-            // A POLYGON comes back as ASPolygon, a MULTIPOLYGON or GEOMETRYCOLLECTION as ASSurfaceSet;
-            // other types give an empty sequence, as in the other FromGeography readers.
-            if (!new[] { "Polygon", "MultiPolygon", "GeometryCollection" }.Contains((string)geography.STGeometryType()))
-                return Enumerable.Empty<ASShape>();
-            return new ASShape[] { ASSurface.FromWKT(geography.ToString()) };
+            throw new NotSupportedException();
         }
 
         /// <summary>

@@ -6,7 +6,7 @@ namespace SelnoTix.Utility.ASUnits.ASMass
     #region Tonne
     /// <summary>
     /// BaseRatio is in tonnes per kilogram: 0.001, so 1500 kg equals 1.5 t. This unit reports the
-    /// US unit system.
+    /// SI unit system.
     /// </summary>
     public class Tonne : IMassUnit
     {
@@ -57,7 +57,7 @@ namespace SelnoTix.Utility.ASUnits.ASMass
         {
             get
             {
-                return Unit_Systems.USUnitSystem.Instance;
+                return Unit_Systems.SIUnitSystem.Instance;
             }
         }
 

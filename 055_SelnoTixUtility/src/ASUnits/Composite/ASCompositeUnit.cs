@@ -24,7 +24,7 @@ namespace SelnoTix.Utility.ASUnits.Composite
             r_CompositionType = compositionType;
         }
 
-        public double BaseRatio
+        public virtual double BaseRatio
         {
             get
             {

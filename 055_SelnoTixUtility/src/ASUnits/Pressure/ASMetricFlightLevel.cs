@@ -11,7 +11,7 @@ namespace SelnoTix.Utility.ASUnits.Pressure
     [Serializable()]
     public class ASMetricFlightLevel : ASFlightLevel
     {
-        static readonly Double sc_MeterConversionFactor = 100.0;
+        static readonly Double sc_MeterConversionFactor = 10.0;
         static readonly Double sc_Precision = 1;
 
         // http://www.icao.int/Meetings/anconf12/Document%20Archive/9905_cons/9905_cu.pdf
@@ -123,14 +123,13 @@ namespace SelnoTix.Utility.ASUnits.Pressure
         { }
 
         /// <summary>
-        /// The metric level is turned into a feet count and assigned through BaseValue, which sets
-        /// Level to the truncated value. For 1010: 1010 × 10 × 3.2808399 = 33136.48, so Level is
-        /// 33136.
+        /// The metric level is turned into a feet count and stored as the measurement's value. For
+        /// 1010: 1010 × 10 × 3.2808399 = 33136.48, so Level is 331.
         /// </summary>
         public ASMetricFlightLevel(Int32 flightLevel)
             : base(0)
         {
-            this.BaseValue = flightLevel * 10 * 3.2808399;
+            this.m_Value = flightLevel * 10 * 3.2808399;
         }
         #endregion
 
@@ -154,13 +153,12 @@ namespace SelnoTix.Utility.ASUnits.Pressure
         #region MetricFlightLevel members (special access)
         /// <summary>
         /// This reverses the constructor's conversion and snaps the result to a standard level.
-        /// Level 33136 / 3.2808399 / 10 = 1009.98, truncated to 1009, which snaps to 1010.
         /// </summary>
         public Int32 MetricLevel
         {
             get
             {
-                return this.GetNearestMetricLevel((int)((this.BaseValue / 3.2808399 / 10)));
+                return this.GetNearestMetricLevel((int)((this.m_Value / 3.2808399 / 10)));
             }
         }
 
@@ -202,17 +200,16 @@ namespace SelnoTix.Utility.ASUnits.Pressure
 
         #region ASFlightLevel members (implemented)
         /// <summary>
-        /// The result is 100 m times Level, using the same stored Level described for the
-        /// constructor.
+        /// The result is 10 m times the metric level.
         /// </summary>
         public override ASLength CalculateStandardAltitude()
         {
-            return ASLength.Create<Meter>(sc_MeterConversionFactor * this.Level);
+            return ASLength.Create<Meter>(sc_MeterConversionFactor * this.MetricLevel);
         }
 
         public override ASLength CalculateAltitude(Double pressure, Double temperature)
         {
-            return ASLength.Create<Meter>(sc_MeterConversionFactor * this.Level);
+            return ASLength.Create<Meter>(sc_MeterConversionFactor * this.MetricLevel);
         }
         #endregion
     }

@@ -12,12 +12,12 @@ namespace SelnoTix.Utility.ASUnits.Speed
         {
         }
 
-        public double BaseRatio
+        public override double BaseRatio
         {
             get
             {
-                // Fixed value, so every MachUnit instance reports the same ratio.
-                return 340.43;
+                // Mach per metre per second: Mach 1 is 340.43 m/s.
+                return 1 / 340.43;
             }
         }
 

@@ -66,9 +66,7 @@ namespace SelnoTix.Utility.ASUnits.Temperature
         {
             get
             {
-                // This returns the pressure unit type of the SI system, not a temperature type;
-                // callers that group units by UnitType will see Kelvin there.
-                return this.UnitSystem.PressureUnitType;
+                return TemperatureUnitType.Instance;
             }
         }
     }

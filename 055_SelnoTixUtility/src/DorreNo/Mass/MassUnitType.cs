@@ -4,8 +4,7 @@ namespace SelnoTix.Utility.ASUnits.Mass
 
 
     /// <summary>
-    /// SI and US subclasses share one static instance slot. Whichever Instance is read first is
-    /// returned by both afterwards.
+    /// The SI subclass keeps its instance in this slot; the US subclass keeps its own.
     /// </summary>
     public abstract class MassUnitType : UnitTypeBase
     {
@@ -50,6 +49,8 @@ namespace SelnoTix.Utility.ASUnits.Mass
 
     public class MassUSUnitType : MassUnitType
     {
+        static MassUnitType s_USInstance;
+
         protected MassUSUnitType()
         {
             // Nothing is preferred here, so Pound, the first added, is the default.
@@ -61,8 +62,8 @@ namespace SelnoTix.Utility.ASUnits.Mass
         {
             get
             {
-                if (instance == null) instance = new MassUSUnitType();
-                return instance;
+                if (s_USInstance == null) s_USInstance = new MassUSUnitType();
+                return s_USInstance;
             }
         }
 

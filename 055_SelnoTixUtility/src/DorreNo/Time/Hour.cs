@@ -47,7 +47,7 @@ namespace SelnoTix.Utility.ASUnits.Time
         }
 
         /// <summary>
-        /// Returns HybridUnitSystem.Instance, so UnitType throws while that Instance is still null.
+        /// Returns HybridUnitSystem.Instance, which holds the time unit type.
         /// </summary>
         public IUnitSystem UnitSystem
         {

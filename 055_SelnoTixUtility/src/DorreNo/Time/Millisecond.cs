@@ -46,7 +46,7 @@ namespace SelnoTix.Utility.ASUnits.Time
         }
 
         /// <summary>
-        /// UnitType reads through HybridUnitSystem.Instance and fails while that is unset.
+        /// UnitType reads through HybridUnitSystem.Instance.
         /// </summary>
         public IUnitSystem UnitSystem
         {

@@ -1,15 +1,22 @@
 namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     /// <summary>
-    /// Instance is a settable static with no default. It stays null until assigned, and units whose
-    /// UnitSystem points here depend on that.
+    /// Instance is a settable static. By default it is the hybrid system, which holds the units
+    /// that the SI and US systems share: time.
     /// </summary>
-    public abstract class HybridUnitSystem : UnitSystemBase
+    public class HybridUnitSystem : UnitSystemBase
     {
-        public static IUnitSystem Instance { get; set; }
+        public static IUnitSystem Instance { get; set; } = new HybridUnitSystem();
 
         protected HybridUnitSystem()
         {
         }
+
+        public override string Name { get { return "Hybrid"; } }
+        public override IUnitType LengthUnitType { get { return null; } }
+        public override IUnitType MassUnitType { get { return null; } }
+        public override IUnitType PressureUnitType { get { return null; } }
+        public override IUnitType TimeUnitType { get { return Time.TimeUnitType.Instance; } }
+        public override IUnitType SpeedUnitType { get { return null; } }
     }
 }

@@ -3,7 +3,7 @@ using SelnoTix.Utility.ASUnits.Length;
 namespace SelnoTix.Utility.ASUnits.Unit_Systems
 {
     /// <summary>
-    /// Singleton for the US system. Only length is populated, and the other quantity getters return
+    /// Singleton for the US system. Only length and mass are populated, and the other quantity getters return
     /// null.
     /// </summary>
     public class USUnitSystem : UnitSystemBase
@@ -22,9 +22,8 @@ namespace SelnoTix.Utility.ASUnits.Unit_Systems
         protected USUnitSystem()
         {
             s_Name = "US";
-            // Mass is left null even though MassUSUnitType exists.
             s_LengthUnit = LengthUSUnitType.Instance;
-            s_MassUnit = null;
+            s_MassUnit = Mass.MassUSUnitType.Instance;
             s_PressureUnit = null;
             s_TimeUnit = null;
             s_SpeedUnit = null;

@@ -36,6 +36,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("No Auto Login")]
         NoAutoLogIn,
         [Description("After First Login")]
-        AfterFirstLogIn
+        AfterFirstLogIn,
+        Fastfuel, ASSelect, None
     }
 }

@@ -165,6 +165,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Satellite")] Satellite,
         [Description("Streets with FIR")] StreetsFir,
         [Description("Streets")] Streets,
+        SelnoTixDefaultV2_unicode, SelnoTixDefaultV2_ascii, SelnoTixSimplifiedV2_unicode, SelnoTixSimplifiedV2_ascii, SelnoTixDetailedV2_unicode, SelnoTixDetailedV2_ascii, SelnoTixOceanicV2_unicode, SelnoTixOceanicV2_ascii, DegreesV2, None,
     }
 
     /// <summary>
@@ -176,6 +177,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Off")] Off,
         [Description("Auto On")] Automatic,
         [Description("Prompt for options")] Manual,
+        Callsign, Registration, BlankSignature,
     }
 
     /// <summary>
@@ -186,6 +188,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Disabled")] DisabledFuelCheck,
         [Description("NM")] FuelCheckNM,
         [Description("Minutes")] FuelCheckMinutes,
+        Optional, Mandatory, None,
     }
 
     /// <summary>
@@ -197,6 +200,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Default fuel")] Classic,
         [Description("Fuel type 1")] FaaBasic,
         [Description("Fuel type 2")] FaaVariant1,
+        CommercialOperation, DeadHeadFlight, Nothing,
     }
 
     /// <summary>

@@ -63,5 +63,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         PPS,
         Nav,
         Xml,
+        UserCodes,
+        SelnoTixDirs,
     }
 }

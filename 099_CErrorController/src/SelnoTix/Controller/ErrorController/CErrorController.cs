@@ -116,11 +116,11 @@ namespace SelnoTix.Controller.ErrorController
         }
 
         /// <summary>
-        /// Sends available Exceptions to all observers
+        /// Sends available Exceptions to all observers; they stay queued while nobody observes
         /// </summary>
         private void sendAvailableExceptions()
         {
-            if (m_exceptions.Count > 0)
+            if (m_exceptions.Count > 0 && NumberOfObservers(HandledExceptionoccurred) > 0)
             {
                 ASException ex = m_exceptions.Dequeue();
 
