@@ -70,5 +70,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         EmailTemplates,
         ASNotepad,
         CREW,
+        UserCodes,
+        SelnoTixDirs,
     }
 }
