@@ -41,3 +41,22 @@ GO
 -- DataBase.GetCrewCodesForFlight
 CREATE PROCEDURE [dbo].[as_WebCB_GetCrewCodesForFlight] @iFlightIDInt int AS
 SELECT CrewCode FROM FlightCrew WHERE FlightIDInt = @iFlightIDInt ORDER BY CrewCode
+GO
+-- Crew-briefing messages (DataBase.GetAnyFlightRelatedMessages): a message to a company's flights, crews,
+-- airports or aircraft, valid from/to as yyyyMMddHHmm; each recipient by its category (FlightID, Crew, DepICAO,
+-- DestICAO, TOA, AcftRegNumber).
+CREATE TABLE [dbo].[CBMessage] (MsgID uniqueidentifier PRIMARY KEY, PPSName nvarchar(20) NOT NULL, Sender nvarchar(50) NOT NULL DEFAULT '',
+  Subject nvarchar(200) NOT NULL DEFAULT '', MsgText nvarchar(max) NOT NULL DEFAULT '', Created datetime NULL,
+  ValidFrom nvarchar(12) NOT NULL, ValidTo nvarchar(12) NOT NULL, Remarks nvarchar(200) NOT NULL DEFAULT '', Recipients nvarchar(200) NOT NULL DEFAULT '');
+CREATE TABLE [dbo].[CBMessageRecipient] (MsgID uniqueidentifier NOT NULL, RecipCat nvarchar(20) NOT NULL, MsgRecipient nvarchar(20) NOT NULL);
+GO
+-- DataBase.CollectAnyFlightRelatedMsgs_ToRlvtRecipient: the messages to a recipient that are valid at @Now
+-- (its id in the second column)
+CREATE PROCEDURE [dbo].[as_PdfMaker_GetMsgsToRecipient] @MsgRecipient nvarchar(20), @RecipCat nvarchar(20), @PPSName nvarchar(20), @Now nvarchar(12) AS
+SELECT r.MsgRecipient, m.MsgID FROM CBMessageRecipient r INNER JOIN CBMessage m ON m.MsgID = r.MsgID
+WHERE r.MsgRecipient = @MsgRecipient AND r.RecipCat = @RecipCat AND m.PPSName = @PPSName AND m.ValidFrom <= @Now AND m.ValidTo >= @Now
+ORDER BY m.ValidFrom
+GO
+-- DataBase.CollectAnyFlightRelatedMsgs_ToRlvtRecipient: one message, remarks in the eighth column
+CREATE PROCEDURE [dbo].[as_PdfMaker_GetMsgRecord] @MsgID uniqueidentifier AS
+SELECT MsgID, Sender, Subject, MsgText, Created, ValidFrom, ValidTo, Remarks, Recipients FROM CBMessage WHERE MsgID = @MsgID

@@ -1,7 +1,7 @@
--- Tables that 063's legacy helpers read and write, per database of DataBases.
+-- Tables that 063's legacy helpers read and write, per database of DataBases, and the stored procedure they call,
+-- its body in the form that the SQL Server stand-in (stubs/SqlServerStandIn) runs. Batches are separated by GO lines.
 
--- SELNOTIX: DBRegistry settings and Serialization objects (saved through the stored procedure sp_UpdateObject,
--- which the code names but does not describe)
+-- SELNOTIX: DBRegistry settings and Serialization objects (saved through the stored procedure sp_UpdateObject)
 CREATE TABLE SELNOTIXSetting (AppName nvarchar(100) NOT NULL, Section nvarchar(100) NOT NULL, [Key] nvarchar(100) NOT NULL, Setting nvarchar(max), PRIMARY KEY (AppName, Section, [Key]));
 CREATE TABLE OBJECTDB (APPNAME nvarchar(100) NOT NULL, OBJECTNAME nvarchar(100) NOT NULL, OBJECT varbinary(max), PRIMARY KEY (APPNAME, OBJECTNAME));
 
@@ -12,4 +12,9 @@ CREATE TABLE FILES (FILEID nvarchar(100) NOT NULL PRIMARY KEY, FILEDATA varbinar
 CREATE TABLE SMS_MESSAGE ([USER] nvarchar(50), NUMBER nvarchar(30), MESSAGE nvarchar(max), SENT bit);
 
 -- WX: Airport
-CREATE TABLE APTUPD (ICAO varchar(4) NOT NULL PRIMARY KEY, IATA varchar(3), NAME nvarchar(100), VAR float, ELEV int, RUNW int, LAT float, LON float);
+CREATE TABLE APTUPD (ICAO varchar(4) NOT NULL PRIMARY KEY, IATA varchar(3), NAME nvarchar(100), VAR int, ELEV int, RUNW int, LAT float, LON float);
+GO
+-- Serialization.SaveObjectToDatabase: the object replaces the one saved before under its application and name
+CREATE PROCEDURE sp_UpdateObject @OBJECT varbinary(max), @APPNAME varchar(100), @OBJECTNAME varchar(100) AS
+DELETE FROM OBJECTDB WHERE APPNAME = @APPNAME AND OBJECTNAME = @OBJECTNAME;
+INSERT INTO OBJECTDB (APPNAME, OBJECTNAME, OBJECT) VALUES (@APPNAME, @OBJECTNAME, @OBJECT)

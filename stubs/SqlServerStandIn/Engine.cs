@@ -9,6 +9,7 @@
 // "SELECT <value> AS @Result [FROM ...]" returns (that statement gives no result set).
 using System;
 using System.Collections.Generic;
+using System.Data;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -27,6 +28,8 @@ namespace SqlServerStandIn
         public bool Max;           // nvarchar(max) / varbinary(max)
         public byte Precision = 38, Scale;
         public string UdtType;     // geography / geometry: a CLR type of Microsoft.SqlServer.Types
+        public string BaseTable, BaseColumn;   // browse mode (SET NO_BROWSETABLE ON, how SqlCommandBuilder asks for key info)
+        public bool IsKey;
     }
 
     /// <summary>What one statement gave: a result set (Columns set) or a count of rows changed.</summary>
@@ -57,6 +60,9 @@ namespace SqlServerStandIn
         }
 
         public string Database { get; private set; }
+
+        /// <summary>SET NO_BROWSETABLE ON: result columns name their table and key (SqlClient's CommandBehavior.KeyInfo).</summary>
+        public bool Browse { get; private set; }
 
         public void Use(string database)
         {
@@ -94,7 +100,9 @@ namespace SqlServerStandIn
             {
                 Match use = Regex.Match(statement, @"^\s*USE\s+\[?(\w+)\]?\s*$", RegexOptions.IgnoreCase);
                 if (use.Success) { Use(use.Groups[1].Value); continue; }
-                if (Regex.IsMatch(statement, @"^\s*SET\s+(NOCOUNT|ANSI_\w+|QUOTED_IDENTIFIER|ARITHABORT|XACT_ABORT|DATEFORMAT|TEXTSIZE|TRANSACTION)\b", RegexOptions.IgnoreCase))
+                Match browse = Regex.Match(statement, @"^\s*SET\s+NO_BROWSETABLE\s+(ON|OFF)\s*$", RegexOptions.IgnoreCase);
+                if (browse.Success) { Browse = browse.Groups[1].Value.ToUpperInvariant() == "ON"; continue; }
+                if (Regex.IsMatch(statement, @"^\s*SET\s+(FMTONLY|NOCOUNT|ANSI_\w+|QUOTED_IDENTIFIER|ARITHABORT|XACT_ABORT|DATEFORMAT|TEXTSIZE|TRANSACTION)\b", RegexOptions.IgnoreCase))
                     continue;
                 Match ifElse = Translator.IfElse.Match(statement);
                 if (ifElse.Success)
@@ -169,6 +177,7 @@ namespace SqlServerStandIn
                     {
                         if (reader.FieldCount > 0)
                         {
+                            DataTable schema = Browse ? reader.GetSchemaTable() : null;
                             while (reader.Read())
                             {
                                 var row = new object[reader.FieldCount];
@@ -178,7 +187,16 @@ namespace SqlServerStandIn
                             }
                             result.Columns = new List<Column>();
                             for (int i = 0; i < reader.FieldCount; i++)
-                                result.Columns.Add(TypeOf(reader.GetName(i), Declared(reader, i), result.Rows.Select(r => r[i])));
+                            {
+                                Column column = TypeOf(reader.GetName(i), Declared(reader, i), result.Rows.Select(r => r[i]));
+                                if (schema != null)
+                                {
+                                    column.BaseTable = schema.Rows[i]["BaseTableName"] as string;
+                                    column.BaseColumn = schema.Rows[i]["BaseColumnName"] as string;
+                                    column.IsKey = schema.Rows[i]["IsKey"] is bool key && key;
+                                }
+                                result.Columns.Add(column);
+                            }
                             result.RowCount = result.Rows.Count;
                         }
                         else

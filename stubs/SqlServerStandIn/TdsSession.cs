@@ -404,6 +404,7 @@ namespace SqlServerStandIn
                     TypeInfo(c);
                     BVarChar(c.Name);
                 }
+                BrowseInfo(result.Columns);
                 foreach (object[] row in result.Rows)
                 {
                     w.Write((byte)0xD1);
@@ -412,6 +413,45 @@ namespace SqlServerStandIn
                 }
             }
             Done(doneToken, (ushort)((more ? 1 : 0) | (result.HasCount ? 0x10 : 0)), result.RowCount, (ushort)(result.Columns != null ? 0xC1 : 0xC3));
+        }
+
+        /// <summary>In browse mode: TABNAME (the base tables) and COLINFO (each column's table, key and base name).</summary>
+        private void BrowseInfo(List<Column> columns)
+        {
+            var tables = columns.Select(c => c.BaseTable).Where(t => !string.IsNullOrEmpty(t)).Distinct().ToList();
+            if (tables.Count == 0)
+                return;
+            var names = new MemoryStream();
+            var n = new BinaryWriter(names, Encoding.Unicode);
+            foreach (string table in tables)
+            {
+                n.Write((byte)1);
+                n.Write((ushort)table.Length);
+                n.Write(Encoding.Unicode.GetBytes(table));
+            }
+            var info = new MemoryStream();
+            var i = new BinaryWriter(info, Encoding.Unicode);
+            for (int k = 0; k < columns.Count; k++)
+            {
+                Column c = columns[k];
+                int table = tables.IndexOf(c.BaseTable) + 1;
+                bool renamed = !string.IsNullOrEmpty(c.BaseColumn) && c.BaseColumn != c.Name;
+                i.Write((byte)(k + 1));
+                i.Write((byte)table);
+                i.Write((byte)((table == 0 ? 0x04 : 0) | (c.IsKey ? 0x08 : 0) | (renamed ? 0x20 : 0)));
+                if (renamed)
+                {
+                    i.Write((byte)c.BaseColumn.Length);
+                    i.Write(Encoding.Unicode.GetBytes(c.BaseColumn));
+                }
+            }
+            var w = W;
+            w.Write((byte)0xA4);
+            w.Write((ushort)names.Length);
+            w.Write(names.ToArray());
+            w.Write((byte)0xA5);
+            w.Write((ushort)info.Length);
+            w.Write(info.ToArray());
         }
 
         private void TypeInfo(Column c)

@@ -1,6 +1,7 @@
 // Part of the SQL Server stand-in: turns the T-SQL forms that the suite's SQL uses into SQLite's:
 // [dbo].[X] and dbo.X, N'...', WITH (NOLOCK), SELECT [DISTINCT] TOP n, GETDATE()/GETUTCDATE(), ISNULL, LEN,
-// CONVERT(type, x), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, and (in Engine)
+// CONVERT(type, x), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, nvarchar(max)/varbinary(max) (to SQLite's
+// type name "nvarchar max", still read back as max), and (in Engine)
 // IF <condition> BEGIN ... END ELSE BEGIN ... END, USE and SET options. Everything else goes to SQLite as written.
 using System.Collections.Generic;
 using System.Text;
@@ -17,6 +18,7 @@ namespace SqlServerStandIn
         {
             (new Regex(@"\[?\bdbo\]?\.", RegexOptions.IgnoreCase), ""),
             (new Regex(@"\bWITH\s*\(\s*NOLOCK\s*\)", RegexOptions.IgnoreCase), ""),
+            (new Regex(@"(?<=\b(n?varchar|varbinary)\s*)\(\s*max\s*\)", RegexOptions.IgnoreCase), " max"),
             (new Regex(@"\bGETDATE\s*\(\s*\)", RegexOptions.IgnoreCase), "datetime('now','localtime')"),
             (new Regex(@"\bGETUTCDATE\s*\(\s*\)", RegexOptions.IgnoreCase), "datetime('now')"),
             (new Regex(@"\bISNULL\s*\(", RegexOptions.IgnoreCase), "IFNULL("),
@@ -61,13 +63,16 @@ namespace SqlServerStandIn
             return sql;
         }
 
-        /// <summary>The statements of a batch: split at ';' outside quotes, and blank ones dropped.</summary>
+        // SqlClient adds these options to a command's text without a ';' (CommandBehavior.KeyInfo / SchemaOnly).
+        private static readonly Regex s_SetOption = new Regex(@"\bSET\s+(FMTONLY|NO_BROWSETABLE)\b", RegexOptions.IgnoreCase);
+
+        /// <summary>The statements of a batch: split at ';' outside quotes (and before SqlClient's SET options), blank ones dropped.</summary>
         public static IEnumerable<string> SplitStatements(string batch)
         {
             var current = new StringBuilder();
             foreach (var (code, literal) in Pieces(batch))
             {
-                string[] parts = code.Split(';');
+                string[] parts = s_SetOption.Replace(code, ";$0").Split(';');
                 for (int i = 0; i < parts.Length; i++)
                 {
                     if (i > 0)

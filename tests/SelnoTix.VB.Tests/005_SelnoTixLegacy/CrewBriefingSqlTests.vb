@@ -52,6 +52,56 @@ Namespace CrewBriefingSql
             Assert.Empty(DataBase.GetCrewCodesForFlight(999))
         End Sub
 
+        ' J10: a flight's messages are collected from its flight id, crew codes, airports, TOA and aircraft through
+        ' as_PdfMaker_GetMsgsToRecipient/GetMsgRecord: each message once, expired ones and other companies' left out;
+        ' a message with remarks marks the caller's first row important.
+        <Fact>
+        Public Sub FlightRelatedMessagesAreCollectedOnce()
+            UseCrewBriefing()
+            Dim db = s_Database.Value
+            Dim message = "INSERT INTO CBMessage (MsgID, PPSName, Sender, Subject, MsgText, ValidFrom, ValidTo, Remarks) VALUES (@Id, @PPSName, 'OPS', @Subject, 'TEXT', '202001010000', @To, @Remarks)"
+            Dim recipient = "INSERT INTO CBMessageRecipient (MsgID, RecipCat, MsgRecipient) VALUES (@Id, @Cat, @Recipient)"
+            Dim crewNotice = Guid.NewGuid(), deIcing = Guid.NewGuid(), expired = Guid.NewGuid(), otherCompany = Guid.NewGuid()
+            SqlServer.Execute(db, message, "@Id", crewNotice, "@PPSName", "LONDON AIR", "@Subject", "CREW NOTICE", "@To", "999912312359", "@Remarks", "")
+            SqlServer.Execute(db, message, "@Id", deIcing, "@PPSName", "LONDON AIR", "@Subject", "DE-ICING", "@To", "999912312359", "@Remarks", "CHECK FLUID")
+            SqlServer.Execute(db, message, "@Id", expired, "@PPSName", "LONDON AIR", "@Subject", "OLD", "@To", "202001020000", "@Remarks", "")
+            SqlServer.Execute(db, message, "@Id", otherCompany, "@PPSName", "OLD AIR", "@Subject", "OTHER", "@To", "999912312359", "@Remarks", "")
+            SqlServer.Execute(db, recipient, "@Id", crewNotice, "@Cat", "Crew", "@Recipient", "JD")
+            SqlServer.Execute(db, recipient, "@Id", crewNotice, "@Cat", "DepICAO", "@Recipient", "EKCH")
+            SqlServer.Execute(db, recipient, "@Id", otherCompany, "@Cat", "DepICAO", "@Recipient", "EKCH")
+            SqlServer.Execute(db, recipient, "@Id", deIcing, "@Cat", "DestICAO", "@Recipient", "ENGM")
+            SqlServer.Execute(db, recipient, "@Id", expired, "@Cat", "FlightID", "@Recipient", "LON101")
+
+            Dim found As New DataSet
+            Dim table = found.Tables.Add("dtFlightRelatedMsgsFound")
+            For i = 0 To 10
+                table.Columns.Add("C" & i)
+            Next
+            table.Rows.Add(Enumerable.Repeat("", 11).ToArray())
+            Dim ids As New ArrayList
+
+            DataBase.GetAnyFlightRelatedMessages("LONDON AIR", "LON101", "JD AB", "EKCH", "ENGM", "", "OY-ABC", found, ids, False, 101, True)
+
+            Assert.Equal(New Object() {crewNotice.ToString(), deIcing.ToString()}, ids.ToArray())
+            Assert.Equal(3, table.Rows.Count)
+            Assert.Equal("Important", table.Rows(0)(9))
+            Assert.Equal({"LON101", "OPS", "CREW NOTICE", "TEXT", "202001010000", "999912312359"}, {table.Rows(1)(1), table.Rows(1)(3), table.Rows(1)(4), table.Rows(1)(5), table.Rows(1)(7), table.Rows(1)(8)})
+            Assert.Equal("CHECK FLUID", table.Rows(2)(9))
+        End Sub
+
+        ' J10: a BLOB column is read in chunks into a stream (the customer logo of AS_DB's PPSCustomers, as 016 reads
+        ' it); no row gives an empty stream.
+        <Fact>
+        Public Sub BlobIsReadAsStream()
+            Dim asDb = SqlServer.NewDatabase("AS_DB", "016_SELNOTIX/src/Schema.sql")
+            Registry.LocalMachine.CreateSubKey(Vendor & "\ServerStrings").SetValue("CONNECT_AS_DB", SqlServer.ConnectionString(asDb))
+            Dim logo = Enumerable.Range(0, 250).Select(Function(i) CByte(i)).ToArray()
+            SqlServer.Execute(asDb, "INSERT INTO PPSCustomers (PPSName, LogoFile) VALUES (@Name, @Logo)", "@Name", "LONDON AIR", "@Logo", logo)
+
+            Assert.Equal(logo, DataBase.GetBLOBAsStream(DataBases.AS_DB, "PPSCustomers", "LogoFile", "PPSName = 'LONDON AIR'").ToArray())
+            Assert.Equal(0, DataBase.GetBLOBAsStream(DataBases.AS_DB, "PPSCustomers", "LogoFile", "PPSName = 'NOBODY'").Length)
+        End Sub
+
         ' J11: a user's login data are loaded by as_CBUser_GetData and the password is checked without case.
         <Fact>
         Public Sub UserIsLoadedAndValidated()

@@ -3,8 +3,7 @@ Imports UglyToad.PdfPig
 
 Namespace PdfEngineTests
     ' The briefing-PDF engine on text, images and forms that the test makes; the PDFs are read back with PdfPig.
-    ' Its database items (J3 flight items, J7 WX/NOTAM sections, J8 airports and flights) need the SQL
-    ' Server stand-in and are not tested here.
+    ' Its database items (J3 flight items, J7 WX/NOTAM sections, J8 airports and flights) are in DatabaseItemsTests.
     Public Class PdfEngineTests
         Implements IDisposable
 

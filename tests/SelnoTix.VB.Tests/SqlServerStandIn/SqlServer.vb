@@ -48,7 +48,11 @@ Namespace SqlServerStandIn
         End Function
 
         Public Function NewDatabase(ByVal name As String, ParamArray scripts As String()) As String
-            Dim database = name & "_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Return LoadDatabase(name & "_" & Guid.NewGuid().ToString("N").Substring(0, 8), scripts)
+        End Function
+
+        ' For code that names its catalog itself: the scripts are loaded into the database of that name.
+        Public Function LoadDatabase(ByVal database As String, ParamArray scripts As String()) As String
             For Each script In scripts
                 For Each batch In Regex.Split(File.ReadAllText(Path.Combine(RepoRoot, script)), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                     If batch.Trim().Length > 0 Then Execute(database, batch)
