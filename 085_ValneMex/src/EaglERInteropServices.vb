@@ -91,28 +91,40 @@ Friend Class EaglERInteropServices
     End Property
 
 
-    Public ReadOnly Property AircraftID As String
+    Public Property AircraftID As String
         Get
             Return CStr(fpc.AircraftID)
         End Get
+        Set(value As String)
+            fpc.AircraftID = value
+        End Set
     End Property
 
-    Public ReadOnly Property AircraftType As String
+    Public Property AircraftType As String
         Get
             Return CStr(fpc.AircraftType)
         End Get
+        Set(value As String)
+            fpc.AircraftType = value
+        End Set
     End Property
 
-    Public ReadOnly Property EngineType As String
+    Public Property EngineType As String
         Get
             Return CStr(fpc.EngineType)
         End Get
+        Set(value As String)
+            fpc.EngineType = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeOrigin As String
+    Public Property ApCodeOrigin As String
         Get
             Return CStr(fpc.ApCodeOrigin)
         End Get
+        Set(value As String)
+            fpc.ApCodeOrigin = value
+        End Set
     End Property
 
     Public ReadOnly Property Method1_METW As Single
@@ -127,10 +139,13 @@ Friend Class EaglERInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property System As String
+    Public Property System As String
         Get
             Return fpc.System
         End Get
+        Set(value As String)
+            fpc.System = value
+        End Set
     End Property
 
     Public ReadOnly Property SolutionID As String
@@ -139,16 +154,22 @@ Friend Class EaglERInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property Username As String
+    Public Property Username As String
         Get
             Return fpc.Username
         End Get
+        Set(value As String)
+            fpc.Username = value
+        End Set
     End Property
 
-    Public ReadOnly Property XmlRequest As String
+    Public Property XmlRequest As String
         Get
             Return fpc.XmlRequest
         End Get
+        Set(value As String)
+            fpc.XmlRequest = value
+        End Set
     End Property
 
     Public ReadOnly Property XmlResults As String
@@ -157,7 +178,7 @@ Friend Class EaglERInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property ErrorMessage As String
+    Public Property ErrorMessage As String
         Get
             If (Not fpc.ErrorMessage Is Nothing) Then
                 ' The text is trimmed, and a Nothing message reads as an empty string.
@@ -165,6 +186,9 @@ Friend Class EaglERInteropServices
             End If
             Return String.Empty
         End Get
+        Set(value As String)
+            fpc.ErrorMessage = value
+        End Set
     End Property
 
     Public ReadOnly Property OptionCodes As clsOptionCodes
@@ -274,6 +298,9 @@ Friend Class EaglERInteropServices
         None
         Takeoff
         Destination
+        FiveHundredMile
+        Metres
+        NauticalMilesPerHour
     End Enum
 
     Public Enum CalcMethods

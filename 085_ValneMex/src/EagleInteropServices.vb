@@ -529,88 +529,130 @@ Friend Class EagleInteropServices
         End Set
     End Property
 
-    Public ReadOnly Property AtcCode As String
+    Public Property AtcCode As String
         Get
             Return fpc.atcCode
         End Get
+        Set(value As String)
+            fpc.atcCode = value
+        End Set
     End Property
 
-    Public ReadOnly Property AircraftID As String
+    Public Property AircraftID As String
         Get
             Return fpc.AircraftID
         End Get
+        Set(value As String)
+            fpc.AircraftID = value
+        End Set
     End Property
 
-    Public ReadOnly Property AircraftType As String
+    Public Property AircraftType As String
         Get
             Return fpc.AircraftType
         End Get
+        Set(value As String)
+            fpc.AircraftType = value
+        End Set
     End Property
 
-    Public ReadOnly Property EngineType As String
+    Public Property EngineType As String
         Get
             Return fpc.EngineType
         End Get
+        Set(value As String)
+            fpc.EngineType = value
+        End Set
     End Property
 
-    Public ReadOnly Property PLDWEnrouteAlt As String
+    Public Property PLDWEnrouteAlt As String
         Get
             Return fpc.PLDWEnrouteAlt
         End Get
+        Set(value As String)
+            fpc.PLDWEnrouteAlt = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeOrigin As String
+    Public Property ApCodeOrigin As String
         Get
             Return fpc.ApCodeOrigin
         End Get
+        Set(value As String)
+            fpc.ApCodeOrigin = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeDest As String
+    Public Property ApCodeDest As String
         Get
             Return fpc.ApCodeDest
         End Get
+        Set(value As String)
+            fpc.ApCodeDest = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeToAlt As String
+    Public Property ApCodeToAlt As String
         Get
             Return fpc.ApCodeToAlt
         End Get
+        Set(value As String)
+            fpc.ApCodeToAlt = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeAlt1 As String
+    Public Property ApCodeAlt1 As String
         Get
             Return fpc.ApCodeAlt1
         End Get
+        Set(value As String)
+            fpc.ApCodeAlt1 = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeAlt2 As String
+    Public Property ApCodeAlt2 As String
         Get
             Return fpc.ApCodeAlt2
         End Get
+        Set(value As String)
+            fpc.ApCodeAlt2 = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeRefileDest As String
+    Public Property ApCodeRefileDest As String
         Get
             Return fpc.ApCodeRefileDest
         End Get
+        Set(value As String)
+            fpc.ApCodeRefileDest = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeRefileAlt1 As String
+    Public Property ApCodeRefileAlt1 As String
         Get
             Return fpc.ApCodeRefileAlt1
         End Get
+        Set(value As String)
+            fpc.ApCodeRefileAlt1 = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeRefileAlt2 As String
+    Public Property ApCodeRefileAlt2 As String
         Get
             Return fpc.ApCodeRefileAlt2
         End Get
+        Set(value As String)
+            fpc.ApCodeRefileAlt2 = value
+        End Set
     End Property
 
-    Public ReadOnly Property ApCodeEnrtAlt As String
+    Public Property ApCodeEnrtAlt As String
         Get
             Return fpc.ApCodeEnrtAlt
         End Get
+        Set(value As String)
+            fpc.ApCodeEnrtAlt = value
+        End Set
     End Property
 
     Public WriteOnly Property SeqParmsLandEnrouteAlt As String
@@ -618,10 +660,13 @@ Friend Class EagleInteropServices
         End Set
     End Property
 
-    Public ReadOnly Property WindGustSet As Single
+    Public Property WindGustSet As Single
         Get
             Return fpc.WindGustSet
         End Get
+        Set(value As Single)
+            fpc.WindGustSet = value
+        End Set
     End Property
 
     Public ReadOnly Property WindGustSetToAlt As Single
@@ -1931,10 +1976,13 @@ Friend Class EagleInteropServices
     End Property
 
 
-    Public ReadOnly Property Runway As String
+    Public Property Runway As String
         Get
             Return fpc.Runway
         End Get
+        Set(value As String)
+            fpc.Runway = value
+        End Set
     End Property
 
     Public ReadOnly Property RunwayToAlt As String
@@ -1973,10 +2021,13 @@ Friend Class EagleInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property System As String
+    Public Property System As String
         Get
             Return fpc.System
         End Get
+        Set(value As String)
+            fpc.System = value
+        End Set
     End Property
 
     Public ReadOnly Property SolutionID As String
@@ -2025,10 +2076,13 @@ Friend Class EagleInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property Username As String
+    Public Property Username As String
         Get
             Return fpc.Username
         End Get
+        Set(value As String)
+            fpc.Username = value
+        End Set
     End Property
 
     Public ReadOnly Property SkipLoadingPrevParms As Boolean
@@ -2037,7 +2091,7 @@ Friend Class EagleInteropServices
         End Get
     End Property
 
-    Public ReadOnly Property ErrorMessage As String
+    Public Property ErrorMessage As String
         Get
             ' The text is trimmed, and a Nothing engine value becomes an empty string.
             If Not fpc.ErrorMessage Is Nothing Then
@@ -2046,6 +2100,9 @@ Friend Class EagleInteropServices
                 Return String.Empty
             End If
         End Get
+        Set(value As String)
+            fpc.ErrorMessage = value
+        End Set
     End Property
 
     Public ReadOnly Property InfoMessage As String
@@ -2137,7 +2194,7 @@ Friend Class EagleInteropServices
     ''' <summary>
     ''' The wind dir unit
     ''' </summary>
-    Public ReadOnly Property WindDirUnit(apType As ApTypes) As Integer
+    Public Property WindDirUnit(apType As ApTypes) As Integer
         Get
             ' The engine's unit code is shifted up by one, so an engine value of 0 is returned
             ' as 1. None, Dest and EnrtAlt all fall to Case Else and read the destination
@@ -2159,6 +2216,25 @@ Friend Class EagleInteropServices
                     Return fpc.windDirUnit + 1
             End Select
         End Get
+        Set(value As Integer)
+            ' The reverse of Get: the value is shifted down by one for the engine.
+            Select Case apType
+                Case ApTypes.TakeAlt
+                    fpc.WindDirUnitToAlt = value - 1
+                Case ApTypes.LandAlt1
+                    fpc.WindDirUnitAlt1 = value - 1
+                Case ApTypes.LandAlt2
+                    fpc.WindDirUnitAlt2 = value - 1
+                Case ApTypes.RefileDest
+                    fpc.WindDirUnitRefileDest = value - 1
+                Case ApTypes.RefileAlt1
+                    fpc.WindDirUnitRefileAlt1 = value - 1
+                Case ApTypes.RefileAlt2
+                    fpc.WindDirUnitRefileAlt2 = value - 1
+                Case Else
+                    fpc.windDirUnit = value - 1
+            End Select
+        End Set
     End Property
 
 
@@ -2410,6 +2486,12 @@ Friend Class EagleInteropServices
         Show = -1
         NonInteract
         Interact
+        standard = 0
+        FromWBL = 1
+        FromMassLimit = 2
+        FromIP = 0
+        FromLD = 1
+        Direct = 2
     End Enum
 
     Public Enum ErrCodes
@@ -2431,6 +2513,7 @@ Friend Class EagleInteropServices
         EngFailure
         System
         Init
+        Success = 0
     End Enum
 
     Public Enum Availability

@@ -127,9 +127,9 @@ Friend Class clsSql
                         ' failed. In that case the list is walked by q; otherwise the remembered
                         ' server is tried first.
                         If _activeServer = String.Empty Then
-                            _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                         Else
-                            _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                         End If
 
 
@@ -229,9 +229,9 @@ Friend Class clsSql
                 Do   'Try all servers sequentially when one fails
                     Try
                         If _activeServer = String.Empty Then
-                            _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                         Else
-                            _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                         End If
 
                         _dbConnection = New SqlConnection(_connectionString)
@@ -319,9 +319,9 @@ Friend Class clsSql
                 Do   'Try all servers sequentially when one fails
                     Try
                         If _activeServer = String.Empty Then
-                            _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                         Else
-                            _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                         End If
 
                         _dbConnection = New SqlConnection(_connectionString)
@@ -407,9 +407,9 @@ Friend Class clsSql
                 Do   'Try all servers sequentially when one fails
                     Try
                         If _activeServer = String.Empty Then
-                            _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                         Else
-                            _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                         End If
 
                         _dbConnection = New SqlConnection(_connectionString)
@@ -485,9 +485,9 @@ Friend Class clsSql
                 Do   'Try all servers sequentially when one fails
                     Try
                         If _activeServer = String.Empty Then
-                            _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                         Else
-                            _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                            _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                         End If
 
                         _dbConnection = New SqlConnection(_connectionString)
@@ -557,9 +557,9 @@ Friend Class clsSql
             Do   'Try all servers sequentially when one fails
                 Try
                     If _activeServer = String.Empty Then
-                        _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                        _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                     Else
-                        _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                        _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                     End If
 
                     _dbConnection = New SqlConnection(_connectionString)
@@ -634,9 +634,9 @@ Friend Class clsSql
             Do   'Try all servers sequentially when one fails
                 Try
                     If _activeServer = String.Empty Then
-                        _connectionString = "Server=" & _servers(q) & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                        _connectionString = String.Format(My.Settings.SqlConnectionString, _servers(q), _port)
                     Else
-                        _connectionString = "Server=" & _activeServer & ";Integrated Security=TRUE;Port=" & _port & ";Enlist=true;Connection Timeout = 5"
+                        _connectionString = String.Format(My.Settings.SqlConnectionString, _activeServer, _port)
                     End If
 
                     _dbConnection = New SqlConnection(_connectionString)

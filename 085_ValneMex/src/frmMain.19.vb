@@ -20,6 +20,7 @@ Partial Class frmMain
         RefileAlt1 = 6
         RefileAlt2 = 7
         EnrouteAlt = 8
+        None = 0
     End Enum
 
     Private Enum ArmTypes
@@ -37,6 +38,7 @@ Partial Class frmMain
         FT
         M
         NM
+        NonSpecific
     End Enum
 
     Private Enum DirectionTypes

@@ -1,6 +1,6 @@
 Imports System.Threading.Thread
 Imports System.Xml
-Imports EagleInteropServices
+Imports ValneMex.EagleInteropServices
 Imports EagleInteropServices.frmFPWD
 Imports EagleInteropServices.clsFcc
 Imports EagleInteropServices.clsLd

@@ -76,7 +76,7 @@ Partial Friend Class frmMain
             If fpcEr Is Nothing Then
                 ' The engine object is created once and reused by later calls. On failure it is
                 ' set back to Nothing, so the next call tries to create it again.
-                fpcEr = New EaglERInteropServices.EaglERInteropServices
+                fpcEr = New EaglERInteropServices
                 If fpcEr Is Nothing OrElse Not fpcEr.Initialized Then
                     MessageBox.Show("ERROR: Cannot instantiate EaglERInteropServices.EaglERInteropServices.  Application cannot run.", "Instantiating API!", MessageBoxButtons.OK, MessageBoxIcon.Stop)
                     fpcEr = Nothing

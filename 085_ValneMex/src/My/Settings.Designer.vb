@@ -47,6 +47,33 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("2477")>  _
+        Public ReadOnly Property ServerPort() As Integer
+            Get
+                Return CType(Me("ServerPort"),Integer)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Server={0},{1};Integrated Security=TRUE;Enlist=true;Connection Timeout = 5")>  _
+        Public ReadOnly Property SqlConnectionString() As String
+            Get
+                Return CType(Me("SqlConnectionString"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public ReadOnly Property LogFile() As String
+            Get
+                Return CType(Me("LogFile"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

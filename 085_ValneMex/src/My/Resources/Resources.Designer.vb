@@ -44,5 +44,23 @@ Namespace My.Resources
                 resourceCulture = value
             End Set
         End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to The message queue could not be reached..
+        '''</summary>
+        Friend ReadOnly Property ActiveMQ_Error() As String
+            Get
+                Return ResourceManager.GetString("ActiveMQ_Error", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Performance engine start failed.
+        '''</summary>
+        Friend ReadOnly Property Eagle_init_fail_title() As String
+            Get
+                Return ResourceManager.GetString("Eagle_init_fail_title", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

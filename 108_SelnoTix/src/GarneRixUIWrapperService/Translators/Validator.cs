@@ -50,12 +50,12 @@ namespace GarneRixUIWrapperService.Translators
                 throw new ValidatorException("Missing information about times.");
             }
 
-            if (req.FlightSpecification.DepartureAirport == null && req.FlightSpecification.DepartureAirport.ICAOCode == string.Empty)
+            if (req.FlightSpecification.DepartureAirport == null || req.FlightSpecification.DepartureAirport.ICAOCode == string.Empty)
             {
                 throw new ValidatorException("Missing ICAO code for departure.");
             }
 
-            if (req.FlightSpecification.DestinationAirport == null && req.FlightSpecification.DestinationAirport.ICAOCode == string.Empty)
+            if (req.FlightSpecification.DestinationAirport == null || req.FlightSpecification.DestinationAirport.ICAOCode == string.Empty)
             {
                 throw new ValidatorException("Missing ICAO code for destination.");
             }

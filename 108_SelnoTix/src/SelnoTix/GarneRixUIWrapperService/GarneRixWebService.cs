@@ -326,14 +326,14 @@ namespace SelnoTix.GarneRixUIWrapperService
 
         air.AirportICAOId = airport.AirportICAOId;
         air.Flap = airport.Flap;
-        air.Kind = airport.Kind;
+        air.Kind = airport.Kind.ToString();
         air.LimitCode = airport.LimitCode;
 
         // MaxWeight is always sent, with default Unit and Value when the source has none. QNH and
         // WindSpeed stay null instead.
         air.MaxWeight = new Weight();
         if (airport.MaxWeight != null) {
-            air.MaxWeight.Unit = airport.MaxWeight.Unit;
+            air.MaxWeight.Unit = airport.MaxWeight.Unit.ToString();
             air.MaxWeight.Value = airport.MaxWeight.Value;
         }
       
@@ -353,7 +353,7 @@ namespace SelnoTix.GarneRixUIWrapperService
           if (airport.Weather.QNH != null)
             qnh = new Pressure
                   {
-                    Unit = airport.Weather.QNH.Unit,
+                    Unit = airport.Weather.QNH.Unit.ToString(),
                     Value = airport.Weather.QNH.Value
                   };
 
@@ -361,7 +361,7 @@ namespace SelnoTix.GarneRixUIWrapperService
           if (airport.Weather.WindSpeed != null)
             windSpeed = new Speed
                         {
-                          Unit = airport.Weather.WindSpeed.Unit,
+                          Unit = airport.Weather.WindSpeed.Unit.ToString(),
                           Value = airport.Weather.WindSpeed.Value
                         };
 
@@ -386,9 +386,8 @@ namespace SelnoTix.GarneRixUIWrapperService
       //GarneRix and HF uses a different numberformat
       log.DebugFormat("garneRixStringResult: {0}", garneRixStringResult);
       // Only replies longer than 10 characters are checked for the root element; shorter ones go
-      // to the deserializer and fail as InvalidOperationException. The length test keeps
-      // Substring(0,11) in range.
-      if (garneRixStringResult.Length > 10 && garneRixStringResult.Substring(0,11) != "<AllaNorUIOut")
+      // to the deserializer and fail as InvalidOperationException.
+      if (garneRixStringResult.Length > 10 && !garneRixStringResult.StartsWith("<AllaNorUIOut"))
       {
         throw new InvalideResultFormatException(garneRixStringResult);
       }

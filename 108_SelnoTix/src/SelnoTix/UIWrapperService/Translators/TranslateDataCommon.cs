@@ -17,14 +17,14 @@ namespace SelnoTix.UIWrapperService.Translators
         {
             // Pounds unless some Weight entry has exactly "KG" (case-sensitive); once set, later
             // entries never switch it back. An empty array gives Pounds.
-            WeightUnit retVal = WeightUnit.Pounds;
+            WeightUnit retVal = WeightUnit.Pound;
             if (units != null)
             {
                 foreach (UnitsTypeUnit unit in units)
                 {
                     if ((unit.Type == UnitsTypeUnitType.Weight) && (unit.Value == "KG"))
                     {
-                        retVal = WeightUnit.Kilograms;
+                        retVal = WeightUnit.Kilogram;
                     }
                 }
             }
@@ -42,16 +42,16 @@ namespace SelnoTix.UIWrapperService.Translators
         /// </summary>
         /// <param name="pressureInPascal">The pressure is given in Pascal</param>
         /// <returns>Default setting</returns>
-        internal static ValneMex.UnitsTypeUnit[] SetUnits(bool pressureInPascal)
+        internal static UnitsTypeUnit[] SetUnits(bool pressureInPascal)
         {
             // One entry per unit type in fixed slots: time, pressure, speed, temperature, weight.
             // Only pressure varies; weight is always sent as "LB".
-            ValneMex.UnitsTypeUnit[] retVal = new ValneMex.UnitsTypeUnit[5];
+            UnitsTypeUnit[] retVal = new UnitsTypeUnit[5];
 
             // time in minutes
-            retVal[0] = new ValneMex.UnitsTypeUnit()
+            retVal[0] = new UnitsTypeUnit()
             {
-                Type = ValneMex.UnitsTypeUnitType.Time,
+                Type = UnitsTypeUnitType.ElapsedTime,
                 Value = "T",
             };
 
@@ -60,40 +60,40 @@ namespace SelnoTix.UIWrapperService.Translators
             if (pressureInPascal == true)
             {
                 // Pressure in Pascal
-                retVal[1] = new ValneMex.UnitsTypeUnit()
+                retVal[1] = new UnitsTypeUnit()
                 {
-                    Type = ValneMex.UnitsTypeUnitType.Pressure,
+                    Type = UnitsTypeUnitType.Pressure,
                     Value = "HPA",
                 };
             }
             else
             {
                 // Pressure in inches of mercury
-                retVal[1] = new ValneMex.UnitsTypeUnit()
+                retVal[1] = new UnitsTypeUnit()
                 {
-                    Type = ValneMex.UnitsTypeUnitType.Pressure,
+                    Type = UnitsTypeUnitType.Pressure,
                     Value = "IN",
                 };
             }
 
             // speed in knots
-            retVal[2] = new ValneMex.UnitsTypeUnit()
+            retVal[2] = new UnitsTypeUnit()
             {
-                Type = ValneMex.UnitsTypeUnitType.Speed,
+                Type = UnitsTypeUnitType.Speed,
                 Value = "KT",
             };
 
             // temp in celsius
-            retVal[3] = new ValneMex.UnitsTypeUnit()
+            retVal[3] = new UnitsTypeUnit()
             {
-                Type = ValneMex.UnitsTypeUnitType.Temperature,
+                Type = UnitsTypeUnitType.Temperature,
                 Value = "C",
             };
 
             // weight is pounds as default.
-            retVal[4] = new ValneMex.UnitsTypeUnit()
+            retVal[4] = new UnitsTypeUnit()
             {
-                Type = ValneMex.UnitsTypeUnitType.Weight,
+                Type = UnitsTypeUnitType.Weight,
                 Value = "LB",
             };
 

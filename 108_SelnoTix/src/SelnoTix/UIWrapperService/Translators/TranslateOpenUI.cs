@@ -5,6 +5,7 @@ namespace SelnoTix.UIWrapperService.Translators
     using System.Globalization;
     using ValneMex;
     using SelnoTix.UIWrapperService.DataContracts;
+    using SelnoTix.AlneRen;
     using log4net;
 
     /// <summary>
@@ -159,7 +160,7 @@ namespace SelnoTix.UIWrapperService.Translators
                 Airport destAirport = req.FlightSpecification.DestinationAirport;
                 // Slots are filled destination, ALT1, ALT2, DALT; the order differs from the
                 // counting order, but only the total matters there.
-                adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(destAirport, ApTypeUIRequestTypeMode.Destination, edaString, etaString);
+                adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(destAirport, ApTypeUIRequestTypeMode.Dest, edaString, etaString);
                 idx++;
 
                 // Alternate airports
@@ -182,7 +183,7 @@ namespace SelnoTix.UIWrapperService.Translators
                     string edaAltString = Alt1Time.ToString("yyyyMMdd");
                     string etaAltString = Alt1Time.ToString("HHmm");
                     Airport altAirport = req.FlightSpecification.ALT1;
-                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.Alternate, edaAltString, etaAltString);
+                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.LandAlt1, edaAltString, etaAltString);
                     idx++;
                 }
 
@@ -202,7 +203,7 @@ namespace SelnoTix.UIWrapperService.Translators
                     string edaAltString = Alt2Time.ToString("yyyyMMdd");
                     string etaAltString = Alt2Time.ToString("HHmm");
                     Airport altAirport = req.FlightSpecification.ALT2;
-                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.Alternate2, edaAltString, etaAltString);
+                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.LandAlt2, edaAltString, etaAltString);
                     idx++;
                 }
 
@@ -215,7 +216,7 @@ namespace SelnoTix.UIWrapperService.Translators
                     string edString = et.ToString("yyyyMMdd");
                     string etString = et.ToString("HHmm");
                     Airport altAirport = req.FlightSpecification.DALT;
-                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.DepartureAlternate, edString, etString);
+                    adReq.LandingUI.ApCodesUI[idx] = FillApTypeWithAirportInfo(altAirport, ApTypeUIRequestTypeMode.TakeAlt, edString, etString);
                     idx++;
                 }
 
@@ -314,14 +315,14 @@ namespace SelnoTix.UIWrapperService.Translators
                         AirportCalculationResult airportCalculationResult = new AirportCalculationResult();
                         airportCalculationResult.AirportICAOId = calcOut.Takeoff.ApCode;
                         airportCalculationResult.Flap = calcOut.Takeoff.Flap;
-                        airportCalculationResult.Kind = KindOfAirport.Departure;
+                        airportCalculationResult.Kind = KindOfAirport.Dep;
                         airportCalculationResult.LimitCode = calcOut.Takeoff.LimitCode;
                         airportCalculationResult.MaxWeight = new Weight() { Value = (double)calcOut.Takeoff.MRTW, Unit = unit };
                         airportCalculationResult.Runway = calcOut.Takeoff.Runway;
                         airportCalculationResult.SolutionID = Convert.ToInt32(calcOut.Takeoff.SolutionID);
                         airportCalculationResult.Weather = new WeatherConditions()
                         {
-                            QNH = new Pressure() { Unit = PressureUnit.HectoPascal, Value = Convert.ToDouble(calcOut.Takeoff.QNH) },
+                            QNH = new Pressure() { Unit = PressureUnit.Hectopascal, Value = Convert.ToDouble(calcOut.Takeoff.QNH) },
                             Temperature = (double)calcOut.Takeoff.OAT,
                             WindComponent = (int)System.Math.Round((double)calcOut.Takeoff.WindComp),
                             WindDirection = (int)System.Math.Round((double)calcOut.Takeoff.WindDir),
@@ -349,8 +350,8 @@ namespace SelnoTix.UIWrapperService.Translators
                             // Response modes that getKindOfAirport does not map come back as None,
                             // not as an error.
                             airportCalculationResult.Kind = getKindOfAirport(response.mode);
-                            airportCalculationResult.MaxQuickTurnaroundWeight = new Weight() { Value = (double)response.MQTW, Unit = WeightUnit.Pounds };
-                            airportCalculationResult.MaxWeight = new Weight() { Value = (double)response.MRLW, Unit = WeightUnit.Pounds };
+                            airportCalculationResult.MaxQuickTurnaroundWeight = new Weight() { Value = (double)response.MQTW, Unit = WeightUnit.Pound };
+                            airportCalculationResult.MaxWeight = new Weight() { Value = (double)response.MRLW, Unit = WeightUnit.Pound };
                             airportCalculationResult.Runway = response.Runway;
                             airportCalculationResult.SolutionID = Convert.ToInt32(response.SolutionID);
 
@@ -376,25 +377,25 @@ namespace SelnoTix.UIWrapperService.Translators
         /// <returns>Kind of airport</returns>
         private static KindOfAirport getKindOfAirport(ApTypeResponseTypeMode mode)
         {
-            if (mode == ApTypeResponseTypeMode.main)
+            if (mode == ApTypeResponseTypeMode.Dest)
             {
-                return KindOfAirport.Destination;
+                return KindOfAirport.Dest;
             }
-            else if (mode == ApTypeResponseTypeMode.alt1)
+            else if (mode == ApTypeResponseTypeMode.LandAlt1)
             {
-                return KindOfAirport.Alternate;
+                return KindOfAirport.Alt1;
             }
-            else if (mode == ApTypeResponseTypeMode.alt2)
+            else if (mode == ApTypeResponseTypeMode.LandAlt2)
             {
-                return KindOfAirport.Alternate2;
+                return KindOfAirport.Alt2;
             }
-            else if (mode == ApTypeResponseTypeMode.DALT)
+            else if (mode == ApTypeResponseTypeMode.TakeAlt)
             {
-                return KindOfAirport.DepartureAlternate;
+                return KindOfAirport.Dalt;
             }
             else
             {
-                return KindOfAirport.None;
+                return KindOfAirport.NotAValue;
             }
         }
 
@@ -464,7 +465,7 @@ namespace SelnoTix.UIWrapperService.Translators
             }
 
             // GarneRix default value is false.
-            if (weatherConditions.QNH.Unit == PressureUnit.InchesOfMercury)
+            if (weatherConditions.QNH.Unit == PressureUnit.InchOfMercury)
             {
                 return false;   // In inches of mercury
             }
@@ -490,7 +491,7 @@ namespace SelnoTix.UIWrapperService.Translators
                 return null;
             }
 
-            if (weatherConditions.QNH.Unit == PressureUnit.InchesOfMercury)
+            if (weatherConditions.QNH.Unit == PressureUnit.InchOfMercury)
             {
                 // The range 27 to 32 is inclusive. F2 with en-US always uses a point, so 29.921
                 // becomes "29.92" on any machine culture.
@@ -509,7 +510,7 @@ namespace SelnoTix.UIWrapperService.Translators
                     throw new DataContracts.TranslateException("QNH out of range. Inch. of mercury has to be: 27 <= QNH <= 32");
                 }
             }
-            else if (weatherConditions.QNH.Unit == PressureUnit.HectoPascal)
+            else if (weatherConditions.QNH.Unit == PressureUnit.Hectopascal)
             {
                 // The range 800 to 1200 is inclusive and has no fixed decimals; en-US keeps the
                 // point, so 1013.25 stays "1013.25". Negative values throw.
