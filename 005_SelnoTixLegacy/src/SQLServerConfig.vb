@@ -12,4 +12,5 @@ End Structure
 Public Enum SettingsLegacyTypes
     PrePPS8 = 100
     PPS8 = 200
+    CP = 300
 End Enum

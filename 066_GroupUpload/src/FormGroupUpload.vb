@@ -18,6 +18,9 @@ Partial Public Class FormGroupUpload
         InitializeWebServiceFactories()
 
         'Add any initialization after the InitializeComponent() call
+        ' The settings of the legacy layer (accounts, users, folders) are read through the application.
+        ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance)
+        EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
 
     End Sub
 
@@ -228,7 +231,7 @@ Partial Public Class FormGroupUpload
             ' If building the path failed, log is Nothing and this entry is silently lost.
             Dim writer As StreamWriter = File.AppendText(log.FullName)
             If success = True Then
-                writer.Write(Format(Now(), "[MM/dd/yyyy HH:mm:ss] Success    ") & LogText & ControlChars.CrLf)
+                writer.Write(Format(Now(), "[MM/dd/yyyy HH:mm:ss]") & " Success    " & LogText & ControlChars.CrLf)
             Else
                 writer.Write(Format(Now(), "[MM/dd/yyyy HH:mm:ss] Error      ") & LogText & ControlChars.CrLf)
                 ' The parameter named success hides the field, so Me.success is needed here; any

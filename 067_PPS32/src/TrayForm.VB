@@ -50,6 +50,7 @@ Public Class TrayForm
 
     Private Sub TrayForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance)
+        EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
         ASLogManager.Instance.UseFileLog(IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData, "PPSTray.log"), "All", "%date{dd-MM-yy HH:mm:ss} %-5level %logger [%thread] - %message%newline")
 
         LogStartAndTimerActions = TraySettings.LogStartAndTimerActions

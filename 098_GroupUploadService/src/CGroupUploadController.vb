@@ -122,7 +122,8 @@ Public Class CGroupUploadController
         Xceed.Zip.Licenser.LicenseKey = "XCEED-LICENSE-KEY-PLACEHOLDER"
 
         'This locks the edit lock file to prevent updating while compressing
-        Using editFile As New FileStream(m_groupLocation.EditLockFilePath, FileMode.OpenOrCreate, FileAccess.Read, FileShare.None)
+        ' Opened for writing too: Mono takes a file lock only on a stream that may write.
+        Using editFile As New FileStream(m_groupLocation.EditLockFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
             ' Staging runs while the lock file is held open with FileShare.None, so other
             ' processes trying to open it fail until the Using block ends.
             editFile.Lock(0, editFile.Length)

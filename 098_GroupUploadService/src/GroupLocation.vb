@@ -26,7 +26,7 @@ Public Class GroupLocation
     Private m_logFileName As String = "GroupUpload_" + Now.ToUniversalTime.ToString("yyyyMMdd") + ".log"
     Private m_settingsFileName As String = "GroupSettings.xml"
 
-    Private m_webserviceLocation As WsLocation = GroupUploadService.WsLocation.ProductionServer
+    Private m_webserviceLocation As WsLocation = WsLocation.ProductionServer
 
     Public Sub New(ByVal rootFolder As ASDirectory)
         m_rootFolder = rootFolder

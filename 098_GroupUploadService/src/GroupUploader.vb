@@ -16,8 +16,8 @@ Public Class GroupUploader
     m_infoController = controller.InfoController
   End Sub
 
-  Friend Property FileToUploadPath As String
-  Friend Property RemoteFileName As String
+  Friend Property FileToUploadPath As String Implements IGroupUploader.FileToUploadPath
+  Friend Property RemoteFileName As String Implements IGroupUploader.RemoteFileName
 
   Friend Sub DoUpload()
 

@@ -1,6 +1,8 @@
 Public Interface IGroupUploader
     Sub UploadToWeb()
     Function CanUpload() As Boolean
+    Property FileToUploadPath As String
+    Property RemoteFileName As String
 End Interface
 
 ''' <summary>

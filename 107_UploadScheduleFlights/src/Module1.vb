@@ -245,6 +245,7 @@ Module Module1
 
                 Dim fResult As New clsResponse
                 ' All flights go in one call, so nothing is uploaded if any line fails to parse.
+                WebServiceFactoryFacade.RegisterLegacyScheduledFlightService()
                 Using ser As ILegacyScheduledFlightService = WebServiceFactoryFacade.GetLegacyScheduledFlightService()
                     fResult = ser.UploadFlights(Definition.PPSName, arr)
                 End Using

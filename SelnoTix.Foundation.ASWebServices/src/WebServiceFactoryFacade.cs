@@ -139,5 +139,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IFlightInfoPDFServiceFactory>().GetFlightInfoPDFService();
         }
+
+        public static void RegisterLegacyScheduledFlightService(string url = null)
+        {
+            Register<ILegacyScheduledFlightServiceFactory, LegacyScheduledFlightServiceFactory>(url, "LegacyScheduledFlightServiceEndpointAddress", "LegacyScheduledFlight");
+        }
+
+        public static ILegacyScheduledFlightService GetLegacyScheduledFlightService()
+        {
+            return Factory<ILegacyScheduledFlightServiceFactory>().GetLegacyScheduledFlightService();
+        }
     }
 }

@@ -32,12 +32,15 @@ namespace ASWebServicesStandIn
 
         public DataSet GetGroupInfo(string userName, string password)
         {
+            // One row for the user's group: the remote name of its group file and the
+            // comma-separated wildcards of the files it takes and leaves out.
             string group = KnownUser(userName, password)[7];
-            var table = new DataTable("GroupSettings");
-            table.Columns.Add("Setting");
-            table.Columns.Add("Value");
+            var table = new DataTable("GroupInfo");
+            table.Columns.Add("GroupFileName");
+            table.Columns.Add("SelectionWildCards");
+            table.Columns.Add("ExclusionWildCards");
             foreach (var row in m_Data.Rows("groups").Where(r => r[0] == group))
-                table.Rows.Add(row[1], row[2]);
+                table.Rows.Add(row[1], row[2], row[3]);
 
             var dataSet = new DataSet(group);
             dataSet.Tables.Add(table);

@@ -1,7 +1,7 @@
 // Stand-in for the suite's back-end web services, which can't be had here: the control panel,
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
-// GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF and
-// RAIM reporting services (SOAP over BasicHttpBinding, the contracts of
+// GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF,
+// RAIM reporting and legacy scheduled-flight services (SOAP over BasicHttpBinding, the contracts of
 // SelnoTix.Foundation.ASWebServices, GarneRixWebService and 045's ReportingService), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
@@ -19,6 +19,7 @@ using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
 using SelnoTix.Foundation.ASWebServices.ErrorFeedbackServiceReference;
 using SelnoTix.Foundation.ASWebServices.FlightInfoPDFServiceReference;
+using SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReference;
 using SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference;
 using SelnoTix.Foundation.ASWebServices.RSChartsServiceReference;
 using SelnoTix.Foundation.ASWebServices.TelemetryServiceReference;
@@ -47,6 +48,7 @@ namespace ASWebServicesStandIn
             Host<IRSCharts>(new RSChartsStandIn(data), baseAddress + "RSChartsService");
             Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
+            Host<ILegacyScheduledFlight>(new LegacyScheduledFlightStandIn(data), baseAddress + "LegacyScheduledFlightService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -88,7 +88,8 @@ namespace SelnoTix.Domain.ManagerFactory
 
         /// <summary>
         /// The public static CreateManagerInstance of a class that implements the asked type, looked up
-        /// in the loaded assemblies and, failing that, in the assemblies they reference.
+        /// in the loaded assemblies and, failing that, in the assemblies they reference and then in the
+        /// program's folder (a program's managers are its plug-ins, beside it).
         /// </summary>
         protected virtual MethodInfo findManagerCreator(Type entityType)
         {
@@ -98,7 +99,8 @@ namespace SelnoTix.Domain.ManagerFactory
                 if (!s_ManagerCreators.TryGetValue(entityType, out creator))
                 {
                     creator = findManagerCreator(entityType, AppDomain.CurrentDomain.GetAssemblies())
-                        ?? findManagerCreator(entityType, referencedAssemblies());
+                        ?? findManagerCreator(entityType, referencedAssemblies())
+                        ?? findManagerCreator(entityType, programFolderAssemblies());
                     // A miss is not kept: an assembly loaded later may hold the manager.
                     if (creator != null)
                         s_ManagerCreators[entityType] = creator;
@@ -162,6 +164,26 @@ namespace SelnoTix.Domain.ManagerFactory
                     pending.Enqueue(loaded);
                     yield return loaded;
                 }
+            }
+        }
+
+        /// <summary>
+        /// The assemblies in the program's folder, loaded now.
+        /// </summary>
+        private static IEnumerable<Assembly> programFolderAssemblies()
+        {
+            foreach (string file in System.IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+            {
+                Assembly loaded;
+                try
+                {
+                    loaded = Assembly.LoadFrom(file);
+                }
+                catch (Exception)
+                {
+                    continue;
+                }
+                yield return loaded;
             }
         }
 

@@ -23,8 +23,7 @@ namespace SelnoTix.Tests.ASWebServices
             {
                 DataTable settings = service.GetGroupInfo("dispatch1", "secret3").Tables[0];
 
-                Assert.Equal(new[] { "DrawingAdvance=false", "UploadFolder=CargoUploads" },
-                             settings.Rows.Cast<DataRow>().Select(r => r["Setting"] + "=" + r["Value"]));
+                Assert.Equal(new object[] { "CARGOGROUP", "*.csv", "" }, settings.Rows.Cast<DataRow>().Single().ItemArray);
                 Assert.Equal("", service.ValidatePassword("dispatch1", "wrong"));
             }
         }

@@ -1,0 +1,15 @@
+using System;
+using ASUploadScheduleFlightsLegacy;
+
+namespace SelnoTix.Foundation.ASWebServices.Interfaces
+{
+    public interface ILegacyScheduledFlightServiceFactory
+    {
+        ILegacyScheduledFlightService GetLegacyScheduledFlightService();
+    }
+
+    public interface ILegacyScheduledFlightService : IDisposable
+    {
+        clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights);
+    }
+}

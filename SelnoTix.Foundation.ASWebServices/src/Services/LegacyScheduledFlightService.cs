@@ -1,0 +1,18 @@
+using ASUploadScheduleFlightsLegacy;
+using SelnoTix.Foundation.ASWebServices.Interfaces;
+using SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReference;
+
+namespace SelnoTix.Foundation.ASWebServices.Services
+{
+    /// <summary>
+    /// Pass-through to the legacy scheduled-flight client.
+    /// </summary>
+    public class LegacyScheduledFlightService : WebServiceClientOwner<LegacyScheduledFlightClient>, ILegacyScheduledFlightService
+    {
+        public LegacyScheduledFlightService(LegacyScheduledFlightClient client) : base(client)
+        {
+        }
+
+        public clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights) => Client.UploadFlights(ppsName, flights);
+    }
+}

@@ -1,0 +1,58 @@
+Imports System.Diagnostics
+Imports System.Net
+Imports System.Net.Sockets
+
+Namespace SuitePrograms
+    ' The stand-in back-end (stubs/ASWebServicesStandIn) of a test class, started from its built exe
+    ' on a free loopback port with a copy of its data folder, so that what it keeps of the calls
+    ' (data/records) is the class's own; stopped after the class.
+    Public Class BackEnd
+        Implements IDisposable
+
+        Private ReadOnly m_Process As Process
+        Public ReadOnly Port As Integer
+        Public ReadOnly DataFolder As String = Path.Combine(Path.GetTempPath(), "backend-" & Guid.NewGuid().ToString("N"))
+
+        Public Sub New()
+            Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(BackEnd).Assembly.Location))
+            While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
+                root = root.Parent
+            End While
+            Dim folder = Path.Combine(root.FullName, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48")
+            Directory.CreateDirectory(DataFolder)
+            For Each file In Directory.GetFiles(Path.Combine(folder, "data"))
+                IO.File.Copy(file, Path.Combine(DataFolder, Path.GetFileName(file)))
+            Next
+            Dim free As New TcpListener(IPAddress.Loopback, 0)
+            free.Start()
+            Port = CType(free.LocalEndpoint, IPEndPoint).Port
+            free.Stop()
+            m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(folder, "ASWebServicesStandIn.exe"), Port, DataFolder)) With {.UseShellExecute = False})
+            For i = 1 To 200
+                Try
+                    Using client As New TcpClient()
+                        client.Connect("127.0.0.1", Port)
+                        Exit For
+                    End Using
+                Catch ex As SocketException
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
+        End Sub
+
+        Public Function Url(ByVal service As String) As String
+            Return "http://127.0.0.1:" & Port & "/" & service
+        End Function
+
+        ' The file in which the stand-in keeps what it was sent under the name.
+        Public Function Record(ByVal name As String) As String
+            Return Path.Combine(DataFolder, "records", name)
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Not m_Process.HasExited Then m_Process.Kill()
+            m_Process.WaitForExit(10000)
+            Directory.Delete(DataFolder, True)
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,80 @@
+Imports System.Diagnostics
+Imports System.Xml.Linq
+
+Namespace SuitePrograms
+    ' A program of the suite installed in a folder of its own (a copy of its build output), with its
+    ' .exe.config pointing its back-end endpoints at the stand-in, and started there with mono.
+    Public Class ProgramRun
+        Implements IDisposable
+
+        Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "prog-" & Guid.NewGuid().ToString("N"))
+        Public ReadOnly Exe As String
+        ' Environment of the program's process beyond the test's own (HOME, TMPDIR, MONO_REGISTRY_PATH...).
+        Public ReadOnly Environment As New Dictionary(Of String, String)
+
+        Public Sub New(ByVal part As String, ByVal exeName As String, ByVal ParamArray settings As String())
+            Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(ProgramRun).Assembly.Location))
+            While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
+                root = root.Parent
+            End While
+            Dim output = Path.Combine(root.FullName, part, "src", "bin", "Debug", "net48")
+            Directory.CreateDirectory(Folder)
+            For Each file In Directory.GetFiles(output)
+                IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
+            Next
+            Exe = Path.Combine(Folder, exeName)
+            ' The program's own configuration (binding redirects...) with the test's settings.
+            Dim config = XDocument.Load(Exe & ".config")
+            config.Root.Elements("appSettings").Remove()
+            Dim appSettings As New XElement("appSettings")
+            For i = 0 To settings.Length - 1 Step 2
+                appSettings.Add(New XElement("add", New XAttribute("key", settings(i)), New XAttribute("value", settings(i + 1))))
+            Next
+            config.Root.AddFirst(appSettings)
+            config.Save(Exe & ".config")
+        End Sub
+
+        Public Function Start(ByVal command As String, ByVal args As String) As Process
+            Dim psi As New ProcessStartInfo(command, args) With {.UseShellExecute = False, .WorkingDirectory = Folder}
+            psi.EnvironmentVariables("MONO_IOMAP") = "all"
+            For Each pair In Environment
+                psi.EnvironmentVariables(pair.Key) = pair.Value
+            Next
+            Return Process.Start(psi)
+        End Function
+
+        ' Runs the exe to its end (within a minute) and gives its exit code.
+        Public Function Run(Optional ByVal args As String = "") As Integer
+            Using p = Start("mono", """" & Exe & """ " & args)
+                Assert.True(p.WaitForExit(60000), Path.GetFileName(Exe) & " did not end")
+                Return p.ExitCode
+            End Using
+        End Function
+
+        Public Function Text(ByVal name As String) As String
+            Dim file = Path.Combine(Folder, name)
+            Return If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
+        End Function
+
+        ' A registry key with string values in the file-backed store of Mono's registry that
+        ' MONO_REGISTRY_PATH (HKLM) or HOME (HKCU) of the program points at.
+        Public Shared Sub WriteRegistryKey(ByVal store As String, ByVal key As String, ByVal ParamArray values As String())
+            Dim dir = Path.Combine(store, key.ToLowerInvariant().Replace("\"c, Path.DirectorySeparatorChar))
+            Directory.CreateDirectory(dir)
+            Dim xml = "<values>"
+            For i = 0 To values.Length - 1 Step 2
+                xml &= String.Format("<value name=""{0}"" type=""string"">{1}</value>", values(i), Security.SecurityElement.Escape(values(i + 1)))
+            Next
+            File.WriteAllText(Path.Combine(dir, "values.xml"), xml & "</values>")
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Directory.Delete(Folder, True)
+        End Sub
+    End Class
+
+    ' The test classes that run the suite's programs run one after the other.
+    <CollectionDefinition("SuitePrograms")>
+    Public Class SuiteProgramsCollection
+    End Class
+End Namespace
