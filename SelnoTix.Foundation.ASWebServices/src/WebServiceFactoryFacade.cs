@@ -149,5 +149,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IEROPSAltsSpecifierServiceFactory>().GetEROPSAltsSpecifierService();
         }
+
+        public static void RegisterLegacyScheduledFlightService(string url = null)
+        {
+            Register<ILegacyScheduledFlightServiceFactory, LegacyScheduledFlightServiceFactory>(url, "LegacyScheduledFlightServiceEndpointAddress", "LegacyScheduledFlight");
+        }
+
+        public static ILegacyScheduledFlightService GetLegacyScheduledFlightService()
+        {
+            return Factory<ILegacyScheduledFlightServiceFactory>().GetLegacyScheduledFlightService();
+        }
     }
 }
