@@ -275,9 +275,9 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
         /// Airport.Identifier becomes ICAOCode; Position must be non-null here, unlike the escape
         /// airport list which substitutes zeros.
         /// </summary>
-        private static Airport Convert(EDTOAirport airport)
+        private static Entities.Airport Convert(EDTOAirport airport)
         {
-	        return new Airport
+	        return new Entities.Airport
 	        {
 		        ICAOCode = airport.Identifier,
 		        Elevation = airport.Elevation,

@@ -149,5 +149,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IEROPSAltsSpecifierServiceFactory>().GetEROPSAltsSpecifierService();
         }
+
+        public static void RegisterEnrouteTerrainAnalysisService(string url = null)
+        {
+            Register<IEnrouteTerrainAnalysisServiceFactory, EnrouteTerrainAnalysisServiceFactory>(url, "EnrouteTerrainAnalysisServiceEndpointAddress", "EnrouteTerrainAnalysis");
+        }
+
+        public static void RegisterBorderIntersectionService(string url = null)
+        {
+            Register<IBorderIntersectionServiceFactory, BorderIntersectionServiceFactory>(url, "BorderIntersectionServiceEndpointAddress", "BorderIntersection");
+        }
     }
 }

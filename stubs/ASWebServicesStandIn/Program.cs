@@ -1,7 +1,7 @@
 // Stand-in for the suite's back-end web services, which can't be had here: the control panel,
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
 // GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF and
-// RAIM reporting and EROPS alternates services (SOAP over BasicHttpBinding, the contracts of
+// RAIM reporting, EROPS alternates, en-route terrain analysis and border intersection services (SOAP over BasicHttpBinding, the contracts of
 // SelnoTix.Foundation.ASWebServices, GarneRixWebService and 045's ReportingService), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
@@ -49,6 +49,8 @@ namespace ASWebServicesStandIn
             Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
             Host<IEROPSAltsSpecifier>(new EROPSAltsSpecifierStandIn(data), baseAddress + "EROPSAltsSpecifierService");
+            Host<SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference.IEnrouteTerrainAnalysisService>(new EnrouteTerrainAnalysisStandIn(data), baseAddress + "EnrouteTerrainAnalysisService");
+            Host<SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference.IBorderIntersection>(new BorderIntersectionStandIn(data), baseAddress + "BorderIntersectionService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -5,6 +5,7 @@ using SelnoTix.Utility.ASErrorHandling;
 using System;
 using System.ServiceModel;
 using Unity;
+using WebServiceFactory = SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 
 using ETARefEntities = SelnoTix.Domain.ASEnrouteTerrainAnalysis.Entities;
 using WS = SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference;
@@ -21,7 +22,7 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis.Adapter.GarneRix
         /// <summary>
         /// CalculateEnrouteTerrainAnalysis is the single function needed by the external regards to the ETA
         /// </summary>
-        public EnrouteTerrainAnalysisResult CalculateEnrouteTerrainAnalysis(EnrouteTerrainAnalysisRequest enrouteTerrainAnalysisRequest, ASInterfaces.UserInterfaces.IUser user)
+        public EnrouteTerrainAnalysisResult CalculateEnrouteTerrainAnalysis(EnrouteTerrainAnalysisRequest enrouteTerrainAnalysisRequest, global::ASInterfaces.UserInterfaces.IUser user)
         {
             // Filled by whichever catch block runs and folded into the error text of the returned
             // result.

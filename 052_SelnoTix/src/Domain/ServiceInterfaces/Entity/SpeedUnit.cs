@@ -15,6 +15,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         KilometersHour,
         // Knot is the name the callers use; not an [EnumMember], so the wire keeps "Knots".
-        Knot = Knots
+        Knot = Knots,
+        // Kilometers is the name 101 uses for KilometersHour, also off the wire.
+        Kilometers = KilometersHour
     }
 }

@@ -13,6 +13,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         Kilogram,
         [EnumMember]
-        Tonnes
+        Tonnes,
+        // The plural names that 034, 036 and 101 use; not [EnumMember]s, so the wire keeps the singular names.
+        Pounds = Pound,
+        Kilograms = Kilogram
     }
 }
