@@ -159,5 +159,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<ILegacyScheduledFlightServiceFactory>().GetLegacyScheduledFlightService();
         }
+
+        public static void RegisterEnrouteTerrainAnalysisService(string url = null)
+        {
+            Register<IEnrouteTerrainAnalysisServiceFactory, EnrouteTerrainAnalysisServiceFactory>(url, "EnrouteTerrainAnalysisServiceEndpointAddress", "EnrouteTerrainAnalysis");
+        }
+
+        public static void RegisterBorderIntersectionService(string url = null)
+        {
+            Register<IBorderIntersectionServiceFactory, BorderIntersectionServiceFactory>(url, "BorderIntersectionServiceEndpointAddress", "BorderIntersection");
+        }
     }
 }

@@ -1,8 +1,8 @@
-// Stand-in for the suite's back-end web services, which can't be had here: the control panel,
-// crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
-// GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF,
-// RAIM reporting, EROPS alternates and legacy scheduled-flight services (SOAP over BasicHttpBinding, the contracts of
-// SelnoTix.Foundation.ASWebServices, GarneRixWebService and 045's ReportingService), and the web configurations API
+// Stand-in for the suite's back-end web services, which can't be had here: every SOAP service that Main
+// hosts below (BasicHttpBinding, the contracts of SelnoTix.Foundation.ASWebServices, GarneRixWebService
+// and 045's ReportingService: control panel, crew briefing user, customer code (licence), token (sign-in),
+// error feedback, telemetry, GarneRix runway analysis, crew-briefing feeds, charts, PDFs, RAIM, EROPS,
+// scheduled flights, terrain, border intersection, ...), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
 // always refuses, the sign-in service gives any named user a token.
@@ -51,6 +51,8 @@ namespace ASWebServicesStandIn
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
             Host<IEROPSAltsSpecifier>(new EROPSAltsSpecifierStandIn(data), baseAddress + "EROPSAltsSpecifierService");
             Host<ILegacyScheduledFlight>(new LegacyScheduledFlightStandIn(data), baseAddress + "LegacyScheduledFlightService");
+            Host<SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference.IEnrouteTerrainAnalysisService>(new EnrouteTerrainAnalysisStandIn(data), baseAddress + "EnrouteTerrainAnalysisService");
+            Host<SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference.IBorderIntersection>(new BorderIntersectionStandIn(data), baseAddress + "BorderIntersectionService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
