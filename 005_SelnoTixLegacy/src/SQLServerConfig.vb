@@ -12,4 +12,5 @@ End Structure
 Public Enum SettingsLegacyTypes
     PrePPS8 = 100
     PPS8 = 200
+    PPS2 = PrePPS8
 End Enum

@@ -40,4 +40,15 @@ Public Enum MapItemType As Integer
     Label = 35
     PaxInfo = 36
     VulcAshArea = 37
+    ' Names 093 uses for the kinds above.
+    RVSMFix = RVSM
+    MNPS = MNPSPoint
+    RestrictedArea = RestrArea
+    STARData = Star
+    ' A fix that is no airway fix proper (type "O" or an MNPS entry/exit), the vector legs to a SID
+    ' or STAR, and a plain position.
+    SoftFix = 38
+    vectortosid = 39
+    vectortostar = 40
+    Position = 41
 End Enum

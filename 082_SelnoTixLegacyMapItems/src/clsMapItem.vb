@@ -132,6 +132,12 @@ Public Class clsMapItem
 
     End Sub
 
+    ''' <summary>A user airport, drawn as an airport.</summary>
+    Public Sub New(ByVal userAirport As SelnoTix.Foundation.Legacy.UserAirports.clsUserAptData)
+        Call Me.New(userAirport.ID, MapItemType.APT, userAirport.Position, Colors.APTColor, userAirport.Name)
+        Me.Item = userAirport
+    End Sub
+
     Public Sub New(ByVal airwayFix As clsAWYFix)
 
         Call Me.New(airwayFix.ID, MapItemType.AWYFix, airwayFix.Position, Colors.AWYFixColor, airwayFix.Name)

@@ -65,6 +65,11 @@ Public Class clsMapShape
         pPositions = New List(Of clsPosition)
     End Sub
 
+    Public Sub New(ByVal Type As MapItemType)
+        Me.New()
+        Me.Type = Type
+    End Sub
+
     Public Sub New(ByVal Type As MapItemType, ByVal LineColor As Color, ByVal FillColor As Color)
         Me.New()
         Me.Type = Type

@@ -9,4 +9,6 @@ Public Enum ASType
     NAT
     AUSOTS
     PACOTS
+    ' A leg to a single point with no airway of its own; its value is the one of SelnoTix.Legacy.AutorouteClasses.
+    PointType = 11
 End Enum

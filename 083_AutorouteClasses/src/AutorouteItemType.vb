@@ -5,4 +5,6 @@ Public Enum AutorouteItemType
     Airport = 0
     Waypoint = 1
     UserDefinedWaypoint = 2
+    ' A point the user picked on the map.
+    UserAirspacePoint = 3
 End Enum

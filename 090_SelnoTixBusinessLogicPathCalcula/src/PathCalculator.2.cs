@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Legacy.ASGeometry;
 using SelnoTix.Legacy.AutorouteClasses;
 using SelnoTix.Legacy.Navigation;
 using ASGraphAdjacencyList = GraphAdjacencyList.Graph;

@@ -368,7 +368,7 @@ Public Class clsStamFile
 
             ' Only the exact value "NO" lets the legacy field decide. Any other value, including
             ' "no", sets NewStoredRoutes to True.
-            If PPSSettings.PPSVersion32Bit = "NO" Then
+            If SelnoTix.Legacy.PPSSettings.PPSVersion32Bit = "NO" Then
                 If pfad.IndexOf("NEWROUTE") >= 0 Then
                     Me.NewStoredRoutes = True
                 Else

@@ -9,16 +9,40 @@ Public Enum ASType
     NAT = 4
     AUSOTS = 5
     PACOTS = 6
+    ' Names the callers use for the same kinds.
+    Awy = Airway
+    Normal = Airway
+    RND = Random
+    Direct = DCT
+    Dist = DCT
+    NatTrack = NAT
+    ORG = NAT
+    AusotsTrack = AUSOTS
+    PacotsTrack = PACOTS
+    ' Legs the route finder adds: arrival legs, the seed leg of a start route, a SID, and a leg to a
+    ' temporary user waypoint.
+    ARR = 7
+    ASt = 8
+    SID = 9
+    atAUTOROUTEWaypointTemp = 10
+    ' A leg to a single point with no airway of its own (Fastrouting's routes).
+    PointType = 11
 End Enum
 Public Enum EdgeType
     [Default] = 0
     Parallel = 1
+    ASSegment = [Default]
+    AutorouteARSegment = Parallel
 End Enum
 Public Enum NodeType
     [Default] = 0
     Source = 1
     Sink = 2
     Force = 3
+    Normal = [Default]
+    Ades = Source
+    Dest = Sink
+    Via = Force
 End Enum
 Public Enum DBSetting
     Local = 0
@@ -59,6 +83,12 @@ Public Enum AutorouteItemType
     Airport = 0
     Waypoint = 1
     UserDefinedWaypoint = 2
+    Navaid = Waypoint
+    User = UserDefinedWaypoint
+    eUDWP = UserDefinedWaypoint
+    ' A point the user picked on the map, and a searched position.
+    UserAirspacePoint = 3
+    itSearchpoint = 4
 End Enum
 ''' <summary>
 ''' No member is 0, so an unset value matches neither, and GetDistanceCalculator falls back to
@@ -67,4 +97,12 @@ End Enum
 Public Enum AutorouteCalcMethod
     Distance = 1
     CALVELIA = 2
+    ' Names the callers use: great circle is the plain distance; time and mixed criteria use the wind.
+    gcd = Distance
+    GreatCircle = Distance
+    Airway = Distance
+    eCritDist = Distance
+    LOP = Distance
+    eCritTime = CALVELIA
+    Mixed = CALVELIA
 End Enum

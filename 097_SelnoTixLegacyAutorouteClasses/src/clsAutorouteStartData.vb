@@ -2,14 +2,14 @@ Option Strict On
 Option Explicit On
 
 Imports System.Collections.Generic
-Imports CALVELIA.Utility.ASMath
-Imports CALVELIA.Utility.ASGeometry
+Imports SelnoTix.Utility.ASMath
+Imports SelnoTix.Utility.ASGeometry
 Imports SelnoTix.Utility.ASGeometry.Coordinates
 Imports SelnoTix.Utility.ASGeometry.Primitives
 Imports SelnoTix.Legacy.Navigation
 Imports SelnoTix.Legacy.NavItems
 Imports SelnoTix.Utility.ASMath
-Imports CALVELIA.Utility
+Imports SelnoTix.Utility
 Imports SelnoTix.NavigationDatabase.Interfaces
 Imports System.Linq
 

@@ -1,7 +1,7 @@
 // Stand-in for the suite's back-end web services, which can't be had here: the control panel,
 // crew briefing user, customer code (licence), token (sign-in), error feedback, telemetry and
 // GarneRix runway-analysis, PPS-to-crew-briefing, route-specific charts, flight info PDF and
-// RAIM reporting services (SOAP over BasicHttpBinding, the contracts of
+// RAIM reporting and AMEXSY flight-message services (SOAP over BasicHttpBinding, the contracts of
 // SelnoTix.Foundation.ASWebServices, GarneRixWebService and 045's ReportingService), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
@@ -14,6 +14,7 @@ using System.ServiceModel;
 using System.Threading;
 using ASRaimPrediction.ReportingService;
 using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
+using SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference;
 using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
 using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
@@ -47,6 +48,7 @@ namespace ASWebServicesStandIn
             Host<IRSCharts>(new RSChartsStandIn(data), baseAddress + "RSChartsService");
             Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
+            Host<IAMEXSY>(new AMEXSYStandIn(data), baseAddress + "AMEXSYService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -294,7 +294,7 @@ Namespace FastroutingData
 
         Public Shared Sub SetSTDDate(ByVal STDDate As Date)
             Try
-                PPSData.StartData.STDDate = STDDate
+                StartData.STDDate = STDDate
             Catch ex As Exception
                 ' Wraps any failure of the assignment with a location text and keeps the original
                 ' exception as the inner one.

@@ -928,12 +928,12 @@ Public Class MapData
             ' visible diagonal grows, so zooming in keeps loaded airways. For example, 2000 then
             ' 3000 clears the list, and 1500 afterwards does not.
             If MaxAwyAreaSize = -1 Then
-                AWYList.Clear()
+                DataLists.AWYList.Clear()
                 MaxAwyAreaSize = GC
             Else
 
                 If GC > MaxAwyAreaSize Then
-                    AWYList.Clear()
+                    DataLists.AWYList.Clear()
                     MaxAwyAreaSize = GC
 
                 End If
@@ -994,21 +994,21 @@ Public Class MapData
 
                 Case Is > 10
 
-                    ItemSize = MapItemSize.Small
+                    Common.ItemSize = MapItemSize.Small
                     AwyLabelFont = New Font(FontFamily.GenericSansSerif, 4)
                     ToolTipPrecision = 25
                     FindNavPrecision = 25
 
                 Case Is > 5
 
-                    ItemSize = MapItemSize.Medium
+                    Common.ItemSize = MapItemSize.Medium
                     AwyLabelFont = New Font(FontFamily.GenericSansSerif, 6)
                     ToolTipPrecision = 10
                     FindNavPrecision = 10
 
                 Case Else
 
-                    ItemSize = MapItemSize.Large
+                    Common.ItemSize = MapItemSize.Large
                     AwyLabelFont = New Font(FontFamily.GenericSansSerif, 8)
                     ' Below 5 degrees the tooltip precision follows the span itself. For example,
                     ' 4.6 gives 5 and 0.4 gives 0.

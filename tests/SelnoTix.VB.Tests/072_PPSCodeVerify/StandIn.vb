@@ -39,7 +39,10 @@ Namespace CodeVerify
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            If m_Process IsNot Nothing AndAlso Not m_Process.HasExited Then m_Process.Kill()
+            If m_Process IsNot Nothing AndAlso Not m_Process.HasExited Then
+                m_Process.Kill()
+                m_Process.WaitForExit()
+            End If
         End Sub
     End Class
 End Namespace

@@ -4,7 +4,6 @@ using SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.Legacy.NavItems;
 using SelnoTix.Utility.AutoFastrouting.Model.Interface;
-using SelnoTix_v_2_1.ASGeometry;
 using AutoFastroutingSegment = AutorouteClasses.clsAutoRouteSegment;
 using AutoFastroutingRoute = AutorouteClasses.clsRoute;
 

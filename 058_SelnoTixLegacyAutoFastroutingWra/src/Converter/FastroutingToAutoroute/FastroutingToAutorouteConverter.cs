@@ -6,6 +6,14 @@ using SelnoTix.Legacy.AutorouteClasses;
 using SelnoTix.Legacy.NavItems;
 using ASInterfaces.UserInterfaces;
 using AutorouteClasses;
+// Types both auto-route libraries declare: the start data and items come from Fastrouting (AutorouteClasses),
+// the found route and its legs from SelnoTix.Legacy.AutorouteClasses.
+using clsAutorouteStartData = AutorouteClasses.clsAutorouteStartData;
+using AutorouteStartItem = AutorouteClasses.AutorouteStartItem;
+using AutorouteEndItem = AutorouteClasses.AutorouteEndItem;
+using AutorouteItemType = AutorouteClasses.AutorouteItemType;
+using clsAutoRouteSegment = SelnoTix.Legacy.AutorouteClasses.clsAutoRouteSegment;
+using ASType = SelnoTix.Legacy.AutorouteClasses.ASType;
 
 namespace SelnoTix.Legacy.AutoFastroutingWrapper.Converter.FastroutingToAutoroute
 {

@@ -40,6 +40,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         PPSDefaultConfig,
         AutoDispatch,
         ValmeTo,
+        CBPlanning,
     }
 
     /// <summary>

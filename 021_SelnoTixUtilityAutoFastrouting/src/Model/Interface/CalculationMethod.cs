@@ -1,0 +1,14 @@
+namespace SelnoTix.Utility.AutoFastrouting.Model.Interface
+{
+    /// <summary>
+    /// What the route generation minimises: the distance, or the time with the winds (the wind-corrected
+    /// CALVELIA distance).
+    /// </summary>
+    public enum CalculationMethod
+    {
+        ShortestDistance,
+        ShortestTime,
+        Distance = ShortestDistance,
+        CALVELIA = ShortestTime
+    }
+}

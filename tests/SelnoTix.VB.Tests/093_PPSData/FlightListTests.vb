@@ -1,0 +1,48 @@
+Imports PPSData
+Imports SelnoTix.Domain.Configurations.Entity.Users
+Imports SelnoTix.Domain.Users
+Imports SelnoTix.Foundation.ASWebServices
+Imports SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference
+Imports SelnoTix.Utility.ASIoUtility
+
+Namespace FastroutingSharedData
+    ' J12: the flight list's helpers; the aircraft of a flight comes from the REG/ of its latest filed plan,
+    ' which the AMEXSY stand-in holds for flight 4711 (stubs/ASWebServicesStandIn/data/amexsymessages.txt).
+    <Collection(InstalledSuite.Name)>
+    Public Class FlightListTests
+        Implements IClassFixture(Of CodeVerify.StandIn)
+
+        Private ReadOnly m_User As New EUser(1, New EUserName("pilot1"), "secret1", New EAccount(1, "EDDF", "Frankfurt Air", New ASDirectory(Path.GetTempPath()), False))
+
+        Public Sub New(ByVal backEnd As CodeVerify.StandIn)
+            WebServiceFactoryFacade.RegisterAMEXSYService(backEnd.Url("AMEXSYService"))
+        End Sub
+
+        <Fact>
+        Public Sub AircraftFromTheLatestFiledPlan()
+            Dim assets = SelnoTix.Legacy.PPS2CBSettings.AssetsDir(Nothing)
+            Directory.CreateDirectory(assets)
+            Dim flight As New FPLListItem With {.Id = 4711, .ATCId = "DLH400", .ATCDep = "EDDF", .ATCDest = "EDDB"}
+            Assert.Equal("", FlightListMethods.GetFPLAcft(m_User, flight))
+            File.WriteAllBytes(Path.Combine(assets, "IBA.ac6"), New Byte(0) {})
+            Try
+                Assert.Equal("IBA", FlightListMethods.GetFPLAcft(m_User, flight))
+                File.WriteAllBytes(Path.Combine(assets, "DAIBA.ac6"), New Byte(0) {})
+                Assert.Equal("DAIBA", FlightListMethods.GetFPLAcft(m_User, flight))
+            Finally
+                File.Delete(Path.Combine(assets, "IBA.ac6"))
+                File.Delete(Path.Combine(assets, "DAIBA.ac6"))
+            End Try
+        End Sub
+
+        <Fact>
+        Public Sub DictionaryAndFuelValues()
+            Dim values As New Dictionary(Of String, String) From {{"FUEL", "23,5"}}
+            Assert.Equal("23,5", FlightListMethods.GetValueFromDictionary(" fuel ", values))
+            Assert.Equal("", FlightListMethods.GetValueFromDictionary("ATC", values))
+            Assert.Equal("24", FlightListMethods.GetFuelValue("23,5"))
+            Assert.Equal("23", FlightListMethods.GetFuelValue("23.4"))
+            Assert.Equal("", FlightListMethods.GetFuelValue(",7"))
+        End Sub
+    End Class
+End Namespace

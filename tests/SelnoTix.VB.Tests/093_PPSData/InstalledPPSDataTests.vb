@@ -1,0 +1,63 @@
+Imports PPSData
+
+Namespace FastroutingSharedData
+    ' Fastrouting's readers of the installation's folders, on the installation of the collection.
+    <Collection(InstalledSuite.Name)>
+    Public Class InstalledPPSDataTests
+        Private Function User() As SelnoTix.Legacy.LegacyPPSUser
+            Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(Installation.SharedFolder, "EGLL")))
+            Return New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
+        End Function
+
+        ' J8: an aircraft file of 1000-byte blocks: name (block 1), ident (block 2), the level table
+        ' (block 10) and speeds (block 12) give the cruise speed.
+        <Fact>
+        Public Sub AircraftProfileFile()
+            Dim blocks(12 * 1000 - 1) As Byte
+            Text.Encoding.ASCII.GetBytes("A320 TEST").CopyTo(blocks, 99)
+            Text.Encoding.ASCII.GetBytes("DAIPA").CopyTo(blocks, 1000)
+            For i As Integer = 0 To 3
+                BitConverter.GetBytes(CShort(290 + 40 * i)).CopyTo(blocks, 9 * 1000 + 99 + i * 30)
+                BitConverter.GetBytes(CShort(440 + 10 * i)).CopyTo(blocks, 11 * 1000 + 99 + i * 40)
+            Next
+            Dim dir = SelnoTix.Legacy.PPS2CBSettings.AssetsDir(User().CurrentAccount)
+            Directory.CreateDirectory(dir)
+            File.WriteAllBytes(Path.Combine(dir, "A320.ac6"), blocks)
+            Dim acft As New clsAcftData()
+            acft.Load(User(), "A320")
+            Assert.Equal(12, acft.Configurations.Count)
+            Assert.Equal("A320 TEST", acft.Name.Trim())
+            Assert.Equal("DAIPA", acft.Ident.Trim())
+            Assert.Equal(440, acft.Speed)
+        End Sub
+
+        ' J9: the SID/STAR closures of the company's CSV (a blank Active counts as active, so closed), closures
+        ' for all SIDs after the specific ones. The
+        ' installer's column definitions (.csc) and CSV list stand in the program data configuration folder.
+        <Fact>
+        Public Sub SidStarClosuresFromCsv()
+            Dim config = SelnoTix.Legacy.MFileLocationsManager.Instance().ProgramDataConfigurationDir()
+            Directory.CreateDirectory(config)
+            Dim installed = {Path.Combine(config, "PPS8CSV.csc"), Path.Combine(config, "PPS8CSV.CSV"), Path.Combine(config, "SIDSTARAvlb.csc")}
+            Try
+                File.WriteAllText(installed(0), "CSVFile;Description")
+                File.WriteAllText(installed(1), "SIDSTARAvlb.csv" & vbCrLf)
+                File.WriteAllText(installed(2), "PointTypeId;PtId;SIDSTARId;AptId;Active;FromToAPT;Rwy;DOW;ValidFrom;ValidTo;Remarks")
+                Dim reader As New clsSIDSTARAvlbCSV(User())
+                Assert.Empty(reader.Load())
+                Dim csv = SelnoTix.Legacy.MFileLocationsManager.Instance().GetCSVFilePath(User(), "SIDSTARAvlb.csv")
+                File.AppendAllText(csv, vbCrLf & "SID;ALL;ALL;EDDF;False;EDDF;;;;;" & vbCrLf & "STAR;ABC;ABC1A;EDDB;;EDDB;25L;1234567;;;closed" & vbCrLf)
+                Dim closures = reader.Load()
+                Assert.Equal({"ABC1A", "ALL"}, closures.Select(Function(c) c.SIDSTARId))
+                Assert.False(closures(0).Open)
+                Assert.True(closures(1).Open)
+                Assert.Equal("25L", closures(0).Rwy)
+            Finally
+                For Each f In installed
+                    File.Delete(f)
+                Next
+            End Try
+        End Sub
+
+    End Class
+End Namespace
