@@ -13,4 +13,5 @@ Public Enum SettingsLegacyTypes
     PrePPS8 = 100
     PPS8 = 200
     CP = 300
+    PPS2 = PrePPS8
 End Enum

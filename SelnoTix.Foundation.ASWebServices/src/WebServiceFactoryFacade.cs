@@ -169,5 +169,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             Register<IBorderIntersectionServiceFactory, BorderIntersectionServiceFactory>(url, "BorderIntersectionServiceEndpointAddress", "BorderIntersection");
         }
+
+        public static void RegisterAMEXSYService(string url = null)
+        {
+            Register<IAMEXSYServiceFactory, AMEXSYServiceFactory>(url, "AMEXSYServiceEndpointAddress", "AMEXSY");
+        }
+
+        public static IAMEXSYService GetAMEXSYService()
+        {
+            return Factory<IAMEXSYServiceFactory>().GetAMEXSYService();
+        }
     }
 }

@@ -2,7 +2,7 @@
 // hosts below (BasicHttpBinding, the contracts of SelnoTix.Foundation.ASWebServices, GarneRixWebService
 // and 045's ReportingService: control panel, crew briefing user, customer code (licence), token (sign-in),
 // error feedback, telemetry, GarneRix runway analysis, crew-briefing feeds, charts, PDFs, RAIM, EROPS,
-// scheduled flights, terrain, border intersection, ...), and the web configurations API
+// scheduled flights, terrain, border intersection, AMEXSY flight messages, ...), and the web configurations API
 // (plain HTTP, with the settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
 // always refuses, the sign-in service gives any named user a token.
@@ -14,6 +14,7 @@ using System.ServiceModel;
 using System.Threading;
 using ASRaimPrediction.ReportingService;
 using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
+using SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference;
 using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
 using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
@@ -53,6 +54,7 @@ namespace ASWebServicesStandIn
             Host<ILegacyScheduledFlight>(new LegacyScheduledFlightStandIn(data), baseAddress + "LegacyScheduledFlightService");
             Host<SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference.IEnrouteTerrainAnalysisService>(new EnrouteTerrainAnalysisStandIn(data), baseAddress + "EnrouteTerrainAnalysisService");
             Host<SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference.IBorderIntersection>(new BorderIntersectionStandIn(data), baseAddress + "BorderIntersectionService");
+            Host<IAMEXSY>(new AMEXSYStandIn(data), baseAddress + "AMEXSYService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
