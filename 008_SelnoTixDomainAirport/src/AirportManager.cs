@@ -3,14 +3,10 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
-using SelnoTix.Domain.ASInterfaces.PluginInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.ASNAV;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.Domain.Configuration;
-using SelnoTix.Domain.Location.Entity;
-using SelnoTix.Domain.NotamData;
 using SelnoTix.FlightPlanning;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -20,7 +16,6 @@ using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Utility.ASUnits.Length;
-using CNotam;
 
 namespace SelnoTix.Domain.Airport
 {
@@ -275,12 +270,12 @@ namespace SelnoTix.Domain.Airport
 
             if (isLandingAirport)
             {
-                procedures = repo.GetSTARListForAirport(airport).Where(s => s.Type == ESIDSTAR.SIDSTARType.STAR || s.Type == ESIDSTAR.SIDSTARType.STARRNAV).ToList();
+                procedures = repo.GetSTARListForAirport(airport).Where(s => s.Type == ESIDSTAR.SIDSTARType.SimpleArrival || s.Type == ESIDSTAR.SIDSTARType.MultiArrival).ToList();
 
                 // Other STAR types are used only as a fallback when no STAR or RNAV STAR exists.
                 if (!procedures.Any())
                 {
-                    procedures = repo.GetSTARListForAirport(airport).Where(s => s.Type == ESIDSTAR.SIDSTARType.OTHER_STAR).ToList();
+                    procedures = repo.GetSTARListForAirport(airport).Where(s => s.Type != ESIDSTAR.SIDSTARType.Approach).ToList();
                 }
             }
             else
@@ -322,7 +317,7 @@ namespace SelnoTix.Domain.Airport
                 ASSphereCoord2D<double> centerPosition = center.SpherePos2D;
 
                 retval = new List<IAirport>(airports
-                    .Where(airport => airport.Position.CalcDistanceTo(centerPosition) < radius && airport.LongestRunwayLength() >= minRunwayLength)
+                    .Where(airport => airport.Position.CalcDistanceTo(centerPosition) < radius && ConvertExtensionMethods.LongestRunwayLength(airport) >= minRunwayLength)
                     .OrderBy(airport => airport.Position.CalcDistanceTo(centerPosition))
                     .ToList());
             }

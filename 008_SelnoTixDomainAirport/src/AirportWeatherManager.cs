@@ -5,7 +5,6 @@ using System.Configuration;
 using System.IO;
 using System.Threading;
 using ASInterfaces.UserInterfaces;
-using ASMediator.Mediator;
 using SelnoTix.Foundation.WX_NOTAM_Fetcher;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;

@@ -11,7 +11,7 @@ namespace SelnoTix.Domain.Airport
         #region CTORs
 
         public AirportWeatherManagerException(string message, Exception innerEx)
-            : base(SeverityLevel.Critical, message, innerEx)
+            : base(SeverityLevel.Critical, message, innerEx, null)
         {
         }
 

@@ -12,7 +12,12 @@ namespace SelnoTix.Utility.ATCRoute
         NDB,
         Terminal,
         Unknown,
-        UserDefined
+        UserDefined,
+        // the types that 130 gives the points of 129's look-up
+        Airport,
+        FlightLevelChange,
+        Position,
+        SpeedChange
     }
 
     /// <summary>
@@ -29,6 +34,8 @@ namespace SelnoTix.Utility.ATCRoute
         AirwayConnectorPoint,
         Departure,
         Destination,
-        Unknown
+        Unknown,
+        // the sources that 130 gives the points of 129's look-up
+        StandardSar, CustomSar, LocalSar, Nav, Nav1, Nav2, PseudoNamed, Predefined, UserDefined
     }
 }

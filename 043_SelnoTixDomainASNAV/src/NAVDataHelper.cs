@@ -1,6 +1,9 @@
 using System;
 using System.Collections.Generic;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.NavigationDatabase.Interfaces;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASNAV
 {
@@ -44,6 +47,35 @@ namespace SelnoTix.Domain.ASNAV
         public string ConnectionString
         {
             get { return NAVDataSet.ConnectionString; }
+        }
+
+        /// <summary>
+        /// The waypoints and navaids of the data set with this identifier (terminal points too when asked); the
+        /// user's own waypoints are not part of a NAV2 data set and come from 129's look-up.
+        /// </summary>
+        public IEnumerable<IPoint> GetAllWaypointsByIdentifier(string identifier, bool shouldIncludeTerminalPoints = false, bool shouldIncludeUserDefinedWaypoints = false, IUser user = null)
+        {
+            return Repository.GetAllWaypointsByIdentifier(identifier, shouldIncludeTerminalPoints);
+        }
+
+        /// <summary>The waypoints of the data set that are named after their position.</summary>
+        public IEnumerable<IPoint> GetAllPseudoNamedWaypoints()
+        {
+            return Repository.PseudoNamedWaypoints.Values;
+        }
+
+        private NavigationManager m_NavigationManager;
+
+        /// <summary>The data set read into memory on first use.</summary>
+        private NavigationRepository Repository
+        {
+            get
+            {
+                lock (s_Lock)
+                {
+                    return (m_NavigationManager ?? (m_NavigationManager = new NavigationManager(ConnectionString))).Repository;
+                }
+            }
         }
 
         /// <summary>

@@ -3,7 +3,7 @@ using SelnoTix.Legacy.MapItems;
 using SelnoTix.NavigationDataManager.ExtensionMethods;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
 using System;
 using System.Collections.Generic;
@@ -399,7 +399,7 @@ namespace SelnoTix.NavigationDataManager
             // CDR entries are grouped by identifier, and every group whose key matches this
             // segment's airway is examined.
             var matchingCdrIdentifiers = NavRepo.CDRAirways
-                .Where(kvp => this.DoesAirwayIdentifierMatchesCDRIdentifier(kvp.Key, airwaySegment.awy));
+                .Where(kvp => this.DoesAirwayIdentifierMatchesCDRIdentifier(kvp.Key, airwaySegment.ID));
             
             var cdrItemsAll = matchingCdrIdentifiers.Select(i => i.Value);
             foreach (var cdrItems in cdrItemsAll)

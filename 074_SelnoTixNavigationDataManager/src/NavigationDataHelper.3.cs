@@ -64,7 +64,7 @@ namespace SelnoTix.NavigationDataManager {
                 var mclsItem = new clsCDRData(mItem.AirwayId, mItem.FromPoint, mItem.ToPoint,
                                     mItem.MinFl, mItem.MaxFl, "",
                                     mItem.CDRCategory, mItem.Monday, mItem.Tuesday, mItem.Wednesday, mItem.Thursday,
-                                    mItem.Friday, mItem.Saturday, mItem.Sunday, mItem.ValidFrom, mItem.ValidTo, mItem.Route);
+                                    mItem.Friday, mItem.Saturday, mItem.Sunday, mItem.ValidFrom ?? DateTime.MinValue, mItem.ValidTo ?? DateTime.MaxValue, mItem.Route);
 
                 lstItems.Add(mclsItem);
             }

@@ -1,17 +1,16 @@
+using SelnoTix.Domain.ASRoute;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.NavigationDatabase.Extension;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDataManager.ExtensionMethods;
-using SelnoTix.NavigationDataManager.Interfaces;
 using SelnoTix.Legacy.MapItems;
 using SelnoTix.Legacy.NavItems;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.NavigationDataManager
 {

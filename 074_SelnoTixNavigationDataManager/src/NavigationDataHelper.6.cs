@@ -5,14 +5,13 @@ using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using System.Threading.Tasks;
-using Toolbox;
 
 namespace SelnoTix.NavigationDataManager
 {

@@ -4,16 +4,10 @@ using System.Linq;
 using SelnoTix.Legacy.MapItems;
 using SelnoTix.Legacy.NavItems;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.NavigationDatabase.FilterCriterias;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.NavigationDataManager.ExtensionMethods;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.Common;
-using SelnoTix.Utility.Common.DateTimeUtilities;
-using SelnoTix.Utility.Common.Logging;
-using SelnoTix.Utility.GeoCalculator;
-using NavItems.CRDItems;
 
 namespace SelnoTix.NavigationDataManager
 {

@@ -1,4 +1,4 @@
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using System;
 using System.Collections.Generic;
 using SelnoTix.Legacy.MapItems;

@@ -1,7 +1,9 @@
+using System;
 using System.Collections.Generic;
+using SelnoTix.Domain.ASNAV;
 using SelnoTix.NavigationDatabase.Route;
 
-namespace SelnoTix.NavigationDataManager
+namespace SelnoTix.Domain.ASRoute
 {
     public class NavigationDataManagerAccessor
     {
@@ -33,6 +35,16 @@ namespace SelnoTix.NavigationDataManager
                     InitializeManager(connString);
                 return _ManagerInstances[connString];
             }
+        }
+
+        /// <summary>
+        /// The manager of the newest installed NAV2 data set valid at the time; with failIfNoneExists
+        /// false, null when no data set is valid then.
+        /// </summary>
+        public static NavigationManager Instance(DateTime dateTime, bool failIfNoneExists = true)
+        {
+            string connString = NAVDataHelper.GetLatestValidNAV2ConnectionString(dateTime, failIfNoneExists);
+            return string.IsNullOrEmpty(connString) ? null : Instance(connString);
         }
 
         private static object _ManagerLockObject = new object();

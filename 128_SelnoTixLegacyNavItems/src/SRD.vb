@@ -9,6 +9,7 @@ Public Enum SRSSource
     UKNATS
     RAD
     FAA
+    DB
 End Enum
 
 ''' <summary>

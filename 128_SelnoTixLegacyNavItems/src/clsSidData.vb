@@ -5,6 +5,7 @@ Imports SelnoTix.Legacy.Navigation
 ''' UniqueId is built from the route ends.
 ''' </summary>
 Public Class clsSidData
+    Implements ILegacySidData
     Private pId, pUniqueId As String
     Public Property AptId As String
     Public Property DepPoints As List(Of clsSidPoint)

@@ -5,6 +5,7 @@ Imports SelnoTix.Legacy.Navigation
 ''' is built from the route ends.
 ''' </summary>
 Public Class clsStarData
+    Implements ILegacyStarData
     Private pId, pUniqueId As String
 
     Public Property AptId As String

@@ -89,6 +89,12 @@ namespace LumenWorks.Framework.IO.Csv
             }
         }
 
+        /// <summary>The header names (none when the file has no header).</summary>
+        public string[] GetFieldHeaders()
+        {
+            return m_HasHeaders ? ReadHeaders() : new string[0];
+        }
+
         private string[] ReadHeaders()
         {
             if (m_Headers != null) return m_Headers;

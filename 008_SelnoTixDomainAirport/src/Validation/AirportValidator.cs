@@ -58,7 +58,7 @@ namespace SelnoTix.Domain.Airport.Validation
                 minimumRunwayLength = ASLength.Zero;
 
             // An equal length passes; only a strictly shorter longest runway fails.
-            if (Airport.LongestRunwayLength() < minimumRunwayLength)
+            if (ConvertExtensionMethods.LongestRunwayLength(Airport) < minimumRunwayLength)
             {
                 SelectabilityStatus = AirportSelectabilityStatus.InvalidRunwayLength;
                 SelectabilityStatusMessage = "Minimum runway length requirement not met";

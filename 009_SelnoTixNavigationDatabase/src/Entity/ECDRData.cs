@@ -27,8 +27,8 @@ namespace SelnoTix.NavigationDatabase.Entity
         public int ToLat { get; set; }
         public int ToLon { get; set; }
         public string Route { get; set; }
-        public DateTime ValidFrom { get; set; }
-        public DateTime ValidTo { get; set; }
+        public DateTime? ValidFrom { get; set; }
+        public DateTime? ValidTo { get; set; }
         public int FromId { get; set; }
         public int ToId { get; set; }
     }

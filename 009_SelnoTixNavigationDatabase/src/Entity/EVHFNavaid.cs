@@ -31,7 +31,12 @@ namespace SelnoTix.NavigationDatabase.Entity
             ILSDME,
             MLSDMEN,
             MLSDMEP,
-            VOR
+            VOR,
+            ILS,
+            TAC,
+            TVOR,
+            VORTAC,
+            VORDME
         }
 
         #endregion enums

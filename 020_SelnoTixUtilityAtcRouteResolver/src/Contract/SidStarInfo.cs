@@ -7,7 +7,8 @@ namespace SelnoTix.Utility.AtcRouteResolver.Contract
         Default,
         Longest,
         Shortest,
-        None
+        None,
+        Homebrew
     }
 
     public class SidStarInfo

@@ -3,7 +3,6 @@ using SelnoTix.Legacy.Navigation;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using SelnoTix.Utility.Common.Logging;
 
 namespace SelnoTix.NavigationDataManager.ExtensionMethods
 {

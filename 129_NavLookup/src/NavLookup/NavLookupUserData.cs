@@ -140,16 +140,16 @@ namespace NavLookup
                 clsPosition udwPosition = new clsPosition(userDefinedWaypointData.Latitude, userDefinedWaypointData.Longitude);
                 // Each waypoint gets ID -1 and no FIR or country; "U" and 6 are passed as given.
                 EUserWaypoint eUserWaypoint = new EUserWaypoint(
-                        new EPoint(ID: -1,
-                        Latitude: udwPosition.Latitude,
-                        Longitude: udwPosition.Longitude,
-                        FIR: string.Empty,
-                        Country: string.Empty,
-                        Identifier: userDefinedWaypointData.Ident,
-                        ICAO: userDefinedWaypointData.Icao,
-                        MagneticVariation: userDefinedWaypointData.MagneticVariation.ToString(),
-                        Frequency: userDefinedWaypointData.Frequency.ToString(CultureInfo.InvariantCulture),
-                        Name: userDefinedWaypointData.Name), "U", 6);
+                        new EPoint(-1,
+                        udwPosition.Latitude,
+                        udwPosition.Longitude,
+                        string.Empty,
+                        string.Empty,
+                        userDefinedWaypointData.Ident,
+                        userDefinedWaypointData.Icao,
+                        userDefinedWaypointData.MagneticVariation.ToString(),
+                        userDefinedWaypointData.Frequency.ToString(CultureInfo.InvariantCulture),
+                        userDefinedWaypointData.Name), "U", 6);
                 customWaypoints.Add(eUserWaypoint);
             }
         }

@@ -2,12 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.Business.Logic.Aviation.Route.Converter;
-using SelnoTix.Business.Logic.Aviation.Route.NavLookup;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.Legacy.ASNavigation.BO.Entities;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -86,11 +84,13 @@ namespace SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver
                     // Errors may be null, in which case ResolveError stays null while
                     // ResolveSuccess is false.
                     result.ResolveError = (resolverResult as AtcResolver.Contract.ResolveFailure).Errors?.ToErrorString();
+                    result.ATCRouteError = result.ResolveError;
                 }
                 else if (resolverResult is AtcResolver.Contract.ResolvePartialSuccess)
                 {
                     result.ResolveSuccess = false;
                     result.ResolveError = (resolverResult as AtcResolver.Contract.ResolvePartialSuccess).Errors?.ToErrorString();
+                    result.ATCRouteError = result.ResolveError;
                     
                 }
                 else if (resolverResult is AtcResolver.Contract.ResolveSuccess)

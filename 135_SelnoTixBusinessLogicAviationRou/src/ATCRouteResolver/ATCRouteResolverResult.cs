@@ -15,7 +15,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver
         public double RouteDistance { get; set; }
         public ResolvedATCRoute ResolvedRoute { get; set; }
         /// <summary>
-        /// Not set by the resolver manager.
+        /// The errors of a failed or partly resolved route, as the callers of the manager read them.
         /// </summary>
         public string ATCRouteError { get; set; }
 

@@ -182,9 +182,9 @@ namespace SelnoTix.Business.Logic.Aviation.Route.Converter
           return NavPointType.Fix;
         case PointType.VORDME:
           return NavPointType.Fix;
-        case PointType.RNAV:
-          return NavPointType.WayPoint;
-        case PointType.AD:
+        case PointType.Waypoint:
+          return NavPointType.Waypoint;
+        case PointType.Airport:
           return NavPointType.Airport;
         case PointType.RADAR_POSITION:
           return NavPointType.RadarPosition;
@@ -207,9 +207,9 @@ namespace SelnoTix.Business.Logic.Aviation.Route.Converter
           return NavPointType.Fix;
         case PointType.VORDME:
           return NavPointType.Fix;
-        case PointType.RNAV:
-          return NavPointType.WayPoint;
-        case PointType.AD:
+        case PointType.Waypoint:
+          return NavPointType.Waypoint;
+        case PointType.Airport:
           return NavPointType.Airport;
         case PointType.RADAR_POSITION:
           return NavPointType.RadarPosition;

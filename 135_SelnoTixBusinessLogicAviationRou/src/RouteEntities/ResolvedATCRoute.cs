@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 
 
 namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
@@ -9,10 +10,12 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
     /// </summary>
     public sealed class SidStarInfo
     {
-        public string SidIdentifier { get; set; } = null;
-        public string StarIdentifier { get; set; } = null;
-        public SidStarStrategyType StarStrategyType { get; set; } = SidStarStrategyType.None;
-        public SidStarStrategyType SidStrategyType { get; set; } = SidStarStrategyType.None;
+        public string SIDIdentifier { get; set; } = null;
+        public string STARIdentifier { get; set; } = null;
+        public string DepartureRunwayIdentifier { get; set; } = null;
+        public string DestinationRunwayIdentifier { get; set; } = null;
+        public SidStarStrategyType StarStrategy { get; set; } = SidStarStrategyType.None;
+        public SidStarStrategyType SidStrategy { get; set; } = SidStarStrategyType.None;
     }
 
     public enum ResolvedRouteConnectionType
@@ -55,7 +58,26 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         /// <summary>
         /// Type
         /// </summary>
-        public string Type { get; set; }
+        public NavPointType Type { get; set; }
+
+        // what ATCRouteConverter copies from the resolver's route point
+        public string Name { get; set; }
+        public string ATCSource { get; set; }
+        public string CruiseTable { get; set; }
+        public int LowerLevel { get; set; }
+        public int UpperLevel { get; set; }
+        public string MagneticVariation { get; set; }
+        public NavPointSource Source { get; set; }
+        public string ConnectionFromPrevious { get; set; }
+        public ResolvedRouteConnectionType ConnectionType { get; set; }
+        public string FL { get; set; }
+        public double Distance_previous { get; set; }
+        public double Distance_accumulated { get; set; }
+        public VHFNavaidType VHFNavaidType { get; set; }
+        public string IcaoAreaCode { get; set; }
+        public bool IsBorderCrossing { get; set; }
+        public string FlightRules { get; set; }
+        public string StayInfo { get; set; }
 
         /// <summary>
         /// Connection to previous Route Point
@@ -140,6 +162,11 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
     public class ResolvedATCRoute
     {
         public List<ResolvedATCRoutePoint> Route { get; set; } = new List<ResolvedATCRoutePoint>();
+
+        public void Add(ResolvedATCRoutePoint routePoint)
+        {
+            Route.Add(routePoint);
+        }
     }
 
 

@@ -6,7 +6,7 @@ using Xunit;
 
 namespace SelnoTix.Tests.OverflightCost
 {
-    [Collection("OfcPackages")]
+    [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
     public class PackageLoaderTests
     {
         static string NewPath() => Path.Combine(Path.GetTempPath(), "ofc013-" + Guid.NewGuid().ToString("N"), "tariff.zip");

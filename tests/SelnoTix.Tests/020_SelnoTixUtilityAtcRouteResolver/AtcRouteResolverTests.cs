@@ -8,9 +8,9 @@ using Xunit;
 
 namespace SelnoTix.Tests.AtcRouteResolver
 {
-    // RouteResolver asks its INavLookupService (129's NavLookupService, not built yet) for both
-    // airports before anything else, so the handlers that need no look-up are run here as
-    // RouteResolver joins them, on a graph of the resolver's own kind.
+    // RouteResolver over 129's NavLookupService runs in RouteResolverNavLookupTests; the handlers
+    // that need no look-up are run here as RouteResolver joins them, on a graph of the resolver's
+    // own kind.
     public class AtcRouteResolverTests
     {
         private static List<AtcElement> Elements(params string[] tokens)

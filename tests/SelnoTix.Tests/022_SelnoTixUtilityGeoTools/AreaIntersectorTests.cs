@@ -1,6 +1,12 @@
+using System;
 using System.Collections.Generic;
+using System.Data;
+using System.Data.SqlClient;
 using System.Linq;
 using Microsoft.SqlServer.Types;
+using SelnoTix.BusinessLogic.OverflightCost;
+using SelnoTix.BusinessLogic.OverflightCost.Model;
+using SelnoTix.Tests.SqlServerStandIn;
 using SelnoTix.Geography.Calculations;
 using SelnoTix.Utility.GeoTools;
 using Xunit;
@@ -9,43 +15,32 @@ namespace SelnoTix.Tests.GeoTools
 {
     public class AreaIntersectorTests
     {
-        // What the program's airspace lookup hands in: FIR polygons as well-known text "lon lat".
-        private class Area : IArea, IAreaInfo
+        // The program's airspace lookup (131) over FIR polygons in a NAV2 database of the SQL Server stand-in,
+        // and its route points.
+        private static IAirspaceLookup Lookup(params (string code, string wkt)[] firs)
         {
-            public Area(string code, string wkt) { Code = code; Name = code + " FIR"; Geo = SqlGeography.Parse(wkt); }
-            public string Code { get; }
-            public string Name { get; }
-            public IAreaInfo Info => this;
-            public SqlGeography Geo { get; }
+            string db = SqlServer.NewDatabase("NAV2", "009_SelnoTixNavigationDatabase/database/NAV2.sql");
+            SqlServer.Execute(db, "INSERT INTO SystemParameters (Id, positionfactor) VALUES (1, 100)");
+            int id = 0;
+            foreach (var fir in firs)
+            {
+                var shape = new SqlParameter { SqlDbType = SqlDbType.Udt, UdtTypeName = "geography", Value = SqlGeography.Parse(fir.wkt) };
+                SqlServer.Execute(db, "INSERT INTO Airspace (Id, ICAOCode, Name, AirspaceAddress, AirspaceType, SQLGeography, SmallerSQLGeography, BufferedSQLGeography) " +
+                    "VALUES (@Id, @Code, @Name, @Code, 0, @Shape, @Shape, @Shape)", "@Id", ++id, "@Code", fir.code, "@Name", fir.code + " FIR", "@Shape", shape);
+            }
+            return new AirspaceLookup(SqlServer.ConnectionString(db));
         }
 
-        private class Lookup : IAirspaceLookup
-        {
-            private readonly IList<IArea> areas;
-            public Lookup(params IArea[] areas) { this.areas = areas; }
-            public IList<IArea> GetAllAreas() => areas;
-        }
+        private static IPoint RoutePoint(string id, double lat, double lon) => new Point { Identifier = id, Lat = lat, Lon = lon, Meta = "", Type = PointType.Routepoint };
 
-        private class RoutePoint : IPoint
-        {
-            public RoutePoint(string id, double lat, double lon) { Identifier = id; Lat = lat; Lon = lon; }
-            public string Identifier { get; }
-            public double Lat { get; }
-            public double Lon { get; }
-            public double DistanceAccumulated => 0;
-            public string Meta => "";
-            public PointType Type => PointType.Routepoint;
-            public IAreaInfo FromArea => null;
-            public IAreaInfo ToArea => null;
-        }
+        private static readonly (string, string) West = ("AAAA", "POLYGON((0 0, 10 0, 10 10, 0 10, 0 0))");
+        private static readonly (string, string) East = ("BBBB", "POLYGON((10 0, 20 0, 20 10, 10 10, 10 0))");
+        private static readonly Lazy<IAirspaceLookup> WestAndEast = new Lazy<IAirspaceLookup>(() => Lookup(West, East));
 
-        private static readonly Area West = new Area("AAAA", "POLYGON((0 0, 10 0, 10 10, 0 10, 0 0))");
-        private static readonly Area East = new Area("BBBB", "POLYGON((10 0, 20 0, 20 10, 10 10, 10 0))");
-
-        private static readonly IList<IPoint> Route = new List<IPoint> { new RoutePoint("A", 5, -5), new RoutePoint("B", 5, 15) };
+        private static readonly IList<IPoint> Route = new List<IPoint> { RoutePoint("A", 5, -5), RoutePoint("B", 5, 15) };
 
         private static double Nm(double lat1, double lon1, double lat2, double lon2) =>
-            new AreaIntersector(new Lookup()).Distance(new RoutePoint("", lat1, lon1), new RoutePoint("", lat2, lon2));
+            new AreaIntersector(WestAndEast.Value).Distance(RoutePoint("", lat1, lon1), RoutePoint("", lat2, lon2));
 
         // The stand-in for SQL Server's geography cuts on the plane, so crossing points may lie a
         // little off the great circle: lengths are compared to a tenth of a mile.
@@ -54,7 +49,7 @@ namespace SelnoTix.Tests.GeoTools
         [Fact]
         public void GetIntersections_GivesTheDistanceFlownInEachArea()
         {
-            var sections = new AreaIntersector(new Lookup(West, East)).GetIntersections(Route).Distances;
+            var sections = new AreaIntersector(WestAndEast.Value).GetIntersections(Route).Distances;
 
             Assert.Equal(new[] { "", "AAAA", "BBBB" }, sections.Select(s => s.Info.Code));
             Near(Nm(5, 0, 5, 10), sections[1].Distance);
@@ -64,7 +59,7 @@ namespace SelnoTix.Tests.GeoTools
         [Fact]
         public void GetCrossings_GivesEntryAndExitPointsBetweenTheRoutePoints()
         {
-            var points = new AreaIntersector(new Lookup(West, East)).GetCrossings(Route);
+            var points = new AreaIntersector(WestAndEast.Value).GetCrossings(Route);
 
             Assert.Equal(new[] { -5.0, 0, 10, 15 }, points.Select(p => p.Lon));
             Assert.Equal(new[] { PointType.Routepoint, PointType.Intersectionpoint, PointType.Intersectionpoint, PointType.Routepoint }, points.Select(p => p.Type).ToArray());
@@ -85,9 +80,9 @@ namespace SelnoTix.Tests.GeoTools
         public void SimpleIntersector_SumsSeveralPassesAndEndsWithThePartOutsideEveryArea()
         {
             // A U-shaped area: the route goes in, out over the gap, and in again.
-            var u = new Area("UUUU", "POLYGON((0 0, 10 0, 10 10, 6 10, 6 2, 4 2, 4 10, 0 10, 0 0))");
+            var u = Lookup(("UUUU", "POLYGON((0 0, 10 0, 10 10, 6 10, 6 2, 4 2, 4 10, 0 10, 0 0))"));
 
-            var sections = new AreaIntersector(new Lookup(u)).SimpleIntersector(Route).Distances;
+            var sections = new AreaIntersector(u).SimpleIntersector(Route).Distances;
 
             Assert.Equal(new[] { "UUUU", "" }, sections.Select(s => s.Info.Code));
             Near(Nm(5, 0, 5, 4) + Nm(5, 6, 5, 10), sections[0].Distance);

@@ -20,7 +20,9 @@ namespace SelnoTix.Tests.DomainASLocation
         private const string Vendor = @"SOFTWARE\SELNOTIX";
         private readonly bool userVendorKeyExisted;
 
-        public Installation()
+        /// <param name="nav2402">Connection string of data set 2 (valid 2024-02-22 to 2024-03-20), e.g. a database of the SQL Server stand-in.</param>
+        /// <param name="userName">Name of the user; airport managers and look-up data are kept per user for the run.</param>
+        public Installation(string nav2402 = null, string userName = "pilot1")
         {
             SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(SharedPath, "EDDF"));
@@ -36,7 +38,7 @@ namespace SelnoTix.Tests.DomainASLocation
                     install.SetValue("SqlServerName", "localhost");
                 }
                 addNav(root, 1, "2401", "2024-01-25", "2024-02-21");
-                addNav(root, 2, "2402", "2024-02-22", "2024-03-20");
+                addNav(root, 2, "2402", "2024-02-22", "2024-03-20", nav2402);
                 using (RegistryKey border = root.CreateSubKey(@"8.0\Common\Border\1"))
                 {
                     border.SetValue("Name", "World");
@@ -54,7 +56,7 @@ namespace SelnoTix.Tests.DomainASLocation
                 users.SetValue("CurrentUser", "1");
                 using (RegistryKey user = users.CreateSubKey("1"))
                 {
-                    user.SetValue("UserName", "pilot1");
+                    user.SetValue("UserName", userName);
                     user.SetValue("Password", "secret1");
                     user.SetValue("CurrentAccount", "1");
                 }
@@ -67,12 +69,12 @@ namespace SelnoTix.Tests.DomainASLocation
             EApplication.StartApplication(MManagerFactory.Instance);
         }
 
-        private static void addNav(RegistryKey root, int id, string name, string validFrom, string validTo)
+        private static void addNav(RegistryKey root, int id, string name, string validFrom, string validTo, string connectionString = null)
         {
             using (RegistryKey nav = root.CreateSubKey(@"8.0\Common\NAV2\" + id))
             {
                 nav.SetValue("Name", name);
-                nav.SetValue("ConnectionString", "Data Source=127.0.0.1;Initial Catalog=NAV" + name);
+                nav.SetValue("ConnectionString", connectionString ?? "Data Source=127.0.0.1;Initial Catalog=NAV" + name);
                 nav.SetValue("ValidFrom", validFrom);
                 nav.SetValue("ValidTo", validTo);
                 nav.SetValue("Created", validFrom);

@@ -9,11 +9,9 @@ using Xunit;
 
 namespace SelnoTix.Tests.OverflightCost
 {
-    /// <summary>013's decryption shares one hasher and cipher between threads, so packages load one at a time.</summary>
-    [CollectionDefinition("OfcPackages")]
-    public class OfcPackagesCollection { }
-
-    [Collection("OfcPackages")]
+    /// <summary>013's decryption shares one hasher and cipher between threads, so packages load one at a time: the tests
+    /// that load them join the collection of the registry tests, as 136 loads its package on an installation.</summary>
+    [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
     public class OverflightCostCalculatorServiceTests
     {
         static readonly string Folder = Path.Combine(Path.GetTempPath(), "ofc131-" + Guid.NewGuid().ToString("N"));
@@ -66,6 +64,33 @@ namespace SelnoTix.Tests.OverflightCost
             var text = SelnoTix.Tests.ErrorHandling.LogFile.Read(file);
             Assert.Contains("Overflight Calculation - no rate for {XYZ}", text);
             Assert.Contains("Overflight Calculation - done", text);
+        }
+    }
+}
+
+namespace SelnoTix.Tests.OverflightCost
+{
+    /// <summary>The PPS8 calculator as 136 initialises it: 129's look-up, the NAV2 FIRs of <see cref="NavigationDataManager.Nav2"/> and a package of OfcTestData.</summary>
+    [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
+    public class PPS8OverflightCostCalculatorTests
+    {
+        [Fact]
+        public void J1_J2_J3_RouteChargesPerFirOfTheResolvedRoute()
+        {
+            string conn = NavigationDataManager.Nav2.ConnectionString;
+            Assert.Equal(new[] { "EDGG", "EDMM" }, new AirspaceLookup(conn).GetAllAreas().Select(a => a.Info.Code).OrderBy(c => c));
+            var package = OfcTestData.WritePackage(Path.Combine(Path.GetTempPath(), "ofc131-" + Guid.NewGuid().ToString("N"), "tariff.zip"), DateTime.UtcNow);
+            var calculator = new SelnoTix.BusinessLogic.OverflightCost.OverflightCostCalculator();
+            calculator.Initialize(new NavLookup.NavLookupService(conn), conn, package, Path.Combine(Path.GetTempPath(), "ofc131.log"));
+
+            var result = calculator.CalculateOverflightCost("EDDF", "EDDM", 350, "ANEKI UL975 TABUM", "A320", 110000, new SelnoTix.Utility.ASUnits.Currency.Euro());
+            var langen = result.OverflightCosts.Single(c => c.FirIcaoCode == "EDGG");
+            Assert.Equal(2.5 * langen.Distance + 10, langen.Cost.BaseValue, 1);
+            Assert.Equal("DE", langen.FirCountryCode);
+            Assert.Equal(200, result.TerminalChargeCost.BaseValue, 6);
+
+            var failed = calculator.CalculateOverflightCost("EDDF", "EDDM", 350, "ANEKI XQZ99 TABUM", "A320", 110000, new SelnoTix.Utility.ASUnits.Currency.Euro());
+            Assert.False(string.IsNullOrEmpty(failed.RouteErrorMessage));
         }
     }
 }

@@ -4,8 +4,8 @@ using Xunit;
 
 namespace SelnoTix.Tests.AviationRoute
 {
-    // ATCRouteResolverManager, the helper's resolver, waits for 129's NavLookupService, so the
-    // editor helper runs here without one.
+    // The editor helper without a resolver; ATCRouteResolverManager over 129's NavLookupService
+    // runs in ATCRouteResolverManagerTests.
     public class AviationRouteTests
     {
         [Theory]

@@ -63,7 +63,16 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         NDB,
         Terminal,
         Unknown,
-        UserDefined
+        UserDefined,
+        // the types that 129, 130 and 135 give route points
+        Airport,
+        Fix,
+        Navaid,
+        Runway,
+        RadarPosition,
+        Position,
+        SpeedChange,
+        FlightLevelChange
     }
 
     /// <summary>
@@ -80,7 +89,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         AirwayConnectorPoint,
         Departure,
         Destination,
-        Unknown
+        Unknown,
+        // the sources that 129 and 135 map to and from the resolver's PointSource
+        Area, Department, FIR, Flow, SID, Star, Database, User,
+        Arinc424, EurDABS, Icao, NavCanada, SystemAccount, Admin, Aixm20, Aixm45, Aixm51
     }
 
 }

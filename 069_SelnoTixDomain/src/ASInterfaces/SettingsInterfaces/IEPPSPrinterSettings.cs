@@ -70,5 +70,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         EmailTemplates,
         ASNotepad,
         CREW,
+        CUSTOMNAV,
     }
 }

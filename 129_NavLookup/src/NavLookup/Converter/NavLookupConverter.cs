@@ -30,14 +30,14 @@ namespace NavLookup.Converter
                     return NavPointType.Fix;
                 case PointType.Navaid:
                     return NavPointType.Navaid;
-                case PointType.Vor:
+                case PointType.VOR:
                     return NavPointType.Navaid;
-                case PointType.Ndb:
+                case PointType.NDB:
                     return NavPointType.Navaid;
                 case PointType.Runway:
                     return NavPointType.Runway;
                 default:
-                    return NavPointType.Undefined;
+                    return NavPointType.Unknown;
             }
         }
 
@@ -55,19 +55,19 @@ namespace NavLookup.Converter
                     if (atcRoutePoint is EVHFNavaid navaid)
                     {
                         // Vor needs both the VHF type and the isVOR flag; isVOR alone gives Ndb.
-                        if (navaid.Type == EVHFNavaid.VHFType.Vor && navaid.isVOR)
-                            return PointType.Vor;
+                        if (navaid.Type == EVHFNavaid.VHFType.VOR && navaid.isVOR)
+                            return PointType.VOR;
                         if (navaid.isVOR)
-                            return PointType.Ndb;
+                            return PointType.NDB;
                         return PointType.Navaid;
                     }
-                    return PointType.Undefined;
+                    return PointType.Unknown;
                 case NavPointType.Fix:
                     return PointType.Fix;
                 case NavPointType.Runway:
                     return PointType.Runway;
                 default:
-                    return PointType.Undefined;
+                    return PointType.Unknown;
             }
         }
 
@@ -97,7 +97,7 @@ namespace NavLookup.Converter
                 case PointSource.User:
                     return NavPointSource.User;
                 default:
-                    return NavPointSource.Undefinded;
+                    return NavPointSource.Unknown;
             }
         }
 
@@ -127,7 +127,7 @@ namespace NavLookup.Converter
                 case NavPointSource.User:
                     return PointSource.User;
                 default:
-                    return PointSource.Undefined;
+                    return PointSource.Unknown;
             }
         }
 

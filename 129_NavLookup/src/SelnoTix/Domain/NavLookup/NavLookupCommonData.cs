@@ -5,7 +5,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.AtcRouteResolver.Contract;
 using SelnoTix.Utility.AtcRouteResolver.Contract.NavLookup;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using NavLookup;
 using System;
 using System.Collections.Generic;
@@ -582,13 +582,13 @@ namespace SelnoTix.Domain.NavLookup
             {
                 if (eVHFNavaid.Type == EVHFNavaid.VHFType.VORDME && eVHFNavaid.isVOR)
                 {
-                    return PointType.VorDme;
+                    return PointType.VORDME;
                 }
                 if (eVHFNavaid.isVOR)
                 {
-                    return PointType.Vor;
+                    return PointType.VOR;
                 }
-                return PointType.Dme;
+                return PointType.DME;
             }
             if (p is EWaypoint)
             {
@@ -596,7 +596,7 @@ namespace SelnoTix.Domain.NavLookup
             }
             if (p is ENDBNavaid)
             {
-                return PointType.Ndb;
+                return PointType.NDB;
             }
             if (p is ETerminalPoint)
             {

@@ -1,12 +1,12 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 
-using SelnoTix.Domain.BrataRen.Entity;
-using SelnoTix.Domain.BrataRen.ExtentionMethods;
-using SelnoTix.Domain.BrataRen.FlightRouteController.Resources;
+using SelnoTix.Domain.ASRoute.Entity;
+using SelnoTix.Domain.ASRoute.ExtentionMethods;
+using SelnoTix.Domain.ASRoute.FlightRouteController.Resources;
 
 using SelnoTix.NavigationDatabase.Interfaces;
 
-namespace SelnoTix.Domain.BrataRen.FlightRouteController.FlightRouteFactory
+namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteFactory
 {
     /// <summary>
     /// Builds each kind of flight route. Every route gets its own clone of the flight rules, so

@@ -9,15 +9,15 @@ using SelnoTix.Business.Logic.Aviation.Route;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 
-using SelnoTix.Domain.BrataRen.Entity;
-using SelnoTix.Domain.BrataRen.ExtentionMethods;
-using SelnoTix.Domain.BrataRen.FlightRouteController.Resources;
+using SelnoTix.Domain.ASRoute.Entity;
+using SelnoTix.Domain.ASRoute.ExtentionMethods;
+using SelnoTix.Domain.ASRoute.FlightRouteController.Resources;
 using SelnoTix.Domain.Navigation.RouteExtentionMethods;
 
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 
-namespace SelnoTix.Domain.BrataRen.FlightRouteController.FlightRouteHelper
+namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper
 {
     /// <summary>
     /// Parses, trims and logs ATC route strings, and sets stay items on flight routes from the STAY

@@ -1,0 +1,22 @@
+using System.Collections.Generic;
+using System.Text.RegularExpressions;
+
+namespace SelnoTix.Utility.ASStringUtility
+{
+    /// <summary>The string helpers that the track parsers (130) use.</summary>
+    public static class StringExtensionMethods
+    {
+        /// <summary>Runs of white space become one space; the ends are trimmed.</summary>
+        public static string RemoveExcessSpaces(this string text)
+        {
+            return text == null ? null : Regex.Replace(text, @"\s+", " ").Trim();
+        }
+
+        /// <summary>Consecutive pieces of at most the given length; the last may be shorter.</summary>
+        public static IEnumerable<string> SplitOnLength(this string text, int length)
+        {
+            for (int i = 0; text != null && i < text.Length; i += length)
+                yield return text.Substring(i, System.Math.Min(length, text.Length - i));
+        }
+    }
+}

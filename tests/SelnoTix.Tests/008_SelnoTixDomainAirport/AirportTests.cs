@@ -1,0 +1,92 @@
+using System;
+using System.IO;
+using System.Linq;
+using ASNotamData.Mediator;
+using SelnoTix.Domain.Airport;
+using SelnoTix.NavigationDatabase.Interfaces;
+using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Tests.NavigationDataManager;
+using SelnoTix.Utility.ASGeometry.Primitives;
+using SelnoTix.Utility.ASUnits.Length;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainAirport
+{
+    /// <summary>008's airport manager over the NAV2 data set of <see cref="Nav2"/> and the account's userapt.csv.</summary>
+    [Collection(Installation.Collection)]
+    public class AirportTests
+    {
+        private static Installation Install() => Nav2.Install("ZZZA;Farm Strip;49.8;9.1;2;500;20;ZZA;;EDGG\r\n");
+
+        [Fact]
+        public void J1_J2_TheManagerMergesNav2AndUserAirports()
+        {
+            using (var installation = Install())
+            {
+                AirportManager manager = AirportManager.GetInstance(Nav2.ValidTime, installation.User);
+                Assert.Same(manager, AirportManager.GetInstance(Nav2.ValidTime.AddHours(3), installation.User));
+                Assert.Equal("FRA", manager.GetAirportByICAO("EDDF").IATA);
+                Assert.Equal("MUC", manager.GetAirportByIATA("MUC").IATA);
+                Assert.Equal("Farm Strip", manager.GetAirportByICAO("ZZZA").Name);
+                Assert.Equal(new[] { "EDDF", "EDDM", "EGLL", "EKCH", "KJFK", "KLAX", "ZZZA" }, manager.GetAllAirports().Select(a => a.Identifier).OrderBy(i => i));
+                Assert.Equal(new[] { "EDDF", "EDDM" }, manager.GetAirports("EDD", true).Keys.OrderBy(k => k));
+            }
+        }
+
+        [Fact]
+        public void J3_J4_SpatialSearch_Runways_AndStars()
+        {
+            using (var installation = Install())
+            {
+                AirportManager manager = AirportManager.GetInstance(Nav2.ValidTime, installation.User);
+                IAirport frankfurt = manager.GetAirportByICAO("EDDF");
+                var found = manager.GetAirportsFromSpatialSearch(null, new ASPoint(frankfurt.Position), 100, ASLength.Create(new Feet(), 10000));
+                Assert.Equal("EDDF", Assert.Single(found).Identifier);
+                Assert.Equal("RW25C", Assert.Single(manager.GetRunways(frankfurt, "25", ASLength.Create(new Feet(), 0))).Identifier);
+                IAirport munich = manager.GetAirportByICAO("EDDM");
+                Assert.Equal("MIQ1A", Assert.Single(manager.GetSTARListForAirport(munich, munich.Runways.Single())).Identifier);
+            }
+        }
+
+        [Fact]
+        public void J6_AdditionalAirportInformationFromTheAccountsFiles()
+        {
+            using (var installation = Install())
+            {
+                string dir = Path.Combine(installation.AccountPath, "AirportData");
+                Directory.CreateDirectory(dir);
+                File.WriteAllText(Path.Combine(dir, "aptdata.csv"), "ICAO;SID;STAR;CAT;X;Y;SIDSTARINATC;COMMENT\r\nEDDF;12;15;B;;;Y;Slot airport\r\n");
+                File.WriteAllText(Path.Combine(installation.AccountPath, "addinfo.csv"), "ICAO;F1;T1;F2;T2;F3;T3;F4;T4;F5;T5\r\nEDDF;121.9;Ground;;;;;;;;\r\n");
+                var manager = MAdditionalAirportInformationManager.CreateManagerInstance(installation.User);
+                var info = manager.GetAdditionalAirportInfoByAirportICAOCode("EDDF");
+                Assert.Equal("12", info.SIDDistance);
+                Assert.True(info.ShouldUseSIDSTARInATC);
+                Assert.Equal("Slot airport", info.Comment);
+                Assert.Equal("121.9", info.FrequencyInformation.Frequency1);
+            }
+        }
+
+        [Fact]
+        public void J5_AMissingUserAirportFileIsReported()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "p008", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            Assert.Throws<AirportUserAirportFileNotFoundException>(() => new MUserAirportCSVAdapter(dir));
+        }
+
+        [Fact]
+        public void J9_NotamsStopAtTheMissingNotamService()
+        {
+            Assert.Throws<NotSupportedException>(() => MNotamDataManager.Instance.GetNonFlightAirfieldNotams(null, new[] { "EDDF" }, true));
+        }
+
+        [Theory]
+        [InlineData("EDDF", true)]
+        [InlineData("EDD", false)]
+        [InlineData(null, false)]
+        public void J10_AirportIdentifiers(string identifier, bool valid)
+        {
+            Assert.Equal(valid, AirportIdentifierValidation.IsAirportIdentifierValid(identifier));
+        }
+    }
+}
