@@ -1,34 +1,26 @@
 Imports System.Globalization
+Imports SelnoTix.Legacy.Navigation
 
 ''' <summary>
-''' One organised North Atlantic track as its message line gives it: the track letter, then its
-''' points in order, e.g. "A PIKIL 56/20 57/30 58/40 59/50 PRAWN". A point written "56/20" is 56N
-''' 020W; "5620N" likewise; a named point keeps only its id until the nav data place it.
+''' North Atlantic track of a track message: a track line "A CYMON 59/20 60/30 ..." gives the
+''' track letter as ID and each later word as a track point. A point written "56/20" or "5620N" is
+''' 56N 020W; a named point keeps only its id until the nav data place it. Levels and other remark
+''' words after the points are not part of the line that clsNATFile hands in.
 ''' </summary>
 Public Class clsNATData
-
-    ''' <summary>One point of the track: its id, FIR and position (Nothing for a named point).</summary>
-    Public Class clsNATPoint
-        Public Property ID As String
-        Public Property FIR As String
-        Public Property Position As clsPosition
-
-        Public Sub New(ByVal ID As String, ByVal Position As clsPosition)
-            Me.ID = ID
-            Me.Position = Position
-        End Sub
-    End Class
-
     Public Property ID As String
     Public Property NATPoints As New List(Of clsNATPoint)
-    ''' <summary>The North American routes that the message lists for this track.</summary>
     Public Property NATNAR As clsNATNARData
 
-    Public Sub New(ByVal Row As String)
-        Dim Parts As String() = Row.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        ID = Parts(0)
-        For i As Integer = 1 To Parts.Length - 1
-            NATPoints.Add(New clsNATPoint(Parts(i), GetPosition(Parts(i))))
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal s As String)
+        Dim words() As String = s.Trim().Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        If words.Length = 0 Then Exit Sub
+        ID = words(0)
+        For i As Integer = 1 To words.Length - 1
+            NATPoints.Add(New clsNATPoint(words(i), GetPosition(words(i))))
         Next
     End Sub
 
@@ -46,22 +38,34 @@ Public Class clsNATData
         End If
         Return Nothing
     End Function
+
+    Public Class clsNATPoint
+        Public Property ID As String
+        Public Property Position As clsPosition
+        Public Property FIR As String
+
+        Public Sub New(ByVal Id As String)
+            Me.ID = Id
+        End Sub
+
+        Public Sub New(ByVal Id As String, ByVal Position As clsPosition)
+            Me.ID = Id
+            Me.Position = Position
+        End Sub
+    End Class
 End Class
 
 ''' <summary>
-''' A NAR line of a NAT message: "NAR" followed by the North American routes that join the tracks,
-''' each written "NAME-" or as a route of points ("NAR KENKI-BERUS N123B-"). Each route becomes a
-''' track of its own in NATList.
+''' North American route line of a track message ("NAR N123A N125B" or "NAR- ..."): one NAT entry
+''' per route name, named "NAT NAR " and the route, whose points come from the airway of that name.
 ''' </summary>
 Public Class clsNATNARData
     Public Property NATList As New List(Of clsNATData)
 
-    Public Sub New(ByVal Row As String)
-        Dim Text As String = Row.Trim().Substring(3).Trim(" "c, "-"c)
-        If Text = "" OrElse Text.ToUpperInvariant() = "NIL" Then Return
-        For Each Route As String In Text.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim NAR As New clsNATData(Route.Replace("-", " "))
-            NATList.Add(NAR)
+    Public Sub New(ByVal s As String)
+        Dim words() As String = s.Substring(4).Split(New Char() {" "c, "-"c}, StringSplitOptions.RemoveEmptyEntries)
+        For Each word As String In words
+            NATList.Add(New clsNATData() With {.ID = "NAT NAR " & word})
         Next
     End Sub
 End Class

@@ -84,7 +84,7 @@ Namespace FastroutingSharedData
                                  "B RESNO 55/20 56/30 57/40 57/50 JANJO" & vbCrLf)
             Dim reader As New clsNATFile()
             Dim tracks = reader.Load(file.Replace("/", "\"))
-            Assert.Equal({"A", "N123B", "N125A", "B"}, tracks.Select(Function(t) t.ID))
+            Assert.Equal({"A", "NAT NAR N123B", "NAT NAR N125A", "B"}, tracks.Select(Function(t) t.ID))
             Assert.Equal(-30.0F, tracks(0).NATPoints(2).Position.Longitude)
             Assert.Equal(2, tracks(0).NATNAR.NATList.Count)
         End Sub

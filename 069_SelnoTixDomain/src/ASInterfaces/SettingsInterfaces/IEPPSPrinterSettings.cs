@@ -73,5 +73,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         CREW,
         UserCodes,
         SelnoTixDirs,
+        CUSTOMNAV,
     }
 }
