@@ -149,5 +149,25 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IEROPSAltsSpecifierServiceFactory>().GetEROPSAltsSpecifierService();
         }
+
+        public static void RegisterPPSDocumentUploadService(string url = null)
+        {
+            Register<IPPSDocumentUploadServiceFactory, PPSDocumentUploadServiceFactory>(url, "PPSDocumentUploadServiceEndpointAddress", "PPS document upload");
+        }
+
+        public static IPPSDocumentUploadService GetPPSDocumentUploadService()
+        {
+            return Factory<IPPSDocumentUploadServiceFactory>().GetPPSDocumentUploadService();
+        }
+
+        public static void RegisterCrewBriefingUploadedDocumentsService(string url = null)
+        {
+            Register<ICrewBriefingUploadedDocumentsServiceFactory, CrewBriefingUploadedDocumentsServiceFactory>(url, "CrewBriefingUploadedDocumentsServiceEndpointAddress", "crew briefing uploaded documents");
+        }
+
+        public static ICrewBriefingUploadedDocumentsService GetCrewBriefingUploadedDocumentsService()
+        {
+            return Factory<ICrewBriefingUploadedDocumentsServiceFactory>().GetCrewBriefingUploadedDocumentsService();
+        }
     }
 }

@@ -49,6 +49,9 @@ namespace ASWebServicesStandIn
             Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
             Host<IEROPSAltsSpecifier>(new EROPSAltsSpecifierStandIn(data), baseAddress + "EROPSAltsSpecifierService");
+            Host<ASDocumentUpload.IDocumentUploadService>(new DocumentUploadStandIn(), baseAddress + "DocumentUpload_131025/DocumentUploadService.svc");
+            Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
+            Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

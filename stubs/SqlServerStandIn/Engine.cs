@@ -53,6 +53,11 @@ namespace SqlServerStandIn
         private SqliteConnection m_Connection;
         private SqliteTransaction m_Transaction;
 
+        static Engine()
+        {
+            SqliteFunction.RegisterFunction(typeof(GeographyToString));
+        }
+
         public Engine(string folder, string database)
         {
             m_Folder = folder;
@@ -112,9 +117,26 @@ namespace SqlServerStandIn
                     results.AddRange(ExecuteBatch(holds ? ifElse.Groups["then"].Value : ifElse.Groups["else"].Value, parameters));
                     continue;
                 }
-                results.Add(Run(Translator.Translate(statement), parameters));
+                results.Add(Run(Translator.Translate(Catalogs(statement)), parameters));
             }
             return results;
+        }
+
+        /// <summary>
+        /// Three-part names [catalog].[dbo].[table]: the current catalog's are left as the table, another catalog's file is
+        /// attached under its name.
+        /// </summary>
+        private string Catalogs(string statement)
+        {
+            return Regex.Replace(statement, @"(\[(?<name>\w+)\]|\b(?<name>\w+))\s*\.\s*\[?dbo\]?\s*\.", m =>
+            {
+                string name = m.Groups["name"].Value;
+                if (name.Equals(Database, StringComparison.OrdinalIgnoreCase))
+                    return "";
+                if (Run("SELECT 1 FROM pragma_database_list WHERE name = @Name COLLATE NOCASE", new Dictionary<string, object> { { "@Name", name } }).Rows.Count == 0)
+                    Run("ATTACH DATABASE @File AS " + name, new Dictionary<string, object> { { "@File", Path.Combine(m_Folder, name + ".sqlite") } });
+                return name + ".";
+            }, RegexOptions.IgnoreCase);
         }
 
         /// <summary>Runs a stored procedure kept by CREATE PROCEDURE; output parameters are set in <paramref name="parameters"/>.</summary>

@@ -1,6 +1,6 @@
 // Part of the SQL Server stand-in: turns the T-SQL forms that the suite's SQL uses into SQLite's:
 // [dbo].[X] and dbo.X, N'...', WITH (NOLOCK), SELECT [DISTINCT] TOP n, GETDATE()/GETUTCDATE(), ISNULL, LEN,
-// CONVERT(type, x), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, nvarchar(max)/varbinary(max) (to SQLite's
+// CONVERT(type, x), DATALENGTH, + beside a string literal (to ||), column.ToString() of a geography (Geography.cs), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, nvarchar(max)/varbinary(max) (to SQLite's
 // type name "nvarchar max", still read back as max), and (in Engine)
 // IF <condition> BEGIN ... END ELSE BEGIN ... END, USE and SET options. Everything else goes to SQLite as written.
 using System.Collections.Generic;
@@ -23,6 +23,8 @@ namespace SqlServerStandIn
             (new Regex(@"\bGETUTCDATE\s*\(\s*\)", RegexOptions.IgnoreCase), "datetime('now')"),
             (new Regex(@"\bISNULL\s*\(", RegexOptions.IgnoreCase), "IFNULL("),
             (new Regex(@"\bLEN\s*\(", RegexOptions.IgnoreCase), "LENGTH("),
+            (new Regex(@"\bDATALENGTH\s*\(", RegexOptions.IgnoreCase), "LENGTH("),
+            (new Regex(@"\b(\w+)\.ToString\s*\(\s*\)", RegexOptions.IgnoreCase), "GeographyToString($1)"),
             (new Regex(@"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b", RegexOptions.IgnoreCase), "last_insert_rowid()"),
             (new Regex(@"\bsys\.tables\b", RegexOptions.IgnoreCase), "(SELECT name, name AS object_id FROM sqlite_master WHERE type = 'table')"),
             (new Regex(@"\bsys\.columns\b", RegexOptions.IgnoreCase), "(SELECT m.name AS object_id, p.name AS name FROM sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table')"),
@@ -41,6 +43,11 @@ namespace SqlServerStandIn
                     s = pattern.Replace(s, replacement);
                 if (literal.StartsWith("'") && Regex.IsMatch(s, @"(^|\W)N$"))
                     s = s.Substring(0, s.Length - 1);
+                // + beside a string literal joins strings
+                if (text.Length > 0 && text[text.Length - 1] == '\'')
+                    s = Regex.Replace(s, @"^\s*\+", " ||");
+                if (literal.StartsWith("'"))
+                    s = Regex.Replace(s, @"\+\s*$", "|| ");
                 text.Append(s).Append(literal);
             }
             string sql = text.ToString();

@@ -307,13 +307,13 @@ namespace ASDocumentUpload.Adapter
         /// </summary>
         /// <param name="missionId">The mission id or the uploadTypeId</param>
         /// <param name="schTimeDep">The schtimedep or "" if unused</param>
-        /// <returns>UploadType.Other if not found, else the upload type</returns>
+        /// <returns>UploadType.Unknown if not found, else the upload type</returns>
         UploadType GetUploadType(int missionId, string schTimeDep)
         {
             IEDocumentUploadType uploadType = GetUploadTypeByUploadTypeId(missionId, schTimeDep);
             if (uploadType != null)
                 return uploadType.Type;
-            return UploadType.Other;
+            return UploadType.Unknown;
         }
 
         /// <summary>
@@ -356,7 +356,7 @@ namespace ASDocumentUpload.Adapter
             HasKey2 = false;
             switch (type)
             {
-                case UploadType.Flight:
+                case UploadType.SpecificFlight:
                     result.CommandText = "SELECT FlightLogID 'Key1', SchTimeDep 'Key2', FlightLogID + ' - ' + SchTimeDep 'Name' from flightlogs WHERE PPSNAME= @ppsname AND SchTimeDep > @now";
                     result.Parameters.AddWithValue("now", DateTime.UtcNow.ToString("yyyyMMddHHmm", System.Globalization.CultureInfo.InvariantCulture));
                     HasKey2 = true;
@@ -365,10 +365,10 @@ namespace ASDocumentUpload.Adapter
                 case UploadType.FlightNumber:
                     result.CommandText = "SELECT FlightLogID 'Key1' FROM FLIGHTLOGS WHERE PPSNAME= @ppsname GROUP BY FlightLogID ORDER BY FlightLogID";
                     break;
-                case UploadType.TailNumber:
+                case UploadType.Tailnumber:
                     result.CommandText = "SELECT AcftRegNumber 'Key1' FROM FLIGHTLOGS WHERE PPSName = @ppsname GROUP BY AcftRegNumber ORDER BY AcftRegNumber";
                     break;
-                case UploadType.AcftType:
+                case UploadType.AircraftType:
                     result.CommandText = "SELECT TOA 'Key1' FROM FLIGHTLOGS WHERE PPSName = @ppsname GROUP BY TOA ORDER BY TOA";
                     break;
                 case UploadType.Airport:

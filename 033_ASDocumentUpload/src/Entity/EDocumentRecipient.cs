@@ -1,7 +1,6 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.DocumentUpload;
 using System;
 using System.Runtime.Serialization;
-using SelnoTix.Domain.ASInterfaces.DataAccess.DocumentUpload;
 
 namespace ASDocumentUpload.Entity
 {

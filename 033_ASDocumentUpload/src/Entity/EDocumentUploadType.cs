@@ -272,7 +272,7 @@ namespace ASDocumentUpload.Entity
 
         public override UploadType Type
         {
-            get { return UploadType.Flight; }
+            get { return UploadType.SpecificFlight; }
         }
 
         public override string GetDataRowName(DataRow row)
@@ -384,7 +384,7 @@ namespace ASDocumentUpload.Entity
 
         public override UploadType Type
         {
-            get { return UploadType.TailNumber; }
+            get { return UploadType.Tailnumber; }
         }
 
         public override string GetDataRowName(DataRow row)

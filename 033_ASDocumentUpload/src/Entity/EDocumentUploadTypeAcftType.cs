@@ -16,7 +16,7 @@ namespace ASDocumentUpload.Entity {
       }
     }
     public override UploadType Type {
-      get { return UploadType.ACFTTYPE; }
+      get { return UploadType.AircraftType; }
     }
 
     public override string GetDataRowName(System.Data.DataRow row)

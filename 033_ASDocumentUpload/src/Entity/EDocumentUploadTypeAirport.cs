@@ -21,7 +21,7 @@ namespace ASDocumentUpload.Entity {
       }
     }
     public override UploadType Type {
-      get { return UploadType.AIRPORT; }
+      get { return UploadType.Airport; }
     }
 
     public override string GetDataRowName(System.Data.DataRow row)

@@ -59,21 +59,21 @@ namespace ASDocumentUpload.Entity {
     public string TypeKey {
       get {
         switch (Type) {
-          case UploadType.FLIGHTLEG:
+          case UploadType.SpecificFlight:
             return $"{FlightLogId} {SchTimeDep}";
-          case UploadType.ARRANGEMENT:
+          case UploadType.AllFlights:
             return "";
-          case UploadType.CBRIEFING:
+          case UploadType.FlightNumber:
             return FlightLogId;
-          case UploadType.TAILNUMBER:
+          case UploadType.Tailnumber:
             return TailNumber;
-          case UploadType.ACFTTYPE:
+          case UploadType.AircraftType:
             return AcftType;
-          case UploadType.AIRPORT:
+          case UploadType.Airport:
             // Wildcards are stored as "%", so they are shown as "*" again, matching what the user
             // typed.
             return AirportIcao.Replace('%', '*');
-          case UploadType.FLYINGPROOF:
+          case UploadType.Company:
             return "";
           default:
             return "";

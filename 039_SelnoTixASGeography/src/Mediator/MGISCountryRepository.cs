@@ -4,7 +4,6 @@ using SelnoTix.ASGeography.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.GIS;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces.Repository_Interfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using SelnoTix.Utility.ASGeometry.Geodectics;
 using SelnoTix.Utility.ASGeometry.Shapes;
 using System.Linq;
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using SelnoTix.ASGeography.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.GIS;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Utility.ASGeometry.Geodectics;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
@@ -399,7 +398,7 @@ namespace SelnoTix.ASGeography.Mediator
         {
             // The location argument is not used; the connection string always comes from the
             // application settings.
-            return new FGISDatabase(ASConfigurations.Configurations.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.BorderIntersectionConnectionString);
+            return new FGISDatabase(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.BorderIntersectionConnectionString);
         }
 
         private static SelnoTix.Utility.ASErrorHandling.ASLog s_Log = SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(typeof(MGISManager));

@@ -76,7 +76,7 @@ namespace SelnoTix.ASGeography.Mediator
                 // the exact inside test.
                 if (!aBBox.IsSphericalRevolved)
                 {
-                    if (aBBox.IsSphericalInside(pos))
+                    if (aBBox.IsSphericalInside(pos, false))
                     {
                         if (curArea.GeoSurface.IsInside(point))
                         {
@@ -287,6 +287,14 @@ namespace SelnoTix.ASGeography.Mediator
         IEnumerator IEnumerable.GetEnumerator()
         {
             return m_Areas.GetEnumerator();
+        }
+
+        /// <summary>
+        /// Drops the areas; the manager builds a new repository when asked to update.
+        /// </summary>
+        public void Clean()
+        {
+            m_Areas = new List<IEGeoArea>();
         }
     }
 }

@@ -7,7 +7,7 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces.RouteOptimization;
 using SelnoTix.Domain.RouteOptimization.Entity;
 using SelnoTix.Utility.ASErrorHandling;
 
-namespace Selnotix.Domain.RouteOptimization.Adapters
+namespace SelnoTix.Domain.RouteOptimization.Adapters
 {
     /// <summary>The OptimizedRoute database adapter class is used to adapt to database calls without letting the database specifics enter the RouteOptimization domain. 
     /// The instance is used for the 'RouteOptimization' database adaption i.e. creation and manipulation of RouteOptimization data stored in a database.</summary>

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Configuration;
 using ASInterfaces.UserInterfaces;
-using Selnotix.Domain.RouteOptimization.Adapters;
+using SelnoTix.Domain.RouteOptimization.Adapters;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.RouteOptimization;
 using SelnoTix.NavigationDatabase.Interfaces;
 using PPSCodeVerify;
