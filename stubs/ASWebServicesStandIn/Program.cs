@@ -55,6 +55,9 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference.IEnrouteTerrainAnalysisService>(new EnrouteTerrainAnalysisStandIn(data), baseAddress + "EnrouteTerrainAnalysisService");
             Host<SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference.IBorderIntersection>(new BorderIntersectionStandIn(data), baseAddress + "BorderIntersectionService");
             Host<IAMEXSY>(new AMEXSYStandIn(data), baseAddress + "AMEXSYService");
+            Host<ASDocumentUpload.IDocumentUploadService>(new DocumentUploadStandIn(), baseAddress + "DocumentUpload_131025/DocumentUploadService.svc");
+            Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
+            Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
