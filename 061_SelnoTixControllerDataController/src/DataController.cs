@@ -159,7 +159,7 @@ namespace SelnoTix.Controller.DataController
             get { return EApplication.UserInstance(User).FuelPriceManager; }
         }
 
-        protected virtual SelnoTix.Domain.ASInterfaces.ManagerInterfaces.IMRunwaySelectionManager RunwaySelectionManager
+        protected virtual ASInterfaces.ManagerInterfaces.IMRunwaySelectionManager RunwaySelectionManager
         {
             get { return EApplication.UserInstance(User).RunwaySelectionManager; }
         }

@@ -65,10 +65,8 @@ namespace SelnoTix.Setup.MigrationTool
         /// <returns></returns>
         public override string ToString()
         {
-            // This assumes the path contains a backslash; with none, LastIndexOf returns -1 and
-            // Substring throws. Example: C:\a\b gives name 'b' in 'C:\a'.
-            string[] Path = this.DestinationName.Split(Convert.ToChar(@"\"));
-            return string.Format("Directory '{0}' created in '{1}'", Path[Path.Length - 1], this.DestinationName.Substring(0, this.DestinationName.LastIndexOf('\\')));
+            // Example: C:\a\b gives name 'b' in 'C:\a' (and /a/b 'b' in '/a').
+            return string.Format("Directory '{0}' created in '{1}'", System.IO.Path.GetFileName(this.DestinationName), System.IO.Path.GetDirectoryName(this.DestinationName));
         }
 
         #endregion

@@ -1,7 +1,6 @@
 using System;
 using System.Linq;
 using System.Xml;
-using SelnoTix.Utility.SolroTec;
 using SelnoTix.Utility.ASErrorHandling;
 using System.IO;
 

@@ -379,9 +379,9 @@ namespace SelnoTix.Setup.MigrationTool
 
         private static bool IsInsideFolder(string folder, string path)
         {
-            // A trailing backslash is appended so that "C:\A\NAV" does not count as lying inside
+            // A trailing separator is appended so that "C:\A\NAV" does not count as lying inside
             // "C:\A\NA".
-            string root = Path.GetFullPath(folder).TrimEnd('\\') + "\\";
+            string root = Path.GetFullPath(folder).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
             return Path.GetFullPath(path).StartsWith(root, StringComparison.OrdinalIgnoreCase);
         }
 

@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using PPS8SettingsMigrationTool.Validator;
 
 namespace PPS8SettingsMigrationTool

@@ -1,6 +1,5 @@
 using SelnoTix.Business.Configuration;
 using SelnoTix.Business.Configuration.Providers.WebAPISettingsProvider;
-using PPS8SettingsMigrationTool.Configurations;
 using PPS8SettingsMigrationTool.Interfaces;
 using System;
 using System.Collections.Generic;

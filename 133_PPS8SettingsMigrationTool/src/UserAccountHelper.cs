@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.Text;
 using SelnoTix.Business.Configuration;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 
 namespace PPS8SettingsMigrationTool
 {

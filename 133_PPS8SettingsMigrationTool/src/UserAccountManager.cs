@@ -13,7 +13,7 @@ namespace PPS8SettingsMigrationTool
     public class UserAccountManager
     {
         private Dictionary<string, EAccount> registeredAccounts;
-        private Dictionary<long, List<SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser>> registeredUsers;
+        private Dictionary<long, List<ASInterfaces.UserInterfaces.IUser>> registeredUsers;
 
         public IEnumerable<AccountToMigrate> GetAccountsToMigrate()
         {
@@ -46,9 +46,9 @@ namespace PPS8SettingsMigrationTool
             return accounts;
         }
 
-        private IEnumerable<SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser> GetUsersForAccount(EAccount account)
+        private IEnumerable<ASInterfaces.UserInterfaces.IUser> GetUsersForAccount(EAccount account)
         {
-            var accountUsers = new List<SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser>();
+            var accountUsers = new List<ASInterfaces.UserInterfaces.IUser>();
 
             if (account == null)
             {
@@ -96,7 +96,7 @@ namespace PPS8SettingsMigrationTool
 
             var userSettings = mRegistrySettingsAdapter.GetUsersFromRegistry();
 
-            this.registeredUsers = new Dictionary<long, List<SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser>>();
+            this.registeredUsers = new Dictionary<long, List<ASInterfaces.UserInterfaces.IUser>>();
 
             foreach (var userSetting in userSettings)
             {
@@ -128,7 +128,7 @@ namespace PPS8SettingsMigrationTool
                 }
                 else
                 {
-                    registeredUsers[currentAccount] = new List<SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser>() {user};
+                    registeredUsers[currentAccount] = new List<ASInterfaces.UserInterfaces.IUser>() {user};
                 }
             }
         }

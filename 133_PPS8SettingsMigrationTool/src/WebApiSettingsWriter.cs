@@ -5,7 +5,7 @@ using System.Text;
 using System.Threading.Tasks;
 using SelnoTix.Business.Configuration.Providers.WebAPISettingsProvider;
 using SelnoTix.Configuration.Contracts;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using Newtonsoft.Json;

@@ -50,6 +50,7 @@ namespace ASWebServicesStandIn
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
             Host<IEROPSAltsSpecifier>(new EROPSAltsSpecifierStandIn(data), baseAddress + "EROPSAltsSpecifierService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
+            new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);

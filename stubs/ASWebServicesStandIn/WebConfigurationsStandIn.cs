@@ -4,7 +4,8 @@
 // service, it answers POST .../api/updated-since (a JSON array of contract names and dates) from
 // the same file, and GET .../api/pps/printer/configuration and
 // .../api/pps/scheduledflightplanning/configuration from the rows of the token user's account in
-// data/printer.txt and data/scheduledflightplanning.txt.
+// data/printer.txt and data/scheduledflightplanning.txt. The settings migration's imports and
+// enveloped reads are answered below.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -123,15 +124,48 @@ namespace ASWebServicesStandIn
                 m_Data.Record("updatedsince", userName, string.Join(",", asked.Select(a => a.ContractName)), changed);
                 return JsonConvert.SerializeObject(changed);
             }
+            // The settings migration (133): POST .../api/pps/<name>/import keeps the contract's values
+            // as rows of the user's account in records/<name>import.txt; GET .../api/pps/<name>
+            // answers the account's rows with those kept, in an envelope of customer specificity.
+            string suffix = request.HttpMethod == "POST" ? "/import" : "";
+            var migration = s_Configurations.FirstOrDefault(c => path.EndsWith(c.Key.Replace("/configuration", suffix))).Value;
+            if (migration != null)
+            {
+                if (request.HttpMethod == "POST")
+                    using (var reader = new StreamReader(request.InputStream, Encoding.UTF8))
+                        foreach (JValue value in JToken.Parse(reader.ReadToEnd()).SelectTokens("..*").OfType<JValue>().Where(v => v.Type != JTokenType.Null))
+                            m_Data.Record(migration.Item1 + "import", user[2], value.Path, value.ToString(CultureInfo.InvariantCulture));
+                JObject kept = Settings(m_Data.Rows(migration.Item1).Concat(m_Data.Records(migration.Item1 + "import")).Where(r => r[0] == user[2]));
+                if (!kept.HasValues)
+                {
+                    response.StatusCode = 204;
+                    return string.Empty;
+                }
+                return new JObject { ["Id"] = Guid.NewGuid(), ["TimeStamp"] = DateTime.UtcNow, ["Specificity"] = JObject.FromObject(ConfigurationSpecificity.Customer),
+                    ["Configuration"] = JObject.FromObject(kept.ToObject(migration.Item2)) }.ToString();
+            }
             if (request.HttpMethod != "GET" || configuration == null)
             {
                 response.StatusCode = 404;
                 return "{\"error\":\"unknown path\"}";
             }
 
-            // Rows: account;setting;value, where a dot in the setting names a member of a member.
+            var settings = Settings(m_Data.Rows(configuration.Item1).Where(r => r[0] == user[2]));
+            if (!settings.HasValues)
+            {
+                response.StatusCode = 204;
+                return string.Empty;
+            }
+            return JsonConvert.SerializeObject(settings.ToObject(configuration.Item2));
+        }
+
+        /// <summary>
+        /// Rows: account;setting;value, where a dot in the setting names a member of a member.
+        /// </summary>
+        private static JObject Settings(IEnumerable<string[]> rows)
+        {
             var settings = new JObject();
-            foreach (string[] row in m_Data.Rows(configuration.Item1).Where(r => r[0] == user[2]))
+            foreach (string[] row in rows)
             {
                 string[] names = row[1].Split('.');
                 JObject parent = settings;
@@ -139,12 +173,7 @@ namespace ASWebServicesStandIn
                     parent = (JObject)(parent[name] ?? (parent[name] = new JObject()));
                 parent[names.Last()] = row[2];
             }
-            if (!settings.HasValues)
-            {
-                response.StatusCode = 204;
-                return string.Empty;
-            }
-            return JsonConvert.SerializeObject(settings.ToObject(configuration.Item2));
+            return settings;
         }
     }
 }

@@ -104,6 +104,16 @@ namespace SqlServerStandIn
                 if (browse.Success) { Browse = browse.Groups[1].Value.ToUpperInvariant() == "ON"; continue; }
                 if (Regex.IsMatch(statement, @"^\s*SET\s+(FMTONLY|NOCOUNT|ANSI_\w+|QUOTED_IDENTIFIER|ARITHABORT|XACT_ABORT|DATEFORMAT|TEXTSIZE|TRANSACTION)\b", RegexOptions.IgnoreCase))
                     continue;
+                // A database is detached by taking its file out of the folder (122's removal of old
+                // data sets); single-user and offline states mean nothing here.
+                if (Regex.IsMatch(statement, @"^\s*ALTER\s+DATABASE\s+\S+\s+SET\s+(SINGLE_USER|MULTI_USER|OFFLINE|ONLINE)\b", RegexOptions.IgnoreCase))
+                    continue;
+                Match detach = Regex.Match(statement, @"^\s*EXEC(UTE)?\s+(\[?dbo\]?\.)?sp_detach_db\s+(@dbname\s*=\s*)?(N?'|\[)(?<name>[^\]']+)", RegexOptions.IgnoreCase);
+                if (detach.Success)
+                {
+                    Detach(detach.Groups["name"].Value);
+                    continue;
+                }
                 Match ifElse = Translator.IfElse.Match(statement);
                 if (ifElse.Success)
                 {
@@ -115,6 +125,16 @@ namespace SqlServerStandIn
                 results.Add(Run(Translator.Translate(statement), parameters));
             }
             return results;
+        }
+
+        private void Detach(string database)
+        {
+            string file = Path.Combine(m_Folder, database + ".sqlite");
+            if (!File.Exists(file))
+                throw new SqlError("The database '" + database + "' does not exist.", 15010);
+            if (string.Equals(database, Database, StringComparison.OrdinalIgnoreCase))
+                Use("master");
+            File.Delete(file);
         }
 
         /// <summary>Runs a stored procedure kept by CREATE PROCEDURE; output parameters are set in <paramref name="parameters"/>.</summary>

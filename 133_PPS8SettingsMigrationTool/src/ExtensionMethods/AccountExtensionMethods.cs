@@ -1,4 +1,3 @@
-using ASInterfaces.Accounting;
 namespace PPS8SettingsMigrationTool.ExtensionMethods
 {
     public static class AccountExtensionMethods

@@ -5,7 +5,6 @@ using System.Linq;
 using SelnoTix.Business.Configuration;
 using SelnoTix.Business.Configuration.Providers;
 using SelnoTix.Configuration.Contracts;
-using ASConfigurations;
 
 namespace PPS8SettingsMigrationTool.MigrationHandler
 {

@@ -85,17 +85,17 @@ namespace PPS8SettingsMigrationTool.LegacyDataReader.PrinterSettings
             {
                 LandscapePrinter = new SelnoTix.Configuration.Contracts.PPS.Printer.PrinterSettings
                 {
-                    MarginLeft = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterLandscapeLeftMargin],
-                    FontSize = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterLandscapeFontSize],
-                    PageLengthLines = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterLandscapePageLengthLines],
-                    PageWidthChar = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterLandscapePageWidthCharacters]
+                    MarginLeft = printerSettings[PPSPrinterSettingsCodes.LandscapePrinterLeftMargin],
+                    FontSize = printerSettings[PPSPrinterSettingsCodes.LandscapePrinterFontSize],
+                    PageLengthLines = printerSettings[PPSPrinterSettingsCodes.LandscapePrinterPageLengthLines],
+                    PageWidthChar = printerSettings[PPSPrinterSettingsCodes.LandscapePrinterPageWidthCharacters]
                 },
                 PortraitPrinter = new SelnoTix.Configuration.Contracts.PPS.Printer.PrinterSettings
                 {
-                    MarginLeft = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterPortraitLeftMargin],
-                    FontSize = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterPortraitFontSize],
-                    PageLengthLines = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterPortraitPageLengthLines],
-                    PageWidthChar = printerSettings[PPSPrinterSettingsCodes.FlightlogPrinterPortraitPageWidthCharacters]
+                    MarginLeft = printerSettings[PPSPrinterSettingsCodes.PortraitPrinterLeftMargin],
+                    FontSize = printerSettings[PPSPrinterSettingsCodes.PortraitPrinterFontSize],
+                    PageLengthLines = printerSettings[PPSPrinterSettingsCodes.PortraitPrinterPageLengthLines],
+                    PageWidthChar = printerSettings[PPSPrinterSettingsCodes.PortraitPrinterPageWidthCharacters]
                 },
                 PriceOfferPrinter = new SelnoTix.Configuration.Contracts.PPS.Printer.PrinterSettings
                 {
@@ -120,14 +120,14 @@ namespace PPS8SettingsMigrationTool.LegacyDataReader.PrinterSettings
 
             return new Dictionary<PPSPrinterSettingsCodes, int>
             {
-                {PPSPrinterSettingsCodes.FlightlogPrinterLandscapePageWidthCharacters, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapePageWidthCharacters},
-                {PPSPrinterSettingsCodes.FlightlogPrinterLandscapePageLengthLines, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapePageLengthLines},
-                {PPSPrinterSettingsCodes.FlightlogPrinterLandscapeFontSize, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapeFontSize},
-                {PPSPrinterSettingsCodes.FlightlogPrinterLandscapeLeftMargin, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapeLeftMargin},
-                {PPSPrinterSettingsCodes.FlightlogPrinterPortraitPageWidthCharacters, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitPageWidthCharacters},
-                {PPSPrinterSettingsCodes.FlightlogPrinterPortraitPageLengthLines, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitPageLengthLines},
-                {PPSPrinterSettingsCodes.FlightlogPrinterPortraitFontSize, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitFontSize},
-                {PPSPrinterSettingsCodes.FlightlogPrinterPortraitLeftMargin, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitLeftMargin},
+                {PPSPrinterSettingsCodes.LandscapePrinterPageWidthCharacters, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapePageWidthCharacters},
+                {PPSPrinterSettingsCodes.LandscapePrinterPageLengthLines, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapePageLengthLines},
+                {PPSPrinterSettingsCodes.LandscapePrinterFontSize, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapeFontSize},
+                {PPSPrinterSettingsCodes.LandscapePrinterLeftMargin, fileBasedPrinterSettingsAdapter.FlightlogPrinterLandscapeLeftMargin},
+                {PPSPrinterSettingsCodes.PortraitPrinterPageWidthCharacters, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitPageWidthCharacters},
+                {PPSPrinterSettingsCodes.PortraitPrinterPageLengthLines, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitPageLengthLines},
+                {PPSPrinterSettingsCodes.PortraitPrinterFontSize, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitFontSize},
+                {PPSPrinterSettingsCodes.PortraitPrinterLeftMargin, fileBasedPrinterSettingsAdapter.FlightlogPrinterPortraitLeftMargin},
                 {PPSPrinterSettingsCodes.PriceOfferPrinterPageWidthCharacters, fileBasedPrinterSettingsAdapter.PriceOfferPrinterPageWidthCharacters},
                 {PPSPrinterSettingsCodes.PriceOfferPrinterPageLengthLines, fileBasedPrinterSettingsAdapter.PriceOfferPrinterPageLengthLines},
                 {PPSPrinterSettingsCodes.PriceOfferPrinterFontSize, fileBasedPrinterSettingsAdapter.PriceOfferPrinterFontSize},

@@ -1,8 +1,6 @@
 using SelnoTix.Configuration.Contracts.PPS.Printer;
 using SelnoTix.Configuration.Contracts.PPS.ScheduledFlightPlanning;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
-using SelnoTix.Domain.PPS.Parts.ScheduledFlightPlanning;
-using SelnoTix.PPS.PrinterModels;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASUnits;
 using PPS8SettingsMigrationTool.Interfaces;
 using PPS8SettingsMigrationTool.MigrationHandler.ScheduledFlightPlanningSettings;

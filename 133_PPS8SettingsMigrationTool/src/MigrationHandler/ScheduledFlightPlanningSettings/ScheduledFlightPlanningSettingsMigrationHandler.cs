@@ -8,7 +8,6 @@ using PPS8SettingsMigrationTool.Interfaces;
 using PPS8SettingsMigrationTool.Validator;
 using System;
 using ASInterfaces.UserInterfaces;
-using ASConfigurations;
 
 namespace PPS8SettingsMigrationTool.MigrationHandler.ScheduledFlightPlanningSettings
 {
