@@ -59,6 +59,7 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
             Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
+            new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);

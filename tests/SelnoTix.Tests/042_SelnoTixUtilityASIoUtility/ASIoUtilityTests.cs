@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.ASIoUtility
             var doc = new XDocument(new XElement("Settings", new XElement("Setting", new XAttribute("Key", "Unit"), "NM")));
 
             var holder = new FileStream(file, FileMode.Create, FileAccess.ReadWrite, FileShare.None);
-            Task.Delay(300).ContinueWith(_ => holder.Dispose());
+            new System.Threading.Thread(() => { System.Threading.Thread.Sleep(300); holder.Dispose(); }).Start();
 
             Assert.True(helper.WaitForFileLockAndWrite(file, doc));
             Assert.Equal(doc.ToString(), helper.WaitForFileLockAndRead(file).ToString());
