@@ -83,6 +83,13 @@ namespace AircraftConfiguration
             return InitializeModuleWrapperView();
         }
 
+        public override MvvmModuleWrapperView InitializeZaldeDorChildWindow()
+        {
+            _container.GetInstance<MvvmModuleWrapperViewModel>().ModuleMode = EModuleMode.ChildWindow;
+            _container.GetInstance<AircraftConfigurationViewModel>().ModuleMode = EModuleMode.ChildWindow;
+            return InitializeModuleWrapperView();
+        }
+
         private MvvmModuleWrapperView InitializeModuleWrapperView()
         {
             InitializeMainView();

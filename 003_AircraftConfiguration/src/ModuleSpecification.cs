@@ -1,7 +1,6 @@
 using Infrastructure.BaseClasses;
 using SelnoTix.UIInfrastructure.Interfaces;
 using ASInterfaces.UserInterfaces;
-using SelnoTix.FlightPlanningViewBaseClasses.Master.DependencyInjection;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using PelveTec.StringRessources;
 

@@ -9,7 +9,6 @@ using FlowInformationAndTracks.Views;
 using SelnoTix.UIInfrastructure.Interfaces;
 using ASInterfaces.UserInterfaces;
 using System.Windows.Controls;
-using ASConfigurations;
 using FlowInformationAndTracks.BannerHandling;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Legacy;
@@ -76,6 +75,14 @@ namespace FlowInformationAndTracks
       // wrapper is initialised.
       _container.GetInstance<MvvmModuleWrapperViewModel>().ModuleMode = EModuleMode.Ppsmodule;
       _container.GetInstance<FlowInformationAndTracksViewModel>().ModuleMode = EModuleMode.Ppsmodule;
+
+      return InitializeModuleWrapperView();
+    }
+
+    public override MvvmModuleWrapperView InitializeZaldeDorChildWindow()
+    {
+      _container.GetInstance<MvvmModuleWrapperViewModel>().ModuleMode = EModuleMode.ChildWindow;
+      _container.GetInstance<FlowInformationAndTracksViewModel>().ModuleMode = EModuleMode.ChildWindow;
 
       return InitializeModuleWrapperView();
     }

@@ -36,7 +36,7 @@ namespace FlowInformationAndTracks
       this.RaiseApplicationEvent(new ApplicationEvent
       {
         Data = new SendToUploadDocumentRequest(fileDescription, filePath, user),
-        EventIdentifier = IntegrationConstants.ApplicationEvent_UploadFlowDocument
+        EventIdentifier = InterModuleCommunicationIdentifiers.UploadFlowDocument
       });
 
       return true;

@@ -2,7 +2,6 @@ using SelnoTix.UIInfrastructure.Interfaces;
 using ASInterfaces.UserInterfaces;
 using PelveTec.StringRessources;
 using System.Drawing;
-using ASConfigurations;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using Infrastructure.BaseClasses;
 

@@ -15,7 +15,7 @@ namespace MvvmFoundation.ModuleIntegration
     }
      
     
-    public enum EModuleMode { NotSet, Module, ChildWindow };
+    public enum EModuleMode { NotSet, Module, ChildWindow, PPSModule = Module, ePPSModule = Module, Ppsmodule = Module, PPSChildWindow = ChildWindow };
 
     public class MvvmModuleWrapperViewModel : AbstractObservableObject
     {

@@ -66,6 +66,28 @@ namespace Telerik.Windows.Controls
 
         public bool CanUserSelect { get; set; } = true;
 
+        /// <summary>
+        /// Raised when a row is double-clicked; a handler that sets Handled keeps the row from editing.
+        /// </summary>
+        public event System.EventHandler<RowEventArgs> RowActivated;
+
+        protected override void OnMouseDoubleClick(System.Windows.Input.MouseButtonEventArgs e)
+        {
+            var row = ItemContainerGenerator.ContainerFromItem(SelectedItem) as DataGridRow;
+            if (row != null && RowActivated != null)
+            {
+                var args = new RowEventArgs(row);
+                RowActivated(this, args);
+                if (args.Handled)
+                {
+                    CancelEdit();
+                    e.Handled = true;
+                    return;
+                }
+            }
+            base.OnMouseDoubleClick(e);
+        }
+
         protected virtual void OnSelectionChanging(SelectionChangingEventArgs args)
         {
         }
@@ -119,6 +141,16 @@ namespace Telerik.Windows.Controls.GridView
 {
     public class GridViewRow : DataGridRow
     {
+    }
+
+    public class RowEventArgs : RoutedEventArgs
+    {
+        public RowEventArgs(DataGridRow row)
+        {
+            Row = row;
+        }
+
+        public DataGridRow Row { get; }
     }
 
     public class DetailsPresenter : System.Windows.Controls.Primitives.DataGridDetailsPresenter

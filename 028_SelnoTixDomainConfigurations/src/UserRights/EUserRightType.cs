@@ -5,6 +5,8 @@ namespace SelnoTix.Domain.Configurations.UserRights
         /// <summary>
         /// CompanySettingsAdminRights is a separate value from AdminRights.
         /// </summary>
-        AdminRights, CompanySettingsAdminRights
+        AdminRights, CompanySettingsAdminRights,
+        // Rights that the modules ask for and the user service does not grant.
+        ScpuEditor, eChangeAircraftConfiguration, UR_CHG_BASE_DATA
     }
 }

@@ -9,7 +9,6 @@ using SelnoTix.Legacy;
 using SelnoTix.Utility.ASIoUtility;
 using ASInterfaces.UserInterfaces;
 using ConfigurationUtilities;
-using Telerik.Windows.Documents.Layout;
 
 namespace SelnoTix.DataEditor.DataReader
 {
@@ -213,7 +212,7 @@ namespace SelnoTix.DataEditor.DataReader
                     continue;
                 }
 
-                var rowData = (rowNumber.ToString() + CSVFIELDSEPARATOR + line).Split(CSVFIELDSEPARATOR);
+                var rowData = (rowNumber.ToString() + CSVFIELDSEPARATOR + line).Split(new[] { CSVFIELDSEPARATOR }, StringSplitOptions.None);
                 // Fewer fields than columns are accepted, but more fields than columns abort the
                 // whole load.
                 if (rowData.Count() > dataSet.ColumnNames.Count())
@@ -259,13 +258,13 @@ namespace SelnoTix.DataEditor.DataReader
             var cscFileContent = new CSCFileContent();
 
             var line1 = GetDataLine(data, 0);
-            cscFileContent.ColumnNames = line1.Split(CSCFIELDSEPARATOR).ToList();
+            cscFileContent.ColumnNames = line1.Split(new[] { CSCFIELDSEPARATOR }, StringSplitOptions.None).ToList();
 
             var line2 = GetDataLine(data, 1);
-            cscFileContent.ValidationRules = line2.Split(CSCFIELDSEPARATOR).ToList();
+            cscFileContent.ValidationRules = line2.Split(new[] { CSCFIELDSEPARATOR }, StringSplitOptions.None).ToList();
 
             var line3 = GetDataLine(data, 2);
-            cscFileContent.ColumnDescriptions = line3.Split(CSCFIELDSEPARATOR).ToList();
+            cscFileContent.ColumnDescriptions = line3.Split(new[] { CSCFIELDSEPARATOR }, StringSplitOptions.None).ToList();
 
             var line4 = GetDataLine(data, 3);
             cscFileContent.SortColumns = line4;

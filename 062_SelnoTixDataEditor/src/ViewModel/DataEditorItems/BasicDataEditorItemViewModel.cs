@@ -4,13 +4,11 @@ using SelnoTix.DataEditor.View;
 using GalaSoft.MvvmLight.Command;
 using Telerik.Windows.Controls;
 using SelnoTix.Utility.ASIoUtility;
-using SelnoTix.Utility.ASErrorhandling;
+using SelnoTix.Utility.ASErrorHandling;
 using System.IO;
 using SelnoTix.DataEditor.ViewModel.Validation;
-using SelnoTix.DataEditor.EventArgs;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Business.Configuration.Model;
-using SelnoTix.DataEditor.Properties;
 
 namespace SelnoTix.DataEditor.ViewModel.DataEditorItems
 {

@@ -6,7 +6,6 @@ using System.Threading.Tasks;
 using System.Windows.Controls;
 using SelnoTix.DataEditor.DataReader;
 using SelnoTix.DataEditor.DataSaver;
-using SelnoTix.DataEditor.Resources;
 using SelnoTix.DataEditor.View;
 using SelnoTix.DataEditor.ViewModel.Validation;
 using SelnoTix.Domain.Airport;

@@ -1,5 +1,5 @@
 using System;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

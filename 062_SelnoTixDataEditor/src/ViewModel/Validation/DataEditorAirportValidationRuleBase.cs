@@ -3,7 +3,7 @@ using System.Linq;
 using System.Text.RegularExpressions;
 using SelnoTix.DataEditor.ViewModel.DataEditorItems;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASStringUtility;

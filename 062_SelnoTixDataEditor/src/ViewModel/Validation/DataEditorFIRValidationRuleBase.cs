@@ -1,6 +1,6 @@
 using System.Linq;
 using System.Text.RegularExpressions;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

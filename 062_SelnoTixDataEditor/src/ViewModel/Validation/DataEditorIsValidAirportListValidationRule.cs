@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.DataEditor.Helpers;
 using SelnoTix.DataEditor.ViewModel.DataEditorItems;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation

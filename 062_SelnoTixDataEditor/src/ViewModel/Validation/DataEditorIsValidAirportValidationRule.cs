@@ -1,6 +1,6 @@
 using System;
 using SelnoTix.DataEditor.ViewModel.DataEditorItems;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation

@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.DataEditor.ViewModel.DataEditorItems;
 using SelnoTix.Utility.ASErrorHandling;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

@@ -1,5 +1,4 @@
 using System;
-using SelnoTix.DataEditor.Properties;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

@@ -1,4 +1,3 @@
-using SelnoTix.DataEditor.Properties;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

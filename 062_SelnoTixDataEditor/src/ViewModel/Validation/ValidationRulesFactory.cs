@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
-using NavigationDatabase.Route;
+using ASInterfaces.ManagerInterfaces;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.DataEditor.ViewModel.Validation
 {

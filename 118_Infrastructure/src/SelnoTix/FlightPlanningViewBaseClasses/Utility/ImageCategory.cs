@@ -74,6 +74,18 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         /// <summary>
         /// Path: FlightPlanningView/Resources/Pictures/FlightList/<![CDATA[<name>]]>.png
         /// </summary>
-        FlightList
+        FlightList,
+
+        /// <summary>
+        /// The ribbon images under the name the modules use.
+        /// </summary>
+        Ribbon = RibbonImage,
+
+        /// <summary>
+        /// Launch buttons of modules on the ribbon.
+        /// </summary>
+        ModuleTaskLaunch = RibbonImage,
+
+        MapToolbar = RibbonImage
     }
 }

@@ -1,0 +1,13 @@
+namespace MvvmFoundation.ModuleIntegration.InterModuleCommunicationHandling
+{
+    /// <summary>
+    /// Identifiers of the application events that modules raise to the shell.
+    /// </summary>
+    public static class InterModuleCommunicationIdentifiers
+    {
+        /// <summary>
+        /// The upload-documents module (142) subscribes under this identifier.
+        /// </summary>
+        public const string UploadFlowDocument = "UploadFlowDocument";
+    }
+}
