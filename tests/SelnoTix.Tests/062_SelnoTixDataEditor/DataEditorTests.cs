@@ -23,12 +23,7 @@ namespace SelnoTix.Tests.DataEditor
     /// The reader takes the account's configuration (059's Config, shared by the whole process) and
     /// the installation's registry, so these run alone.
     /// </summary>
-    [CollectionDefinition("Data editor tables", DisableParallelization = true)]
-    public class DataEditorCollection
-    {
-    }
-
-    [Collection("Data editor tables")]
+    [Collection(Installation.Collection)]
     public class DataEditorTests
     {
         // J2, J3, J6: the listed table is found in the company data, read under its schema with line
