@@ -12,4 +12,6 @@ End Structure
 Public Enum SettingsLegacyTypes
     PrePPS8 = 100
     PPS8 = 200
+    PPS_Online_Gateway = 300
+    SettingsCrew3_0 = 400
 End Enum

@@ -274,7 +274,7 @@ Public Class AdvancedSettings
         Try
             Me.CheckBoxAutoCreateRA.Checked = SelnoTix.Legacy.PPS2CBSettings.APG_RAAutoCreate
 
-            If InStr(SelnoTix.Legacy.PPS2CBSettings.Username, "MASTERUSER") Then
+            If InStr(SelnoTix.Legacy.PPS2CBSettings.Username(SelnoTix.Legacy.PPS2CBSettings.GetCurrentUser().CurrentAccount), "MASTERUSER") Then
                 'Upload Log feature only visible for masteruser 
                 Me.CheckBoxUploadLog.Visible = True
             End If

@@ -12,7 +12,7 @@ Public Class Form1
   ''' <summary>
   ''' Shared, so all instances and IsCurrentUserAdmin see the same cached user.
   ''' </summary>
-  Shared CBUserObject As CBUser = Nothing
+  Shared CBUserObject As CrewBriefingUserServiceReference.CBUser = Nothing
   Public PasswordValidationOk As Boolean = False
   Private CurrentUser As ASInterfaces.UserInterfaces.IUser
   Private PPSName As String
@@ -36,6 +36,7 @@ Public Class Form1
   Private Sub InitializeWebServiceFactories()
     WebServiceFactoryFacade.RegisterCrewBriefingUserService()
     WebServiceFactoryFacade.RegisterControlPanelService(Nothing)
+    WebServiceFactoryFacade.RegisterAMEXSYService()
   End Sub
 
   Private Sub ButtonBar1_ItemClick(ByVal sender As System.Object, ByVal e As Janus.Windows.ButtonBar.ItemEventArgs) Handles ButtonBar1.ItemClick
@@ -327,6 +328,7 @@ Public Class Form1
   Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     Try
       ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance)
+      SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
 
       HideButtonBarItems()
 

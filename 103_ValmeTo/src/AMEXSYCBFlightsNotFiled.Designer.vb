@@ -53,7 +53,7 @@ Partial Class AMEXSYCBFlightsNotFiled
         '
         'ClsCBFlightLogBindingSource
         '
-        Me.ClsCBFlightLogBindingSource.DataSource = GetType(SelnoTix.Foundation.ASWebServices.TELREREXServiceReference.CBFlightLog)
+        Me.ClsCBFlightLogBindingSource.DataSource = GetType(SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference.CBFlightLog)
         '
         'btnOk
         '

@@ -71,7 +71,7 @@ Partial Class AMEXSYCNLRefile
         '
         'ClsCNLRefileBindingSource
         '
-        Me.ClsCNLRefileBindingSource.DataSource = GetType(ValmeTo.clsCNLRefile)
+        Me.ClsCNLRefileBindingSource.DataSource = GetType(clsCNLRefile)
         '
         'TableLayoutPanel1
         '

@@ -32,6 +32,7 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Runs first so the manager factory is in place before any settings or services are used.
         ASConfiguration.EApplication.StartApplication(MManagerFactory.Instance)
+        SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
 
         Dim lUsername As String = Nothing
         Dim lUserList As String = Nothing
@@ -81,7 +82,7 @@ Public Class Form1
             CurrentUser = GetUserFromCommandLine()
 
             If CurrentUser Is Nothing Then
-                CurrentUser = GetCurrentUser()
+                CurrentUser = PPS2CBSettings.GetCurrentUser()
             End If
         Else
             CurrentUser = InitUserFromUserString(User)
@@ -304,7 +305,7 @@ Public Class Form1
             Return lCurrentUser
         End If
 
-        Dim lAccount As IAccount = GetAccountByPPSName(accountString)
+        Dim lAccount As IAccount = PPS2CBSettings.GetAccountByPPSName(accountString)
 
         If lAccount IsNot Nothing Then
             lCurrentUser = SelnoTix.Legacy.MSettingsManager.Instance.GetUser(lAccount, False)
@@ -416,6 +417,7 @@ Public Class Form1
     Private Sub InitializeWebServiceFactories()
         WebServiceFactoryFacade.RegisterControlPanelService(Nothing)
         WebServiceFactoryFacade.RegisterCrewBriefingUserService()
+        WebServiceFactoryFacade.RegisterAMEXSYService()
     End Sub
 
     Public Sub InitiatePPSEnvironment()
@@ -436,7 +438,7 @@ Public Class Form1
                     ' or Item(index) throws. An account with an empty user name hides its menu
                     ' entry.
                     For index As Integer = 1 To 10
-                        lAccountName = Username(SelnoTix.Legacy.MSettingsManager.Instance.GetAccountByIndex(index))
+                        lAccountName = PPS2CBSettings.Username(SelnoTix.Legacy.MSettingsManager.Instance.GetAccountByIndex(index))
                         If lAccountName = "" Then
                             DropDownCommandsList.Item(index).Visible = False
                         Else

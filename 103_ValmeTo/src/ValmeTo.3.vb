@@ -620,7 +620,7 @@ Partial Public Class ValmeTo
                 If FlightMessages.Count > 0 Then
                     ' The loop runs only when ConfirmCancel returns True. Otherwise every
                     ' collected message is dropped.
-                    If AMEXSYShared.ConfirmCancel(FlightMessages, MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Send Cancel message(s)") Then
+                    If TELREREXShared.ConfirmCancel(FlightMessages, MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Send Cancel message(s)") Then
 
                         For Each Id In FlightMessages.Keys
                             Using ASServiceClient As IAMEXSYService = WebServiceFactoryFacade.GetAMEXSYService()

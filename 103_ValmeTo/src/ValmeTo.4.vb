@@ -10,16 +10,6 @@ Imports Janus.Windows.GridEX
 Partial Public Class ValmeTo
     Inherits System.Windows.Forms.UserControl
 
-    ''' <summary>
-    ''' Raised with a short status text when an action starts, and with "Ready" when it ends.
-    ''' </summary>
-    Public Event AMEXSYActionEvent As AMEXSYActionEventHandler
-
-    ''' <summary>
-    ''' False while a user action is running, so the list is not refreshed underneath open dialogs.
-    ''' </summary>
-    Private Property AllowUpdate As Boolean
-
     Private Sub CancelRefileSelectedFlights()
         Dim FPLListItemList As List(Of FPLListItem)
 
@@ -30,7 +20,7 @@ Partial Public Class ValmeTo
         Try
             ' Stops timed refreshes while dialogs for the selected flights are open.
             AllowUpdate = False
-            RaiseEvent AMEXSYActionEvent("Cancel-Refile flights action")
+            RaiseEvent AMEXSYAction("Cancel-Refile flights action")
 
             FPLListItemList = GetFPLListSelectedItems()
             If FPLListItemList.Count > 0 Then
@@ -91,7 +81,7 @@ Partial Public Class ValmeTo
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            RaiseEvent AMEXSYActionEvent("Ready")
+            RaiseEvent AMEXSYAction("Ready")
             AllowUpdate = True
             ' Finally also runs on the early Exit Sub. The 1 second interval makes the next tick
             ' refresh the list almost at once, and that refresh restores DefaultTimerInterval.

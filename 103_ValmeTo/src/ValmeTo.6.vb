@@ -302,8 +302,6 @@ Partial Public Class ValmeTo
     End Sub
 #End Region
 
-    Private Property AllowUpdate As Boolean
-
     Private Sub ValmeTo_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Try
             ' FileMode.Create overwrites any earlier layout file. Failures here are ignored.

@@ -1,7 +1,7 @@
 Imports System.Configuration
 
 Partial Public Class PPSControlPannelBaseForm
-Public PPSParent As ValmeTo.Form1
+Public PPSParent As Form1
 Public Event UpdateParent(ByVal FormName As String)
 Friend Sub UpdateMyParent(ByVal FormName As String)
     RaiseEvent UpdateParent(FormName)

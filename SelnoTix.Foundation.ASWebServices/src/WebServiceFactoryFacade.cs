@@ -139,5 +139,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IFlightInfoPDFServiceFactory>().GetFlightInfoPDFService();
         }
+
+        public static void RegisterAMEXSYService(string url = null)
+        {
+            Register<IAMEXSYServiceFactory, AMEXSYServiceFactory>(url, "AMEXSYServiceEndpointAddress", "AMEXSY");
+        }
+
+        public static IAMEXSYService GetAMEXSYService()
+        {
+            return Factory<IAMEXSYServiceFactory>().GetAMEXSYService();
+        }
     }
 }

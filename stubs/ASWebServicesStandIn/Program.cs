@@ -14,6 +14,7 @@ using System.ServiceModel;
 using System.Threading;
 using ASRaimPrediction.ReportingService;
 using GarneRixWebService.RunwayAnalysisGarneRixServiceReference;
+using SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference;
 using SelnoTix.Foundation.ASWebServices.ControlPanelServiceReference;
 using SelnoTix.Foundation.ASWebServices.CrewBriefingUserServiceReference;
 using SelnoTix.Foundation.ASWebServices.CustomerCodeServiceReference;
@@ -47,6 +48,7 @@ namespace ASWebServicesStandIn
             Host<IRSCharts>(new RSChartsStandIn(data), baseAddress + "RSChartsService");
             Host<IFlightInfoPDF>(new FlightInfoPDFStandIn(data), baseAddress + "FlightInfoPDFService");
             Host<IReportingService>(new RaimReportingStandIn(), baseAddress + "ReportingService");
+            Host<IAMEXSY>(new AMEXSYStandIn(data), baseAddress + "AMEXSYService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -1,6 +1,7 @@
 using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using System;
+using System.IO;
 using System.Collections.Generic;
 using System.Linq;
 using System.Reflection;
@@ -98,7 +99,8 @@ namespace SelnoTix.Domain.ManagerFactory
                 if (!s_ManagerCreators.TryGetValue(entityType, out creator))
                 {
                     creator = findManagerCreator(entityType, AppDomain.CurrentDomain.GetAssemblies())
-                        ?? findManagerCreator(entityType, referencedAssemblies());
+                        ?? findManagerCreator(entityType, referencedAssemblies())
+                        ?? findManagerCreator(entityType, programFolderAssemblies());
                     // A miss is not kept: an assembly loaded later may hold the manager.
                     if (creator != null)
                         s_ManagerCreators[entityType] = creator;
@@ -162,6 +164,32 @@ namespace SelnoTix.Domain.ManagerFactory
                     pending.Enqueue(loaded);
                     yield return loaded;
                 }
+            }
+        }
+
+        /// <summary>
+        /// The assemblies that ship in the program's folder and are not loaded yet (a program such as a
+        /// Windows Forms tool that names no manager's assembly in its code), loaded now.
+        /// </summary>
+        private static IEnumerable<Assembly> programFolderAssemblies()
+        {
+            var loaded = new HashSet<string>(AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetName().Name), StringComparer.OrdinalIgnoreCase);
+            foreach (string file in Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll"))
+            {
+                if (loaded.Contains(Path.GetFileNameWithoutExtension(file)))
+                {
+                    continue;
+                }
+                Assembly assembly;
+                try
+                {
+                    assembly = Assembly.LoadFrom(file);
+                }
+                catch (Exception)
+                {
+                    continue;
+                }
+                yield return assembly;
             }
         }
 

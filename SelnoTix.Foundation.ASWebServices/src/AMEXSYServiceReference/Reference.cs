@@ -6,7 +6,7 @@ namespace SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference
     using System.Runtime.Serialization;
 
     [DataContract(Namespace = "http://selnotix.aswebservices/amexsy")]
-    public class FPLListItem
+    public partial class FPLListItem
     {
         [DataMember] public string ATCDep { get; set; }
         [DataMember] public string ATCDest { get; set; }
