@@ -14,4 +14,6 @@ Public Enum SettingsLegacyTypes
     PPS8 = 200
     CP = 300
     PPS2 = PrePPS8
+    PPS_Online_Gateway = 400
+    SettingsCrew3_0 = 500
 End Enum

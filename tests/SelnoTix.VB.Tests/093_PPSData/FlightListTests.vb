@@ -7,7 +7,7 @@ Imports SelnoTix.Utility.ASIoUtility
 
 Namespace FastroutingSharedData
     ' J12: the flight list's helpers; the aircraft of a flight comes from the REG/ of its latest filed plan,
-    ' which the AMEXSY stand-in holds for flight 4711 (stubs/ASWebServicesStandIn/data/amexsymessages.txt).
+    ' which the AMEXSY stand-in holds for flight 4711 (stubs/ASWebServicesStandIn/data/amexsy_messages.txt).
     <Collection(InstalledSuite.Name)>
     Public Class FlightListTests
         Implements IClassFixture(Of CodeVerify.StandIn)
