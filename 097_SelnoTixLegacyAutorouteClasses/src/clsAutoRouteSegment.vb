@@ -22,6 +22,8 @@ Public Class clsAutoRouteSegment
     Public Property MaxFL As Integer
     Public Property HasAwyConnection As Boolean
     Public Property CruiseTables As List(Of String)
+    ''' <summary>The leg as a geography line, for airspace tests.</summary>
+    Public Property Shape As Microsoft.SqlServer.Types.SqlGeography
 
     Public Sub New()
     End Sub

@@ -562,7 +562,7 @@ Public Class clsAutorouteStartDataBaseClass
     ''' Use the lower airways if within arr range of dest
     ''' </summary>
     ''' <remarks></remarks>
-    Public UseLowerAwysNearDest As Boolean
+    Public Property UseLowerAwysNearDest As Boolean
     Public UseTacanRoutes As Boolean
 
     Public FromItem As AutorouteStartItem

@@ -124,4 +124,29 @@ Public Class clsSRSData
         Next
         Distance = total
     End Sub
+    ''' <summary>The box around the points that have a position; empty without them.</summary>
+    Public ReadOnly Property BoundingBox As SelnoTix.Utility.ASGeometry.Primitives.ASBoundingBox
+        Get
+            Dim box As New SelnoTix.Utility.ASGeometry.Primitives.ASBoundingBox()
+            For Each p In SRSPoints
+                If p.Position IsNot Nothing Then box.IncludePoint(New SelnoTix.Utility.ASGeometry.Coordinates.ASSphereCoord2D(CDbl(p.Position.Latitude), CDbl(p.Position.Longitude)))
+            Next
+            Return box
+        End Get
+    End Property
+
+    Public Function BoundingBoxIntersects(ByVal box As SelnoTix.Utility.ASGeometry.Primitives.ASBoundingBox) As Boolean
+        Return BoundingBox.Intersects(box)
+    End Function
+
+    ''' <summary>True when a leg between two consecutive points with a position crosses the line.</summary>
+    Public Function PointsIntersects(ByVal line As SelnoTix.Line) As Boolean
+        Dim previous As clsPosition = Nothing
+        For Each p In SRSPoints
+            If p.Position Is Nothing Then Continue For
+            If previous IsNot Nothing AndAlso New SelnoTix.Line(previous, p.Position).Intersects(line) Then Return True
+            previous = p.Position
+        Next
+        Return False
+    End Function
 End Class

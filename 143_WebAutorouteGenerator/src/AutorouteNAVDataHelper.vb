@@ -1410,7 +1410,7 @@ Public Class AutorouteNAVDataHelper
         navList.AddRange(
             availableNavaids.OfType(Of EVHFNavaid)().Where(
                 Function(v) _
-                    v.Type = EVHFNavaid.VHFType.VOR_DME OrElse
+                    v.Type = EVHFNavaid.VHFType.VORDME OrElse
                     v.Type = EVHFNavaid.VHFType.DME))
 
         Dim foundPointItem As AutorouteDeparturePoint = Nothing

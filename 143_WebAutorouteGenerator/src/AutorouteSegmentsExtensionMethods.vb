@@ -11,6 +11,7 @@ Imports SelnoTix.Utility.ASGeometry.Coordinates
 ''' The geography shape can be used to get the bounding box.
 ''' </summary>
 Public Module AutorouteSegmentsExtensionMethods
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetSqlGeographyShape(autorouteSegment As clsAutoRouteSegment) As SqlGeography
         If autorouteSegment Is Nothing Then Return Nothing
         If autorouteSegment.FromPoint Is Nothing OrElse autorouteSegment.FromPoint.Position Is Nothing OrElse autorouteSegment.ToPoint Is Nothing OrElse autorouteSegment.ToPoint.Position Is Nothing Then Return Nothing
@@ -31,6 +32,7 @@ Public Module AutorouteSegmentsExtensionMethods
     ''' <summary>
     ''' Returns Nothing for an empty box, an all-zero box, or a box whose corners all coincide.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function GetSqlGeographyShape(boundingBox As ASBoundingBox) As SqlGeography
         If boundingBox.IsEmpty Then Return Nothing
         'Special case - this means that GetSegmentPoints has never been run (or that the AutorouteLayer has been cleared)

@@ -4,7 +4,7 @@ Imports SelnoTix.Utility.ASGeometry.Primitives
 Imports WebAutorouteGenerator
 
 Namespace WebAutoroute
-    ' The parts of the auto-route engine that need no NAV2 helper (074, not built yet): the AUSOTS
+    ' The parts of the auto-route engine that need no NAV2 data: the AUSOTS
     ' track file read from where it is given, and the segment shapes the engine tests for crossings.
     Public Class WebAutorouteGeneratorTests
         ' J9: the AUSOTS file holds one TDM message per track; the name must be a full path.

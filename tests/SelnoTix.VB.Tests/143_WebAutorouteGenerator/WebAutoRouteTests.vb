@@ -1,0 +1,67 @@
+Imports SelnoTix.Legacy.AutorouteClasses
+Imports SelnoTix.Legacy.Navigation
+Imports SelnoTix.Legacy.NavItems
+Imports SelnoTix.VB.Tests.SqlServerStandIn
+Imports WebAutorouteGenerator
+
+Namespace WebAutoroute
+    ' The engine on a small NAV2 data set: Frankfurt and Munich, VORs FFM and MIQ, waypoints ANEKI
+    ' and TABUM on airway UL975 FFM-ANEKI-TABUM-MIQ.
+    Public Class WebAutoRouteTests
+        Private Shared ReadOnly s_Nav2 As New Lazy(Of String)(AddressOf CreateNav2)
+
+        Private Shared Function CreateNav2() As String
+            Dim db = SqlServer.NewDatabase("NAV2", "009_SelnoTixNavigationDatabase/database/NAV2.sql")
+            Dim Point = Sub(id As Integer, ident As String, lat As Double, lon As Double, fir As String) SqlServer.Execute(db,
+                "INSERT INTO [dbo].[Point] (Id, Latitude, Longitude, FIR, UIR, Identifier, ICAO, MagneticVariation, Frequency, Name) VALUES (@Id, @Lat, @Lon, @FIR, 'EDUU', @Ident, 'ED', '2', '114.2', @Ident)",
+                "@Id", id, "@Lat", lat, "@Lon", lon, "@FIR", fir, "@Ident", ident)
+            SqlServer.Execute(db, "INSERT INTO SystemParameters (Id, positionfactor, ValidFrom, ValidTo, ProductionToolVersion) VALUES (1, 100, @From, @To, '7.1')",
+                              "@From", New Date(2024, 2, 22), "@To", New Date(2024, 3, 20))
+            Point(1, "EDDF", 50.033, 8.57, "EDGG") : Point(3, "EDDM", 48.354, 11.786, "EDMM")
+            Point(10, "ANEKI", 49.9, 8.9, "EDGG") : Point(11, "TABUM", 49.5, 10.2, "EDMM")
+            Point(12, "FFM", 50.054, 8.637, "EDGG") : Point(13, "MIQ", 48.57, 11.6, "EDMM")
+            SqlServer.Execute(db, "INSERT INTO Airport (Id, Point, IFR, AirportOfEntry, LongestRunway, AirportType, AirportElevation, IATA) VALUES (1, 1, 1, 1, '130', 0, 364, 'FRA'), (2, 3, 1, 0, '131', 0, 1487, 'MUC')")
+            SqlServer.Execute(db, "INSERT INTO Waypoint (Id, Point, WaypointType, UsageType) VALUES (1, 10, 'W', 2), (2, 11, 'W', 2)")
+            SqlServer.Execute(db, "INSERT INTO VHFNavaid (Id, Point, VHFType, IsVOR) VALUES (1, 12, 6, 1), (2, 13, 6, 1)")
+            SqlServer.Execute(db, "INSERT INTO Airway (Id, Identifier, AreaCode) VALUES (7, 'UL975', 'EUR')")
+            SqlServer.Execute(db, "INSERT INTO AirwaySegment (Id, Airway, [From], [To], Direction, Level, MaxFlightLevel, MinFlightLevel, MinFlightLevelReverse, RouteType, CruiseTable, [Order]) VALUES " &
+                "(21, 7, 12, 10, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 1), (22, 7, 10, 11, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 2), (23, 7, 11, 13, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 3)")
+            Return SqlServer.ConnectionString(db)
+        End Function
+
+        Private Shared Function StartData() As clsAutorouteStartData
+            Dim data As New clsAutorouteStartData(s_Nav2.Value, New clsAPT(New clsPosition(50.033, 8.57), "EDDF"),
+                                                  New clsAPT(New clsPosition(48.354, 11.786), "EDDM"), AutorouteCalcMethod.Distance, 450, False, False)
+            data.Flightlevel = 350
+            Return data
+        End Function
+
+        ' J1, J3, J7: a route from EDDF to EDDM computed from the data set.
+        <Fact>
+        Public Sub WebAutoRouteFindsTheShortestRoute()
+            Dim data = StartData()
+            Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
+            generator.WebAutoRoute(data)
+            Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
+            ' The airway legs come from NAV2.
+            Assert.Equal("UL975", data.AutoRouteSegments("ANEKI-TABUM").Airway)
+            ' With fewer than three navaids near Frankfurt, the departure points are searched around
+            ' the middle of the leg, so MIQ is one; the shortest route leaves by it.
+            Assert.Equal("MIQ, EDDM", generator.ATCRoute)
+            Dim legs = generator.GetShortestRoute().RouteStart.Concat(generator.GetShortestRoute().RouteSegments).ToList()
+            Assert.Equal("EDDF", legs.First().FromPoint.Identifier)
+            Assert.Equal(162.4, legs.Sum(Function(s) s.Dist), 1)
+        End Sub
+
+        ' J3: a point on the not-via list is left out of the network, so the route goes around it.
+        <Fact>
+        Public Sub NotViaPointIsAvoided()
+            Dim data = StartData()
+            data.NotViaList.Add(SelnoTix.VB.Tests.LegacyAutorouteClasses.AutorouteClassesTests.Pt(13, "MIQ", 48.57, 11.6))
+            Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
+            generator.WebAutoRoute(data)
+            Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
+            Assert.Equal("TABUM, EDDM", generator.ATCRoute)
+        End Sub
+    End Class
+End Namespace
