@@ -1,7 +1,9 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 
@@ -62,6 +64,13 @@ namespace SelnoTix.Domain.ASNAV
         public IEnumerable<IPoint> GetAllPseudoNamedWaypoints()
         {
             return Repository.PseudoNamedWaypoints.Values;
+        }
+
+        /// <summary>The standard routes (SRS) of the data set whose type is this, e.g. "APTAPT" for airport to airport.</summary>
+        public IEnumerable<ESRSData> GetAllSRSItemsByType(string type)
+        {
+            var items = Repository.SRSDataElements;
+            return items == null ? new List<ESRSData>() : items.Values.Where(i => i.Type == type).ToList();
         }
 
         private NavigationManager m_NavigationManager;

@@ -9,13 +9,18 @@ namespace SelnoTix.Domain.ASRoute
     {
         Idle = 0,
         Locked = 1,
-        Updated = 2
+        Updated = 2,
+        None = 3,
+        Read = 4,
+        Write = 5,
+        LastModified = 6
     }
 
     public enum CompanyRoutesEditorProgramAccessTypes
     {
         MenuOrHistory = 0,
-        CompanyRoutesEditorInWindow = 1
+        CompanyRoutesEditorInWindow = 1,
+        PPS8 = 2
     }
 
     public class CompanyRoutesEditorLock : IEquatable<CompanyRoutesEditorLock>

@@ -2,10 +2,9 @@ namespace SelnoTix.Domain.ASRoute
 {
     #region Using Directives
 
-    using ASErrorhandling.ErrorhandlerInterfaces;
-    using ASErrorhandling;
+    using SelnoTix.Utility.ASErrorHandling;
 
-    using ASDesignPatterns;
+    using SelnoTix.Utilities.ASDesignPatterns;
 
     using SelnoTix.Domain.ASLocation;
     using SelnoTix.Domain.ASRoute.Mediator;
@@ -18,15 +17,12 @@ namespace SelnoTix.Domain.ASRoute
 
     using Microsoft.SqlServer.Types;
 
-    using NavLookup;
+    using global::NavLookup;
 
     using ConfigurationUtilities;
 
-    using ASNAV.AIRACycle;
 
-    using ASUnits.UnitBase;
 
-    using ASUnits.UnitTypes;
 
 
 

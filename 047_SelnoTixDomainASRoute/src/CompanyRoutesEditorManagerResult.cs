@@ -5,7 +5,9 @@ namespace SelnoTix.Domain.ASRoute
         None = 0,
         Information = 1,
         Warning = 2,
-        Error = 3
+        Error = 3,
+        DataLocked = 4,
+        NotValidData = 5
     }
 
     public class CompanyRoutesEditorManagerResult

@@ -1,8 +1,7 @@
-using SelnoTix.Business.Logic.Aviation.Route.ExtentionMethods;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
-using SelnoTix.Domain.ASMediator.EntityMediator;
+using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute.FlightRouteController;
@@ -14,7 +13,7 @@ using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Shapes;
-using SelnoTix.Utility.ASLocation;
+using SelnoTix.Domain.ASLocation;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Currency;
@@ -1175,7 +1174,7 @@ namespace SelnoTix.Domain.ASRoute
                 if (RouteMessages != null && RouteMessages.Any())
                     return (int)RouteMessages.OrderBy(m => m.Type).Last().Type;
                 else if (!string.IsNullOrEmpty(RouteRemarks))
-                    return (int)RouteMessageType.Info;
+                    return (int)RouteMessageType.INFORMATION;
                 else
                     return null;
             }
@@ -1221,12 +1220,12 @@ namespace SelnoTix.Domain.ASRoute
                     if(!string.IsNullOrEmpty(fullText))
                         fullText += Environment.NewLine;                    
                         
-                    if (!previousMessageType.Equals(RouteMessageType.Info))
+                    if (!previousMessageType.Equals(RouteMessageType.INFORMATION))
                     {
                         if (!previousMessageType.Equals((RouteMessageType)0))
                             fullText += Environment.NewLine;
 
-                        fullText += RouteMessageType.Info.ToString();
+                        fullText += RouteMessageType.INFORMATION.ToString();
                         fullText += Environment.NewLine;
                     }
 

@@ -900,10 +900,10 @@ namespace SelnoTix.Domain.ASRoute
         /// </summary>
         private static string GetChecksum(string file)
         {
-            long fileSizeInLenght = new FileInfo(file).Length;
             s_Log.Debug("Getting Checksum for file: " + file);
             try
             {
+                long fileSizeInLenght = new FileInfo(file).Length;
                 using (var stream = new BufferedStream(File.OpenRead(file), (int)fileSizeInLenght + 1000))
                 {
                     var sha = new SHA256Managed();
@@ -960,7 +960,7 @@ namespace SelnoTix.Domain.ASRoute
         {
             var ADEPAirportIdentifier = ADEPCode;
             var DESTAirportIdentifier = DESTCode;
-            var userSettings = ASConfigurations.ASConfiguration.EApplication.GenericInstance.UserInstance(m_User).UserSettings;
+            var userSettings = global::ASConfiguration.EApplication.GenericInstance.UserInstance(m_User).UserSettings;
             if (userSettings.UseIATAAirportIdentifiers)
             {
                 IAirport depAirport = airportManagerInstance.GetAirportByICAO(ADEPCode);
@@ -981,9 +981,9 @@ namespace SelnoTix.Domain.ASRoute
         /// <summary>
         /// Reads every line through Route.LoadRoute and skips lines for which it returns null.
         /// </summary>
-        private List<Route.Route> ReadExistingData()
+        private List<ASRoute.Route> ReadExistingData()
         {
-            var existingList = new List<Route.Route>();
+            var existingList = new List<ASRoute.Route>();
             if (File.Exists(CompanyRouteFileName))
             {
                 using (var file = new FileStream(CompanyRouteFileName, FileMode.Open, FileAccess.ReadWrite))
@@ -993,7 +993,7 @@ namespace SelnoTix.Domain.ASRoute
                         string line;
                         while ((line = streamReader.ReadLine()) != null)
                         {
-                            var route = Route.Route.LoadRoute(line);
+                            var route = ASRoute.Route.LoadRoute(line);
                             if (route != null)
                             {
                                 existingList.Add(route);
@@ -1014,13 +1014,13 @@ namespace SelnoTix.Domain.ASRoute
         /// </summary>
         public void SaveAsDefaultRoutes(IEnumerable<EFlightRoute> routes)
         {
-            List<Route.Route> routeList = ReadExistingData();
+            List<ASRoute.Route> routeList = ReadExistingData();
 
             foreach (EFlightRoute item in routes)
             {
                 var adep = item.DepartureAirport.Airport.Identifier;
                 var dest = item.DestinationAirport.Airport.Identifier;
-                Func<Route.Route, bool> check = r => r.Dest == dest && r.Adep == adep && String.IsNullOrEmpty(r.RouteVariant) && String.IsNullOrEmpty(r.RouteType);
+                Func<ASRoute.Route, bool> check = r => r.Dest == dest && r.Adep == adep && String.IsNullOrEmpty(r.RouteVariant) && String.IsNullOrEmpty(r.RouteType);
                 var flightLevel = "";
                 // A flight level of -1 means none, and is written as an empty column.
                 if (item.FlightLevel != -1)
@@ -1032,14 +1032,14 @@ namespace SelnoTix.Domain.ASRoute
                     var element = routeList.First(check);
                     routeList.Remove(element);
                 }
-                routeList.Add(new Route.Route { Adep = adep, Dest = dest, ATCRoute = item.ATCRoute, FL = flightLevel, Failed = null });
+                routeList.Add(new ASRoute.Route { Adep = adep, Dest = dest, ATCRoute = item.ATCRoute, FL = flightLevel, Failed = null });
             }
 
             Stream inputStream = Assembly.GetAssembly(typeof(MCompanyRouteAdapter)).GetManifestResourceStream("SelnoTix.Domain.ASRoute.Mediator.Adapters.CompanyRouteFormat.xml");
 
             DataTable outputTable = ASFixedWidthWriter.CreateDataTable(inputStream);
             string fileName = Path.Combine(m_Path, "ppsroute.pps");
-            foreach (Route.Route route in routeList)
+            foreach (ASRoute.Route route in routeList)
             {
             
                 try
@@ -1081,7 +1081,7 @@ namespace SelnoTix.Domain.ASRoute
                         string ADEPAirportIdentifier = ADEPCode;
                         string DESTAirportIdentifier = DESTCode;
 
-                        var userSettings = ASConfigurations.ASConfiguration.EApplication.GenericInstance.UserInstance(m_User).UserSettings;
+                        var userSettings = global::ASConfiguration.EApplication.GenericInstance.UserInstance(m_User).UserSettings;
                         // Here IATA codes are taken only from the routes passed in, not from the
                         // airport manager, so pairs already in the file keep their ICAO names
                         // unless they also appear in that input.

@@ -1,7 +1,6 @@
 #region
 
 using System;
-using SelnoTix.Utilities.ASDesignPatterns.AbstractFactory;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 

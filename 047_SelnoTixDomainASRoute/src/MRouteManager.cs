@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Domain.ASGeometry.Entity;
 using SelnoTix.Domain.ASInterfaces;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
@@ -13,22 +12,15 @@ using SelnoTix.Domain.ASLocation.Locator;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASMediator.Managers;
 using SelnoTix.Domain.ASNAV;
-using SelnoTix.Domain.ASNAV.Manager;
-using SelnoTix.Domain.ASNAV.Manager.Interface;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute.FlightRouteController;
 using SelnoTix.Domain.ASRoute.Mediator;
 using SelnoTix.Domain.ASRoute.Mediator.Adapters;
-using SelnoTix.Factories.NavigationDatabase;
-using SelnoTix.Foundation.Legacy.CFMURoutesFoundation;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.NavigationDatabase.Managers.RouteExpansion;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASLog;
 using ASInterfaces.UserInterfaces;
-using InitialView.Controller;
 
 namespace SelnoTix.Domain.ASRoute
 {

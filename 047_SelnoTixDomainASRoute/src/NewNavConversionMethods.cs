@@ -1,7 +1,5 @@
 using SelnoTix.Domain.ASRoute.Entity;
-using SelnoTix.Factories.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.NavigationDatabase.Managers.RouteExpansion;
 using SelnoTix.NavigationDatabase.Route;
 using System;
 using System.Collections.Generic;

@@ -69,6 +69,11 @@ Public Class clsStoredRoute
 
 
     Public Property Source As String
+    Public Property RouteUniqueId As String = ""
+    Public Property SIDIdent As String = ""
+    Public Property STARIdent As String = ""
+    Public Property LastUsedDate As Date
+    Public Property UseSpecifiedATCRoutingForFiling As Boolean?
 
     Public Sub New()
 
@@ -156,6 +161,13 @@ Public Class clsStoredRoute
             MinFL = PPSStoredRoute.Substring(80, 5).Trim           '5
             MaxFL = PPSStoredRoute.Substring(85, 5).Trim           '5
             DOW = PPSStoredRoute.Substring(90, 10).Trim            '10
+            ' Company route file (047): unique id at 168..203, "use specified ATC routing" flag at 205,
+            ' SID at 207..214 and STAR at 216..223.
+            RouteUniqueId = PPSStoredRoute.Substring(167, 36).Trim
+            Dim filingFlag As String = PPSStoredRoute.Substring(204, 1).Trim
+            If filingFlag <> "" Then UseSpecifiedATCRoutingForFiling = (filingFlag = "1")
+            SIDIdent = PPSStoredRoute.Substring(206, 8).Trim
+            STARIdent = PPSStoredRoute.Substring(215, 8).Trim
 
             'DOLF:
             dateString = PPSStoredRoute.Substring(100, 10).Trim

@@ -35,11 +35,11 @@ namespace SelnoTix.Domain.ASRoute.Entity
 		/// The constructor is private, so these six fields are the only instances. Their short
 		/// names are the lookup keys used by GetRouteSource.
 		/// </summary>
-		public static ERouteSource CustomRouteSource = new ERouteSource ( RouteTypeFlags.Normal, CustomRouteSourceStr, CustomRouteSourceDescriptionStr );
-		public static ERouteSource CustomAutoRouteSource = new ERouteSource ( RouteTypeFlags.Normal, CustomAutoRouteSourceStr, CustomAutoRouteSourceDescriptionStr );
-		public static ERouteSource AutoRouteSource = new ERouteSource ( RouteTypeFlags.AutoRouter, AutoRouteSourceStr, AutoRouteSourceDescriptionStr );
-		public static ERouteSource CompanyRouteSource = new ERouteSource ( RouteTypeFlags.CompanyRoute, CompanyRouteSourceStr, CompanyRouteSourceDescriptionStr );
-		public static ERouteSource FastroutingRouteSource = new ERouteSource ( RouteTypeFlags.FastRoute, FastroutingRouteSourceStr, FastroutingRouteSourceDescriptionStr );
+		public static ERouteSource CustomRouteSource = new ERouteSource ( RouteTypeFlags.Custom, CustomRouteSourceStr, CustomRouteSourceDescriptionStr );
+		public static ERouteSource CustomAutoRouteSource = new ERouteSource ( RouteTypeFlags.Custom, CustomAutoRouteSourceStr, CustomAutoRouteSourceDescriptionStr );
+		public static ERouteSource AutoRouteSource = new ERouteSource ( RouteTypeFlags.AutoRoute, AutoRouteSourceStr, AutoRouteSourceDescriptionStr );
+		public static ERouteSource CompanyRouteSource = new ERouteSource ( RouteTypeFlags.Company, CompanyRouteSourceStr, CompanyRouteSourceDescriptionStr );
+		public static ERouteSource FastroutingRouteSource = new ERouteSource ( RouteTypeFlags.FastRouting, FastroutingRouteSourceStr, FastroutingRouteSourceDescriptionStr );
 		public static ERouteSource RouteServiceRouteSource = new ERouteSource ( RouteTypeFlags.RouteService, RouteServiceRouteSourceStr, RouteServiceRouteSourceDescriptionStr );
 
 		#endregion

@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 
+using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASRoute.Entity

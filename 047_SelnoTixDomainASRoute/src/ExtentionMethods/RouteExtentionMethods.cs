@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute.FlightRouteController;
-using SelnoTix.NavigationDatabase.DatabaseMapper.ExtentionMethods;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
@@ -17,7 +16,7 @@ using System.Globalization;
 using System.Data.SqlTypes;
 using System.Linq;
 using SelnoTix.StoredRoutesFoundation;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASRoute.ExtentionMethods
 {
@@ -184,7 +183,7 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
                 flightRoute.UseSpecifiedATCRoutingForFiling = storedRoute.UseSpecifiedATCRoutingForFiling.GetValueOrDefault();
                 if (flightRoute.UseSpecifiedATCRoutingForFiling)
                 {
-                    flightRoute.RouteMessageAdd("Option <Use specified ATC ROUTING for Filing> ticked ON", RouteMessageType.Info,
+                    flightRoute.RouteMessageAdd("Option <Use specified ATC ROUTING for Filing> ticked ON", RouteMessageType.INFORMATION,
                              "UseSpecifiedATCRoutingForFiling");
                 }
             }
@@ -619,7 +618,7 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
         {
             // A missed approach never looks for a shared point; only the route's first point is
             // dropped, because MergeSidWithRouteParts puts it back in front.
-            if (sid is global::NavigationDatabase.Route.IMissedApproachWrapper)
+            if (sid is global::SelnoTix.NavigationDatabase.Route.IMissedApproachWrapper)
             {
                 return path.Skip(1);
             }
@@ -718,7 +717,7 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
             }
 
             var sidPoints = new List<ESIDSTARPoint>(sid.Path.Points);
-            if (sid is global::NavigationDatabase.Route.IMissedApproachWrapper)
+            if (sid is global::SelnoTix.NavigationDatabase.Route.IMissedApproachWrapper)
             {
                 // Removes the last point of the Missed approach, as this is the same point that the route path starts at
                 if (sidPoints.Last().Identifier == updatedPath.First().Identifier)
@@ -830,7 +829,7 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
                 // The first STAR point defaults to a direct route leg, since it connects to the
                 // en-route part rather than following the procedure.
                 firstPointInStarPath.ConnectionFromPrevious = "DCT";
-                firstPointInStarPath.ConnectionType = ResolvedRouteConnectionType.RouteLeg;
+                firstPointInStarPath.ConnectionType = ResolvedRouteConnectionType.DCT;
 
                 // When the STAR starts on the route's last point, that point is replaced, keeping
                 // its flight level and how it was reached, so the route does not have the fix
@@ -892,16 +891,16 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
             switch (procedureConnectionType)
             {
                 case ProcedureConnectionType.SID:
-                    return ResolvedRouteConnectionType.Sid;
+                    return ResolvedRouteConnectionType.SID;
                 case ProcedureConnectionType.STAR:
-                    return ResolvedRouteConnectionType.Star;
+                    return ResolvedRouteConnectionType.STAR;
                 case ProcedureConnectionType.Approach:
                     return ResolvedRouteConnectionType.Approach;
                 case ProcedureConnectionType.MissedApproach:
                     return ResolvedRouteConnectionType.MissedApproach;
                 // Any other value gives a normal route leg.
                 default:
-                    return ResolvedRouteConnectionType.RouteLeg;
+                    return ResolvedRouteConnectionType.DCT;
             }
         }
 

@@ -11,7 +11,6 @@ using SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationData;
 using SelnoTix.Domain.ASRoute.FlightRouteController.Resources;
 using SelnoTix.Domain.ASRoute.Route_entities;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.NavigationDatabase.Geodetics;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
@@ -263,7 +262,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController
 
                 // The full per-runway no-use dictionaries are passed here, not the runway-filtered
                 // lists built above.
-                Route.Route route = 
+                global::SelnoTix.NavigationDatabase.Route.Route route = 
                     _navigationManager.CreateRoute(flightRoute.ATCRoute, flightRoute.DepartureAirport.Airport,
                                                    flightRoute.DestinationAirport.Airport, noUseSids, noUseStars,
                                                    sidStarCalculationSpecification);
@@ -402,7 +401,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController
                     && !route.AtcRoute.EndsWith(EFlightRoute.DCTString))
                 {
                     sidStarCalculationSpecification.ShouldAddApproachEnrouteTransitionsToSTARList = true;
-                    Route.Route returnedRoute2 =
+                    global::SelnoTix.NavigationDatabase.Route.Route returnedRoute2 =
                         _navigationManager.CreateRoute(flightRoute.ATCRoute, flightRoute.DepartureAirport.Airport,
                                                    flightRoute.DestinationAirport.Airport, noUseSids, noUseStars,
                                                    sidStarCalculationSpecification);
@@ -756,7 +755,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController
 
                 var sidstarCalcSpec = SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification();
                 sidstarCalcSpec.DestinationRunwayIdentifier = flightRoute.STAR.RunwayIdentifier;
-                Route.Route route = _navigationManager.CreateRoute(flightRoute.ATCRoute,
+                global::SelnoTix.NavigationDatabase.Route.Route route = _navigationManager.CreateRoute(flightRoute.ATCRoute,
                                                               flightRoute.DepartureAirport.Airport,
                                                               flightRoute.DestinationAirport.Airport,
                                                               noUseSids,

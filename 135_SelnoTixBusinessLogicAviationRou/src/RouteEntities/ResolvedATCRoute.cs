@@ -71,6 +71,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         public string ConnectionFromPrevious { get; set; }
         public ResolvedRouteConnectionType ConnectionType { get; set; }
         public string FL { get; set; }
+        public double CourseFromPrevious { get; set; }
         public double Distance_previous { get; set; }
         public double Distance_accumulated { get; set; }
         public VHFNavaidType VHFNavaidType { get; set; }

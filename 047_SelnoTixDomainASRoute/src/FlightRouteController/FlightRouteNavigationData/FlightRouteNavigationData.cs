@@ -129,7 +129,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
         /// Uses the no-use dictionaries passed in rather than the ones set through SetNoUseSids or
         /// SetNoUseStars.
         /// </summary>
-        public Route.Route CreateRoute(string atcRoute, IAirport departureAirport, IAirport destinationAirport, Dictionary<string, List<string>> noUseSids, Dictionary<string, List<string>> noUseStars, IESIDSTARCalculationSpecification sidStarCalculationSpecification)
+        public global::SelnoTix.NavigationDatabase.Route.Route CreateRoute(string atcRoute, IAirport departureAirport, IAirport destinationAirport, Dictionary<string, List<string>> noUseSids, Dictionary<string, List<string>> noUseStars, IESIDSTARCalculationSpecification sidStarCalculationSpecification)
         {
             return _navigationManager.CreateRoute(atcRoute, departureAirport.Identifier, destinationAirport.Identifier, noUseSids, noUseStars, sidStarCalculationSpecification);
         }
@@ -148,7 +148,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
             // expects.
             string atcRoute = flightRoute.ATCRouteItems.ToString();
 
-            Route.Route route = null;
+            global::SelnoTix.NavigationDatabase.Route.Route route = null;
             try
             {
                 IESIDSTARCalculationSpecification calculationSpecification = SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification();
@@ -179,7 +179,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
         /// </summary>
         public bool DoesATCRouteContainSTAR(string atcRoute, IAirport departureAirport, IAirport destinationAirport)
         {
-            Route.Route route = null;
+            global::SelnoTix.NavigationDatabase.Route.Route route = null;
             try
             {
                 IESIDSTARCalculationSpecification calculationSpecification = SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification();
@@ -207,7 +207,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
         /// </summary>
         public bool DoesATCRouteContainSID(string atcRoute, IAirport departureAirport, IAirport destinationAirport)
         {
-            Route.Route route = null;
+            global::SelnoTix.NavigationDatabase.Route.Route route = null;
             try
             {
                 IESIDSTARCalculationSpecification calculationSpecification = SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification();
@@ -236,7 +236,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
         {
             string atcRoute = flightRoute.ATCRouteItems.ToString();
 
-            Route.Route route = null;
+            global::SelnoTix.NavigationDatabase.Route.Route route = null;
             try
             {
                 
@@ -395,7 +395,7 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteNavigationDat
 
                 var noUseStars = GetNoUseStarsForAirport(destinationAirport.Identifier);
                 var stars = this._navigationManager.Repository.GetSTARListForAirport(destinationAirport.Identifier, noUseStars, "");
-                stars.Where(s => s.Type != ESIDSTAR.SIDSTARType.APPROACH).ToList().Select(s =>
+                stars.Where(s => s.Type != ESIDSTAR.SIDSTARType.Approach).ToList().Select(s =>
                 {
                     s.GetAllSidStarWrappers().Select(w =>
                     {

@@ -12,7 +12,6 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute.FlightRouteController.Resources;
-using SelnoTix.Domain.Navigation.RouteExtentionMethods;
 
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;

@@ -1,0 +1,15 @@
+namespace SelnoTix.Domain.ASRoute.Entity
+{
+    /// <summary>
+    /// Where the SID or STAR of a route came from (see SidStarSource).
+    /// </summary>
+    public enum ProcedureSourceType
+    {
+        None,
+        Unassigned,
+        NotSelected,
+        FromSource,
+        AutoSelected,
+        ManuallySelected
+    }
+}
