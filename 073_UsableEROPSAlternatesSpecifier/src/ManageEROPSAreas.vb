@@ -111,9 +111,9 @@ Public Class ManageEROPSAreas
         btnDefault.Width = 0
         '* Store user credentials for later use by web service calls at this form
         c_User = PPS2CBSettings.GetCurrentUser()
-        c_UserName = PPS2CBSettings.GetCurrentAccount.Username
-        c_sPW = PPS2CBSettings.GetCurrentAccount.Password
-        c_sPPSName = PPS2CBSettings.GetCurrentAccount.PPSName
+        c_UserName = PPS2CBSettings.Username(PPS2CBSettings.GetCurrentAccount)
+        c_sPW = PPS2CBSettings.Password(PPS2CBSettings.GetCurrentAccount)
+        c_sPPSName = PPS2CBSettings.PPSName(PPS2CBSettings.GetCurrentAccount)
         dgrApts.UseWaitCursor = True
         lblLoadingData.Visible = True
         ' Lets the wait cursor and loading label paint before the blocking TestConnect call in the

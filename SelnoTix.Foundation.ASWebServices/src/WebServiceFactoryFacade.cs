@@ -169,5 +169,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             Register<IBorderIntersectionServiceFactory, BorderIntersectionServiceFactory>(url, "BorderIntersectionServiceEndpointAddress", "BorderIntersection");
         }
+
+        public static void RegisterWXDataService(string url = null)
+        {
+            Register<IWXDataServiceFactory, WXDataServiceFactory>(url, "WXDataServiceEndpointAddress", "WX data");
+        }
+
+        public static IWXDataService GetWXDataService()
+        {
+            return Factory<IWXDataServiceFactory>().GetWXDataService();
+        }
     }
 }

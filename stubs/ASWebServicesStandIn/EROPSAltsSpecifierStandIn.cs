@@ -32,7 +32,7 @@ namespace ASWebServicesStandIn
             return DataSetOf(table);
         }
 
-        public void InsertAreaNameInDB(string areaName, string userName, string password)
+        public int InsertAreaNameInDB(string areaName, string userName, string password)
         {
             lock (m_Areas)
             {
@@ -41,9 +41,10 @@ namespace ASWebServicesStandIn
                     throw new FaultException("The area " + areaName + " exists already.");
                 areas.Add(areaName, string.Empty);
             }
+            return 1;
         }
 
-        public void UpdateAreaNameInDB(string oldAreaName, string newAreaName, string userName, string password)
+        public int UpdateAreaNameInDB(string oldAreaName, string newAreaName, string userName, string password)
         {
             lock (m_Areas)
             {
@@ -54,9 +55,10 @@ namespace ASWebServicesStandIn
                 areas.Remove(oldAreaName);
                 areas.Add(newAreaName, airports);
             }
+            return 1;
         }
 
-        public void DeleteAreaNameInDB(string areaName, string userName, string password)
+        public int DeleteAreaNameInDB(string areaName, string userName, string password)
         {
             lock (m_Areas)
             {
@@ -64,9 +66,10 @@ namespace ASWebServicesStandIn
                 Area(areas, areaName);
                 areas.Remove(areaName);
             }
+            return 1;
         }
 
-        public void UpdateAreaNameAptsInDB(string areaName, string aptICAOsDelimited, string userName, string password)
+        public int UpdateAreaNameAptsInDB(string areaName, string aptICAOsDelimited, string userName, string password)
         {
             lock (m_Areas)
             {
@@ -74,6 +77,7 @@ namespace ASWebServicesStandIn
                 Area(areas, areaName);
                 areas[areaName] = aptICAOsDelimited ?? string.Empty;
             }
+            return 1;
         }
 
         public string GetEROPSAreaAptICAOsFromDB(string areaName, string userName, string password)
@@ -84,22 +88,80 @@ namespace ASWebServicesStandIn
 
         /// <summary>
         /// One row (ICAO, IATA, Name) per code of the '>'-separated list, in its order; a code that
-        /// airports.txt lacks keeps empty IATA and name.
+        /// airports.txt lacks keeps empty IATA and name. For the specifier form the rows also
+        /// carry an unticked Usable and the airport's heading.
         /// </summary>
         public DataSet LoadAreaAptsCodesAndNames(string aptICAOsDelimited, bool boForm_SpecifyApts, string userName, string password)
         {
             KnownUser(userName, password);
             var airports = m_Data.Rows("airports");
-            var table = new DataTable("Airports");
-            table.Columns.Add("ICAO");
-            table.Columns.Add("IATA");
-            table.Columns.Add("Name");
+            var table = AirportTable(boForm_SpecifyApts);
             foreach (string icao in (aptICAOsDelimited ?? string.Empty).Split(new[] { '>' }, StringSplitOptions.RemoveEmptyEntries))
             {
                 string[] airport = airports.FirstOrDefault(r => string.Equals(r[0], icao.Trim(), StringComparison.OrdinalIgnoreCase));
-                table.Rows.Add(icao.Trim().ToUpperInvariant(), airport?[1] ?? string.Empty, airport?[2] ?? string.Empty);
+                AddAirport(table, boForm_SpecifyApts, icao.Trim().ToUpperInvariant(), airport?[1] ?? string.Empty, airport?[2] ?? string.Empty);
             }
             return DataSetOf(table);
+        }
+
+        /// <summary>
+        /// A 3-letter code is looked up as IATA, any other as ICAO. Found: the airport's row and a
+        /// second row naming the kind of code; not found: that one row alone.
+        /// </summary>
+        public DataSet AptCodeValidationAndLookup(string aptICAOorIATA, string userName, string password)
+        {
+            KnownUser(userName, password);
+            string code = (aptICAOorIATA ?? string.Empty).Trim();
+            int column = code.Length == 3 ? 1 : 0;
+            string[] airport = m_Data.Rows("airports").FirstOrDefault(r => string.Equals(r[column], code, StringComparison.OrdinalIgnoreCase));
+            var table = AirportTable(true);
+            if (airport != null)
+                AddAirport(table, true, airport[0], airport[1], airport[2]);
+            table.Rows.Add(false, column == 1 ? "IATA code" : "ICAO code");
+            table.Columns.RemoveAt(0);
+            return DataSetOf(table);
+        }
+
+        /// <summary>
+        /// For each airport of the sAptICAO table: its NOTAMs of data/notams.txt, one a line.
+        /// </summary>
+        public DataSet LoadNOTAMsForAllAptICAOsInAnArea(DataSet aptICAOs, string userName, string password)
+        {
+            KnownUser(userName, password);
+            var notams = m_Data.Rows("notams");
+            var table = new DataTable("NOTAMs");
+            table.Columns.Add("sAptICAO");
+            table.Columns.Add("sAllNOTAMsForAnApt");
+            foreach (DataRow row in aptICAOs.Tables[0].Rows)
+            {
+                string icao = row["sAptICAO"].ToString();
+                var lines = notams.Where(r => string.Equals(r[0], icao, StringComparison.OrdinalIgnoreCase)).Select(r => r[1]).ToList();
+                table.Rows.Add(icao, lines.Count > 0 ? string.Join(Environment.NewLine, lines) : "No NOTAMs found.");
+            }
+            return DataSetOf(table);
+        }
+
+        public string TestConnect(string text) => text;
+
+        private static DataTable AirportTable(bool boForm_SpecifyApts)
+        {
+            var table = new DataTable("Airports");
+            if (boForm_SpecifyApts)
+                table.Columns.Add("Usable", typeof(bool));
+            table.Columns.Add("IATA");
+            table.Columns.Add("ICAO");
+            table.Columns.Add("Name");
+            if (boForm_SpecifyApts)
+                table.Columns.Add("AptHeading");
+            return table;
+        }
+
+        private static void AddAirport(DataTable table, bool boForm_SpecifyApts, string icao, string iata, string name)
+        {
+            if (boForm_SpecifyApts)
+                table.Rows.Add(false, iata, icao, name, icao + " / " + iata + " - " + name);
+            else
+                table.Rows.Add(iata, icao, name);
         }
 
         private Dictionary<string, string> Areas(string userName, string password)

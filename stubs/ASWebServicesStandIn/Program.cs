@@ -53,6 +53,7 @@ namespace ASWebServicesStandIn
             Host<ILegacyScheduledFlight>(new LegacyScheduledFlightStandIn(data), baseAddress + "LegacyScheduledFlightService");
             Host<SelnoTix.Foundation.ASWebServices.EnrouteTerrainAnalysisServiceReference.IEnrouteTerrainAnalysisService>(new EnrouteTerrainAnalysisStandIn(data), baseAddress + "EnrouteTerrainAnalysisService");
             Host<SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference.IBorderIntersection>(new BorderIntersectionStandIn(data), baseAddress + "BorderIntersectionService");
+            Host<SelnoTix.Foundation.ASWebServices.WXDataServiceReference.IWXData>(new WXDataStandIn(data), baseAddress + "WXDataService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");

@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using ASInterfaces.UserInterfaces;
+using SelnoTix.Foundation.ASWebServices.EROPSAltsSpecifierServiceReference;
 
 namespace SelnoTix.Foundation.ASWebServices.Interfaces
 {
@@ -10,7 +11,8 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
     }
 
     /// <summary>
-    /// The EROPS alternates service; each call is made with the given user's credentials.
+    /// The EROPS alternates service; each call is made with the given user's credentials. An
+    /// XxxAsync call reports on the XxxCompleted event of Client.
     /// </summary>
     public interface IEROPSAltsSpecifierService : IDisposable
     {
@@ -21,5 +23,16 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         void UpdateAreaNameAptsInDB(string areaName, string aptICAOsDelimited, IUser user);
         string GetEROPSAreaAptICAOsFromDB(string areaName, IUser user);
         DataSet LoadAreaAptsCodesAndNames(string aptICAOsDelimited, bool boForm_SpecifyApts, IUser user);
+        EROPSAltsSpecifierClient Client { get; }
+        string TestConnect(string text);
+        void GetEROPSAreaNamesFromDBAsync(bool boForm_SpecifyApts, IUser user);
+        void GetEROPSAreaAptICAOsFromDBAsync(string areaName, IUser user);
+        void LoadAreaAptsCodesAndNamesAsync(string aptICAOsDelimited, bool boForm_SpecifyApts, IUser user);
+        void AptCodeValidationAndLookupAsync(string aptICAOorIATA, IUser user);
+        void LoadNOTAMsForAllAptICAOsInAnAreaAsync(DataSet aptICAOs, IUser user);
+        void InsertAreaNameInDBAsync(string areaName, IUser user);
+        void UpdateAreaNameInDBAsync(string oldAreaName, string newAreaName, IUser user);
+        void DeleteAreaNameInDBAsync(string areaName, IUser user);
+        void UpdateAreaNameAptsInDBAsync(string areaName, string aptICAOsDelimited, IUser user);
     }
 }

@@ -9,13 +9,28 @@ namespace SelnoTix.Tests.ASRegistryDataUtility
     public class RegistryUtilityTests
     {
         [Fact]
-        public void WriteAsAdministratorReportsAMissingHelper()
+        public void WriteAsAdministratorWritesThroughTheHelperAndReadsBack()
         {
-            // WriteRegistryData.exe is not in the repo, so starting it fails and its error is reported
-            var result = RegistryUtility.WriteRegistryDataAsAdministrator(@"""HKEY_CURRENT_USER\Software\SelnoTixTests"" ""A"" ""1"" ""System.Int32""");
-            Assert.False(result.Status);
-            Assert.NotEqual("Error setting RegistryData!", result.Message);
-            Assert.NotEmpty(result.Message);
+            // WriteRegistryData.exe is built beside the tests, in the current directory where 046 starts it
+            var subKey = @"Software\SelnoTixTests\" + Guid.NewGuid().ToString("N");
+            var key = @"HKEY_CURRENT_USER\" + subKey;
+            try
+            {
+                var result = RegistryUtility.WriteRegistryDataAsAdministrator($@"""{key}"" ""Enabled"" ""True"" ""System.Boolean"" ""{key}"" ""Count"" ""42"" ""System.Int32"" ""{key}"" ""Dir"" ""C:\PPS 8"" ""System.String""");
+                Assert.True(result.Status, result.Message);
+                Assert.Equal(string.Empty, result.Message);
+                Assert.Equal(@"C:\PPS 8", Registry.GetValue(key, "Dir", null));
+                Assert.Equal(42, Registry.GetValue(key, "Count", null));
+
+                // a value the helper cannot write fails the read-back check
+                var failed = RegistryUtility.WriteRegistryDataAsAdministrator($@"""HKEY_NOWHERE\X"" ""A"" ""1"" ""System.Int32""");
+                Assert.False(failed.Status);
+                Assert.Equal("Error setting RegistryData!", failed.Message);
+            }
+            finally
+            {
+                Registry.CurrentUser.DeleteSubKeyTree(subKey, false);
+            }
         }
 
         [Fact]
