@@ -199,5 +199,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<ICrewBriefingUploadedDocumentsServiceFactory>().GetCrewBriefingUploadedDocumentsService();
         }
+
+        public static void RegisterWXDataService(string url = null)
+        {
+            Register<IWXDataServiceFactory, WXDataServiceFactory>(url, "WXDataServiceEndpointAddress", "WX data");
+        }
+
+        public static IWXDataService GetWXDataService()
+        {
+            return Factory<IWXDataServiceFactory>().GetWXDataService();
+        }
     }
 }

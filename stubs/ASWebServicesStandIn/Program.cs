@@ -58,6 +58,7 @@ namespace ASWebServicesStandIn
             Host<ASDocumentUpload.IDocumentUploadService>(new DocumentUploadStandIn(), baseAddress + "DocumentUpload_131025/DocumentUploadService.svc");
             Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
             Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
+            Host<SelnoTix.Foundation.ASWebServices.WXDataServiceReference.IWXData>(new WXDataStandIn(data), baseAddress + "WXDataService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
 
