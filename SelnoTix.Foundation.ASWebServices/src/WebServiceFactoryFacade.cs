@@ -22,6 +22,13 @@ namespace SelnoTix.Foundation.ASWebServices
         private static void Register<TFactoryInterface, TFactory>(string url, string appSettingKey, string serviceName)
             where TFactory : TFactoryInterface
         {
+            var serviceSpecification = CreateSpecification(url, appSettingKey, serviceName);
+
+            WebServiceFactoryContainer.WebServiceFactories.RegisterType<TFactoryInterface, TFactory>(new InjectionConstructor(serviceSpecification));
+        }
+
+        internal static WebServiceSpecification.WebServiceSpecification CreateSpecification(string url, string appSettingKey, string serviceName)
+        {
             var urlToUse = url;
             if (string.IsNullOrEmpty(urlToUse))
             {
@@ -30,9 +37,7 @@ namespace SelnoTix.Foundation.ASWebServices
                     throw new Exception(string.Format("The URL for the {0} Service is missing", serviceName));
             }
 
-            var serviceSpecification = new WebServiceSpecification.WebServiceSpecification { Url = urlToUse, TimeOut = DefaultTimeOutInMilliseconds };
-
-            WebServiceFactoryContainer.WebServiceFactories.RegisterType<TFactoryInterface, TFactory>(new InjectionConstructor(serviceSpecification));
+            return new WebServiceSpecification.WebServiceSpecification { Url = urlToUse, TimeOut = DefaultTimeOutInMilliseconds };
         }
 
         private static TFactoryInterface Factory<TFactoryInterface>()
@@ -208,6 +213,50 @@ namespace SelnoTix.Foundation.ASWebServices
         public static IWXDataService GetWXDataService()
         {
             return Factory<IWXDataServiceFactory>().GetWXDataService();
+        }
+
+        public static void RegisterGenerateRouteService(string url = null)
+        {
+            Register<IGenerateRouteServiceFactory, GenerateRouteServiceFactory>(url, "GenerateRouteServiceEndpointAddress", "GenerateRoute");
+        }
+
+        public static GenerateRouteServiceReference.IGenerateRouteService GetGenerateRouteService()
+        {
+            return Factory<IGenerateRouteServiceFactory>().GetGenerateRouteService();
+        }
+
+        public static void RegisterMelDataService(string url = null)
+        {
+            Register<IMelDataServiceFactory, MelDataServiceFactory>(url, "MelDataServiceEndpointAddress", "MEL data");
+        }
+
+        public static MelDataServiceReference.IMelDataService GetMelDataDataService(ASInterfaces.UserInterfaces.IUser user)
+        {
+            return Factory<IMelDataServiceFactory>().GetMelDataDataService(user);
+        }
+
+        public static void RegisterFlightPlanValidationService(string url = null)
+        {
+            Register<IFlightPlanValidationServiceFactory, FlightPlanValidationServiceFactory>(url, "FlightPlanValidationServiceEndpointAddress", "FlightPlanValidation");
+        }
+
+        public static FlightPlanValidationAndRouteAssistanceServiceReference.IFlightPlanValidationAndRouteAssistance GetFlightPlanValidationService()
+        {
+            return Factory<IFlightPlanValidationServiceFactory>().GetFlightPlanValidationService();
+        }
+
+        /// <summary>
+        /// Registers the runway selection and the runway retrieval factories, both on the runway selection endpoint.
+        /// </summary>
+        public static void RegisterRunwaySelectionService(string url = null)
+        {
+            Register<IRunwaySelectionServiceFactory, RunwaySelectionServiceFactory>(url, "RunwaySelectionServiceEndpointAddress", "Runway Selection");
+            Register<IRunwayRetrievalServiceFactory, RunwayRetrievalServiceFactory>(url, "RunwaySelectionServiceEndpointAddress", "Runway Selection");
+        }
+
+        public static void RegisterRiskAssessmentService(string url = null)
+        {
+            Register<IRiskAssessmentServiceFactory, RiskAssessmentServiceFactory>(url, "RiskAssessmentServiceEndpointAddress", "RiskAssessment");
         }
     }
 }
