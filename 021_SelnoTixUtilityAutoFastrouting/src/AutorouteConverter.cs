@@ -13,6 +13,11 @@ using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.AutoFastrouting.Exceptions;
 using SelnoTix.Utility.AutoFastrouting.Model;
+using SelnoTix.Domain.ASNAV.Entity;
+using SelnoTix.Domain.Airport;
+// The engine's start and end items (the model's own take the request's values).
+using AutorouteStartItem = SelnoTix.Legacy.AutorouteClasses.AutorouteStartItem;
+using AutorouteEndItem = SelnoTix.Legacy.AutorouteClasses.AutorouteEndItem;
 
 namespace SelnoTix.Utility.AutoFastrouting
 {

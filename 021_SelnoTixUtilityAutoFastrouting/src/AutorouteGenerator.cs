@@ -16,6 +16,11 @@ using SelnoTix.Utility.AutoFastrouting.Model;
 using SelnoTix.Utility.AutoFastrouting.Model.Interface;
 
 using WebAutorouteGenerator;
+using SelnoTix.Domain.ASNAV.Entity;
+// The engine's start and end items and SID/STAR exclusions (the model's own take the request's values).
+using AutorouteStartItem = SelnoTix.Legacy.AutorouteClasses.AutorouteStartItem;
+using AutorouteEndItem = SelnoTix.Legacy.AutorouteClasses.AutorouteEndItem;
+using AutorouteProcedureIdentifier = SelnoTix.Legacy.AutorouteClasses.AutorouteProcedureIdentifier;
 
 
 namespace SelnoTix.Utility.AutoFastrouting

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using SelnoTix.Legacy.AutoFastroutingWrapper.Converter;
-using SelnoTix.Legacy.AutoFastroutingWrapper.Converter.AutoRouteToFastrouting;
+using SelnoTix.Legacy.AutoFastroutingWrapper.Converter.AutorouteToFastrouting;
 using SelnoTix.Legacy.AutoFastroutingWrapper.Converter.FastroutingToAutoroute;
 using SelnoTix.Legacy.AutoFastroutingWrapper.Interfaces;
 using SelnoTix.Legacy.AutorouteClasses;
@@ -14,6 +14,14 @@ using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.AutoFastrouting;
 using SelnoTix.Utility.AutoFastrouting.Model;
 using SelnoTix.Utility.AutoFastrouting.Model.Interface;
+using SelnoTix.Domain.ASNAV.Entity;
+// The engine's request types (the wrapper's own converter classes carry the wrapper interfaces).
+using AutoFastroutingPoint = SelnoTix.Utility.AutoFastrouting.Model.AutoFastroutingPoint;
+using AutoFastroutingSRSData = SelnoTix.Utility.AutoFastrouting.Model.AutoFastroutingSRSData;
+using AutoFastroutingSRSPoint = SelnoTix.Utility.AutoFastrouting.Model.AutoFastroutingSRSPoint;
+using AutorouteStartItem = SelnoTix.Utility.AutoFastrouting.Model.AutorouteStartItem;
+using AutorouteEndItem = SelnoTix.Utility.AutoFastrouting.Model.AutorouteEndItem;
+using AutorouteProcedureIdentifier = SelnoTix.Utility.AutoFastrouting.Model.AutorouteProcedureIdentifier;
 
 namespace SelnoTix.Legacy.AutoFastroutingWrapper
 {

@@ -5,7 +5,9 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
     public enum WrapperCalculationMethod
     {
         CALVELIA,
-        Distance
+        Distance,
+        // The name the generator reads for the wind-corrected method.
+        Random = CALVELIA
     }
 
     public enum LimitSetting

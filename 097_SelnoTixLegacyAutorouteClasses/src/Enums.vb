@@ -19,11 +19,12 @@ Public Enum ASType
     ORG = NAT
     AusotsTrack = AUSOTS
     PacotsTrack = PACOTS
-    ' Legs the route finder adds: arrival legs, the seed leg of a start route, a SID, and a leg to a
+    ' A leg over a standard route (SID, STAR or airport-to-airport route), as the route converter (021) reads it.
+    SID = SRS
+    ' Legs the route finder adds: arrival legs, the seed leg of a start route, and a leg to a
     ' temporary user waypoint.
     ARR = 7
     ASt = 8
-    SID = 9
     atAUTOROUTEWaypointTemp = 10
     ' A leg to a single point with no airway of its own (Fastrouting's routes).
     PointType = 11
@@ -77,6 +78,8 @@ Public Enum AutorouteLimitSetting
     Normal = 0
     Quick = 1
     [Default] = 2
+    ' The name the wrapper (058) gives the widest search.
+    Extensive = [Default]
 End Enum
 
 Public Enum AutorouteItemType

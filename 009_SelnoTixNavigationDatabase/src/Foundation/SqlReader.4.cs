@@ -785,7 +785,8 @@ namespace SelnoTix.NavigationDatabase.Foundation
 		/// </summary>
 		public void LoadSRSRouteItems(IEnumerable<ESRSData> srsDataCollection)
 		{
-			var srsById = srsDataCollection.ToDictionary(s => s.Id, s => s);
+			// The repository keeps its SRS entries, so an entry whose items are loaded already is not read (and added to) again.
+			var srsById = srsDataCollection.Where(s => s.SRSRouteItems == null).ToDictionary(s => s.Id, s => s);
 			if (!srsById.Any())
 			{
 				return;

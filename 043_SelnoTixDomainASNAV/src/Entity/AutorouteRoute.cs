@@ -16,7 +16,7 @@ namespace SelnoTix.Domain.ASNAV.Entity
         /// <summary>
         /// Default constructor
         /// </summary>
-        public AutorouteRoute(EAirport departureAirport, EAirport destinationAirport)
+        public AutorouteRoute(IAirport departureAirport, IAirport destinationAirport)
         {
             DepartureAirport = departureAirport;
             DestinationAirport = destinationAirport;
@@ -115,12 +115,12 @@ namespace SelnoTix.Domain.ASNAV.Entity
         /// <summary>
         /// Departure airport
         /// </summary>
-        public EAirport DepartureAirport { get; private set; }
+        public IAirport DepartureAirport { get; private set; }
 
         /// <summary>
         /// Destination airport
         /// </summary>
-        public EAirport DestinationAirport { get; private set; }
+        public IAirport DestinationAirport { get; private set; }
         #endregion
     }
 }

@@ -26,6 +26,9 @@ Namespace WebAutoroute
             SqlServer.Execute(db, "INSERT INTO Airway (Id, Identifier, AreaCode) VALUES (7, 'UL975', 'EUR')")
             SqlServer.Execute(db, "INSERT INTO AirwaySegment (Id, Airway, [From], [To], Direction, Level, MaxFlightLevel, MinFlightLevel, MinFlightLevelReverse, RouteType, CruiseTable, [Order]) VALUES " &
                 "(21, 7, 12, 10, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 1), (22, 7, 10, 11, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 2), (23, 7, 11, 13, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 3)")
+            ' UL975 ANEKI-TABUM is a conditional route (category 2, no hours of its own) from FL100 to FL460.
+            SqlServer.Execute(db, "INSERT INTO CDR (Id, Air_Route_Id, From_Point_Id, To_Point_Id, Min, Max, Monday, Tuesday, Wednesday, Thursday, Friday, Saturday, Sunday, CDR_Cat, Route) VALUES " &
+                "(1, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', 'UL975'), (2, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', '/ANEKI/TABUM/')")
             Return SqlServer.ConnectionString(db)
         End Function
 
@@ -33,6 +36,7 @@ Namespace WebAutoroute
             Dim data As New clsAutorouteStartData(s_Nav2.Value, New clsAPT(New clsPosition(50.033, 8.57), "EDDF"),
                                                   New clsAPT(New clsPosition(48.354, 11.786), "EDDM"), AutorouteCalcMethod.Distance, 450, False, False)
             data.Flightlevel = 350
+            data.STD = New Date(2024, 3, 1, 12, 0, 0)
             Return data
         End Function
 
@@ -62,6 +66,18 @@ Namespace WebAutoroute
             generator.WebAutoRoute(data)
             Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
             Assert.Equal("TABUM, EDDM", generator.ATCRoute)
+        End Sub
+
+        ' J8: with category 2 conditional routes taken as closed, the leg ANEKI-TABUM stays out of the network
+        ' (the first test has it, open).
+        <Fact>
+        Public Sub ClosedConditionalRouteIsLeftOut()
+            Dim data = StartData()
+            data.CDR2Closed = True
+            Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
+            generator.WebAutoRoute(data)
+            Assert.False(data.AutoRouteSegments.ContainsKey("ANEKI-TABUM"))
+            Assert.True(data.AutoRouteSegments.ContainsKey("FFM-ANEKI"))
         End Sub
     End Class
 End Namespace

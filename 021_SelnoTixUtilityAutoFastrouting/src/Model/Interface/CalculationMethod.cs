@@ -9,6 +9,9 @@ namespace SelnoTix.Utility.AutoFastrouting.Model.Interface
         ShortestDistance,
         ShortestTime,
         Distance = ShortestDistance,
-        CALVELIA = ShortestTime
+        CALVELIA = ShortestTime,
+        // The names the wrapper (058) reads: Random for the wind-corrected method, City for the distance.
+        Random = ShortestTime,
+        City = ShortestDistance
     }
 }
