@@ -258,5 +258,35 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             Register<IRiskAssessmentServiceFactory, RiskAssessmentServiceFactory>(url, "RiskAssessmentServiceEndpointAddress", "RiskAssessment");
         }
+
+        public static void RegisterFlightRegistrationService(string url = null)
+        {
+            Register<IFlightRegistrationServiceFactory, FlightRegistrationServiceFactory>(url, "FlightRegistrationServiceEndpointAddress", "FlightRegistration");
+        }
+
+        public static IFlightRegistrationService GetFlightRegistrationService(ASInterfaces.UserInterfaces.IUser user)
+        {
+            return Factory<IFlightRegistrationServiceFactory>().GetFlightRegistrationService(user);
+        }
+
+        public static void RegisterRetrieveScheduledFlightService(string url = null)
+        {
+            Register<IRetrieveScheduledFlightServiceFactory, RetrieveScheduledFlightServiceFactory>(url, "RetrieveScheduledFlightServiceEndpointAddress", "RetrieveScheduledFlight");
+        }
+
+        public static IRetrieveScheduledFlightService GetRetrieveScheduledFlightService()
+        {
+            return Factory<IRetrieveScheduledFlightServiceFactory>().GetRetrieveScheduledFlightService();
+        }
+
+        public static void RegisterCFMURouteService(string url = null)
+        {
+            Register<ICFMURouteServiceFactory, CFMURouteServiceFactory>(url, "CFMURouteServiceEndpointAddress", "CFMURoute");
+        }
+
+        public static CFMURouteServiceReference.ICFMURouteService GetCFMURouteService()
+        {
+            return Factory<ICFMURouteServiceFactory>().GetCFMURouteService();
+        }
     }
 }

@@ -1,4 +1,5 @@
-// Stand-in back-end (see Program.cs): the PPS-to-crew-briefing weather feeds, the route-specific
+// Stand-in back-end (see Program.cs): the PPS-to-crew-briefing weather feeds (with its password
+// check, FMS upload counters, user info and e-mails, kept in data/records/), the route-specific
 // charts service and the flight information PDF service. The feeds answer from data/metars.txt,
 // tafs.txt and ltas.txt; the charts are drawn from the route the request holds, the NOTAM and
 // weather PDFs list, for each airport and FIR of the request, its rows of data/notams.txt or its
@@ -38,6 +39,40 @@ namespace ASWebServicesStandIn
         public string GetAllTafs() => Feed("tafs");
 
         public string GetAllLtas() => Feed("ltas");
+
+        public string ValidatePassword(string userName, string password) => m_Data.User(userName, password)?[2] ?? string.Empty;
+
+        /// <summary>
+        /// One more than the account's last number in data/records/fmscounters.txt, from 1 again after
+        /// 32767; the user must be known and belong to the account.
+        /// </summary>
+        public short GetUniqueFspUploadNumberCounter(string accountName, string userName, string password)
+        {
+            if (!string.Equals(m_Data.User(userName, password)?[2], accountName, StringComparison.OrdinalIgnoreCase))
+                throw new FaultException("Unknown user name or wrong password for the account '" + accountName + "'.");
+            lock (m_Data)
+            {
+                var last = m_Data.Records("fmscounters").LastOrDefault(r => string.Equals(r[0], accountName, StringComparison.OrdinalIgnoreCase));
+                short next = (short)(last == null || last[1] == short.MaxValue.ToString() ? 1 : short.Parse(last[1]) + 1);
+                m_Data.Record("fmscounters", accountName, next);
+                return next;
+            }
+        }
+
+        public void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem)
+            => m_Data.Record("userinfo", DateTime.UtcNow.ToString("s"), machineName, windowsUserName, operatingSystem);
+
+        /// <summary>
+        /// No mail leaves this machine: a mail of a known user with both addresses is kept, one line
+        /// each, in data/records/emails.txt (line breaks as "\n").
+        /// </summary>
+        public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
+        {
+            if (m_Data.User(userName, password) == null || string.IsNullOrWhiteSpace(toAddress) || string.IsNullOrWhiteSpace(returnAddress))
+                return false;
+            m_Data.Record("emails", DateTime.UtcNow.ToString("s"), userName, returnAddress, toAddress, subject, (message ?? string.Empty).Replace("\r", string.Empty).Replace("\n", "\\n"), machineName, appName);
+            return true;
+        }
 
         /// <summary>
         /// One "ICAO;text" line per station of data/&lt;name&gt;.txt.

@@ -2,8 +2,10 @@
 // hosts below (BasicHttpBinding, the contracts of SelnoTix.Foundation.ASWebServices, GarneRixWebService
 // and 045's ReportingService: control panel, crew briefing user, customer code (licence), token (sign-in),
 // error feedback, telemetry, GarneRix runway analysis, crew-briefing feeds, charts, PDFs, RAIM, EROPS,
-// scheduled flights, terrain, border intersection, AMEXSY flight messages, ...), and the web configurations API
-// (plain HTTP, with the settings providers' configuration API). It answers from the request and
+// scheduled flights, terrain, border intersection, AMEXSY flight messages, route generation, MEL data,
+// flight-plan validation, runway selection, risk assessment, CFMU routes, flight registration, ...), and
+// the web configurations API, the routes-fetcher API and the risk assessment PDFs (plain HTTP, with the
+// settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
 // always refuses, the sign-in service gives any named user a token.
 //
@@ -59,6 +61,17 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
             Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
             Host<SelnoTix.Foundation.ASWebServices.WXDataServiceReference.IWXData>(new WXDataStandIn(data), baseAddress + "WXDataService");
+            Host<SelnoTix.Foundation.ASWebServices.GenerateRouteServiceReference.IGenerateRouteService>(new GenerateRouteStandIn(data), baseAddress + "GenerateRouteService");
+            Host<SelnoTix.Foundation.ASWebServices.MelDataServiceReference.IMelDataService>(new MelDataStandIn(data), baseAddress + "MelDataService");
+            Host<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.IFlightPlanValidationAndRouteAssistance>(new FlightPlanValidationStandIn(data), baseAddress + "FlightPlanValidationService");
+            Host<SelnoTix.Foundation.ASWebServices.RunwaySelectionServiceReference.IRunwaySelection>(new RunwaySelectionStandIn(data), baseAddress + "RunwaySelectionService");
+            var riskAssessment = new RiskAssessmentStandIn(data, baseAddress, "http://*:" + port + "/RiskAssessmentFiles/");
+            Host<SelnoTix.Foundation.ASWebServices.RiskAssessmentServiceReference.IRiskAssessment>(riskAssessment, baseAddress + "RiskAssessmentService");
+            riskAssessment.Start();
+            Host<SelnoTix.Foundation.ASWebServices.CFMURouteServiceReference.ICFMURouteService>(new CFMURouteStandIn(data), baseAddress + "CFMURouteService");
+            Host<SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference.IRetrieveScheduledFlight>(new RetrieveScheduledFlightStandIn(data), baseAddress + "RetrieveScheduledFlightService");
+            Host<SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference.IFlightRegistration>(new FlightRegistrationStandIn(data), baseAddress + "FlightRegistrationService");
+            new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
 

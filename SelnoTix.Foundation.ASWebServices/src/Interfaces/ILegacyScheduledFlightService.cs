@@ -11,5 +11,6 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
     public interface ILegacyScheduledFlightService : IDisposable
     {
         clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights);
+        LegacyScheduledFlightServiceReference.clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName);
     }
 }

@@ -1,5 +1,6 @@
 // Client proxy of the PPS-to-crew-briefing service: worldwide METAR, TAF and LTA text, one
-// "ICAO;text" line per station.
+// "ICAO;text" line per station; the user's password check, the account's FMS upload counter, the
+// machine's user info and the e-mails that the crew-briefing back end sends.
 namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
 {
     using System.ServiceModel;
@@ -11,6 +12,10 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] string GetAllMetarsExcludeInvalidChars();
         [OperationContract] string GetAllTafs();
         [OperationContract] string GetAllLtas();
+        [OperationContract] string ValidatePassword(string userName, string password);
+        [OperationContract] short GetUniqueFspUploadNumberCounter(string accountName, string userName, string password);
+        [OperationContract] void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem);
+        [OperationContract] bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName);
     }
 
     public class PPSToCrewBriefingClient : ClientBase<IPPSToCrewBriefing>, IPPSToCrewBriefing
@@ -22,5 +27,10 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         public string GetAllMetarsExcludeInvalidChars() => Channel.GetAllMetarsExcludeInvalidChars();
         public string GetAllTafs() => Channel.GetAllTafs();
         public string GetAllLtas() => Channel.GetAllLtas();
+        public string ValidatePassword(string userName, string password) => Channel.ValidatePassword(userName, password);
+        public short GetUniqueFspUploadNumberCounter(string accountName, string userName, string password) => Channel.GetUniqueFspUploadNumberCounter(accountName, userName, password);
+        public void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem) => Channel.SaveUserInfo(machineName, windowsUserName, operatingSystem);
+        public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
+            => Channel.SendEmailWithMachineAndAppName(userName, password, toAddress, returnAddress, subject, message, machineName, appName);
     }
 }

@@ -14,5 +14,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         }
 
         public clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights) => Client.UploadFlights(ppsName, flights);
+        public clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName) => Client.RetrieveLegacyScheduledFlights(ppsName);
     }
 }

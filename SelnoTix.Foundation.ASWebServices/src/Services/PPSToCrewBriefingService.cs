@@ -12,5 +12,10 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public string GetAllMetarsExcludeInvalidChars() => Client.GetAllMetarsExcludeInvalidChars();
         public string GetAllTafs() => Client.GetAllTafs();
         public string GetAllLtas() => Client.GetAllLtas();
+        public string ValidatePassword(string userName, string password) => Client.ValidatePassword(userName, password);
+        public short GetUniqueFspUploadNumberCounter(ASInterfaces.UserInterfaces.IUser user) => Client.GetUniqueFspUploadNumberCounter(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password);
+        public void SaveUserInfo() => Client.SaveUserInfo(System.Environment.MachineName, System.Environment.UserName, System.Environment.OSVersion.ToString());
+        public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
+            => Client.SendEmailWithMachineAndAppName(userName, password, toAddress, returnAddress, subject, message, machineName, appName);
     }
 }
