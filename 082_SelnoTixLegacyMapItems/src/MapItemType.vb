@@ -51,4 +51,19 @@ Public Enum MapItemType As Integer
     vectortosid = 39
     vectortostar = 40
     Position = 41
+    ' Names 120 (the map) uses: the route stay, SID and STAR items under their older names, and the kinds
+    ' only the map draws.
+    itmRouteStayItem = STAY
+    itmSIDData = Sid
+    itmSTAR = Star
+    Waypoint = 42
+    XCHAR = 43
+    transparent = 44
+    ETOPS = 45
+    NATIONBORDERSHAPE = 46
+    LABELSHAPE = 47
+    NATIONBORDER = 48
+    AWY = 49
+    GCTRACK = 50
+    TRACK = 51
 End Enum

@@ -20,9 +20,9 @@ End Class
 ''' <summary>One latitude or longitude line of the chart grid; its label is its Id.</summary>
 Public Class clsGridLine
     Public Property Id As String
-    Public Property Positions As List(Of Legacy.Navigation.clsPosition)
+    Public Property Positions As Legacy.Navigation.clsPosition()
 
-    Public Sub New(ByVal Positions As List(Of Legacy.Navigation.clsPosition), ByVal Id As String)
+    Public Sub New(ByVal Positions As Legacy.Navigation.clsPosition(), ByVal Id As String)
         Me.Positions = Positions
         Me.Id = Id
     End Sub

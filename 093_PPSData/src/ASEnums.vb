@@ -58,6 +58,14 @@ Public Enum ETOPSType
     Min0
     Min1
     Min2
+    ' The area kinds the map (120) draws, and the rings of the aircraft's first, second and third
+    ' ETOPS certification that it draws as them.
+    EROPS
+    ELOPS
+    CDA
+    OneToETOPS120 = EROPS
+    OneToETOPS120Max = ELOPS
+    ETOPS120 = CDA
 End Enum
 
 ''' <summary>
@@ -67,6 +75,14 @@ Public Enum FastroutingMode
     Normal = 0
     ShowAirway = 1
     ShowRoute = 2
+    ' The modes FastRouting and its map (120) start in.
+    Fastrouting = 3
+    Direct = 4
+    Viewer = 5
+    PriceCalc = 6
+    Regular = 7
+    ETOfromPPS_CIPOffset_And_CIP = 8
+    PlanningModeUseAirwayId = 9
 End Enum
 
 ''' <summary>

@@ -10,7 +10,7 @@ Imports SelnoTix.Legacy.MapItems
 ''' which are shared and rewritten by several methods here.
 ''' </summary>
 Public Class NatTrackLoader
-    Property NAVDataHelperInstance As SelnoTix.Domain.ASNAV.NAVDataHelper
+    Property NAVDataHelperInstance As NavigationDataHelper
     Property NATOppositeSRSList As List(Of clsMapItem)
     Property NATSRSList As List(Of clsSRSData)
     Property NATEndTimeEastBound As Date
@@ -39,7 +39,7 @@ Public Class NatTrackLoader
         Me.NATOppositeSRSList = NATOppositeSRSList
         Me.SRSList = SRSList
 
-        Me.NAVDataHelperInstance = NAVDataHelper.Instance(NAVDataSet)
+        Me.NAVDataHelperInstance = NavigationDataHelper.Instance(NAVDataSet)
 
     End Sub
 
@@ -499,7 +499,7 @@ Public Class PaxInfoDataLoader
         Try
             Dim AllPaxInfoData As List(Of clsPaxInfo)
             Dim PaxInfoBT177 As clsPaxInfo
-            AllPaxInfoData = NAVDataHelper.Instance(NAVCycle).GetPaxInfoData
+            AllPaxInfoData = NavigationDataHelper.Instance(NAVCycle).GetPaxInfoData
 
             For Each PaxInfoBT177 In AllPaxInfoData
                 RaiseEvent DrawPaxInfo_Event(PaxInfoBT177)

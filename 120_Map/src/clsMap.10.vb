@@ -25,7 +25,7 @@ Partial Public Class clsMap
                     Dim Region As Region = Me.GetRegion(MapShape)
                     ' EROPS regions are collected as well as filled, for use with the line paths.
                     ' ELOPS and CDA shapes are only drawn.
-                    DataLists.EropsRegions.Add(Region)
+                    FastroutingData.DataLists.EropsRegions.Add(Region)
                     Me.FillRegionHatchBrush(Region, HatchStyle.Percent50, Color.Transparent, Colors.EropsCirclesColor)
                 ElseIf MapShape.SubType.ToUpper = ETOPSType.ELOPS.ToString.ToUpper Then
                     'Path voor lijn
@@ -129,7 +129,7 @@ Partial Public Class clsMap
             Dim n As Integer = 0
             Dim PointMNPS As Integer
 
-            For Each IMapItem As clsMapItem In DataLists.NATOppositeSRSList
+            For Each IMapItem As clsMapItem In FastroutingData.DataLists.NATOppositeSRSList
                 ' Reset per track so the first point of a track is never compared with the last
                 ' point of the previous one.
                 Prev = Nothing
@@ -213,7 +213,7 @@ Partial Public Class clsMap
 
         Try
             Fastrouting_Action("Getting AUSOTS Track data from AUSOTSOppositeSRSList")
-            For Each SRSData In DataLists.AUSOTSOppositeSRSList
+            For Each SRSData In FastroutingData.DataLists.AUSOTSOppositeSRSList
                 If SRSData IsNot Nothing Then
                     Prev = Nothing
                     Points = New List(Of clsMapPoint)
@@ -297,7 +297,7 @@ Partial Public Class clsMap
 
         Try
             Fastrouting_Action("Getting PACOTS Track data from PACOTSOppositeSRSList")
-            For Each SRSData In DataLists.PACOTSOppositeSRSList
+            For Each SRSData In FastroutingData.DataLists.PACOTSOppositeSRSList
                 ' Prev and Points are reset before the null check here. The AUSOTS loop resets
                 ' them inside it, and either way each track starts clean.
                 Prev = Nothing
@@ -636,12 +636,12 @@ Partial Public Class clsMap
         Try
             ' Closure data is loaded only when the list is empty and no earlier load came back
             ' empty. It is loaded with the airports of whichever call gets here first.
-            If DataLists.SIDSTARCSVList.Count = 0 AndAlso Not m_NoSIDSTARAvlbDataFound Then
+            If FastroutingData.DataLists.SIDSTARCSVList.Count = 0 AndAlso Not m_NoSIDSTARAvlbDataFound Then
                 'Lees data eventueel
                 FileData.LoadSIDSTARAvlb(user, adep, dest)
-                m_NoSIDSTARAvlbDataFound = (DataLists.SIDSTARCSVList.Count = 0)
+                m_NoSIDSTARAvlbDataFound = (FastroutingData.DataLists.SIDSTARCSVList.Count = 0)
             End If
-            Return IsSIDAvailable(DataLists.SIDSTARCSVList, stdDateTime, adep, dest, sidId, pointId, acftType)
+            Return IsSIDAvailable(FastroutingData.DataLists.SIDSTARCSVList, stdDateTime, adep, dest, sidId, pointId, acftType)
         Catch ex As Exception
             Throw New Exception("SIDData - IsSIDAvailable", ex)
         End Try
@@ -653,7 +653,7 @@ Partial Public Class clsMap
     ''' </summary>
     Public Shared Function IsSIDAvailable(sidStarClosureList As List(Of clsSIDSTARClosure), stdDateTime As Date, adep As clsAPT, dest As clsAPT, sidId As String, pointId As String, acftType As String) As Boolean
         Try
-            Return NAVDataHelper.IsSIDAvailable(sidStarClosureList, stdDateTime, adep, dest, sidId, pointId, acftType)
+            Return NavigationDataHelper.IsSIDAvailable(sidStarClosureList, stdDateTime, adep, dest, sidId, pointId, acftType)
         Catch ex As Exception
             Throw New Exception("SIDData - IsSIDAvailable", ex)
         End Try

@@ -12,7 +12,7 @@ Partial Public Class clsMap
 
     Public Function IsSIDByATCOnly(departureAirport As clsAPT, ByVal sidIdentifier As String) As Boolean
         Try
-            Return NAVDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet).IsSIDByATCOnly(departureAirport, sidIdentifier)
+            Return NavigationDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet).IsSIDByATCOnly(departureAirport, sidIdentifier)
         Catch ex As Exception
             Throw New Exception("STARData - IsSTARByATCOnly", ex)
         End Try
@@ -40,7 +40,7 @@ Partial Public Class clsMap
 
     Public Shared Function IsSTARAvailable(sidStarClosureList As List(Of clsSIDSTARClosure), stdDateTime As Date, adep As clsAPT, dest As clsAPT, starId As String, pointId As String, acftType As String) As Boolean
         Try
-            Return NAVDataHelper.IsSTARAvailable(sidStarClosureList, stdDateTime, adep, dest, starId, pointId, acftType)
+            Return NavigationDataHelper.IsSTARAvailable(sidStarClosureList, stdDateTime, adep, dest, starId, pointId, acftType)
         Catch ex As Exception
             Throw New Exception("STARData - IsSTARAvailable", ex)
         End Try
@@ -48,7 +48,7 @@ Partial Public Class clsMap
 
     Public Function IsSTARByATCOnly(destinationAirport As clsAPT, ByVal starIdentifier As String, pointIdentifier As String) As Boolean
         Try
-            Return NAVDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet).IsSTARByATCOnly(destinationAirport, starIdentifier, pointIdentifier)
+            Return NavigationDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet).IsSTARByATCOnly(destinationAirport, starIdentifier, pointIdentifier)
         Catch ex As Exception
             Throw New Exception("STARData - IsSTARByATCOnly", ex)
         End Try
@@ -716,7 +716,7 @@ Partial Public Class clsMap
     End Sub
 
     Private Function ConvertToAirwayItem(airway As SelnoTix.NavigationDatabase.Entity.EAirway) As clsAirWay
-        Return NAVDataHelper.ConvertToClsAirway(airway)
+        Return NavigationDataHelper.ConvertToClsAirway(airway)
     End Function
 
     Private Function GetAirwaySegmentIsWeekend(segment As SelnoTix.NavigationDatabase.Entity.EAirwaySegment) As Boolean

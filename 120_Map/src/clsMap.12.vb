@@ -444,7 +444,7 @@ Partial Public Class clsMap
 
     Public Function ExistsCRAMData(CDR As clsCDRData) As Boolean
         Try
-            For Each C As clsCRAMData In DataLists.CRAMList
+            For Each C As clsCRAMData In FastroutingData.DataLists.CRAMList
                 If C.AirRouteDesignator = CDR.Air_Route_Id Then
                     Return True
                 End If
@@ -458,7 +458,7 @@ Partial Public Class clsMap
 
     Public Sub ApplyCRAM(ByRef CDR As clsCDRData)
         Try
-            For Each C As clsCRAMData In DataLists.CRAMList
+            For Each C As clsCRAMData In FastroutingData.DataLists.CRAMList
                 If C.AirRouteDesignator = CDR.Air_Route_Id Then
                     ' Both CRAM end points must appear slash-delimited in the CDR route.
                     If CDR.Route.IndexOf("/" & C.FromPt & "/") >= 0 And CDR.Route.IndexOf("/" & C.ToPt & "/") >= 0 Then

@@ -322,7 +322,7 @@ Partial Public Class clsMap
                 ' A segment that ends at the current point is reversed, so that drawing runs away
                 ' from the current point.
                 If segment.To.PointId = currentItemNr Then
-                    Dim reverseSegment As EAirwaySegment = NAVDataHelper.ConvertToReverseAirwaySegment(segment)
+                    Dim reverseSegment As EAirwaySegment = NavigationDataHelper.ConvertToReverseAirwaySegment(segment)
 
                     If IsAirwayOpen(airway.Identifier, FastroutingData.StartData.STDDate, reverseSegment.From, reverseSegment.To, FastroutingData.StartData.FlightLevel, FastroutingData.StartData.LoadTacanRoutes) Then
                         startSegments.Add(reverseSegment)

@@ -14,9 +14,7 @@ Partial Public Class clsMap
         Try
             Dim MapPoint As clsMapPoint
 
-            With PPSData.FastroutingData.MapData
                 MapPoint = PPSData.FastroutingData.MapData.NewMapPoint(MapItem.Position)
-            End With
 
             ' Stored on the item so the screen position computed for this draw stays with it.
             MapItem.MapPoint = MapPoint
@@ -35,11 +33,9 @@ Partial Public Class clsMap
     Private Function DrawStayItem(ByVal MapItem As clsMapItem) As Boolean
         Dim MapPoint As clsMapPoint
         Try
-            With PPSData.FastroutingData.MapData
 
                 MapPoint = PPSData.FastroutingData.MapData.NewMapPoint(MapItem.Position)
 
-            End With
             MapItem.MapPoint = MapPoint
 
             ' Circle of radius 10 centred on the item's position.
@@ -129,12 +125,11 @@ Partial Public Class clsMap
 
             If restrictedAirspace Is Nothing OrElse restrictedAirspace.Shape Is Nothing Then Return False
 
-            With PPSData.FastroutingData
 
                 ' In this Boolean function Return Nothing yields False.
-                If Not .RestrAreaData.IsValidShape(restrictedAirspace) Then Return Nothing
+                If Not PPSData.FastroutingData.RestrAreaData.IsValidShape(restrictedAirspace) Then Return Nothing
 
-                MapShape = .RestrAreaData.GetMapShape(restrictedAirspace)
+                MapShape = PPSData.FastroutingData.RestrAreaData.GetMapShape(restrictedAirspace)
 
                 If MapShape Is Nothing Then Return Nothing
 
@@ -157,7 +152,6 @@ Partial Public Class clsMap
                     DrawLabel(Center, MapShape.LabelText, LabelSize, True, True, New Point(0, 0), Color.Black)
 
                 End If
-            End With
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try

@@ -277,7 +277,7 @@ Partial Public Class clsMap
                     ' ends at the airway item.
                     If toItem.Type = MapItemType.XCHAR Then
                         If item.Position.CompareTo(toPoint.Position) Then
-                            NewRouteLine(objects, FromPoint, toPoint, RouteLineAWYColor, True, performDistanceCalculation)
+                            NewRouteLine(objects, FromPoint, toPoint, Colors.RouteLineAWYColor, True, performDistanceCalculation)
                         Else
                             NewRouteLine(objects, FromPoint, item, performDistanceCalculation)
                         End If

@@ -28,9 +28,9 @@ Partial Public Class clsMap
 
             ' If no SRS carries this identifier, every SRS part is searched instead of returning
             ' nothing.
-            If PPSData.FastroutingData.DataLists.SRSList.Any(Function(srs) srs.SRSIdentifier = srsIdentifier) Then
+            If PPSData.FastroutingData.DataLists.SRSList.Any(Function(srs) srs.Identifier = srsIdentifier) Then
                 'foreach srs with same identifier to get all parts
-                currentSRSIdentifierList = PPSData.FastroutingData.DataLists.SRSList.Where(Function(srs) srs.SRSIdentifier = srsIdentifier).ToList
+                currentSRSIdentifierList = PPSData.FastroutingData.DataLists.SRSList.Where(Function(srs) srs.Identifier = srsIdentifier).ToList
             Else
                 'check ALL SRS parts
                 currentSRSIdentifierList = PPSData.FastroutingData.DataLists.SRSList

@@ -69,16 +69,16 @@ Partial Public Class clsMap
         ' Collects the departure airport's SID points, then the destination's STAR points, then
         ' its arrival points. Procedures or points that are Nothing are skipped, and so are points
         ' with no matching waypoint.
-        Dim depSidStars = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetSIDsForAirport(FastroutingData.StartData.ADEP.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
+        Dim depSidStars = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetSIDsForAirport(FastroutingData.StartData.ADEP.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
         For Each sid In depSidStars
             For Each point In sid.EnroutePoints
                 If point?.Point IsNot Nothing Then
                     ' GetAllWaypoints is queried again for every procedure point. The first
                     ' waypoint whose identifier matches wins.
-                    Dim nav = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
+                    Dim nav = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
                     If nav IsNot Nothing AndAlso Not FastroutingData.DataLists.DepDestNAVList.ContainsKey(nav.Identifier) Then
 
-                        Dim mapItem As clsMapItem = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
+                        Dim mapItem As clsMapItem = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
                         If mapItem IsNot Nothing Then
                             FastroutingData.DataLists.DepDestNAVList.Add(mapItem.Id, mapItem)
                         End If
@@ -86,17 +86,17 @@ Partial Public Class clsMap
                 End If
             Next
         Next
-        Dim destArrs = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetSTARsForAirport(FastroutingData.StartData.DEST.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
+        Dim destArrs = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetSTARsForAirport(FastroutingData.StartData.DEST.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
         For Each sid In destArrs
             For Each point In sid.EnroutePoints
                 If point?.Point IsNot Nothing Then
-                    Dim nav = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
+                    Dim nav = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
                     ' A point already listed under its identifier is skipped, so a fix shared by
                     ' several procedures is converted only once. SID, STAR and arrival points all
                     ' feed the same list.
                     If nav IsNot Nothing AndAlso Not FastroutingData.DataLists.DepDestNAVList.ContainsKey(nav.Identifier) Then
 
-                        Dim mapItem As clsMapItem = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
+                        Dim mapItem As clsMapItem = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
                         If mapItem IsNot Nothing Then
                             FastroutingData.DataLists.DepDestNAVList.Add(mapItem.Id, mapItem)
                         End If
@@ -104,14 +104,14 @@ Partial Public Class clsMap
                 End If
             Next
         Next
-        Dim arrPoints = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetArrPointsForAirport(FastroutingData.StartData.DEST.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
+        Dim arrPoints = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetArrPointsForAirport(FastroutingData.StartData.DEST.Id).Where(Function(s) s IsNot Nothing AndAlso s.EnroutePoints IsNot Nothing).ToList
         For Each arr In arrPoints
             For Each point In arr.EnroutePoints
                 If point?.Point IsNot Nothing Then
-                    Dim nav = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
+                    Dim nav = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).GetAllWaypoints(True, False, Nothing).FirstOrDefault(Function(x) point.Point IsNot Nothing AndAlso x.Identifier = point.Point.Identifier)
                     If nav IsNot Nothing AndAlso Not FastroutingData.DataLists.DepDestNAVList.ContainsKey(nav.Identifier) Then
 
-                        Dim mapItem As clsMapItem = NAVDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
+                        Dim mapItem As clsMapItem = NavigationDataHelper.Instance(FastroutingData.StartData.NAVDataSet).ConvertToMapItem(nav, False)
                         If mapItem IsNot Nothing Then
                             FastroutingData.DataLists.DepDestNAVList.Add(mapItem.Id, mapItem)
                         End If

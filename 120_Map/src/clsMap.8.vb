@@ -382,7 +382,7 @@ Partial Public Class clsMap
                 End If
             Next
 
-            sidsLastPointHash.Values.ToList.ForEach(Sub(item) DrawDEPPoint(item))
+            sidsLastPointHash.Values.ToList.ForEach(Sub(item) DrawSidPoint(item))
 
             Dim stopTime As DateTime = DateTime.Now
             Dim timeTaken As TimeSpan = stopTime.Subtract(startTime)

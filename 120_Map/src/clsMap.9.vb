@@ -275,7 +275,7 @@ Partial Public Class clsMap
                 If Not arrPointList.ContainsKey(starPoint.NAVNumber) Then arrPointList.Add(starPoint.NAVNumber, starPoint)
             Next
 
-            arrPointList.Values.ToList.ForEach(Sub(p) DrawArrPoint(p))
+            arrPointList.Values.ToList.ForEach(Sub(p) DrawStarPoint(p))
             Dim t1 As DateTime = DateTime.Now
             Dim ts As TimeSpan = t1.Subtract(t0)
             RaiseEvent Map_Action("ArrPoints drawn. The process took " & ts.TotalMilliseconds.ToString & " milliseconds")
@@ -342,7 +342,7 @@ Partial Public Class clsMap
         Dim EropsFile As New PPSData.clsEropsFile
         Dim EropsApts As List(Of clsEropsData)
         Dim EropsObj As clsEropsData
-        Dim sb As New Text.StringBuilder
+        Dim sb As New System.Text.StringBuilder
         Try
             If ViewHandler.DrawEropsCircles Then
                 RaiseEvent Map_Action("Loading Etops airports")

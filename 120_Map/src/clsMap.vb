@@ -24,17 +24,17 @@ Partial Public Class clsMap
     ''' <summary>when this is true, AirwaySegments will be added to the cruise level tables after drawing operations</summary>
     Private pShouldAirwaySegmentsBeAddedToCruiseTables As Boolean?
 
-    Public Event Map_Clicked(ByVal Pos As SelnoTix.Legacy.MapItems.clsMapPoint, ByVal R As SelnoTix.Legacy.MapItems.clsRoute, ByVal Loc As SelnoTix.Legacy.MapItems.clsLocation, ByVal scrPos As Point)
-    Public Event Map_DragDrop(ByVal Routes() As SelnoTix.Legacy.MapItems.clsRoute, ByVal Pos As SelnoTix.Legacy.MapItems.clsMapPoint)
-    Public Event Map_MouseMove(ByVal Pos As SelnoTix.Legacy.MapItems.clsMapPoint, ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-    Public Event Map_PositionMove(ByVal Pos As SelnoTix.Legacy.MapItems.clsMapPoint)
-    Public Event Map_MouseZoomStart(ByVal origPos As SelnoTix.Legacy.MapItems.clsMapPoint)
-    Public Event Map_MouseZoomEnd(ByVal origPos As SelnoTix.Legacy.MapItems.clsMapPoint, ByVal newPos As SelnoTix.Legacy.MapItems.clsMapPoint)
-    Public Event Map_RouteObjectAdded(ByVal sender As Object)
-    Public Event Map_Action()
-    Public Event Map_Updating(ByVal Text As String)
-    Public Event Map_Refreshed()
-    Public Event Map_ChangeFL(ByVal Route As SelnoTix.Legacy.MapItems.clsRoute, ByVal PosFL As SelnoTix.Legacy.MapItems.clsPosFL, ByVal FunctionType As SelnoTix.Legacy.clsRefresh.RefreshFunctionTypes)
+    Public Event Map_Clicked As Map_ClickedEventHandler
+    Public Event Map_DragDrop As Map_DragDropEventHandler
+    Public Event Map_MouseMove As Map_MouseMoveEventHandler
+    Public Event Map_PositionMove As Map_PositionMoveEventHandler
+    Public Event Map_MouseZoomStart As Map_MouseZoomStartEventHandler
+    Public Event Map_MouseZoomEnd As Map_MouseZoomEndEventHandler
+    Public Event Map_RouteObjectAdded As Map_RouteObjectAddedEventHandler
+    Public Event Map_Action As Map_ActionEventHandler
+    Public Event Map_Updating As Map_UpdatingEventHandler
+    Public Event Map_Refreshed As Map_RefreshedEventHandler
+    Public Event Map_ChangeFL As Map_ChangeFLEventHandler
 
     Dim WithEvents pPBox As New PictureBox
     Dim CurrentPos As SelnoTix.Legacy.MapItems.clsMapPoint
@@ -98,15 +98,15 @@ Partial Public Class clsMap
     Dim SRSLabelPoints As New Dictionary(Of String, clsLabel)
     Public ForceDCTSegment As Boolean
 
-    Private m_NavDataHelperInstance As SelnoTix.Domain.ASNAV.NAVDataHelper
+    Private m_NavDataHelperInstance As NavigationDataHelper
     Private m_NavigationDataHelperInstance As SelnoTix.NavigationDataManager.NavigationDataHelper
 
-    Public ReadOnly Property NAVDataHelperInstance() As SelnoTix.Domain.ASNAV.NAVDataHelper
+    Public ReadOnly Property NAVDataHelperInstance() As NavigationDataHelper
         Get
             ' Created on first read and cached. Later changes to the StartData NAV data set are
             ' not picked up by this instance.
             If m_NavDataHelperInstance Is Nothing Then
-                m_NavDataHelperInstance = Domain.ASNAV.NAVDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet)
+                m_NavDataHelperInstance = NavigationDataHelper.Instance(PPSData.FastroutingData.StartData.NAVDataSet)
             End If
             Return m_NavDataHelperInstance
         End Get

@@ -109,6 +109,13 @@ Public Class clsSRSData
         End Get
     End Property
 
+    ''' <summary>An SRS with at least two points makes a route leg.</summary>
+    Public ReadOnly Property IsValid As Boolean
+        Get
+            Return SRSPoints.Count > 1
+        End Get
+    End Property
+
     Public Function ContainsPoint(ByVal PointId As String) As Boolean
         Return SRSPoints.Any(Function(p) p.ID = PointId)
     End Function

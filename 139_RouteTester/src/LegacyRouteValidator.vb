@@ -169,7 +169,7 @@ Public Class LegacyRouteValidator
                 ' position.
                 _depPoint = GetUDWP(departurePoint.Id, departurePoint.Position)
                 If _depPoint Is Nothing Then
-                    _depPoint = NAVDataHelper.Instance(_navDataSet).FindClosestNavMapItem(departurePoint.Id, departurePoint.Position, True)
+                    _depPoint = NavigationDataHelper.Instance(_navDataSet).FindClosestNavMapItem(departurePoint.Id, departurePoint.Position, True)
                     If _depPoint Is Nothing Then Return "Error! Departure point is missing"
                 End If
             End If
@@ -191,7 +191,7 @@ Public Class LegacyRouteValidator
         End If
 
         If tt Is Nothing Then
-            tt = NAVDataHelper.Instance(_navDataSet).FindApt(text)
+            tt = NavigationDataHelper.Instance(_navDataSet).FindApt(text)
         End If
 
         Return tt
@@ -228,20 +228,20 @@ Public Class LegacyRouteValidator
                 tempItem = GetUDWP(firstPosition)
 
                 If tempItem Is Nothing Then
-                    tempItem = NAVDataHelper.Instance(_navDataSet).FindClosestNavWithinRangeFromNAV2(firstPosition, _navPrecision)
+                    tempItem = NavigationDataHelper.Instance(_navDataSet).FindClosestNavWithinRangeFromNAV2(firstPosition, _navPrecision)
                 End If
             Else
                 firstPoint = firstPoint
                 If nextPoint = "" Then
-                    tempItem = NAVDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
+                    tempItem = NavigationDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
                 ElseIf nextPoint = "DCT" Then
-                    tempItem = NAVDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
+                    tempItem = NavigationDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
                 Else
                     nextPoint = nextPoint
-                    If NAVDataHelper.Instance(_navDataSet).IsAirway(nextPoint) Then
-                        tempItem = NAVDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(firstPoint, nextPoint)
+                    If NavigationDataHelper.Instance(_navDataSet).IsAirway(nextPoint) Then
+                        tempItem = NavigationDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(firstPoint, nextPoint)
                     Else
-                        tempItem = NAVDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
+                        tempItem = NavigationDataHelper.Instance(_navDataSet).FindFirstNavMapItemFromNAV2(firstPoint)
                     End If
                 End If
             End If
@@ -355,7 +355,7 @@ Public Class LegacyRouteValidator
                 Do
                     If isFirstPoint Then 'on first route 
                         'If the point is intersection of departure or arrival
-                        If NAVDataHelper.Instance(_navDataSet).IsSid(navDataItem, inputDepartureAirport.Id) Then
+                        If NavigationDataHelper.Instance(_navDataSet).IsSid(navDataItem, inputDepartureAirport.Id) Then
                             ' The SID is added as a single row holding its last point, flown
                             ' "DCT" at the current levels. The airways and points after it
                             ' continue from there.
@@ -407,7 +407,7 @@ Public Class LegacyRouteValidator
                                 holdShortOnPoint = "Z"
                                 Continue Do
                             End If
-                        ElseIf NAVDataHelper.Instance(_navDataSet).IsAirway(navDataItem) Then
+                        ElseIf NavigationDataHelper.Instance(_navDataSet).IsAirway(navDataItem) Then
                             legAirwayLabel = navDataItem
                         ElseIf navDataItem <> "DCT" Then
                             'Treat as plain point
@@ -430,12 +430,12 @@ Public Class LegacyRouteValidator
                             inputFlightLevel = CInt(navDataItem.Substring(6))
                             inputAtcFlightLevel = inputFlightLevel
                             holdShortOnPoint = ""
-                        ElseIf i = navDataArray.Length - 1 AndAlso NAVDataHelper.Instance(_navDataSet).IsStar(navDataItem, inputDestinationAirport.Id) Then
+                        ElseIf i = navDataArray.Length - 1 AndAlso NavigationDataHelper.Instance(_navDataSet).IsStar(navDataItem, inputDestinationAirport.Id) Then
                             _star = GetSTARFromId(inputDestinationAirport.Id, navDataItem)
                             If Not _star Is Nothing Then
                                 arrivalToAdd = _star.FirstPoint.ID
                                 Dim seeSTARLastPoint As Boolean = True
-                                If NAVDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(CStr(isFirstPoint), legAirwayLabel) Is Nothing AndAlso Not NAVDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(navDataItem, legAirwayLabel) Is Nothing Then
+                                If NavigationDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(CStr(isFirstPoint), legAirwayLabel) Is Nothing AndAlso Not NavigationDataHelper.Instance(_navDataSet).FindNavMapItemOnAirwayFromNAV2(navDataItem, legAirwayLabel) Is Nothing Then
                                     seeSTARLastPoint = False
                                 End If
 
@@ -519,7 +519,7 @@ Public Class LegacyRouteValidator
                             holdShortOnPoint = ""
                             Continue Do
                         Else
-                            If NAVDataHelper.Instance(_navDataSet).IsAirway(navDataItem) Then
+                            If NavigationDataHelper.Instance(_navDataSet).IsAirway(navDataItem) Then
                                 legAirwayLabel = navDataItem
                             Else
                                 ' Short tokens that end in digits are taken as airway labels
@@ -527,7 +527,7 @@ Public Class LegacyRouteValidator
                                 ' "UL610" has Substring(2) = "610", and "N601" has
                                 ' Substring(1) = "601".
                                 If (navDataItem.Length = 5 AndAlso IsNumeric(navDataItem.Substring(2))) OrElse (navDataItem.Length = 4 AndAlso IsNumeric(navDataItem.Substring(1))) Then
-                                    If Not NAVDataHelper.Instance(_navDataSet).IsNAV(navDataItem) Then
+                                    If Not NavigationDataHelper.Instance(_navDataSet).IsNAV(navDataItem) Then
                                         legAirwayLabel = navDataItem
                                     Else
                                         legLastPointOnRoute = navDataItem
@@ -585,7 +585,7 @@ Public Class LegacyRouteValidator
             If sidData.AptId = airportId Then Return sidData
         End If
 
-        Return NAVDataHelper.Instance(_navDataSet).GetSIDDataFromId(sidId, airportId)
+        Return NavigationDataHelper.Instance(_navDataSet).GetSIDDataFromId(sidId, airportId)
     End Function
 
     Private Function GetSTARFromId(airportId As String, starId As String) As clsStarData
@@ -594,7 +594,7 @@ Public Class LegacyRouteValidator
             If starData.AptId = airportId Then Return starData
         End If
 
-        Return NAVDataHelper.Instance(_navDataSet).GetSTARDataFromId(starId, airportId)
+        Return NavigationDataHelper.Instance(_navDataSet).GetSTARDataFromId(starId, airportId)
     End Function
 
     ''' <summary>
@@ -609,7 +609,7 @@ Public Class LegacyRouteValidator
 
             If firstNavDataArray.Length > 0 Then
                 firstPoint = firstNavDataArray(0).ToUpper
-                If NAVDataHelper.Instance(_navDataSet).IsSid(firstPoint, departure.Id) Then
+                If NavigationDataHelper.Instance(_navDataSet).IsSid(firstPoint, departure.Id) Then
                     Return GetSIDFromId(departure.Id, firstPoint)
                 End If
             End If
@@ -631,7 +631,7 @@ Public Class LegacyRouteValidator
             ' A single-token route never yields a STAR. Only the last token is checked.
             If navDataArray.Length > 1 Then
                 arrivalId = navDataArray(navDataArray.Length - 1).ToUpper
-                If NAVDataHelper.Instance(_navDataSet).IsStar(arrivalId, destination.Id) Then Return GetSTARFromId(destination.Id, arrivalId)
+                If NavigationDataHelper.Instance(_navDataSet).IsStar(arrivalId, destination.Id) Then Return GetSTARFromId(destination.Id, arrivalId)
             End If
 
             Return Nothing

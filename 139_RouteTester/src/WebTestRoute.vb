@@ -2,9 +2,9 @@ Imports SelnoTix.Domain.ASInterfaces.EntityInterfaces
 Imports SelnoTix.Domain.ASNAV
 Imports SelnoTix.Foundation.ASWebServices
 Imports Janus.Windows.GridEX
-Imports MapItems
-Imports NavItems
-Imports PPSData_v_2_1
+Imports SelnoTix.Legacy.MapItems
+Imports SelnoTix.Legacy.NavItems
+Imports PPSData
 Imports SelnoTix.Foundation
 Imports SelnoTix.Legacy
 Imports SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference
@@ -571,11 +571,11 @@ Public Class WebTestRoute
     End Function
 
     Private Function ExistsNAV(ByVal pointId As String) As Boolean
-        Return NAVDataHelper.Instance(Me.m_NAVCycle).IsNAV(pointId)
+        Return NavigationDataHelper.Instance(Me.m_NAVCycle).IsNAV(pointId)
     End Function
 
     Private Function IsAWY(ByVal airwayId As String) As Boolean
-        Return NAVDataHelper.Instance(Me.m_NAVCycle).IsAirway(airwayId)
+        Return NavigationDataHelper.Instance(Me.m_NAVCycle).IsAirway(airwayId)
     End Function
 
 End Class

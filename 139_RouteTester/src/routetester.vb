@@ -24,8 +24,8 @@ Public Class RouteTester
 
     Private Property UserAptList As New List(Of SelnoTix.Legacy.MapItems.clsMapItem)
 
-    Private _NavDataHelperInstance As SelnoTix.Domain.ASNAV.NAVDataHelper
-    Public ReadOnly Property NavDataHelperInstance As SelnoTix.Domain.ASNAV.NAVDataHelper
+    Private _NavDataHelperInstance As NavigationDataHelper
+    Public ReadOnly Property NavDataHelperInstance As NavigationDataHelper
         Get
             Return _NavDataHelperInstance
         End Get
@@ -40,7 +40,7 @@ Public Class RouteTester
     Protected Sub New(ByVal navDataSet As INAVDataSet)
         Me.NavDataSet = navDataSet
 
-        _NavDataHelperInstance = SelnoTix.Domain.ASNAV.NAVDataHelper.Instance(Me.NavDataSet)
+        _NavDataHelperInstance = NavigationDataHelper.Instance(Me.NavDataSet)
     End Sub
 
     Private Shared m_Instances As New Dictionary(Of INAVDataSet, RouteTester)
@@ -486,7 +486,7 @@ Public Class RouteTester
             ' Nothing.
             lastNavFound = ModifiedRoute.Substring(startIndex, (indexFirstBlank - startIndex)).Trim()
 
-            If (lastNavFound <> "DCT") AndAlso (SelnoTix.Domain.ASNAV.NAVDataHelper.Instance(NavDataSet).IsNAV(lastNavFound)) Then
+            If (lastNavFound <> "DCT") AndAlso (NavigationDataHelper.Instance(NavDataSet).IsNAV(lastNavFound)) Then
                 navFound = True
             End If
 
@@ -530,8 +530,8 @@ Public Class RouteTester
         Try
             ' As in the other overload, the airports loaded here replace the stored ones and feed
             ' the ZZZZ names and the cruise table lookup.
-            DepartureAirportIcaoCode = flightLog.FlightSpecification.DepartureAirport.ICAOCode
-            DestinationAirportIcaoCode = flightLog.FlightSpecification.DestinationAirport.ICAOCode
+            DepartureAirportIcaoCode = flightLog.FlightSpecification.DepartureAirport.Identifier
+            DestinationAirportIcaoCode = flightLog.FlightSpecification.DestinationAirport.Identifier
             LoadAPTs(User, DepartureAirportIcaoCode, DestinationAirportIcaoCode, "", "")
 
             Dim AcftType As String = flightLog.FlightSpecification.Aircraft.AircraftTypeSpecification.AircraftType.AircraftICAOId
@@ -1385,7 +1385,7 @@ Public Class RouteTester
 
     Private Function LoadAPTFromSQL(ByVal IdList As String) As List(Of SelnoTix.Legacy.NavItems.clsAPT)
         Try
-            Return SelnoTix.Domain.ASNAV.NAVDataHelper.Instance(Me.NavDataSet).LoadAPTFromNAV2(IdList)
+            Return NavigationDataHelper.Instance(Me.NavDataSet).LoadAPTFromNAV2(IdList)
 
         Catch ex As Exception
             Throw New Exception("Map - clsMAP", ex)

@@ -209,5 +209,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IWXDataServiceFactory>().GetWXDataService();
         }
+
+        public static void RegisterFlightPlanValidationService(string url = null)
+        {
+            Register<IFlightPlanValidationServiceFactory, FlightPlanValidationServiceFactory>(url, "FlightPlanValidationServiceEndpointAddress", "flight plan validation");
+        }
+
+        public static IFlightPlanValidationService GetFlightPlanValidationService()
+        {
+            return Factory<IFlightPlanValidationServiceFactory>().GetFlightPlanValidationService();
+        }
     }
 }

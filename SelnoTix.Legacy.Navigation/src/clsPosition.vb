@@ -81,6 +81,11 @@ Public Class clsPosition
         Return GCDistanceTo(Position) / Speed * 60
     End Function
 
+    ''' <summary>Minutes of flight for Distance nautical miles at Speed knots.</summary>
+    Public Function TimeDistance(ByVal Distance As Double, ByVal Speed As Double) As Double
+        Return Distance / Speed * 60
+    End Function
+
     ''' <summary>The position reached after Distance nautical miles on the great circle that leaves here on Course.</summary>
     Public Function DistanceCourse(ByVal Distance As Double, ByVal Course As Double) As clsPosition
         Dim d As Double = Distance / 60 * Math.PI / 180

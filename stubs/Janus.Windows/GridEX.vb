@@ -49,14 +49,33 @@ Namespace Janus.Windows.GridEX
         [True]
     End Enum
 
-    ''' <summary>The saved layout of a grid: here the keys of its columns, separated by ';'.</summary>
+    ''' <summary>
+    ''' The saved layout of a grid: here the keys of its columns, separated by ';'; an entry
+    ''' "DropDown:Key" declares a drop-down list of the grid instead.
+    ''' </summary>
     Public Class GridEXLayout
         Public Property LayoutString As String = ""
         Public Property Key As String = ""
 
-        Public Function GetColumnKeys() As String()
+        Private Function Entries() As String()
             Return LayoutString.Split(New Char() {";"c, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) s.Trim()).Where(Function(s) s <> "").ToArray()
         End Function
+
+        Public Function GetColumnKeys() As String()
+            Return Entries().Where(Function(s) Not s.StartsWith("DropDown:")).ToArray()
+        End Function
+
+        Public Function GetDropDownKeys() As String()
+            Return Entries().Where(Function(s) s.StartsWith("DropDown:")).Select(Function(s) s.Substring(9)).ToArray()
+        End Function
+    End Class
+
+    ''' <summary>A drop-down list that a column's cells edit with.</summary>
+    Public Class GridEXDropDown
+        Public Sub New(ByVal key As String)
+            Me.Key = key
+        End Sub
+        Public Property Key As String
     End Class
 
     Public Class GridEXFormatStyle
@@ -77,6 +96,7 @@ Namespace Janus.Windows.GridEX
         Public Property DataMember As String
         Public Property Visible As Boolean = True
         Public Property Width As Integer = 100
+        Public Property DropDown As GridEXDropDown
         Public Property Table As GridEXTable
         Public ReadOnly Property Index As Integer
             Get
@@ -337,6 +357,7 @@ Namespace Janus.Windows.GridEX
         Public Property GroupByBoxVisible As Boolean
         Public Property VisualStyle As VisualStyle
         Public Property DesignTimeLayout As GridEXLayout
+        Public ReadOnly Property DropDowns As New List(Of GridEXDropDown)
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
@@ -417,6 +438,9 @@ Namespace Janus.Windows.GridEX
             If RootTable.Columns.Count = 0 AndAlso DesignTimeLayout IsNot Nothing Then
                 For Each key In DesignTimeLayout.GetColumnKeys()
                     RootTable.Columns.Add(key)
+                Next
+                For Each key In DesignTimeLayout.GetDropDownKeys()
+                    If Not DropDowns.Any(Function(d) d.Key = key) Then DropDowns.Add(New GridEXDropDown(key))
                 Next
             End If
             Dim items As New List(Of Object)

@@ -31,6 +31,27 @@ namespace SelnoTix.NavigationDatabase.Entity
         public string AreaCode { get; set; }
         public List<EAirwaySegment> Segments { get; private set; }
 
+        /// <summary>The airway that this one belongs to: its own id unless set.</summary>
+        public int MainId
+        {
+            get { return m_MainId ?? Id; }
+            set { m_MainId = value; }
+        }
+
+        private int? m_MainId;
+
+        /// <summary>The point where the first segment starts, 0 without segments.</summary>
+        public int FromPointId
+        {
+            get { return Segments.Count == 0 || Segments[0].From == null ? 0 : Segments[0].From.PointId; }
+        }
+
+        /// <summary>The point where the last segment ends, 0 without segments.</summary>
+        public int ToPointId
+        {
+            get { return Segments.Count == 0 || Segments[Segments.Count - 1].To == null ? 0 : Segments[Segments.Count - 1].To.PointId; }
+        }
+
         /// <summary>
         /// Records that the airway with the given id was joined into this one.
         /// </summary>

@@ -21,7 +21,9 @@ namespace SelnoTix.NavigationDatabase.Entity
             Normal = 1,
             Backward = 2,
             ReverseOnly = 2,
-            Reverse = 2
+            Reverse = 2,
+            Forwards = 1,
+            Backwards = 2
         }
 
         private static int idCounter;
@@ -67,6 +69,17 @@ namespace SelnoTix.NavigationDatabase.Entity
         public short Order { get; set; }
         public string CruiseTable { get; set; }
         public EAirway Airway { get; set; }
+
+        /// <summary>True when the other segment joins the same two points, in either direction.</summary>
+        public bool IsEqualToWithOrWithoutReversedTest(EAirwaySegment other)
+        {
+            if (other == null || From == null || To == null || other.From == null || other.To == null)
+            {
+                return false;
+            }
+            return (From.PointId == other.From.PointId && To.PointId == other.To.PointId)
+                || (From.PointId == other.To.PointId && To.PointId == other.From.PointId);
+        }
 
         public EAirwaySegment Clone()
         {

@@ -105,6 +105,9 @@ namespace SelnoTix.NavigationDatabase.Entity
         public string Identifier { get; set; }
         public IAirport Airport { get; set; }
 
+        /// <summary>True when a part of the procedure is flown by ATC clearance only.</summary>
+        public bool IsByATCOnly { get { return this.SIDSTARParts.Any(p => p.ByATCOnly == ByATCType.ByATCOnly); } }
+
         #endregion
 
         #region Public Methods

@@ -1337,6 +1337,13 @@ Public Class MapData
         End Try
     End Function
 
+    ''' <summary>The airport as a map item, with its map point on the current map.</summary>
+    Public Shared Function NewMapPoint(ByVal Apt As SelnoTix.Legacy.NavItems.clsAPT) As clsMapItem
+        Dim Item As New clsMapItem(Apt)
+        Item.MapPoint = NewMapPoint(Apt.Position)
+        Return Item
+    End Function
+
     Public Shared Function NewMapPoint(ByVal Pos As clsPosition, ByVal Datum As Integer) As clsMapPoint
         'Sets the mappoint representing the given with the given datum, it sets the x and y coordinate of the mappoint.
         'Set the Y-attribute of the pointinterface by using the formula ;

@@ -27,17 +27,14 @@ Namespace SuitePrograms
             free.Start()
             Port = CType(free.LocalEndpoint, IPEndPoint).Port
             free.Stop()
-            m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(folder, "ASWebServicesStandIn.exe"), Port, DataFolder)) With {.UseShellExecute = False})
-            For i = 1 To 200
-                Try
-                    Using client As New TcpClient()
-                        client.Connect("127.0.0.1", Port)
-                        Exit For
-                    End Using
-                Catch ex As SocketException
-                    Threading.Thread.Sleep(100)
-                End Try
-            Next
+            m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(folder, "ASWebServicesStandIn.exe"), Port, DataFolder)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            ' It writes its "listening" line once every service is hosted; the rest of its output is read on.
+            m_Process.StandardOutput.ReadLine()
+            Dim output As New Threading.Thread(Sub()
+                                                   While m_Process.StandardOutput.ReadLine() IsNot Nothing
+                                                   End While
+                                               End Sub) With {.IsBackground = True}
+            output.Start()
         End Sub
 
         Public Function Url(ByVal service As String) As String

@@ -15,6 +15,11 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         IFR_THEN_VFR,
         [EnumMember]
-        VFR_THEN_IFR
+        VFR_THEN_IFR,
+        // The ICAO letters of item 8 that 139 uses; not [EnumMember]s, so the wire keeps the names above.
+        I = IFR,
+        V = VFR,
+        Y = IFR_THEN_VFR,
+        Z = VFR_THEN_IFR
     }
 }

@@ -18,5 +18,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Military,
         [EnumMember]
         Other,
+        // The name 139 uses for Other (ICAO type X); off the wire.
+        SPECIALFLIGHT = Other
     }
 }

@@ -17,6 +17,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         // Knot is the name the callers use; not an [EnumMember], so the wire keeps "Knots".
         Knot = Knots,
         // Kilometers is the name 101 uses for KilometersHour, also off the wire.
-        Kilometers = KilometersHour
+        Kilometers = KilometersHour,
+        // Names 139 uses, off the wire.
+        MachNumber = Mach,
+        KilometersPerHour = KilometersHour
     }
 }

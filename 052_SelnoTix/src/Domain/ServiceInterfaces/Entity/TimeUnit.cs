@@ -13,6 +13,10 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         Minutes,
         [EnumMember]
-        Hours
+        Hours,
+        // Names 139 uses; off the wire, as is DecimalHour.
+        Minute = Minutes,
+        Hour = Hours,
+        DecimalHour
     }
 }

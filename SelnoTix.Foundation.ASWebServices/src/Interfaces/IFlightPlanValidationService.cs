@@ -1,0 +1,16 @@
+using System;
+using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
+
+namespace SelnoTix.Foundation.ASWebServices.Interfaces
+{
+    public interface IFlightPlanValidationServiceFactory
+    {
+        IFlightPlanValidationService GetFlightPlanValidationService();
+    }
+
+    /// <summary>The flight-plan validation service (NM/IFPS).</summary>
+    public interface IFlightPlanValidationService : IDisposable
+    {
+        clsFlightPlanValidationReply ValidateViaFPLString(string accountName, string fpl);
+    }
+}

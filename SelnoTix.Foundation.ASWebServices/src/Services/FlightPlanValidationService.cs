@@ -1,0 +1,14 @@
+using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
+using SelnoTix.Foundation.ASWebServices.Interfaces;
+
+namespace SelnoTix.Foundation.ASWebServices.Services
+{
+    public class FlightPlanValidationService : WebServiceClientOwner<FlightPlanValidationAndRouteAssistanceClient>, IFlightPlanValidationService
+    {
+        public FlightPlanValidationService(FlightPlanValidationAndRouteAssistanceClient client) : base(client)
+        {
+        }
+
+        public clsFlightPlanValidationReply ValidateViaFPLString(string accountName, string fpl) => Client.ValidateViaFPLString(accountName, fpl);
+    }
+}

@@ -1,0 +1,72 @@
+Imports System.Drawing
+Imports Map
+Imports PPSData.FastroutingData
+Imports SelnoTix.Legacy.MapItems
+Imports SelnoTix.Legacy.Navigation
+Imports SelnoTix.Legacy.NavItems
+Imports SelnoTix.VB.Tests.FastroutingSharedData
+
+Namespace MapTests
+    ' The map on the installation of the collection: its airways come from the NAV2 data set that
+    ' is installed for the day of the flight (MapNav2's, valid in March 2024).
+    <Collection(InstalledSuite.Name)>
+    Public Class MapRouteTests
+        Private Shared ReadOnly s_Installed As New Lazy(Of Boolean)(Function()
+                                                                        CType(ASConfiguration.EApplication.GenericInstance.ApplicationSettings, SelnoTix.Domain.Configurations.EDomainSettings).AddNAV2DataSet(MapNav2.DataSet())
+                                                                        Return True
+                                                                    End Function)
+
+        Private Shared Function NewMap() As clsMap
+            Assert.True(s_Installed.Value)
+            StartData.STDDate = New Date(2024, 3, 1, 9, 30, 0)
+            StartData.ADEP = New clsAPT(New clsPosition(50.033, 8.57), "EDDF")
+            StartData.DEST = New clsAPT(New clsPosition(48.354, 11.786), "EDDM")
+            Return MapTests.NewMap()
+        End Function
+
+        ' J3: the airways of the installed data set are drawn between their points.
+        <Fact>
+        Public Sub AirwaysAreDrawnFromTheInstalledDataSet()
+            Dim map = NewMap()
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            ViewHandler.DrawAirway = True
+            map.DrawAWYFromSQL("")
+            Dim changed = Enumerable.Range(0, 11).Select(Function(i) MapTests.Pixel(map, 49.9 - 0.04 * i, 8.9 + 0.13 * i).ToArgb()).Count(Function(c) c <> water)
+            Assert.True(changed > 5, changed & " of 11 points on ANEKI-TABUM drawn")
+        End Sub
+
+        ' J5: a point's airway adds its cruise table for the point when the flight leaves its region (Istanbul to
+        ' Munich), and a route point on it makes that table the current one; within north-west Europe nothing is added.
+        <Fact>
+        Public Sub CruiseTableOfTheAirwayIsTaken()
+            Dim map = NewMap()
+            StartData.ADEP = New clsAPT(New clsPosition(41.26, 28.74), "LTFM") With {.FIR = "LTBB"}
+            StartData.FlightLevel = 350
+            PPSData.FastroutingData.RouteData.CruiseTableList.Clear()
+            PPSData.CruiseTableHandler.CurrentCruiseTableList.Clear()
+            map.UpdateCruiseTableListForNavItem("ANEKI", "UL975")
+            Assert.Equal({"EE"}, PPSData.FastroutingData.RouteData.GetCruiseTableListForNavId("ANEKI"))
+            map.DoCheckCruiseTables(New clsMapItem(New clsPosition(49.9, 8.9)) With {.Id = "ANEKI"})
+            Assert.Equal({"EE"}, PPSData.CruiseTableHandler.CurrentCruiseTableList)
+
+            PPSData.FastroutingData.RouteData.CruiseTableList.Clear()
+            map = NewMap()
+            map.UpdateCruiseTableListForNavItem("ANEKI", "UL975")
+            Assert.Empty(PPSData.FastroutingData.RouteData.GetCruiseTableListForNavId("ANEKI"))
+        End Sub
+
+        ' J4: a route leg to Munich is added to the route objects, announced, and the route distance counted from the departure.
+        <Fact>
+        Public Sub RouteLineIsAddedAndMeasured()
+            Dim map = NewMap()
+            Dim added As New List(Of clsMapItem)
+            AddHandler map.Map_RouteObjectAdded, Sub(item) added.Add(item)
+            Dim objects As New PPSData.clsRouteObjects()
+            Dim munich As New clsMapItem(New clsAPT(New clsPosition(48.354, 11.786), "EDDM"))
+            map.NewRouteLine(objects, StartData.ADEP.Position, munich, Color.Blue, False, True)
+            Assert.Same(munich, objects.Items.Single())
+            Assert.Same(munich, added.Single())
+            Assert.Equal(CInt(Math.Round(StartData.ADEP.Position.GCDistanceTo(munich.Position))), map.CalcRouteDistance(objects))
+        End Sub
+    End Class
+End Namespace

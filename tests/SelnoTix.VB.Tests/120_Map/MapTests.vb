@@ -1,0 +1,148 @@
+Imports System.Data.SqlClient
+Imports System.Drawing
+Imports Map
+Imports Microsoft.SqlServer.Types
+Imports PPSData.FastroutingData
+Imports SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
+Imports SelnoTix.Legacy.MapItems
+Imports SelnoTix.Legacy.Navigation
+Imports SelnoTix.Legacy.NavItems
+Imports SelnoTix.VB.Tests.SqlServerStandIn
+
+Namespace MapTests
+    ' The FastRouting map drawn on its bitmap (no window is shown): the NAV2 data set of MapNav2 with
+    ' the FIR EDGG (6-10E, 48-52N) and a border data set with one country, on the SQL Server stand-in.
+    Public Class MapTests
+        Private Shared ReadOnly s_Border As New Lazy(Of String)(AddressOf CreateBorder)
+
+        Private Shared Sub Insert(ByVal connection As String, ByVal sql As String, ByVal wkt As String)
+            Using c As New SqlConnection(connection), command As New SqlCommand(sql, c)
+                command.Parameters.Add(New SqlParameter("@Shape", SqlDbType.Udt) With {.UdtTypeName = "geography", .Value = SqlGeography.Parse(wkt)})
+                c.Open()
+                command.ExecuteNonQuery()
+            End Using
+        End Sub
+
+        Friend Shared Sub AddFir(ByVal connection As String)
+            Insert(connection, "INSERT INTO Airspace (Id, ICAOCode, Name, FIRUpperLimitFl, UIRLowerLimitFl, UIRUpperLimitFl, AirspaceAddress, AirspaceType, SQLGeography, SmallerSQLGeography, BufferedSQLGeography) " &
+                   "VALUES (1, 'EDGG', 'LANGEN', 245, 245, 660, 'EDGG', 0, @Shape, @Shape, @Shape)", "POLYGON((6 48, 10 48, 10 52, 6 52, 6 48))")
+        End Sub
+
+        Private Shared Function CreateBorder() As String
+            Dim db = SqlServer.NewDatabase("Border", "078_ASGISFoundationv01/src/Database/GIS.sql")
+            Insert(SqlServer.ConnectionString(db), "INSERT INTO COUNTRIES (ID, GEOUNITCODE, TERRITORYID, COUNTRYTYPEID, METADATA, COUNTRYSURFACE) VALUES (1, 'LU', 1, 3, '<m name=""Luxembourg""/>', @Shape)",
+                   "POLYGON((5.7 49.4, 6.5 49.4, 6.5 50.2, 5.7 50.2, 5.7 49.4))")
+            Return SqlServer.ConnectionString(db)
+        End Function
+
+        ' A map of 46-54N, 4-15E on a 400x300 bitmap, over the test data sets.
+        Friend Shared Function NewMap() As clsMap
+            ValneMexTests.Display.Ensure()
+            StartData.NAVDataSet = MapNav2.DataSet()
+            StartData.BorderDataSet = New EBorderDataSet("World", New Date(2020, 1, 1), New Date(2099, 1, 1), New Date(2020, 1, 1), "", s_Border.Value)
+            StartData.OrigBLPos = New clsPosition(46, 4)
+            StartData.OrigTRPos = New clsPosition(54, 15)
+            ViewHandler.CurrentView = New PPSData.clsView()
+            Dim map As New clsMap(Nothing)
+            map.Size = New Size(400, 300)
+            map.Initialize(New clsPosition(46, 4), New clsPosition(54, 15), True)
+            Return map
+        End Function
+
+        Friend Shared Function Pixel(ByVal map As clsMap, ByVal lat As Double, ByVal lon As Double) As Color
+            Dim p = MapData.NewMapPoint(New clsPosition(lat, lon))
+            Return map.Image.GetPixel(CInt(p.x), CInt(p.y))
+        End Function
+
+        ' J1, J3: FIR outlines and country borders come from their databases onto the bitmap, which is saved as a picture.
+        <Fact>
+        Public Sub FirAndBorderAreDrawnAndSaved()
+            Dim map = NewMap()
+            Dim water = map.Image.GetPixel(200, 150).ToArgb()
+            ViewHandler.DrawFIR = True
+            ViewHandler.DrawChart = True
+            map.DrawFIRFromSQL()
+            map.DrawBorderFromSQL()
+            Assert.NotEqual(water, Pixel(map, 48, 8).ToArgb())
+            Assert.NotEqual(water, Pixel(map, 49.4, 6.1).ToArgb())
+            Assert.Equal(water, Pixel(map, 50, 8).ToArgb())
+            Dim file = Path.Combine(Path.GetTempPath(), "map120-" & Guid.NewGuid().ToString("N") & ".png")
+            map.SaveToFile(file)
+            Using saved As New Bitmap(file)
+                Assert.Equal(400, saved.Width)
+            End Using
+            IO.File.Delete(file)
+        End Sub
+
+        ' J10: a bull's eye is kept with the user graphics and drawn at its position.
+        <Fact>
+        Public Sub BullsEyeIsKeptAndDrawn()
+            Dim map = NewMap()
+            Dim before = map.Image.GetPixel(0, 0).ToArgb()
+            map.NewBullsEye(New clsPosition(50, 10), "")
+            Dim bullsEye = DataLists.UserGraphics.OfType(Of clsUserGraphics)().Last()
+            Assert.StartsWith("BULLSEYE", bullsEye.Id)
+            Dim centre = MapData.NewMapPoint(New clsPosition(50, 10))
+            Assert.NotEqual(before, map.Image.GetPixel(CInt(centre.x) + 15, CInt(centre.y)).ToArgb())
+        End Sub
+
+        ' J8: the standard routes between the airports at the flight level, from NAV2.
+        <Fact>
+        Public Sub StandardRoutesAreLoaded()
+            Dim map = NewMap()
+            Dim nav = SelnoTix.NavigationDataManager.NavigationDataHelper.Instance(MapNav2.DataSet())
+            StartData.ADEP = nav.FindApt("EDDF")
+            StartData.DEST = nav.FindApt("EDDM")
+            StartData.FlightLevel = 350
+            DataLists.SRSList.Clear()
+            map.LoadSRS()
+            Dim srs = DataLists.SRSList.Single()
+            Assert.Equal({"FFM", "ANEKI", "TABUM", "MIQ"}, srs.SRSPoints.Select(Function(p) p.ID))
+        End Sub
+
+        ' J9: the EROPS area of an alternate (its first certification's distance around it) is hatched, and a
+        ' position inside it is inside EROPS, one beyond it is not.
+        <Fact>
+        Public Sub EropsAreaOfTheAlternates()
+            Dim map = NewMap()
+            ViewHandler.DrawEropsCircles = True
+            ViewHandler.DrawEtops0 = True
+            StartData.EtopsCertifications.Clear()
+            StartData.EtopsCertifications.Add(New PPSData.EtopsCertification With {.Distance = 60})
+            StartData.ETOPSAirportList = "EDDM"
+            map.DoDrawEtopsFromSQL(Guid.Empty, False)
+            Assert.True(map.InsideErops(New clsPosition(48.8, 11.8)))
+            Assert.False(map.InsideErops(New clsPosition(50.5, 11.8)))
+        End Sub
+
+        ' J12: courses, distances and flight times.
+        <Fact>
+        Public Sub GeometryHelpers()
+            Dim map = NewMap()
+            Assert.Equal(20, map.CourseDiff(350, 10))
+            Assert.Equal(60, map.DistNM(map.DistRad(60)), 6)
+            Assert.Equal(80, map.TimeDistance(600, 450), 6)
+        End Sub
+
+        ' J6: the SIDs and STARs of the airports from NAV2 (the longest SID to a point, a STAR given by ATC only);
+        ' a closed SID is not available on the days its closure applies, another SID is.
+        <Fact>
+        Public Sub SidStarAvailability()
+            Dim map = NewMap()
+            Dim nav = SelnoTix.NavigationDataManager.NavigationDataHelper.Instance(MapNav2.DataSet())
+            ' The legacy SID name carries its last point in full.
+            Assert.Equal("ANEKI1A", map.GetLongestSID("EDDF", "ANEKI").ID)
+            Assert.Equal("ANEKI", map.GetSIDFromId("EDDF", "ANEK1A").LastPoint().ID)
+            Assert.False(map.IsSIDByATCOnly(nav.FindApt("EDDF"), "ANEK1A"))
+            Assert.True(map.IsSTARByATCOnly(nav.FindApt("EDDM"), "MIQ1A", "TABUM"))
+            Dim closure As New clsSIDSTARClosure("SID", "ANEKI", "ANEK1A", "EDDF", True) With {.FromToAPT = "", .DOW = "12345", .ValidFrom = "2024-02-01", .ValidTo = "2024-03-31"}
+            Dim closures As New List(Of clsSIDSTARClosure) From {closure}
+            Dim adep As New clsAPT(New clsPosition(50.03, 8.57), "EDDF")
+            Dim dest As New clsAPT(New clsPosition(48.35, 11.79), "EDDM")
+            ' Friday 1 March 2024 is within the closure, Saturday 2 March is not.
+            Assert.False(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 1), adep, dest, "ANEK1A", "ANEKI", "A320"))
+            Assert.True(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 2), adep, dest, "ANEK1A", "ANEKI", "A320"))
+            Assert.True(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 1), adep, dest, "TOBA2B", "TOBAK", "A320"))
+        End Sub
+    End Class
+End Namespace
