@@ -240,7 +240,7 @@ namespace SelnoTix.Foundation.ASWebServices
             Register<IFlightPlanValidationServiceFactory, FlightPlanValidationServiceFactory>(url, "FlightPlanValidationServiceEndpointAddress", "FlightPlanValidation");
         }
 
-        public static FlightPlanValidationAndRouteAssistanceServiceReference.IFlightPlanValidationAndRouteAssistance GetFlightPlanValidationService()
+        public static IFlightPlanValidationService GetFlightPlanValidationService()
         {
             return Factory<IFlightPlanValidationServiceFactory>().GetFlightPlanValidationService();
         }

@@ -1,7 +1,7 @@
 using System;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 
 namespace SelnoTix.Foundation.ASWebServices.Helpers
@@ -10,7 +10,7 @@ namespace SelnoTix.Foundation.ASWebServices.Helpers
     /// Builds the flight log that the flight-plan validation service checks, from the flight's
     /// user, aircraft, rules, type, speed, airports, time, level, route, distance and flight time.
     /// </summary>
-    public class FlightPlanValidationAndRouteAssistanceServiceReferenceHelper
+    public partial class FlightPlanValidationAndRouteAssistanceServiceReferenceHelper
     {
         public EDTOFlightLog CreateEDTOFlightLog(IUser user, IEAircraft aircraft, IEFlightRules flightRules, IEATCTypeOfFlight typeOfFlight, int cruiseSpeed, IAirport departureAirport, IAirport destinationAirport, DateTime departureTime, int flightLevel, string atcRoute, int distanceInNauticalMiles, double flighTimeInMinutes)
         {
@@ -32,8 +32,8 @@ namespace SelnoTix.Foundation.ASWebServices.Helpers
                     ATCData = new EDTOFlightATCData { FlightRules = rules, ATCFlightType = ToFlightType(typeOfFlight?.ShortDescription) },
                     IsVFRFlight = rules == EDTOATCFlightRules.Visual || rules == EDTOATCFlightRules.VFRFirst,
                     DepartureTime = departureTime,
-                    DepartureAirport = new EDTOAirport { ICAOCode = departureAirport?.Identifier },
-                    DestinationAirport = new EDTOAirport { ICAOCode = destinationAirport?.Identifier },
+                    DepartureAirport = new EDTOAirport { Identifier = departureAirport?.Identifier },
+                    DestinationAirport = new EDTOAirport { Identifier = destinationAirport?.Identifier },
                     Flightlevel = flightLevel,
                     FlightRoute = new EDTORoute { ATCRoute = atcRoute, Distance = distanceInNauticalMiles, FlightLevel = flightLevel }
                 },

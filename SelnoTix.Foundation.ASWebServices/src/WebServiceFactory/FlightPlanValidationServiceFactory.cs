@@ -1,5 +1,4 @@
 using System.ServiceModel;
-using GarneRixWebService.Interfaces;
 using GarneRixWebService.WebServiceFactory;
 using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
@@ -9,7 +8,7 @@ namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
     /// <summary>
     /// Builds FlightPlanValidationAndRouteAssistanceClient clients over the BasicHttpBinding that the registered specification describes.
     /// </summary>
-    public class FlightPlanValidationServiceFactory : WebServiceFactoryBase<IFlightPlanValidationAndRouteAssistance>, IWebServiceFactory<IFlightPlanValidationAndRouteAssistance>, IFlightPlanValidationServiceFactory
+    public class FlightPlanValidationServiceFactory : WebServiceFactoryBase<IFlightPlanValidationAndRouteAssistance>, IFlightPlanValidationServiceFactory
     {
         public FlightPlanValidationServiceFactory(GarneRixWebService.Interfaces.IWebServiceSpecification webServiceSpecification)
         {
@@ -21,9 +20,9 @@ namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
             return new FlightPlanValidationAndRouteAssistanceClient(binding, endpoint);
         }
 
-        public IFlightPlanValidationAndRouteAssistance GetFlightPlanValidationService()
+        public IFlightPlanValidationService GetFlightPlanValidationService()
         {
-            return (FlightPlanValidationAndRouteAssistanceClient)CreateWebServiceClient();
+            return new Services.FlightPlanValidationService((FlightPlanValidationAndRouteAssistanceClient)CreateWebServiceClient());
         }
     }
 }

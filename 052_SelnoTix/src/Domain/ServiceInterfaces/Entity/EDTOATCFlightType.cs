@@ -18,5 +18,10 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Military,
         [EnumMember]
         Other,
+        // The name 139 uses for Other (ICAO type X); off the wire.
+        SPECIALFLIGHT = Other,
+        // 036's names of the flights that ICAO files as type X; off the wire.
+        Special = Other,
+        Informational = Other
     }
 }

@@ -19,5 +19,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
 		public EDTOSphericPoint Position { get; set; }
 		[DataMember]
 		public double Elevation { get; set; }
+
+		/// <summary>The name 036's validation gives the identifier; not a member of the contract.</summary>
+		public string ICAOCode { get => Identifier; set => Identifier = value; }
 	}
 }
