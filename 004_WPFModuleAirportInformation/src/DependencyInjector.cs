@@ -1,4 +1,3 @@
-using SelnoTix.FlightPlanningViewBaseClasses.Communication;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.UIInfrastructure.Interfaces;
 using ASInterfaces.UserInterfaces;
@@ -8,6 +7,7 @@ using MvvmFoundation.ModuleIntegration;
 using MvvmFoundation.PopupHandling;
 
 using SimpleInjector;
+using MainView = MvvmFoundation.PopupHandling.MainView;
 using System;
 using System.Windows.Controls;
 using WPFModule.AirportInformation.Implementations;
@@ -132,7 +132,7 @@ namespace WPFModule.AirportInformation
         {
             // The settings return an ASPath object; Name is used here for the shared data folder,
             // while Path is used below for the temporary PDF folder.
-            string dataDir = ((ASPath)EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.PPSDataServiceDataType, _user.CurrentAccount)).Name;
+            string dataDir = ((ASPath)EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.ASNotepad, _user.CurrentAccount)).Name;
             string airportInformationFilePath = Path.Combine(dataDir, "AirportInfos.xml");
             string userAirportMappingFilePath = Path.Combine(dataDir, "userapt.csv");
             var userPdfTempDirInfo = EApplication.GenericInstance.ApplicationSettings.GetUserTempPDFsDir();

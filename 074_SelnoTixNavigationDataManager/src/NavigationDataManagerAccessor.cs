@@ -47,6 +47,14 @@ namespace SelnoTix.Domain.ASRoute
             return string.IsNullOrEmpty(connString) ? null : Instance(connString);
         }
 
+        /// <summary>
+        /// The manager of an installed NAV2 data set.
+        /// </summary>
+        public static NavigationManager Instance(SelnoTix.Domain.ASInterfaces.EntityInterfaces.INAVDataSet dataSet)
+        {
+            return Instance(dataSet.ConnectionString);
+        }
+
         private static object _ManagerLockObject = new object();
     }
 }

@@ -48,7 +48,7 @@ namespace Telerik.Windows.Controls
     {
     }
 
-    public class RadGridView : DataGrid
+    public partial class RadGridView : DataGrid
     {
         private bool _reverting;
 
@@ -58,6 +58,7 @@ namespace Telerik.Windows.Controls
             Columns.CollectionChanged += (s, e) => SyncColumns();
             SortDescriptors = new SortDescriptorCollection();
             SortDescriptors.CollectionChanged += (s, e) => ApplySort();
+            HookEditing();
         }
 
         public new ObservableCollection<GridViewColumn> Columns { get; private set; }
@@ -133,13 +134,17 @@ namespace Telerik.Windows.Controls
                 descriptor.Column.SortDirection = descriptor.SortDirection;
                 Items.SortDescriptions.Add(new SortDescription(descriptor.Column.SortMemberPath ?? descriptor.Column.UniqueName, descriptor.SortDirection));
             }
+            foreach (var descriptor in SortDescriptors.OfType<SortDescriptor>())
+            {
+                Items.SortDescriptions.Add(new SortDescription(descriptor.Member, descriptor.SortDirection));
+            }
         }
     }
 }
 
 namespace Telerik.Windows.Controls.GridView
 {
-    public class GridViewRow : DataGridRow
+    public class GridViewRow : GridViewRowItem
     {
     }
 
@@ -170,6 +175,14 @@ namespace Telerik.Windows.Data
     public interface ISortDescriptor
     {
         ListSortDirection SortDirection { get; }
+    }
+
+    /// <summary>Sorts by a property (a column of the rows) by name.</summary>
+    public class SortDescriptor : ISortDescriptor
+    {
+        public string Member { get; set; }
+
+        public ListSortDirection SortDirection { get; set; }
     }
 
     public class SortDescriptorCollection : ObservableCollection<ISortDescriptor>

@@ -15,7 +15,7 @@ using PigDocument = UglyToad.PdfPig.PdfDocument;
 
 namespace ceTe.DynamicPDF
 {
-    public enum PageSize { Letter, A4 }
+    public enum PageSize { Letter, A4, A3 }
     public enum PageOrientation { Portrait, Landscape }
     public enum TextAlign { Left, Center, Right, Justify }
 
@@ -80,7 +80,7 @@ namespace ceTe.DynamicPDF
         public Page(PageSize size, PageOrientation orientation) : this(size, orientation, 50) { }
         public Page(PageSize size, PageOrientation orientation, float margins)
         {
-            float w = size == PageSize.A4 ? 595 : 612, h = size == PageSize.A4 ? 842 : 792;
+            float w = size == PageSize.A3 ? 842 : size == PageSize.A4 ? 595 : 612, h = size == PageSize.A3 ? 1191 : size == PageSize.A4 ? 842 : 792;
             if (orientation == PageOrientation.Landscape) { var t = w; w = h; h = t; }
             Dimensions = new PageDimensions { Width = w, Height = h, LeftMargin = margins, TopMargin = margins, RightMargin = margins, BottomMargin = margins };
         }

@@ -36,7 +36,9 @@ namespace SelnoTix.NavigationDatabase.Entity
             TAC,
             TVOR,
             VORTAC,
-            VORDME
+            VORDME,
+            TACANVOR,
+            Unknown
         }
 
         #endregion enums

@@ -18,7 +18,8 @@ namespace SelnoTix.NavigationDatabase.Entity
             RNAV_LowAltitude,
             TerminalOnly,
             RNAV,
-            Unknown
+            Unknown,
+            Mixed
         }
 
         private static int idCounter;

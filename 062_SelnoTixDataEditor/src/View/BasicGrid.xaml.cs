@@ -16,6 +16,7 @@ using SelnoTix.Utility.ASErrorHandling;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.GridView;
 using Telerik.Windows.Controls.GridView.Cells;
+using GridViewColumn = Telerik.Windows.Controls.GridViewColumn;
 
 namespace SelnoTix.DataEditor.View
 {

@@ -8,7 +8,9 @@ namespace MvvmFoundation.PopupHandling.Enums
         None,
         Add,
         Edit,
-        Delete
+        Delete,
+        Create = Add,
+        Update = Edit
     }
 
     /// <summary>
@@ -18,6 +20,7 @@ namespace MvvmFoundation.PopupHandling.Enums
     {
         None,
         Ok,
-        Cancel
+        Cancel,
+        Canceled = Cancel
     }
 }

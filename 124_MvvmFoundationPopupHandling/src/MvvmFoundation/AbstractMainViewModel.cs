@@ -14,6 +14,16 @@ namespace MvvmFoundation
             ViewModels = viewModels;
         }
 
+        /// <summary>
+        /// A main view model that shows popups through the module's popup handler.
+        /// </summary>
+        protected AbstractMainViewModel(ViewModelCollection viewModels, PopupHandling.IBasicPopupHandler popupHandler) : this(viewModels)
+        {
+            _basePopupHandler = popupHandler;
+        }
+
+        protected readonly PopupHandling.IBasicPopupHandler _basePopupHandler;
+
         public ViewModelCollection ViewModels { get; private set; }
 
         /// <summary>

@@ -22,7 +22,7 @@ namespace NavDatabaseViewer
 {
     public class AirportsViewModel : NavDataViewModelBase
     {
-        private NavigationDatabase.Route.NavigationRepository m_NAVRepo;
+        private SelnoTix.NavigationDatabase.Route.NavigationRepository m_NAVRepo;
         private ObservableCollection<EAirport> m_Airports;
         private ObservableCollection<ETerminalPoint> m_TerminalPoints;
         private IAirport m_SelectedAirport;
@@ -50,7 +50,7 @@ namespace NavDatabaseViewer
         /// Constructor
         /// </summary>
         /// <param name="parent">Parent viewmodel</param>
-        public AirportsViewModel(NavDatabasesViewModel parent, NavigationDatabase.Route.NavigationRepository navRepo) : base(parent)
+        public AirportsViewModel(NavDatabasesViewModel parent, SelnoTix.NavigationDatabase.Route.NavigationRepository navRepo) : base(parent)
         {
             SIDSTARMapLines = new ObservableCollection<FrameworkElement>();
             m_NAVRepo = navRepo;
@@ -299,7 +299,7 @@ namespace NavDatabaseViewer
                     return false;
                 }
 
-                if (SelectedProcedure.Type == ESIDSTAR.SIDSTARType.ApproachProcedure)
+                if (SelectedProcedure.Type == ESIDSTAR.SIDSTARType.Approach)
                 {
                     return true;
                 }
@@ -483,9 +483,9 @@ namespace NavDatabaseViewer
                 // Entries are added in a fixed order: arrivals that are not approaches, then
                 // approaches, then departures. That order is the order shown in the list. Each
                 // call queries the repository again.
-                sidStars.AddRange(m_NAVRepo.GetSTARListForAirport(SelectedAirport, null, "").Where(s => s.Type != ESIDSTAR.SIDSTARType.ApproachProcedure));
+                sidStars.AddRange(m_NAVRepo.GetSTARListForAirport(SelectedAirport, null, "").Where(s => s.Type != ESIDSTAR.SIDSTARType.Approach));
 
-                sidStars.AddRange(m_NAVRepo.GetSTARListForAirport(SelectedAirport, null, "").Where(s => s.Type == ESIDSTAR.SIDSTARType.ApproachProcedure));
+                sidStars.AddRange(m_NAVRepo.GetSTARListForAirport(SelectedAirport, null, "").Where(s => s.Type == ESIDSTAR.SIDSTARType.Approach));
                 
                 sidStars.AddRange(m_NAVRepo.GetSIDListForAirport(SelectedAirport, null, false, ""));
             }
@@ -640,7 +640,7 @@ namespace NavDatabaseViewer
             // Extra distances can be maintained only on arrival procedures that are not
             // approaches, with a transition selected, and only when the parent view model allows
             // the user to edit data.
-            return (SelectedProcedure != null) && (SelectedProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.STAR) && (SelectedProcedure.Type != ESIDSTAR.SIDSTARType.ApproachProcedure) && (SelectedTransition != null) && CanUserEditData();
+            return (SelectedProcedure != null) && (SelectedProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.STAR) && (SelectedProcedure.Type != ESIDSTAR.SIDSTARType.Approach) && (SelectedTransition != null) && CanUserEditData();
         }
 
         private bool CanUserEditData()

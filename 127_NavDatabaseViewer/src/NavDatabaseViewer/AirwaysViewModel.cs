@@ -8,7 +8,7 @@ namespace NavDatabaseViewer
     using System.Windows.Media;
     using SelnoTix.NavigationDatabase.Entity;
     using SelnoTix.NavigationDatabase.Interfaces;
-    using NavigationDatabase.Route;
+    using SelnoTix.NavigationDatabase.Route;
     using Telerik.Windows.Controls.Map;
     using System.Windows.Controls;
 

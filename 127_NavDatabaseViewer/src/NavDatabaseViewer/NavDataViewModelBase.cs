@@ -1,4 +1,3 @@
-using SelnoTix.UIInfrastructure.Utility;
 using SelnoTix.UIInfrastructure.ViewModels;
 using ASInterfaces.UserInterfaces;
 using System;

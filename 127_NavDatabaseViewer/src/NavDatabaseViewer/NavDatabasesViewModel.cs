@@ -5,10 +5,6 @@ using SelnoTix.Domain.Configurations.UserRights;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.UIUtilities.NavCycleSelector;
-using SelnoTix.Utility.ASMVVM.Interfaces;
-using SelnoTix.Utility.ExportImportAS.Common;
-using SelnoTix.Utility.ExportImportAS.NAVDataManagerSupport;
-using SelnoTix.Utility.SimpleImportExportNAV.NavigationRepositoryManagers;
 using GalaSoft.MvvmLight.Command;
 using System;
 using System.Collections.Generic;
@@ -17,7 +13,7 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using ASConfiguration;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace NavDatabaseViewer
 {
@@ -29,7 +25,7 @@ namespace NavDatabaseViewer
     {
 
         private NAVCycleViewItem m_SelectedNavCycle;
-        private NavigationDatabase.Route.NavigationRepository m_NAVRepo;
+        private SelnoTix.NavigationDatabase.Route.NavigationRepository m_NAVRepo;
 
         #region Constructor
         /// <summary>

@@ -11,7 +11,7 @@ using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using GalaSoft.MvvmLight.Command;
 using ASConfiguration;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using NavigationDatabaseEditor.ViewModel.Navaids;
 using Telerik.Windows.Controls.Map;
 using Location = Telerik.Windows.Controls.Map.Location;
@@ -370,7 +370,7 @@ namespace NavDatabaseViewer
 
         /// <summary>
         /// Symbol choice. An NDB gets the NDB symbol. VHF types VORTAC and TACANVOR share one
-        /// symbol, VOR_DME has its own, and every other VHF type falls back to the plain VOR
+        /// symbol, VORDME has its own, and every other VHF type falls back to the plain VOR
         /// symbol.
         /// </summary>
         private ImageSource GetImageSource(SelnoTix.NavigationDatabase.Interfaces.IPoint selectedNavaid)
@@ -387,7 +387,7 @@ namespace NavDatabaseViewer
                 {
                     return BitmapLoader.Instance.LoadImageSource("VORTAC_Symbol.png", ImageCategory.NavigationAids);
                 }
-                if (vhfNavaid.Type == EVHFNavaid.VHFType.VOR_DME)
+                if (vhfNavaid.Type == EVHFNavaid.VHFType.VORDME)
                 {
                     return BitmapLoader.Instance.LoadImageSource("VOR-DME_Symbol.png", ImageCategory.NavigationAids);
                 }

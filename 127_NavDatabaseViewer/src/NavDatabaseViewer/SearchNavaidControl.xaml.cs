@@ -1,6 +1,5 @@
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.UIInfrastructure.Utility;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -11,7 +10,7 @@ using System.Windows.Controls;
 using System.Windows;
 using System.Windows.Input;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
-using NavigationDatabase.Annotations;
+using SelnoTix.NavigationDatabase.Annotations;
 
 namespace NavDatabaseViewer
 {

@@ -38,6 +38,22 @@ namespace SelnoTix.Utility.ASGeometry.Formating
         }
 
       /// <summary>
+      /// The latitude in degrees, minutes and seconds (N51:49.23).
+      /// </summary>
+      public static string LatitudeToFormatedString(ISphericalCoordinate coordinate)
+      {
+        return LatitudeToFormatedString(coordinate, ECoordinateFormat.USERNAV_Degree_Minute_Second);
+      }
+
+      /// <summary>
+      /// The longitude in degrees, minutes and seconds.
+      /// </summary>
+      public static string LongitudeToFormatedString(ISphericalCoordinate coordinate)
+      {
+        return LongitudeToFormatedString(coordinate, ECoordinateFormat.USERNAV_Degree_Minute_Second);
+      }
+
+      /// <summary>
       /// Returns the format name itself for formats this method does not handle.
       /// </summary>
       public static string LatitudeToFormatedString(ISphericalCoordinate coordinate, ECoordinateFormat format)

@@ -86,6 +86,10 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         /// </summary>
         ModuleTaskLaunch = RibbonImage,
 
-        MapToolbar = RibbonImage
+        MapToolbar = RibbonImage,
+        Color = RibbonImage,
+        General = Default,
+        ToolbarIcon = RibbonImage,
+        NavigationAids = Map
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.UIInfrastructure.Interfaces;
 
 namespace SelnoTix.UIInfrastructure.ViewModels
@@ -18,6 +19,11 @@ namespace SelnoTix.UIInfrastructure.ViewModels
         }
 
         public IModule Module { get; private set; }
+
+        /// <summary>
+        /// The user of a user-dependent module's tab; null for a module that serves every user.
+        /// </summary>
+        public IUser AssociatedUser => (Module as IUserDependentModule)?.AssociatedUser;
 
         public string Title
         {

@@ -37,7 +37,7 @@ namespace NavigationDatabaseEditor.ViewModel.Navaids
 
         public override string Name => VhfNavaid != null ? VhfNavaid.Name : string.Empty;
 
-        public EVHFNavaid.VHFType Type => VhfNavaid?.Type ?? EVHFNavaid.VHFType.UNKNOWN;
+        public EVHFNavaid.VHFType Type => VhfNavaid?.Type ?? EVHFNavaid.VHFType.Unknown;
 
         public override bool IsTerminalPoint { get; set; }
 

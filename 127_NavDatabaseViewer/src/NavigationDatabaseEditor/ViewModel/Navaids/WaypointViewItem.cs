@@ -41,7 +41,7 @@ namespace NavigationDatabaseEditor.ViewModel.Navaids
 
         public string WaypointTypeText => GetWaypointTypeText(WaypointType);
 
-        public EWaypoint.WaypointUsageType UsageType => Waypoint?.UsageType ?? EWaypoint.WaypointUsageType.UNKNOWN;
+        public EWaypoint.WaypointUsageType UsageType => Waypoint?.UsageType ?? EWaypoint.WaypointUsageType.Unknown;
 
         public override bool IsTerminalPoint { get; set; }
 
