@@ -56,12 +56,16 @@ namespace SelnoTix.Tests.ASWebServices
                     free.Start();
                     s_Port = ((IPEndPoint)free.LocalEndpoint).Port;
                     free.Stop();
-                    s_Process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Folder, "ASWebServicesStandIn.exe") + "\" " + s_Port) { UseShellExecute = false });
+                    s_Process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(Folder, "ASWebServicesStandIn.exe") + "\" " + s_Port) { UseShellExecute = false, RedirectStandardOutput = true });
                     EventHandler stop = (s, e) => { if (!s_Process.HasExited) s_Process.Kill(); };
                     AppDomain.CurrentDomain.DomainUnload += stop;
                     AppDomain.CurrentDomain.ProcessExit += stop;
-                    for (int i = 0; i < 100 && !Listening(); i++)
-                        Thread.Sleep(100);
+                    // It writes its "listening" line once every service is hosted; the rest of its output is read on.
+                    string line;
+                    while ((line = s_Process.StandardOutput.ReadLine()) != null && !line.Contains("listening"))
+                    {
+                    }
+                    new Thread(() => { while (s_Process.StandardOutput.ReadLine() != null) { } }) { IsBackground = true }.Start();
                 }
             }
         }
@@ -73,22 +77,6 @@ namespace SelnoTix.Tests.ASWebServices
         {
             string path = Path.Combine(Folder, "data", "records", name + ".txt");
             return File.Exists(path) ? File.ReadAllLines(path) : new string[0];
-        }
-
-        private static bool Listening()
-        {
-            try
-            {
-                using (var client = new TcpClient())
-                {
-                    client.Connect("127.0.0.1", s_Port);
-                    return true;
-                }
-            }
-            catch (SocketException)
-            {
-                return false;
-            }
         }
     }
 

@@ -19,25 +19,20 @@ Namespace CodeVerify
                         dir = dir.Parent
                     End While
                     Dim exe = Path.Combine(dir.FullName, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48", "ASWebServicesStandIn.exe")
-                    m_Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & m_Port) With {.UseShellExecute = False})
-                    For i = 1 To 100
-                        If Listening() Then Exit For
-                        Threading.Thread.Sleep(100)
-                    Next
+                    m_Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & exe & """ " & m_Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                    ' It writes its "listening" line once every service is hosted; the rest of its output is read on.
+                    Dim line = m_Process.StandardOutput.ReadLine()
+                    While line IsNot Nothing AndAlso Not line.Contains("listening")
+                        line = m_Process.StandardOutput.ReadLine()
+                    End While
+                    Dim output As New Threading.Thread(Sub()
+                                                           While m_Process.StandardOutput.ReadLine() IsNot Nothing
+                                                           End While
+                                                       End Sub) With {.IsBackground = True}
+                    output.Start()
                 End If
             End SyncLock
             Return "http://127.0.0.1:" & m_Port & "/" & service
-        End Function
-
-        Private Function Listening() As Boolean
-            Try
-                Using client As New Net.Sockets.TcpClient()
-                    client.Connect("127.0.0.1", m_Port)
-                    Return True
-                End Using
-            Catch ex As Net.Sockets.SocketException
-                Return False
-            End Try
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
