@@ -5,7 +5,6 @@ using System.Linq;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using SelnoTix.Domain.ASAircraft;
 
 namespace SelnoTix.Domain.ASFlight
 {

@@ -5,8 +5,7 @@ using System.Linq;
 
 using SelnoTix.Domain.ASRoute;
 
-using ErrorHandling.ASErrorHandling;
-using SelnoTix.Domain.ASFlight.SupportRessource;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Domain.ASFlight.Ressources;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Time;

@@ -16,7 +16,7 @@ using SelnoTix.Utility.ASStringUtility;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.ASMass;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
 
@@ -212,7 +212,7 @@ namespace SelnoTix.Domain.ASFlight
                 // identifier, that identifier is cut off. For example, with SID "ABC1X", the route
                 // "ABC1X DCT XYZ" becomes "DCT XYZ".
                 if (flightRoute != null
-                    && flightRoute.SID != null && flightRoute.SID is global::NavigationDatabase.Route.IMissedApproachWrapper
+                    && flightRoute.SID != null && flightRoute.SID is global::SelnoTix.NavigationDatabase.Route.IMissedApproachWrapper
                     && atcRoute.StartsWith(flightRoute.SID.Identifier))
                 {
                     atcRoute = atcRoute.Substring(flightRoute.SID.Identifier.Length).Trim();

@@ -1,6 +1,6 @@
 using System;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Utility.ASMediator;
+using SelnoTix.Domain.ASMediator;
 using SelnoTix.Utility.ASUnits.ASMass;
 
 namespace SelnoTix.Domain.ASFlight.Entity

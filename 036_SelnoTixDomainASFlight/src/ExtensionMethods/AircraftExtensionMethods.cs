@@ -4,7 +4,6 @@ using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits;
-using SelnoTix.Domain.ASInterfaces.DomainInterfaces;
 using SelnoTix.Utility.ASUnits.Length;
 
 namespace SelnoTix.Domain.ASFlight.ExtensionMethods

@@ -1330,7 +1330,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
             // Additional distance applies only to proper SIDs and STARs. Approaches and missed
             // approaches are skipped.
-            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.Undefined || airportProcedure.Type == ESIDSTAR.SIDSTARType.Approach || airportProcedure is global::NavigationDatabase.Route.IMissedApproachWrapper)
+            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.Undefined || airportProcedure.Type == ESIDSTAR.SIDSTARType.Approach || airportProcedure is global::SelnoTix.NavigationDatabase.Route.IMissedApproachWrapper)
             {
                 return;
             }
@@ -2544,7 +2544,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
         private static IPoint GetPointByIdentifier(NavigationManager navManager, string pointIdentifier)
         {
-            global::NavigationDatabase.Route.NavigationRepository repo = navManager.Repository;
+            global::SelnoTix.NavigationDatabase.Route.NavigationRepository repo = navManager.Repository;
             if (string.IsNullOrEmpty(pointIdentifier))
             {
                 return null;
@@ -2584,7 +2584,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
         public static List<IPoint> GetPointsByIdentifier(NavigationManager navManager, string pointIdentifier)
         {
-            global::NavigationDatabase.Route.NavigationRepository repo = navManager.Repository;
+            global::SelnoTix.NavigationDatabase.Route.NavigationRepository repo = navManager.Repository;
             if (string.IsNullOrEmpty(pointIdentifier))
             {
                 return null;

@@ -3,10 +3,7 @@ using System.Diagnostics;
 using System.IO;
 
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
-using VB.SelnoTix.LegacyFoundation.ASUtilityPPS.ASUtilityPPS;
-using SelnoTix.Utilities.ASAviationCodes;
-using SelnoTix.Utilities.PelroVo;
-using SelnoTix.Utilities.ASStringUtility;
+using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASIoUtility;

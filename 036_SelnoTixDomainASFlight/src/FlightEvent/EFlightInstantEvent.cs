@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASInterfaces.Aircraft;
 using SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase;
 using System;
 using SelnoTix.Utility.ASGeometry.Coordinates;

@@ -1,6 +1,5 @@
 using System;
 using SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase;
-using SelnoTix.Domain.ASInterfaces.Aircraft;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASStringUtility;

@@ -1,14 +1,8 @@
-using SelnoTix.Utility.ASCrew.Entity;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Utility.ASKeyLib.FlightEventLogger;
-using SelnoTix.Utility.ASUnits.ASDistance;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASSpeed;
-using SelnoTix.Utility.ASAircraftDynamics.WindTriangle;
-using SelnoTix.Utility.ASNAV.FlightPhase;
 using SelnoTix.Utility.ASAviationCodes.ICAO;
 using PhaseChangeEvent = SelnoTix.Domain.ASFlight.FlightEvent.EFlightPhaseChangeEvent;
 using LandingSequence = SelnoTix.Domain.ASFlight.FlightEvent.ELandingStageEventSequence;

@@ -4,24 +4,12 @@ using System.Xml.Serialization;
 
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ServiceInterfaces;
 using SelnoTix.Domain.ASRoute;
 
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASGeometry.Geographic;
-using SelnoTix.Utility.ASUnits.ASApproach;
-using SelnoTix.Utility.ASUnits.ASDistance;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASSpeed;
-using SelnoTix.Utility.ASNumber.Conversion;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASLocation.AirspaceBorderCrossing;
-using SelnoTix.Domain.ASInterfaces.WebServiceInterfaces;
-using SelnoTix.Utility.ASNumber.Clustering;
-using SelnoTix.Utility.ASWebServices;
-using SelnoTix.Utility.ASVersioning;
 
-using SelnoTix.Domain.ASRoute.ERules.ERuleEngine;
 
 namespace SelnoTix.Domain.ASFlight.FlightLog
 {

@@ -5,10 +5,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
     using System.ComponentModel;
     using System.Linq;
     using System.Runtime.CompilerServices;
-    using SelnoTix.Domain.AirCraft;
-    using SelnoTix.Domain.AirCraft.Exceptions;
     using SelnoTix.Domain.Airport;
-    using SelnoTix.Domain.ASCrew.Entity;
     using SelnoTix.Domain.ASFlight.Entity;
     using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
@@ -18,17 +15,13 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
     using SelnoTix.Domain.ASRoute.Route_entities;
     using SelnoTix.NavigationDatabase.Entity;
     using SelnoTix.NavigationDatabase.Interfaces;
-    using SelnoTix.Utilities.AsEnums;
     using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
     using SelnoTix.Utility.ASUnits;
     using SelnoTix.Utility.ASUnits.ASMass;
-    using SelnoTix.Utility.ASUnits.Aspeed;
-    using SelnoTix.Utility.ASUnits.Frequency;
     using SelnoTix.Utility.ASUnits.Length;
     using SelnoTix.Utility.ASUnits.Pressure;
     using SelnoTix.Utility.ASUnits.Temperature;
     using SelnoTix.Utility.ASUnits.Time;
-    using Domain.ASInterfaces.ASRouteInterfaces;
     using TelemetryController;
 
     public partial class EFlightSpecification : IEFlightSpecification,

@@ -12,7 +12,6 @@ using SelnoTix.Utility.ASUnits.Time;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Utility.ASWebProviders;
 using global::ASInterfaces.ManagerInterfaces;
 using System.Collections;
 

@@ -2,30 +2,20 @@ using System;
 using System.ComponentModel;
 using System.Linq;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
-using SelnoTix.Utilities.ASStringUtility;
-using SelnoTix.Domain.ASAircraft.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Entity_Interfaces;
-using SelnoTix.Utility.ARVerticalTerrainAnalysis;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.Currency;
-using BriefingData = SelnoTix.Classes.Data.BriefingData;
-using Route = SelnoTix.NavigationDatabase.Interfaces.Route;
 using SelnoTix.Utility.ASUnits;
-using SelnoTix.Domain.ASInterfaces.ASMediator;
 using SelnoTix.Domain.ASFlight.Ressources;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
-using SelnoTix.Domain.ASFlight.Entity.PerformanceDataForRoute;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Aircraft.Entity;
-using SelnoTix.Domain.FuelCalculation.Entity;
-using SelnoTix.Enroute.Utilities.Utility.ASCrewBriefingData;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using SelnoTix.Domain.ASWebservices.Misc;
 
 
 namespace SelnoTix.Domain.ASFlight.FlightSpecification

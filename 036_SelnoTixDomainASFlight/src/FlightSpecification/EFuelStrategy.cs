@@ -2,11 +2,7 @@ using System;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ServiceInterfaces;
 using SelnoTix.Domain.ASFlight;
-using SelnoTix.Utility.ASNumber.Conversion;
-using SelnoTix.Utility.ASNumber.Math;
-using SelnoTix.Utility.ASNumber.Rounding;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASErrorHandling;
 

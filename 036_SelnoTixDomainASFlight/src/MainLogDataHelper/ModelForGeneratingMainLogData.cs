@@ -1,16 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Utility.ASConstants;
-using SelnoTix.Utility.ASCoordinate;
-using SelnoTix.Utility.ASNumber;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Utility.ASRoute;
-using SelnoTix.Utility.ASString;
-using SelnoTix.Utility.ASTime;
-using SelnoTix.Domain.ASAircraft.Aircraft;
+using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.Airport;
 using SelnoTix.NavigationDatabase.Interfaces;
 

@@ -4,7 +4,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
     using SelnoTix.Domain.ASFlight.Mediator.Adapters.ATCCallsign;
     using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-    using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+    using global::ASInterfaces.ManagerInterfaces;
     using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
     using global::ASInterfaces.UserInterfaces;
     using SelnoTix.Domain.ASLocation;
@@ -26,7 +26,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
     {
         private IMATCCallsignAdapter adapter;
         private EATCCallsignMatcher m_StdMatcher;
-        private SelnoTix.Domain.ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
+        private global::ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
 
         internal MATCCallsignManager(IUserSpecificManagersRepository owner, global::ASInterfaces.UserInterfaces.IUser user)
             : base(user)

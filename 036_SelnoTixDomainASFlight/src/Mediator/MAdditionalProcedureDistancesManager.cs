@@ -4,7 +4,6 @@ using SelnoTix.Domain.ASFlight.Entity.AdditionalProcedureDistance;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.AirportProcedure;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Locator;
@@ -16,7 +15,7 @@ using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {

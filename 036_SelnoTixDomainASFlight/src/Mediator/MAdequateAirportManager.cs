@@ -3,18 +3,16 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 
-using ASConfiguration.EApplication;
+using ASConfiguration;
 
-using SelnoTix.Domain.ASConfiguration;
 
 using ASInterfaces.UserInterfaces;
 
-using ASIoUtility;
+using SelnoTix.Utility.ASIoUtility;
 
 using SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
-using SelnoTix.Domain.ASFlight.Mediator.Adapters.AdequateAirports;
 using SelnoTix.Domain.ASFlight.Mediator.ExtensionMethods;
 using SelnoTix.Domain.ASRoute;
 

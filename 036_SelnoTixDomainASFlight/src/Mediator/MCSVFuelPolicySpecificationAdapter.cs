@@ -3,7 +3,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
     using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
     using SelnoTix.Domain.ASInterfaces.Enums;
-    using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+    using global::ASInterfaces.ManagerInterfaces;
     using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
     using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
     using SelnoTix.Domain.Aircraft;

@@ -3,14 +3,13 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 
-using ASConfiguration.EApplication;
+using ASConfiguration;
 
-using SelnoTix.Domain.ASConfiguration;
 
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 
-using ASIoUtility;
+using SelnoTix.Utility.ASIoUtility;
 
 using SelnoTix.Domain.ASFlight.Entity.Email;
 using SelnoTix.Domain.ASFlight.FlightSpecification;

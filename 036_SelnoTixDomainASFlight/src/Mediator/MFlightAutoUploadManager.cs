@@ -1,12 +1,12 @@
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 
-using ASConfiguration.EApplication;
+using ASConfiguration;
 
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 
-using ASIoUtility;
+using SelnoTix.Utility.ASIoUtility;
 
 using SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload;
 using SelnoTix.Domain.ASFlight.FlightSpecification;

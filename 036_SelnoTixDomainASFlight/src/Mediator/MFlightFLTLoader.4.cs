@@ -4,11 +4,6 @@ using System.Linq;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Entity.GoogleLocalTime;
 using SelnoTix.Domain.ASFlight.Entity.StandardAlternate;
-using SelnoTix.Domain.ASFlight.Entity.Weight;
-using SelnoTix.Domain.ASFlight.Entity.WindWarning;
-using SelnoTix.Domain.ASFlight.ExtentionMethods;
-using SelnoTix.Domain.ASFlight.ExtentionMethods.StandardAlternate;
-using SelnoTix.Domain.ASFlight.ExtentionMethods.TripFuelLoad;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
@@ -18,23 +13,15 @@ using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASMediator.Sources;
-using SelnoTix.Utility.ASMediator.Subscriptions;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Speed;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
-using Location = SelnoTix.Domain.ASFlight.Entity.Location.EMFlightLocation;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASConfigurations;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.Domain.Airport;
-using Utility.NumberUtility;
-using SelnoTix.Utility.ASMediator.Messages;
-using SelnoTix.Utility.ASMediator;
+using SelnoTix.Domain.ASMediator;
 using SelnoTix.Utility.ASUnits.Length;
-using ASAviationCodes.KeywordHandling;
-using SelnoTix.Utility.ASMediator.DataProviders;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {

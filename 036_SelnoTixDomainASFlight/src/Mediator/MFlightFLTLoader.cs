@@ -1,6 +1,5 @@
 using System;
 using ASInterfaces.UserInterfaces;
-using ASUnits.Units;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {
@@ -41,7 +40,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             return ASNAV.NAVDataHelper.Instance(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetMostRecentValidNAVDataSet(dateTime, true));
         }
 
-        private ASInterfaces.ManagerInterfaces.IAirportManager GetAirportManagerInstance(DateTime dateTime)
+        private global::ASInterfaces.ManagerInterfaces.IAirportManager GetAirportManagerInstance(DateTime dateTime)
         {
             return Airport.AirportManager.GetInstance(dateTime, m_user);
         }

@@ -4,7 +4,6 @@ using System.Linq;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightNoUpload;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASFlight.Entity.FlightNoUpload.Comparer;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.FlightNoUploads;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
 using ASInterfaces.UserInterfaces;

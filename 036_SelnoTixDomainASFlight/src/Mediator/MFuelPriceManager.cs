@@ -6,14 +6,13 @@ using System.Runtime.CompilerServices;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 
-using ASConfiguration.EApplication;
+using ASConfiguration;
 
 using SelnoTix.Domain.ASFlight.Entity.FuelPrice;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelPrices;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 
 using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Locator;

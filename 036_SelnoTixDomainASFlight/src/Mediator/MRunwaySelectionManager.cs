@@ -7,7 +7,7 @@ using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.RunwaySelection;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASMediator.Managers;
@@ -16,7 +16,7 @@ using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.UserInterfaces;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {

@@ -1,9 +1,7 @@
 namespace SelnoTix.Domain.ASFlight.Mediator
 {
-    using SelnoTix.Domain.Airport.Settings;
     using SelnoTix.Domain.ASFlight.Entity.FlightSIDSTARAvailability;
     using SelnoTix.Domain.ASFlight.FlightSpecification;
-    using SelnoTix.Domain.ASFlight.Mediator.Adapters.FlightValidation;
     using SelnoTix.Domain.ASFlight.Mediator.Adapters.SIDSTARAvailability;
     using SelnoTix.Domain.ASLocation;
     using SelnoTix.Domain.ASLocation.Locator;
@@ -14,7 +12,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
     using global::ASInterfaces.ManagerInterfaces;
     using global::ASInterfaces.UserInterfaces;
     using LumenWorks.Framework.IO.Csv;
-    using global::NavigationDatabase.Route;
+    using global::SelnoTix.NavigationDatabase.Route;
     using System;
     using System.Collections.Generic;
     using System.IO;

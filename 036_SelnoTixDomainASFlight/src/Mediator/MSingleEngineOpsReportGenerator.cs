@@ -6,7 +6,6 @@ using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Length;
 using ceTe.DynamicPDF;
 using ceTe.DynamicPDF.PageElements;
-using ceTe.DynamicPDF.Text;
 using System;
 using System.Collections.Generic;
 using System.IO;

@@ -17,7 +17,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 	using SelnoTix.NavigationDatabase.Interfaces;
 	using global::ASInterfaces.ManagerInterfaces;
 	using global::ASInterfaces.UserInterfaces;
-	using ASRoute;
+	using SelnoTix.Domain.ASRoute;
 	using ASFlight.Mediator.Adapters.StandardAlternate;
 
 	/// <summary>

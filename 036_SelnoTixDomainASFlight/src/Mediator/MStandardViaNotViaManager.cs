@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using SelnoTix.Domain.ASFlight.Entity.FlightViaNotVia;
-using SelnoTix.Domain.ASFlight.Mediator.Adapters.Airport;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.ViaNotVia;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
@@ -8,7 +7,6 @@ using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Locator;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASMediator.Managers;
-using ASIoUtility.CsvAccess.CsvReader;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using LumenWorks.Framework.IO.Csv;

@@ -7,7 +7,6 @@ using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
 using System.Linq;
 using System.Globalization;
-using SelnoTix.Domain.ASFlight.FlightSpecification.Interface;
 using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Utility.ASUnits.ASMass;
@@ -20,18 +19,8 @@ using SelnoTix.Legacy.Navigation;
 using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using NavLookup;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.CalculationModifier;
-using SelnoTix.Domain.PPSEX.OverflightCost.Interfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Domain.PerformanceReport.Entity;
-using SelnoTix.Domain.RouteCalculation.Entity;
-using SelnoTix.Domain.ASInterfaces.FlightCalculation.CrewCalculationInterface;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.CalculationModifier.Enum;
-using OverflightCost.Interfaces;
-using SelnoTix.Domain.PerformanceReport.Interface;
-using SelnoTix.Domain.PerformanceReport.Enums;
-using global::NavigationDatabase.Route;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.Closable;
+using global::SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 {

@@ -8,8 +8,8 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
     using Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
     using Domain.ASInterfaces.EntityInterfaces;
     using Domain.ASRoute;
-    using NavigationDatabase.Entity;
-    using NavigationDatabase.Interfaces;
+    using SelnoTix.NavigationDatabase.Entity;
+    using SelnoTix.NavigationDatabase.Interfaces;
     using System;
     using System.Linq;
     using Utility.ASStringUtility;
@@ -20,7 +20,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
     /// Creates instance of PPSEXECalculation class and all other objects PPSEXECalculation object needs to
     /// function properly.
     /// </summary>
-    public class PPSEXECalculationDataHelper : IPPSEXECalculationDataHelper
+    public partial class PPSEXECalculationDataHelper : IPPSEXECalculationDataHelper
     {
         /// <summary>
         /// Checks whether a navigation point matches route point type.

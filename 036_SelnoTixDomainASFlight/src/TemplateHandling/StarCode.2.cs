@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASFlight.CodeExport;
 using System;
 
 namespace SelnoTix.Domain.ASFlight.TemplateHandling

@@ -12,7 +12,6 @@ using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Utility.ASGeometry.Formating;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.BaseUnits;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Airport;

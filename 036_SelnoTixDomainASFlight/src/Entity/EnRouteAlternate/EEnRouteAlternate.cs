@@ -5,7 +5,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate
     using global::ASInterfaces.ManagerInterfaces;
     using Domain.ASFlight.Mediator;
     using Domain.ASInterfaces.EntityInterfaces;
-    using NavigationDatabase.Interfaces;
+    using SelnoTix.NavigationDatabase.Interfaces;
 
     /// <summary>
     /// One configured en-route alternate rule; empty fields act as wildcards in

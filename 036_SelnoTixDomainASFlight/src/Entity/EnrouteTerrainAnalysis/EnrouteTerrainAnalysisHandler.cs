@@ -16,7 +16,6 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis
     using SelnoTix.Domain.ServiceInterfaces.Entity;
     using SelnoTix.NavigationDatabase.Interfaces;
     using SelnoTix.Utility.ASErrorHandling;
-    using SelnoTix.Utility.ASNavigation;
     using SelnoTix.Utility.ASUnits;
     using SelnoTix.Utility.ASUnits.ASMass;
     using SelnoTix.Utility.ASUnits.Length;

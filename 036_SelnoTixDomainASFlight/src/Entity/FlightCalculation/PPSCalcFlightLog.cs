@@ -4,7 +4,6 @@ using System.IO;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASMass.ASMassExtension;
 
 namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
 {

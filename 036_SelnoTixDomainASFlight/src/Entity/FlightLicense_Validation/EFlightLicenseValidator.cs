@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.ManagerInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Configurations.Exceptions;

@@ -1,6 +1,6 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator;
-using SelnoTix.Utilities.ASErrorHandling;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utilities.ASRuleEngine;
 using System;
 using System.Collections.Generic;

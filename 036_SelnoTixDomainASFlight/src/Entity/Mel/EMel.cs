@@ -1,5 +1,4 @@
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASStringUtility;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;

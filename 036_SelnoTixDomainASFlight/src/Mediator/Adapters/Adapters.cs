@@ -1,36 +1,15 @@
-using SelnoTix.Domain.ASCrew.CrewData;
-using SelnoTix.Domain.ASFlight.Entity.Aircraft;
-using SelnoTix.Domain.ASFlight.Entity.AirportCategory;
-using SelnoTix.Domain.ASFlight.Entity.FlightCrew;
-using SelnoTix.Domain.ASFlight.Entity.FlightData;
 using SelnoTix.Domain.ASFlight.Entity.FlightLog;
-using SelnoTix.Domain.ASFlight.Entity.FlightOFP;
-using SelnoTix.Domain.ASFlight.Entity.FlightPerformanceReport;
 using SelnoTix.Domain.ASFlight.Entity.StandardAlternate;
-using SelnoTix.Domain.ASFlight.Entity.TakeOffAlternateAirport;
 using SelnoTix.Domain.ASFlight.Exceptions;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASFlight.Mediator.CommandHandlers;
-using SelnoTix.Domain.ASFlight.Mediator.CommandHandlers.PPS;
-using SelnoTix.Domain.ASFlight.Mediator.CommandHandlers.Tif;
-using SelnoTix.Domain.ASFlight.ValueType;
-using SelnoTix.Domain.AsIniSettings;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASMediator.Managers;
-using SelnoTix.Domain.ASMediator.NavData;
 using SelnoTix.Domain.DataReloadStrategies;
-using SelnoTix.FLTFileFoundation;
-using SelnoTix.NavigationDatabase.Properties;
 using SelnoTix.Utility.ASErrorHandling;
-using ASFileWatcher;
-using ASFlight.Domain.ASRoute.RouteType;
 using Microsoft.VisualBasic.FileIO;
 using Newtonsoft.Json;
-using Route.Calculation.Costindex.Interface;
-using RouteCalculation.Interfaces.FuelCalculation;
-using RouteCalculation.Interfaces.RouteCalculation;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -49,7 +28,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters
     /// </summary>
     public class MAvailableAdequateAirportTextFileAdapter : IMWXDataAdapter, IMAvailableAdequateAirportTextFileAdapter
     {
-        readonly ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
+        readonly global::ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
         private List<NavigationDatabase.Interfaces.IAirport> m_AdequateAirportList;
         private Utility.ASIoUtility.ASFileName m_CSVPath;
         private string m_Filename = "Adequate.pps";

@@ -3,9 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport;
-using SelnoTix.Domain.ASFlight.Mediator.Adapters.AdequateAirports;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.DataReloadStrategies;
@@ -15,8 +14,7 @@ using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASGenericConverters;
 using ASInterfaces.UserInterfaces;
-using ASLocation.Airport.Interface;
-using ASConfiguration = ASConfigurations.New.ASConfiguration;
+using ASConfiguration = global::ASConfiguration;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.Adapters
 {

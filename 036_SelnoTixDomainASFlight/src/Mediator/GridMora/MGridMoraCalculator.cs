@@ -2,7 +2,6 @@ using System;
 using System.Threading.Tasks;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
-using SelnoTix.Domain.ASFlight.Entity.Crew;
 using SelnoTix.Domain.ASFlight.Entity.GridMora;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;

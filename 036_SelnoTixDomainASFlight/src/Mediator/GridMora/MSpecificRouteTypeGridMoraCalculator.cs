@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Business.Logic.Aviation.Aircraft;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASFlight.Entity.GridMora;
@@ -12,16 +11,14 @@ using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
-using SelnoTix.Domain.Tactical.AircraftManagement;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.NavigationDatabase.NAV;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.Length;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 using Microsoft.SqlServer.Types;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {

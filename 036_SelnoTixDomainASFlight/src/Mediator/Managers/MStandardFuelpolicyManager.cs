@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASMediator.Managers;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;

@@ -13,7 +13,7 @@ using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.NMValidationHandling;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.Validation
 {

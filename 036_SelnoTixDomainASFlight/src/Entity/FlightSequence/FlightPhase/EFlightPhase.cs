@@ -1,6 +1,5 @@
-using ASGeometry;
+using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.Exceptions;
 using System;
 using System.Linq;
 

@@ -2,7 +2,6 @@ using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASUnits.ASDistance;
 using System;
 using ASInterfaces.UserInterfaces;
 

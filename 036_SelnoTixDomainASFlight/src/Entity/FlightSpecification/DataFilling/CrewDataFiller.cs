@@ -8,7 +8,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
     using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
     using Crew;
     using Crew.Entity;
-    using ASLocation;
+    using SelnoTix.Domain.ASLocation;
 
 
     /// <summary>

@@ -3,7 +3,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
     using ASConfiguration;
     using SelnoTix.Utility.ASErrorHandling;
     using global::ASInterfaces.UserInterfaces;
-    using ASLocation;
+    using SelnoTix.Domain.ASLocation;
     using SelnoTix.Domain.ASFlight.FlightSpecification;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
     using System.Collections.Generic;

@@ -1,7 +1,6 @@
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.FlightSpecification;
 using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 

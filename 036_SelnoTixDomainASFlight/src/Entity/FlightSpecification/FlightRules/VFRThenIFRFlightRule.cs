@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASFlight.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Utility.ASErrorHandling;

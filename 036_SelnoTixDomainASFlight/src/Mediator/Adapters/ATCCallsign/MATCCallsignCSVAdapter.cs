@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Utility.ASIoUtility;
@@ -66,6 +66,19 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.ATCCallsign
         }
 
         public IMDataReloadStrategy ReloadStrategy { get; set; }
+
+        /// <summary>
+        /// Detaches from the reload strategy, cleans it and drops the cached rows.
+        /// </summary>
+        public void Clean()
+        {
+            if (ReloadStrategy != null)
+            {
+                ReloadStrategy.DataChanged -= ReloadStrategy_DataChanged;
+                ReloadStrategy.Clean();
+            }
+            m_ATCCallsign?.Clear();
+        }
 
         /// <summary>
         /// This is set to true when the data is substantially changed and must be loaded again.

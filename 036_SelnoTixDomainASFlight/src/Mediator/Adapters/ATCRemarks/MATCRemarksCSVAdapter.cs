@@ -1,11 +1,11 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Domain.ASErrorHandling;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Domain.ASFlight.Entity.FlightATCRemarks;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASRoute;
@@ -15,7 +15,6 @@ using SelnoTix.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
-using SelnoTix.Utility.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
 

@@ -413,7 +413,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
         }
 
         public IMDataReloadStrategy ReloadStrategy { get; set; }
-        private global::NavigationDatabase.Route.NavigationRepository m_NAVRepo;
+        private global::SelnoTix.NavigationDatabase.Route.NavigationRepository m_NAVRepo;
 
         #endregion
     }

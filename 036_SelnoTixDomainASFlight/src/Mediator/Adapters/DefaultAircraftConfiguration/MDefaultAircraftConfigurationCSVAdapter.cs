@@ -1,8 +1,7 @@
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASFlight.Entity.FlightDefaultAircraftConfiguration;
-using SelnoTix.Domain.ASFlight.Mediator.Adapters.AircraftConfiguration;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.DataReloadStrategies;
 using SelnoTix.Foundation.PelroVo;
@@ -65,6 +64,19 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.DefaultAircraftConfiguratio
         }
 
         public IMDataReloadStrategy ReloadStrategy { get; set; }
+
+        /// <summary>
+        /// Detaches from the reload strategy, cleans it and drops the cached rows.
+        /// </summary>
+        public void Clean()
+        {
+            if (ReloadStrategy != null)
+            {
+                ReloadStrategy.DataChanged -= ReloadStrategy_DataChanged;
+                ReloadStrategy.Clean();
+            }
+            m_DefaultAircraftConfigurationList?.Clear();
+        }
 
         /// <summary>
         /// Loads lazily: the file is read only while the cached list is empty, so a file with no

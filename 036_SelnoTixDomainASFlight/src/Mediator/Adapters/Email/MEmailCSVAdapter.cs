@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using SelnoTix.Domain.ASFlight.Entity.Email;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.DataReloadStrategies;
 using SelnoTix.Utility.ASErrorHandling;

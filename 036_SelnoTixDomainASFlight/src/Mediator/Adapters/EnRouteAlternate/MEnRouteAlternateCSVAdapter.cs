@@ -4,7 +4,7 @@ using System.Linq;
 using SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.Airport;

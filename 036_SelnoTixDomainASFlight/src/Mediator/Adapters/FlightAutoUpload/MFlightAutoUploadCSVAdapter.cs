@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
 using SelnoTix.Domain.Airport;

@@ -2,7 +2,7 @@ using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASFlight.Entity.FuelPrice;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.DataReloadStrategies;

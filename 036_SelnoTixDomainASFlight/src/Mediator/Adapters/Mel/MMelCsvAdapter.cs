@@ -9,18 +9,15 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASLocation.Location.Derived_Location_types;
 using SelnoTix.Domain.ASLocation.Locator;
 using SelnoTix.Domain.DataReloadStrategies;
-using SelnoTix.Utility.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Domain.ASFlight.Entity;
 using ASConfiguration;
-using ASConfiguration.Ver1;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASGenericConverters;
-using SelnoTix.Utility.ASExtensions.ASIEnumerableT;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Mel {
     /// <summary>

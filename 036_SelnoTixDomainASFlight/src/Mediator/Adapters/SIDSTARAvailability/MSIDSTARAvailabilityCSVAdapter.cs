@@ -1,8 +1,7 @@
 using ASConfiguration;
-using ASConfiguration.Attributes.InstanceType;
 using SelnoTix.Domain.ASFlight.Entity.FlightSIDSTARAvailability;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.DataReloadStrategies;
@@ -39,7 +38,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.SIDSTARAvailability
         #endregion
 
         #region Constructors
-        public MSIDSTARAvailabilityCSVAdapter(string dirPath, ASInterfaces.UserInterfaces.IUser user)
+        public MSIDSTARAvailabilityCSVAdapter(string dirPath, global::ASInterfaces.UserInterfaces.IUser user)
         {
             airportManagerInstance = AirportManager.GetInstance(DateTime.UtcNow, user);
             aircraftRepo = EApplication.UserInstance(user).AircraftManager.GetAircraftRepository();

@@ -1,11 +1,8 @@
-using SelnoTix.Domain.AsIniSettings;
 using SelnoTix.Domain.ASFlight.Entity.StandardAlternate;
 using SelnoTix.Domain.DataReloadStrategies;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGenericConverters;
-using SelnoTix.NavigationDatabase.View;
-using ASFileWatcher;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -23,7 +20,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.StandardAlternate
     /// </summary>
     public class MStandardAlternateCSVAdapter : IMStandardAlternateAdapter, IMUserDataAdapter
     {
-        private ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
+        private global::ASInterfaces.ManagerInterfaces.IAirportManager airportManagerInstance;
         private IMAircraftRepository aircraftRepo;
 
         private Utility.ASIoUtility.ASFileName csvPath;

@@ -1,8 +1,7 @@
 using ASConfiguration;
-using ASConfiguration.Attributes.InstanceType;
 using SelnoTix.Domain.ASFlight.Entity.FlightTaxi;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASLocation;
@@ -41,7 +40,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
         #endregion
 
         #region Constructors
-        public MTaxiCSVAdapter(string dirPath, ASInterfaces.UserInterfaces.IUser user)
+        public MTaxiCSVAdapter(string dirPath, global::ASInterfaces.UserInterfaces.IUser user)
         {
             airportManagerInstance = AirportManager.GetInstance(DateTime.UtcNow, user);
             aircraftRepo = EApplication.UserInstance(user).AircraftManager.GetAircraftRepository();
@@ -109,7 +108,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
         /// Checks the user's personal taxi.csv against the template of the same file name and a
         /// companion file with the .csc extension in the configuration directory.
         /// </summary>
-        public static void IntegrityCheck(string templateDir, string configurationDir, ASInterfaces.UserInterfaces.IUser user)
+        public static void IntegrityCheck(string templateDir, string configurationDir, global::ASInterfaces.UserInterfaces.IUser user)
         {
             MDirectoryAddress personalDir = (MDirectoryAddress)new MTaxiLocator().ResolveLocation(MTaxiDefaultLocation.Create(user.CurrentAccount));
             ASFileName file = new ASFileName(System.IO.Path.Combine(personalDir.Path, Filename));

@@ -4,7 +4,6 @@ using SelnoTix.Domain.ASMediator;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Locator;
-using SelnoTix.Domain.ASInterfaces.DistpatcherInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 

@@ -1,6 +1,6 @@
-namespace SelnoTix.Domain.RalteZo.Entity.AvoidCountry
+namespace SelnoTix.Domain.ASFlight.Entity.AvoidCountry
 {
-    using SelnoTix.Domain.GarroBex.EntityInterfaces;
+    using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
     using System.Collections.Generic;
     using System.Linq;
 
