@@ -41,11 +41,11 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
         string CalculatedATCRoute { get; set; }
         System.IO.DirectoryInfo MainLogPath { get; set; }
         IEFlightLogFileContent MainLogContent { get; set; }
-        SelnoTix.Domain.ASFlight.FlightLog.EFlightSequence Alternate1Sequence { get; set; }
-        SelnoTix.Domain.ASFlight.FlightLog.EFlightSequence Alternate2Sequence { get; set; }
-        SelnoTix.Domain.ASFlight.FlightLog.EFlightSequence DepartureAlternateSequence { get; set; }
-        SelnoTix.Domain.ASFlight.FlightLog.EFlightSequence DPPSequence { get; set; }
-        SelnoTix.Domain.ASFlight.FlightLog.EFlightSequence DPPAlternateSequence { get; set; }
+        SelnoTix.Domain.ASFlight.EFlightSequence Alternate1Sequence { get; set; }
+        SelnoTix.Domain.ASFlight.EFlightSequence Alternate2Sequence { get; set; }
+        SelnoTix.Domain.ASFlight.EFlightSequence DepartureAlternateSequence { get; set; }
+        SelnoTix.Domain.ASFlight.EFlightSequence DPPSequence { get; set; }
+        SelnoTix.Domain.ASFlight.EFlightSequence DPPAlternateSequence { get; set; }
         ASMass CalculatedPayload { get; set; }
         string STARIdent { get; set; }
         String SIDIdent { get; set; }

@@ -2,7 +2,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate
 {
     using System;
     using System.Collections.Generic;
-    using FlightSpecification;
+    using ASFlight.FlightSpecification;
     using Utilities.ASRuleEngine;
 
     /// <summary>

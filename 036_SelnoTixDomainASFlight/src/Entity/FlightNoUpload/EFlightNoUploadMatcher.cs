@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utilities.ASRuleEngine;
 using System.Collections.Generic;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
