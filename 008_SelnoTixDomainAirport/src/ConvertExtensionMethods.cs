@@ -11,7 +11,7 @@ namespace SelnoTix.Domain.Airport
         /// Returns null for a null airport or one without an identifier. Position is left unset
         /// when the airport has no position.
         /// </summary>
-        public static EDTOAirport ToDTOAirport(IAirport airport)
+        public static EDTOAirport ToDTOAirport(this IAirport airport)
         {
             if ((airport != null) && (airport.Identifier != null))
             {

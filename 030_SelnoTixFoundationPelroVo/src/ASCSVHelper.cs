@@ -440,14 +440,14 @@ namespace SelnoTix.Foundation.PelroVo
         /// <param name="mapper">Used CsvMapper of the generic type, will be used to map the header field to property setter methods.</param>
         /// <param name="delimiter">Used delimiter to separate the fields in the csv sheet (Default value = ';').</param>
         /// <returns>List of specified type containing data from the csv sheet.</returns>
-        public static List<T> readCsvFile<T>(string path, CsvMapper<T> mapper, char delimiter = ';', bool errorTolerant = false) where T : class, new()
+        public static List<T> readCsvFile<T>(string path, CsvMapper<T> mapper, char delimiter = ';', bool errorTolerant = false, bool hasHeader = true) where T : class, new()
         {
             List<T> objList = new List<T>();
 
 
-            // The first row is taken as the header. With errorTolerant set, short rows yield null
-            // fields instead of throwing.
-            using (CachedCsvReader csvReader = new CachedCsvReader(new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)), true, delimiter))
+            // The first row is taken as the header unless hasHeader is false. With errorTolerant
+            // set, short rows yield null fields instead of throwing.
+            using (CachedCsvReader csvReader = new CachedCsvReader(new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)), hasHeader, delimiter))
             {
                 csvReader.DuplicateHeaderEncountered += delegate(object s, DuplicateHeaderEventArgs e)
                 {

@@ -30,7 +30,7 @@ namespace SelnoTix.Domain.ASFlight
         /// <summary>
         /// Lets subclasses pass their own sender instead of the calling assembly.
         /// </summary>
-        protected ASFlightException(SeverityLevel severityLevel, string message, Exception innerException, object sender)
+        protected ASFlightException(SeverityLevel severityLevel, string message, Exception innerException = null, object sender = null)
             : base(severityLevel, message, innerException, sender)
         {
         }

@@ -22,7 +22,7 @@ namespace SelnoTix.Domain.ASFlight
             m_Exception = sEx;
         }
 
-        protected ASFlightParserException(SeverityLevel severityLevel, string message, Exception innerException, object sender)
+        protected ASFlightParserException(SeverityLevel severityLevel, string message, Exception innerException = null, object sender = null)
             : base(severityLevel, message, innerException, sender)
         {
         }

@@ -16,8 +16,8 @@ namespace SelnoTix.Domain.ASFlight
             ECruiseStageEventSequence cruiseSequence,
             ELandingStageEventSequence landingSequence)
         {
-            Add(new EFlightStage(FlightStage.Cruise), cruiseSequence);
-            Add(new EFlightStage(FlightStage.Arrival), landingSequence);
+            Add(new EFlightStage(FlightStage.CruiseStage), cruiseSequence);
+            Add(new EFlightStage(FlightStage.LandingStage), landingSequence);
         }
     }
 }

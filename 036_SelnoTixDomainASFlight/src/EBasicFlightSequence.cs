@@ -15,9 +15,9 @@ namespace SelnoTix.Domain.ASFlight
             ECruiseStageEventSequence cruiseSequence,
             ELandingStageEventSequence landingSequence)
         {
-            Add(new EFlightStage(FlightStage.Takeoff), takeOffSequence);
-            Add(new EFlightStage(FlightStage.Cruise), cruiseSequence);
-            Add(new EFlightStage(FlightStage.Arrival), landingSequence);
+            Add(new EFlightStage(FlightStage.TakeoffStage), takeOffSequence);
+            Add(new EFlightStage(FlightStage.CruiseStage), cruiseSequence);
+            Add(new EFlightStage(FlightStage.LandingStage), landingSequence);
         }
     }
 }

@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.InClimb;
+            return FlightProgressMode.Climb;
         }
 
         protected override ASMass getInitialFuelMass()

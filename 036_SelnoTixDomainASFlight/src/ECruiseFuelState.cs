@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.InCruise;
+            return FlightProgressMode.Cruise;
         }
 
         protected override ASMass getInitialFuelMass()

@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.InDescend;
+            return FlightProgressMode.Descend;
         }
 
         protected override ASMass getInitialFuelMass()

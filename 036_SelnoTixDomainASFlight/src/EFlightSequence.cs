@@ -145,11 +145,11 @@ namespace SelnoTix.Domain.ASFlight
         {
             get
             {
-                if (this.ContainsKey((EFlightStage)FlightStage.Takeoff))
+                if (this.ContainsKey((EFlightStage)FlightStage.TakeoffStage))
                 {
-                    if (this[(EFlightStage)FlightStage.Takeoff].ContainsKey(FlightPhaseCode.AtRampStart))
+                    if (this[(EFlightStage)FlightStage.TakeoffStage].ContainsKey(FlightPhaseCode.RampPhase))
                     {
-                        var tuple = this[(EFlightStage)FlightStage.Takeoff].GetValue(FlightPhaseCode.AtRampStart);
+                        var tuple = this[(EFlightStage)FlightStage.TakeoffStage].GetValue(FlightPhaseCode.RampPhase);
                         if (tuple != null)
                         {
                             return tuple.Item2 as EFlightRampEvent;
@@ -170,11 +170,11 @@ namespace SelnoTix.Domain.ASFlight
         {
             get
             {
-                if (this.ContainsKey((EFlightStage)FlightStage.Takeoff))
+                if (this.ContainsKey((EFlightStage)FlightStage.TakeoffStage))
                 {
-                    if (this[(EFlightStage)FlightStage.Takeoff].ContainsKey(FlightPhaseCode.InTakeoff))
+                    if (this[(EFlightStage)FlightStage.TakeoffStage].ContainsKey(FlightPhaseCode.TakeOffPhase))
                     {
-                        var tuple = this[(EFlightStage)FlightStage.Takeoff].GetValue(FlightPhaseCode.InTakeoff);
+                        var tuple = this[(EFlightStage)FlightStage.TakeoffStage].GetValue(FlightPhaseCode.TakeOffPhase);
                         if (tuple != null)
                         {
                             return tuple.Item2 as EFlightNavEvent;
@@ -196,11 +196,11 @@ namespace SelnoTix.Domain.ASFlight
         {
             get
             {
-                if (this.ContainsKey((EFlightStage)FlightStage.Arrival))
+                if (this.ContainsKey((EFlightStage)FlightStage.LandingStage))
                 {
-                    if (this[(EFlightStage)FlightStage.Arrival].ContainsKey(FlightPhaseCode.InLanding))
+                    if (this[(EFlightStage)FlightStage.LandingStage].ContainsKey(FlightPhaseCode.LandingPhase))
                     {
-                        var tuple = this[(EFlightStage)FlightStage.Arrival].GetValue(FlightPhaseCode.InLanding);
+                        var tuple = this[(EFlightStage)FlightStage.LandingStage].GetValue(FlightPhaseCode.LandingPhase);
                         if (tuple != null)
                         {
                             return tuple.Item2 as EFlightNavEvent;
@@ -217,11 +217,11 @@ namespace SelnoTix.Domain.ASFlight
         {
             get
             {
-                if (this.ContainsKey((EFlightStage)FlightStage.Arrival))
+                if (this.ContainsKey((EFlightStage)FlightStage.LandingStage))
                 {
-                    if (this[(EFlightStage)FlightStage.Arrival].ContainsKey(FlightPhaseCode.OnBlock))
+                    if (this[(EFlightStage)FlightStage.LandingStage].ContainsKey(FlightPhaseCode.OnBlockPhase))
                     {
-                        var tuple = this[(EFlightStage)FlightStage.Arrival].GetValue(FlightPhaseCode.OnBlock);
+                        var tuple = this[(EFlightStage)FlightStage.LandingStage].GetValue(FlightPhaseCode.OnBlockPhase);
                         if (tuple != null)
                         {
                             return tuple.Item2 as EFlightOnBlockEvent;

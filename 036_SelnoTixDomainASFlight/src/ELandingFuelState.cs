@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.InLanding;
+            return FlightProgressMode.Landing;
         }
 
         protected override ASMass getInitialFuelMass()

@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.AtRampStart;
+            return FlightProgressMode.Ramp;
         }
 
         protected override ASMass getInitialFuelMass()

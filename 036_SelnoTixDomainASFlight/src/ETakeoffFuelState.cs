@@ -24,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override FlightProgressMode getFlightMode()
         {
-            return FlightProgressMode.InTakeoff;
+            return FlightProgressMode.Takeoff;
         }
 
         protected override ASMass getInitialFuelMass()

@@ -99,7 +99,7 @@ namespace SelnoTix.Domain.ASFlight
 				// *SIGNOFFDAYTIME code is left in the text as it is.
 				string base64Signature = string.Empty;
 				//check if signature if configured
-				if (!flightSpec.SignatureSignoffMethod.Equals(ESignatureSignoffMethodType.None))
+				if (!flightSpec.SignatureSignoffMethod.Equals(ESignatureSignoffMethodType.NotSet))
 				{
 					//instantiate helper used for in replacement
 					IMainLogDataHelper helper = MainLogDataHelperLocator.MainLogDataHelper;
@@ -181,7 +181,7 @@ namespace SelnoTix.Domain.ASFlight
 
 			// Signature files are kept per account in the shared signature directory and named
 			// after the user.
-			ASDirectory signDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.PPSDataTypeSignature, flightSpec.User.CurrentAccount);
+			ASDirectory signDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.Signatures, flightSpec.User.CurrentAccount);
 
 			// For example, user "jdoe" gives "<signature dir>\jdoe.png".
 			return String.Format("{0}\\{1}.png", signDir, userName);
@@ -196,7 +196,7 @@ namespace SelnoTix.Domain.ASFlight
 		{
 			// The logo is one fixed file name per account, so every user of an account gets the
 			// same logo.
-			ASDirectory signDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.PPSDataTypeCompanyLogo, flightSpec.User.CurrentAccount);
+			ASDirectory signDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.Logo, flightSpec.User.CurrentAccount);
 			return String.Format("{0}\\{1}.png", signDir, "CompanyLogo");
 		}
 

@@ -178,7 +178,7 @@ namespace SelnoTix.Domain.ASFlight
             {
                 flightEvent.IsSTARProcedure = true;
             }
-            else flightEvent.ProcValue = FlightEventProcedure.UNDEFINED;
+            else flightEvent.ProcValue = FlightEventProcedure.Undefined;
 
             return flightEvent;
         }
@@ -220,7 +220,7 @@ namespace SelnoTix.Domain.ASFlight
             {
                 flightEvent.IsSTARProcedure = true;
             }
-            else flightEvent.ProcValue = FlightEventProcedure.UNDEFINED;
+            else flightEvent.ProcValue = FlightEventProcedure.Undefined;
 
             return flightEvent;
         }
@@ -234,7 +234,7 @@ namespace SelnoTix.Domain.ASFlight
             // lb initial and 3500 lb burned gives 16500 lb.
             fuelState.TakeoffFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
 
-            FlightEventProcedure procValue = FlightEventProcedure.UNDEFINED;
+            FlightEventProcedure procValue = FlightEventProcedure.Undefined;
 
             if (data.Procedure == 1)
             {
@@ -248,7 +248,7 @@ namespace SelnoTix.Domain.ASFlight
             EFlightNavEvent flightEvent = new EFlightNavEvent(this.flightSpec.DepartureTime + data.AccumulatedTime, new ASSphereCoord3D<double, int>(data.WaypointLatitude, data.WaypointLongitude, data.FlightLevel),
                                                             fuelState,
                                                             procValue,
-                                                            new EFlightPhase(FlightPhaseCode.TakeoffStage));
+                                                            new EFlightPhase(FlightPhaseCode.TakeOffPhase));
 
             return assignProperties(flightEvent, data);
         }
@@ -265,7 +265,7 @@ namespace SelnoTix.Domain.ASFlight
             fuelState.FlightTime = data.AccumulatedTime;
             fuelState.ClimbFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
 
-            FlightEventProcedure procValue = FlightEventProcedure.UNDEFINED;
+            FlightEventProcedure procValue = FlightEventProcedure.Undefined;
 
             if (data.Procedure == 1)
             {
@@ -294,7 +294,7 @@ namespace SelnoTix.Domain.ASFlight
             fuelState.FlightTime = data.AccumulatedTime;
             fuelState.CruiseFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
 
-            FlightEventProcedure procValue = FlightEventProcedure.UNDEFINED;
+            FlightEventProcedure procValue = FlightEventProcedure.Undefined;
 
             if (data.Procedure == 1)
             {
@@ -339,17 +339,17 @@ namespace SelnoTix.Domain.ASFlight
         {
             EFuelState fuelState = null;
 
-            if (phase.PhaseCode == FlightPhaseCode.DescendStage)
+            if (phase.PhaseCode == FlightPhaseCode.DescendPhase)
             {
                 fuelState = new EDescendFuelState();
                 ((EDescendFuelState)fuelState).DescendFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
             }
-            else if (phase.PhaseCode == FlightPhaseCode.LandingStage)
+            else if (phase.PhaseCode == FlightPhaseCode.LandingPhase)
             {
                 fuelState = new ELandingFuelState();
                 ((ELandingFuelState)fuelState).LandingFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
             }
-            else if (phase.PhaseCode == FlightPhaseCode.OnBlock)
+            else if (phase.PhaseCode == FlightPhaseCode.OnBlockPhase)
             {
                 fuelState = new EOnBlockFuelState();
                 ((EOnBlockFuelState)fuelState).OnBlockFuelMass = this.initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
@@ -358,7 +358,7 @@ namespace SelnoTix.Domain.ASFlight
 
             fuelState.FlightTime = data.AccumulatedTime;
 
-            FlightEventProcedure procValue = FlightEventProcedure.UNDEFINED;
+            FlightEventProcedure procValue = FlightEventProcedure.Undefined;
 
             // A SID code during descent or landing yields no event.
             if (data.Procedure == 1)
@@ -395,12 +395,12 @@ namespace SelnoTix.Domain.ASFlight
 
         protected override EFlightNavEvent createDescendEvent(EFlightEvent previousEvent, FFlightLogElementData data)
         {
-            return createLandingEvent(previousEvent, data, new EFlightPhase(FlightPhaseCode.DescendStage));
+            return createLandingEvent(previousEvent, data, new EFlightPhase(FlightPhaseCode.DescendPhase));
         }
 
         protected override EFlightNavEvent createLandingEvent(EFlightEvent previousEvent, FFlightLogElementData data)
         {
-            return createLandingEvent(previousEvent, data, new EFlightPhase(FlightPhaseCode.LandingStage));
+            return createLandingEvent(previousEvent, data, new EFlightPhase(FlightPhaseCode.LandingPhase));
         }
 
         protected override EFlightOnBlockEvent createOnBlockEvent(EFlightEvent previousEvent, FFlightLogElementData data)

@@ -247,7 +247,7 @@ namespace SelnoTix.Domain.ASFlight
 
             if (rampEvent != null)
             {
-                takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.Ramp), rampEvent);
+                takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.RampPhase), rampEvent);
             }
 
             List<EFlightNavEvent> takeOffEvents = new List<EFlightNavEvent>();
@@ -262,7 +262,7 @@ namespace SelnoTix.Domain.ASFlight
 
                     foreach (var evt in takeOffEvents)
                     {
-                        takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.Takeoff), evt);
+                        takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.TakeOffPhase), evt);
                     }
                 }
                 else
@@ -280,7 +280,7 @@ namespace SelnoTix.Domain.ASFlight
                                                                        rampEvent.Position,
                                                                        tOState,
                                                                        rampEvent.ProcValue,
-                                                                       new EFlightPhase(FlightPhaseCode.Takeoff));
+                                                                       new EFlightPhase(FlightPhaseCode.TakeOffPhase));
 
                     // The navigation data for the synthesized takeoff comes from the first log
                     // line, which is the ramp line already consumed by parseRampPhase.
@@ -295,7 +295,7 @@ namespace SelnoTix.Domain.ASFlight
                     if (takeOffEvent != null)
                     {
                         addPhaseChange(takeOffSequence, rampEvent, takeOffEvent);
-                        takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.Takeoff), takeOffEvent);
+                        takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.TakeOffPhase), takeOffEvent);
                     }
                 }
             }
@@ -319,7 +319,7 @@ namespace SelnoTix.Domain.ASFlight
 
                 foreach (var evt in climbEvents)
                 {
-                    takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.Climb), evt);
+                    takeOffSequence.Add(new EFlightPhase(FlightPhaseCode.ClimbPhase), evt);
                 }
             }
 
@@ -495,9 +495,9 @@ namespace SelnoTix.Domain.ASFlight
                 // When the log gives an on-block event but no landing event, a landing is
                 // synthesized 30 seconds before on-block, with 102% of the on-block fuel mass.
                 // Example: on-block at 3000 lb gives landing at 3060 lb.
-                if (!landingSequence.ContainsKey(FlightPhaseCode.Landing) && landingSequence.ContainsKey(FlightPhaseCode.OnBlock))
+                if (!landingSequence.ContainsKey(FlightPhaseCode.LandingPhase) && landingSequence.ContainsKey(FlightPhaseCode.OnBlockPhase))
                 {
-                    EFlightOnBlockEvent tmpEOnBlockEvent = landingSequence.GetEvent(new EFlightPhase(FlightPhaseCode.OnBlock)) as EFlightOnBlockEvent;
+                    EFlightOnBlockEvent tmpEOnBlockEvent = landingSequence.GetEvent(new EFlightPhase(FlightPhaseCode.OnBlockPhase)) as EFlightOnBlockEvent;
                     if (tmpEOnBlockEvent != null)
                     {
                         lState = new ELandingFuelState();
@@ -509,7 +509,7 @@ namespace SelnoTix.Domain.ASFlight
                                                                            tmpEOnBlockEvent.Position,
                                                                            lState,
                                                                            tmpEOnBlockEvent.ProcValue,
-                                                                           new EFlightPhase(FlightPhaseCode.Landing));
+                                                                           new EFlightPhase(FlightPhaseCode.LandingPhase));
 
                         if (landingEvent != null)
                         {
@@ -522,8 +522,8 @@ namespace SelnoTix.Domain.ASFlight
                                 if (sequenceElement.Item2 is EFlightPhaseChangeEvent)
                                 {
                                     EFlightPhaseChangeEvent evt = sequenceElement.Item2 as EFlightPhaseChangeEvent;
-                                    if (evt != null && evt.Phase != null && evt.Phase.PhaseCode == FlightPhaseCode.OnBlock &&
-                                        evt.PreviousPhase.PhaseCode != FlightPhaseCode.Landing)
+                                    if (evt != null && evt.Phase != null && evt.Phase.PhaseCode == FlightPhaseCode.OnBlockPhase &&
+                                        evt.PreviousPhase.PhaseCode != FlightPhaseCode.LandingPhase)
                                     {
                                         EFlightNavEvent beforeLandingEvent = new EFlightNavEvent(prevLandingPhase.EntryTime,
                                                                                                  prevLandingPhase.Position,
@@ -534,12 +534,12 @@ namespace SelnoTix.Domain.ASFlight
                                         // The insert index is one before the current end, so the
                                         // new entry goes ahead of the last element and not after
                                         // it.
-                                        landingSequence.Add(FlightPhaseCode.Landing, new EFlightPhaseChangeEvent(beforeLandingEvent, landingEvent), landingSequence.Sequence.Count - 1);
+                                        landingSequence.Add(new EFlightPhase(FlightPhaseCode.LandingPhase), new EFlightPhaseChangeEvent(beforeLandingEvent, landingEvent), landingSequence.Sequence.Count - 1);
                                         break;
                                     }
                                 }
                             }
-                            landingSequence.Add(FlightPhaseCode.Landing, landingEvent, landingSequence.Sequence.Count - 1);
+                            landingSequence.Add(new EFlightPhase(FlightPhaseCode.LandingPhase), landingEvent, landingSequence.Sequence.Count - 1);
                         }
                     }
                 }
@@ -575,9 +575,9 @@ namespace SelnoTix.Domain.ASFlight
 
             // The first line is always treated as the ramp phase, whatever phase the string parser
             // reported.
-            if (phase.PhaseCode != FlightPhaseCode.Ramp)
+            if (phase.PhaseCode != FlightPhaseCode.RampPhase)
             {
-                phase.PhaseCode = FlightPhaseCode.Ramp;
+                phase.PhaseCode = FlightPhaseCode.RampPhase;
             }
 
             //IN CASE TOD == TOC ProcedureSTAR will be assigned
@@ -637,7 +637,7 @@ namespace SelnoTix.Domain.ASFlight
 
                 // The loop stops at the first non-takeoff line and leaves it in the list for the
                 // climb parser.
-                if (phase.PhaseCode != FlightPhaseCode.Takeoff) return true;
+                if (phase.PhaseCode != FlightPhaseCode.TakeOffPhase) return true;
 
                 navEvent = createTakeOffEvent(data);
 
@@ -712,7 +712,7 @@ namespace SelnoTix.Domain.ASFlight
                     return !EFlightStage.IsTakeoffPhase(phase);
                 }
 
-                if (phase.PhaseCode != FlightPhaseCode.Climb) return true;
+                if (phase.PhaseCode != FlightPhaseCode.ClimbPhase) return true;
 
                 navEvent = createClimbEvent(data);
 
@@ -1046,15 +1046,15 @@ namespace SelnoTix.Domain.ASFlight
                         }
                     }
 
-                    if (phase.PhaseCode == FlightPhaseCode.Descend)
+                    if (phase.PhaseCode == FlightPhaseCode.DescendPhase)
                     {
                         navEvent = createDescendEvent(previousEvent, data);
                     }
-                    else if (phase.PhaseCode == FlightPhaseCode.Landing)
+                    else if (phase.PhaseCode == FlightPhaseCode.LandingPhase)
                     {
                         navEvent = createLandingEvent(previousEvent, data);
                     }
-                    else if (phase.PhaseCode == FlightPhaseCode.OnBlock)
+                    else if (phase.PhaseCode == FlightPhaseCode.OnBlockPhase)
                     {
                         navEvent = createOnBlockEvent(previousEvent, data);
                     }
@@ -1122,15 +1122,15 @@ namespace SelnoTix.Domain.ASFlight
                         return true;
                     }
 
-                    if (phase.PhaseCode == FlightPhaseCode.Descend)
+                    if (phase.PhaseCode == FlightPhaseCode.DescendPhase)
                     {
                         navEvent = createDescendEvent(previousEvent, data);
                     }
-                    else if (phase.PhaseCode == FlightPhaseCode.Landing)
+                    else if (phase.PhaseCode == FlightPhaseCode.LandingPhase)
                     {
                         navEvent = createLandingEvent(previousEvent, data);
                     }
-                    else if (phase.PhaseCode == FlightPhaseCode.OnBlock)
+                    else if (phase.PhaseCode == FlightPhaseCode.OnBlockPhase)
                     {
                         navEvent = createOnBlockEvent(previousEvent, data);
                     }
@@ -1226,7 +1226,7 @@ namespace SelnoTix.Domain.ASFlight
                                                                                           data.FlightLevel),
                                                                tOState,
                                                                flightProcDef,
-                                                               new EFlightPhase(FlightPhaseCode.Takeoff));
+                                                               new EFlightPhase(FlightPhaseCode.TakeOffPhase));
             return assignProperties(takeOffEvent, data);
         }
 
@@ -1299,15 +1299,15 @@ namespace SelnoTix.Domain.ASFlight
             ASMass currFuelMass = ASMass.Create<Pound>(0);
             currFuelMass = initialFuelMass - ASMass.Create<Pound>(data.AccumulatedFuel);
 
-            if (phase.PhaseCode == FlightPhaseCode.Descend)
+            if (phase.PhaseCode == FlightPhaseCode.DescendPhase)
             {
                 flightState = new EDescendFuelState { DescendFuelMass = currFuelMass };
             }
-            else if (phase.PhaseCode == FlightPhaseCode.Landing)
+            else if (phase.PhaseCode == FlightPhaseCode.LandingPhase)
             {
                 flightState = new ELandingFuelState { LandingFuelMass = currFuelMass };
             }
-            else if (phase.PhaseCode == FlightPhaseCode.OnBlock)
+            else if (phase.PhaseCode == FlightPhaseCode.OnBlockPhase)
             {
                 flightState = new EOnBlockFuelState { OnBlockFuelMass = currFuelMass };
             }
@@ -1353,7 +1353,7 @@ namespace SelnoTix.Domain.ASFlight
         {
             return createLandingEvent(previousEvent,
                                       data,
-                                      new EFlightPhase(FlightPhaseCode.Descend));
+                                      new EFlightPhase(FlightPhaseCode.DescendPhase));
         }
 
         protected virtual EFlightNavEvent createLandingEvent(EFlightEvent previousEvent,
@@ -1361,7 +1361,7 @@ namespace SelnoTix.Domain.ASFlight
         {
             return createLandingEvent(previousEvent,
                                       data,
-                                      new EFlightPhase(FlightPhaseCode.Landing));
+                                      new EFlightPhase(FlightPhaseCode.LandingPhase));
         }
 
         protected virtual EFlightOnBlockEvent createOnBlockEvent(EFlightEvent previousEvent,

@@ -11,6 +11,7 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.NavigationDatabase.Interfaces;
+using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASStringUtility;
 using SelnoTix.Utility.ASUnits.Length;
@@ -621,7 +622,7 @@ namespace SelnoTix.Domain.ASFlight
 
             // Unless the user chose a load based on the balance table, passengers, cargo and
             // luggage are cleared from the ramp state. Only the fuel set below stays on it.
-            if (flightSpec.SelectedLoadType.TypeId != SelectedLoadType.LoadType.BALANCE_TABLE_BASED
+            if (flightSpec.SelectedLoadType.TypeId != (int)ELoadTypes.Cargo
                 && rampState.Structure != null
                 && rampState.Structure.CargoCompartmentList != null)
             {

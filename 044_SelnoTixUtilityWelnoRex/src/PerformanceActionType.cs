@@ -30,6 +30,10 @@ namespace SelnoTix.Utility.WelnoRex
         PerformSingleEngineCalculation,
         PerformGridMoreCalculation,
         ApplyDefaultValues,
-        BootStrapping
+        BootStrapping,
+        PerformMainCalculationEvaluateFlightConsole = 25,
+        PerformMainCalculationFlightCharacteristicCalculation = 26,
+        PerformMainCalculationPPSExeCalculationRunner = 27,
+        ReusePreviousResult = 28,
     }
 }

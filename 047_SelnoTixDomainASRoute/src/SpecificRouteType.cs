@@ -6,5 +6,22 @@ namespace SelnoTix.Domain.ASRoute
     /// </summary>
     public enum SpecificRouteType
     {
+        _Uninitialized = 0,
+        Alternate1 = 1,
+        Alternate2 = 2,
+        TakeOffAlternate = 3,
+        BADA = 4,
+        DCTDepartureRoute = 5,
+        DaltRoute = 6,
+        DepartureRoute = 7,
+        DepartureToDestination = 8,
+        DepartureToDestinationReversed = 9,
+        Destination = 10,
+        DestinationAlternateRoute = 11,
+        DestinationRoute = 12,
+        DestinationToAlternate = 13,
+        OATCr = 14,
+        PDP = 15,
+        StandardRoute = 16,
     }
 }

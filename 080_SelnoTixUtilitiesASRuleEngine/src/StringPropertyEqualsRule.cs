@@ -1,3 +1,4 @@
+using System.Linq;
 using System;
 using System.Linq.Expressions;
 
@@ -12,9 +13,11 @@ namespace SelnoTix.Utilities.ASRuleEngine
     {
         private bool m_ignoreCase;
         private bool m_EnableWildsCards;
-        public StringPropertyEqualsRule(Func<SpecificationType, string> specProp, Func<SearchType, string> searchProp, EmptyAction emptyAction = EmptyAction.FalseOnEitherEmpty, bool ignoreCase = false, bool enableWildCards = true, string description = "") : base(specProp, searchProp, emptyAction, description)
+        private bool m_RemoveWhiteSpace;
+        public StringPropertyEqualsRule(Func<SpecificationType, string> specProp, Func<SearchType, string> searchProp, EmptyAction emptyAction = EmptyAction.FalseOnEitherEmpty, bool ignoreCase = false, bool enableWildCards = true, string description = "", bool removeWhiteSpace = false) : base(specProp, searchProp, emptyAction, description)
         {
             this.m_ignoreCase = ignoreCase;
+            this.m_RemoveWhiteSpace = removeWhiteSpace;
             this.m_EnableWildsCards = enableWildCards; 
         }
 
@@ -22,6 +25,12 @@ namespace SelnoTix.Utilities.ASRuleEngine
         {
            string val1 = (string)searchValue;
            string val2 = (string)specValue;
+            // With removeWhiteSpace, "AB 123" and "AB123" compare equal.
+            if (this.m_RemoveWhiteSpace)
+            {
+                val1 = new string(val1.Where(c => !char.IsWhiteSpace(c)).ToArray());
+                val2 = new string(val2.Where(c => !char.IsWhiteSpace(c)).ToArray());
+            }
             // Both values are lowered with the invariant culture, so a pattern and its value
             // compare without case.
             if (this.m_ignoreCase)

@@ -8,6 +8,7 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
         NotUsed = 0,
         Error = 1,
         Success = 2,
-        Success_with_decreasing_TakeOffMassLimit = 3
+        Success_with_decreasing_TakeOffMassLimit = 3,
+        old = 4,
     }
 }

@@ -1,5 +1,5 @@
 // Stand-in for the LumenWorks CSV reader (LumenWorks.Framework.IO.Csv.CachedCsvReader), which NuGet does not serve
-// here: only the members that SelnoTix.Foundation.PelroVo calls. CsvHelper parses the text.
+// here: only the members that SelnoTix.Foundation.PelroVo and 036 call. CsvHelper parses the text.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -93,6 +93,12 @@ namespace LumenWorks.Framework.IO.Csv
         public string[] GetFieldHeaders()
         {
             return m_HasHeaders ? ReadHeaders() : new string[0];
+        }
+
+        /// <summary>Index of the header field with this name, or -1 (the file has no header or no such field).</summary>
+        public int GetFieldIndex(string header)
+        {
+            return m_HasHeaders ? Array.IndexOf(ReadHeaders(), header) : -1;
         }
 
         private string[] ReadHeaders()

@@ -1,5 +1,5 @@
-// Stand-in for ceTe DynamicPDF Generator (commercial, not to be had): only the members that parts 016, 077, 079
-// and 084 call. Documents, pages and page elements are kept as objects and written by PdfPig (NuGet) as real
+// Stand-in for ceTe DynamicPDF Generator (commercial, not to be had): only the members that parts 016, 036, 077,
+// 079 and 084 call. Documents, pages and page elements are kept as objects and written by PdfPig (NuGet) as real
 // PDF files with the standard 14 fonts, so the placed text can be read back. The licence key is kept, no key
 // is needed. PdfPig writes no encryption: the StandardSecurity flags are kept on the document, not in the file.
 using System;
@@ -142,6 +142,16 @@ namespace ceTe.DynamicPDF
         public static RgbColor Blue => new RgbColor(0, 0, 1);
     }
 
+    public class Grayscale : Color
+    {
+        private readonly float _gray;
+        public Grayscale(float gray) { _gray = gray; }
+        internal override byte[] ToRgb() => new[] { (byte)(_gray * 255), (byte)(_gray * 255), (byte)(_gray * 255) };
+        public static Grayscale Black => new Grayscale(0);
+        public static Grayscale White => new Grayscale(1);
+        public static Grayscale LightGrey => new Grayscale(0.83f);
+    }
+
     public class CmykColor : Color
     {
         private readonly float _c, _m, _y, _k;
@@ -160,19 +170,25 @@ namespace ceTe.DynamicPDF
         public static CmykColor Gray => new CmykColor(0, 0, 0, 0.5f);
     }
 
+    /// <summary>A standard font as the form elements take it; the standard fonts of Font are of this kind.</summary>
+    public class FormFont : Font
+    {
+        internal FormFont(Standard14Font standard) : base(standard) { }
+    }
+
     public class Font
     {
         internal readonly Standard14Font Standard;
-        private Font(Standard14Font standard) { Standard = standard; }
+        private protected Font(Standard14Font standard) { Standard = standard; }
 
-        public static Font Helvetica { get; } = new Font(Standard14Font.Helvetica);
-        public static Font HelveticaBold { get; } = new Font(Standard14Font.HelveticaBold);
-        public static Font HelveticaOblique { get; } = new Font(Standard14Font.HelveticaOblique);
-        public static Font HelveticaBoldOblique { get; } = new Font(Standard14Font.HelveticaBoldOblique);
-        public static Font Courier { get; } = new Font(Standard14Font.Courier);
-        public static Font CourierBold { get; } = new Font(Standard14Font.CourierBold);
-        public static Font TimesRoman { get; } = new Font(Standard14Font.TimesRoman);
-        public static Font ZapfDingbats { get; } = new Font(Standard14Font.ZapfDingbats);
+        public static FormFont Helvetica { get; } = new FormFont(Standard14Font.Helvetica);
+        public static FormFont HelveticaBold { get; } = new FormFont(Standard14Font.HelveticaBold);
+        public static FormFont HelveticaOblique { get; } = new FormFont(Standard14Font.HelveticaOblique);
+        public static FormFont HelveticaBoldOblique { get; } = new FormFont(Standard14Font.HelveticaBoldOblique);
+        public static FormFont Courier { get; } = new FormFont(Standard14Font.Courier);
+        public static FormFont CourierBold { get; } = new FormFont(Standard14Font.CourierBold);
+        public static FormFont TimesRoman { get; } = new FormFont(Standard14Font.TimesRoman);
+        public static FormFont ZapfDingbats { get; } = new FormFont(Standard14Font.ZapfDingbats);
 
         internal double Ascent => Standard14.GetAdobeFontMetrics(Standard).Ascender / 1000.0;
 

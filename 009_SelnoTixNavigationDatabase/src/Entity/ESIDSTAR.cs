@@ -16,12 +16,14 @@ namespace SelnoTix.NavigationDatabase.Entity
 
         public enum SIDOrSTAR
         {
-            SID, STAR
+            SID, STAR,
+            Undefined = 2,
         }
 
         public enum SIDSTARType
         {
-            MultiArrival, MultiDeparture, SimpleDeparture, SimpleArrival, Approach
+            MultiArrival, MultiDeparture, SimpleDeparture, SimpleArrival, Approach,
+            MISAP = 5,
         }
 
         public enum RNAVType

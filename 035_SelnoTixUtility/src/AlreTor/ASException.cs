@@ -16,7 +16,7 @@ namespace SelnoTix.Utility.ASErrorHandling
 		/// Base arguments pass empty user and machine names; ASExceptionBase fills both from the
 		/// current process.
 		/// </summary>
-		protected ASException(SeverityLevel severityLevel, string message, Exception innerException, object sender) : base(severityLevel, message, innerException, "", "")
+		protected ASException(SeverityLevel severityLevel, string message, Exception innerException = null, object sender = null) : base(severityLevel, message, innerException, "", "")
 		{
 			// A null sender leaves ProgramName empty.
 			if (sender != null)

@@ -114,7 +114,7 @@ namespace SelnoTix.Domain.ASFlight.Entity
         /// </summary>
         public bool IsCompanyFuelDefined()
         {
-            if (this.NextLegFuelPolicy == NextLegFuelPolicySettings.None)
+            if (this.NextLegFuelPolicy == NextLegFuelPolicySettings.NotDefined)
             {
                 if (this.CompanyFuel == null || CompanyFuel.IsZero())
                 {

@@ -198,7 +198,7 @@ namespace SelnoTix.Domain.ASFlight.Entity
             {
                 // NA and on-block events are skipped here; on-block fuel is added once after the
                 // loop.
-                if (currEvent.Phase.PhaseCode == FlightPhaseCode.NA || currEvent.Phase.PhaseCode == FlightPhaseCode.ONB)
+                if (currEvent.Phase.PhaseCode == FlightPhaseCode.NA || currEvent.Phase.PhaseCode == FlightPhaseCode.OnBlockPhase)
                 {
                     continue;
                 }
@@ -241,7 +241,7 @@ namespace SelnoTix.Domain.ASFlight.Entity
             // If on block in flight event sequence
             EFlightOnBlockEvent onblockEvent = (EFlightOnBlockEvent)flightSequence.OnBlockEvent;
             // On-block fuel is added only when no event already holds the ONB phase.
-            if (onblockEvent != null && !fuelSequence.ContainsPhase(FlightPhaseCode.ONB))
+            if (onblockEvent != null && !fuelSequence.ContainsPhase(FlightPhaseCode.OnBlockPhase))
             {
                 if (!calculateOnBlockFuel(onblockEvent, ref currFuel))
                 {

@@ -51,7 +51,7 @@ namespace SelnoTix.Domain.ASFlight.Entity
         {
             get
             {
-                return new ASPoint(new ASSphereCoord2D(Latitude.ParsePPSDouble(0d), Longitude.ParsePPSDouble(0d)));
+                return new ASPoint(new ASSphereCoord2D(SelnoTix.Utility.TalnoRex.PPSNumbers.ParsePPSDouble(Latitude, 0d), SelnoTix.Utility.TalnoRex.PPSNumbers.ParsePPSDouble(Longitude, 0d)));
             }
         }
 

@@ -60,7 +60,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return result;
         }
 
-        public static int? ECONCostIndex(ASInterfaces.EntityInterfaces.IEFlightSpecification iflightSpec, global::ASInterfaces.UserInterfaces.IUser iUser)
+        public static int? ECONCostIndex(this ASInterfaces.EntityInterfaces.IEFlightSpecification iflightSpec, global::ASInterfaces.UserInterfaces.IUser iUser)
         {
             FlightSpecification.EFlightSpecification eFlightSpecification = iflightSpec as FlightSpecification.EFlightSpecification;
             if (null == eFlightSpecification || null == eFlightSpecification.Aircraft || !Entity.CostIndex.CostIndexFactory.SupportsCostIndex(iUser, eFlightSpecification.Aircraft))
@@ -78,7 +78,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 return null;
             }
             // The calculator is chosen per user and aircraft; support was checked above.
-            Entity.CostIndex.ICostIndexCalculator calculator = Entity.CostIndex.CostIndexFactory.CreateCostIndexCalculator(iUser, eFlightSpecification.Aircraft);
+            Entity.CostIndex.IECostIndexCalculator calculator = Entity.CostIndex.CostIndexFactory.CreateCostIndexCalculator(iUser, eFlightSpecification.Aircraft);
             return calculator.CalculateECONCostIndex(eFlightSpecification.DepartureFuelPrice, eFlightSpecification.Aircraft.OperationalCost);
         }
     }

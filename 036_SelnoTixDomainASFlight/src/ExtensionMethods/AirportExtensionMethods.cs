@@ -8,7 +8,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// <summary>
         /// Null or empty codes are skipped; a null list throws. Returns true on the first match.
         /// </summary>
-        public static bool IsAnyEUROCONTROLAirport(List<string> airportICAOCodes)
+        public static bool IsAnyEUROCONTROLAirport(this List<string> airportICAOCodes)
         {
             foreach (string airportICAO in airportICAOCodes)
             {

@@ -197,7 +197,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// <param name="text">The input string to format.</param>
         /// <returns>A new string with line breaks inserted.</returns>
         /// <exception cref="Exception">Thrown if an error occurs during string formatting.</exception>
-        public static string InsertCRLF(string text)
+        public static string InsertCRLF(this string text)
         {
             List<char> textAsList = new List<char>();
             // Lines are broken at or before index 69; each inserted newline is then followed by a
@@ -270,7 +270,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                     builder.Append(flightSpec.FlightRules.FormatSpeed(fl.ATCSpeed));
                     if (flightSpec.ForceFilingFlightLevelUnit)
                     {
-                        if (flightSpec.FilingFlightLevelUnit == FilingFlightLevelUnit.FlightLevelMeter)
+                        if (flightSpec.FilingFlightLevelUnit == FilingFlightLevelUnit.StandardMetric)
                         {
                             // ConvertTo is called on the shared ATCFlightLevel object, so this
                             // changes the flight log's own unit and not just this output.
@@ -393,7 +393,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
             // Events whose phase is Unknown count as climb, so the cruise filter below has to
             // exclude them as well.
-            List<IEFlightNavEvent> climbEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode == FlightPhaseCode.Climb || e.Phase.PhaseCode == FlightPhaseCode.Unknown));
+            List<IEFlightNavEvent> climbEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode == FlightPhaseCode.ClimbPhase || e.Phase.PhaseCode == FlightPhaseCode.Unknown));
             if (climbEvents.Any())
             {
                 if (climbEvents.Count > 1)
@@ -407,7 +407,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 navEvent.ExitTime = flightSpecification.DepartureTime.Add(flightLog.ClimbTime);
             }
 
-            List<IEFlightNavEvent> descentEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode == FlightPhaseCode.InitialDescent || e.Phase.PhaseCode == FlightPhaseCode.Descent || e.Phase.PhaseCode == FlightPhaseCode.Approach));
+            List<IEFlightNavEvent> descentEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode == FlightPhaseCode.InitialDescent || e.Phase.PhaseCode == FlightPhaseCode.DescendPhase || e.Phase.PhaseCode == FlightPhaseCode.APPROACH));
             // Descent is taken to start at departure plus trip time minus descent time. This reads
             // TripPackage without a null check.
             DateTime firstDescentEventEntryTime = flightSpecification.DepartureTime.Add(flightLog.TripPackage.TimePackage.DestinationTime.TimeSpan).Subtract(flightLog.DescentTime);
@@ -449,7 +449,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
             // Cruise is every phase not claimed by climb or descent, so the three lists never
             // share an event.
-            List<IEFlightNavEvent> cruiseNavEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode != FlightPhaseCode.Climb && e.Phase.PhaseCode != FlightPhaseCode.Unknown && e.Phase.PhaseCode != FlightPhaseCode.InitialDescent && e.Phase.PhaseCode != FlightPhaseCode.Descent && e.Phase.PhaseCode != FlightPhaseCode.Approach));
+            List<IEFlightNavEvent> cruiseNavEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode != FlightPhaseCode.ClimbPhase && e.Phase.PhaseCode != FlightPhaseCode.Unknown && e.Phase.PhaseCode != FlightPhaseCode.InitialDescent && e.Phase.PhaseCode != FlightPhaseCode.DescendPhase && e.Phase.PhaseCode != FlightPhaseCode.APPROACH));
 
             if (cruiseNavEvents.Any())
             {
@@ -503,9 +503,9 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 cruiseNavEvents.Last().ExitTime = descentStartEventForCruise.EntryTime;
             }
 
-            results.Add(FlightPhaseCode.Climb, climbEvents);
-            results.Add(FlightPhaseCode.Cruise, cruiseNavEvents);
-            results.Add(FlightPhaseCode.Descent, descentEvents);
+            results.Add(FlightPhaseCode.ClimbPhase, climbEvents);
+            results.Add(FlightPhaseCode.CruisePhase, cruiseNavEvents);
+            results.Add(FlightPhaseCode.DescendPhase, descentEvents);
             return results;
         }
 

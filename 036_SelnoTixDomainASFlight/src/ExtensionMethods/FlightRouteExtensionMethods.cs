@@ -157,7 +157,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 lResult.UseSpecifiedATCRoutingForFiling = iUseSpecifiedATCRoutingForFiling;
                 if (iUseSpecifiedATCRoutingForFiling)
                 {
-                    lResult.RouteMessageAdd("Option <Use specified ATC ROUTING for Filing> ticked ON", RouteMessageType.Information, "UseSpecifiedATCRoutingForFiling");
+                    lResult.RouteMessageAdd("Option <Use specified ATC ROUTING for Filing> ticked ON", RouteMessageType.INFORMATION, "UseSpecifiedATCRoutingForFiling");
                 }
             }
 
@@ -202,7 +202,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             int calculateFlightlevel = selectedRoute == null ? iFlightSpec.Flightlevel : selectedRoute.FlightLevel;
 
             Domain.ASInterfaces.LogicInterfaces.IValidationResult lNAVValidation = null;
-            lNAVValidation = new Business.Logic.Aviation.Route.RouteValidator(new NavLookup.NavLookupService(iFlightSpec.DepartureTime, iFlightSpec.User)).ValidateRoute(iFlightSpec.DepartureTime, iFlightSpec.User, calculateFlightlevel.ToString(System.Globalization.CultureInfo.InvariantCulture), iDepartureAirport.Identifier, iDestinationAirport.Identifier, lATCValidateRoute, true, null);
+            lNAVValidation = new Business.Logic.Aviation.Route.RouteValidator(new global::NavLookup.NavLookupService(iFlightSpec.DepartureTime, iFlightSpec.User)).ValidateRoute(iFlightSpec.DepartureTime, iFlightSpec.User, calculateFlightlevel.ToString(System.Globalization.CultureInfo.InvariantCulture), iDepartureAirport.Identifier, iDestinationAirport.Identifier, lATCValidateRoute, true, null);
             // A null navigation result, or a null IsValid, counts as invalid.
             lIsValid = lNAVValidation?.IsValid == true;
             EFlightValidationResult lNMValidation = null;
@@ -379,7 +379,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
                 // Auto routes are requested only for company-route-plus-OTS when iRouteTo is "Y",
                 // or for company-route-only when no company route exists.
-                if ((iRouteFromType.Equals(TypeOfUseRouteFromSettings.CompanyRouteAndOTS) && iRouteTo.Equals("Y")) || (iRouteFromType.Equals(TypeOfUseRouteFromSettings.CompanyRouteOnly) && listOfCompanyRoutes.Count == 0))
+                if ((iRouteFromType.Equals(TypeOfUseRouteFromSettings.CompanyRouteAndOTS) && iRouteTo.Equals("Y")) || (iRouteFromType.Equals(TypeOfUseRouteFromSettings.Company) && listOfCompanyRoutes.Count == 0))
                 {
                     string optimizationType = DISTANCE_OPTIMIZATION;
                     if (iUserSettings.IsCALVELIA == true)
@@ -1549,7 +1549,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 return true;
             }
 
-            var resolver = new ATCRouteResolverManager(NavLookup.NavLookupService.Instance(departureTime, user));
+            var resolver = new ATCRouteResolverManager(global::NavLookup.NavLookupService.Instance(departureTime, user));
 
             string lAtcRoute = string.Empty;
 
@@ -1669,7 +1669,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             nonValideRoutes = new List<RouteValidationResult>();
             // If the upload setting matches none of these three values, no route can be accepted
             // and the result is always null.
-            bool shouldAllowOnlyValidRoutes     = iRouteUploadType.Equals(TypeOfRouteUploadSettings.ValidRoutesOnly);
+            bool shouldAllowOnlyValidRoutes     = iRouteUploadType.Equals(TypeOfRouteUploadSettings.ValidRoute);
             bool shouldAcceptLastResortRoutes   = iRouteUploadType.Equals(TypeOfRouteUploadSettings.ValidRoutesAndValidCustomRoutes);
             bool shouldAllowAllRoutes           = iRouteUploadType.Equals(TypeOfRouteUploadSettings.AllRoutes);
 
@@ -1938,14 +1938,14 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
             var equipment = new WebServices.GenerateRouteServiceReference.Equipment();
 
-            List<string> communicationEquipmentList = GetValueFromItem18(iATCItem18, Item18Fields.CommunicationEquipment);
+            List<string> communicationEquipmentList = GetValueFromItem18(iATCItem18, Item18Fields.COM);
             // Empty Item 18 fields are sent as null rather than as empty values.
             string communicationEqString = communicationEquipmentList.Count == 0 ? null : String.Join(" ", communicationEquipmentList);
 
-            List<string> dataLinkList = GetValueFromItem18(iATCItem18, Item18Fields.DataLink);
+            List<string> dataLinkList = GetValueFromItem18(iATCItem18, Item18Fields.DAT);
             WebServices.GenerateRouteServiceReference.DataLink dataEq = dataLinkList.Count == 0 ? null : new WebServices.GenerateRouteServiceReference.DataLink { DataLinkCapabilities = dataLinkList.ToArray() };
 
-            List<string> navigationEquipmentList = GetValueFromItem18(iATCItem18, Item18Fields.NavigationEquipment);
+            List<string> navigationEquipmentList = GetValueFromItem18(iATCItem18, Item18Fields.NAV);
             string navigationEqString = navigationEquipmentList.Count == 0 ? null : String.Join(" ", navigationEquipmentList);
 
             equipment.AircraftEquipment = new WebServices.GenerateRouteServiceReference.AircraftEquipment
@@ -2063,7 +2063,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             {
                 foreach (Remark error in route.Remarks.Errors)
                 {
-                    flightRoute.RouteMessageAdd($"(e) {error.Description}", RouteMessageType.Information, routeMessageType);
+                    flightRoute.RouteMessageAdd($"(e) {error.Description}", RouteMessageType.INFORMATION, routeMessageType);
                 }
             }
 
@@ -2071,7 +2071,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             {
                 foreach (Remark warning in route.Remarks.Warnings)
                 {
-                    flightRoute.RouteMessageAdd($"(w) {warning.Description}", RouteMessageType.Information, routeMessageType);
+                    flightRoute.RouteMessageAdd($"(w) {warning.Description}", RouteMessageType.INFORMATION, routeMessageType);
                 }
             }
 
@@ -2079,7 +2079,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             {
                 foreach (Remark info in route.Remarks.Info)
                 {
-                    flightRoute.RouteMessageAdd($"(i) {info.Description}", RouteMessageType.Information, routeMessageType);
+                    flightRoute.RouteMessageAdd($"(i) {info.Description}", RouteMessageType.INFORMATION, routeMessageType);
                 }
             }
         }
@@ -2216,7 +2216,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         {
             if (typeOfFlight != null)
             {
-                if (typeOfFlight.Type == IEATCTypeOfFlightEnum.OTHER)
+                if (typeOfFlight.Type == IEATCTypeOfFlightEnum.Other)
                 {
                     return FlightType.MILITARY;
                 }
@@ -2224,11 +2224,11 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 {
                     return FlightType.STATE;
                 }
-                else if (typeOfFlight.Type == IEATCTypeOfFlightEnum.SCHEDULED)
+                else if (typeOfFlight.Type == IEATCTypeOfFlightEnum.ScheduledTransport)
                 {
                     return FlightType.SCHEDULED;
                 }
-                else if (typeOfFlight.Type == IEATCTypeOfFlightEnum.NONSCHEDULED)
+                else if (typeOfFlight.Type == IEATCTypeOfFlightEnum.NonScheduledTransport)
                 {
                     return FlightType.NON_SCHEDULED;
                 }
@@ -2270,7 +2270,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             {
                 foreach (var item in ATCItem18.GetFieldListCopy())
                 {
-                    if(item.Key == Item18Fields.PBN_NAV)
+                    if(item.Key == Item18Fields.PBN)
                     {
                         // PBN values are joined with no separator, so a code could be found across
                         // the boundary between two fields.

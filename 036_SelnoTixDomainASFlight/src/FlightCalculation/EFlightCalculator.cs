@@ -947,6 +947,14 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         {
              return true;
         }
+
+        /// <summary>
+        /// Exceptions notified to this observer are logged.
+        /// </summary>
+        public void OnExceptionoccurred(ASException ex)
+        {
+            m_Logger.Warning(ex.Message, ex);
+        }
     }
 
 

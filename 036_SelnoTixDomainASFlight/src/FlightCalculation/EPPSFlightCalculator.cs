@@ -89,7 +89,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
                               IAirport destination,
                               IAirport departure)
         {
-            Aircraft.MBaseAircraft craft = flightSpec.AircraftState;
+            var craft = flightSpec.AircraftState;
 
             // Cruise level is fixed at 11000 m here and is not taken from the specification.
             ASLength cruiseLevel = ASLength.Create<Meter>(11000);
@@ -117,7 +117,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
             ASTime totalTime = climbTime + cruiseTime + descendTime;
             ASLength totalDist = climbLength + cruiseLength + descendLength;
 
-            Aircraft.MBaseAircraft craftsState = flightSpec.AircraftState; 
+            var craftsState = flightSpec.AircraftState; 
 
 
             // The log is a fresh draft; the computed totals are not stored in it.

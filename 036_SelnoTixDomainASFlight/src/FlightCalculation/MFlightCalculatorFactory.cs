@@ -73,9 +73,9 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
                 // Get calculator with type from Hash, create else.
                 switch (type)
                 {
-                    // Only PPSUM is handled; any other type leaves ret null and ends in the
+                    // Only the default calculator is handled; any other type leaves ret null and ends in the
                     // not-implemented exception below.
-                    case FlightCalculatorType.PPSUM:
+                    case FlightCalculatorType.DefaultFlightCalculator:
                         name = "Single";
                         // The first call caches its calculator under "Single", so later calls get
                         // that same object even when they pass a different flight specification.

@@ -24,6 +24,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         AutoDispatch,
         RecalcPPS7,
         PPS8,
-        RecalcPPS8
+        RecalcPPS8,
+        WebDispatch = 5,
     }
 }

@@ -14,7 +14,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
             EFuelState blockFuelState,
             FlightEventProcedure proc)
             : base(eventTime, blockPosition, blockFuelState,
-            proc, new EFlightPhase(FlightPhaseCode.Climb))
+            proc, new EFlightPhase(FlightPhaseCode.ClimbPhase))
         {
         }
     }

@@ -141,7 +141,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
                 new EFlightPhase(FlightPhaseCode.TOPOFDESCENT),
-                new EFlightPhase(FlightPhaseCode.DESCENT),
+                new EFlightPhase(FlightPhaseCode.DescendPhase),
                 new EFlightPhase(FlightPhaseCode.DIVERT)
         };
         #endregion
@@ -266,11 +266,11 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
-                new EFlightPhase(FlightPhaseCode.CLIMB),
+                new EFlightPhase(FlightPhaseCode.ClimbPhase),
                 new EFlightPhase(FlightPhaseCode.ACCELERATE),
-                new EFlightPhase(FlightPhaseCode.CRUISE),
+                new EFlightPhase(FlightPhaseCode.CruisePhase),
                 new EFlightPhase(FlightPhaseCode.TOPOFDESCENT),
-                new EFlightPhase(FlightPhaseCode.DESCENT),
+                new EFlightPhase(FlightPhaseCode.DescendPhase),
                 new EFlightPhase(FlightPhaseCode.DIVERT),
                 new EFlightPhase(FlightPhaseCode.DECELERATE),
                 new EFlightPhase(FlightPhaseCode.APPROACH),
@@ -433,9 +433,9 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
-                new EFlightPhase(FlightPhaseCode.CLIMB),
+                new EFlightPhase(FlightPhaseCode.ClimbPhase),
                 new EFlightPhase(FlightPhaseCode.ACCELERATE),
-                new EFlightPhase(FlightPhaseCode.CRUISE)
+                new EFlightPhase(FlightPhaseCode.CruisePhase)
         };
         #endregion
 
@@ -479,7 +479,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         protected EFlightPhaseChangeEvent(DateTime eventTime, ASSphereCoord3D<double, int> position, EFuelState fuelState, 
                                           EFlightPhase currentPhase, EFlightPhase previousPhase,
-                                          FlightEventProcedure proc = FlightEventProcedure.AUTO) : base(eventTime, position, fuelState, proc, currentPhase)
+                                          FlightEventProcedure proc = FlightEventProcedure.NotApplicable) : base(eventTime, position, fuelState, proc, currentPhase)
         {
             m_CurrentPhase = currentPhase;
             m_PreviousPhase = previousPhase;
@@ -525,7 +525,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         public EFlightRampEvent(DateTime eventTime, ASSphereCoord3D<double, int> rampPosition, EFuelState rampFuelState,
                                 ICAOAirport airportID) : base(eventTime, rampPosition, rampFuelState,
-                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.CLIMB))
+                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.ClimbPhase))
         {
             m_DepartureAirport = airportID;
         }

@@ -1,3 +1,4 @@
+using ASErrorHandling = SelnoTix.Utility.ASErrorHandling;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -17,6 +18,7 @@ using SelnoTix.Utility.ASUnits.Pressure;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
+using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Utility.ASUnits.ASMass;
@@ -136,13 +138,13 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
       // create fuel burn from given time and fuel 
       m_FuelBurn = TripPackage.FuelPackage.CreateFuelBurnSequence( m_FlightSequence);
 
-      if( m_FuelBurn.GetFirstState( FlightPhaseCode.Ramp ) == null) 
+      if( m_FuelBurn.GetFirstState( FlightPhaseCode.RampPhase ) == null) 
         throw new ASFlightException("Flight sequence does not contain a ramp phase", ASErrorHandling.SeverityLevel.Critical);
-      if( m_FuelBurn.GetFirstState( FlightPhaseCode.Takeoff) == null) 
+      if( m_FuelBurn.GetFirstState( FlightPhaseCode.TakeOffPhase) == null) 
         throw new ASFlightException("Flight sequence does not contain a take-off phase", ASErrorHandling.SeverityLevel.Critical);
-      if( m_FuelBurn.GetFirstState( FlightPhaseCode.Land) == null) 
+      if( m_FuelBurn.GetFirstState( FlightPhaseCode.LandingPhase) == null) 
         throw new ASFlightException("Flight sequence does not contain a landing phase", ASErrorHandling.SeverityLevel.Critical);
-      if( m_FuelBurn.GetFirstState( FlightPhaseCode.OnBlock) == null) 
+      if( m_FuelBurn.GetFirstState( FlightPhaseCode.OnBlockPhase) == null) 
         throw new ASFlightException("Flight sequence does not contain a on-block phase", ASErrorHandling.SeverityLevel.Critical);
 
       if( m_FuelBurn == null || m_FuelBurn.Count == 0) throw new ASFlightException("Initial fuel burn is either null or contains no elements!",
@@ -252,7 +254,7 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
           EFlightEvent taxiEvent = null;
           foreach( var item in rampSequence.Sequence)
           {
-            if( item.Item2 != null && item.Item2.Phase.PhaseCode == FlightPhaseCode.Takeoff)
+            if( item.Item2 != null && item.Item2.Phase.PhaseCode == FlightPhaseCode.TakeOffPhase)
             {
               taxiEvent = (EFlightEvent)item.Item2;
             }
@@ -342,7 +344,7 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
     /// <returns></returns>
     public virtual bool GetLandingFuelState(ref ELandingFuelState landingFuelState)
     {
-      if (this.getFuelState<ELandingFuelState>(FlightProgressMode.Land, ref landingFuelState))
+      if (this.getFuelState<ELandingFuelState>(FlightProgressMode.Landing, ref landingFuelState))
       {
         return true;
       }
@@ -467,12 +469,12 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
 
     public bool IsRampStateDefined => AircraftRampState != null;
     
-    public bool IsTakeoffStateDefined => this.hasAircraftState(FlightPhaseCode.Takeoff);
-    public bool IsClimbStateDefined => this.hasAircraftState(FlightPhaseCode.Climb);
-    public bool IsCruiseStateDefined => this.hasAircraftState(FlightPhaseCode.Cruise);
-    public bool IsDescendStateDefined => this.hasAircraftState(FlightPhaseCode.Descend);
-    public bool IsLandingStateDefined => this.hasAircraftState(FlightPhaseCode.Land);
-    public bool IsOnBlockStateDefined => this.hasAircraftState(FlightPhaseCode.OnBlock);
+    public bool IsTakeoffStateDefined => this.hasAircraftState(FlightPhaseCode.TakeOffPhase);
+    public bool IsClimbStateDefined => this.hasAircraftState(FlightPhaseCode.ClimbPhase);
+    public bool IsCruiseStateDefined => this.hasAircraftState(FlightPhaseCode.CruisePhase);
+    public bool IsDescendStateDefined => this.hasAircraftState(FlightPhaseCode.DescendPhase);
+    public bool IsLandingStateDefined => this.hasAircraftState(FlightPhaseCode.LandingPhase);
+    public bool IsOnBlockStateDefined => this.hasAircraftState(FlightPhaseCode.OnBlockPhase);
 
 
     public List<IEWarning> WarningMessages { get; set; }
@@ -563,12 +565,12 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
     public EOverFlightCostCollection OverflightCosts { get; set; } = null;
 
     public IEAircraftState AircraftRampState { get => m_AircraftRampState;}
-    public EAircraftState AircraftTakeoffState  { get => getAircraftState( FlightPhaseCode.Takeoff); }
-    public EAircraftState AircraftClimbState    { get => getAircraftState( FlightPhaseCode.Climb); }
-    public EAircraftState AircraftCruiseState   { get => getAircraftState( FlightPhaseCode.Cruise); }
-    public EAircraftState AircraftDescendState  { get => getAircraftState( FlightPhaseCode.Descend); }
-    public EAircraftState AircraftLandingState  { get => getAircraftState( FlightPhaseCode.Land); }
-    public EAircraftState AircraftOnBlockState  { get => getAircraftState( FlightPhaseCode.OnBlock); }
+    public EAircraftState AircraftTakeoffState  { get => getAircraftState( FlightPhaseCode.TakeOffPhase); }
+    public EAircraftState AircraftClimbState    { get => getAircraftState( FlightPhaseCode.ClimbPhase); }
+    public EAircraftState AircraftCruiseState   { get => getAircraftState( FlightPhaseCode.CruisePhase); }
+    public EAircraftState AircraftDescendState  { get => getAircraftState( FlightPhaseCode.DescendPhase); }
+    public EAircraftState AircraftLandingState  { get => getAircraftState( FlightPhaseCode.LandingPhase); }
+    public EAircraftState AircraftOnBlockState  { get => getAircraftState( FlightPhaseCode.OnBlockPhase); }
 
     public ASMass AircraftRampMass => m_AircraftRampState.CalculateTotalWeight();
     public ASMass AircraftTakeoffMass => AircraftTakeoffState.CalculateTotalWeight();

@@ -71,7 +71,7 @@ namespace SelnoTix.Domain.ASFlight.FlightPhase
         /// </summary>
         public static bool IsTakeoffPhase(IEFlightPhase phase)
         {
-            return (phase.PhaseCode == FlightPhaseCode.Takeoff
+            return (phase.PhaseCode == FlightPhaseCode.TakeOffPhase
                 || phase.PhaseCode == FlightPhaseCode.Initial_Climb_TO
                 || phase.PhaseCode == FlightPhaseCode.Initial_Climb_TO_Climb2);
         }
@@ -79,8 +79,8 @@ namespace SelnoTix.Domain.ASFlight.FlightPhase
         public static bool IsCruisePhase(IEFlightPhase phase)
         {
             return (phase.PhaseCode == FlightPhaseCode.Climb_TO_Cruise
-                || phase.PhaseCode == FlightPhaseCode.CruiseClimb
-                || phase.PhaseCode == FlightPhaseCode.Level_Cruise);
+                || phase.PhaseCode == FlightPhaseCode.CruiseClimbPhase
+                || phase.PhaseCode == FlightPhaseCode.CruisePhase);
         }
 
         public static bool IsLandingPhase(IEFlightPhase phase)

@@ -352,7 +352,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                         // The ALT1 route starts at the destination airport, so it depends on
                         // DestinationAirport being set first.
                         this.CreateALT1FlightRouteController(this.DestinationAirport, this.ALT1);
-                        this.ALT1Route = this.ALT1FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.ALT1, this));
+                        this.ALT1Route = this.ALT1FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, this));
                         UseInitialFlightlevelAlt1 = true; //When adding new ALT1 airport make sure the intitial flightlevel is used not the current flightlevel
                     }
                     transcontroller.Commit();
@@ -417,7 +417,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                         // The start airport for the ALT2 route comes from
                         // GetAlt2RouteDepartureAirport, not directly from the destination.
                         this.CreateALT2FlightRouteController(this.GetAlt2RouteDepartureAirport(), this.ALT2);
-                        this.ALT2Route = this.ALT2FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.ALT2, this));
+                        this.ALT2Route = this.ALT2FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, this));
                         UseInitialFlightlevelAlt2 = true; //When adding new ALT2 airport make sure the intitial flightlevel is used not the current flightlevel
                     }
                     transcontroller.Commit();
@@ -480,7 +480,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                     {
                         // The DALT route starts at the departure airport, not the destination.
                         this.CreateDALTFlightRouteController(this.DepartureAirport, this.DALT);
-                        this.DALTRoute = this.DALTFlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.DALT, this));
+                        this.DALTRoute = this.DALTFlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.TakeOffAlternate, this));
                         UseInitialFlightlevelDAlt = true; //When adding new DALT airport make sure the intitial flightlevel is used not the current flightlevel
                     }
                     transcontroller.Commit();

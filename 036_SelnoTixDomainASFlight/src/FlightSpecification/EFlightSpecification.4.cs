@@ -718,7 +718,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             {
                 // Under a Manual policy, the policy value is returned. Otherwise the total from
                 // the fuel tanks is used.
-                return m_FuelPolicy?.PolicyType == FuelLoadPolicyType.Manual ?
+                return m_FuelPolicy?.PolicyType == FuelLoadPolicyType.ManuallySpecifiedPolicy ?
                                                  ((EValueFuelPolicy)m_FuelPolicy).Value : ActualFuel;
             }
 
@@ -733,16 +733,16 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                     // Manual one with this value.
                     if (FuelPolicy != null &&
                         FuelPolicy is EValueFuelPolicy &&
-                        FuelPolicy.PolicyType == FuelLoadPolicyType.Manual)
+                        FuelPolicy.PolicyType == FuelLoadPolicyType.ManuallySpecifiedPolicy)
                     {
                         if ((FuelPolicy as EValueFuelPolicy).Value != value)
                         {
-                            m_FuelPolicy = new EValueFuelPolicy(FuelLoadPolicyType.Manual, value);
+                            m_FuelPolicy = new EValueFuelPolicy(FuelLoadPolicyType.ManuallySpecifiedPolicy, value);
                         }
                     }
                     else
                     {
-                        m_FuelPolicy = new EValueFuelPolicy(FuelLoadPolicyType.Manual, value);
+                        m_FuelPolicy = new EValueFuelPolicy(FuelLoadPolicyType.ManuallySpecifiedPolicy, value);
                     }
                 }
             }

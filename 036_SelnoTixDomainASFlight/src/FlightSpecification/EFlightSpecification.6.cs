@@ -62,7 +62,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                 // falls to the default branch, which derives the load from the aircraft structure.
                 switch ((ELoadTypes)SelectedLoadType.TypeId)
                 {
-                    case ELoadTypes.GivenPayLoad:
+                    case ELoadTypes.Payload:
 
                         ASMass payload = this.PayLoad;
 
@@ -70,7 +70,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
 
                         break;
 
-                    case ELoadTypes.GivenZFM:
+                    case ELoadTypes.ZeroFuelMass:
 
                         // In GivenZFM mode the value entered by the user is returned as it stands,
                         // so neither dry operating mass nor ballast is added.
@@ -137,8 +137,8 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             int total = 0;
             switch ((ELoadTypes)this.SelectedLoadType.TypeId)
             {
-                case ELoadTypes.GivenPayLoad:
-                case ELoadTypes.GivenZFM:
+                case ELoadTypes.Payload:
+                case ELoadTypes.ZeroFuelMass:
 
                     total = this.TotalPax;
                     break;
@@ -413,7 +413,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             {
                 // The flight counts as valid only if every entry in ValidatedProperties yields no
                 // error. The local-flight route check is not part of this.
-                foreach (string propertyName in this.ValidatedProperties)
+                foreach (string propertyName in ValidatedProperties)
                 {
                     if (GetValidationError(propertyName) != null)
                         return false;
@@ -469,7 +469,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
         public string GetValidationError()
         {
             string error = string.Empty;
-            foreach (string propertyName in this.ValidatedProperties)
+            foreach (string propertyName in ValidatedProperties)
             {
                 error = this.GetValidationError(propertyName);
                 if (error != null)
@@ -486,7 +486,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
         {
             // Names not listed in ValidatedProperties always return null, even when the switch
             // below has a case for them.
-            if (Array.IndexOf(this.ValidatedProperties, propertyName) < 0)
+            if (Array.IndexOf(ValidatedProperties, propertyName) < 0)
                 return null;
 
             string error = null;

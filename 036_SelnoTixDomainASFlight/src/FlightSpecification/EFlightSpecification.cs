@@ -517,7 +517,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             m_State = new EFlightSpecificationState();
             m_AircraftState = null;
             ShouldInitializeFlightlevel = true;
-            FilingFlightLevelUnit = FilingFlightLevelUnit.FL;
+            FilingFlightLevelUnit = FilingFlightLevelUnit.FlightLevel;
             // The default departure is two hours ahead with minutes and seconds truncated, all in
             // UTC. At 13:47 UTC that gives 15:00 UTC the same day, and 23:10 UTC rolls over to
             // 01:00 the next day.

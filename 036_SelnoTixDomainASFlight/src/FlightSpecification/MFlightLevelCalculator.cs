@@ -691,8 +691,8 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification {
                 var result = new FlightLevelHigherThanMaxValidationResult();
                 try
                 {
-                    IAirport departureAirport = flightSpec.DepartureAirport(specificRouteType);
-                    IAirport destinationAirport = flightSpec.DestinationAirport(specificRouteType);
+                    IAirport departureAirport = FlightRouteExtensionMethods.DepartureAirport(flightSpec, specificRouteType);
+                    IAirport destinationAirport = FlightRouteExtensionMethods.DestinationAirport(flightSpec, specificRouteType);
                     IEAircraft aircraft = flightSpec.Aircraft;
                     int flightLevel = flightRoute.FlightLevel;
 

@@ -260,7 +260,7 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             var terminalResult = terminalTextInfo + " " + Math.Round(terminalCharges.BaseValue, 1).ToString("0.0", System.Globalization.CultureInfo.InvariantCulture).PadLeft(61 - terminalTextInfo.Length);
             sb.Append(StrToRouteAnalysisLine(string.Empty, terminalResult, string.Empty));
 
-            var costTextInfo = "Total in " + totalCost.CurrencyTextAbbreviation();
+            var costTextInfo = "Total in " + totalCost.Unit.Abrevation;
             var costResult = costTextInfo + " " + Math.Round(totalCost.BaseValue, 1).ToString("0.0", System.Globalization.CultureInfo.InvariantCulture).PadLeft(61 - costTextInfo.Length);
             sb.Append(StrToRouteAnalysisLine(string.Empty, costResult, string.Empty));
         }
@@ -498,7 +498,7 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
 
             // Outside the "None" policy, and whenever flightSpec is null, the nested checks decide
             // the result. Any missing part leaves the placeholder "----".
-            if (flightSpec == null || flightSpec.FuelPolicy?.NextLegFuelPolicy != SelnoTix.Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.None)
+            if (flightSpec == null || flightSpec.FuelPolicy?.NextLegFuelPolicy != SelnoTix.Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.NotDefined)
             { 
             
                 if (flightSpec?.NextLegSpecification != null)

@@ -188,9 +188,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         {
             if (typeOfFlight == EDTOATCFlightType.CALL) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.CALL);
             if (typeOfFlight == EDTOATCFlightType.FERRY) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.FERRY);
-            if (typeOfFlight == EDTOATCFlightType.MILITARY) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.MILITARY);
-            if (typeOfFlight == EDTOATCFlightType.OTHER) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.OTHER);
-            if (typeOfFlight == EDTOATCFlightType.SCHEDULED) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.SCH);
+            if (typeOfFlight == EDTOATCFlightType.Military) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.Military);
+            if (typeOfFlight == EDTOATCFlightType.Other) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.Other);
+            if (typeOfFlight == EDTOATCFlightType.Scheduled) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.ScheduledTransport);
             return null;
         }
 
@@ -202,8 +202,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         {
             if (fr == EDTOATCFlightRules.IFR) return "I";
             if (fr == EDTOATCFlightRules.VFR) return "V";
-            if (fr == EDTOATCFlightRules.IFRVVFR) return "Y";
-            if (fr == EDTOATCFlightRules.VFRIIFR) return "Z";
+            if (fr == EDTOATCFlightRules.IFR_THEN_VFR) return "Y";
+            if (fr == EDTOATCFlightRules.VFR_THEN_IFR) return "Z";
             return string.Empty;
         }
 
@@ -450,14 +450,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 // Any flight rule that starts under VFR files its level in meters; all other rules
                 // file a flight level.
-                if (result.ATCData.FlightRules == EDTOATCFlightRules.VFR || result.ATCData.FlightRules == EDTOATCFlightRules.VFRIIFR)
+                if (result.ATCData.FlightRules == EDTOATCFlightRules.VFR || result.ATCData.FlightRules == EDTOATCFlightRules.VFR_THEN_IFR)
                 {
-                    result.FilingFlightLevelUnit = EDTOFlightLevelUnit.Meters;
+                    result.FilingFlightLevelUnit = EDTOFlightLevelUnit.PlaintAltitude_M;
                     result.IsVFRFlight = true;
                 }
                 else
                 {
-                    result.FilingFlightLevelUnit = EDTOFlightLevelUnit.Flightlevel;
+                    result.FilingFlightLevelUnit = EDTOFlightLevelUnit.FlightLevel;
                 }
             }
             return result;
@@ -503,11 +503,11 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             else if (flightRules is IFRThenVFRFlightRule)
             {
-                return EDTOATCFlightRules.IFRVVFR;
+                return EDTOATCFlightRules.IFR_THEN_VFR;
             }
             else if (flightRules is VFRThenIFRFlightRule)
             {
-                return EDTOATCFlightRules.VFRIIFR;
+                return EDTOATCFlightRules.VFR_THEN_IFR;
             }
             return EDTOATCFlightRules.IFR;
         }
@@ -519,9 +519,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         {
             if (typeOfFlight.Type == IEATCTypeOfFlightEnum.CALL) return EDTOATCFlightType.CALL;
             if (typeOfFlight.Type == IEATCTypeOfFlightEnum.FERRY) return EDTOATCFlightType.FERRY;
-            if (typeOfFlight.Type == IEATCTypeOfFlightEnum.MILITARY) return EDTOATCFlightType.MILITARY;
-            if (typeOfFlight.Type == IEATCTypeOfFlightEnum.SCH) return EDTOATCFlightType.SCHEDULED;
-            return EDTOATCFlightType.OTHER;
+            if (typeOfFlight.Type == IEATCTypeOfFlightEnum.Military) return EDTOATCFlightType.Military;
+            if (typeOfFlight.Type == IEATCTypeOfFlightEnum.ScheduledTransport) return EDTOATCFlightType.Scheduled;
+            return EDTOATCFlightType.Other;
         }
 
         /// <summary>
@@ -537,7 +537,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 EDTOSpeed result = new EDTOSpeed();
                 if (atcSpeed.StartsWith("K"))
                 {
-                    result.Unit = SpeedUnit.Kmh;
+                    result.Unit = SpeedUnit.KilometersHour;
                 }
                 else if (atcSpeed.StartsWith("M"))
                 {
@@ -978,15 +978,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         cruiseProfile.Id = aircraftState.CurrentCruiseProfile.Id;
                         if (aircraftState.CurrentCruiseProfile is Aircraft.EAircraftMachIndexedCruiseProfile)
                         {
-                            cruiseProfile.ProfileType = CruiseProfileType.Mach;
+                            cruiseProfile.ProfileType = CruiseProfileType.MachIndexedProfile;
                         }
                         else if (aircraftState.CurrentCruiseProfile is Aircraft.EAircraftCostIndexedCruiseProfile)
                         {
-                            cruiseProfile.ProfileType = CruiseProfileType.CostIndex;
+                            cruiseProfile.ProfileType = CruiseProfileType.CostIndexedProfile;
                         }
                         else if (aircraftState.CurrentCruiseProfile is Aircraft.EAircraftNonIndexedCruiseProfile)
                         {
-                            cruiseProfile.ProfileType = CruiseProfileType.Fixed;
+                            cruiseProfile.ProfileType = CruiseProfileType.NonIndexedProfile;
                         }
                     }
                     else
@@ -996,11 +996,11 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         cruiseProfile.HigherProfileId = (aircraftState.CurrentCruiseProfile as Aircraft.Entity.Profiles.EInterpolatedCruiseProfile).HigherProfile.Id;
                         if  (aircraftState.CurrentCruiseProfile is Aircraft.Entity.Profiles.EInterpolatedMachProfile)
                         {
-                            cruiseProfile.ProfileType = CruiseProfileType.InterpolatedMach;
+                            cruiseProfile.ProfileType = CruiseProfileType.InterpolatedMachProfile;
                         }
                         else
                         {
-                            cruiseProfile.ProfileType = CruiseProfileType.InterpolatedCostIndex;
+                            cruiseProfile.ProfileType = CruiseProfileType.InterpolatedIndexProfile;
                         }
                     }
                     cruiseProfile.Name = aircraftState.CurrentCruiseProfile.Name;
@@ -1095,10 +1095,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     EDTOPaxLoad load = new EDTOPaxLoad();
                     if (eSectionLoad.PaxLoad is Aircraft.EStandardPaxLoad)
                     {
-                        load.NumberOfChildren = eSectionLoad.PaxLoad.NumberOf(PaxTypes.CHILD);
-                        load.NumberOfFemales = eSectionLoad.PaxLoad.NumberOf(PaxTypes.FEMALE);
-                        load.NumberOfInfants = eSectionLoad.PaxLoad.NumberOf(PaxTypes.INFANT);
-                        load.NumberOfMales = eSectionLoad.PaxLoad.NumberOf(PaxTypes.MALE);
+                        load.NumberOfChildren = eSectionLoad.PaxLoad.NumberOf(PaxTypes.Child);
+                        load.NumberOfFemales = eSectionLoad.PaxLoad.NumberOf(PaxTypes.Female);
+                        load.NumberOfInfants = eSectionLoad.PaxLoad.NumberOf(PaxTypes.Infant);
+                        load.NumberOfMales = eSectionLoad.PaxLoad.NumberOf(PaxTypes.Male);
                         load.IsStandardPaxLoad = true;
                     }
                     else

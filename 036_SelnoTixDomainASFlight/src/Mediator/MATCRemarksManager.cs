@@ -129,7 +129,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             combinedATCRemarks = flightSpecification.ATCOtherInfoItem18;
             // Old remark data is cleared before rebuilding so repeated calls do not stack
             // duplicate entries.
-            combinedATCRemarks.RemoveField(Item18Fields.RMK_Data);
+            combinedATCRemarks.RemoveField(Item18Fields.RMK);
             if (flightSpecification.AircraftState != null &&
                 flightSpecification.AircraftState.Aircraft != null &&
                 (flightSpecification.AircraftState.Aircraft as EAircraft).ATCInfo != null &&
@@ -191,7 +191,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 // Without a takeoff alternate, any TALT entry from a previous build is removed
                 // from both the remark data and its field.
                 combinedATCRemarks.RemoveRMKData("TALT");
-                combinedATCRemarks.RemoveField(Item18Fields.RMK_Taltkuretting);
+                combinedATCRemarks.RemoveField(Item18Fields.TALT);
             }
 
             // Alternate aerodromes
@@ -257,14 +257,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             {
                 // Remove all current STAY entries
                 flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_Staying, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY1, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY2, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY3, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY4, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY5, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY6, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY7, false);
-                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_STAY8, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO1, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO2, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO3, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO4, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO5, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO6, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO7, false);
+                flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.STAYINFO8, false);
 
                 if (flightSpec.FlightRoute.ATCStayItems != null)
                 {
@@ -293,7 +293,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     if (string.IsNullOrEmpty(flightLog.EETFIR))
                     {
-                        flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_EETFIR);
+                        flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.EET);
                     }
                     else
                     {
@@ -302,7 +302,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 }
                 else
                 {
-                    flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_EETFIR);
+                    flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.EET);
                 }
             }
             else
@@ -322,7 +322,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             // Any earlier RIF entry is always removed first, so the entry reflects only the
             // current reclearance or reduced contingency fuel state.
-            flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RMK_Rif);
+            flightSpec.ATCOtherInfoItem18.RemoveField(Item18Fields.RIF);
 
             // Reclearance takes precedence; the reduced contingency fuel route is used only when
             // there is no reclearance and the feature is enabled.

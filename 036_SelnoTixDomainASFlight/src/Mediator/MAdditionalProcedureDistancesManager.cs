@@ -133,7 +133,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             // Unset procedures and missed approaches never get an additional distance, and the
             // value they already hold is left as it is.
-            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.None || airportProcedure is IMissedApproachWrapper || airportProcedure.Type == ESIDSTAR.SIDSTARType.MISAP)
+            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.Undefined || airportProcedure is IMissedApproachWrapper || airportProcedure.Type == ESIDSTAR.SIDSTARType.MISAP)
             {
                 return;
             }

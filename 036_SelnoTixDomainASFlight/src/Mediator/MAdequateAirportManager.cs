@@ -82,7 +82,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             flightSpec.IsAvailableAdequateAirportListUserDefined = userdefinedAdequateAirports;
 
             var adequateAirports =
-                ApplyInsideFlightPathRule(ApplyRunWayRule(filteredAdequateAirports, flightSpec), route,
+                filteredAdequateAirports.ApplyRunWayRule(flightSpec).ApplyInsideFlightPathRule(route,
                     GetBufferDistanceInMeters());
 
             // Driftdown airports come only from user-defined data; without it this list is empty.
@@ -91,7 +91,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     userDefinedAdequateAirportsList)
                 : new List<IAirport>();
             var driftdownAirports =
-                ApplyInsideFlightPathRule(ApplyRunWayRule(filteredDriftdownAirports, flightSpec), route,
+                filteredDriftdownAirports.ApplyRunWayRule(flightSpec).ApplyInsideFlightPathRule(route,
                     GetBufferDistanceInMeters());
 
             // Only fills an empty driftdown list, so a list set earlier is kept, and an empty
@@ -118,13 +118,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
         private static IMAvailableAdequateAirportTextFileAdapter GetAvailableAdequateAirportsAdapter(IUser user)
         {
-            var userPath = ApplicationSettings.WXDataPath.Path;
+            var userPath = EApplication.GenericInstance.ApplicationSettings.WXDataPath.Path;
             return new MAvailableAdequateAirportTextFileAdapter(user, userPath);
         }
 
         private static IMAdequateAirportAdapter GetUserDefinedAdequateAirportsAdapter(IUser user)
         {
-            return new MAdequateAirportCSVFileAdapter(ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user, false);
+            return new MAdequateAirportCSVFileAdapter(EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user, false);
         }
 
         private static Double AircraftAdequateRangeInNM { get; set; }

@@ -273,7 +273,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     spec.PolicyType = FuelLoadPolicyType.PerHourPlusMin;
                 }
 
-                nextLegFuelpolicy = NextLegFuelPolicySettings.None;
+                nextLegFuelpolicy = NextLegFuelPolicySettings.NotDefined;
                 if (!string.IsNullOrWhiteSpace(CompanyFuelField))
                 {
                     // The next-leg policy is set to None here only when company fuel is present;
@@ -519,7 +519,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         /// </summary>
         public static void IntegrityCheck(string templateDir, string configurationDir, IAccount account)
         {
-            ASFileName m_templateFilename = new ASFileName(Path.Combine(new MFuelPolicySpecificationLocator().ResolveLocation(SelnoTix.Domain.ASLocation.Location.Derived_Location_types.MFuelPolicySpecificationDefaultLocation.Create(account)).Path, StdfuelCsvFilename));
+            ASFileName m_templateFilename = new ASFileName(Path.Combine((new MFuelPolicySpecificationLocator().ResolveLocation(SelnoTix.Domain.ASLocation.Location.Derived_Location_types.MFuelPolicySpecificationDefaultLocation.Create(account)) as MDirectoryAddress).Path, StdfuelCsvFilename));
             var templateFilename = Path.Combine(templateDir, m_templateFilename.FileName);
             var configurationFilename = Path.Combine(configurationDir, Path.ChangeExtension(m_templateFilename.FileName, "csc"));
 

@@ -33,7 +33,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
         private IMFlightAutoUploadAdapter getAdapter(IUser user)
         {
-            return new MFlightAutoUploadCSVAdapter(ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user);
+            return new MFlightAutoUploadCSVAdapter(EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user);
         }
         public IEnumerable<IEFlightAutoUpload> GetFlightAutoUploads(IEFlightSpecification flightSpec)
         {

@@ -317,7 +317,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         int standardPax = GetStandardPax(standardAcConfig);
                         if (standardPax > 0)
                         {
-                            flightSpecification.AircraftState.Structure.PaxCompartmentList.SetPax(standardPax, ASInterfaces.EntityInterfaces.PaxTypes.Adults, true);
+                            flightSpecification.AircraftState.Structure.PaxCompartmentList.SetPax(standardPax, ASInterfaces.EntityInterfaces.PaxTypes.Adult, true);
                         }
                     }
                 }

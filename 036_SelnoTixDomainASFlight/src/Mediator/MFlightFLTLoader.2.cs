@@ -16,9 +16,9 @@ using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
+using SelnoTix.Domain.Flight;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Entity;
-using SelnoTix.Domain.Flight;
 using SelnoTix.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -100,10 +100,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 ELoadTypes loadType = (ELoadTypes)Enum.Parse(typeof(ELoadTypes), FLT.LoadType);
                 switch (loadType)
                 {
-                    case ELoadTypes.PayloadType:
+                    case ELoadTypes.Payload:
                         selectedLoadType = new EPayloadType();
                         break;
-                    case ELoadTypes.ZeroFuelMassType:
+                    case ELoadTypes.ZeroFuelMass:
                         selectedLoadType = new EZeroFuelMassType();
                         break;
                 }
@@ -251,7 +251,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 flightSpecification.ATCOtherInfoItem18.RemoveRMKData("TOW");
 
                 //after append, verify field
-                foreach (var add in flightSpecification.ATCOtherInfoItem18.GetFieldListCopy().Where(a => !a.IsValid))
+                foreach (var add in flightSpecification.ATCOtherInfoItem18.GetFieldListCopy().Where(a => a.ValidationResult == EATCItem18EntryValidationResult.Invalid))
                 {
                     // The first invalid item 18 field ends the load. Its validation message
                     // replaces the generic error text, so the caller sees which field failed.
@@ -322,10 +322,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var countryDisplayItems = CountryListHelper.GetCountryDisplayItems();
                 foreach (var avoidedCountry in avoidCountryList)
                 {
-                    // Country codes are compared to CountryIso2 case-sensitively and must match
+                    // Country codes are compared to the ISO3ICAO code case-sensitively and must match
                     // exactly. Unknown codes are dropped without an error.
                     var firstMatchingCountryIso2 = countryDisplayItems
-                        .FirstOrDefault(c => c.CountryIso2 == avoidedCountry);
+                        .FirstOrDefault(c => c.ISO3ICAO == avoidedCountry);
 
                     if (firstMatchingCountryIso2 != null)
                     {
@@ -362,12 +362,12 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             if (!string.IsNullOrEmpty(FLT.FL) && int.TryParse(FLT.FL, out flValue))
             {
                 ASLogManager.Instance.GetLogger(GetType()).Debug("Setting FL of flight to flightlevel specified in the FLT file");
-                flightSpecification.SetFlightLevel(flValue, EFlightLevelSource.FromFltFile);
+                flightSpecification.SetFlightLevel(flValue, EFlightLevelSource.ByExternalData);
             }
 
             if (recalcFlight != null && recalcFlight.FlightLevel > 0)
             {
-                flightSpecification.SetFlightLevel(recalcFlight.FlightLevel, EFlightLevelSource.Recalc);
+                flightSpecification.SetFlightLevel(recalcFlight.FlightLevel, EFlightLevelSource.ByRecalcSelection);
             }
 
             ASLogManager.Instance.GetLogger(GetType()).DebugFormat("FL of flight is: {0}",
@@ -396,7 +396,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 // positions. Recalc values are not applied to the alternates.
                 if (int.TryParse(FLT.FLA1, out flAlt1))
                 {
-                    flightSpecification.SetFlightLevelAlt1(flAlt1, EFlightLevelSource.FromFltFile);
+                    flightSpecification.SetFlightLevelAlt1(flAlt1, EFlightLevelSource.ByExternalData);
                 }
 
                 if (flightSpecification.FlightlevelAlt1 == 0 && flightSpecification.DestinationAirport.Position != null &&
@@ -419,7 +419,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 int flAlt2;
                 if (int.TryParse(FLT.FLA2, out flAlt2))
                 {
-                    flightSpecification.SetFlightLevelAlt2(flAlt2, EFlightLevelSource.FromFltFile);
+                    flightSpecification.SetFlightLevelAlt2(flAlt2, EFlightLevelSource.ByExternalData);
                 }
 
                 if (flightSpecification.FlightlevelAlt2 == 0)
@@ -453,7 +453,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 int flDalt;
                 if (int.TryParse(FLT.FLDALT, out flDalt))
                 {
-                    flightSpecification.SetFlightLevelDAlt(flDalt, EFlightLevelSource.FromFltFile);
+                    flightSpecification.SetFlightLevelDAlt(flDalt, EFlightLevelSource.ByExternalData);
                 }
 
                 // The departure alternate's level is calculated from the departure airport to
@@ -557,7 +557,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     // profile ID only produces a debug log entry.
                     var aircraftType = flightSpecification.Aircraft.Type as EAircraftType;
                     var alternateCruiseProfile = aircraftType.CruiseProfileList
-                        .Where(cruiseProfileOption => cruiseProfileOption.CruiseProfileType.Identifier == cruiseProfileId)
+                        .Where(cruiseProfileOption => cruiseProfileOption.Id == cruiseProfileId)
                         .FirstOrDefault();
 
                     if (alternateCruiseProfile != null)
@@ -781,13 +781,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 var atc1FlightRoute =
                     flightSpecification.ALT1FlightRouteController.CreateFlightRoute(
-                        EFlightRule.GetFlightRules(SpecificRouteType.Alt1, flightSpecification), FLT.ATCA1);
+                        EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, flightSpecification), FLT.ATCA1);
                 atc1FlightRoute.RouteSource = ERouteSource.CustomRouteSource;
 
                 // A departure of type MAPT from the destination is a missed approach and is set
                 // with SetSID. Any other departure type is looked up as a SID from the destination
                 // runway.
-                if (!String.IsNullOrEmpty(FLT.DEPALT1Id) && FLT.DEPTYPEALT1 == FLTFile.DepType.MAPT)
+                if (!String.IsNullOrEmpty(FLT.DEPALT1Id) && FLT.DEPTYPEALT1 == FLTFile.DepType.MAP)
                 {
                     var missedApproachWrapper =
                         GetMissedApproach(flightSpecification.DestinationAirport, arrivalTime, FLT.DEPALT1Id,
@@ -874,10 +874,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 var atc2FlightRoute =
                     flightSpecification.ALT2FlightRouteController.CreateFlightRoute(
-                        EFlightRule.GetFlightRules(SpecificRouteType.Alt2, flightSpecification), FLT.ATCA2);
+                        EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, flightSpecification), FLT.ATCA2);
                 atc2FlightRoute.RouteSource = ERouteSource.CustomRouteSource;
 
-                if (!String.IsNullOrEmpty(FLT.DEPALT2Id) && FLT.DEPTYPEALT2 == FLTFile.DepType.MAPT)
+                if (!String.IsNullOrEmpty(FLT.DEPALT2Id) && FLT.DEPTYPEALT2 == FLTFile.DepType.MAP)
                 {
                     var missedApproachWrapper =
                         GetMissedApproach(routeToAlt2StartPoint, alt2ArrivalTime, FLT.DEPALT2Id,
@@ -944,7 +944,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     var dAltFlightRoute =
                         flightSpecification.DALTFlightRouteController.CreateFlightRoute(
-                            EFlightRule.GetFlightRules(SpecificRouteType.DAlt, flightSpecification), FLT.ATCDALT);
+                            EFlightRule.GetFlightRules(SpecificRouteType.TakeOffAlternate, flightSpecification), FLT.ATCDALT);
                     dAltFlightRoute.RouteSource = ERouteSource.CustomRouteSource;
                     flightSpecification.DALTRoute = dAltFlightRoute;
                 }
@@ -977,7 +977,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     int flDAlt = 0;
                     if (int.TryParse(FLT.FLDALT, out flDAlt))
                     {
-                        flightSpecification.SetFlightLevelDAlt(flDAlt, EFlightLevelSource.FromFltFile);
+                        flightSpecification.SetFlightLevelDAlt(flDAlt, EFlightLevelSource.ByExternalData);
                     }
                 }
 
@@ -1021,7 +1021,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     var destination = GetAirportManagerInstance(flightSpecification.DepartureTime)
                         .GetAirportByICAO(altAirport.ICAOCode);
                     var newflightRoute =
-                        FlightRouteController.FlightRouteControllerFactoryLocator.ControllerFactory
+                        ASRoute.FlightRouteController.FlightRouteControllerFactoryLocator.ControllerFactory
                             .CreateFlightRouteController(flightSpecification.User, flightSpecification.DepartureTime,
                                 flightSpecification.DestinationAirport, destination)
                             .CreateCustomFlightRoute(flightRule, altAirport.ATCRoute, false);
@@ -1082,7 +1082,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             // inclusion flags stored in the file. Every other case derives the flags from user
             // settings and the specification.
             if (flightListSourceEnum == FlightListSource.CrewBriefing &&
-                GetCalculationMode(FLT) != CalculationMode.CalculateFlightLevel)
+                GetCalculationMode(FLT) != PPSCalculationMode.AutoUpload)
             {
                 flightSpecification.IncludeSIDSTARInATCRoute = FLT.IncludeSIDSTARInATCRoute;
                 flightSpecification.IncludeSIDInATCRoute = FLT.IncludeSIDInATCRoute;

@@ -128,7 +128,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 flightSpec.RcfSettings.IsERAAirportRequired = flt.IsRCFERAAirportRequired;
             } else
             {
-                flightSpec.RcfSettings.IsERAAirportRequired = flightSpec.User.GetConfiguration().Features.IsRCFERAAirportRequiredBool;
+                flightSpec.RcfSettings.IsERAAirportRequired = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.IsRCFERAAirportRequiredBool;
             }
 
             flightSpec.RcfSettings.IsRCFERAFlight = flt.IsRCFERAFlight;
@@ -201,7 +201,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             else
             {
-                flightSpec.ContingencyFuelSettings.IsERAAirportRequired = flightSpec.User.GetConfiguration().Features.IsERAAirportRequiredBool;
+                flightSpec.ContingencyFuelSettings.IsERAAirportRequired = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.IsERAAirportRequiredBool;
             }
             flightSpec.ContingencyFuelSettings.HaveSettingsBeenInitialized = true;
         }
@@ -244,7 +244,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 return;
             }
             
-            var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.RestrictSidsAndStars, StarStrategy = SidStarStrategyType.RestrictSidsAndStars };
+            var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
             var atcRouteResolverManager = new ATCRouteResolverManager(navLookup);
 
             string atcRoute = string.Empty;;
@@ -270,7 +270,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         private bool SetLocalTimeForAirports(EFlightSpecification flightSpec)
         {
             bool allAirportsHaveResolvedSunTimes = false;
-            if (flightSpec.User.GetConfiguration().Features.LocalTimeOnBool)
+            if (ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.LocalTimeOnBool)
             {
                 if (!flightSpec.DepartureLocalTime.Succes || !flightSpec.DestintationLocalTime.Succes || (flightSpec.ALT1 != null && !flightSpec.ALT1LocalTime.Succes) || (flightSpec.ALT2 != null && !flightSpec.ALT2LocalTime.Succes))
                 {

@@ -331,7 +331,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         // down reads it, so this clearing must stay before that check.
                         FLT.ATCA1 = "";
                         FLT.FLA1 = "";
-                        flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotUsed);
+                        flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotSet);
                         flightSpec.ALT1Route = null;
                     }
                 }
@@ -339,7 +339,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     FLT.ATCA1 = "";
                     FLT.FLA1 = "";
-                    flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotUsed);
+                    flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotSet);
                     flightSpec.ALT1Route = null;
                 }
                 ALT1Identifier = recalcFlight.Alt1;
@@ -408,7 +408,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         {
                             FLT.ATCA2 = "";
                             FLT.FLA2 = "";
-                            flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotUsed);
+                            flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotSet);
                             flightSpec.ALT2Route = null;
                         }
                     }
@@ -416,7 +416,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     {
                         FLT.ATCA2 = "";
                         FLT.FLA2 = "";
-                        flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotUsed);
+                        flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotSet);
                         flightSpec.ALT2Route = null;
                     }
                     ALT2Identifier = recalcFlight.Alt2;

@@ -342,13 +342,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     // A custom-distance circle is only set when FlightDistance parses as a whole
                     // number of nautical miles; an unparsable value is skipped without an error.
                     // With several custom entries the last parsable one wins.
-                    if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.CustomDistance.ToString()))
+                    if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.Custom.ToString()))
                     {
                         int flightDistanceInt = 0;
                         if (int.TryParse(circle.FlightDistance, out flightDistanceInt))
                         {
                             var flightDitstance = ASLength.Create<NauticalMile>(flightDistanceInt);
-                            flightSpec.ETOPSCircleCustom = new EETOPSCircle() { TypeOfCircle = TypeOfETOPSCircle.CustomDistance, FlightDistance = flightDitstance, ShowOnCB = true, ShowOnMap = true };
+                            flightSpec.ETOPSCircleCustom = new EETOPSCircle() { TypeOfCircle = TypeOfETOPSCircle.Custom, FlightDistance = flightDitstance, ShowOnCB = true, ShowOnMap = true };
                         }
                     }
                     if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.CriticalEngineOut.ToString()))

@@ -285,13 +285,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     switch (policyType)
                     {
                         case 0:
-                            policy = FuelLoadPolicyType.Minimum;
+                            policy = FuelLoadPolicyType.MinimumRequiredPolicy;
                             break;
                         case 1:
                             policy = FuelLoadPolicyType.Block;
                             break;
                         case 2:
-                            policy = FuelLoadPolicyType.Manual;
+                            policy = FuelLoadPolicyType.ManuallySpecifiedPolicy;
                             break;
                         case 3:
                             policy = FuelLoadPolicyType.ERA;
@@ -303,14 +303,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                             policy = FuelLoadPolicyType.MinCost;
                             break;
                         case 6:
-                            policy = FuelLoadPolicyType.Manual;
+                            policy = FuelLoadPolicyType.ManuallySpecifiedPolicy;
                             break;
                         case 7:
-                            policy = FuelLoadPolicyType.Maximum;
+                            policy = FuelLoadPolicyType.MaximumCapacityPolicy;
                             break;
 
                         default:
-                            policy = FuelLoadPolicyType.Minimum;
+                            policy = FuelLoadPolicyType.MinimumRequiredPolicy;
                             break;
                     }
 
@@ -357,7 +357,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             else if (FuelHandlingCost != ASMass.Create())
             {
-                flightSpec.FuelPolicy = EFuelPolicyFactory.CreateFuelPolicy(FuelLoadPolicyType.Minimum, ASMass.Create(), FuelHandlingCost, NextLegFuelPolicySettings.AllLoaded, null, 0, "", null);
+                flightSpec.FuelPolicy = EFuelPolicyFactory.CreateFuelPolicy(FuelLoadPolicyType.MinimumRequiredPolicy, ASMass.Create(), FuelHandlingCost, NextLegFuelPolicySettings.AllLoaded, null, 0, "", null);
             }
 
         }

@@ -104,16 +104,16 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             if (flightSpec == null) return;
 
             ASMoney defaultFuelPrice = ASConfiguration.EApplication.UserInstance(flightSpec.User).UserSettings.JetFuelPrice;
-            double fuelDensity = ApplicationSettings.JetFuelDensityLbsPerUsGallon;
+            double fuelDensity = EApplication.GenericInstance.ApplicationSettings.JetFuelDensityLbsPerUsGallon;
 
             if (flightSpec.AircraftType != null)
             {
                 // Avgas aircraft use the Avgas price and density; all others, and a missing
                 // aircraft type, use jet fuel.
-                if (flightSpec.AircraftType.FuelType.Equals(SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft.AircraftFuelType.Avgas))
+                if (flightSpec.AircraftType.FuelType.Equals(SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft.AircraftFuelType.AvgGas))
                 {
                     defaultFuelPrice = ASConfiguration.EApplication.UserInstance(flightSpec.User).UserSettings.AvGasPrice;
-                    fuelDensity = ApplicationSettings.AvGasDensityLbsPerUsGallon;
+                    fuelDensity = EApplication.GenericInstance.ApplicationSettings.AvGasDensityLbsPerUsGallon;
                 }
 
             }
@@ -121,8 +121,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             // derived from it.
             flightSpec.FuelCostPerLiter = defaultFuelPrice;
             // Price per gallon divided by pounds per gallon gives price per pound.
-            flightSpec.FuelCostPerLbs = defaultFuelPrice * ApplicationSettings.GallonLiterFactor / fuelDensity;
-            flightSpec.FuelCostPerGallon = defaultFuelPrice * ApplicationSettings.GallonLiterFactor;
+            flightSpec.FuelCostPerLbs = defaultFuelPrice * EApplication.GenericInstance.ApplicationSettings.GallonLiterFactor / fuelDensity;
+            flightSpec.FuelCostPerGallon = defaultFuelPrice * EApplication.GenericInstance.ApplicationSettings.GallonLiterFactor;
         }
     }
 }

@@ -143,7 +143,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var alt1RunwaySelection = selections.FirstOrDefault(r => r != null 
                                                                      && r.Airport != null
                                                                      && r.Airport.Identifier == alt1AirportIcaoCode 
-                                                                     && r.RunwaySelectionType == RunwaySelectionTypes.Alt1);
+                                                                     && r.RunwaySelectionType == RunwaySelectionTypes.Alternate1);
                 var alt1HasPrevSelectedRunway = flightSpec.ALT1Runway != null;
                 if (overWritePrevSelectedRunways || !alt1HasPrevSelectedRunway)
                 {
@@ -162,7 +162,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var alt2RunwaySelection = selections.FirstOrDefault(r => r != null 
                                                                  && r.Airport != null
                                                                  && r.Airport.Identifier == alt2AirportIcaoCode 
-                                                                 && r.RunwaySelectionType == RunwaySelectionTypes.Alt2);
+                                                                 && r.RunwaySelectionType == RunwaySelectionTypes.Alternate2);
                 var alt2HasPrevSelectedRunway = flightSpec.ALT2Runway != null;
                 if (overWritePrevSelectedRunways || !alt2HasPrevSelectedRunway)
                 {
@@ -181,7 +181,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var daltRunwaySelection = selections.FirstOrDefault(r => r != null 
                                                    && r.Airport != null
                                                     && r.Airport.Identifier == daltAirportIcaoCode 
-                                                    && r.RunwaySelectionType == RunwaySelectionTypes.DepartureAlternate);
+                                                    && r.RunwaySelectionType == RunwaySelectionTypes.TakeOffAlternate);
                 var daltHasPrevSelectedRunway = flightSpec.DALTRunway != null;
                 if (overWritePrevSelectedRunways || !daltHasPrevSelectedRunway)
                 {
@@ -250,7 +250,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var alt1Runways = runways.FirstOrDefault(r => r != null
                                                                    && r.Airport != null
                                                                    && r.Airport.Identifier == alt1AirportIcaoCode
-                                                                   && r.RunwayCollectionType == RunwayCollectionTypes.Alt1);
+                                                                   && r.RunwayCollectionType == RunwayCollectionTypes.Alternate1);
 
                 if (alt1Runways !=  null && alt1Runways.NoUseStars != null)
                 {
@@ -264,7 +264,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var alt2Runways = runways.FirstOrDefault(r => r != null
                                                               && r.Airport != null
                                                               && r.Airport.Identifier == alt2AirportIcaoCode
-                                                              && r.RunwayCollectionType == RunwayCollectionTypes.Alt2);
+                                                              && r.RunwayCollectionType == RunwayCollectionTypes.Alternate2);
 
                 if (alt2Runways !=  null && alt2Runways.NoUseStars != null)
                 {
@@ -278,7 +278,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 var daltRunways = runways.FirstOrDefault(r => r != null
                                                                && r.Airport != null
                                                                && r.Airport.Identifier == daltAirportIcaoCode
-                                                               && r.RunwayCollectionType == RunwayCollectionTypes.DepartureAlternate);
+                                                               && r.RunwayCollectionType == RunwayCollectionTypes.TakeOffAlternate);
 
                 // STARs are also registered for the take-off alternate, the same as for the
                 // arrival slots.
@@ -392,7 +392,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.ALT1 != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alt1))
+                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alternate1))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for alternate1 airport");
                     }
@@ -400,7 +400,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.ALT2 != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alt2))
+                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alternate2))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for alternate2 airport");
                     }
@@ -408,7 +408,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.DALT != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.DepartureAlternate))
+                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.TakeOffAlternate))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for takeoff alternate airport");
                     }

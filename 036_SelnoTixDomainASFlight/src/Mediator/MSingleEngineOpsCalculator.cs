@@ -358,14 +358,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             if (sequenceEvents == null)
                 return;
 
-            ClimbEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Climb)
-                ? sequenceEvents[FlightPhaseCode.Climb]
+            ClimbEvents = sequenceEvents.ContainsKey(FlightPhaseCode.ClimbPhase)
+                ? sequenceEvents[FlightPhaseCode.ClimbPhase]
                 : new List<IEFlightNavEvent>();
-            CruiseEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Cruise)
-                ? sequenceEvents[FlightPhaseCode.Cruise]
+            CruiseEvents = sequenceEvents.ContainsKey(FlightPhaseCode.CruisePhase)
+                ? sequenceEvents[FlightPhaseCode.CruisePhase]
                 : new List<IEFlightNavEvent>();
-            DescentEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Descent)
-                ? sequenceEvents[FlightPhaseCode.Descent]
+            DescentEvents = sequenceEvents.ContainsKey(FlightPhaseCode.DescendPhase)
+                ? sequenceEvents[FlightPhaseCode.DescendPhase]
                 : new List<IEFlightNavEvent>();
         }
 

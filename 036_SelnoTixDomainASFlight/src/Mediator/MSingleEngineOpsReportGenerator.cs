@@ -138,7 +138,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 Page.Elements.Add(new Label(Strings.SingleEngineOpsReport_SegmentETAColumnHeader, ThirdRowLeft, CurrentTop, ColumnWidth4, EntryHeight, HeadingFont, FontSize));
                 CurrentTop += VerticalDistance;
                 int WidthOfLine = ThirdRowLeft + ColumnWidth4;
-                Page.Elements.Add(new Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
+                Page.Elements.Add(new ceTe.DynamicPDF.PageElements.Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
                 CurrentTop += VerticalDistance;
 
                 TimeSpan CurrentAccumulatedDuration = TimeSpan.Zero;
@@ -204,7 +204,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     Page.Elements.Add(new Label((EstimatedTimeOfArrival.ToString("HH:mm:ss")), ThirdRowLeft, CurrentTop, ColumnWidth4, EntryHeight, font, FontSize));
 
                     CurrentTop += VerticalDistance;
-                    Page.Elements.Add(new Line(LeftMargin, CurrentTop - 1, WidthOfLine, CurrentTop));
+                    Page.Elements.Add(new ceTe.DynamicPDF.PageElements.Line(LeftMargin, CurrentTop - 1, WidthOfLine, CurrentTop));
                 }
 
                 CurrentTop += VerticalDistance;
@@ -214,7 +214,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 ColumnWidth1 = SecondRowLeft - LeftMargin;
                 FirstRowLeft = SecondRowLeft;
 
-                Page.Elements.Add(new Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
+                Page.Elements.Add(new ceTe.DynamicPDF.PageElements.Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
                 Page.Elements.Add(new Rectangle(CurrentLeft, CurrentTop + 1, WidthOfLine - LeftMargin,
                                 EntryHeight - 2, Grayscale.LightGrey, Grayscale.LightGrey));
 
@@ -222,7 +222,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 Page.Elements.Add(new Label(CumulativeSOPsTime.ToString(@"hh\:mm\:ss"), FirstRowLeft, CurrentTop, EntryWidthSingle, EntryHeight, font, FontSize));
 
                 CurrentTop += VerticalDistance;
-                Page.Elements.Add(new Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
+                Page.Elements.Add(new ceTe.DynamicPDF.PageElements.Line(LeftMargin, CurrentTop, WidthOfLine, CurrentTop));
                 /*********** End of Sequence List *************/
 
 

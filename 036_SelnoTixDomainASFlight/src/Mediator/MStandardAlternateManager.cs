@@ -187,7 +187,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 							}
 
 							int initialFLAlt1 = MFlightLevelCalculator.GetInitialFlightlevel( flightSpec, flightSpec.DestinationAirport, newAlt1Airport, true );
-							flightSpec.SetFlightLevelAlt1( initialFLAlt1, EFlightLevelSource.CalculationResult );
+							flightSpec.SetFlightLevelAlt1( initialFLAlt1, EFlightLevelSource.ByCalculator );
 							break;
 						}
 					}
@@ -279,7 +279,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 								}
 
 								int initialFLAlt2 = MFlightLevelCalculator.GetInitialFlightlevel( flightSpec, flightSpec_DestinationAirport, newAlt2Airport, true );
-								flightSpec.SetFlightLevelAlt2( initialFLAlt2, EFlightLevelSource.CalculationResult );
+								flightSpec.SetFlightLevelAlt2( initialFLAlt2, EFlightLevelSource.ByCalculator );
 
 								break;
 							}

@@ -66,7 +66,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculation
 
             // Only the main calculation gets the flight-level and route checks; other types pass
             // once the aircraft type exists.
-            if (calculationType == EFlightCalculationType.MAIN_CALCULATION)
+            if (calculationType == EFlightCalculationType.Main)
             {
                 return ValidatePPSExeMainCalculationInput(flightSpecification, flightRoute, landingMass);
             }
@@ -94,7 +94,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculation
                     return retval;
                 }
 
-                FlightLevelHigherThanMaxValidationResult validationResult = MFlightLevelCalculator.IsFlightlevelHigherThanMax(session, session.ALT1Route, SpecificRouteType.ALT1, landingMass);
+                FlightLevelHigherThanMaxValidationResult validationResult = MFlightLevelCalculator.IsFlightlevelHigherThanMax(session, session.ALT1Route, SpecificRouteType.Alternate1, landingMass);
                 if (validationResult.HigherThanMax)
                 {
                     retval.IsValid = false;
@@ -118,7 +118,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculation
                     return retval;
                 }
 
-                FlightLevelHigherThanMaxValidationResult validationResult = MFlightLevelCalculator.IsFlightlevelHigherThanMax(session, session.ALT2Route, SpecificRouteType.ALT2, landingMass);
+                FlightLevelHigherThanMaxValidationResult validationResult = MFlightLevelCalculator.IsFlightlevelHigherThanMax(session, session.ALT2Route, SpecificRouteType.Alternate2, landingMass);
                 if (validationResult.HigherThanMax)
                 {
                     retval.IsValid = false;

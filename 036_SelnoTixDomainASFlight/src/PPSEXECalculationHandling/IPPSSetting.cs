@@ -5,7 +5,8 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
     /// </summary>
     public interface IPPSSetting
     {
+        string CodeName { get; }
         string Name { get; }
-        object Value { get; }
+        object Value { get; set; }
     }
 }

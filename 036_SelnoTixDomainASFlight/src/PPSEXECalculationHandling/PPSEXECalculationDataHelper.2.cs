@@ -573,7 +573,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 
             // Company fuel is sent only when no next-leg fuel policy is set; the two are never
             // written together.
-            if (flightSpec.NextLegFuelPolicy != NextLegFuelPolicySettings.NoSetting)
+            if (flightSpec.NextLegFuelPolicy != NextLegFuelPolicySettings.NotDefined)
             {
                 retval.NextLegFuelPolicy = flightSpec.NextLegFuelPolicy.ToString();
             }

@@ -206,7 +206,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     crewRoles += ";";
                 }
 
-                var coPilots = aircraftStructure.CrewCompartmentList.GetCrewByType(CrewType.CoPilot);
+                var coPilots = aircraftStructure.CrewCompartmentList.GetCrewByType(CrewType.FirstOfficer);
                 if (coPilots.Count > 0)
                 {
                     var cop = coPilots[0];
@@ -215,7 +215,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     retval.CoPilot = retval.CoPilot == null ? "" : retval.CoPilot;
                     crewNames = crewNames + cop.CrewMember.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, cop) + ";";
-                    crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.CoPilot, 
+                    crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.FirstOfficer, 
                         cop.CrewRole.Name) + ";";
                     crewGSMNumbers = crewGSMNumbers + cop.CrewMember.GSMNumber + ";";
                     crewIDNumbers = crewIDNumbers + cop.CrewMember.IDNumber + ";";
@@ -481,7 +481,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             }
             // Alternate route data is only filled in for Calculate and Recalculate. Other
             // calculation types leave it empty.
-            if (flightCalculationType == EFlightCalculationType.Calculate || flightCalculationType == EFlightCalculationType.Recalculate)
+            if (flightCalculationType == EFlightCalculationType.Main || flightCalculationType == EFlightCalculationType.Recalculate)
             {
                 GetFLTFileAlternatesRouteData(flightSpec, fltFile);
             }

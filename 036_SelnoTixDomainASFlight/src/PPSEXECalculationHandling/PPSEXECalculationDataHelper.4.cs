@@ -45,7 +45,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 				Longitude = airport.Position == null ? 0 : airport.Position.Longitude,
 				Variation = airport.MagneticVariation,
 				Elevation = (double)airport.AirportElevation,
-				LongestRwyLength = airport.LongestRunwayLength().In(new SelnoTix.Utility.ASUnits.Length.Feet())
+				LongestRwyLength = airport.LongestRunwayLength * 100.0
 			};
 		}
 
@@ -96,11 +96,11 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 
 					if (route.SID is IMissedApproachWrapper)
 					{
-						routeData.DepartureProcedureType = FLTFile.DepType.DM;
+						routeData.DepartureProcedureType = FLTFile.DepType.MAP;
 					}
 					else
 					{
-						routeData.DepartureProcedureType = FLTFile.DepType.DD;
+						routeData.DepartureProcedureType = FLTFile.DepType.SID;
 					}
 
 					string trimmedAtcRoute = route.ATCRouteWithoutSID.Trim();

@@ -174,7 +174,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
 
       // SID and STAR are added automatically during resolution, so the route text passed in is the
       // one without SID/STAR.
-      var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.AutomaticallyAdd, StarStrategy = SidStarStrategyType.AutomaticallyAdd };
+      var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
       var routeResolverManager = new ATCRouteResolverManager(navLookup);
       string atcRouteToResolve = string.Empty;
 
@@ -360,11 +360,11 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
       }
 
       switch (type.Type) {
-        case IEATCTypeOfFlightEnum.Scheduled:
+        case IEATCTypeOfFlightEnum.ScheduledTransport:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightS;
-        case IEATCTypeOfFlightEnum.NonScheduled:
+        case IEATCTypeOfFlightEnum.NonScheduledTransport:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightN;
-        case IEATCTypeOfFlightEnum.General:
+        case IEATCTypeOfFlightEnum.GeneralAviation:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightG;
         case IEATCTypeOfFlightEnum.Military:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightM;

@@ -577,7 +577,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
         {
             if (atcRoutePoint == null || 
                 atcRoutePoint.Type == NavPointType.Position ||
-                atcRoutePoint.Type == NavPointType.Speedchange)
+                atcRoutePoint.Type == NavPointType.SpeedChange)
             {
                 return "";
             }

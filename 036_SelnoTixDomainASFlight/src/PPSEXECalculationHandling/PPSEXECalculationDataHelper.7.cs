@@ -33,7 +33,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             // Each concrete point class maps to exactly one point type; any other point class
             // never matches, whatever type is asked for.
             if (navPoint is ENDBNavaid) return navPointType == NavPointType.Navaid;
-            if (navPoint is EVHFNavaid) return navPointType == NavPointType.VHFNavaid;
+            if (navPoint is EVHFNavaid) return navPointType == NavPointType.VHF;
             if (navPoint is EWaypoint) return navPointType == NavPointType.Waypoint;
             return false;
         }
@@ -79,7 +79,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             }
 
             // Decide type: check if navaid is a VOR or a DME
-            if (atcRoutePoint.Type == NavPointType.VHFNavaid)
+            if (atcRoutePoint.Type == NavPointType.VHF)
             {
                 // A VHF navaid that is neither VOR, DME nor TACAN falls through to the generic
                 // first-letter rule.
@@ -279,7 +279,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 
                 // For crew only, the landing mass already excludes payload; every other load type
                 // adds the calculated payload.
-                if (payloadOption == (int)PayloadMassDefinitionTypes.CrewOnly)
+                if (payloadOption == (int)ELoadTypes.ZeroFuelMass)
                 {
                     returnMass = flightLog.AircraftLandingMass;
                 }
@@ -289,7 +289,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                 }
 
                 // For extra payload, the crew mass is taken back out of landing mass plus payload.
-                if (payloadOption == (int)PayloadMassDefinitionTypes.ExtraPayload)
+                if (payloadOption == (int)ELoadTypes.Payload)
                 {
                     ASMass totalCrewMass = GetTotalCrewWeight(flightSpec);
                     returnMass = returnMass - totalCrewMass;

@@ -3,6 +3,8 @@ using ASInterfaces.UserInterfaces;
 using SelnoTix.Business.Configuration;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Business.Configuration.Providers;
+using FMSProviderType = SelnoTix.Domain.ASInterfaces.EntityInterfaces.FMSProviderType;
+using PPSStamDataProvider = SelnoTix.Business.Configuration.Providers.PPSStamDataProvider;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.Configurations.Adapters;
 using System;
@@ -49,241 +51,241 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             object settingValue = null;
             switch (code)
             {
-                case StamDataFplVerCodes.StamDataMinusPrefix:
+                case StamDataFplVerCodes.MinusPRFX:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .MinusPrefix;
                     break;
-                case StamDataFplVerCodes.StamDataSecondALT:
+                case StamDataFplVerCodes.SecondALT:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .SecondALT;
                     break;
-                case StamDataFplVerCodes.StamDataDisableAdditionalFuel:
+                case StamDataFplVerCodes.DEAF:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DisableAdditionalFuel;
                     break;
-                case StamDataFplVerCodes.StamDataUseDYNA:
+                case StamDataFplVerCodes.DYNA:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseDYNA;
                     break;
-                case StamDataFplVerCodes.StamDataUseDYNB:
+                case StamDataFplVerCodes.DYNB:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseDYNB;
                     break;
-                case StamDataFplVerCodes.StamDataUseDYNC:
+                case StamDataFplVerCodes.DYNC:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseDYNC;
                     break;
-                case StamDataFplVerCodes.StamDataGainLossValuesInEUR:
+                case StamDataFplVerCodes.EUR:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .GainLossValuesInEUR;
                     break;
-                case StamDataFplVerCodes.StamDataIncludeEETInRemarks:
+                case StamDataFplVerCodes.EET:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .IncludeEETInRemarks;
                     break;
-                case StamDataFplVerCodes.StamDataUseFixedFlightlevel:
+                case StamDataFplVerCodes.FXFL:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseFixedFlightlevel;
                     break;
-                case StamDataFplVerCodes.StamDataIsITX:
+                case StamDataFplVerCodes.ITX:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .IsITX;
                     break;
-                case StamDataFplVerCodes.StamDataUseIATAAirportIdentifiers:
+                case StamDataFplVerCodes.IATA:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseIATAAirportIdentifiers;
                     break;
-                case StamDataFplVerCodes.StamDataShowFuelValuesInThousandsOfPounds:
+                case StamDataFplVerCodes.KLBS:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShowFuelValuesInThousandsOfPounds;
                     break;
-                case StamDataFplVerCodes.StamDataShowFuelLegInTonnes:
+                case StamDataFplVerCodes.LEGT:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShowFuelLegInTonnes;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotPrintFirstLine:
+                case StamDataFplVerCodes.N1L:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotPrintFirstLine;
                     break;
-                case StamDataFplVerCodes.StamDataUseThreeLinesForNavLog:
+                case StamDataFplVerCodes.N3L:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseThreeLinesForNavLog;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotShowAdditionalInfoOnATCFlightplan:
+                case StamDataFplVerCodes.NAI:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotShowAdditionalInfoOnATCFlightplan;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotShowFrequencyShowAirportElevation:
+                case StamDataFplVerCodes.NF:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotShowFrequencyShowAirportElevation;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotShowHorisontalLines:
+                case StamDataFplVerCodes.NHL:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotShowHorisontalLines;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotShowTwoHorisontalLines:
+                case StamDataFplVerCodes.NHL2:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotShowTwoHorisontalLines;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotShowClimbCruiseDescentOnFlightlog:
+                case StamDataFplVerCodes.NOCCD:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotShowClimbCruiseDescentOnFlightlog;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotPrintLinesOnFlightlog:
+                case StamDataFplVerCodes.NOLI:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotPrintLinesOnFlightlog;
                     break;
-                case StamDataFplVerCodes.StamDataDoNotPrintNavLog:
+                case StamDataFplVerCodes.NONAV:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .DoNotPrintNavLog;
                     break;
-                case StamDataFplVerCodes.StamDataPerformNewWindShearFactorCalculation:
+                case StamDataFplVerCodes.NSH:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PerformNewWindShearFactorCalculation;
                     break;
-                case StamDataFplVerCodes.StamDataUseOpeningHoursPlus2OnEtops:
+                case StamDataFplVerCodes.OH2:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseOpeningHoursPlus2OnEtops;
                     break;
-                case StamDataFplVerCodes.StamDataIsOPTFL:
+                case StamDataFplVerCodes.OPTFL:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .IsOPTFL;
                     break;
-                case StamDataFplVerCodes.StamDataShouldPrintAdequatesOnCharts:
+                case StamDataFplVerCodes.PAC:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShouldPrintAdequatesOnCharts;
                     break;
-                case StamDataFplVerCodes.StamDataShouldPrintATCFlightplan:
+                case StamDataFplVerCodes.PDA:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShouldPrintATCFlightplan;
                     break;
-                case StamDataFplVerCodes.StamDataPrintEmergencyAirports:
+                case StamDataFplVerCodes.PDC:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintEmergencyAirports;
                     break;
-                case StamDataFplVerCodes.StamDataPrintLatLonList:
+                case StamDataFplVerCodes.PDL:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintLatLonList;
                     break;
-                case StamDataFplVerCodes.StamDataPrintAdequateList:
+                case StamDataFplVerCodes.PDQ:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintAdequateList;
                     break;
-                case StamDataFplVerCodes.StamDataPrintDiversionRoutings:
+                case StamDataFplVerCodes.PDR:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintDiversionRoutings;
                     break;
-                case StamDataFplVerCodes.StamDataShouldRasterSecondLine:
+                case StamDataFplVerCodes.R2L:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShouldRasterSecondLine;
                     break;
-                case StamDataFplVerCodes.StamDataPrintRCFNavLog:
+                case StamDataFplVerCodes.RCFNAV:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintRCFNavLog;
                     break;
-                case StamDataFplVerCodes.StamDataPrintRVSMCheck:
+                case StamDataFplVerCodes.RVSM:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintRVSMCheck;
                     break;
-                case StamDataFplVerCodes.StamDataUseAdequateAirportsFromOwnFile:
+                case StamDataFplVerCodes.SADQ:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UseAdequateAirportsFromOwnFile;
                     break;
-                case StamDataFplVerCodes.StamDataSSLS:
+                case StamDataFplVerCodes.SSLS:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .SSLS;
                     break;
-                case StamDataFplVerCodes.StamDataUsePaxTBNOnATCFlightplan:
+                case StamDataFplVerCodes.TBN:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .UsePaxTBNOnATCFlightplan;
                     break;
-                case StamDataFplVerCodes.StamDataPrintTOCAndTODOnFlightlog:
+                case StamDataFplVerCodes.TCD:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .PrintTOCAndTODOnFlightlog;
                     break;
-                case StamDataFplVerCodes.StamDataShowFuelValuesInTonnes:
+                case StamDataFplVerCodes.TON:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
                                                 .ShowFuelValuesInTonnes;
                     break;
-                case StamDataFplVerCodes.StamDataExtraFuelSetting:
+                case StamDataFplVerCodes.XTT:
                     settingValue = EApplication.GenericInstance
                                                 .UserInstance(User)
                                                 .UserSettings
@@ -419,33 +421,33 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             var configuration = GetConfiguration(User);
             //PortraitSettings
             
-            var portraitPageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPageWidthChar, configuration.Printing.Portrait.PageWidthChar);
+            var portraitPageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPrinterPageWidthCharacters, configuration.Printing.Portrait.PageWidthChar);
             result.Add(portraitPageWidthChar);
-            var portraitPageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPageLengthLines, configuration.Printing.Portrait.PageLengthLines);
+            var portraitPageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPrinterPageLengthLines, configuration.Printing.Portrait.PageLengthLines);
             result.Add(portraitPageLengthLines);
-            var portraitFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitFontSize, configuration.Printing.Portrait.FontSize);
+            var portraitFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPrinterFontSize, configuration.Printing.Portrait.FontSize);
             result.Add(portraitFontSize);
-            var portraitMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitMarginLeft, configuration.Printing.Portrait.MarginLeft);
+            var portraitMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.PortraitPrinterLeftMargin, configuration.Printing.Portrait.MarginLeft);
             result.Add(portraitMarginLeft);
 
             //Landscape
-            var landscapePageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePageWidthChar, configuration.Printing.Landscape.PageWidthChar);
+            var landscapePageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePrinterPageWidthCharacters, configuration.Printing.Landscape.PageWidthChar);
             result.Add(landscapePageWidthChar);
-            var landscapePageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePageLengthLines, configuration.Printing.Landscape.PageLengthLines);
+            var landscapePageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePrinterPageLengthLines, configuration.Printing.Landscape.PageLengthLines);
             result.Add(landscapePageLengthLines);
-            var landscapeFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapeFontSize, configuration.Printing.Landscape.FontSize);
+            var landscapeFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePrinterFontSize, configuration.Printing.Landscape.FontSize);
             result.Add(landscapeFontSize);
-            var landscapeMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapeMarginLeft, configuration.Printing.Landscape.MarginLeft);
+            var landscapeMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.LandscapePrinterLeftMargin, configuration.Printing.Landscape.MarginLeft);
             result.Add(landscapeMarginLeft);
 
             //PriceOffer
-            var priceOfferPageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPageWidthChar, configuration.Printing.PriceOffer.PageWidthChar);
+            var priceOfferPageWidthChar = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPrinterPageWidthCharacters, configuration.Printing.PriceOffer.PageWidthChar);
             result.Add(priceOfferPageWidthChar);
-            var priceOfferPageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPageLengthLines, configuration.Printing.PriceOffer.PageLengthLines);
+            var priceOfferPageLengthLines = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPrinterPageLengthLines, configuration.Printing.PriceOffer.PageLengthLines);
             result.Add(priceOfferPageLengthLines);
-            var priceOfferFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferFontSize, configuration.Printing.PriceOffer.FontSize);
+            var priceOfferFontSize = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPrinterFontSize, configuration.Printing.PriceOffer.FontSize);
             result.Add(priceOfferFontSize);
-            var priceOfferMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferMarginLeft, configuration.Printing.PriceOffer.MarginLeft);
+            var priceOfferMarginLeft = new PPSPrinterSetting(PPSPrinterSettingsCodes.PriceOfferPrinterLeftMargin, configuration.Printing.PriceOffer.MarginLeft);
             result.Add(priceOfferMarginLeft);
 
 

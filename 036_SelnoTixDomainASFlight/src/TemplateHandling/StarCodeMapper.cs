@@ -1,3 +1,4 @@
+using SelnoTix.Utility.ASGeometry.Coordinates;
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -156,7 +157,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -168,7 +169,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -180,7 +181,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -193,7 +194,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                     // Cabin crew map by position: C3 is 0, C4 is 1, C7 is 2, C8 is 3 and C9 is 4.
                     var index = 1;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -205,7 +206,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 1;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -217,7 +218,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 1;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -229,7 +230,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -241,7 +242,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -253,7 +254,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -265,7 +266,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -277,7 +278,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -289,7 +290,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -301,7 +302,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -313,7 +314,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -325,7 +326,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -429,7 +430,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                     var cockpitCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cockpit);
                     var seniorCabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.SeniorCabin);
                     var traineeCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Trainee);
-                    var cabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var cabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
 
                     // The output has the form "A/B". A is cockpit plus senior cabin plus trainee
                     // crew, and B is cabin crew. For example, 2 cockpit, 1 senior, 1 trainee and 4

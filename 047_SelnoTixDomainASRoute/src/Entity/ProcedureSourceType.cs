@@ -10,6 +10,9 @@ namespace SelnoTix.Domain.ASRoute.Entity
         NotSelected,
         FromSource,
         AutoSelected,
-        ManuallySelected
+        ManuallySelected,
+        Database = 6,
+        FlightPlan = 7,
+        Unknown = 8,
     }
 }

@@ -94,7 +94,7 @@ namespace SelnoTix.Domain.ASRoute.ExtentionMethods
         /// specification or null options keep the defaults, including both ForceUseNamed flags as
         /// true.
         /// </summary>
-        public static IESIDSTARCalculationSpecification GetSidStarCalculationSpecification(IEFlightSpecification flightSpecification, string departureRunwayIdentifier, string destinationRunwayIdentifier)
+        public static IESIDSTARCalculationSpecification GetSidStarCalculationSpecification(this IEFlightSpecification flightSpecification, string departureRunwayIdentifier, string destinationRunwayIdentifier)
         {
             var specification = GetDefaultSIDSTARCalculationSpecification();
 

@@ -416,7 +416,7 @@ namespace SelnoTix.Utility.ASUnits
             return (valueCompare(toBase(), other.toBase(), epsilon) == -1);
         }
 
-        public bool BiggerThan(Measurement<UnitType> other, double epsilon)
+        public bool BiggerThan(Measurement<UnitType> other, double epsilon = 0)
         {
             return (valueCompare(toBase(), other.toBase(), epsilon) == 1);
         }

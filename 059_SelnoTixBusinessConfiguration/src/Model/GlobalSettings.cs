@@ -217,7 +217,13 @@ namespace SelnoTix.Business.Configuration.Model
         OPTRT,
         RTA,
         CALT,
-        NJAR
+        NJAR,
+        ChangeNominatedFuel = 59,
+        StamDataEnableEETCheck = 60,
+        StamDataEnableRVSMCheck = 61,
+        StamDataShowWarningForMissingFplCrew = 62,
+        StamDataUsePerfSpec9 = 63,
+        StamDataUsePerfSpecX = 64,
     }
 
     public enum TypeOfFuelCheckSettings

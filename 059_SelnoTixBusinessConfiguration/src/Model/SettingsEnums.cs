@@ -46,7 +46,9 @@ namespace SelnoTix.Business.Configuration.Model
         /// First valid route
         /// </summary>
         [Description("First valid route")]
-        FirstValidRoute
+        FirstValidRoute,
+        AllRoutes = 3,
+        ValidRoutesAndValidCustomRoutes = 4,
     }
 
     /// <summary>
@@ -91,6 +93,7 @@ namespace SelnoTix.Business.Configuration.Model
         /// Dynamic and Company
         /// </summary>
         [Description("Dynamic and Company")]
-        DynamicAndCompany
+        DynamicAndCompany,
+        CompanyRouteAndOTS = 3,
     }
 }

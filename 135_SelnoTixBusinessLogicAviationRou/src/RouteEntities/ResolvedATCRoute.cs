@@ -176,7 +176,8 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         None,
         VOR,
         DME,
-        VORDME
+        VORDME,
+        TACAN = 4,
     }
 
 

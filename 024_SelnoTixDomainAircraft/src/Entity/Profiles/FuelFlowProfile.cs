@@ -7,6 +7,9 @@ namespace SelnoTix.Domain.Aircraft.Entity.Profiles
     {
         None,
         Feet1500,
-        TopofDescent
+        TopofDescent,
+        ABHOLDFF_KG_PER_HOUR = 3,
+        ABHOLDFF_PERCENTAGE_OF_CRUISE_FF = 4,
+        Average = 5,
     }
 }

@@ -23,14 +23,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
                 new SearchSequenceContainsRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.Aircraft.TailNumber,
                     Email => Email.TailNumber,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Tail number' in the Email configuration is empty or if it's equal to the tail number on the Flight Specification")
             );
             flightSpecMatches.AddRule(
                 new StringPropertyEqualsRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.FLTNumber,
                     Email => Email.FlightNumber,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     false,
                     true,
                     "Returns true if the 'Flight Number' in the Email configuration is empty or if it's equal to the flight number on the Flight Specification")
@@ -39,7 +39,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
                 new StringPropertyEqualsRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.DepartureAirport.Identifier,
                     Email => Email.DepartureAirportIdentifier,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     false,
                     true,
                     "Returns true if the 'Departure Airport' in the Email configuration is empty or if it's equal to the departure airport on the Flight Specification")
@@ -48,7 +48,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
                 new StringPropertyEqualsRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.DestinationAirport.Identifier,
                     Email => Email.DestinationAirportIdentifier,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     false,
                     true,
                     "Returns true if the 'Destination Airport' in the Email configuration is empty or if it's equal to the destination airport on the Flight Specification")
@@ -57,7 +57,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
                 new SearchSequenceContainsRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.DepartureTime.DayOfWeek,
                     Email => Email.Weekdays,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Weekdays' in the Email configuration is empty or if it matches the day of week of the departure time on the Flight Specification")
             );
             // FromTime and ToTime are checked independently, so setting only one gives an
@@ -66,16 +66,16 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
                 new PropertyCompareRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.DepartureTime,
                     Email => Email.FromTime,
-                    CompareRequirement.PropertyAValueIsGreaterOrEqualsPropertyBValue,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.BiggerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'From time' in the Email configuration is empty or if it's before or equal to the departure time on the Flight Specification")
             );
             flightSpecMatches.AddRule(
                 new PropertyCompareRule<EFlightSpecification, EEmail>(
                     flightSpec => flightSpec.DepartureTime,
                     Email => Email.ToTime,
-                    CompareRequirement.PropertyAValueIsLessOrEqualsPropertyBValue,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.SmallerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'To Time' in the Email configuration is empty or if it's after or equal to the departure time on the Flight Specification")
             );
             this.Rule = flightSpecMatches;

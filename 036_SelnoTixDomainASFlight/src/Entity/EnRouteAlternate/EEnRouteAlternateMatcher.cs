@@ -23,35 +23,35 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate
             ruleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EEnRouteAlternate>(
                 (flightSpec) => flightSpec.FLTNumber,
                 (stdAlt) => stdAlt.FltNumber,
-                emptyHandle: EmptyAction.ReturnTrue,
-                trimValues: true,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
+                removeWhiteSpace: true,
                 ignoreCase: true,
                 description:
                     "Returns true if the 'Flight number' in the EnRoute Alternate configuration is empty or if it's equal to the flight number on the Flight Specification"));
             ruleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => flightSpec.Aircraft,
                 stdAlt => stdAlt.TypeOfAircraft,
-                emptyHandle: EmptyAction.ReturnTrue,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'Type Of Aircraft' in the EnRoute Alternate configuration is empty or if it's equal to the aircraft type on the Flight Specification"));
             // Inactive alternates are never matched.
             ruleChain.AddRule(new SimplePropertySelectionRule<EFlightSpecification, EEnRouteAlternate>(
                 stdAlt => stdAlt.IsActive,
                 true,
-                EmptyAction.ReturnTrue));
+                EmptyAction.TrueOnEitherEmpty));
             // The weekday comes from the departure time, while all the date and time rules below
             // use the estimated arrival time.
             ruleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => flightSpec.DepartureTime.DayOfWeek,
                 stdAlt => stdAlt.Weekdays,
-                emptyHandle: EmptyAction.ReturnTrue,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'Day Of week' in the EnRoute Alternate configuration is empty or if it's equal to the day of week of the DepartureTime on the Flight Specification"));
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => new DateTime?(flightSpec.EstimatedArrivalTime),
                 stdAlt => stdAlt.FromDate,
-                CompareRequirement.BiggerThanOrEqualTo,
-                emptyHandle: EmptyAction.ReturnTrue,
+                CompareRequirement.BiggerThanOrEqual,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'From Date' in the EnRoute Alternate configuration is empty or if it's bigger than or equal to the ScheduledTimeOfArrival on the Flight Specification"));
             // One day is added so the whole ToDate day is included: with ToDate 2 March at
@@ -59,8 +59,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => new DateTime?(flightSpec.EstimatedArrivalTime),
                 stdAlt => stdAlt.ToDate.HasValue ? new DateTime?(stdAlt.ToDate.Value.AddDays(1)) : stdAlt.ToDate,
-                CompareRequirement.SmallerThanOrEqualTo,
-                emptyHandle: EmptyAction.ReturnTrue,
+                CompareRequirement.SmallerThanOrEqual,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'To Date' in the EnRoute Alternate configuration is empty or if it's smaller than or equal to the ScheduledTimeOfArrival on the Flight Specification"));
             // The time window is checked against time of day only, separately from the dates, so
@@ -69,15 +69,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnRouteAlternate
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => new TimeSpan?(flightSpec.EstimatedArrivalTime.TimeOfDay),
                 stdAlt => stdAlt.FromTime,
-                CompareRequirement.BiggerThanOrEqualTo,
-                emptyHandle: EmptyAction.ReturnTrue,
+                CompareRequirement.BiggerThanOrEqual,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'From Time' in the EnRoute Alternate configuration is empty or if it's bigger than or equal to the time-part of the ScheduledTimeOfArrival on the Flight Specification"));
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EEnRouteAlternate>(
                 flightSpec => new TimeSpan?(flightSpec.EstimatedArrivalTime.TimeOfDay),
                 stdAlt => stdAlt.ToTime,
-                CompareRequirement.SmallerThanOrEqualTo,
-                emptyHandle: EmptyAction.ReturnTrue,
+                CompareRequirement.SmallerThanOrEqual,
+                emptyAction: EmptyAction.TrueOnEitherEmpty,
                 description:
                 "Returns true if the 'To Time' in the EnRoute Alternate configuration is empty or if it's smaller than or equal to the time-part of the ScheduledTimeOfArrival on the Flight Specification"));
 

@@ -116,20 +116,20 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis
                     var maxTakeOffMassString = Math.Round(maxTakeOffMass.In(aircraftUnit)).ToString();
                     resultMessage =
                         $"{resultMessage}. Aircraft max. Take Off Mass limit has changed to: {maxTakeOffMassString} {aircraftUnit.Abrevation}";
-                    result.State = EnrouteTerrainAnalysisResultStateTypes.SuccesWithTakeOffMassReduction;
+                    result.State = EnrouteTerrainAnalysisResultStateTypes.Success_with_decreasing_TakeOffMassLimit;
                 }
 
                 // Stored even when it is not below the current limit, so this value always
                 // reflects the latest successful analysis.
                 flightSpec.TakeOffMassLimitEnrouteTerrainAnalysis = maxTakeOffMass;
                 var messageFromService =
-                    result.GetMessage(EnrouteTerrainAnalysisResultMessageTypes.MessageFromService);
+                    result.GetMessage(EnrouteTerrainAnalysisResultMessageTypes.EnrouteTerrainAnalysisServiceMessage);
                 if (!string.IsNullOrEmpty(messageFromService))
                 {
                     log.InfoFormat("EnrouteTerrain Analysis - Message from service:\n{0}", messageFromService);
                 }
 
-                result.SetMessage(EnrouteTerrainAnalysisResultMessageTypes.ResultMessageToUser, resultMessage);
+                result.SetMessage(EnrouteTerrainAnalysisResultMessageTypes.EnrouteTerrainAnalysisResultMessage, resultMessage);
 
                 return result;
             }

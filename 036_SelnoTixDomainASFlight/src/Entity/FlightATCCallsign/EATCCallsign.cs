@@ -8,7 +8,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
     /// <summary>
     /// A configuration of ATCCallsign to be replaced depending on the filter parameters
     /// </summary>
-    public class EATCCallsign : IEATCCallsign, IEquatable<EATCCallsign>
+    public class EATCCallsign : IEATCCallsign, IEquatable<EATCCallsign>, Identifiable<string>
     {
         /// <summary>
         /// The commercial or company flightnumber. The CommercialFlightnumber is the original callsign that should be replaced

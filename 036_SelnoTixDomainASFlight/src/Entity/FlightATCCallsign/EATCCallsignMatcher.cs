@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
             andRuleChain.AddRule(new StringPropertyEqualsRule<ATCCallSignSpecification, EATCCallsign>(
                 flightSpec => flightSpec.FLTNumber,
                 callsign => callsign.CommercialFlightNumber,
-                EmptyAction.True,
+                EmptyAction.TrueOnEitherEmpty,
                 true,
                 true,
                 "Returns true if the 'Commercial Flightnumber (Original callsign)' in the ATC Callsign configuration is empty or if it's equal to the flight number on the Flight Specification"));
@@ -32,13 +32,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
             andRuleChain.AddRule(new PropertyEqualsRule<ATCCallSignSpecification, EATCCallsign>(
                 flightSpec => flightSpec.DepartureAirportIdentifier,
                 callsign => callsign.DepartureAirport.Identifier,
-                EmptyAction.True,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'Departure airport' in the ATC Callsign configuration is empty or if it's equal to the departure airport on the Flight Specification"));
 
             andRuleChain.AddRule(new SearchSequenceContainsRule<ATCCallSignSpecification, EATCCallsign>(
                 flightSpec => flightSpec.DepartureTime.DayOfWeek,
                 callsign => callsign.Weekdays,
-                EmptyAction.True,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'Weekdays' in the ATC Callsign configuration is empty or if it matches the day of week of the departure time on the Flight Specification"));
 
             // From and To are full DateTimes compared with the departure, so they bound a date and
@@ -46,15 +46,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
             andRuleChain.AddRule(new PropertyCompareRule<ATCCallSignSpecification, EATCCallsign>(
                 flightSpec => flightSpec.DepartureTime,
                 callsign => callsign.FromTime,
-                CompareRequirement.LessThanOrEqualTo,
-                EmptyAction.True,
+                CompareRequirement.SmallerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'From time' in the ATC Callsign configuration is empty or if it's before or equal to the departure time on the Flight Specification"));
 
             andRuleChain.AddRule(new PropertyCompareRule<ATCCallSignSpecification, EATCCallsign>(
                 flightSpec => flightSpec.DepartureTime,
                 callsign => callsign.ToTime,
-                CompareRequirement.GreaterThanOrEqualTo,
-                EmptyAction.True,
+                CompareRequirement.BiggerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'To Time' in the ATC Callsign configuration is empty or if it's after or equal to the departure time on the Flight Specification"));
 
             Rule = andRuleChain;

@@ -49,7 +49,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 
 			// A new entry always starts as NotValidated until a validator sets the result and
 			// message.
-			ValidationResult = EATCItem18EntryValidationResult.NotValidated;
+			ValidationResult = EATCItem18EntryValidationResult.NotSet;
 			ValidationMessage = ATCItem18ResourceTexts.NoValidationPerformed;
 
 		}

@@ -157,7 +157,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 
 			// Only entries not yet validated are checked here, so a result is not recomputed after
 			// the entry's value changes.
-			foreach (var item18Entry in _AtcItem18Entries.Where(a => a.ValidationResult == EATCItem18EntryValidationResult.Undefined))
+			foreach (var item18Entry in _AtcItem18Entries.Where(a => a.ValidationResult == EATCItem18EntryValidationResult.NotSet))
 			{
 				ValidateEntry(item18Entry);
 			}
@@ -756,7 +756,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 				if (_AtcItem18Entries == null || _AtcItem18Entries.Any() == false)
 					return true;
 
-				foreach (var item18Entry in _AtcItem18Entries.Where(a => a.ValidationResult == EATCItem18EntryValidationResult.Undefined))
+				foreach (var item18Entry in _AtcItem18Entries.Where(a => a.ValidationResult == EATCItem18EntryValidationResult.NotSet))
 				{
 					ValidateEntry(item18Entry);
 				}

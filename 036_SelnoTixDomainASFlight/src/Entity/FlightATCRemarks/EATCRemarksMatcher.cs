@@ -19,64 +19,64 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCRemarks
 
 			//FLT NUMBER
 			chain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.FLTNumber,
-				propertyInEntity: rmk => rmk.FltNumber,
-				EmptyAction.defaultToTrue,
-				doCaseSensitivity:false,
-				currentOperationDiscription: "Returns true if the 'Flight number' in the ATC remarks configuration is empty or if it's equal to the flight number on the Flight Specification"
+				specProp: flightSpec => flightSpec.FLTNumber,
+				searchProp: rmk => rmk.FltNumber,
+				EmptyAction.TrueOnEitherEmpty,
+				ignoreCase: true,
+				description: "Returns true if the 'Flight number' in the ATC remarks configuration is empty or if it's equal to the flight number on the Flight Specification"
 			));
 			//DEPARTURE ICAOCODE
 			chain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.DepartureAirport == null ? string.Empty : flightSpec.DepartureAirport.Identifier,
-				propertyInEntity: rmk => rmk.DepartureAirportIdentifier,
-				EmptyAction.defaultToTrue,
-				doCaseSensitivity:false,
-				currentOperationDiscription: "Returns true if the 'Departure airport' in the ATC remarks configuration is empty or if it's equal to the departure airport icaocode on the Flight Specification"
+				specProp: flightSpec => flightSpec.DepartureAirport == null ? string.Empty : flightSpec.DepartureAirport.Identifier,
+				searchProp: rmk => rmk.DepartureAirportIdentifier,
+				EmptyAction.TrueOnEitherEmpty,
+				ignoreCase: true,
+				description: "Returns true if the 'Departure airport' in the ATC remarks configuration is empty or if it's equal to the departure airport icaocode on the Flight Specification"
 			));
 			//DESTINATION ICAOCODE
 			chain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.DestinationAirport == null ? string.Empty : flightSpec.DestinationAirport.Identifier,
-				propertyInEntity: rmk => rmk.DestinationAirportIdentifier,
-				EmptyAction.defaultToTrue,
-				doCaseSensitivity:false,
-				currentOperationDiscription: "Returns true if the 'Destination airport' in the ATC remarks configuration is empty or if it's equal to the destination airport icaocode on the Flight Specification"
+				specProp: flightSpec => flightSpec.DestinationAirport == null ? string.Empty : flightSpec.DestinationAirport.Identifier,
+				searchProp: rmk => rmk.DestinationAirportIdentifier,
+				EmptyAction.TrueOnEitherEmpty,
+				ignoreCase: true,
+				description: "Returns true if the 'Destination airport' in the ATC remarks configuration is empty or if it's equal to the destination airport icaocode on the Flight Specification"
 			));
 			//WEEKDAYS
 			chain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.DepartureTime.DayOfWeek,
-				sequenceInEntity: rmk => rmk.Weekdays,
-				EmptyAction.defaultToTrue,
-				currentOperationDiscription: "Returns true if the 'Weekdays' in the ATC remarks configuration is empty or if it matches the day of week of the departure time on the Flight Specification"
+				specProp: flightSpec => flightSpec.DepartureTime.DayOfWeek,
+				searchProp: rmk => rmk.Weekdays,
+				EmptyAction.TrueOnEitherEmpty,
+				description: "Returns true if the 'Weekdays' in the ATC remarks configuration is empty or if it matches the day of week of the departure time on the Flight Specification"
 			));
 			//FROM TIME
 			chain.AddRule(new PropertyCompareRule<EFlightSpecification, EATCRemarks>(
-				leftSide: flightSpec => flightSpec.DepartureTime,
-				rightSide: rmk => rmk.FromTime,
-				operation: CompareRequirement.LessThanOrEqual,
-				EmptyAction.defaultToTrue,
-				currentOperationDiscription: $"Returns true if the 'From time' in the ATC remarks configuration is empty or if it's before or equal to the departure time on the Flight Specification"
+				specProp: flightSpec => flightSpec.DepartureTime,
+				searchProp: rmk => rmk.FromTime,
+				req: CompareRequirement.SmallerThanOrEqual,
+				EmptyAction.TrueOnEitherEmpty,
+				description: $"Returns true if the 'From time' in the ATC remarks configuration is empty or if it's before or equal to the departure time on the Flight Specification"
 			));
 			//TO TIME
 			chain.AddRule(new PropertyCompareRule<EFlightSpecification, EATCRemarks>(
-				leftSide: flightSpec => flightSpec.DepartureTime,
-				rightSide: rmk => rmk.ToTime,
-				operation: CompareRequirement.GreaterThanOrEqual,
-				EmptyAction.defaultToTrue,
-				currentOperationDiscription: $"Returns true if the 'To Time' in the ATC remarks configuration is empty or if it's after or equal to the departure time on the Flight Specification"
+				specProp: flightSpec => flightSpec.DepartureTime,
+				searchProp: rmk => rmk.ToTime,
+				req: CompareRequirement.BiggerThanOrEqual,
+				EmptyAction.TrueOnEitherEmpty,
+				description: $"Returns true if the 'To Time' in the ATC remarks configuration is empty or if it's after or equal to the departure time on the Flight Specification"
 			));
 			//DESTINATION FIR
 			chain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.DestinationFIR,
-				sequenceInEntity: rmk => rmk.ToFIR,
-				EmptyAction.defaultToTrue,
-				currentOperationDiscription: $"Returns true if the 'To FIR' in the ATC remarks configuration is empty or if it's equal to the destination FIR on the Flight Specification"
+				specProp: flightSpec => flightSpec.DestinationFIR,
+				searchProp: rmk => rmk.ToFIR,
+				EmptyAction.TrueOnEitherEmpty,
+				description: $"Returns true if the 'To FIR' in the ATC remarks configuration is empty or if it's equal to the destination FIR on the Flight Specification"
 			));
 			//FIR LIST
 			chain.AddRule(new SequenceContainsCommonObjectRule<EFlightSpecification, EATCRemarks>(
-				conditionChecked: flightSpec => flightSpec.FirList,
-				sequenceInEntity: rmk => rmk.OverFIR,
-				EmptyAction.defaultToTrue,
-				currentOperationDiscription: $"Returns true if the 'Over FIR' in the ATC remarks configuration is empty or if it matches the FIR list on the Flight Specification"
+				specProp: flightSpec => flightSpec.FirList,
+				searchProp: rmk => rmk.OverFIR,
+				EmptyAction.TrueOnEitherEmpty,
+				description: $"Returns true if the 'Over FIR' in the ATC remarks configuration is empty or if it matches the FIR list on the Flight Specification"
 			));
 			
 			// Rule must be assigned before GetMatches is called, which is why the chain is built

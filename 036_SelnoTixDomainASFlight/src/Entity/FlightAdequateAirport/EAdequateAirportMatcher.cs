@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new SimplePropertySelectionRule< EFlightSpecification, EAdequateAirport >( 
                     aAdequateAirport => aAdequateAirport.Active, 
                     true,
-                    EmptyAction.ReturnTrue ) 
+                    EmptyAction.TrueOnEitherEmpty ) 
                 );
             
             // The departure weekday must be one of the configured Weekdays. An empty list accepts
@@ -32,7 +32,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new SearchSequenceContainsRule< EFlightSpecification, EAdequateAirport >(
                     flightSpec => flightSpec.DepartureTime.DayOfWeek,
                     aAdequateAirport => aAdequateAirport.Weekdays,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     description: "Returns true if the 'Weekdays' in the Adequate Airports configuration is empty or if it matches the day of week of the departure time on the Flight Specification"
                     )
                 );
@@ -49,8 +49,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new PropertyCompareRule< EFlightSpecification, EAdequateAirport >(
                     fromDateExpression,
                     aAdequateAirport => aAdequateAirport.FromDate,
-                    CompareRequirement.GreaterThanOrEqual,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.BiggerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'From date' in the Adequate Airports configuration is empty or if it's before or equal to the departure time on the Flight Specification"
                     )
                 );
@@ -59,8 +59,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new PropertyCompareRule< EFlightSpecification, EAdequateAirport >(
                     fromDateExpression,
                     aAdequateAirport => aAdequateAirport.ToDate,
-                    CompareRequirement.LessThanOrEqual,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.SmallerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'To date' in the Adequate Airports configuration is empty or if it's after or equal to the departure time on the Flight Specification"
                     )
                 );
@@ -76,8 +76,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new PropertyCompareRule< EFlightSpecification, EAdequateAirport >(
                     fromDateExpression,
                     fromTimeExpression1,
-                    CompareRequirement.GreaterThanOrEqual,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.BiggerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'From time' in the Adequate Airports configuration is empty or if it's before or equal to the departure time on the Flight Specification"
                     )
                 );
@@ -93,8 +93,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                                                 aAdequateAirport.FromTime == default( TimeSpan? ) ? DateTime.Today.Add( (TimeSpan)aAdequateAirport.ToTime ) :
                                                 DateTime.Today.Add( (TimeSpan)aAdequateAirport.ToTime ) < DateTime.Today.Add( (TimeSpan)aAdequateAirport.FromTime ) ? 
                                                                 DateTime.Today.Add( (TimeSpan)aAdequateAirport.ToTime ).AddDays( 1 ) : DateTime.Today.Add( (TimeSpan)aAdequateAirport.ToTime ),
-                    CompareRequirement.LessThanOrEqual,
-                    EmptyAction.ReturnTrue,
+                    CompareRequirement.SmallerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'To time' in the Adequate Airports configuration is empty or if it's after or equal to the departure time on the Flight Specification"
                     )
                 );
@@ -105,7 +105,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new SearchSequenceContainsRule< EFlightSpecification, EAdequateAirport >(
                     aFlightSpec => aFlightSpec.Aircraft.ATCInfo.TypeOfAircraft,
                     aAdequateAirport => aAdequateAirport.TypeOfAircrafts,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     description: "Returns true if the 'Type of Aircraft' in the Adequate Airports configuration is empty or if it's equal to the Type of Aircraft on the Flight Specification"
                     )
                 );
@@ -116,7 +116,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new SearchSequenceContainsRule< EFlightSpecification, EAdequateAirport >(
                     aFlightSpec => aFlightSpec.DestinationAirport.Identifier,
                     aAdequateAirport => aAdequateAirport.DestinationAirportIdentifiers,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     description: "Returns true if the 'Destination airport' in the Adequate Airports configuration is empty or if it's equal to the departure airport on the Flight Specification"
                     )
                 );
@@ -127,7 +127,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
                 new SearchSequenceContainsRule< EFlightSpecification, EAdequateAirport >(
                     aFlightSpec => aFlightSpec.DepartureAirport.Identifier,
                     aAdequateAirport => aAdequateAirport.DepartureAirportIdentifiers,
-                    EmptyAction.ReturnTrue,
+                    EmptyAction.TrueOnEitherEmpty,
                     description: "Returns true if the 'Departure airport' in the Adequate Airports configuration is empty or if it's equal to the departure airport on the Flight Specification"
                     )
                 );

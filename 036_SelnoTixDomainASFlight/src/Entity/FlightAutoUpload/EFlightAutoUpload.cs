@@ -64,51 +64,51 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
             matchRule.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => { return flightSpec.FLTNumber; },
                 (flightNoUpload) => { return flightNoUpload.FlightNumber; },
-                EmptyAction.AlwaysMatch,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,
                 "Returns true if the 'Flight Number' in the FlightAutoUpload configuration is empty or if it's equal to the flight number on the Flight Specification"));
             matchRule.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => { return flightSpec.Aircraft.TailNumber; },
                 (flightNoUpload) => { return flightNoUpload.TailNumber; },
-                EmptyAction.AlwaysMatch,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,
                 "Returns true if the 'Tail number' in the FlightAutoUpload configuration is empty or if it's equal to the tail number on the Flight Specification"));
             matchRule.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => { return flightSpec.DepartureAirport.Identifier; },
                 (flightNoUpload) => { return flightNoUpload.DepartureAirportIdentifier; },
-                EmptyAction.AlwaysMatch,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,
                 "Returns true if the 'Departure Airport' in the FlightAutoUpload configuration is empty or if it's equal to the departure airport on the Flight Specification"));
             matchRule.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => { return flightSpec.DestinationAirport.Identifier; },
                 (flightNoUpload) => { return flightNoUpload.DestinationAirportIdentifier; },
-                EmptyAction.AlwaysMatch,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,
                 "Returns true if the 'Destination Airport' in the FlightAutoUpload configuration is empty or if it's equal to the destination airport on the Flight Specification"));
             matchRule.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => flightSpec.DepartureTime.DayOfWeek,
                 (flightNoUpload) => flightNoUpload.WeekDays,
-                EmptyAction.AlwaysMatch,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'Weekdays' in the FlightAutoUpload configuration is empty or if it matches the day of week of the departure time on the Flight Specification"));
             // Greater with FromDate means the departure must be at or after FromDate, as the
             // description states.
             matchRule.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => flightSpec.DepartureTime,
                 (flightNoUpload) => flightNoUpload.FromDate,
-                CompareRequirement.Greater,
-                EmptyAction.AlwaysMatch,
+                CompareRequirement.BiggerThan,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'From time' in the FlightAutoUpload configuration is empty or if it's before or equal to the departure time on the Flight Specification"));
             // Less with ToDate means the departure must be at or before ToDate; a date-only ToDate
             // therefore excludes departures later that same day.
             matchRule.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => flightSpec.DepartureTime,
                 (flightNoUpload) => flightNoUpload.ToDate,
-                CompareRequirement.Less,
-                EmptyAction.AlwaysMatch,
+                CompareRequirement.SmallerTham,
+                EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'To Time' in the FlightAutoUpload configuration is empty or if it's after or equal to the departure time on the Flight Specification"));
 
             Rule = matchRule;

@@ -130,6 +130,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
             return m_FlightCalculator.CalculateFlightLog(flightSpec, flightRoute, flightCalculationType);
         }
 
+        public bool CalculateRouteCompareData(IEFlightSpecification flightSpec,
+            EFlightRoute flightRoute,
+            EFlightCalculationType flightCalculationType)
+        {
+            return m_FlightCalculator.CalculateRouteCompareData(flightSpec, flightRoute, flightCalculationType);
+        }
+
         public bool CompareRoutes(EFlightSpecification flightSpec, List<EFlightRoute> routes, Action<ASException> exceptionCallBack, EFlightCalculationType flightCalculationType,
             Action<Guid> routeCompareCompletedCallBack, Guid routeCompareGuid)
         {

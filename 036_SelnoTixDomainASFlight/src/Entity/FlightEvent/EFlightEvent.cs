@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightEvent
 		private ASSphereCoord3D<double, int> m_Position = null;
 		private IEFuelState m_FuelState = null;
 		private IEFlightPhase m_Phase = null;
-		private FlightEventProcedure m_flightEventProcedure = FlightEventProcedure.Standard;
+		private FlightEventProcedure m_flightEventProcedure = FlightEventProcedure.Normal;
 
 		/// <summary> Standard ctor of the EFlightEvent Class</summary>
 		public EFlightEvent( )
@@ -33,7 +33,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightEvent
 			m_Position = null;
 			m_FuelState = null;
 			m_Phase = null;
-			m_flightEventProcedure = FlightEventProcedure.Standard;
+			m_flightEventProcedure = FlightEventProcedure.Normal;
 		}
 
 		/// <summary> ctor of the EFlightEvent Class</summary>

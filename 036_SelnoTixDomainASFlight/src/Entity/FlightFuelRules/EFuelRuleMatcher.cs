@@ -12,7 +12,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
     public class EFuelRuleMatcher : ASMatcher<EFlightSpecification, EFuelRule>
     {
         /// <summary>
-        /// All rules must pass (AND). Each criterion with EmptyAction.MatchAll accepts a rule whose
+        /// All rules must pass (AND). Each criterion with EmptyAction.TrueOnEitherEmpty accepts a rule whose
         /// field is empty.
         /// </summary>
         public EFuelRuleMatcher(IEnumerable<EFuelRule> searchObjects) : base(searchObjects)
@@ -25,7 +25,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.Aircraft,
                     fuelRule => fuelRule.TypeOfAircraft, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     "Returns true if the 'Type Of Aircraft' in the FuelRules configuration is empty or if it's equal to the aircraft type on the Flight Specification"
                 )
             );
@@ -36,7 +36,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     fuelRule => fuelRule.TypeOfAircraft == null, 
                     false, 
-                    EmptyAction.MatchAll
+                    EmptyAction.TrueOnEitherEmpty
                 )
             );
 
@@ -46,7 +46,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.FLTNumber,
                     fuelRule => fuelRule.FlightNumber, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     false, 
                     true,
                     "Returns true if the 'Flight Number' in the FuelRules configuration is empty or if it's equal to the flight number on the Flight Specification"
@@ -59,7 +59,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.Aircraft.TailNumber,
                     fuelRule => fuelRule.TailNumber, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     "Returns true if the 'Tail number' in the FuelRules configuration is empty or if it's equal to the tail number on the Flight Specification"
                 )
             );
@@ -70,7 +70,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.DepartureAirport == null ? string.Empty : flightSpec.DepartureAirport.Identifier,
                     fuelRule => fuelRule.DepartureAirportIdentifier, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     false, 
                     true,
                     "Returns true if the 'Departure Airport' in the FuelRules configuration is empty or if it's equal to the departure airport on the Flight Specification"
@@ -83,7 +83,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.DestinationAirport == null ? string.Empty : flightSpec.DestinationAirport.Identifier,
                     fuelRule => fuelRule.DestinationAirportIdentifier, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     false, 
                     true,
                     "Returns true if the 'Destination Airport' in the FuelRules configuration is empty or if it's equal to the destination airport on the Flight Specification"
@@ -96,7 +96,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.DepartureAirport == null ? string.Empty : flightSpec.DepartureAirport.Identifier,
                     fuelRule => fuelRule.NotDepartureAirportIdentifier, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     false, 
                     true,
                     "Returns true if the 'Departure Airport' in the FuelRules configuration is empty or if it's NOT equal to the departure airport on the Flight Specification"
@@ -109,7 +109,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 (
                     flightSpec => flightSpec.DestinationAirport == null ? string.Empty : flightSpec.DestinationAirport.Identifier,
                     fuelRule => fuelRule.NotDestinationAirportIcaoCode, 
-                    EmptyAction.MatchAll, 
+                    EmptyAction.TrueOnEitherEmpty, 
                     false, 
                     true,
                     "Returns true if the 'Destination Airport' in the FuelRules configuration is empty or if it's NOT equal to the destination airport on the Flight Specification"

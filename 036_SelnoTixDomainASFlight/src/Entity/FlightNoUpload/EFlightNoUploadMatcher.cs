@@ -19,7 +19,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
             ruleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.Aircraft,
                     flightNoUpload => flightNoUpload.TypeOfAircraft,
-                    EmptyAction.AcceptEmpty,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Type Of Aircraft' in the NoUploads configuration is empty or if it's equal" +
                     " to the aircraft type on the Flight Specification"));
             // String checks ignore case, so "ab12" matches "AB12"; an empty value on the entry
@@ -27,36 +27,36 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
             ruleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.FLTNumber,
                     flightNoUpload => flightNoUpload.FlightNumber,
-                    EmptyAction.AcceptEmpty,
-                    useIgnorecaseComparer: true,
+                    EmptyAction.TrueOnEitherEmpty,
+                    ignoreCase: true,
                     description: "Returns true if the 'Flight Number' in the NoUploads configuration is empty" +
                     " or if it's equal to the flight number on the Flight Specification"));
             ruleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.Aircraft.TailNumber,
                     flightNoUpload => flightNoUpload.TailNumber,
-                    EmptyAction.AcceptEmpty,
-                    useIgnorecaseComparer: true,
+                    EmptyAction.TrueOnEitherEmpty,
+                    ignoreCase: true,
                     description: "Returns true if the 'Tail number' in the NoUploads configuration is empty"
                     + " or if it's equal to the tail number on the Flight Specification"));
             ruleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.DepartureAirport.Identifier,
                     flightNoUpload => flightNoUpload.DepartureAirportIdentifier,
-                    EmptyAction.AcceptEmpty,
-                    useIgnorecaseComparer: true,
+                    EmptyAction.TrueOnEitherEmpty,
+                    ignoreCase: true,
                     description: "Returns true if the 'Departure Airport' in the NoUploads configuration is empty"
                     + " or if it's equal to the departure airport on the Flight Specification"));
             ruleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.DestinationAirport.Identifier,
                     flightNoUpload => flightNoUpload.DestinationAirportIdentifier,
-                    EmptyAction.AcceptEmpty,
-                    useIgnorecaseComparer: true,
+                    EmptyAction.TrueOnEitherEmpty,
+                    ignoreCase: true,
                     description: "Returns true if the 'Destination Airport' in the NoUploads configuration is empty"
                     + " or if it's equal to the destination airport on the Flight Specification"));
             // The departure weekday must be in the list; an empty list accepts every day.
             ruleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.DepartureTime.DayOfWeek,
                     flightNoUpload => flightNoUpload.WeekDays,
-                    EmptyAction.AcceptEmpty,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Weekdays' in the FlightNoUploads configuration is empty or if it" +
                     " matches the day of week of the departure time on the Flight Specification"));
             // The departure time must be on or after the from date; a missing from date leaves the
@@ -64,8 +64,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.DepartureTime,
                     flightNoUpload => flightNoUpload.FromDate,
-                    CompareRequirement.GreaterThanOrEquals_GTE,
-                    EmptyAction.AcceptEmpty,
+                    CompareRequirement.BiggerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'From time' in the FlightNoUploads configuration is empty or if it's " +
                     "before or equal to the departure time on the Flight Specification"));
             // The departure time must be on or before the to date; with both dates missing, any
@@ -73,8 +73,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightNoUpload>(
                     flightSpec => flightSpec.DepartureTime,
                     flightNoUpload => flightNoUpload.ToDate,
-                    CompareRequirement.LesserThenOrEquals_LTE,
-                    EmptyAction.AcceptEmpty,
+                    CompareRequirement.SmallerThanOrEqual,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'To Time' in the FlightNoUploads configuration is empty or if it's " +
                     "after or equal to the departure time on the Flight Specification"));
             // The chain is used only after every rule has been added.

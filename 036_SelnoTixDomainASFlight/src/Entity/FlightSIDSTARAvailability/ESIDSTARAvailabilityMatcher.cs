@@ -15,7 +15,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSIDSTARAvailability
             // An empty or null aircraft type on the entry matches any aircraft.
             res.AddRule(new PropertyEqualsRule<EFlightSpecification, ESIDSTARAvailability>(
                 flightSpec => flightSpec.Aircraft, a => a.TypeOfAircraft,
-                EmptyAction.Empty | EmptyAction.Null, 
+                EmptyAction.FalseOnEitherEmpty | EmptyAction.FalseOnEitherEmpty, 
                 "Returns true if the 'TOA (Type Of Aircraft)' in the SID/STAR Availability configuration is empty or if it's equal to the Aircraft type on the Flight Specification"));
 
             // The two airport rules sit in an OR chain so that one availability list serves both
@@ -23,12 +23,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSIDSTARAvailability
             var orChain = new OrRuleChain<EFlightSpecification, ESIDSTARAvailability>();
             orChain.AddRule(new PropertyEqualsRule<EFlightSpecification, ESIDSTARAvailability>(
                 flightSpec => flightSpec.DepartureAirport.Identifier, rmk => rmk.Airport.Identifier,
-                EmptyAction.Empty | EmptyAction.Null, 
+                EmptyAction.FalseOnEitherEmpty | EmptyAction.FalseOnEitherEmpty, 
                 "Returns true if the 'Airport' in the ATC remarks configuration is empty or if it's equal to the departure airport on the Flight Specification"));
 
             orChain.AddRule(new PropertyEqualsRule<EFlightSpecification, ESIDSTARAvailability>(
                 flightSpec => flightSpec.DestinationAirport.Identifier, rmk => rmk.Airport.Identifier,
-                EmptyAction.Empty | EmptyAction.Null, 
+                EmptyAction.FalseOnEitherEmpty | EmptyAction.FalseOnEitherEmpty, 
                 "Returns true if the 'Airport' in the ATC remarks configuration is empty or if it's equal to the destination airport on the Flight Specification"));
             
             // The OR chain is added as a single rule of the AND chain, so at least one airport

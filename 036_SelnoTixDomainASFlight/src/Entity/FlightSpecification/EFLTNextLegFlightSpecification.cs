@@ -51,6 +51,6 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
         /// <summary>
         /// Fixed to FLT, because NextLegData holds the lines in that format.
         /// </summary>
-        public override NextLegDataFormat NextLegDataFormat => NextLegDataFormat.FLT;
+        public override NextLegDataFormat NextLegDataFormat => NextLegDataFormat.FLTNextLegFlight;
     }
 }

@@ -15,7 +15,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
         /// Starts at NONE, so IsValidForCalculation returns false until a real fuel-flow profile is
         /// assigned.
         /// </summary>
-        EAircraftHoldingProfileV2 m_holdingFuelType = new EAircraftHoldingProfileV2 { FuelFlowProfile = FuelFlowProfile.NONE };
+        EAircraftHoldingProfileV2 m_holdingFuelType = new EAircraftHoldingProfileV2 { FuelFlowProfile = FuelFlowProfile.None };
         public bool IsFuelManuel { get; set; }
         /// <summary>
         /// Assigns without opening a transaction, so no change is recorded and validity is not
@@ -109,7 +109,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
         public bool IsValidForCalculation()
         {
             // The setter accepts null, hence the null check before reading the profile.
-            if (HoldingFuelType != null && HoldingFuelType.FuelFlowProfile != FuelFlowProfile.NONE)
+            if (HoldingFuelType != null && HoldingFuelType.FuelFlowProfile != FuelFlowProfile.None)
             {
                 // A percentage of cruise fuel flow also needs a cruise profile; without one this
                 // branch falls through and the method returns false.

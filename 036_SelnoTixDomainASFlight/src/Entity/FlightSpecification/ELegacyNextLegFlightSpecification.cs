@@ -53,7 +53,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
 		/// formats.
 		/// </summary>
 		public override NextLegDataFormat NextLegDataFormat 
-			=> NextLegDataFormat.Legacy;
+			=> NextLegDataFormat.LegacyUploadScheduleFlight;
 
 		#region NonPublic Fields
 

@@ -21,14 +21,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
             andRules.AddRule(new SearchSequenceContainsRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.Aircraft,
                 taxi => taxi.TypeOfAircraft, 
-                EmptyAction.ReturnTrueOnEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'Type Of Aircraft' in the Taxi configuration is empty or if it's equal to the aircraft on the Flight Specification"));
             // A missing airport or an empty identifier on the flight is passed on as null, so the
             // rule's empty handling applies.
             andRules.AddRule(new StringPropertyEqualsRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.DepartureAirport is null ? null : string.IsNullOrEmpty(flightSpec.DepartureAirport.Identifier) ? null : flightSpec.DepartureAirport.Identifier,
                 taxi => taxi.AirportIdentifier,
-                EmptyAction.ReturnTrueOnEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,
                 $"Returns true if the 'Airport' in the Taxi configuration is empty or if it's equal to the departure airport on the Flight Specification"));
@@ -37,7 +37,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
             andRules.AddRule(new StringPropertyEqualsRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.DepartureRunway is null ? null : string.IsNullOrEmpty(flightSpec.DepartureRunway.Identifier) ? null : flightSpec.DepartureRunway.Identifier,
                 taxi => taxi.RunwayId,
-                EmptyAction.ReturnTrueOnEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 true,
                 true,
                 "Returns true if the 'Runway' in the Taxi configuration is empty or if it's equal to the departure runway on the Flight Specification"));
@@ -47,8 +47,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
             andRules.AddRule(new PropertyCompareRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.DepartureTime, 
                 taxi => taxi.FromDate,
-                CompareRequirement.EqualOrBigger,
-                EmptyAction.ReturnTrueOnEmpty,
+                CompareRequirement.BiggerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'From Date' in the Taxi configuration is empty or if it's bigger than or equal to the departure time on the Flight Specification"));
             // A ToDate of 2024-03-10 00:00 becomes 2024-03-11 00:00, so a departure at 18:00 on
             // the 10th still matches.
@@ -56,8 +56,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
                 // Add 1 day to ToDate to include the last day. Otherwise only hours outside the route's active dates will be considered
                 flightSpec => flightSpec.DepartureTime, 
                 taxi => taxi.ToDate.HasValue ? taxi.ToDate.Value.AddDays(1) : taxi.ToDate,
-                CompareRequirement.EqualOrSmaller,
-                EmptyAction.ReturnTrueOnEmpty,
+                CompareRequirement.SmallerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'To Date' in the Taxi configuration is empty or if it's smaller than or equal to the departure time on the Flight Specification"));
 
             // Compares only the time of day, so the time window applies on every day inside the
@@ -65,18 +65,18 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
             andRules.AddRule(new PropertyCompareRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.DepartureTime.TimeOfDay, 
                 taxi => taxi.FromTime,
-                CompareRequirement.EqualOrBigger,
-                EmptyAction.ReturnTrueOnEmpty,
+                CompareRequirement.BiggerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'From Time' in the Taxi configuration is empty or if it's bigger than or equal to the time-part of the departure time on the Flight Specification"));
             andRules.AddRule(new PropertyCompareRule<EFlightSpecification, ETaxi>(
                 flightSpec => flightSpec.DepartureTime.TimeOfDay, 
                 taxi => taxi.ToTime,
-                CompareRequirement.EqualOrSmaller,
-                EmptyAction.ReturnTrueOnEmpty,
+                CompareRequirement.SmallerThanOrEqual,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'To Time' in the Taxi configuration is empty or if it's smaller than or equal to the time-part of the departure time on the Flight Specification"));
 
             // Only entries with ActiveTakeoff set to true pass this rule.
-            andRules.AddRule(new SimplePropertySelectionRule<EFlightSpecification, ETaxi>(taxi => taxi.ActiveTakeoff, true, EmptyAction.ReturnTrueOnEmpty));
+            andRules.AddRule(new SimplePropertySelectionRule<EFlightSpecification, ETaxi>(taxi => taxi.ActiveTakeoff, true, EmptyAction.TrueOnEitherEmpty));
             Rule = andRules;
         }
 

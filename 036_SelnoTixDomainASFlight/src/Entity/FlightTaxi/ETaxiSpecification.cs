@@ -5,7 +5,7 @@ using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
 
 namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
 {
-    public class ETaxiSpecification : IETaxiSpecification
+    public class ETaxiSpecification : IETaxiSpecification, INotifyPropertyTransactionEnabledObject
     {
         public event PropertyChangedEventHandler PropertyChanged;
         /// <summary>

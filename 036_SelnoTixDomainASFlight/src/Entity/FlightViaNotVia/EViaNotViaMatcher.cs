@@ -19,13 +19,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightViaNotVia
             andRules.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EViaNotVia>(
                 flightSpec => flightSpec.DepartureAirport.Identifier,
                 viaNotvia => viaNotvia.DepartureAirportIdentifiers, 
-                EmptyAction.ReturnTrueOnEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'Airport' in the Via/NotVia is empty or if one of the listed airports is equal to the departure airport on the Flight Specification"));
             // An entry with an empty destination list applies to every destination airport.
             andRules.AddRule(new SearchSequenceContainsRule<EFlightSpecification, EViaNotVia>(
                 flightSpec => flightSpec.DestinationAirport.Identifier,
                 viaNotvia => viaNotvia.DestinationAirportIdentifiers, 
-                EmptyAction.ReturnTrueOnEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 $"Returns true if the 'Airport' in the Via/NotVia is empty or if one of the listed airports is equal to the destination airport on the Flight Specification"));
 
             Rule = andRules;

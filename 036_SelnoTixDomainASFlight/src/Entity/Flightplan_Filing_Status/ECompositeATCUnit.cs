@@ -26,6 +26,16 @@ namespace SelnoTix.Domain.ASFlight.Entity.Flightplan_Filing_Status
 		/// <summary>
 		/// Builds no filing status and returns null for any stage and result.
 		/// </summary>
+		public override Business_Rules.EATCStageValidator CreateStageValidator()
+		{
+			throw new NotSupportedException();
+		}
+
+		public override Business_Rules.EATCResponseValidator CreateResponseValidator()
+		{
+			throw new NotSupportedException();
+		}
+
 		protected override EATCFilingStatus createFilingStatus(EATCStage stage, EATCFilingResult result)
 		{
 			return null;

@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ASFlight.Entity.Flightplan_Filing_Status.Business_Rules;
 using SelnoTix.Utility.ASAviationCodes.ICAO;
 using System;
 namespace SelnoTix.Domain.ASFlight.Entity.Flightplan_Filing_Status
@@ -8,6 +9,16 @@ namespace SelnoTix.Domain.ASFlight.Entity.Flightplan_Filing_Status
             : base(atcName, atcAddress)
 		{
 		}
+
+        public override EATCStageValidator CreateStageValidator()
+        {
+            return new ENonInteractiveATCStageValidator();
+        }
+
+        public override EATCResponseValidator CreateResponseValidator()
+        {
+            return new EATCResponseValidator();
+        }
 
         protected override EATCFilingStatus createFilingStatus(EATCStage stage, EATCFilingResult result)
 		{

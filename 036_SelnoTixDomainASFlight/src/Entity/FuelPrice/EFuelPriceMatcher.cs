@@ -17,26 +17,26 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelPrice
                 new PropertyEqualsRule<EFlightSpecification, EFuelPrice>(
                     flightSpec => flightSpec.DepartureAirport.Identifier,
                     price => price.Airport.Identifier,
-                    EmptyAction.IsAlwaysAMatch,
-                    explanation: "Returns true if the 'Airport' in the FuelPrice configuration is empty or if it's equal to the departure airport on the Flight Specification"));
+                    EmptyAction.TrueOnEitherEmpty,
+                    description: "Returns true if the 'Airport' in the FuelPrice configuration is empty or if it's equal to the departure airport on the Flight Specification"));
 
             // Checks the flight's destination against the configured destination list.
             andRuleChain.AddRule(
                 new SearchSequenceContainsRule<EFlightSpecification, EFuelPrice>(
                     flightSpec => flightSpec.DestinationAirport.Identifier,
                     price => price.DestinationAirportIdentifiers,
-                    EmptyAction.IsAlwaysAMatch,
-                    explanation: "Returns true if the 'Destination airports' collection in the FuelPrice configuration is empty or if it contains the departure airport on the Flight Specification"));
+                    EmptyAction.TrueOnEitherEmpty,
+                    description: "Returns true if the 'Destination airports' collection in the FuelPrice configuration is empty or if it contains the departure airport on the Flight Specification"));
 
             // Flight number comparison is case-sensitive after whitespace removal.
             andRuleChain.AddRule(
                 new StringPropertyEqualsRule<EFlightSpecification, EFuelPrice>(
                     flightSpec => flightSpec.FLTNumber,
                     price => price.FltNumber,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     ignoreCase: false,
-                    removeWhiteSpaceBeforeChecking: true,
-                    explanation: "Returns true if the 'Flight number' in the FuelPrice configuration is empty or if it's equal to the flight number on the Flight Specification"));
+                    removeWhiteSpace: true,
+                    description: "Returns true if the 'Flight number' in the FuelPrice configuration is empty or if it's equal to the flight number on the Flight Specification"));
             
             Rule = andRuleChain;
         }

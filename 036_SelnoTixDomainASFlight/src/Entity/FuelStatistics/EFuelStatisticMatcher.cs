@@ -19,7 +19,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelStatistics
                 new SearchSequenceContainsRule<EFlightSpecification, IEFuelStatistic>(
                     flightSpec => flightSpec.Aircraft,
                     fuelStatistic => fuelStatistic.TypeOfAircraft,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Type Of Aircraft' in the fuel statistic configuration is empty or if it's equal to the aircraft type on the Flight Specification"));
           
             // Comparison is case-sensitive, with whitespace removed before checking.
@@ -27,20 +27,20 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelStatistics
                 new StringPropertyEqualsRule<EFlightSpecification, IEFuelStatistic>(
                     flightSpec => flightSpec.DepartureAirport.Identifier,
                     fuelStatistic => fuelStatistic.DepartureAirportIcaoCode,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     ignoreCase: false,
-                    removeWhiteSpaceBeforeChecking: true,
-                    explanation: "Returns true if the 'Departure Airport' in the fuel statistic configuration is empty or if it's equal to the departure airport on the Flight Specification"));
+                    removeWhiteSpace: true,
+                    description: "Returns true if the 'Departure Airport' in the fuel statistic configuration is empty or if it's equal to the departure airport on the Flight Specification"));
 
             // Same rules as the departure check, applied to the destination airport.
             andRuleChain.AddRule(
                 new StringPropertyEqualsRule<EFlightSpecification, IEFuelStatistic>(
                     flightSpec => flightSpec.DestinationAirport.Identifier,
                     fuelStatistic => fuelStatistic.DestinationAirportIcaoCode,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     ignoreCase: false,
-                    removeWhiteSpaceBeforeChecking: true,
-                    explanation: "Returns true if the 'Destination Airport' in the fuel statistic configuration is empty or if it's equal to the destination airport on the Flight Specification"));
+                    removeWhiteSpace: true,
+                    description: "Returns true if the 'Destination Airport' in the fuel statistic configuration is empty or if it's equal to the destination airport on the Flight Specification"));
 
             Rule = andRuleChain;
         }

@@ -17,7 +17,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Index
                 new SearchSequenceContainsRule<EFlightSpecification, EIndex>(
                     flightSpec => flightSpec.Aircraft.ATCInfo.TypeOfAircraft,
                     e => e.TypeOfAircrafts,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Aircraft' in the Aircraft configuration is empty or if it's equal to the Aircraft on the Flight Specification"));
 
             // The parameter named Email is the index being tested.
@@ -25,7 +25,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Index
                 new SearchSequenceContainsRule<EFlightSpecification, EIndex>(
                     flightSpec => flightSpec.Aircraft.TailNumber,
                     Email => Email.TailNumber,
-                    EmptyAction.IsAlwaysAMatch,
+                    EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'Tail number' in the Email configuration is empty or if it's equal to the tail number on the Flight Specification"));
 
             Rule = andRuleChain;

@@ -55,12 +55,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 			// The order matters. The load is first refilled to the maximum, then cut by zero-fuel
 			// mass, fuel policy, ramp, takeoff and then landing limits. Each step may hand a null
 			// log to the next, which forces a recalculation.
-			TrySetMaxLoad(flightSpec, ELoadTypes.CARGO, flightlog, flightCalculationType);
-			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.CARGO);
-			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.CARGO);
-			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.CARGO);
-			flightlog = TryTakeoffMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.CARGO);
-			flightlog = TryLandingMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.CARGO);
+			TrySetMaxLoad(flightSpec, ELoadTypes.Cargo, flightlog, flightCalculationType);
+			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.Cargo);
+			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
+			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
+			flightlog = TryTakeoffMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
+			flightlog = TryLandingMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
 			// These figures are recorded so the next TrySetMaxLoad can tell whether a maximum-load
 			// refill is needed.
 			flightSpec.LastActualFuel = flightlog.TripPackage.FuelPackage.ActualFuel.In(flightSpec.Aircraft.Type.WeightUnit);
@@ -93,12 +93,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				return flightlog;
 			}
 
-			TrySetMaxLoad(flightSpec, ELoadTypes.PAYLOAD, flightlog, flightCalculationType);
-			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.PAYLOAD);
-			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.PAYLOAD);
-			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.PAYLOAD);
-			flightlog = TryTakeoffMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.PAYLOAD);
-			flightlog = TryLandingMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.PAYLOAD);
+			TrySetMaxLoad(flightSpec, ELoadTypes.Payload, flightlog, flightCalculationType);
+			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.Payload);
+			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
+			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
+			flightlog = TryTakeoffMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
+			flightlog = TryLandingMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
 
 			flightSpec.LastActualFuel = flightlog.TripPackage.FuelPackage.ActualFuel.In(flightSpec.Aircraft.Type.WeightUnit);
 			flightSpec.LastAircraftTakeOffMassLimit = flightSpec.TakeOffMassLimit.In(flightSpec.Aircraft.Type.WeightUnit);
@@ -113,7 +113,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				var totalScheduledCargoLoad = GetScheduledLoad(flightSpec, loadType, false);
 
 				var scheduleTotalCargoLoad = 0.0;
-				if (loadType == ELoadTypes.CARGO)
+				if (loadType == ELoadTypes.Cargo)
 				{
 					var totalCargoCapacity = flightSpec.AircraftState.Structure.CargoCompartmentList.TotalRemainingCapacity().In(flightSpec.Aircraft.Type.WeightUnit);
 					scheduleTotalCargoLoad = totalScheduledCargoLoad + totalCargoCapacity;
@@ -193,8 +193,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
 		private EFlightLog TryFuelOffloading(EFlightSpecification flightSpec, EFlightRoute flightRoute, EFlightCalculationType flightCalculationType, EFlightLog flightlog, ELoadTypes loadType)
 		{
-			if (flightSpec.FuelPolicy.PolicyType == FuelLoadPolicyType.Maximum ||
-				flightSpec.FuelPolicy.PolicyType == FuelLoadPolicyType.MaxFuel)
+			if (flightSpec.FuelPolicy.PolicyType == FuelLoadPolicyType.MaximumCapacityPolicy ||
+				flightSpec.FuelPolicy.PolicyType == FuelLoadPolicyType.MaximumCapacityPolicy)
 			{
 				return flightlog;
 			}
@@ -306,7 +306,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				var totalAcMaxZfm = flightSpec.AircraftState.Aircraft.Type.MaxRampMass.In(flightSpec.Aircraft.Type.WeightUnit);
 				// For payload, the calculated payload is added on top of the mass in the log
 				// before it is compared with the limit.
-				var totalZfm = loadType == ELoadTypes.CARGO
+				var totalZfm = loadType == ELoadTypes.Cargo
 					? flightlog.AircraftRampMass.In(flightSpec.Aircraft.Type.WeightUnit)
 					: (flightlog.AircraftRampMass + flightlog.CalculatedPayload).In(flightSpec.Aircraft.Type.WeightUnit);
 
@@ -346,7 +346,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
 				//Checks take off load against maximum
 				var totalAcMaxZfm = flightSpec.TakeOffMassLimit.In(flightSpec.Aircraft.Type.WeightUnit);
-				var totalZfm = loadType == ELoadTypes.CARGO
+				var totalZfm = loadType == ELoadTypes.Cargo
 					? flightlog.AircraftTakeoffMass.In(flightSpec.Aircraft.Type.WeightUnit)
 					: (flightlog.AircraftTakeoffMass + flightlog.CalculatedPayload).In(flightSpec.Aircraft.Type.WeightUnit);
 
@@ -386,7 +386,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
 				//Checks landing load against maximum
 				var totalAcMaxZfm = flightSpec.LandingMassLimit.In(flightSpec.Aircraft.Type.WeightUnit);
-				var totalZfm = loadType == ELoadTypes.CARGO
+				var totalZfm = loadType == ELoadTypes.Cargo
 					? flightlog.AircraftLandingMass.In(flightSpec.Aircraft.Type.WeightUnit)
 					: (flightlog.AircraftLandingMass + flightlog.CalculatedPayload).In(flightSpec.Aircraft.Type.WeightUnit);
 
@@ -423,7 +423,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
 		private static double GetScheduledLoad(EFlightSpecification flightSpec, ELoadTypes loadType, bool tryFirstCargoOffLoad = false)
 		{
-			if (loadType == ELoadTypes.CARGO)
+			if (loadType == ELoadTypes.Cargo)
 			{
 				if (tryFirstCargoOffLoad == false)
 				{
@@ -457,7 +457,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 			// The load is rounded to whole units in the aircraft weight unit. Example: 849.6
 			// becomes 850.
 			var passengerMass = ASMass.Create((int) System.Math.Round(load), flightSpec.Aircraft.Type.WeightUnit);
-			if (loadType == ELoadTypes.CARGO)
+			if (loadType == ELoadTypes.Cargo)
 			{
 				flightSpec.AircraftState.Structure.PaxCompartmentList.StandardLuggageEnabled = standardLuggageEnabled;
 				flightSpec.AircraftState.Structure.CargoCompartmentList.SetWeight(passengerMass, CargoType.Cargo);

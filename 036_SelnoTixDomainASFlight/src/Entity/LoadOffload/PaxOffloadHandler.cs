@@ -86,7 +86,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
                 if (flightlog == null)
                 {
-                    flightlog = FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
+                    flightlog = (EFlightLog)FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
                 }
 
                 if (flightSpec.AircraftState.Structure.PaxCompartmentList.TotalNumberOfPax() == 0)
@@ -119,7 +119,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
                 if (flightlog == null)
                 {
-                    flightlog = FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
+                    flightlog = (EFlightLog)FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
                 }
 
                 if (flightSpec.AircraftState.Structure.PaxCompartmentList.TotalNumberOfPax() == 0)
@@ -150,7 +150,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 
                 if (flightlog == null)
                 {
-                    flightlog = FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
+                    flightlog = (EFlightLog)FlightCalculatorAdapter.CalculateFinalizedFlightLog(flightSpec, flightRoute, flightCalculationType);
                 }
 
                 if (flightSpec.AircraftState.Structure.PaxCompartmentList.TotalNumberOfPax() == 0)

@@ -20,7 +20,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Mel
             andRuleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, IEMel>(
                 flightSpec => flightSpec.Aircraft.Type.ICAOId,
                 mel => mel.TypeOfAircraftIcao,
-                EmptyAction.ReturnTrueWhenEmpty,               
+                EmptyAction.TrueOnEitherEmpty,               
                 "Returns true if the 'Type Of Aircraft' in the Mel configuration is empty or if it's equal to the aircraft type on the Flight Specification"
             ));
 
@@ -29,7 +29,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Mel
             andRuleChain.AddRule(new StringPropertyEqualsRule<EFlightSpecification, IEMel>(
                 flightSpec => flightSpec.FLTNumber,
                 mel => mel.FlightNumber,
-                EmptyAction.ReturnTrueWhenEmpty,
+                EmptyAction.TrueOnEitherEmpty,
                 false,
                 true,             
                 "Returns true if the 'Flight Number' in the Mel configuration is empty or if it's equal to the flight number on the Flight Specification"
@@ -39,7 +39,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Mel
             andRuleChain.AddRule(new SearchSequenceContainsRule<EFlightSpecification, IEMel>(
                 flightSpec => flightSpec.Aircraft.TailNumber,
                 mel => mel.TailNumber,
-                EmptyAction.ReturnTrueWhenEmpty,                
+                EmptyAction.TrueOnEitherEmpty,                
                 "Returns true if the 'Tail number' in the Mel configuration is empty or if it's equal to the tail number on the Flight Specification"
             ));
 

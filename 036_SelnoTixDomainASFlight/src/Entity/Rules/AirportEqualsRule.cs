@@ -15,7 +15,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Rules
         public AirportEqualsRule(
             Expression<Func<SpecificationType, object>> specProp,
             Expression<Func<SearchType, object>> searchProp,
-            EmptyAction emptyAction = EmptyAction.Empty | EmptyAction.Null,
+            EmptyAction emptyAction = EmptyAction.FalseOnEitherEmpty,
             string description = ""
         ) : base(specProp, searchProp, emptyAction, description) { }
 

@@ -20,34 +20,34 @@ namespace SelnoTix.Domain.ASFlight.Entity.StandardAlternate
       rule.AddRule(
         new PropertyEqualsRule<EFlightSpecification, EStandardAlternate>(flightSpec => flightSpec.DestinationAirport == null ? string.Empty : flightSpec.DestinationAirport.Identifier,
           stdAlt => stdAlt.DestinationAirport == null ? string.Empty : stdAlt.DestinationAirport.Identifier,
-          EmptyAction.BothEmptyReturnFalse,
+          EmptyAction.FalseOnBothEmpty,
           "Returns true if the 'Destination airport' in the Standard Alternate configuration is equal to the destination airport on the Flight Specification. If the destination airport in both the Standard Alternate configuration and on the Flight Specification is empty, then return false")
       );
       rule.AddRule(
         new StringPropertyEqualsRule<EFlightSpecification, EStandardAlternate>(flightSpec => flightSpec.FLTNumber, stdAlt => stdAlt.FltNumber,
-          EmptyAction.OneEmptyReturnTrue, true, true,
+          EmptyAction.TrueOnEitherEmpty, true, true,
           "Returns true if the 'Flight number' in the Standard Alternate configuration is empty or if it's equal to the flight number on the Flight Specification")
       );
       rule.AddRule(
         new SearchSequenceContainsRule<EFlightSpecification, EStandardAlternate>(flightSpec => flightSpec.Aircraft, stdAlt => stdAlt.TypeOfAircraft,
-          EmptyAction.OneEmptyReturnTrue,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'Type Of Aircraft' in the Standard Alternate configuration is empty or if it's equal to the aircraft type on the Flight Specification")
       );
       rule.AddRule(
-        new SimplePropertySelectionRule<EFlightSpecification, EStandardAlternate>(stdAlt => stdAlt.IsActive, true, EmptyAction.OneEmptyReturnTrue)
+        new SimplePropertySelectionRule<EFlightSpecification, EStandardAlternate>(stdAlt => stdAlt.IsActive, true, EmptyAction.TrueOnEitherEmpty)
       );
       // The weekday comes from the departure time, while the date and time windows below are
       // checked against the estimated arrival time.
       rule.AddRule(
         new SearchSequenceContainsRule<EFlightSpecification, EStandardAlternate>(flightSpec => flightSpec.DepartureTime.DayOfWeek, stdAlt => stdAlt.Weekdays,
-          EmptyAction.OneEmptyReturnTrue,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'Day Of week' in the Standard Alternate configuration is empty or if it's equal to the day of week of the DepartureTime on the Flight Specification"));
       rule.AddRule(
         new PropertyCompareRule<EFlightSpecification, EStandardAlternate>(
           flightSpec => (DateTime?)flightSpec.EstimatedArrivalTime,
           stdAlt => stdAlt.FromDate,
-          CompareRequirement.SourceBiggerThanOrEqualToCompareObject,
-          EmptyAction.OneEmptyReturnTrue,
+          CompareRequirement.BiggerThanOrEqual,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'From Date' in the Standard Alternate configuration is empty or if it's bigger than or equal to the ScheduledTimeOfArrival on the Flight Specification")
       );
       // ToDate is moved one day on, so a ToDate of 2nd at midnight becomes 3rd at midnight and an
@@ -56,8 +56,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.StandardAlternate
         new PropertyCompareRule<EFlightSpecification, EStandardAlternate>(
           flightSpec => (DateTime?)flightSpec.EstimatedArrivalTime,
           stdAlt => stdAlt.ToDate.HasValue ? (DateTime?)stdAlt.ToDate.Value.AddDays(1) : stdAlt.ToDate,//adding a day so that it includes the end date
-          CompareRequirement.SourceSmallerThanOrEqualToCompareObject,
-          EmptyAction.OneEmptyReturnTrue,
+          CompareRequirement.SmallerThanOrEqual,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'To Date' in the Standard Alternate configuration is empty or if it's smaller than or equal to the ScheduledTimeOfArrival on the Flight Specification")
       );
       // The time window uses only the time of day, so it applies on every date within the date
@@ -66,8 +66,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.StandardAlternate
         new PropertyCompareRule<EFlightSpecification, EStandardAlternate>(
           flightSpec => (TimeSpan?)flightSpec.EstimatedArrivalTime.TimeOfDay,
           stdAlt => stdAlt.FromTime,
-          CompareRequirement.SourceBiggerThanOrEqualToCompareObject,
-          EmptyAction.OneEmptyReturnTrue,
+          CompareRequirement.BiggerThanOrEqual,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'From Time' in the Standard Alternate configuration is empty or if it's bigger than or equal to the time-part of the ScheduledTimeOfArrival on the Flight Specification")
       );
       // FromTime and ToTime are compared independently, so a window that crosses midnight
@@ -76,8 +76,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.StandardAlternate
         new PropertyCompareRule<EFlightSpecification, EStandardAlternate>(
           flightSpec => (TimeSpan?)flightSpec.EstimatedArrivalTime.TimeOfDay,
           stdAlt => stdAlt.ToTime,
-          CompareRequirement.SourceSmallerThanOrEqualToCompareObject,
-          EmptyAction.OneEmptyReturnTrue,
+          CompareRequirement.SmallerThanOrEqual,
+          EmptyAction.TrueOnEitherEmpty,
           "Returns true if the 'To Time' in the Standard Alternate configuration is empty or if it's smaller than or equal to the time-part of the ScheduledTimeOfArrival on the Flight Specification")
       );
       // The chain is only assigned once every rule has been added, so matching always uses the

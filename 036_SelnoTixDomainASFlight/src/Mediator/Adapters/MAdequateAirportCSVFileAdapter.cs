@@ -14,7 +14,7 @@ using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Foundation.PelroVo;
 using SelnoTix.Utility.ASGenericConverters;
 using ASInterfaces.UserInterfaces;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.Adapters
 {

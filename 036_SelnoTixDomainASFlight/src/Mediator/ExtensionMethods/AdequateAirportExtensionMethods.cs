@@ -7,6 +7,7 @@ using SelnoTix.Utility.ASGeometry.Primitives;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute;
+using SelnoTix.Utility.ASUnits.Length;
 using Microsoft.SqlServer.Types;
 using System.Data.SqlTypes;
 
@@ -28,7 +29,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.ExtensionMethods
             list = airports.Where(airport => airport != null &&
                                              airport.Position != null &&
                                              airport.Runways != null &&
-                                             airport.LongestRunwayLength() > flightSpec.Aircraft.Type.MinRunwayLength).ToList();
+                                             ASLength.Create<Feet>(airport.LongestRunwayLength * 100) > flightSpec.Aircraft.Type.MinRunwayLength).ToList();
 
             return list;
 		}

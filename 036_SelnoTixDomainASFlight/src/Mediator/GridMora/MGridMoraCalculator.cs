@@ -214,7 +214,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
                     // The remark carries the "Warning: " header; the route message does not, since
                     // its type already marks it as an error.
                     this.FlightSpec.FlightRoute.GridMoraRemarks = WarningHeader + message;
-                    this.FlightSpec.FlightRoute.RouteMessageAdd(message, RouteMessageType.Error, RouteMessageSource);
+                    this.FlightSpec.FlightRoute.RouteMessageAdd(message, RouteMessageType.ERROR, RouteMessageSource);
                 }
             }
         }
@@ -229,7 +229,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
                 {
                     var message = Strings.FlightBelowGridMora + Environment.NewLine + alternate1GridMoraResult.GridMoraWarning;
                     this.FlightSpec.ALT1Route.GridMoraRemarks = WarningHeader + message;
-                    this.FlightSpec.ALT1Route.RouteMessageAdd(message, RouteMessageType.Error, RouteMessageSource);
+                    this.FlightSpec.ALT1Route.RouteMessageAdd(message, RouteMessageType.ERROR, RouteMessageSource);
                 }
             }
         }
@@ -244,7 +244,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
                 {
                     string message = Strings.FlightBelowGridMora + Environment.NewLine + alternate2GridMoraResult.GridMoraWarning;
                     this.FlightSpec.ALT2Route.GridMoraRemarks = WarningHeader + message;
-                    this.FlightSpec.ALT2Route.RouteMessageAdd(message, RouteMessageType.Error, RouteMessageSource);
+                    this.FlightSpec.ALT2Route.RouteMessageAdd(message, RouteMessageType.ERROR, RouteMessageSource);
                 }
             }
         }
@@ -259,7 +259,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
                 {
                     var message = Strings.FlightBelowGridMora + Environment.NewLine + takeOffAlternateGridMoraResult.GridMoraWarning;
                     this.FlightSpec.DALTRoute.GridMoraRemarks = WarningHeader + message;
-                    this.FlightSpec.DALTRoute.RouteMessageAdd(message, RouteMessageType.Error, RouteMessageSource);
+                    this.FlightSpec.DALTRoute.RouteMessageAdd(message, RouteMessageType.ERROR, RouteMessageSource);
                 }
             }
         }

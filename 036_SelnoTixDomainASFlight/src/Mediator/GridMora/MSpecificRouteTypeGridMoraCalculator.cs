@@ -211,17 +211,17 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             // The checks run in order, so a later match overrides an earlier one. Descent is
             // tested last and wins over cruise. Example: route 300 NM, descent 100 NM gives
             // descent start 200 NM, so a segment starting at 210 NM is Descent.
-            FlightPhaseCode flightPhase = FlightPhaseCode.Climb;
+            FlightPhaseCode flightPhase = FlightPhaseCode.ClimbPhase;
             // The phase moves to cruise only once the segment end lies strictly past top of climb.
             // A segment ending exactly at the climb distance stays Climb.
             if (routeSegment.ToPoint.AccumulatedDistance > climbDistance) {
-                flightPhase = FlightPhaseCode.Cruise;
+                flightPhase = FlightPhaseCode.CruisePhase;
             }
             var descentDistanceStart = GetDescentStartDistance(descentDistance);
             // Descent is decided by the segment start, not its end, so a segment that crosses top
             // of descent counts as cruise.
             if (routeSegment.FromPoint.AccumulatedDistance > descentDistanceStart) {
-                flightPhase = FlightPhaseCode.Descent;
+                flightPhase = FlightPhaseCode.DescendPhase;
             }
             return flightPhase;
         }
@@ -244,15 +244,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
 
             // A phase other than the three handled here leaves the level at 0.
             var flightLevel = 0;
-            if (flightPhase == FlightPhaseCode.Climb) {
+            if (flightPhase == FlightPhaseCode.ClimbPhase) {
                 // Calculate flightlevel during climb phase
                 flightLevel = GetFlightlevelForClimbPoint(routePoint, climbDistance);
             }
-            if (flightPhase == FlightPhaseCode.Cruise) {
+            if (flightPhase == FlightPhaseCode.CruisePhase) {
                 // Calculate flightlevel during cruise phase
                 flightLevel = GetFlightlevelForCruisePoint(routePoint);
             }
-            if (flightPhase == FlightPhaseCode.Descent) {
+            if (flightPhase == FlightPhaseCode.DescendPhase) {
                 // Calculate flightlevel during descent phase
                 flightLevel = GetFlightlevelForDescentPoint(routePoint, descentDistance);
             }
@@ -495,9 +495,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             warningText += GetRoutePointName(toPoint);
             // The wording follows the phase stored in the violation, not the phase worked out in
             // GetGridMoraResult.
-            if (gridMoraViolation.FlightPhase == FlightPhaseCode.Climb) {
+            if (gridMoraViolation.FlightPhase == FlightPhaseCode.ClimbPhase) {
                 warningText += " - Climbing to flightlevel: " + (currentFlightlevel);
-            } else if (gridMoraViolation.FlightPhase == FlightPhaseCode.Descent) {
+            } else if (gridMoraViolation.FlightPhase == FlightPhaseCode.DescendPhase) {
                 warningText += " - Descending from flightlevel: " + (currentFlightlevel);
             } else {
                 warningText += " - Flightlevel: " + (currentFlightlevel);
@@ -738,7 +738,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                                                                                                  routeSegment.ToPoint); // The current cruise flightlevel...
 
                 // Check whether the Grid Mora elements intersect the climb segment...
-                gridMoraViolation = GetGridMoraViolationFromRouteSegment(climbSegmentToOriginalFromPoint, gridMoraList, FlightPhaseCode.Climb);
+                gridMoraViolation = GetGridMoraViolationFromRouteSegment(climbSegmentToOriginalFromPoint, gridMoraList, FlightPhaseCode.ClimbPhase);
             } else {
                 // The climb distance is not greater than the departure procedure - calculate Grid Mora for cruise part of departure procedure segment (the remaining departure procedure part of the route segment)
                 // This means that climb violation will not be checked for this route segment...
@@ -767,7 +767,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
         protected GridMoraViolation GetGridMoraViolationFromCruiseSegment(GridMoraRouteSegment routeSegment, List<IEGridMora> gridMoraList) {
             // The cruise check is the general segment check with the phase fixed to Cruise, which
             // only affects the warning wording.
-            return GetGridMoraViolationFromRouteSegment(routeSegment, gridMoraList, FlightPhaseCode.Cruise);
+            return GetGridMoraViolationFromRouteSegment(routeSegment, gridMoraList, FlightPhaseCode.CruisePhase);
         }
 
         /// <summary>
@@ -846,7 +846,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                 var descentSegmentToSecondPoint = new GridMoraRouteSegment(descentSegmentFromFirstPoint,
                                                                            descentPointToSecondPoint);
                 // Check whether the Grid Mora elements intersect the descent segment...
-                gridMoraViolation = GetGridMoraViolationFromRouteSegment(descentSegmentToSecondPoint, gridMoraList, FlightPhaseCode.Descent);
+                gridMoraViolation = GetGridMoraViolationFromRouteSegment(descentSegmentToSecondPoint, gridMoraList, FlightPhaseCode.DescendPhase);
             } else {
                 // The descent distance is not greater than the arrival procedure - calculate Grid Mora for cruise part of arrival procedure segment (the remaining arrival procedure part of the route segment)
                 // This means that descent violation will not be checked for this route segment...
@@ -1154,7 +1154,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             try {
                 atcRoutePartWithoutSidStar = route.ATCRouteWithoutSIDSTAR;
                 // Both SID and STAR are chosen with the Best strategy.
-                var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Best, StarStrategy = SidStarStrategyType.Best };
+                var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
                 var result = resolver.ResolveAtcRoute(route.DepartureAirport.Airport.Identifier, route.DestinationAirport.Airport.Identifier, atcRoutePartWithoutSidStar, route.FlightLevel, sidStarInfo);
                 // The FIR list depends on DepartureTime as well.
                 var firs = resolver.GetFirListFromResolvedRoute(DepartureTime, result);

@@ -167,10 +167,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Validation
 
             switch (pEATCFlightType.Type)
             {
-                case IEATCTypeOfFlightEnum.General : return EDTOATCFlightType.General;
+                case IEATCTypeOfFlightEnum.GeneralAviation : return EDTOATCFlightType.General;
                 case IEATCTypeOfFlightEnum.Special: return EDTOATCFlightType.Special;
                 case IEATCTypeOfFlightEnum.Informational: return EDTOATCFlightType.Informational;
-                case IEATCTypeOfFlightEnum.Miltary: return EDTOATCFlightType.Military;
+                case IEATCTypeOfFlightEnum.Military: return EDTOATCFlightType.Military;
                 // Any unmapped type, including Scheduled itself, becomes Scheduled.
                 default: return EDTOATCFlightType.Scheduled;
             }

@@ -5,6 +5,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     /// </summary>
     public enum CargoType
     {
-        Luggage, Cargo
+        Luggage, Cargo,
+        Load = 2,
     }
 }

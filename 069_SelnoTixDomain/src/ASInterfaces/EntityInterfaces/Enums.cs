@@ -39,7 +39,11 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         STAYINFO6,
         STAYINFO7,
         STAYINFO8,
-        STAYINFO9
+        STAYINFO9,
+        CHART_REF = 35,
+        INFO = 36,
+        TITLE = 37,
+        RMK_Staying = 38,
     }
 
     /// <summary>

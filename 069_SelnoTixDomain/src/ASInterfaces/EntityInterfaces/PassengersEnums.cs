@@ -11,7 +11,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Female,
         Child,
         Infant,
-        HalfAdult
+        HalfAdult,
+        BLUE = 7,
     }
 
     /// <summary>
@@ -20,7 +21,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     public enum PaxLoadType
     {
         Standard,
-        Adult
+        Adult,
+        PaxCompartments = 2,
     }
 
     /// <summary>

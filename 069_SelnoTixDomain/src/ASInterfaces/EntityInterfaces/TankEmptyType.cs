@@ -7,6 +7,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     {
         BothFuelBallast,
         OnlyFuel,
-        OnlyBallast
+        OnlyBallast,
+        NonZeroTanks = 3,
+        Normal = 4,
     }
 }

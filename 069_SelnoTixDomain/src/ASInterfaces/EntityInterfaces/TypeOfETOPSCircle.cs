@@ -8,6 +8,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Custom,
         Structual0,
         Structual1,
-        Structual2
+        Structual2,
+        CriticalEngineOut = 4,
+        Cruise = 5,
+        Transition = 6,
     }
 }

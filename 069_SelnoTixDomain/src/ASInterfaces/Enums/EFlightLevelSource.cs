@@ -18,6 +18,10 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         ByRecalcSelection = 4,
         ByAutoDispatchSelection = 5,
         ByExternalData = 6,
-        ByCompanyRouteRestrictions = 7
+        ByCompanyRouteRestrictions = 7,
+        Backup = 8,
+        CalculatedInitialFlightlevel = 9,
+        Lido = 10,
+        PDPPlanning = 11,
     }
 }

@@ -15,6 +15,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         
         //signoff, revision or FDPL via SignoffHelper, called by RecalcWH and SignoffWH
         //UploadWithoutSignature is the ONLY signed/send trigger by the server
-        UploadWithoutSignature = 3
+        UploadWithoutSignature = 3,
+        CaptainSignatureType = 4,
+        Daytime = 5,
     }
 }

@@ -21,6 +21,13 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         /// meaning: tripFuel is taken from INT_FMS_FUEL5
         /// meaning: contFuel is taken from from INT_FMS_FUEL6
         /// </summary>
-        NEXTLEGC = 2
+        NEXTLEGC = 2,
+        AddExtraFuelForNextLegMinimum = 3,
+        AllLoaded = 4,
+        Fixed = 5,
+        FuelOnBoartd = 6,
+        PerHour = 7,
+        UseTankeringDependingNextLegMinReqFuel = 8,
+        WithContingencyFuel = 9,
     }
 }

@@ -201,6 +201,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("Fuel type 1")] FaaBasic,
         [Description("Fuel type 2")] FaaVariant1,
         CommercialOperation, DeadHeadFlight, Nothing,
+        NOT_SET = 6,
     }
 
     /// <summary>

@@ -40,7 +40,11 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		/// <summary>
 		/// A placeholder crew member
 		/// </summary>
-		Dummy = 7
+		Dummy = 7,
 		#endregion
+		Captain = 7,
+		Cockpit = 8,
+		SeniorCabin = 9,
+		Trainee = 10,
 	}
 }

@@ -11,5 +11,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         SATCOMD, 
         UNIV,
         SITA,
+        LidoFMSProvider = 5,
+        ERAUProvider = 6,
+        SelnoTixFFP = 7,
+        SelnoTixRVSM = 8,
+        SelnoTixOFP = 9,
     }
 }

@@ -13,5 +13,11 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Normal = 1,
         SID = 0,
         STAR = 2,
+        AIRPORT_DEPARTURE = 3,
+        EnteredInAirspace = 4,
+        NoValue = 5,
+        OffBlock = 6,
+        Takeoff = 7,
+        Undefined = 8,
     }
 }

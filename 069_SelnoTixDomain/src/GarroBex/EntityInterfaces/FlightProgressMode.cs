@@ -75,5 +75,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		/// Taxiing to ramp, after landing at the destination.
 		/// </summary>
 		OnBlock,
+		None = 14,
 	}
 }

@@ -10,6 +10,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         /// </summary>
         TakeoffStage,
         CruiseStage,
-        LandingStage
+        LandingStage,
+        Ramp = 3,
     }
 }

@@ -25,6 +25,13 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		
 		Military,
 
-		Other
+		Other,
+		CALL = 5,
+		FERRY = 6,
+		IFR_FLIGHT = 7,
+		Informational = 8,
+		STATE = 9,
+		Special = 10,
+		SpecialMilitary = 11,
 	}
 }

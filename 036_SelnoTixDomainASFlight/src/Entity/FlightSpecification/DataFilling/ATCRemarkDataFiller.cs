@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 

@@ -6,7 +6,7 @@ using ASInterfaces.UserInterfaces;
 namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
 {
   /// <summary>
-  /// Filler that sets no function type and does not override FillData.
+  /// Filler that sets no function type; it has nothing of its own to fill.
   /// </summary>
   public class AddInfoDataFiller : FlightDataFillerBase
   {
@@ -14,6 +14,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
     public AddInfoDataFiller(IUser user)
     {
       m_User = user;
+    }
+
+    public override void FillData(IEFlightSpecification flightSpec, IFlightLog flightLog)
+    {
     }
   }
 }

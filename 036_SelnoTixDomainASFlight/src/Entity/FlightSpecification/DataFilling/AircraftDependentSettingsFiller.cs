@@ -103,11 +103,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
       }
 
       // Company fuel from the aircraft type is applied only when no next leg fuel policy is used.
-      if (flightSpec.Aircraft.Type.CompanyFuel != null && flightSpec.NextLegFuelPolicy == Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.NOT_USED)
+      if (flightSpec.Aircraft.Type.CompanyFuel != null && flightSpec.NextLegFuelPolicy == Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.NotDefined)
       {
         if (flightSpec.FuelPolicy == null)
         {
-          flightSpec.FuelPolicy = EFuelPolicyFactory.CreateFuelPolicy(FuelLoadPolicyType.CF, ASMass.Create(), flightSpec.Aircraft.Type.CompanyFuel, Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.NOT_USED, null, 0, "", null);
+          flightSpec.FuelPolicy = EFuelPolicyFactory.CreateFuelPolicy(FuelLoadPolicyType.CompanyFuelPolicy, ASMass.Create(), flightSpec.Aircraft.Type.CompanyFuel, Domain.ASInterfaces.Enums.NextLegFuelPolicySettings.NotDefined, null, 0, "", null);
         }
         else
         {

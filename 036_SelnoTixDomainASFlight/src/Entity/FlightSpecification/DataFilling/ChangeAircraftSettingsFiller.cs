@@ -45,7 +45,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
           var aircraftType = aircraftState.Aircraft.Type as Aircraft.EAircraftType;
           // A profile is interpolated for the cost index when the current profile index differs
           // from it.
-          aircraftState.CurrentCruiseProfile = aircraftType.CruiseProfileList.CreateInterpolatedProfile(econIndex.Value, Aircraft.IndexedCruiseProfileType.ECON);
+          aircraftState.CurrentCruiseProfile = aircraftType.CruiseProfileList.CreateInterpolatedProfile(econIndex.Value, Aircraft.IndexedCruiseProfileType.CostIndex);
         }
       }
     }

@@ -61,7 +61,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
                                 if (crew != null)
                                 {
                                     IECrewRole role = crew.CrewRole;
-                                    if (role.Type.Equals(CrewType.Commander) || role.Type.Equals(CrewType.Copilot))
+                                    if (role.Type.Equals(CrewType.Captain) || role.Type.Equals(CrewType.FirstOfficer))
                                     {
                                         needEmail = true;
                                     }

@@ -1,6 +1,6 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 

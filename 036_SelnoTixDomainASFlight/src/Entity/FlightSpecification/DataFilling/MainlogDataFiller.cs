@@ -3,7 +3,7 @@ using System.Linq;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 

@@ -1,7 +1,7 @@
 using System;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.StandardAlternate;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utility.ASErrorHandling;

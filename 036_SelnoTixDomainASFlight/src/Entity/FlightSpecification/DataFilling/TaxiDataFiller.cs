@@ -1,5 +1,5 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using ASConfiguration = global::ASConfiguration;
+using ASConfiguration;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 

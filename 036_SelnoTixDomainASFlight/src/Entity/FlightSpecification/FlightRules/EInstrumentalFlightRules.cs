@@ -64,18 +64,18 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
 
             ASLogManager.Instance.GetLogger(typeof(EInstrumentalFlightRules)).Debug("Formatting Flightlevel using given flight level unit.");
             // Any other unit value returns an empty string.
-            if (flightLevelUnit == FilingFlightLevelUnit.Metric)
+            if (flightLevelUnit == FilingFlightLevelUnit.StandardMetric)
             {
                 // Precondition: for the Metric unit the level must be an ASMetricFlightLevel.
                 // Otherwise the cast yields null and the next line throws.
                 ASMetricFlightLevel mFlightLevel = flightLevel as ASMetricFlightLevel;
                 filingFlightLevel = string.Format("S{0}", mFlightLevel.MetricLevel.ToString("D4"));
             }
-            else if (flightLevelUnit == FilingFlightLevelUnit.Flightlevel)
+            else if (flightLevelUnit == FilingFlightLevelUnit.FlightLevel)
             {
                 filingFlightLevel = string.Format("F{0}", flightLevel.Level.ToString("D3"));
             }
-            else if (flightLevelUnit == FilingFlightLevelUnit.Altitude)
+            else if (flightLevelUnit == FilingFlightLevelUnit.PlainAltitude)
             {
                 // Uses the same Level value as the F form, so 50 gives "A050".
                 filingFlightLevel = string.Format("A{0}", flightLevel.Level.ToString("D3"));

@@ -118,15 +118,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
             ASLogManager.Instance.GetLogger(typeof(IFRThenVFRFlightRule)).Debug("Formatting Flightlevel using given flight level unit.");
             switch (flightLevelUnit)
             {
-                case FilingFlightLevelUnit.METER:
+                case FilingFlightLevelUnit.StandardMetric:
                     var metricLevel = flightLevel as ASMetricFlightLevel;
 
                     levelString = $"S{metricLevel.MetricLevel:D4}";
                     break;
-                case FilingFlightLevelUnit.FEET:
+                case FilingFlightLevelUnit.FlightLevel:
                     levelString = $"F{flightLevel.Level:D3}";
                     break;
-                case FilingFlightLevelUnit.ALTITUDE:
+                case FilingFlightLevelUnit.PlainAltitude:
                     levelString = $"A{flightLevel.Level:D3}";
                     break;
             }

@@ -81,7 +81,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
             var nav2DataSet = nav2DataSets.GetMostRecentValidNAVDataSet(DateTime.UtcNow, false);
             if (nav2DataSet == null)
                 return;
-            var navManager = NavigationDataManagerAccessor.Instance(nav2DataSet);
+            var navManager = NavigationDataManagerAccessor.Instance(nav2DataSet.ConnectionString);
             if (navManager == null)
                 return;
             m_NAVRepo = navManager.Repository;

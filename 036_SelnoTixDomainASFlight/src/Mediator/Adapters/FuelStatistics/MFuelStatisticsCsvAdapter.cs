@@ -96,7 +96,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
                 // change.
                 if (mapLength != 7) throw new Exception(string.Format("'{0}' -  Missing columns - Mapped '{1}' - Expected '{2}'", Filename, mapLength, 7));
                 var getFuelStatistics = ASCSVHelper.readCsvFile<EFuelStatistic>(csvPath.Name, _mapper, ';', false);
-                fuelStatistics = getFuelStatistics.ToList();
+                fuelStatistics = getFuelStatistics.ToList<IEFuelStatistic>();
             }
             return fuelStatistics;
         }

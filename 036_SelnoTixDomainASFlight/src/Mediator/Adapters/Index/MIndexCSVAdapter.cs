@@ -39,7 +39,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Index
             if (!m_CSVPath.Exists)
             {
                 // Attempt IntegrityCheck and repair of file!
-                string errorMessage = IntegrityChecker.Instance.ExecuteCheckAndRepairCvsIntegrity(CSVAdapterType.Index,
+                string errorMessage = IntegrityChecker.Instance.ExecuteCheckAndRepairCvsIntegrity(CSVAdapterType.index,
                     user);
                 // Re-check the file
                 if (!string.IsNullOrEmpty(errorMessage))

@@ -77,7 +77,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Mel {
 
                 // The copy into a list keeps the cache independent of whatever collection the
                 // reader returned.
-                melList = mels.ToList();
+                melList = mels.ToList<IEMel>();
             }
             return melList;
         }

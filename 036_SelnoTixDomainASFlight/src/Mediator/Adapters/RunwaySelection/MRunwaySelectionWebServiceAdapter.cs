@@ -138,7 +138,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.RunwaySelection
                     var rs = GetRunwaySelection(flightSpecification.DALT, flightSpecification.Aircraft, flightSpecification.User, flightSpecification.DepartureTime, RunwayUsage.Landing, flightSpecification.Gufi);
                     if (rs != null)
                     {
-                        rs.RunwaySelectionType = SelnoTix.Domain.ASInterfaces.EntityInterfaces.RunwaySelectionTypes.Daltn;
+                        rs.RunwaySelectionType = SelnoTix.Domain.ASInterfaces.EntityInterfaces.RunwaySelectionTypes.TakeOffAlternate;
                         retval.Add(rs);
                     }
                 });
@@ -339,7 +339,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.RunwaySelection
                     var runways = GetAllRunways(flightSpecification.DALT, flightSpecification.Aircraft, flightSpecification.User, RunwayUsage.Landing, flightSpecification.Gufi);
                     if (runways != null)
                     {
-                        runways.RunwayCollectionType = SelnoTix.Domain.ASInterfaces.EntityInterfaces.RunwayCollectionTypes.Daltn;
+                        runways.RunwayCollectionType = SelnoTix.Domain.ASInterfaces.EntityInterfaces.RunwayCollectionTypes.TakeOffAlternate;
                         retval.Add(runways);
                     }
                 });

@@ -63,7 +63,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.StandardAlternate
                 // first.
                 if (m_alternates == null)
                 {
-                    m_alternates = ASCSVHelper.readCsvFile<EStandardAlternate>(this.csvPath.Name, mapping, separator: ';', hasHeader: false);
+                    m_alternates = ASCSVHelper.readCsvFile<EStandardAlternate>(this.csvPath.Name, mapping, delimiter: ';', hasHeader: false);
                 }
 
                 // Rows whose alternate list is null are filtered out. The converter below returns

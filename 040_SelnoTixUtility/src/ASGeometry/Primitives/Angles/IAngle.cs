@@ -6,7 +6,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
     public enum AngleSystemType
     {
         Degree,
-        Radian
+        Radian,
+        North = 2,
     }
 
     /// <summary>

@@ -18,5 +18,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Military,
         [EnumMember]
         Other,
+        CALL = 5,
+        FERRY = 6,
     }
 }

@@ -35,6 +35,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelPrice
     public enum FuelMassUnit
     {
         Gallon,
-        Liter
+        Liter,
+        LBS = 2,
     }
 }

@@ -18,6 +18,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft
         Normal,
         VFR,
         Zero,
-        FAA
+        FAA,
+        NotSpecified = 5,
     }
 }
