@@ -519,7 +519,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         /// </summary>
         public static void IntegrityCheck(string templateDir, string configurationDir, IAccount account)
         {
-            ASFileName m_templateFilename = new ASFileName(Path.Combine((new MFuelPolicySpecificationLocator().ResolveLocation(SelnoTix.Domain.ASLocation.Location.Derived_Location_types.MFuelPolicySpecificationDefaultLocation.Create(account)) as MDirectoryAddress).Path, StdfuelCsvFilename));
+            ASFileName m_templateFilename = new ASFileName(Path.Combine((new MFuelPolicySpecificationLocator().ResolveLocation(SelnoTix.Domain.ASLocation.Location.Derived_Location_types.MFuelPolicySpecificationDefaultLocation.Create(account)) as SelnoTix.Domain.ASLocation.MDirectoryAddress).Path, StdfuelCsvFilename));
             var templateFilename = Path.Combine(templateDir, m_templateFilename.FileName);
             var configurationFilename = Path.Combine(configurationDir, Path.ChangeExtension(m_templateFilename.FileName, "csc"));
 
