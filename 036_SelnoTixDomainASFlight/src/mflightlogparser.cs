@@ -11,12 +11,13 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.NavigationDatabase.Interfaces;
+using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASStringUtility;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.ASMass;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
 
@@ -212,7 +213,7 @@ namespace SelnoTix.Domain.ASFlight
                 // identifier, that identifier is cut off. For example, with SID "ABC1X", the route
                 // "ABC1X DCT XYZ" becomes "DCT XYZ".
                 if (flightRoute != null
-                    && flightRoute.SID != null && flightRoute.SID is global::NavigationDatabase.Route.IMissedApproachWrapper
+                    && flightRoute.SID != null && flightRoute.SID is global::SelnoTix.NavigationDatabase.Route.IMissedApproachWrapper
                     && atcRoute.StartsWith(flightRoute.SID.Identifier))
                 {
                     atcRoute = atcRoute.Substring(flightRoute.SID.Identifier.Length).Trim();
@@ -621,7 +622,7 @@ namespace SelnoTix.Domain.ASFlight
 
             // Unless the user chose a load based on the balance table, passengers, cargo and
             // luggage are cleared from the ramp state. Only the fuel set below stays on it.
-            if (flightSpec.SelectedLoadType.TypeId != SelectedLoadType.LoadType.BALANCE_TABLE_BASED
+            if (flightSpec.SelectedLoadType.TypeId != (int)ELoadTypes.Cargo
                 && rampState.Structure != null
                 && rampState.Structure.CargoCompartmentList != null)
             {

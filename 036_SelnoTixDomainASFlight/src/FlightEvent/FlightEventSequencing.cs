@@ -1,14 +1,8 @@
-using SelnoTix.Utility.ASCrew.Entity;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Utility.ASKeyLib.FlightEventLogger;
-using SelnoTix.Utility.ASUnits.ASDistance;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASSpeed;
-using SelnoTix.Utility.ASAircraftDynamics.WindTriangle;
-using SelnoTix.Utility.ASNAV.FlightPhase;
 using SelnoTix.Utility.ASAviationCodes.ICAO;
 using PhaseChangeEvent = SelnoTix.Domain.ASFlight.FlightEvent.EFlightPhaseChangeEvent;
 using LandingSequence = SelnoTix.Domain.ASFlight.FlightEvent.ELandingStageEventSequence;
@@ -147,7 +141,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
                 new EFlightPhase(FlightPhaseCode.TOPOFDESCENT),
-                new EFlightPhase(FlightPhaseCode.DESCENT),
+                new EFlightPhase(FlightPhaseCode.DescendPhase),
                 new EFlightPhase(FlightPhaseCode.DIVERT)
         };
         #endregion
@@ -272,11 +266,11 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
-                new EFlightPhase(FlightPhaseCode.CLIMB),
+                new EFlightPhase(FlightPhaseCode.ClimbPhase),
                 new EFlightPhase(FlightPhaseCode.ACCELERATE),
-                new EFlightPhase(FlightPhaseCode.CRUISE),
+                new EFlightPhase(FlightPhaseCode.CruisePhase),
                 new EFlightPhase(FlightPhaseCode.TOPOFDESCENT),
-                new EFlightPhase(FlightPhaseCode.DESCENT),
+                new EFlightPhase(FlightPhaseCode.DescendPhase),
                 new EFlightPhase(FlightPhaseCode.DIVERT),
                 new EFlightPhase(FlightPhaseCode.DECELERATE),
                 new EFlightPhase(FlightPhaseCode.APPROACH),
@@ -439,9 +433,9 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         private static EFlightPhase[] s_PossibleFlightPhases = new EFlightPhase[]
         {
-                new EFlightPhase(FlightPhaseCode.CLIMB),
+                new EFlightPhase(FlightPhaseCode.ClimbPhase),
                 new EFlightPhase(FlightPhaseCode.ACCELERATE),
-                new EFlightPhase(FlightPhaseCode.CRUISE)
+                new EFlightPhase(FlightPhaseCode.CruisePhase)
         };
         #endregion
 
@@ -485,7 +479,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         protected EFlightPhaseChangeEvent(DateTime eventTime, ASSphereCoord3D<double, int> position, EFuelState fuelState, 
                                           EFlightPhase currentPhase, EFlightPhase previousPhase,
-                                          FlightEventProcedure proc = FlightEventProcedure.AUTO) : base(eventTime, position, fuelState, proc, currentPhase)
+                                          FlightEventProcedure proc = FlightEventProcedure.NotApplicable) : base(eventTime, position, fuelState, proc, currentPhase)
         {
             m_CurrentPhase = currentPhase;
             m_PreviousPhase = previousPhase;
@@ -531,7 +525,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         /// </summary>
         public EFlightRampEvent(DateTime eventTime, ASSphereCoord3D<double, int> rampPosition, EFuelState rampFuelState,
                                 ICAOAirport airportID) : base(eventTime, rampPosition, rampFuelState,
-                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.CLIMB))
+                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.ClimbPhase))
         {
             m_DepartureAirport = airportID;
         }

@@ -2,30 +2,20 @@ using System;
 using System.ComponentModel;
 using System.Linq;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
-using SelnoTix.Utilities.ASStringUtility;
-using SelnoTix.Domain.ASAircraft.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Entity_Interfaces;
-using SelnoTix.Utility.ARVerticalTerrainAnalysis;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.Currency;
-using BriefingData = SelnoTix.Classes.Data.BriefingData;
-using Route = SelnoTix.NavigationDatabase.Interfaces.Route;
 using SelnoTix.Utility.ASUnits;
-using SelnoTix.Domain.ASInterfaces.ASMediator;
 using SelnoTix.Domain.ASFlight.Ressources;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
-using SelnoTix.Domain.ASFlight.Entity.PerformanceDataForRoute;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Aircraft.Entity;
-using SelnoTix.Domain.FuelCalculation.Entity;
-using SelnoTix.Enroute.Utilities.Utility.ASCrewBriefingData;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using SelnoTix.Domain.ASWebservices.Misc;
 
 
 namespace SelnoTix.Domain.ASFlight.FlightSpecification
@@ -72,7 +62,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                 // falls to the default branch, which derives the load from the aircraft structure.
                 switch ((ELoadTypes)SelectedLoadType.TypeId)
                 {
-                    case ELoadTypes.GivenPayLoad:
+                    case ELoadTypes.Payload:
 
                         ASMass payload = this.PayLoad;
 
@@ -80,7 +70,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
 
                         break;
 
-                    case ELoadTypes.GivenZFM:
+                    case ELoadTypes.ZeroFuelMass:
 
                         // In GivenZFM mode the value entered by the user is returned as it stands,
                         // so neither dry operating mass nor ballast is added.
@@ -147,8 +137,8 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             int total = 0;
             switch ((ELoadTypes)this.SelectedLoadType.TypeId)
             {
-                case ELoadTypes.GivenPayLoad:
-                case ELoadTypes.GivenZFM:
+                case ELoadTypes.Payload:
+                case ELoadTypes.ZeroFuelMass:
 
                     total = this.TotalPax;
                     break;
@@ -423,7 +413,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             {
                 // The flight counts as valid only if every entry in ValidatedProperties yields no
                 // error. The local-flight route check is not part of this.
-                foreach (string propertyName in this.ValidatedProperties)
+                foreach (string propertyName in ValidatedProperties)
                 {
                     if (GetValidationError(propertyName) != null)
                         return false;
@@ -479,7 +469,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
         public string GetValidationError()
         {
             string error = string.Empty;
-            foreach (string propertyName in this.ValidatedProperties)
+            foreach (string propertyName in ValidatedProperties)
             {
                 error = this.GetValidationError(propertyName);
                 if (error != null)
@@ -496,7 +486,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
         {
             // Names not listed in ValidatedProperties always return null, even when the switch
             // below has a case for them.
-            if (Array.IndexOf(this.ValidatedProperties, propertyName) < 0)
+            if (Array.IndexOf(ValidatedProperties, propertyName) < 0)
                 return null;
 
             string error = null;

@@ -4,7 +4,6 @@ using SelnoTix.Domain.ASFlight.Entity.AdditionalProcedureDistance;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.AirportProcedure;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Locator;
@@ -16,7 +15,7 @@ using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {
@@ -134,7 +133,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             // Unset procedures and missed approaches never get an additional distance, and the
             // value they already hold is left as it is.
-            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.None || airportProcedure is IMissedApproachWrapper || airportProcedure.Type == ESIDSTAR.SIDSTARType.MISAP)
+            if (airportProcedure.SimpleType == ESIDSTAR.SIDOrSTAR.Undefined || airportProcedure is IMissedApproachWrapper || airportProcedure.Type == ESIDSTAR.SIDSTARType.MISAP)
             {
                 return;
             }

@@ -1,12 +1,12 @@
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 
-using ASConfiguration.EApplication;
+using ASConfiguration;
 
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 
-using ASIoUtility;
+using SelnoTix.Utility.ASIoUtility;
 
 using SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
@@ -33,7 +33,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
         private IMFlightAutoUploadAdapter getAdapter(IUser user)
         {
-            return new MFlightAutoUploadCSVAdapter(ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user);
+            return new MFlightAutoUploadCSVAdapter(EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user);
         }
         public IEnumerable<IEFlightAutoUpload> GetFlightAutoUploads(IEFlightSpecification flightSpec)
         {

@@ -1,86 +1,49 @@
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.Aircraft;
-using SelnoTix.Domain.ASAircraft.Interface.Managers.Interfaces;
-using SelnoTix.Domain.ASCrew.Interfaces.Managers.Interfaces;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
-using SelnoTix.Domain.ASFlight.Interfaces.Managers.Interfaces;
-using SelnoTix.Domain.ASGeometry.MapView.Managers.Interfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using SelnoTix.Domain.ASMediator;
-using SelnoTix.Domain.ASMediator.Factories;
-using SelnoTix.Domain.ASPerformance;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Route_entities;
-using SelnoTix.Domain.ASWindLib.WindLibExtensions;
 using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Time;
 using SelnoTix.Utility.TalnoRex;
-using ASFLTFileFoundation_v_0_2;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using NavLookup;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using System.Diagnostics;
-using SelnoTix.Utility.ASAviationCodes.AviationCodes;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
-using ASWindLib;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
-using SelnoTix.Domain.ASRoute.Entity.Converters;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Domain.ASFlight.FlightSpecectionCreator;
 using SelnoTix.Utility.ASUnits.Speed;
-using SelnoTix.Domain.ASMediator.Managers.Interfaces;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.Domain.ASFlight.FlightSpecification.AdditionalAirportInformation;
-using SelnoTix.Domain.ASBriefingDocument.Managers.Entity;
 #if ALTERNATES
 using SelnoTix.Business.Logic.Aviation.Alternates;
 #endif
 using System.Drawing;
-using ASLocation_v_0_3;
-using SelnoTix.Domain.ASCrew.Entities;
-using static ASFLTFileFoundation_v_0_2.FLTFile;
-using SelnoTix.Domain.ASRouteOptimization.ConstantMetrics;
-using VB.SelnoTix.NavigationDatabase.NavigationDatabase;
 using SelnoTix.Domain.ASRoute.Entity;
-using ASFLTFileFoundation_v_0_2.FLTParser;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
 using ConfigurationUtilities;
-using SelnoTix.Domain.ASFlight.Entity.Route.AircraftFlightRestrictions;
-using SelnoTix.Domain.ASFlight.Entity.RouteConstraints;
-using SelnoTix.Business.Logic.CodeLists;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
-using DMD.NAB;
-using DMD.NAB.Configuration;
-using DMD.NAB.Scrapers;
-using SelnoTix.Domain.MainLogReader.MediatorFactories;
-using SelnoTix.Domain.ASQueueManager.Entity;
-using ASFuelConfiguration;
-using SelnoTix.Domain.ASFlight.Interface.Managers.Interfaces;
 using SelnoTix.Domain.ASFlight.Entity;
-using SelnoTix.Domain.ASFlight.Managers.Entity;
-using SelnoTix.Domain.ASFlight.Entity.ETOPS;
-using SelnoTix.Domain.ASCrew.Entities2;
-using SelnoTix.Domain.ASFlight.Entity.OverflightCost;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
-using SelnoTix.Domain.ASFlight.Entity.Aircraft;
-using SelnoTix.Domain.ASFlight.FlightSpecectionCreator.InternalFlightNumber;
 namespace SelnoTix.Domain.ASFlight.Mediator
 {
     public partial class MFlightFLTLoader
@@ -165,7 +128,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 flightSpec.RcfSettings.IsERAAirportRequired = flt.IsRCFERAAirportRequired;
             } else
             {
-                flightSpec.RcfSettings.IsERAAirportRequired = flightSpec.User.GetConfiguration().Features.IsRCFERAAirportRequiredBool;
+                flightSpec.RcfSettings.IsERAAirportRequired = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.IsRCFERAAirportRequiredBool;
             }
 
             flightSpec.RcfSettings.IsRCFERAFlight = flt.IsRCFERAFlight;
@@ -238,7 +201,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             else
             {
-                flightSpec.ContingencyFuelSettings.IsERAAirportRequired = flightSpec.User.GetConfiguration().Features.IsERAAirportRequiredBool;
+                flightSpec.ContingencyFuelSettings.IsERAAirportRequired = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.IsERAAirportRequiredBool;
             }
             flightSpec.ContingencyFuelSettings.HaveSettingsBeenInitialized = true;
         }
@@ -281,7 +244,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 return;
             }
             
-            var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.RestrictSidsAndStars, StarStrategy = SidStarStrategyType.RestrictSidsAndStars };
+            var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
             var atcRouteResolverManager = new ATCRouteResolverManager(navLookup);
 
             string atcRoute = string.Empty;;
@@ -307,7 +270,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         private bool SetLocalTimeForAirports(EFlightSpecification flightSpec)
         {
             bool allAirportsHaveResolvedSunTimes = false;
-            if (flightSpec.User.GetConfiguration().Features.LocalTimeOnBool)
+            if (ConfigurationUtilities.ConfigurationHelper.GetConfiguration(flightSpec.User).Features.LocalTimeOnBool)
             {
                 if (!flightSpec.DepartureLocalTime.Succes || !flightSpec.DestintationLocalTime.Succes || (flightSpec.ALT1 != null && !flightSpec.ALT1LocalTime.Succes) || (flightSpec.ALT2 != null && !flightSpec.ALT2LocalTime.Succes))
                 {

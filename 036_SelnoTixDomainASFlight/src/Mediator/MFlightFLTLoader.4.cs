@@ -4,11 +4,6 @@ using System.Linq;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Entity.GoogleLocalTime;
 using SelnoTix.Domain.ASFlight.Entity.StandardAlternate;
-using SelnoTix.Domain.ASFlight.Entity.Weight;
-using SelnoTix.Domain.ASFlight.Entity.WindWarning;
-using SelnoTix.Domain.ASFlight.ExtentionMethods;
-using SelnoTix.Domain.ASFlight.ExtentionMethods.StandardAlternate;
-using SelnoTix.Domain.ASFlight.ExtentionMethods.TripFuelLoad;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
@@ -18,23 +13,15 @@ using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASMediator.Sources;
-using SelnoTix.Utility.ASMediator.Subscriptions;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Speed;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
-using Location = SelnoTix.Domain.ASFlight.Entity.Location.EMFlightLocation;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASConfigurations;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.Domain.Airport;
-using Utility.NumberUtility;
-using SelnoTix.Utility.ASMediator.Messages;
-using SelnoTix.Utility.ASMediator;
+using SelnoTix.Domain.ASMediator;
 using SelnoTix.Utility.ASUnits.Length;
-using ASAviationCodes.KeywordHandling;
-using SelnoTix.Utility.ASMediator.DataProviders;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
 {
@@ -344,7 +331,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         // down reads it, so this clearing must stay before that check.
                         FLT.ATCA1 = "";
                         FLT.FLA1 = "";
-                        flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotUsed);
+                        flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotSet);
                         flightSpec.ALT1Route = null;
                     }
                 }
@@ -352,7 +339,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     FLT.ATCA1 = "";
                     FLT.FLA1 = "";
-                    flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotUsed);
+                    flightSpec.SetFlightLevelAlt1(0, EFlightLevelSource.NotSet);
                     flightSpec.ALT1Route = null;
                 }
                 ALT1Identifier = recalcFlight.Alt1;
@@ -421,7 +408,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         {
                             FLT.ATCA2 = "";
                             FLT.FLA2 = "";
-                            flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotUsed);
+                            flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotSet);
                             flightSpec.ALT2Route = null;
                         }
                     }
@@ -429,7 +416,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     {
                         FLT.ATCA2 = "";
                         FLT.FLA2 = "";
-                        flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotUsed);
+                        flightSpec.SetFlightLevelAlt2(0, EFlightLevelSource.NotSet);
                         flightSpec.ALT2Route = null;
                     }
                     ALT2Identifier = recalcFlight.Alt2;

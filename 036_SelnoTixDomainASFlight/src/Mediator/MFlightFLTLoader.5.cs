@@ -2,39 +2,24 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using ASEnrouteTerrainAnalysis;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility;
 using SelnoTix.Utility.ASAviationCodes;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.Geometry;
+using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using SelnoTix.Utility.ASIUtility;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASVertical;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Speed;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Controller_interfaces;
-using SelnoTix.Domain.ASAircraft;
-using SelnoTix.Domain.ASFlight.ContingencyLabel;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.Entity.SingleEngineOps;
-using SelnoTix.Domain.ASFlight.FlightController.RouteController;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
-using SelnoTix.Utility.MediatorFoundation;
-using SelnoTix.Domain.ASFlight.Weather.Commands;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Factory_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
-using SelnoTix.Domain.ASRoute.RouteDocument.Entity.Point.Route;
-using SelnoTix.Domain.ASRoute.RouteDocument.Entity.Point.Route.Segment;
-using SelnoTix.Domain.SingleEngineOps;
 using SelnoTix.Domain.Aircraft;
-using PPS.SelnoTix.ASFlight.FLTFile.API.Controller;
-using PPS.SelnoTix.ASFlight.FLTFile.Enumerator;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
 
 namespace SelnoTix.Domain.ASFlight.Mediator
@@ -357,13 +342,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     // A custom-distance circle is only set when FlightDistance parses as a whole
                     // number of nautical miles; an unparsable value is skipped without an error.
                     // With several custom entries the last parsable one wins.
-                    if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.CustomDistance.ToString()))
+                    if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.Custom.ToString()))
                     {
                         int flightDistanceInt = 0;
                         if (int.TryParse(circle.FlightDistance, out flightDistanceInt))
                         {
                             var flightDitstance = ASLength.Create<NauticalMile>(flightDistanceInt);
-                            flightSpec.ETOPSCircleCustom = new EETOPSCircle() { TypeOfCircle = TypeOfETOPSCircle.CustomDistance, FlightDistance = flightDitstance, ShowOnCB = true, ShowOnMap = true };
+                            flightSpec.ETOPSCircleCustom = new EETOPSCircle() { TypeOfCircle = TypeOfETOPSCircle.Custom, FlightDistance = flightDitstance, ShowOnCB = true, ShowOnMap = true };
                         }
                     }
                     if (circle.TypeOfCircle.Equals(TypeOfETOPSCircle.CriticalEngineOut.ToString()))

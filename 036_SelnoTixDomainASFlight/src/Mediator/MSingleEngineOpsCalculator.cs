@@ -10,11 +10,10 @@ using SelnoTix.Domain.ASFlight.Entity.SingleEngineOps;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASGeometry.Coordinates;
+using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
-using SelnoTix.Domain.ASStringUtility;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
@@ -359,14 +358,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             if (sequenceEvents == null)
                 return;
 
-            ClimbEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Climb)
-                ? sequenceEvents[FlightPhaseCode.Climb]
+            ClimbEvents = sequenceEvents.ContainsKey(FlightPhaseCode.ClimbPhase)
+                ? sequenceEvents[FlightPhaseCode.ClimbPhase]
                 : new List<IEFlightNavEvent>();
-            CruiseEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Cruise)
-                ? sequenceEvents[FlightPhaseCode.Cruise]
+            CruiseEvents = sequenceEvents.ContainsKey(FlightPhaseCode.CruisePhase)
+                ? sequenceEvents[FlightPhaseCode.CruisePhase]
                 : new List<IEFlightNavEvent>();
-            DescentEvents = sequenceEvents.ContainsKey(FlightPhaseCode.Descent)
-                ? sequenceEvents[FlightPhaseCode.Descent]
+            DescentEvents = sequenceEvents.ContainsKey(FlightPhaseCode.DescendPhase)
+                ? sequenceEvents[FlightPhaseCode.DescendPhase]
                 : new List<IEFlightNavEvent>();
         }
 

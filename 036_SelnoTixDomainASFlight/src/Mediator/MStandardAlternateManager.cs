@@ -17,7 +17,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 	using SelnoTix.NavigationDatabase.Interfaces;
 	using global::ASInterfaces.ManagerInterfaces;
 	using global::ASInterfaces.UserInterfaces;
-	using ASRoute;
+	using SelnoTix.Domain.ASRoute;
 	using ASFlight.Mediator.Adapters.StandardAlternate;
 
 	/// <summary>
@@ -187,7 +187,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 							}
 
 							int initialFLAlt1 = MFlightLevelCalculator.GetInitialFlightlevel( flightSpec, flightSpec.DestinationAirport, newAlt1Airport, true );
-							flightSpec.SetFlightLevelAlt1( initialFLAlt1, EFlightLevelSource.CalculationResult );
+							flightSpec.SetFlightLevelAlt1( initialFLAlt1, EFlightLevelSource.ByCalculator );
 							break;
 						}
 					}
@@ -279,7 +279,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 								}
 
 								int initialFLAlt2 = MFlightLevelCalculator.GetInitialFlightlevel( flightSpec, flightSpec_DestinationAirport, newAlt2Airport, true );
-								flightSpec.SetFlightLevelAlt2( initialFLAlt2, EFlightLevelSource.CalculationResult );
+								flightSpec.SetFlightLevelAlt2( initialFLAlt2, EFlightLevelSource.ByCalculator );
 
 								break;
 							}

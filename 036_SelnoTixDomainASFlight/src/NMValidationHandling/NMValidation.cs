@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Foundation.ASWebServices;
 using Unity;
 using Unity.Resolution;

@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Domain.ASFlight.NMValidationHandling.Interfaces;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;

@@ -3,42 +3,25 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using System.Runtime.Remoting.Channels;
-using SelnoTix.Domain.ASFlight.FlightProfile;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
-using SelnoTix.Domain.ASFlight.FlightCalculation.Entity;
 using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
 using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Route_entities;
-using SelnoTix.Domain.useraccount;
-using VB.SelnoTix.LegacyFoundation.ASAircraftPerf;
-using VB.SelnoTix.LegacyFoundation.ASFlight;
-using SelnoTix.Legacy.Aircraft;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.Crew;
-using SelnoTix.Domain.ASFlight.FuelPricing;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASTemperature;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.Domain.ASFlight.FuelValve;
-using SelnoTix.Domain.Fix;
-using SelnoTix.Domain.Weather;
 using SelnoTix.Domain.Airport;
-using SelnoTix.Utility.ASDesignPatterns.OptionalType;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits;
-using SelnoTix.Utility.ASUnits.Altitude;
 using SelnoTix.Utility.ASUnits.Speed;
 using SelnoTix.Legacy.Navigation;
-using SelnoTix.Domain.NotamModule;
-using SelnoTix.Domain.OverflightPermits;
-using VB.SelnoTix.LegacyFoundation.Route;
-using SelnoTix.Domain.OverflightPermit;
 
 namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 {
@@ -223,7 +206,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     crewRoles += ";";
                 }
 
-                var coPilots = aircraftStructure.CrewCompartmentList.GetCrewByType(CrewType.CoPilot);
+                var coPilots = aircraftStructure.CrewCompartmentList.GetCrewByType(CrewType.FirstOfficer);
                 if (coPilots.Count > 0)
                 {
                     var cop = coPilots[0];
@@ -232,7 +215,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     retval.CoPilot = retval.CoPilot == null ? "" : retval.CoPilot;
                     crewNames = crewNames + cop.CrewMember.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, cop) + ";";
-                    crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.CoPilot, 
+                    crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.FirstOfficer, 
                         cop.CrewRole.Name) + ";";
                     crewGSMNumbers = crewGSMNumbers + cop.CrewMember.GSMNumber + ";";
                     crewIDNumbers = crewIDNumbers + cop.CrewMember.IDNumber + ";";
@@ -498,7 +481,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             }
             // Alternate route data is only filled in for Calculate and Recalculate. Other
             // calculation types leave it empty.
-            if (flightCalculationType == EFlightCalculationType.Calculate || flightCalculationType == EFlightCalculationType.Recalculate)
+            if (flightCalculationType == EFlightCalculationType.Main || flightCalculationType == EFlightCalculationType.Recalculate)
             {
                 GetFLTFileAlternatesRouteData(flightSpec, fltFile);
             }

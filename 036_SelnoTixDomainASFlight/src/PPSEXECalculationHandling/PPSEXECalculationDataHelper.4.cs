@@ -3,43 +3,27 @@ using System.Collections.Generic;
 using System.Linq;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
-using SelnoTix.Domain.ASFlight.EntityPropertyValues;
-using SelnoTix.Domain.ASFlight.FlightAircraftHandling;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
-using SelnoTix.Domain.ASFlight.FlightCrewHandling;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
-using SelnoTix.Domain.ASFlight.WindDownloadHandling;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.Route_entities;
-using SelnoTix.Domain.Route.Entity;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
-using SelnoTix.LegacyFoundation.ZALDEDORConfiguration;
 using SelnoTix.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Utility.ASDesignPatterns.Mandelbrot.Visitor.Implementations;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASErrorHandling.Exceptions;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Utility.TalnoRex;
 using SelnoTix.Utility.ASStringUtility;
 using SelnoTix.Utility.ASUnits.Length;
-using ASConfigurations.Enumerations;
-using ASConfiguration.ReqCol;
-using ASGenericConverters;
-using ASInterfaces.EntityInterfaces.SettingsInterfaces;
 using ASInterfaces.UserInterfaces;
-using ASLegacyCostingData;
-using ASMediator;
-using ASMediator.AircraftAlternate.Queries.GetAircraftAlternateFuelEnumerable;
-using ASMediator.Fuel.Calculation.Queries.GetPlanningFuelEnumerableResult;
-using ASMediator.WindSetup.Queries.GetWindSetupById;
-using NavigationDatabase.Route;
+using SelnoTix.Domain.ASMediator;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 {
@@ -61,7 +45,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 				Longitude = airport.Position == null ? 0 : airport.Position.Longitude,
 				Variation = airport.MagneticVariation,
 				Elevation = (double)airport.AirportElevation,
-				LongestRwyLength = airport.LongestRunwayLength().In(new SelnoTix.Utility.ASUnits.Length.Feet())
+				LongestRwyLength = airport.LongestRunwayLength * 100.0
 			};
 		}
 
@@ -112,11 +96,11 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 
 					if (route.SID is IMissedApproachWrapper)
 					{
-						routeData.DepartureProcedureType = FLTFile.DepType.DM;
+						routeData.DepartureProcedureType = FLTFile.DepType.MAP;
 					}
 					else
 					{
-						routeData.DepartureProcedureType = FLTFile.DepType.DD;
+						routeData.DepartureProcedureType = FLTFile.DepType.SID;
 					}
 
 					string trimmedAtcRoute = route.ATCRouteWithoutSID.Trim();

@@ -5,96 +5,34 @@ using System.Linq;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using SelnoTix.Business.Logic.Aviation.Route.Converter;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
-using SelnoTix.Business.Logic.Settings.Factory;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASFlight.OverflightCost;
 using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
-using SelnoTix.Domain.ASFlight.RouteCalculation.Entities;
-using SelnoTix.Domain.ASFlight.RouteCalculation.RouteParser;
-using SelnoTix.Domain.ASFlight.RouteCalculation.RouteParser.Common;
-using SelnoTix.Domain.ASInterfaces.AircraftInterfaces;
-using SelnoTix.Domain.ASInterfaces.CrewInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
-using SelnoTix.Domain.WelnoRex.Entity;
-using SelnoTix.Domain.WelnoRex.Entity.DataSections.Tripfuel;
-using SelnoTix.Domain.WelnoRex.Entity.PerformanceRuleData;
-using SelnoTix.Domain.WelnoRex.ExtensionMethods;
-using SelnoTix.Domain.WelnoRex.Performance_rule_data;
-using SelnoTix.Domain.WelnoRex.PerformanceRuleDataCollector;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute.Route_entities;
-using SelnoTix.NavigationDatabase.Connection;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.Security.CoreIoCContainer.IoCContainer;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASStringUtility;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.AtcRouteResolver;
-using ASAircraft_v_0_5.ASAircraftData.Interface;
-using ASCommon.AS2FLT;
-using ASCrew_v_0_5.Factory;
-using ASCrew_v_0_5.Interface;
-using ASCrew_v_0_5.Obsolete_factory;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
-using Configuration.CoreApplication.Account;
-using Configuration.CoreApplication.Common;
-using Configuration.CoreApplication.Service;
-using Configuration.DataLayer.BaseConfigManager;
-using Configuration.DataLayer.Connect;
-using Configuration.DataLayer.DataHandling.Request;
-using Configuration.DataLayer.DataHandling.Response;
-using Configuration.DataLayer.Interface;
-using Configuration.OriFactories;
 using ConfigurationUtilities;
-using Navigation.Business.Logic.ATC;
-using Navigation.DomainModel.Entities;
-using Navigation.DomainModel.Entities.SpecializedEntities;
-using Navigation.Service.Logic;
-using Navigation.Service.Logic.Factory;
-using Navigation.Service.Logic.Interface;
 using NavLookup;
 using Newtonsoft.Json;
-using PerformanceReporting.FileParser;
-using PerformanceReporting.MLGW.File;
-using PerformanceReporting.MLGW.PerfRepDataCollectorManager;
-using PerformanceReporting.MLGW.ProfileRuleCalculation;
-using PerformanceReporting.MLGW.Profiles;
-using PerformanceReporting.MLGW.RPreport;
-using PerformanceReporting.MLGW.RPreport.Common;
-using PerformanceReporting.Serializer;
-using PerformanceReporting.SimplePRDataCollector;
-using PerformanceReporting.SQLOperations.Operations;
-using PerformanceReporting.STW;
-using PerformanceReporting.SummaryReport;
-using PerformanceReporting.TableRules;
-using ServiceProvider;
-using ServiceProvider.Common;
-using ServiceProvider.Models;
-using ServiceProvider.RequestPrototypes;
-using ServiceProvider.ResponsePrototypes;
-using Telemetry.Controller;
-using Telemetry.Data.Manager;
-using Telemetry.Data.Validation;
-using Telemetry.DataLayer.Adapter;
-using Telemetry.DataLayer.Entity;
 using Unity;
 using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
-using XmlHandling.SerializeHandling;
-using static ASAircraft_v_0_5.ASAircraftFactory.ASAircraftFactory;
-using static SelnoTix.Domain.ASCalculateMassBalanceLimit.CalculateLoad;
 using static SelnoTix.Domain.ASFlight.FlightSpecification.EFlightSpecification;
-using static ASRouteGeneration.Route;
 
 namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
   public partial class PPSEXECalculationDataHelper : IPPSEXECalculationDataHelper {
@@ -236,7 +174,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
 
       // SID and STAR are added automatically during resolution, so the route text passed in is the
       // one without SID/STAR.
-      var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.AutomaticallyAdd, StarStrategy = SidStarStrategyType.AutomaticallyAdd };
+      var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
       var routeResolverManager = new ATCRouteResolverManager(navLookup);
       string atcRouteToResolve = string.Empty;
 
@@ -422,11 +360,11 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
       }
 
       switch (type.Type) {
-        case IEATCTypeOfFlightEnum.Scheduled:
+        case IEATCTypeOfFlightEnum.ScheduledTransport:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightS;
-        case IEATCTypeOfFlightEnum.NonScheduled:
+        case IEATCTypeOfFlightEnum.NonScheduledTransport:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightN;
-        case IEATCTypeOfFlightEnum.General:
+        case IEATCTypeOfFlightEnum.GeneralAviation:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightG;
         case IEATCTypeOfFlightEnum.Military:
           return ConfigurationHelper.GetConfiguration(account).Features.CustomTypeOfFlightM;

@@ -1,3 +1,4 @@
+using SelnoTix.Utility.ASGeometry.Coordinates;
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -12,7 +13,6 @@ using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Utility.ASGeometry.Formating;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.BaseUnits;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Airport;
@@ -157,7 +157,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -169,7 +169,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -181,7 +181,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 0;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -194,7 +194,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                     // Cabin crew map by position: C3 is 0, C4 is 1, C7 is 2, C8 is 3 and C9 is 4.
                     var index = 1;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -206,7 +206,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 1;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -218,7 +218,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 1;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -230,7 +230,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -242,7 +242,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -254,7 +254,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 2;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -266,7 +266,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -278,7 +278,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -290,7 +290,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 3;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -302,7 +302,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberId = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberId = crewList.GetCrewMemberId(index);
@@ -314,7 +314,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberName = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberName = crewList.GetCrewMemberName(index);
@@ -326,7 +326,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                 {
                     var index = 4;
                     var crewMemberGSM = string.Empty;
-                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var crewList = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
                     if (crewList != null)
                     {
                         crewMemberGSM = crewList.GetCrewMemberGSMNumber(index);
@@ -430,7 +430,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                     var cockpitCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cockpit);
                     var seniorCabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.SeniorCabin);
                     var traineeCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Trainee);
-                    var cabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.Cabin);
+                    var cabinCrew = flightSpecification.AircraftState?.Structure?.CrewCompartmentList?.GetCrewByType(CrewType.CabinAttendant);
 
                     // The output has the form "A/B". A is cockpit plus senior cabin plus trainee
                     // crew, and B is cabin crew. For example, 2 cockpit, 1 senior, 1 trainee and 4

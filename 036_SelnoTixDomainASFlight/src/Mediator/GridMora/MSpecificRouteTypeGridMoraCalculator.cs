@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.Business.Logic.Aviation.Aircraft;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Domain.ASFlight.Entity.GridMora;
@@ -12,16 +11,14 @@ using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
-using SelnoTix.Domain.Tactical.AircraftManagement;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.NavigationDatabase.NAV;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASUnits.Length;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 using Microsoft.SqlServer.Types;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
@@ -214,17 +211,17 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             // The checks run in order, so a later match overrides an earlier one. Descent is
             // tested last and wins over cruise. Example: route 300 NM, descent 100 NM gives
             // descent start 200 NM, so a segment starting at 210 NM is Descent.
-            FlightPhaseCode flightPhase = FlightPhaseCode.Climb;
+            FlightPhaseCode flightPhase = FlightPhaseCode.ClimbPhase;
             // The phase moves to cruise only once the segment end lies strictly past top of climb.
             // A segment ending exactly at the climb distance stays Climb.
             if (routeSegment.ToPoint.AccumulatedDistance > climbDistance) {
-                flightPhase = FlightPhaseCode.Cruise;
+                flightPhase = FlightPhaseCode.CruisePhase;
             }
             var descentDistanceStart = GetDescentStartDistance(descentDistance);
             // Descent is decided by the segment start, not its end, so a segment that crosses top
             // of descent counts as cruise.
             if (routeSegment.FromPoint.AccumulatedDistance > descentDistanceStart) {
-                flightPhase = FlightPhaseCode.Descent;
+                flightPhase = FlightPhaseCode.DescendPhase;
             }
             return flightPhase;
         }
@@ -247,15 +244,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
 
             // A phase other than the three handled here leaves the level at 0.
             var flightLevel = 0;
-            if (flightPhase == FlightPhaseCode.Climb) {
+            if (flightPhase == FlightPhaseCode.ClimbPhase) {
                 // Calculate flightlevel during climb phase
                 flightLevel = GetFlightlevelForClimbPoint(routePoint, climbDistance);
             }
-            if (flightPhase == FlightPhaseCode.Cruise) {
+            if (flightPhase == FlightPhaseCode.CruisePhase) {
                 // Calculate flightlevel during cruise phase
                 flightLevel = GetFlightlevelForCruisePoint(routePoint);
             }
-            if (flightPhase == FlightPhaseCode.Descent) {
+            if (flightPhase == FlightPhaseCode.DescendPhase) {
                 // Calculate flightlevel during descent phase
                 flightLevel = GetFlightlevelForDescentPoint(routePoint, descentDistance);
             }
@@ -498,9 +495,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             warningText += GetRoutePointName(toPoint);
             // The wording follows the phase stored in the violation, not the phase worked out in
             // GetGridMoraResult.
-            if (gridMoraViolation.FlightPhase == FlightPhaseCode.Climb) {
+            if (gridMoraViolation.FlightPhase == FlightPhaseCode.ClimbPhase) {
                 warningText += " - Climbing to flightlevel: " + (currentFlightlevel);
-            } else if (gridMoraViolation.FlightPhase == FlightPhaseCode.Descent) {
+            } else if (gridMoraViolation.FlightPhase == FlightPhaseCode.DescendPhase) {
                 warningText += " - Descending from flightlevel: " + (currentFlightlevel);
             } else {
                 warningText += " - Flightlevel: " + (currentFlightlevel);
@@ -741,7 +738,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                                                                                                  routeSegment.ToPoint); // The current cruise flightlevel...
 
                 // Check whether the Grid Mora elements intersect the climb segment...
-                gridMoraViolation = GetGridMoraViolationFromRouteSegment(climbSegmentToOriginalFromPoint, gridMoraList, FlightPhaseCode.Climb);
+                gridMoraViolation = GetGridMoraViolationFromRouteSegment(climbSegmentToOriginalFromPoint, gridMoraList, FlightPhaseCode.ClimbPhase);
             } else {
                 // The climb distance is not greater than the departure procedure - calculate Grid Mora for cruise part of departure procedure segment (the remaining departure procedure part of the route segment)
                 // This means that climb violation will not be checked for this route segment...
@@ -770,7 +767,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
         protected GridMoraViolation GetGridMoraViolationFromCruiseSegment(GridMoraRouteSegment routeSegment, List<IEGridMora> gridMoraList) {
             // The cruise check is the general segment check with the phase fixed to Cruise, which
             // only affects the warning wording.
-            return GetGridMoraViolationFromRouteSegment(routeSegment, gridMoraList, FlightPhaseCode.Cruise);
+            return GetGridMoraViolationFromRouteSegment(routeSegment, gridMoraList, FlightPhaseCode.CruisePhase);
         }
 
         /// <summary>
@@ -849,7 +846,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                 var descentSegmentToSecondPoint = new GridMoraRouteSegment(descentSegmentFromFirstPoint,
                                                                            descentPointToSecondPoint);
                 // Check whether the Grid Mora elements intersect the descent segment...
-                gridMoraViolation = GetGridMoraViolationFromRouteSegment(descentSegmentToSecondPoint, gridMoraList, FlightPhaseCode.Descent);
+                gridMoraViolation = GetGridMoraViolationFromRouteSegment(descentSegmentToSecondPoint, gridMoraList, FlightPhaseCode.DescendPhase);
             } else {
                 // The descent distance is not greater than the arrival procedure - calculate Grid Mora for cruise part of arrival procedure segment (the remaining arrival procedure part of the route segment)
                 // This means that descent violation will not be checked for this route segment...
@@ -1157,7 +1154,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
             try {
                 atcRoutePartWithoutSidStar = route.ATCRouteWithoutSIDSTAR;
                 // Both SID and STAR are chosen with the Best strategy.
-                var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Best, StarStrategy = SidStarStrategyType.Best };
+                var sidStarInfo = new SidStarInfo { SidStrategy = SidStarStrategyType.Default, StarStrategy = SidStarStrategyType.Default };
                 var result = resolver.ResolveAtcRoute(route.DepartureAirport.Airport.Identifier, route.DestinationAirport.Airport.Identifier, atcRoutePartWithoutSidStar, route.FlightLevel, sidStarInfo);
                 // The FIR list depends on DepartureTime as well.
                 var firs = resolver.GetFirListFromResolvedRoute(DepartureTime, result);

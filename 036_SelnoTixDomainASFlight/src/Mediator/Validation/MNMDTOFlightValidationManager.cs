@@ -51,7 +51,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Validation
         /// <summary>
         /// A null reply from the service yields a default result rather than an exception.
         /// </summary>
-        public EFlightValidationResult ValidateFlight(FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightLog dtoFlightLog)
+        public EFlightValidationResult ValidateFlight(SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightLog dtoFlightLog)
         {
             var flightPlanValidationReply = WebServiceFactoryFacade.GetFlightPlanValidationService().ValidateViaFlightLog(dtoFlightLog);
             return ConvertToFlightValidationResult(flightPlanValidationReply);

@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -13,7 +14,7 @@ using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.NMValidationHandling;
-using ASUnits;
+using SelnoTix.Utility.ASUnits;
 
 namespace SelnoTix.Domain.ASFlight.Mediator.Validation
 {
@@ -167,10 +168,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Validation
 
             switch (pEATCFlightType.Type)
             {
-                case IEATCTypeOfFlightEnum.General : return EDTOATCFlightType.General;
+                case IEATCTypeOfFlightEnum.GeneralAviation : return EDTOATCFlightType.General;
                 case IEATCTypeOfFlightEnum.Special: return EDTOATCFlightType.Special;
                 case IEATCTypeOfFlightEnum.Informational: return EDTOATCFlightType.Informational;
-                case IEATCTypeOfFlightEnum.Miltary: return EDTOATCFlightType.Military;
+                case IEATCTypeOfFlightEnum.Military: return EDTOATCFlightType.Military;
                 // Any unmapped type, including Scheduled itself, becomes Scheduled.
                 default: return EDTOATCFlightType.Scheduled;
             }

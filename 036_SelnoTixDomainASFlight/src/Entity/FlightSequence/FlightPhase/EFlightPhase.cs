@@ -1,6 +1,5 @@
-using ASGeometry;
+using SelnoTix.Utility.ASGeometry;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.Exceptions;
 using System;
 using System.Linq;
 
@@ -71,14 +70,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase
         /// </summary>
         private static Tuple<FlightPhaseCode, FlightPhaseCode[],FlightPhaseCode[]>[] s_FlightPhases = new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>[]{
             new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.PreDeparture, new FlightPhaseCode[]{}, new FlightPhaseCode[]{FlightPhaseCode.Taxiing}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Taxiing, new FlightPhaseCode[]{FlightPhaseCode.PreDeparture}, new FlightPhaseCode[]{FlightPhaseCode.TakeOff}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.TakeOff, new FlightPhaseCode[]{FlightPhaseCode.Taxiing}, new FlightPhaseCode[]{FlightPhaseCode.Cruise, FlightPhaseCode.Climb, FlightPhaseCode.Diversion, FlightPhaseCode.Descent}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Cruise, new FlightPhaseCode[]{FlightPhaseCode.TakeOff, FlightPhaseCode.Climb, FlightPhaseCode.Diversion}, new FlightPhaseCode[]{FlightPhaseCode.Descent, FlightPhaseCode.Climb, FlightPhaseCode.Diversion}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Climb, new FlightPhaseCode[]{FlightPhaseCode.TakeOff, FlightPhaseCode.Cruise, FlightPhaseCode.Diversion}, new FlightPhaseCode[]{FlightPhaseCode.Cruise, FlightPhaseCode.Diversion, FlightPhaseCode.Descent}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Diversion, new FlightPhaseCode[]{FlightPhaseCode.TakeOff, FlightPhaseCode.Cruise, FlightPhaseCode.Climb}, new FlightPhaseCode[]{FlightPhaseCode.Cruise, FlightPhaseCode.Climb, FlightPhaseCode.Descent}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Descent, new FlightPhaseCode[]{FlightPhaseCode.TakeOff, FlightPhaseCode.Climb, FlightPhaseCode.Diversion, FlightPhaseCode.Cruise}, new FlightPhaseCode[]{FlightPhaseCode.Landing}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Landing, new FlightPhaseCode[]{FlightPhaseCode.Descent}, new FlightPhaseCode[]{FlightPhaseCode.Parking}),
-            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Parking, new FlightPhaseCode[]{FlightPhaseCode.Landing}, new FlightPhaseCode[]{}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Taxiing, new FlightPhaseCode[]{FlightPhaseCode.PreDeparture}, new FlightPhaseCode[]{FlightPhaseCode.TakeOffPhase}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.TakeOffPhase, new FlightPhaseCode[]{FlightPhaseCode.Taxiing}, new FlightPhaseCode[]{FlightPhaseCode.CruisePhase, FlightPhaseCode.ClimbPhase, FlightPhaseCode.DIVERT, FlightPhaseCode.DescendPhase}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.CruisePhase, new FlightPhaseCode[]{FlightPhaseCode.TakeOffPhase, FlightPhaseCode.ClimbPhase, FlightPhaseCode.DIVERT}, new FlightPhaseCode[]{FlightPhaseCode.DescendPhase, FlightPhaseCode.ClimbPhase, FlightPhaseCode.DIVERT}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.ClimbPhase, new FlightPhaseCode[]{FlightPhaseCode.TakeOffPhase, FlightPhaseCode.CruisePhase, FlightPhaseCode.DIVERT}, new FlightPhaseCode[]{FlightPhaseCode.CruisePhase, FlightPhaseCode.DIVERT, FlightPhaseCode.DescendPhase}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.DIVERT, new FlightPhaseCode[]{FlightPhaseCode.TakeOffPhase, FlightPhaseCode.CruisePhase, FlightPhaseCode.ClimbPhase}, new FlightPhaseCode[]{FlightPhaseCode.CruisePhase, FlightPhaseCode.ClimbPhase, FlightPhaseCode.DescendPhase}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.DescendPhase, new FlightPhaseCode[]{FlightPhaseCode.TakeOffPhase, FlightPhaseCode.ClimbPhase, FlightPhaseCode.DIVERT, FlightPhaseCode.CruisePhase}, new FlightPhaseCode[]{FlightPhaseCode.LandingPhase}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.LandingPhase, new FlightPhaseCode[]{FlightPhaseCode.DescendPhase}, new FlightPhaseCode[]{FlightPhaseCode.Parking}),
+            new Tuple<FlightPhaseCode, FlightPhaseCode[], FlightPhaseCode[]>(FlightPhaseCode.Parking, new FlightPhaseCode[]{FlightPhaseCode.LandingPhase}, new FlightPhaseCode[]{}),
         };
 
 

@@ -11,14 +11,12 @@ using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.ASLocation.Location.Derived_Location_types;
 using SelnoTix.Domain.ASLocation.Locator;
 using SelnoTix.Domain.DataReloadStrategies;
-using SelnoTix.Utility.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
 using System.IO;
 using ASConfiguration;
-using ASConfiguration.Ver1;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
@@ -98,7 +96,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
                 // change.
                 if (mapLength != 7) throw new Exception(string.Format("'{0}' -  Missing columns - Mapped '{1}' - Expected '{2}'", Filename, mapLength, 7));
                 var getFuelStatistics = ASCSVHelper.readCsvFile<EFuelStatistic>(csvPath.Name, _mapper, ';', false);
-                fuelStatistics = getFuelStatistics.ToList();
+                fuelStatistics = getFuelStatistics.ToList<IEFuelStatistic>();
             }
             return fuelStatistics;
         }

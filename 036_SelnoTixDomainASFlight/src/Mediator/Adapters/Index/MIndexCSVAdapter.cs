@@ -4,14 +4,13 @@ using System.Linq;
 using SelnoTix.Domain.ASFlight.Entity.Index;
 using SelnoTix.Domain.ASInterfaces.AdapterInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.DataReload;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.Configurations;
 using SelnoTix.Domain.Configurations.Entity.Settings.CSVAdapterSettings;
 using SelnoTix.Domain.DataReloadStrategies;
 using SelnoTix.Foundation.PelroVo;
-using SelnoTix.Utility.PelroVo;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGenericConverters;
 using SelnoTix.Utility.ASIoUtility;
@@ -40,7 +39,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Index
             if (!m_CSVPath.Exists)
             {
                 // Attempt IntegrityCheck and repair of file!
-                string errorMessage = IntegrityChecker.Instance.ExecuteCheckAndRepairCvsIntegrity(CSVAdapterType.Index,
+                string errorMessage = IntegrityChecker.Instance.ExecuteCheckAndRepairCvsIntegrity(CSVAdapterType.index,
                     user);
                 // Re-check the file
                 if (!string.IsNullOrEmpty(errorMessage))

@@ -18,6 +18,10 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Military,
         [EnumMember]
         Other,
+        [EnumMember]
+        CALL = 5,
+        [EnumMember]
+        FERRY = 6,
         // The name 139 uses for Other (ICAO type X); off the wire.
         SPECIALFLIGHT = Other,
         // 036's names of the flights that ICAO files as type X; off the wire.
