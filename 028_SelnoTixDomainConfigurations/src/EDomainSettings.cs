@@ -7,6 +7,7 @@ using SelnoTix.Domain.Configurations.Entity;
 using SelnoTix.Domain.Configurations.Entity.Settings;
 using SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data;
 using SelnoTix.Domain.Users;
+using SelnoTix.Foundation.ConfigurationsFoundation;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Utility.ASUnits.Time;
 using System;
@@ -76,6 +77,16 @@ namespace SelnoTix.Domain.Configurations
                 m_Users.Add(account, new SortedSet<IUser>());
         }
 
+        /// <summary>
+        /// Adds the account under the given registry id.
+        /// </summary>
+        public void AddAccountAt(IAccount account, long accountId)
+        {
+            if (account is EAccount entity)
+                entity.AccountId = accountId;
+            AddAccount(account);
+        }
+
         public void AddNAV2DataSet(INAVDataSet dataSet)
         {
             m_NAVDataSets.Add(dataSet);
@@ -109,6 +120,7 @@ namespace SelnoTix.Domain.Configurations
         }
 
         public ASDirectory SharedDataPath { get; set; }
+        public ASDirectory FlightPlanningProgramDir { get { return GetProgramFilesDir(PPSPrograms.PPS8); } }
         public ASDirectory TempCommunicationsFolder { get { return new ASDirectory(GetUserTempDir(), "Communications", true); } }
         public ASDirectory TempPPSCommunicationsFolder { get { return new ASDirectory(GetUserTempDir(), "PPSCommunications", true); } }
         public ASDirectory UserTempPDFsDir { get { return GetUserTempPDFsDir(); } }
@@ -624,6 +636,30 @@ namespace SelnoTix.Domain.Configurations
         public void SaveInstallRootSettings()
         {
             r_Adapter.SaveInstallRootSettings(this);
+        }
+
+        /// <summary>
+        /// The registry values that SaveInstallRootSettings, UpdateInstalledAccounts and SetCurrentAccount
+        /// write, unwritten (for a write by an elevated helper).
+        /// </summary>
+        public FSettingsLeaf GetFSettingsLeafToSaveInstallRootSettings()
+        {
+            return r_Adapter.GetFSettingsLeafToSaveInstallRootSettings(this);
+        }
+
+        public List<FSettingsLeaf> GetFSettingsLeafToUpdateAccountInRegistry(IAccount account)
+        {
+            return r_Adapter.GetFSettingsLeafToUpdateAccountInRegistry(account);
+        }
+
+        public List<FSettingsLeaf> GetFSettingsLeafToUpdateOnlyAccounts()
+        {
+            return r_Adapter.GetFSettingsLeafToUpdateOnlyAccounts(m_Users);
+        }
+
+        public FSettingsLeaf GetFSettingsLeafToSetCurrentAccount(IAccount account)
+        {
+            return r_Adapter.GetFSettingsLeafToSetCurrentAccount(account);
         }
 
         public void SaveAllSettings()

@@ -23,6 +23,7 @@ namespace PPS8Wizards
             // window.
             viewModel.Finished += new EventHandler(AvalonWizardMVVMTextWizard_Cancelled);            
             this.DataContext = viewModel;
+            MVVMWizard.WizardBinding.Attach(AvalonWizardMVVMTextWizard, viewModel.WizardPages, viewModel.FinishCommand);
         }
 
         private void InitializeWebServiceFactories()

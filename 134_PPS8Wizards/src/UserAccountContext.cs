@@ -8,7 +8,7 @@ using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Utility.ASRegistryDataUtility;
 using ASInterfaces.UserInterfaces;
 using GalaSoft.MvvmLight;
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

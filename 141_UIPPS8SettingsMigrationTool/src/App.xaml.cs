@@ -5,6 +5,7 @@ using System.Reflection;
 using System.Windows;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ManagerFactory;
+using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Utility.ASErrorHandling;
 using GalaSoft.MvvmLight.Threading;
 using PPS8SettingsMigrationTool;
@@ -29,7 +30,7 @@ namespace UI.PPS8SettingsMigrationTool
         private void Application_Startup(object sender, StartupEventArgs e)
         {
             DispatcherHelper.Initialize();
-            ASConfigurations.ASConfiguration.EApplication.StartApplication(MManagerFactory.Instance);
+            ASConfiguration.EApplication.StartApplication(MManagerFactory.Instance);
             // Runs after StartApplication and before the handlers are registered, so failures from
             // this point on can reach the file log.
             InitLogging();
@@ -68,6 +69,8 @@ namespace UI.PPS8SettingsMigrationTool
             PPS8SettingsMigrationManager.UnityContainer.RegisterType<ILegacyPrinterSettingsDataReader, LegacyPrinterSettingsDataReader>();
             PPS8SettingsMigrationManager.UnityContainer.RegisterType<IPrinterSettingsMigrationValidator, PrinterSettingsMigrationValidator>();
             PPS8SettingsMigrationManager.UnityContainer.RegisterType<IPrinterSettingsMigrationHandler, PrinterSettingsMigrationHandler>();
+            // The migration's web writes take their bearer token from the token service.
+            WebServiceFactoryFacade.RegisterTokenService();
         }
     }
 }

@@ -1,7 +1,9 @@
 using System;
+using System.Linq;
 using System.Windows;
 using AvalonWizard;
 using UI.PPS8SettingsMigrationTool.ViewModel;
+using UI.PPS8SettingsMigrationTool.ViewModel.WizardPages;
 
 namespace UI.PPS8SettingsMigrationTool
 {
@@ -19,6 +21,29 @@ namespace UI.PPS8SettingsMigrationTool
             // Finishing the wizard reuses the cancel handler, so both paths close the window.
             viewModel.Finished += AvalonWizardMVVMTextWizard_Cancelled;
             DataContext = viewModel;
+            MVVMWizard.WizardBinding.Attach(AvalonWizardMVVMTextWizard, viewModel.WizardPages, viewModel.FinishCommand);
+            Loaded += (sender, e) => Prepare(viewModel);
+        }
+
+        /// <summary>
+        /// The preparation page checks the accounts first: with nothing to migrate the tool closes,
+        /// else the wizard goes on to the next page.
+        /// </summary>
+        private void Prepare(MainViewModel viewModel)
+        {
+            var preparationPage = viewModel.WizardPages?.OfType<PreparationPageViewModel>().FirstOrDefault();
+            if (preparationPage == null)
+            {
+                return;
+            }
+            if (preparationPage.ShouldShowUI())
+            {
+                preparationPage.GotoNextStep();
+            }
+            else
+            {
+                Close();
+            }
         }
 
         private void AvalonWizardMVVMTextWizard_Cancelled(object sender, EventArgs e)

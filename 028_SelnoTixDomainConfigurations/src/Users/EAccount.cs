@@ -1,6 +1,7 @@
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASIoUtility;
 using System;
+using System.ComponentModel;
 
 namespace SelnoTix.Domain.Users
 {
@@ -8,8 +9,23 @@ namespace SelnoTix.Domain.Users
     /// An installed account: registry id, ICAO code, name and the account folder under the shared
     /// data path. Accounts are the same when their ids and ICAO codes are.
     /// </summary>
-    public class EAccount : IAccount, IEquatable<EAccount>
+    public class EAccount : IAccount, IEquatable<EAccount>, INotifyPropertyChanged
     {
+        private string m_ICAOID;
+        private string m_Name;
+        private ASDirectory m_Path;
+        private bool m_IsActiveAutoUploadAccount;
+        private bool m_IsFSPAccount;
+        private bool m_EnableAlternateFilingAccount;
+        private IAccount m_AlternateFilingAccount;
+
+        public event PropertyChangedEventHandler PropertyChanged;
+
+        private void OnPropertyChanged(string propertyName)
+        {
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName));
+        }
+
         public EAccount()
         {
         }
@@ -24,13 +40,13 @@ namespace SelnoTix.Domain.Users
         }
 
         public long AccountId { get; set; }
-        public string ICAO_ID { get; set; }
-        public string Name { get; set; }
-        public ASDirectory Path { get; set; }
-        public bool IsActiveAutoUploadAccount { get; set; }
-        public bool IsFSPAccount { get; set; }
-        public bool EnableAlternateFilingAccount { get; set; }
-        public IAccount AlternateFilingAccount { get; set; }
+        public string ICAO_ID { get { return m_ICAOID; } set { m_ICAOID = value; OnPropertyChanged("ICAO_ID"); } }
+        public string Name { get { return m_Name; } set { m_Name = value; OnPropertyChanged("Name"); } }
+        public ASDirectory Path { get { return m_Path; } set { m_Path = value; OnPropertyChanged("Path"); } }
+        public bool IsActiveAutoUploadAccount { get { return m_IsActiveAutoUploadAccount; } set { m_IsActiveAutoUploadAccount = value; OnPropertyChanged("IsActiveAutoUploadAccount"); } }
+        public bool IsFSPAccount { get { return m_IsFSPAccount; } set { m_IsFSPAccount = value; OnPropertyChanged("IsFSPAccount"); } }
+        public bool EnableAlternateFilingAccount { get { return m_EnableAlternateFilingAccount; } set { m_EnableAlternateFilingAccount = value; OnPropertyChanged("EnableAlternateFilingAccount"); } }
+        public IAccount AlternateFilingAccount { get { return m_AlternateFilingAccount; } set { m_AlternateFilingAccount = value; OnPropertyChanged("AlternateFilingAccount"); } }
 
         /// <summary>
         /// A saved account has a positive id, an ICAO code and a name.

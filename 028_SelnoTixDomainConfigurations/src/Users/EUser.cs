@@ -5,6 +5,7 @@ using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
+using System.ComponentModel;
 using System.Text;
 
 namespace SelnoTix.Domain.Users
@@ -14,8 +15,20 @@ namespace SelnoTix.Domain.Users
     /// and the account the user works under. Users order by id, then by name; equal users share
     /// one managers repository.
     /// </summary>
-    public class EUser : IUser, IEquatable<EUser>, Identifiable<string>
+    public class EUser : IUser, IEquatable<EUser>, Identifiable<string>, INotifyPropertyChanged
     {
+        private IUserName m_UserName;
+        private string m_Password;
+        private IAccount m_CurrentAccount;
+        private bool m_SystemUser;
+
+        public event PropertyChangedEventHandler PropertyChanged;
+
+        private void OnPropertyChanged(string propertyName)
+        {
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(propertyName));
+        }
+
         public EUser()
         {
             UserName = new EUserName();
@@ -42,9 +55,13 @@ namespace SelnoTix.Domain.Users
         }
 
         public long Id { get; set; }
-        public IUserName UserName { get; set; }
-        public string Password { get; set; }
-        public IAccount CurrentAccount { get; set; }
+        public IUserName UserName { get { return m_UserName; } set { m_UserName = value; OnPropertyChanged("UserName"); } }
+        /// <summary>
+        /// A user of the machine's own (HKLM) user list, such as the scheduled flight planning user.
+        /// </summary>
+        public bool SystemUser { get { return m_SystemUser; } set { m_SystemUser = value; OnPropertyChanged("SystemUser"); } }
+        public string Password { get { return m_Password; } set { m_Password = value; OnPropertyChanged("Password"); } }
+        public IAccount CurrentAccount { get { return m_CurrentAccount; } set { m_CurrentAccount = value; OnPropertyChanged("CurrentAccount"); } }
 
         public string UserNameString
         {

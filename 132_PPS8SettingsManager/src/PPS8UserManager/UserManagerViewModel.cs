@@ -1,7 +1,6 @@
 using System;
 using GalaSoft.MvvmLight;
 using SelnoTix.Domain.Users;
-using SelnoTix.Domain.Users.Schedules;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Utility.ASIoUtility;
 using ASInterfaces.UserInterfaces;
@@ -10,7 +9,6 @@ using System.Linq;
 using ASConfiguration;
 using GalaSoft.MvvmLight.Command;
 using System.Security.Principal;
-using PPS8SettingsMigrationTool.Utility;
 using System.Windows;
 using System.Configuration;
 using PPS8SettingsManager.ViewModels;
@@ -226,7 +224,7 @@ namespace PPS8UserManager
         {
             if (account != null)
             {
-                var sharedFolder = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.SharedData, account);
+                var sharedFolder = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.Default, account);
                 if (sharedFolder.Exists)
                 {
                     return true;

@@ -2,7 +2,7 @@ using SelnoTix.Utility.ASErrorHandling;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Ioc;
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 using PPS8Wizards.ViewModel.Interfaces;
 using PPS8Wizards.ViewModel.WizardPages;
 using PPS8Wizards.ViewModel.XmlConfiguration;

@@ -1,5 +1,5 @@
 using GalaSoft.MvvmLight.Ioc;
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 using UI.PPS8SettingsMigrationTool.ViewModel.WizardPages;
 
 namespace UI.PPS8SettingsMigrationTool.ViewModel

@@ -13,6 +13,8 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings
     {
         public int TimerIntervalMinutes { get; set; }
 
+        public int DownloadTimeoutSeconds { get; set; }
+
         [XmlElement("GroupDownloadURL")]
         public string BaseURL { get; set; }
 

@@ -16,7 +16,7 @@ namespace PPS8SettingsManager.ViewModels
         {
             // Shown in dollars with no rounding, formatted in the current culture; null when no
             // account has been loaded or no rate is set.
-            get { return m_Settings?.EuroRate?.In(new Dollar(), -1)?.ToString(CultureInfo.CurrentCulture); }
+            get { return m_Settings?.EuroRate?.In(new Dollar(), -1).ToString(CultureInfo.CurrentCulture); }
             set
             {
                 // Empty input is ignored, so the stored rate cannot be cleared from here.

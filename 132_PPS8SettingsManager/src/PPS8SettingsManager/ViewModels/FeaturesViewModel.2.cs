@@ -1,8 +1,5 @@
 #region PPS8USERMANAGER_RALTENORCLASSES
 
-using ASManagerFactory.Globals;
-using PPS8EncryptionUtility;
-using PPS8UserManager.Communications;
 using PPS8UserManager.DisplayItemClasses;
 using PPS8UserManager.ViewModels;
 using PPS8SettingsManager.ViewModels;
@@ -13,8 +10,6 @@ using System.Linq;
 
 namespace PPS8SettingsManager.ViewModels
 {
-    using PPS8SettingsManager.Communications;
-    using static ASManagerFactory.Globals.AS_GlobalDefines;
 
     public partial class FeaturesViewModel : CorporateAccountViewModel
     {

@@ -47,10 +47,10 @@ namespace PPS8SettingsManager.ViewModels
                 if (value)
                 {
                     // Only switching the scheme on touches these. Company and holding fuel are
-                    // forced back to ReadAndWrite. Switching it off leaves both settings as they
+                    // forced back to VisibleAndEditable. Switching it off leaves both settings as they
                     // were.
-                    CompanyFuelSettings = HiddenVisibleEditableSettings.ReadAndWrite;
-                    HoldingFuelSettings = HiddenVisibleEditableSettings.ReadAndWrite;
+                    CompanyFuelSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
+                    HoldingFuelSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                 }
 
             }
@@ -141,8 +141,8 @@ namespace PPS8SettingsManager.ViewModels
         /// </summary>
         public TypeOfOperationSettings SelectedTypeOfOperation
         {
-            // NSCO is reported as the type of operation until settings are loaded.
-            get { return (m_Settings != null ? m_Settings.TypeOfOperation : TypeOfOperationSettings.NSCO); }
+            // CommercialOperation is reported as the type of operation until settings are loaded.
+            get { return (m_Settings != null ? m_Settings.TypeOfOperation : TypeOfOperationSettings.CommercialOperation); }
             set
             {
                 if (value == SelectedTypeOfOperation) return;
@@ -509,8 +509,8 @@ namespace PPS8SettingsManager.ViewModels
         /// </summary>
         public MiniMapTypeSettings SelectedMiniMapType
         {
-            // OpenEarth is reported until settings are loaded.
-            get { return (m_Settings != null ? m_Settings.MiniMapType : MiniMapTypeSettings.OpenEarth); }
+            // Default is reported until settings are loaded.
+            get { return (m_Settings != null ? m_Settings.MiniMapType : MiniMapTypeSettings.Default); }
             set
             {
                 if (value == SelectedMiniMapType) return;
@@ -533,7 +533,7 @@ namespace PPS8SettingsManager.ViewModels
                 foreach (var item in Enum.GetValues(typeof(MiniMapTypeSettings)).Cast<MiniMapTypeSettings>().ToList())
                 {
                     // None is left out so the user cannot pick it from the list. When there are no
-                    // settings, the getter for SelectedMiniMapType reports OpenEarth instead.
+                    // settings, the getter for SelectedMiniMapType reports Default instead.
                     if (!item.Equals(MiniMapTypeSettings.None))
                     {
                         list.Add(item);

@@ -288,7 +288,7 @@ namespace PPS8SettingsManager.ViewModels
                     // reads as Hidden.
                     if (m_Settings.FuelAndSpeedBiasVisible && m_Settings.FuelAndSpeedBiasEditable)
                     {
-                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.Editable;
+                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -314,7 +314,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.FuelAndSpeedBiasVisible = true;
                         m_Settings.FuelAndSpeedBiasEditable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         m_Settings.FuelAndSpeedBiasVisible = true;
                         m_Settings.FuelAndSpeedBiasEditable = true;
@@ -339,7 +339,7 @@ namespace PPS8SettingsManager.ViewModels
                     // reads as Hidden.
                     if (m_Settings.TaxiFuelTimeVisible && m_Settings.TaxiFuelTimeEditable)
                     {
-                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.Editable;
+                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -365,7 +365,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.TaxiFuelTimeVisible = true;
                         m_Settings.TaxiFuelTimeEditable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         m_Settings.TaxiFuelTimeVisible = true;
                         m_Settings.TaxiFuelTimeEditable = true;
@@ -387,7 +387,7 @@ namespace PPS8SettingsManager.ViewModels
                 // Without settings this property reports Visible, whereas the other fuel fields
                 // report Hidden.
                 if (m_Settings.CommercialFlightNoEditable)
-                    return HiddenVisibleEditableSettings.Editable;
+                    return HiddenVisibleEditableSettings.VisibleAndEditable;
                 else if (!m_Settings.CommercialFlightNoVisible)
                     return HiddenVisibleEditableSettings.Hidden;
                 else
@@ -408,7 +408,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.CommercialFlightNoVisible = true;
                         m_Settings.CommercialFlightNoEditable = false;
                         break;
-                    case HiddenVisibleEditableSettings.Editable:
+                    case HiddenVisibleEditableSettings.VisibleAndEditable:
                         m_Settings.CommercialFlightNoVisible = true;
                         m_Settings.CommercialFlightNoEditable = true;
                         break;
@@ -432,7 +432,7 @@ namespace PPS8SettingsManager.ViewModels
                 // The Editable flag takes precedence here too, so Editable with Visible false
                 // still reads as Editable.
                 if (m_Settings.CompanyFuelEditable)
-                    return HiddenVisibleEditableSettings.Editable;
+                    return HiddenVisibleEditableSettings.VisibleAndEditable;
                 else if (m_Settings.CompanyFuelVisible)
                     return HiddenVisibleEditableSettings.Visible;
                 else return HiddenVisibleEditableSettings.Hidden;
@@ -450,7 +450,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.CompanyFuelVisible = true;
                         m_Settings.CompanyFuelEditable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         m_Settings.CompanyFuelVisible = true;
                         m_Settings.CompanyFuelEditable = true;
@@ -527,7 +527,7 @@ namespace PPS8SettingsManager.ViewModels
                 // The Editable flag takes precedence, so Editable with Visible false still reads
                 // as Editable.
                 if (m_Settings.HoldingFuelEditable)
-                    return HiddenVisibleEditableSettings.Editable;
+                    return HiddenVisibleEditableSettings.VisibleAndEditable;
                 else if (m_Settings.HoldingFuelVisible)
                     return HiddenVisibleEditableSettings.Visible;
                 else return HiddenVisibleEditableSettings.Hidden;
@@ -545,7 +545,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.HoldingFuelVisible = true;
                         m_Settings.HoldingFuelEditable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         m_Settings.HoldingFuelVisible = true;
                         m_Settings.HoldingFuelEditable = true;
@@ -677,7 +677,7 @@ namespace PPS8SettingsManager.ViewModels
                     // reads as Hidden.
                     if (m_Settings.IsDryOperatingMassVisible && m_Settings.IsDryOperatingMassEditable)
                     {
-                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.Editable;
+                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -703,7 +703,7 @@ namespace PPS8SettingsManager.ViewModels
                         m_Settings.IsDryOperatingMassVisible = true;
                         m_Settings.IsDryOperatingMassEditable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         m_Settings.IsDryOperatingMassVisible = true;
                         m_Settings.IsDryOperatingMassEditable = true;
@@ -729,7 +729,7 @@ namespace PPS8SettingsManager.ViewModels
                     // name used by the setter below.
                     if (m_Settings.IsDataEditorCsvVisible(csvType) && m_Settings.IsDataEditorCsvEditable(csvType))
                     {
-                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.Editable;
+                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -755,7 +755,7 @@ namespace PPS8SettingsManager.ViewModels
                         visible = true;
                         editable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         visible = true;
                         editable = true;
@@ -787,7 +787,7 @@ namespace PPS8SettingsManager.ViewModels
                     var csvType = "addinfo.csv";
                     if (m_Settings.IsDataEditorCsvVisible(csvType) && m_Settings.IsDataEditorCsvEditable(csvType))
                     {
-                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.Editable;
+                        hiddenVisibleEditableSettings = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -813,7 +813,7 @@ namespace PPS8SettingsManager.ViewModels
                         visible = true;
                         editable = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                     {
                         visible = true;
                         editable = true;

@@ -31,21 +31,21 @@ namespace PPS8SettingsManager.ViewModels
                     IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Hidden;
                     string strFileName = "adequate.csv";
                     // Visible and editable together give VisibleEditable, and visible alone gives
-                    // VisibleNotEditable. When the file is not visible the editable flag is
+                    // Visible. When the file is not visible the editable flag is
                     // ignored, so a stored pair of visible false and editable true still reads as
                     // Hidden.
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
-                // For example, stored visible true and editable false return VisibleNotEditable,
+                // For example, stored visible true and editable false return Visible,
                 // while stored visible false and editable true return Hidden.
                 return IsVisibleEditableNotVisible;
             }
@@ -65,12 +65,12 @@ namespace PPS8SettingsManager.ViewModels
 
                     // These are two independent ifs rather than an else chain. A value can match
                     // at most one of them, so their order does not change the result.
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -80,7 +80,7 @@ namespace PPS8SettingsManager.ViewModels
                     // and writes another.
                     var strFileName = "adequate.csv";
 
-                    // VisibleNotEditable writes visible true and editable false, and
+                    // Visible writes visible true and editable false, and
                     // VisibleEditable writes true and true. Hidden writes false and false.
                     // Editable is never written true unless visible is also written true.
                     m_Settings.SetDataEditorCsvVisible(strFileName, bIsChecked);
@@ -113,11 +113,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -131,12 +131,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -171,11 +171,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -189,12 +189,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -229,11 +229,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -247,12 +247,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -287,11 +287,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -305,12 +305,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -345,11 +345,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -363,12 +363,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -403,11 +403,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -421,12 +421,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -461,11 +461,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -479,12 +479,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -519,11 +519,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -537,12 +537,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -577,11 +577,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -595,12 +595,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -635,11 +635,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -653,12 +653,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -693,11 +693,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -711,12 +711,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -751,11 +751,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -769,12 +769,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -811,11 +811,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -829,12 +829,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;
@@ -869,11 +869,11 @@ namespace PPS8SettingsManager.ViewModels
                     if (m_Settings.IsDataEditorCsvVisible(strFileName) == true &&
                         m_Settings.IsDataEditorCsvEditable(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else if (m_Settings.IsDataEditorCsvVisible(strFileName) == true)
                     {
-                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.VisibleNotEditable;
+                        IsVisibleEditableNotVisible = HiddenVisibleEditableSettings.Visible;
                     }
                 }
 
@@ -887,12 +887,12 @@ namespace PPS8SettingsManager.ViewModels
                     bool bIsChecked = false;
                     bool IsVisibleEditableNotVisible = false;
 
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleNotEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.Visible) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = false;
                     }
-                    if (value.Equals(HiddenVisibleEditableSettings.VisibleEditable) == true)
+                    if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable) == true)
                     {
                         bIsChecked = true;
                         IsVisibleEditableNotVisible = true;

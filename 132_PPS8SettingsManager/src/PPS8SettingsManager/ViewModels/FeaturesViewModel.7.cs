@@ -27,7 +27,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSPrice_filename = "ppsprice.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSPrice_filename) && m_Settings.IsDataEditorCsvEditable(PPSPrice_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -56,7 +56,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -91,7 +91,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSRaim_filename = "raim.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSRaim_filename) && m_Settings.IsDataEditorCsvEditable(PPSRaim_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -113,7 +113,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -144,7 +144,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSRmk18_filename = "rmk18.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSRmk18_filename) && m_Settings.IsDataEditorCsvEditable(PPSRmk18_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -166,7 +166,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -198,7 +198,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSSidStarAvlb_filename = "sidstaravlb.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSSidStarAvlb_filename) && m_Settings.IsDataEditorCsvEditable(PPSSidStarAvlb_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -220,7 +220,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -251,7 +251,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSStdFuel_filename = "stdfuel.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSStdFuel_filename) && m_Settings.IsDataEditorCsvEditable(PPSStdFuel_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -273,7 +273,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -304,7 +304,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSStdAlt_filename = "stdalt.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSStdAlt_filename) && m_Settings.IsDataEditorCsvEditable(PPSStdAlt_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -326,7 +326,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -358,7 +358,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSStdVianoTvia_filename = "stdvianotvia.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSStdVianoTvia_filename) && m_Settings.IsDataEditorCsvEditable(PPSStdVianoTvia_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -380,7 +380,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -410,7 +410,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSTaxi_filename = "taxi.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSTaxi_filename) && m_Settings.IsDataEditorCsvEditable(PPSTaxi_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -432,7 +432,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -461,7 +461,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSUserapt_filename = "userapt.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSUserapt_filename) && m_Settings.IsDataEditorCsvEditable(PPSUserapt_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -483,7 +483,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -512,7 +512,7 @@ namespace PPS8SettingsManager.ViewModels
                     string PPSUsernav_filename = "usernav.csv";
                     if (m_Settings.IsDataEditorCsvVisible(PPSUsernav_filename) && m_Settings.IsDataEditorCsvEditable(PPSUsernav_filename))
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -534,7 +534,7 @@ namespace PPS8SettingsManager.ViewModels
                     visible = true;
                     editable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     visible = true;
                     editable = true;
@@ -556,7 +556,7 @@ namespace PPS8SettingsManager.ViewModels
         /// </summary>
         protected void SetDefaultFuelCheck()
         {
-            SelectedTypeOfFuelCheck = TypeOfFuelCheckSettings.NM;
+            SelectedTypeOfFuelCheck = TypeOfFuelCheckSettings.FuelCheckNM;
             SelectedValueToFuelCheck = DefaultValueToFuelCheck;
         }
 
@@ -566,7 +566,7 @@ namespace PPS8SettingsManager.ViewModels
             {
                 // NM is only a fallback for display when no settings are loaded. Nothing is
                 // written in that case.
-                return (m_Settings != null) ? m_Settings.TypeOfFuelCheck : TypeOfFuelCheckSettings.NM;
+                return (m_Settings != null) ? m_Settings.TypeOfFuelCheck : TypeOfFuelCheckSettings.FuelCheckNM;
             }
             set
             {
@@ -607,7 +607,7 @@ namespace PPS8SettingsManager.ViewModels
                 // For NM the value is held between MinimumValueToFuelCheckNM and
                 // MaximumValueToFuelCheckNM. For example, with a range of 10 to 500, an input of 3
                 // is stored as 10 and an input of 900 is stored as 500.
-                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.NM))
+                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.FuelCheckNM))
                 {
                     if (value < MinimumValueToFuelCheckNM)
                     {
@@ -620,7 +620,7 @@ namespace PPS8SettingsManager.ViewModels
                     }
                 }
 
-                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.Minutes))
+                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.FuelCheckMinutes))
                 {
                     if (value < MinimumValueToFuelCheckMinutes)
                     {
@@ -635,7 +635,7 @@ namespace PPS8SettingsManager.ViewModels
 
                 // A Disabled check always stores 0, whatever value was passed. Switching back to
                 // NM or Minutes then clamps that 0 up to the minimum of the new range.
-                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.Disabled))
+                if (SelectedTypeOfFuelCheck.Equals(TypeOfFuelCheckSettings.DisabledFuelCheck))
                 {
                     value = 0;
                 }
@@ -674,7 +674,7 @@ namespace PPS8SettingsManager.ViewModels
                     result = HiddenVisibleEditableSettings.Hidden;
                     if (m_Settings.URFMilitaryIdVisible && m_Settings.URFMilitaryIdEditable)
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -698,7 +698,7 @@ namespace PPS8SettingsManager.ViewModels
                     m_Settings.URFMilitaryIdVisible = true;
                     m_Settings.URFMilitaryIdEditable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     m_Settings.URFMilitaryIdVisible = true;
                     m_Settings.URFMilitaryIdEditable = true;
@@ -725,7 +725,7 @@ namespace PPS8SettingsManager.ViewModels
                     result = HiddenVisibleEditableSettings.Hidden;
                     if (m_Settings.URFIdVisible && m_Settings.URFIdEditable)
                     {
-                        result = HiddenVisibleEditableSettings.Editable;
+                        result = HiddenVisibleEditableSettings.VisibleAndEditable;
                     }
                     else
                     {
@@ -749,7 +749,7 @@ namespace PPS8SettingsManager.ViewModels
                     m_Settings.URFIdVisible = true;
                     m_Settings.URFIdEditable = false;
                 }
-                if (value.Equals(HiddenVisibleEditableSettings.Editable))
+                if (value.Equals(HiddenVisibleEditableSettings.VisibleAndEditable))
                 {
                     m_Settings.URFIdVisible = true;
                     m_Settings.URFIdEditable = true;

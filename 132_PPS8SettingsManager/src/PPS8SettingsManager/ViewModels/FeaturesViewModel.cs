@@ -1,9 +1,4 @@
-using SelnoTix.Domain.NorveTia;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
-using PPS8SettingsManager.Classes;
-using PPS8SettingsManager.DisplayItemClasses;
-using PPS8SettingsManager.Interfaces;
-using PPS8SettingsManager.ViewModels.Base;
 using PPS8UserManager.DisplayItemClasses;
 using System;
 using System.Collections.Generic;

@@ -7,6 +7,7 @@ using ConfigurationUtilities;
 using GalaSoft.MvvmLight;
 using System.Collections.Generic;
 using System.Linq.Expressions;
+using RaimPredictionProvider = SelnoTix.Domain.ASInterfaces.SettingsInterfaces.RaimPredictionProvider;
 
 namespace PPS8SettingsManager.ViewModels
 {
@@ -22,11 +23,11 @@ namespace PPS8SettingsManager.ViewModels
 
         public RaimPredictionViewModel()
         {
-            // The choices offered for PredictionProvider. NGX is the only entry, whatever the
+            // The choices offered for PredictionProvider. ASPrediction is the only entry, whatever the
             // loaded settings hold.
             m_Providers = new List<RaimPredictionProvider>();
 
-            m_Providers.Add(RaimPredictionProvider.NGX);
+            m_Providers.Add(RaimPredictionProvider.ASPrediction);
         }
 
         internal override void AccountChanged()

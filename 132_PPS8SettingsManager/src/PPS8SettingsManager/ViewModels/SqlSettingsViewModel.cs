@@ -1,6 +1,5 @@
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
-using AutoDispatch.Domain.ASDomains.ASConfigurations;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using System;

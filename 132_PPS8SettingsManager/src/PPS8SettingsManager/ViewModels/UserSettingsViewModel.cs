@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASDomains.ASConfigurations;
 using SelnoTix.Utility.ASErrorHandling;
 using CErrorController;
 using GalaSoft.MvvmLight;

@@ -1,6 +1,5 @@
 using System.Linq;
 using ASConfiguration;
-using ASInterfaces.BaseInterfaces;
 using ASInterfaces.UserInterfaces;
 using PPS8SettingsManager.Properties;
 using PPS8SettingsManager.ViewModels;
@@ -18,6 +17,7 @@ using PPS8SettingsMigrationTool.Interfaces;
 using PPS8SettingsMigrationTool.LegacyDataReader.ScheduledFlightPlanningSettings;
 using PPS8SettingsMigrationTool.MigrationHandler.ScheduledFlightPlanningSettings;
 using PPS8SettingsMigrationTool.Validator.ScheduledFlightPlanningSettings;
+using Settings = PPS8SettingsManager.Properties.Settings;
 
 namespace PPS8UserManager.ViewModels
 {

@@ -3,13 +3,11 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
 using System.Windows;
-using ASConfigurations.AircraftQualifierInfo.Application;
 using SelnoTix.Domain.Users;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utility;
 using GalaSoft.MvvmLight.Command;
 using MVVMWizard;
-using PPS8Wizards.ViewModel.SubViews;
 
 namespace PPS8Wizards.ViewModel.WizardPages
 {

@@ -3,7 +3,6 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using SelnoTix.Utility.ASErrorHandling;
 using PPS8SettingsMigrationTool;
-using PPS8SettingsMigrationTool.Exceptions;
 
 namespace UI.PPS8SettingsMigrationTool.ViewModel.WizardPages
 {

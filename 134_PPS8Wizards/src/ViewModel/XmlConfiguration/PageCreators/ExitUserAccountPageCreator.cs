@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using System.Xml.Linq;
-using SelnoTix.Exceptions;
 using MVVMWizard;
 using PPS8Wizards.ViewModel.WizardPages;
 
