@@ -22,6 +22,8 @@ namespace UploadDocuments
             // before any call to GetViewModel.
             var viewModel = new UploadDocumentsViewModel(this) { Title = "Upload documents" };
             uploadDocumentsView.DataContext = viewModel;
+            // Cancel finishes the view model: the shell closes the module.
+            viewModel.Finished += (sender, e) => this.RaiseApplicationEvent(new ApplicationEvent { EventIdentifier = "CloseModule", Data = this });
 
             this.Content = uploadDocumentsView;
         }

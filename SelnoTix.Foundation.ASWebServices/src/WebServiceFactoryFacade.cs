@@ -288,5 +288,23 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<ICFMURouteServiceFactory>().GetCFMURouteService();
         }
+
+        /// <summary>
+        /// A web address of the crew-briefing server with its http path (scheme, host and port) replaced by that of the
+        /// crew-briefing uploaded-documents service endpoint the settings name; unchanged when no endpoint is set.
+        /// </summary>
+        public static string ReplaceHttpPathInUrl(string url)
+        {
+            string endpoint = ConfigurationManager.AppSettings["CrewBriefingUploadedDocumentsServiceEndpointAddress"];
+            if (string.IsNullOrEmpty(endpoint))
+                return url;
+
+            var address = new UriBuilder(url);
+            var server = new Uri(endpoint);
+            address.Scheme = server.Scheme;
+            address.Host = server.Host;
+            address.Port = server.Port;
+            return address.Uri.ToString();
+        }
     }
 }

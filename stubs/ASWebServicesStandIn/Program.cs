@@ -74,6 +74,7 @@ namespace ASWebServicesStandIn
             new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
+            new UploadedDocumentsViewerStandIn(data, "http://*:" + port + "/UploadedDocumentsViewer/").Start();
 
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);

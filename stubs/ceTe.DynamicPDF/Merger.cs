@@ -32,8 +32,16 @@ namespace ceTe.DynamicPDF.Merger
                     pages[i] = new PdfPage(this, i + 1, (float)p.Width, (float)p.Height);
                 }
                 Pages = new PdfPageList(pages);
+                Title = doc.Information.Title;
+                Author = doc.Information.Author;
+                Creator = doc.Information.Creator;
             }
         }
+
+        /// <summary>The document information's title, author and creating program (null where the file names none).</summary>
+        public string Title { get; }
+        public string Author { get; }
+        public string Creator { get; }
 
         public PdfPageList Pages { get; }
 

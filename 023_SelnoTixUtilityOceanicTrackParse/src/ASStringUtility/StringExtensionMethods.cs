@@ -18,5 +18,11 @@ namespace SelnoTix.Utility.ASStringUtility
             for (int i = 0; text != null && i < text.Length; i += length)
                 yield return text.Substring(i, System.Math.Min(length, text.Length - i));
         }
+
+        /// <summary>The text with the given number of characters from start on replaced by the replacement (142's document types).</summary>
+        public static string Stuff(this string text, int start, int length, string replacement)
+        {
+            return text.Remove(start, length).Insert(start, replacement);
+        }
     }
 }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using System.Configuration;
+using System.Data;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -899,7 +900,7 @@ namespace UploadDocuments.ViewModel
                 
                 // Subfolders for the settings file are created on demand. Any failure is only
                 // logged, because the last folder is a convenience.
-                File.WriteAllText(LastUsedSettingsHelper.GetLastUsedDocumentUploadDirectoryFileName(createSubDirectories:true), directoryPath);
+                File.WriteAllText(LastUsedSettingsHelper.GetLastUsedDocumentUploadDirectoryFileName(createIfNotExists:true), directoryPath);
             }
             catch (Exception e)
             {
@@ -911,7 +912,7 @@ namespace UploadDocuments.ViewModel
         {
             try
             {
-                string directoryPath = File.ReadAllText(LastUsedSettingsHelper.GetLastUsedDocumentUploadDirectoryFileName(createSubDirectories:true));
+                string directoryPath = File.ReadAllText(LastUsedSettingsHelper.GetLastUsedDocumentUploadDirectoryFileName(createIfNotExists:true));
                 // A saved folder that no longer exists returns null, so the dialog falls back to
                 // the Documents folder.
                 if (Directory.Exists(directoryPath) == false)
@@ -990,7 +991,7 @@ namespace UploadDocuments.ViewModel
                 return null;    // in case of offline mode, we don't retrieve any data.
             }
             
-            CrewBriefingUploadedDocumentDto[] documents = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetDocumentsAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet documents = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetDocumentsAsync(AssociatedUser).ConfigureAwait(false);
             return DocumentConverter.ConvertToDocuments(documents);
         }
         
@@ -1056,7 +1057,7 @@ namespace UploadDocuments.ViewModel
                 return new List<StandardDocument>();
             }
             
-            StandardDocumentDto[] standardDocumentList = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetStandardDocumentListAsync().ConfigureAwait(false);
+            DataSet standardDocumentList = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetStandardDocumentListAsync().ConfigureAwait(false);
             return StandardDocumentConverter.ConvertToStandardDocuments(standardDocumentList);
         }
         
@@ -1195,7 +1196,7 @@ namespace UploadDocuments.ViewModel
                 return new List<DocumentRecipient>();
             }
             
-            SpecificAircraftTailNumberDto[] specificAircraftTailNumbers = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAircraftTailsAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet specificAircraftTailNumbers = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAircraftTailsAsync(AssociatedUser).ConfigureAwait(false);
             return RecipientConverter.ConvertToSpecificAircraftTailNumberRecipients(specificAircraftTailNumbers);
         }
 
@@ -1206,7 +1207,7 @@ namespace UploadDocuments.ViewModel
                 return new List<DocumentRecipient>();
             }
             
-            SpecificFlightDto[] specificFlights = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetSpecificFlightsAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet specificFlights = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetSpecificFlightsAsync(AssociatedUser).ConfigureAwait(false);
             return RecipientConverter.ConvertToSpecificFlightRecipients(specificFlights);
         }
 
@@ -1217,7 +1218,7 @@ namespace UploadDocuments.ViewModel
                 return new List<DocumentRecipient>();
             }
             
-            FlightDto[] flights = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetFlightsAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet flights = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetFlightsAsync(AssociatedUser).ConfigureAwait(false);
             return RecipientConverter.ConvertToFlightNumberRecipients(flights);
         }
 
@@ -1228,7 +1229,7 @@ namespace UploadDocuments.ViewModel
                 return new List<DocumentRecipient>();
             }
             
-            AircraftTypeDto[] aircraftTypes = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAircraftTypesAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet aircraftTypes = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAircraftTypesAsync(AssociatedUser).ConfigureAwait(false);
             return RecipientConverter.ConvertToAircraftTypeRecipients(aircraftTypes);
         }
 
@@ -1239,7 +1240,7 @@ namespace UploadDocuments.ViewModel
                 return new List<DocumentRecipient>();
             }
             
-            AirportDto[] airportsDto = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAirportsAsync(AssociatedUser).ConfigureAwait(false);
+            DataSet airportsDto = await WebServiceFactoryFacade.GetCrewBriefingUploadedDocumentsService().GetAirportsAsync(AssociatedUser).ConfigureAwait(false);
             return RecipientConverter.ConvertToAirportRecipients(airportsDto);
         }
 

@@ -23,7 +23,7 @@ namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
 
         public ICrewBriefingUploadedDocumentsService GetCrewBriefingUploadedDocumentsService()
         {
-            return new Services.CrewBriefingUploadedDocumentsService((CrewBriefingUploadedDocumentsClient)CreateWebServiceClient());
+            return new Services.CrewBriefingUploadedDocumentsService.CrewBriefingUploadedDocumentsWebService((CrewBriefingUploadedDocumentsClient)CreateWebServiceClient());
         }
     }
 }

@@ -4,7 +4,6 @@ using System.Data;
 using System.Linq;
 
 using ASDocumentUpload.Entity;
-using ASDocumentUpload.Entity.Interfaces;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.DocumentUpload;
 using SelnoTix.Utility.ASStringUtility;
@@ -180,11 +179,11 @@ namespace UploadDocuments.ViewModel.Converters
         case UploadType.AllFlights: return RecipientTypes.AllFlights;
         case UploadType.Airport: return RecipientTypes.Airport;
         case UploadType.AircraftType: return RecipientTypes.AircraftType;
-        case UploadType.Flight: return RecipientTypes.SpecificFlight;
-        case UploadType.TailNumber: return RecipientTypes.SpecificAircraftTailNumber;
+        case UploadType.SpecificFlight: return RecipientTypes.SpecificFlight;
+        case UploadType.Tailnumber: return RecipientTypes.SpecificAircraftTailNumber;
         case UploadType.Company: return RecipientTypes.CompanyDocument;
         case UploadType.FlightNumber: return RecipientTypes.FlightNumber;
-        case UploadType.NotSelected: return RecipientTypes.NotSelected;
+        case UploadType.Unknown: return RecipientTypes.NotSelected;
         // Any UploadType added without a case here makes the whole document list fail to convert.
         default: throw new Exception(string.Format("Error converting Document Type: {0} - type is unknown", uploadedDocumentType));
       }
@@ -238,7 +237,7 @@ namespace UploadDocuments.ViewModel.Converters
         return documentType.Type;
       }
 
-      return UploadType.NotSelected;
+      return UploadType.Unknown;
     }
 
     /// <summary>
@@ -251,12 +250,12 @@ namespace UploadDocuments.ViewModel.Converters
       if (String.IsNullOrEmpty(missionId))
       {
         // Null or empty input maps to NotSelected.
-        return AvailableUploadTypes.FirstOrDefault(u => u.Type == UploadType.NotSelected);
+        return AvailableUploadTypes.FirstOrDefault(u => u.Type == UploadType.Unknown);
       }
 
       if (missionId.ToLowerInvariant().Contains(ACFT_TAIL_TYPE_STRING))
       {
-        return AvailableUploadTypes.FirstOrDefault(u => u.Type == UploadType.TailNumber);
+        return AvailableUploadTypes.FirstOrDefault(u => u.Type == UploadType.Tailnumber);
       }
 
       if (missionId.ToLowerInvariant().Contains(ACFT_TYPE_TYPE_STRING))

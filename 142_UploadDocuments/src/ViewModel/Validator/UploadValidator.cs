@@ -127,7 +127,7 @@ namespace UploadDocuments.ViewModel.Validator
                 return result;
             }
 
-            if (recipientType == RecipientTypes.None)
+            if (recipientType == RecipientTypes.NotSelected)
             {
                 // No recipient has been selected
                 result.IsSuccess = false;

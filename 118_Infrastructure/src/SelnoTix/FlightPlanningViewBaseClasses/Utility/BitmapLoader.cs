@@ -68,7 +68,7 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         /// <param name="name">The name of the file to load</param>
         /// <param name="category">The category, it is used to include the right image folder</param>
         /// <returns>A BitmapImage equivalent the file to load in needed folder at run-time</returns>
-        public BitmapImage Load(string name, ImageCategory category)
+        public BitmapImage Load(string name, ImageCategory category = ImageCategory.Default)
         {
             BitmapImage bitmapImage = null;
 
