@@ -1,9 +1,7 @@
-using SelnoTix.FlightPlanningViewBaseClasses.BaseClasses;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using SelnoTix.UIInfrastructure.Interfaces;
 using ASConfiguration;
 using ASInterfaces.UserInterfaces;
-using ASNavigationDatabaseInterface;
 using Infrastructure.BaseClasses;
 using Infrastructure.EnviromenteCheck;
 using Infrastructure.Interfaces;

@@ -2,8 +2,6 @@ using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using SelnoTix.UIInfrastructure.Interfaces;
 using ASConfiguration;
 using ASInterfaces.UserInterfaces;
-using ASNavigationDatabaseInterface;
-using ASWebServices;
 using Infrastructure.BaseClasses;
 using Infrastructure.EnviromenteCheck;
 using Infrastructure.Interfaces;
@@ -11,7 +9,6 @@ using System.Collections.Generic;
 using System.Linq;
 using PelveTec.StringRessources;
 using System.Windows;
-using FlightPlanModel = ASFlight.FlightPlanModel;
 
 namespace SelnoTix.FlightList
 {

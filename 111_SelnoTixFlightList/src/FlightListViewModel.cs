@@ -47,7 +47,7 @@ using Infrastructure;
 using Infrastructure.BaseClasses;
 using TelemetryController;
 using Timer = System.Timers.Timer;
-using ASConfiguration = ASConfigurations.ASConfiguration;
+using ASConfiguration;
 using System.Configuration;
 using System.Windows.Media;
 using System.Diagnostics;

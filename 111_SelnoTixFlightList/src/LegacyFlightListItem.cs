@@ -3,9 +3,8 @@ using System.Collections;
 using System.Collections.Generic;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.Legacy;
-using SelnoTix.Foundation.ASModels.WPF;
 using SelnoTix.Flight.Models.Flights;
-using SelnoTix.Foundation.ASDesignPatterns;
+using SelnoTix.Utilities.ASDesignPatterns;
 using System.Runtime.CompilerServices;
 using System.Collections.Generic;
 

@@ -6,7 +6,7 @@ using System.Linq;
 using System.Text;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Legacy;
-using SelnoTix.Legacy.File.FlightPlan;
+using ASUploadScheduleFlightsLegacy;
 using SelnoTix.Legacy.Connectivity;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReference;

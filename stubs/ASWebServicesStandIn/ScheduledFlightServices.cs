@@ -27,7 +27,7 @@ using LoadUnit = SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServic
 namespace ASWebServicesStandIn
 {
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
-    public class LegacyScheduledFlightStandIn : ILegacyScheduledFlight
+    public partial class LegacyScheduledFlightStandIn : ILegacyScheduledFlight
     {
         private readonly DataFiles m_Data;
 

@@ -192,10 +192,13 @@ namespace Telerik.Windows.Data
     public enum FilterOperator
     {
         IsEqualTo,
-        Contains
+        Contains,
+        IsNotNull,
+        IsGreaterThanOrEqualTo,
+        IsLessThanOrEqualTo
     }
 
-    public class FilterDescriptor
+    public partial class FilterDescriptor
     {
     }
 }

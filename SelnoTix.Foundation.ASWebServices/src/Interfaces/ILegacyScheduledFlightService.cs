@@ -12,5 +12,7 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
     {
         clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights);
         LegacyScheduledFlightServiceReference.clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName);
+        clsUploadFlight[] GetUploadedFlights(string ppsName);
+        void SetAutoMan(int id, string autoMan);
     }
 }

@@ -23,5 +23,18 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         void SaveUserInfo();
 
         bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName);
+
+        PPSToCrewBriefingServiceReference.RouteOptimizationUnit[] GetRouteOptimizationUnits();
+        PPSToCrewBriefingServiceReference.RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
+        PPSToCrewBriefingServiceReference.RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();
+
+        /// <summary>The optimized routes of the user's account, one per uploaded flight (flight log) that was optimized.</summary>
+        PPSToCrewBriefingServiceReference.OptimizedRoute[] GetOptimizedRoutesList(ASInterfaces.UserInterfaces.IUser user);
+
+        /// <summary>The optimized route of the account's flight log, or null.</summary>
+        PPSToCrewBriefingServiceReference.OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int flightLogId);
+
+        /// <summary>Sets the automatic/manual dispatch flag ("AUTO", "MAN", ...) of an uploaded flight.</summary>
+        void SetCBAUTOMAN(int flightLogId, string autoMan);
     }
 }

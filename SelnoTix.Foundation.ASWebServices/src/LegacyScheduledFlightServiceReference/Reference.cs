@@ -37,6 +37,16 @@ namespace ASUploadScheduleFlightsLegacy
         [DataMember] public string CA4 { get; set; }
         [DataMember] public string CA5 { get; set; }
         [DataMember] public string CA6 { get; set; }
+        // What the service keeps beside an uploaded flight (the flight list reads these).
+        [DataMember] public int ID { get; set; }
+        [DataMember] public string UniqueID { get; set; }
+        [DataMember] public string AUTOMAN { get; set; }
+        [DataMember] public string ATCCallsign { get; set; }
+        [DataMember] public string CustomerMeta { get; set; }
+        [DataMember] public string CBRouteKey { get; set; }
+        [DataMember] public string FlightlogID { get; set; }
+        [DataMember] public string CBLogDownloadedBy { get; set; }
+        [DataMember] public DateTime CBLogDownloadedTime { get; set; }
     }
 
     [CollectionDataContract(Namespace = "http://selnotix.aswebservices/legacyscheduledflight", ItemName = "clsUploadFlight")]
@@ -67,6 +77,12 @@ namespace SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReferenc
 
         /// <summary>The scheduled flights of the account, with what the crew briefing and the filing hold of each.</summary>
         [OperationContract] clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName);
+
+        /// <summary>The flights uploaded for the account, each with its id and dispatch flag.</summary>
+        [OperationContract] clsUploadFlight[] GetUploadedFlights(string ppsName);
+
+        /// <summary>Sets the automatic/manual dispatch flag of the uploaded flight with the id.</summary>
+        [OperationContract] void SetAutoMan(int id, string autoMan);
     }
 
     public class LegacyScheduledFlightClient : ClientBase<ILegacyScheduledFlight>, ILegacyScheduledFlight
@@ -78,6 +94,10 @@ namespace SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReferenc
         public clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights) => Channel.UploadFlights(ppsName, flights);
 
         public clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName) => Channel.RetrieveLegacyScheduledFlights(ppsName);
+
+        public clsUploadFlight[] GetUploadedFlights(string ppsName) => Channel.GetUploadedFlights(ppsName);
+
+        public void SetAutoMan(int id, string autoMan) => Channel.SetAutoMan(id, autoMan);
     }
 
     /// <summary>

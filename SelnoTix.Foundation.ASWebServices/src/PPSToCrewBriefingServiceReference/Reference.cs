@@ -16,6 +16,12 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] short GetUniqueFspUploadNumberCounter(string accountName, string userName, string password);
         [OperationContract] void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem);
         [OperationContract] bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName);
+        [OperationContract] RouteOptimizationUnit[] GetRouteOptimizationUnits();
+        [OperationContract] RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
+        [OperationContract] RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();
+        [OperationContract] OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password);
+        [OperationContract] OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId);
+        [OperationContract] void SetCBAUTOMAN(int flightLogId, string autoMan);
     }
 
     public class PPSToCrewBriefingClient : ClientBase<IPPSToCrewBriefing>, IPPSToCrewBriefing
@@ -32,5 +38,11 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         public void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem) => Channel.SaveUserInfo(machineName, windowsUserName, operatingSystem);
         public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
             => Channel.SendEmailWithMachineAndAppName(userName, password, toAddress, returnAddress, subject, message, machineName, appName);
+        public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Channel.GetRouteOptimizationUnits();
+        public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Channel.GetRouteOptimizationStatusCodes();
+        public RouteOptimizationResultCode[] GetRouteOptimizationResultCodes() => Channel.GetRouteOptimizationResultCodes();
+        public OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password) => Channel.GetOptimizedRoutesList(accountName, userName, password);
+        public OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId) => Channel.GetOptimizedRoute(accountName, userName, password, flightLogId);
+        public void SetCBAUTOMAN(int flightLogId, string autoMan) => Channel.SetCBAUTOMAN(flightLogId, autoMan);
     }
 }

@@ -17,5 +17,11 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public void SaveUserInfo() => Client.SaveUserInfo(System.Environment.MachineName, System.Environment.UserName, System.Environment.OSVersion.ToString());
         public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
             => Client.SendEmailWithMachineAndAppName(userName, password, toAddress, returnAddress, subject, message, machineName, appName);
+        public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Client.GetRouteOptimizationUnits();
+        public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Client.GetRouteOptimizationStatusCodes();
+        public RouteOptimizationResultCode[] GetRouteOptimizationResultCodes() => Client.GetRouteOptimizationResultCodes();
+        public OptimizedRoute[] GetOptimizedRoutesList(ASInterfaces.UserInterfaces.IUser user) => Client.GetOptimizedRoutesList(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password);
+        public OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int flightLogId) => Client.GetOptimizedRoute(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password, flightLogId);
+        public void SetCBAUTOMAN(int flightLogId, string autoMan) => Client.SetCBAUTOMAN(flightLogId, autoMan);
     }
 }

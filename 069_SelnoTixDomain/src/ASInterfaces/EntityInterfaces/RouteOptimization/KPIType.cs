@@ -45,6 +45,12 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces.RouteOptimization
         Time = 4,
         Fuel = 5,
         OverFlightCost = 6,
-        TotalCost = 7
+        TotalCost = 7,
+
+        // The names the flight list (111) gives the same KPIs.
+        FlightTime = Time,
+        CO2Savings = Fuel,
+        OverflightCosts = OverFlightCost,
+        StatisticalOperatingCosts = TotalCost
     }
 }

@@ -1,0 +1,69 @@
+using System;
+using System.IO;
+using System.Linq;
+using ASUploadScheduleFlightsLegacy;
+using SelnoTix.Domain.Configurations.Entity.Users;
+using SelnoTix.Domain.Users;
+using SelnoTix.FlightList;
+using SelnoTix.FlightList.RouteOptimization;
+using SelnoTix.Foundation.ASWebServices;
+using SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference;
+using SelnoTix.Legacy.Connectivity;
+using SelnoTix.Tests.ASWebServices;
+using SelnoTix.Utility.ASIoUtility;
+using Xunit;
+
+namespace SelnoTix.Tests.FlightList
+{
+    /// <summary>111's flight list logic that runs without WPF, over the stand-in's crew-briefing and legacy schedule services.</summary>
+    [Collection("WebServiceFactories")]
+    public class FlightListTests
+    {
+        private static EUser DemoPilot()
+            => new EUser(1, new EUserName("pilot1"), "secret1", new EAccount(1, "EKCH", "PPS-DEMO", new ASDirectory(Path.GetTempPath()), false));
+
+        [Fact]
+        public void J9_OptimizedRouteKPIsOfTheAccountAreFormatted()
+        {
+            WebServiceFactoryFacade.RegisterPPSToCrewBriefingService(StandIn.Url("PPSToCrewBriefingService"));
+            OptimizedRoute route;
+            using (var service = WebServiceFactoryFacade.GetPPSToCrewBriefingService())
+                route = service.GetOptimizedRoutesList(DemoPilot()).Single(r => r.FlightLogId == 1);
+
+            var distance = route.KPIValues.Single(k => k.KPIType.Id == 1);
+            var time = route.KPIValues.Single(k => k.KPIType.Id == 4);
+            Assert.Equal("Distance saving: 17 NM", KPIValueFormatConverter.CreateFormatConverter(distance.KPIType).FormatPrimary(distance.KPIType, distance.Value, distance.Unit, distance.OriginalValue));
+            Assert.IsType<TimeKPIFormatConverter>(KPIValueFormatConverter.CreateFormatConverter(time.KPIType));
+            Assert.IsType<TimeKPIFormatConverter>(KPIValueFormatConverter.CreateFormatConverter(Domain.ASInterfaces.EntityInterfaces.RouteOptimization.KPIType.FlightTime));
+        }
+
+        [Fact]
+        public void J10_UploadedFlightsOfTheAccountBecomeFLTText()
+        {
+            WebServiceFactoryFacade.RegisterLegacyScheduledFlightService(StandIn.Url("LegacyScheduledFlightService"));
+            string flightNumber = "T" + Guid.NewGuid().ToString("N").Substring(0, 6).ToUpperInvariant();
+            var std = new DateTime(2026, 12, 20, 9, 15, 0);
+            using (var service = WebServiceFactoryFacade.GetLegacyScheduledFlightService())
+                Assert.True(service.UploadFlights("PPS-DEMO", new ArrayOfClsUploadFlight { new clsUploadFlight { FLT = flightNumber, ACFT = "OY-DEM", DEP = "EKCH", DEST = "ESSA", ALT1 = "ESGG", STD = std, STA = std.AddHours(1), PAX = 80, CARGO = 500, FL = "350", CMD = "ABE", COP = "CDA" } }).SUCCEED);
+
+            Network.IsConnected = true;
+            try
+            {
+                var flight = LegacyFlightListMethods.GetAllScheduledFlights(DemoPilot()).Single(f => f.Ident == flightNumber);
+                Assert.True(flight.ScheduleFlightID > 0);
+                Assert.Equal(80, flight.TotalPax);
+                var uniqueId = Guid.NewGuid();
+                var lines = LegacyFlightListMethods.GetFLTFileContent(flight, uniqueId).Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+                Assert.Equal(new[] { "PPSFLTVER", "FLT;" + flightNumber, "DEP;EKCH", "DEST;ESSA", "ACFT;OY-DEM", "STD;0915", "DOF;20261220", "STA;1015" }, lines.Take(8));
+                Assert.Contains("ALT;ESGG", lines);
+                Assert.Contains("CMD;ABE", lines);
+                Assert.Contains("AUTOMAN;AUTO", lines);
+                Assert.Equal("UNIQUEID;" + uniqueId, lines.Last());
+            }
+            finally
+            {
+                Network.IsConnected = false;
+            }
+        }
+    }
+}
