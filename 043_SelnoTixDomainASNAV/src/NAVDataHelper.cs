@@ -13,7 +13,7 @@ namespace SelnoTix.Domain.ASNAV
     /// The navigation data (NAV2) sets installed with the application: which one is valid at a
     /// time and its connection string, and one helper per data set for the look-ups made in it.
     /// </summary>
-    public class NAVDataHelper
+    public partial class NAVDataHelper
     {
         private static readonly Dictionary<string, NAVDataHelper> s_Instances = new Dictionary<string, NAVDataHelper>();
         private static readonly object s_Lock = new object();

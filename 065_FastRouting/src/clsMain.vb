@@ -43,6 +43,7 @@ Public Class clsMain
     Public Shared Sub Main()
         Try
             ASConfiguration.EApplication.StartApplication(FastRoutingManagerFactory.Instance)
+            EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
             ConfigurationUtilities.ConfigurationHelper.ConfigInitialize()
             SqlServerTypesIntegration.SqlServerTypes.Loader.LoadNativeAssemblies(AppDomain.CurrentDomain.BaseDirectory)
             ASLogManager.Instance.UseFileLog(
@@ -375,7 +376,7 @@ Public Class clsMain
             StartData.CurrentUser = PPS2CBSettings.GetUserByUserName(strValue)
             If StartData.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(StartData.ACFT) Then
                 'get only the ACType so we do not need a aircraft/performance/flightplandata license
-                Dim ac As New clsAcftData(StartData.CurrentUser)
+                Dim ac As New PPSData.clsAcftData(StartData.CurrentUser)
                 ac.Load(StartData.ACFT)
                 StartData.ACFTType = ac.GetACType()
             End If

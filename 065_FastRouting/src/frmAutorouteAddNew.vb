@@ -1,4 +1,4 @@
-Imports FastRouting.ErrorHandler.ErrorHandler
+Imports ErrorHandler.ErrorHandler
 Imports SelnoTix
 Imports SelnoTix.Domain.ASNAV
 Imports SelnoTix.Legacy.Navigation

@@ -19,7 +19,7 @@ Imports SelnoTix.Utility.ASIoUtility
 Imports SelnoTix.Utility.TalnoRex
 Imports ASInterfaces.UserInterfaces
 Imports AutorouteClasses
-Imports NavigationDatabase.Route
+Imports SelnoTix.NavigationDatabase.Route
 Imports PPSData
 
 Public Class frmStartAutoRoute

@@ -51,4 +51,17 @@ Public Enum MapItemType As Integer
     vectortosid = 39
     vectortostar = 40
     Position = 41
+    ' Names 065 uses: the kinds of a chosen point (airport, navaid, airway fix, track point, user
+    ' waypoint, oceanic or soft fix, reporting point) and the procedure items of a route.
+    Airport = APT
+    Navaid = VOR
+    Waypoint = AWYFix
+    TrackPoint = MNPSPoint
+    UserDefined = UDWP
+    Oceanic = SoftFix
+    Reporting = 42
+    mitSidData = Sid
+    mitStarData = Star
+    SID_ITEM = Sid
+    STAR_ITEM = Star
 End Enum

@@ -24,6 +24,7 @@ Public Class clsPosition
         MinutesAndDecimals
         Aviation
         UserInteface
+        DDMM
     End Enum
 
     Public Enum PositionParts
@@ -49,6 +50,14 @@ Public Class clsPosition
     ''' decimal minutes, optional ":seconds"), the hemisphere also last ("52:30.5N"), or signed
     ''' decimal degrees ("-12.25").
     ''' </summary>
+    ''' <summary>
+    ''' Degrees, minutes and seconds as a dialog takes them: the latitude's hemisphere as "N" or "S",
+    ''' a west longitude as negative degrees.
+    ''' </summary>
+    Public Sub New(ByVal LatDeg As Integer, ByVal LatMin As Integer, ByVal LatSec As Integer, ByVal LonDeg As Integer, ByVal LonMin As Integer, ByVal LonSec As Integer, ByVal NS As String)
+        Me.New(If(NS = "S", -1, 1) * (LatDeg + LatMin / 60 + LatSec / 3600), Math.Sign(LonDeg + 0.5) * (Math.Abs(LonDeg) + LonMin / 60 + LonSec / 3600))
+    End Sub
+
     Public Sub New(ByVal Latitude As String, ByVal Longitude As String)
         Me.New(ReadCoordinate(Latitude, "N", "S"), ReadCoordinate(Longitude, "E", "W"))
     End Sub
@@ -178,7 +187,7 @@ Public Class clsPosition
         Dim inv As CultureInfo = CultureInfo.InvariantCulture
         Dim dd As String = New String("0"c, DegDigits)
         Select Case Format
-            Case PositionFormats.DMS, PositionFormats.ddmmssN
+            Case PositionFormats.DMS, PositionFormats.ddmmssN, PositionFormats.DDMM
                 Dim s As Long = CLng(Math.Round(v * 3600))
                 Return (s \ 3600).ToString(dd) & ((s Mod 3600) \ 60).ToString("00") & (s Mod 60).ToString("00") & hemi
             Case PositionFormats.DecimalDegrees, PositionFormats.Format_Decimal

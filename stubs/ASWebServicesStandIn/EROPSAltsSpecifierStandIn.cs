@@ -143,6 +143,15 @@ namespace ASWebServicesStandIn
 
         public string TestConnect(string text) => text;
 
+        /// <summary>The airport's NOTAMs, one a line.</summary>
+        public string LoadNOTAMsForAptICAO(string aptICAO, string userName, string password)
+        {
+            var aptICAOs = new DataSet();
+            aptICAOs.Tables.Add("Apts").Columns.Add("sAptICAO");
+            aptICAOs.Tables[0].Rows.Add(aptICAO);
+            return LoadNOTAMsForAllAptICAOsInAnArea(aptICAOs, userName, password).Tables[0].Rows[0][1].ToString();
+        }
+
         private static DataTable AirportTable(bool boForm_SpecifyApts)
         {
             var table = new DataTable("Airports");

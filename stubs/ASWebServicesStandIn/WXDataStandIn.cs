@@ -43,5 +43,14 @@ namespace ASWebServicesStandIn
         }
 
         public string TestConnect(string text) => text;
+
+        /// <summary>The airport's METAR and TAF, one a line.</summary>
+        public string GetWXForAptICAO(string aptICAO, string userName, string password)
+        {
+            var aptICAOs = new DataSet();
+            aptICAOs.Tables.Add("Apts").Columns.Add("sAptICAO");
+            aptICAOs.Tables[0].Rows.Add(aptICAO);
+            return LoadWXForAllAptICAOsInAnArea(aptICAOs, userName, password).Tables[0].Rows[0][1].ToString();
+        }
     }
 }

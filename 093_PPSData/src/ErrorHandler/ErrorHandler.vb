@@ -1,15 +1,16 @@
 Namespace Global.ErrorHandler
     ''' <summary>
     ''' The legacy parts' error sink: an error caught in a handler is written to the trace listeners
-    ''' (and so to the debug log) with its message and stack, and the work goes on.
+    ''' (and so to the debug log) with its message and stack, and the work goes on. A module, so that
+    ''' callers reach CatchError as ErrorHandler.CatchError or alone after Imports ErrorHandler.
     ''' </summary>
-    Public Class ErrorHandler
-        Public Shared Sub CatchError(ByVal ex As Exception)
+    Public Module ErrorHandler
+        Public Sub CatchError(ByVal ex As Exception)
             CatchError("", ex)
         End Sub
 
-        Public Shared Sub CatchError(ByVal Message As String, ByVal ex As Exception)
+        Public Sub CatchError(ByVal Message As String, ByVal ex As Exception)
             Trace.TraceError("{0}{1}", If(Message = "", "", Message & ": "), ex)
         End Sub
-    End Class
+    End Module
 End Namespace

@@ -21,6 +21,7 @@ namespace SelnoTix.Foundation.ASWebServices.EROPSAltsSpecifierServiceReference
         [OperationContract] DataSet AptCodeValidationAndLookup(string aptICAOorIATA, string userName, string password);
         [OperationContract] DataSet LoadNOTAMsForAllAptICAOsInAnArea(DataSet aptICAOs, string userName, string password);
         [OperationContract] string TestConnect(string text);
+        [OperationContract] string LoadNOTAMsForAptICAO(string aptICAO, string userName, string password);
     }
 
     public class EROPSAltsSpecifierClient : ClientBase<IEROPSAltsSpecifier>, IEROPSAltsSpecifier
@@ -39,6 +40,7 @@ namespace SelnoTix.Foundation.ASWebServices.EROPSAltsSpecifierServiceReference
         public DataSet AptCodeValidationAndLookup(string aptICAOorIATA, string userName, string password) => Channel.AptCodeValidationAndLookup(aptICAOorIATA, userName, password);
         public DataSet LoadNOTAMsForAllAptICAOsInAnArea(DataSet aptICAOs, string userName, string password) => Channel.LoadNOTAMsForAllAptICAOsInAnArea(aptICAOs, userName, password);
         public string TestConnect(string text) => Channel.TestConnect(text);
+        public string LoadNOTAMsForAptICAO(string aptICAO, string userName, string password) => Channel.LoadNOTAMsForAptICAO(aptICAO, userName, password);
 
         public event EventHandler<GetEROPSAreaNamesFromDBCompletedEventArgs> GetEROPSAreaNamesFromDBCompleted;
         public event EventHandler<GetEROPSAreaAptICAOsFromDBCompletedEventArgs> GetEROPSAreaAptICAOsFromDBCompleted;

@@ -34,5 +34,6 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         void UpdateAreaNameInDBAsync(string oldAreaName, string newAreaName, IUser user);
         void DeleteAreaNameInDBAsync(string areaName, IUser user);
         void UpdateAreaNameAptsInDBAsync(string areaName, string aptICAOsDelimited, IUser user);
+        string LoadNOTAMsForAptICAO(string aptICAO, IUser user);
     }
 }

@@ -19,5 +19,6 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         WXDataClient Client { get; }
         string TestConnect(string text);
         void LoadWXForAllAptICAOsInAnAreaAsync(DataSet aptICAOs, IUser user);
+        string GetWXForAptICAO(IUser user, string aptICAO);
     }
 }

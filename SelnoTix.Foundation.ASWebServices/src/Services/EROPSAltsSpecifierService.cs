@@ -29,5 +29,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public void UpdateAreaNameInDBAsync(string oldAreaName, string newAreaName, IUser user) => Client.UpdateAreaNameInDBAsync(oldAreaName, newAreaName, user.UserNameString, user.Password);
         public void DeleteAreaNameInDBAsync(string areaName, IUser user) => Client.DeleteAreaNameInDBAsync(areaName, user.UserNameString, user.Password);
         public void UpdateAreaNameAptsInDBAsync(string areaName, string aptICAOsDelimited, IUser user) => Client.UpdateAreaNameAptsInDBAsync(areaName, aptICAOsDelimited, user.UserNameString, user.Password);
+        public string LoadNOTAMsForAptICAO(string aptICAO, IUser user) => Client.LoadNOTAMsForAptICAO(aptICAO, user.UserNameString, user.Password);
     }
 }

@@ -14,5 +14,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         WXDataClient IWXDataService.Client => Client;
         public string TestConnect(string text) => Client.TestConnect(text);
         public void LoadWXForAllAptICAOsInAnAreaAsync(DataSet aptICAOs, IUser user) => Client.LoadWXForAllAptICAOsInAnAreaAsync(aptICAOs, user.UserNameString, user.Password);
+        public string GetWXForAptICAO(IUser user, string aptICAO) => Client.GetWXForAptICAO(aptICAO, user.UserNameString, user.Password);
     }
 }

@@ -12,6 +12,7 @@ namespace SelnoTix.Foundation.ASWebServices.WXDataServiceReference
     {
         [OperationContract] DataSet LoadWXForAllAptICAOsInAnArea(DataSet aptICAOs, string userName, string password);
         [OperationContract] string TestConnect(string text);
+        [OperationContract] string GetWXForAptICAO(string aptICAO, string userName, string password);
     }
 
     public class WXDataClient : ClientBase<IWXData>, IWXData
@@ -22,6 +23,7 @@ namespace SelnoTix.Foundation.ASWebServices.WXDataServiceReference
 
         public DataSet LoadWXForAllAptICAOsInAnArea(DataSet aptICAOs, string userName, string password) => Channel.LoadWXForAllAptICAOsInAnArea(aptICAOs, userName, password);
         public string TestConnect(string text) => Channel.TestConnect(text);
+        public string GetWXForAptICAO(string aptICAO, string userName, string password) => Channel.GetWXForAptICAO(aptICAO, userName, password);
 
         public event EventHandler<LoadWXForAllAptICAOsInAnAreaCompletedEventArgs> LoadWXForAllAptICAOsInAnAreaCompleted;
 

@@ -1,0 +1,297 @@
+Imports AutorouteClasses
+Imports PPSData
+Imports PPSData.FastroutingData
+Imports SelnoTix.Legacy.MapItems
+Imports SelnoTix.Legacy.Navigation
+Imports SelnoTix.Legacy.NavItems
+Imports SelnoTix.NavigationDataManager
+
+''' <summary>
+''' FastRouting's map window: hosts the map, builds the start-up route on it and opens the dialogs
+''' from its menu. Map clicks pick the via / not-via points of the auto-route while that is on.
+''' </summary>
+Public Class frmMain
+    ''' <summary>The input of the last auto-route, kept for the dialogs that read it back.</summary>
+    Public Shared AutoRouteStartData As clsAutorouteStartData
+    Public Shared AutorouteViaList As New List(Of clsMapItem)
+    Public Shared AutorouteNotViaList As New List(Of clsMapItem)
+    Public AutorouteDistance As Double
+
+    Public Event MapAction(ByVal strAction As String)
+    Public Event AutorouteViaNotViaItemSelected(ByVal MI As clsMapItem)
+
+    Private WithEvents MainMap As Map.clsMap
+    Private Actions As New List(Of String)
+    Private PickViaNotVia As Boolean
+
+    Private ReadOnly Property NavHelper As NavigationDataHelper
+        Get
+            Return NavigationDataHelper.Instance(StartData.NAVDataSet.ConnectionString)
+        End Get
+    End Property
+
+#Region "Start"
+    ''' <summary>The window's size and place of the last session; none saved leaves the designer's.</summary>
+    Public Sub ReadSizeAndLocation()
+        If Not My.Settings.MainFormSize.IsEmpty Then Me.Size = My.Settings.MainFormSize
+        Me.Location = My.Settings.MainFormLocation
+    End Sub
+
+    ''' <summary>Keeps the window on a screen.</summary>
+    Public Sub SetLocation()
+        If Not Screen.AllScreens.Any(Function(s) s.WorkingArea.IntersectsWith(Me.Bounds)) Then
+            Me.Location = Screen.PrimaryScreen.WorkingArea.Location
+        End If
+    End Sub
+
+    ''' <summary>Creates the map for the user and loads the basic data; the map spans departure to destination.</summary>
+    Public Sub LoadForm()
+        ' The airport WX and NOTAM dialog's services, at the endpoints of the program's settings.
+        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterWXDataService()
+        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService()
+        MainMap = New Map.clsMap(StartData.CurrentUser, Me)
+        MainMap.Dock = DockStyle.Fill
+        MainMap.PBox.BringToFront()
+        MainMap.LoadStam()
+        MainMap.LoadStartup()
+        If StartData.ADEP IsNot Nothing AndAlso StartData.DEST IsNot Nothing Then
+            MainMap.Initialize(StartData.ADEP.Position, StartData.DEST.Position)
+        Else
+            MainMap.Initialize()
+        End If
+    End Sub
+
+    ''' <summary>Shows the map in the start-up mode: the route to edit, the airway, or the route's waypoints.</summary>
+    Public Sub Start()
+        Me.Text = My.Settings.FastroutingApplicationTitle
+        Select Case StartData.StartUpMode
+            Case FastroutingMode.ShowAirway
+                If StartData.AirwayMainId >= 0 Then
+                    MainMap.DrawAWYByMainIdFromSQL(StartData.AirwayMainId)
+                Else
+                    MainMap.DrawAWYFromSQL(StartData.AirwayId)
+                End If
+                Me.Text = Me.Text & " - " & StartData.AirwayId
+            Case Else
+                If StartData.CreateInitDep Then MainMap.CreateStartup()
+                BuildRoute(StartData.ATCRoute)
+                Me.Text = Me.Text & " - " & StartData.StrAdep & " " & StartData.StrDest
+        End Select
+        MainMap.Refresh()
+        Me.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Lays an ATC route ("DCT", points, airways between two points) from departure on the route
+    ''' objects and draws it; each point is the one of its name closest to the previous point.
+    ''' </summary>
+    Public Sub BuildRoute(ByVal ATCRoute As String)
+        If String.IsNullOrEmpty(ATCRoute) OrElse ATCRoute = "NEWROUTE" OrElse StartData.ADEP Is Nothing Then Exit Sub
+        Dim Objects As PPSData.clsRouteObjects = StartData.RouteObjects
+        Dim LastItem As New clsMapItem(StartData.ADEP)
+        Dim Airway As String = ""
+        For Each Token As String In ATCRoute.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            If Token = "DCT" OrElse Token = StartData.StrAdep Then Continue For
+            If NavHelper.IsAirway(Token) Then
+                Airway = Token
+                Continue For
+            End If
+            Dim Item As clsMapItem = NavHelper.FindClosestNavMapItem(Token, LastItem.Position)
+            If Item Is Nothing Then
+                OnMapAction("Route item not found: " & Token)
+                Continue For
+            End If
+            If Airway = "" Then
+                MainMap.NewRouteLine(Objects, LastItem.Position, Item, True)
+            Else
+                MainMap.CreateRouteByName(Objects, Airway, LastItem, Item, True)
+            End If
+            Airway = ""
+            LastItem = Item
+        Next
+        If StartData.DEST IsNot Nothing Then MainMap.NewRouteLine(Objects, LastItem.Position, New clsMapItem(StartData.DEST), True)
+        MainMap.UpdateMap(Objects)
+    End Sub
+#End Region
+
+#Region "Called by the dialogs"
+    Public Sub DrawAirway(ByVal Airway As clsAirWay)
+        MainMap.DrawAirWay(Airway, Nothing)
+        MainMap.Refresh()
+    End Sub
+
+    Public Sub ShowItemOnMap(ByVal Item As clsMapItem)
+        MainMap.NewZoomCross(Item.Position, Item.Id)
+        MainMap.Refresh()
+    End Sub
+
+    ''' <summary>Route draws the auto-route's result: its ATC route replaces the route on the map.</summary>
+    Public Sub DrawRoute(ByVal Route As clsRoute)
+        StartData.RouteObjects = New PPSData.clsRouteObjects
+        BuildRoute(Route.ATCRoute)
+        MainMap.Refresh()
+    End Sub
+
+    Public Sub DrawArc(ByVal Position As clsPosition, ByVal Distance As Double)
+        AddUserGraphic("ARC", Position, 0, Distance)
+    End Sub
+
+    Public Sub DrawRadial(ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
+        AddUserGraphic("RADIAL", Position, Radial, Distance)
+    End Sub
+
+    Public Sub DrawUserDefinedWaypoint(ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
+        AddUserGraphic("UDWP", Position, Radial, Distance)
+    End Sub
+
+    ''' <summary>A user waypoint at the bearing and distance from the position, added to the route.</summary>
+    Public Sub CreateUserDefinedWaypoint(ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
+        Dim WpPos As clsPosition = Position.DistanceCourse(Distance, Radial)
+        Dim Item As clsMapItem = NavHelper.CreateUserDefinedWaypoint(WpPos.ToString(clsPosition.PositionFormats.ddmmssN).Replace(" ", ""), WpPos)
+        MainMap.NewRouteLine(StartData.RouteObjects, LastRoutePosition(), Item, True)
+        MainMap.UpdateMap(StartData.RouteObjects)
+    End Sub
+
+    Private Function LastRoutePosition() As clsPosition
+        Dim Items = StartData.RouteObjects.Items
+        If Items IsNot Nothing AndAlso Items.Count > 0 Then Return Items.Last.Position
+        Return StartData.ADEP.Position
+    End Function
+
+    Private Sub AddUserGraphic(ByVal Type As String, ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
+        MainMap.DrawUserGraphics()
+        MainMap.Refresh()
+    End Sub
+
+    Public Function GetAwysFromNavItem(ByVal Item As clsMapItem) As String
+        Return MainMap.GetAwysFromNavItem(Item)
+    End Function
+
+    Public Sub ClearActions()
+        Actions.Clear()
+    End Sub
+
+    Public Function LoadUDWP(ByVal User As ASInterfaces.UserInterfaces.IUser) As List(Of clsMapItem)
+        Return MainMap.LoadUDWP(User)
+    End Function
+
+    Public Sub LoadSIDSTARAvlb(ByVal ADEP As clsAPT, ByVal DEST As clsAPT)
+        MainMap.LoadSIDSTARAvlb(ADEP, DEST)
+    End Sub
+
+    ''' <summary>While on, a click on the map picks the nearest point for the via / not-via dialog.</summary>
+    Public Sub SetAutorouteViaNotVia(ByVal PickOnMap As Boolean)
+        PickViaNotVia = PickOnMap
+    End Sub
+
+    ''' <summary>Marks the points of the via or not-via list on the map.</summary>
+    Public Sub UpdateAutorouteViaNotViaList(ByVal Type As String)
+        For Each Item As clsMapItem In If(Type.ToUpper = "VIA", AutorouteViaList, AutorouteNotViaList)
+            MainMap.NewBullsEye(Item.Position, Type.ToUpper & " " & Item.Id)
+        Next
+        MainMap.Refresh()
+    End Sub
+#End Region
+
+#Region "Map events"
+    Private Sub OnMapAction(ByVal strAction As String)
+        Actions.Add(strAction)
+        SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(GetType(frmMain)).Info(strAction)
+        lblAction.Text = strAction
+        RaiseEvent MapAction(strAction)
+    End Sub
+
+    Private Sub MainMap_Map_Action(ByVal Action As String) Handles MainMap.Map_Action
+        OnMapAction(Action)
+    End Sub
+
+    Private Sub MainMap_Map_Clicked(ByVal Pos As clsPosition, ByVal e As MouseEventArgs) Handles MainMap.Map_Clicked
+        Try
+            If Not PickViaNotVia Then Exit Sub
+            Dim Item As clsMapItem = NavHelper.FindClosestNavWithinRangeFromNAV2(Pos, MainMap.FindPointOffset)
+            If Item IsNot Nothing Then RaiseEvent AutorouteViaNotViaItemSelected(Item)
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
+    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        If Me.WindowState = FormWindowState.Normal Then
+            My.Settings.MainFormSize = Me.Size
+            My.Settings.MainFormLocation = Me.Location
+            My.Settings.Save()
+        End If
+        Application.Exit()
+    End Sub
+#End Region
+
+#Region "Menu"
+    Private Sub mnuAutoRoute_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAutoRoute.Click
+    End Sub
+
+    Private Sub mnuVia_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuVia.Click, mnuNotVia.Click
+        Dim frm As New frmAutorouteAddNew
+        frm.Type = If(sender Is mnuVia, "VIA", "NOTVIA")
+        frm.Show(Me)
+    End Sub
+
+    Private Sub mnuAirwayInfo_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAirwayInfo.Click
+        Dim frm As New frmAirwayInfo
+        frm.Show(Me)
+    End Sub
+
+    Private Sub mnuCommonAwy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCommonAwy.Click
+        Dim frm As New frmCommonAwy
+        frm.Show(Me)
+    End Sub
+
+    Private Sub mnuFindNav_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFindNav.Click
+        Using frm As New frmFindNAV
+            frm.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub mnuUDWP_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuUDWP.Click
+        Using frm As New frmCreateUserDefinedWaypoint
+            frm.Pos = LastRoutePosition()
+            If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.Pos IsNot Nothing Then CreateUserDefinedWaypoint(frm.Pos, 0, 0)
+        End Using
+    End Sub
+
+    Private Sub mnuFlightLevel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFlightLevel.Click
+        Using frm As New frmSelectFlightLevel
+            frm.CurrentFL = StartData.FlightLevel
+            If frm.ShowDialog(Me) = DialogResult.OK Then StartData.FlightLevel = frm.CurrentFL
+        End Using
+    End Sub
+
+    Private Sub mnuShowItems_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuShowItems.Click
+        Using frm As New frmShowItems
+            If frm.ShowDialog(Me) = DialogResult.OK Then MainMap.Refresh()
+        End Using
+    End Sub
+
+    Private Sub mnuRestrAreas_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRestrAreas.Click
+        Using frm As New frmShowRestrAreaTypes
+            If frm.ShowDialog(Me) = DialogResult.OK Then MainMap.Refresh()
+        End Using
+    End Sub
+
+    Private Sub mnuWXNotam_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuWXNotamDep.Click, mnuWXNotamDest.Click
+        Dim frm As New frmAPTWXNotam
+        frm.User = StartData.CurrentUser
+        frm.APTId = If(sender Is mnuWXNotamDep, StartData.StrAdep, StartData.StrDest)
+        frm.Show(Me)
+    End Sub
+
+    Private Sub mnuActions_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuActions.Click
+        Dim frm As New frmShowActions
+        frm.lstActions.DataSource = Actions.ToList
+        frm.Show(Me)
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuExit.Click
+        Me.Close()
+    End Sub
+#End Region
+End Class

@@ -1,0 +1,36 @@
+Imports FastRouting
+Imports SelnoTix.Domain.Users
+Imports SelnoTix.Domain.Configurations.Entity.Users
+Imports System.Windows.Forms
+Imports SelnoTix.Foundation.ASWebServices
+Imports SelnoTix.VB.Tests.SuitePrograms
+
+Namespace FastRoutingTests
+    ' The airport's weather and NOTAMs from the stand-in back-end's WX data and EROPS alternates services.
+    <Collection("WebServiceFactories")>
+    Public Class ServicesTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+        End Sub
+
+        ' J13: METAR and TAF, and the NOTAMs of the airport, for the user's account.
+        <Fact>
+        Public Sub AirportDialogShowsWeatherAndNotams()
+            ValneMexTests.Display.Ensure()
+            WebServiceFactoryFacade.RegisterWXDataService(StandIn.Url("WXDataService"))
+            WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService(StandIn.Url("EROPSAltsSpecifierService"))
+            Using frm As New frmAPTWXNotam With {.APTId = "EDDF", .User = New EUser(1, New EUserName("pilot1"), "secret1", Nothing)}
+                frm.Show()
+                Dim wx = FormsTests.Find(Of TextBoxBase)(frm, "txtWX").Text
+                Assert.StartsWith("EDDF 150050Z 24012KT", wx)
+                Assert.Contains("TAF", wx)
+                Assert.Contains("A1234/26 RWY 07C/25C CLSD", FormsTests.Find(Of TextBoxBase)(frm, "txtNOTAM").Text)
+                Assert.EndsWith(" EDDF", frm.Text)
+            End Using
+        End Sub
+    End Class
+End Namespace
