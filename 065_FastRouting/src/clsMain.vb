@@ -45,6 +45,7 @@ Public Class clsMain
             ASConfiguration.EApplication.StartApplication(FastRoutingManagerFactory.Instance)
             EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
             ConfigurationUtilities.ConfigurationHelper.ConfigInitialize()
+            SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterTokenService()
             SqlServerTypesIntegration.SqlServerTypes.Loader.LoadNativeAssemblies(AppDomain.CurrentDomain.BaseDirectory)
             ASLogManager.Instance.UseFileLog(
                 IO.Path.Combine(PPSFileSystem.GetHomepath(), "Fastrouting.log"), "All",

@@ -46,9 +46,6 @@ Public Class frmMain
 
     ''' <summary>Creates the map for the user and loads the basic data; the map spans departure to destination.</summary>
     Public Sub LoadForm()
-        ' The airport WX and NOTAM dialog's services, at the endpoints of the program's settings.
-        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterWXDataService()
-        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService()
         MainMap = New Map.clsMap(StartData.CurrentUser, Me)
         MainMap.Dock = DockStyle.Fill
         MainMap.PBox.BringToFront()
@@ -91,7 +88,7 @@ Public Class frmMain
         Dim LastItem As New clsMapItem(StartData.ADEP)
         Dim Airway As String = ""
         For Each Token As String In ATCRoute.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-            If Token = "DCT" OrElse Token = StartData.StrAdep Then Continue For
+            If Token = "DCT" OrElse Token = StartData.ADEP.Id OrElse (StartData.DEST IsNot Nothing AndAlso Token = StartData.DEST.Id) Then Continue For
             If NavHelper.IsAirway(Token) Then
                 Airway = Token
                 Continue For
@@ -125,10 +122,10 @@ Public Class frmMain
         MainMap.Refresh()
     End Sub
 
-    ''' <summary>Route draws the auto-route's result: its ATC route replaces the route on the map.</summary>
+    ''' <summary>Draws an auto-route's result in place of the route on the map: its legs' end points, along their airways.</summary>
     Public Sub DrawRoute(ByVal Route As clsRoute)
         StartData.RouteObjects = New PPSData.clsRouteObjects
-        BuildRoute(Route.ATCRoute)
+        BuildRoute(String.Join(" ", Route.RouteStart.Concat(Route.RouteSegments).Select(Function(s) (s.Airway & " " & s.SlutId).Trim)))
         MainMap.Refresh()
     End Sub
 
@@ -159,6 +156,7 @@ Public Class frmMain
     End Function
 
     Private Sub AddUserGraphic(ByVal Type As String, ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
+        FastroutingData.DataLists.UserGraphics.Add(New clsUserGraphics With {.Type = Type, .Position = Position, .Radial = Radial, .Distance = Distance})
         MainMap.DrawUserGraphics()
         MainMap.Refresh()
     End Sub
@@ -226,9 +224,6 @@ Public Class frmMain
 #End Region
 
 #Region "Menu"
-    Private Sub mnuAutoRoute_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuAutoRoute.Click
-    End Sub
-
     Private Sub mnuVia_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuVia.Click, mnuNotVia.Click
         Dim frm As New frmAutorouteAddNew
         frm.Type = If(sender Is mnuVia, "VIA", "NOTVIA")
@@ -278,6 +273,9 @@ Public Class frmMain
     End Sub
 
     Private Sub mnuWXNotam_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuWXNotamDep.Click, mnuWXNotamDest.Click
+        ' The dialog's services, at the endpoints of the program's settings.
+        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterWXDataService()
+        SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService()
         Dim frm As New frmAPTWXNotam
         frm.User = StartData.CurrentUser
         frm.APTId = If(sender Is mnuWXNotamDep, StartData.StrAdep, StartData.StrDest)

@@ -55,13 +55,14 @@ Public Enum MapItemType As Integer
     ' waypoint, oceanic or soft fix, reporting point) and the procedure items of a route.
     Airport = APT
     Navaid = VOR
-    Waypoint = AWYFix
     TrackPoint = MNPSPoint
     UserDefined = UDWP
     Oceanic = SoftFix
-    Reporting = 42
+    Reporting = 52
     mitSidData = Sid
     mitStarData = Star
     SID_ITEM = Sid
     STAR_ITEM = Star
+    ItemSID = Sid
+    ItemRoutePoint = RoutePoint
 End Enum

@@ -9,6 +9,10 @@ Namespace Global.ErrorHandler
             CatchError("", ex)
         End Sub
 
+        Public Sub CatchError(ByVal ErrorText As String)
+            Trace.TraceError("{0}", ErrorText)
+        End Sub
+
         Public Sub CatchError(ByVal Message As String, ByVal ex As Exception)
             Trace.TraceError("{0}{1}", If(Message = "", "", Message & ": "), ex)
         End Sub

@@ -85,6 +85,7 @@ Namespace FastRoutingTests
         <Fact>
         Public Sub RestrictedAreaTypesDialogSetsTheLetters()
             ValneMexTests.Display.Ensure()
+            If Map.ViewHandler.CurrentView Is Nothing Then Map.ViewHandler.CurrentView = New PPSData.clsView
             Map.ViewHandler.DrawRestrAreaTypes = "DP"
             Using frm As New frmShowRestrAreaTypes
                 frm.Show()

@@ -5,7 +5,7 @@ Imports SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
 Imports SelnoTix.VB.Tests.SqlServerStandIn
 
 Namespace FastRoutingTests
-    ' The airway and navaid dialogs on a small NAV2 data set: VOR FFM twice (Frankfurt and far away),
+    ' The airway and navaid dialogs on a small NAV2 data set: Frankfurt and Munich, VOR FFM twice (Frankfurt and far away),
     ' waypoints ANEKI and TABUM, VOR MIQ; airway UL975 FFM-ANEKI-TABUM-MIQ and T161 ANEKI-TABUM.
     Public Class NavigationTests
         Private Shared ReadOnly s_Nav2 As New Lazy(Of String)(AddressOf CreateNav2)
@@ -17,8 +17,10 @@ Namespace FastRoutingTests
                 "@Id", id, "@Lat", lat, "@Lon", lon, "@FIR", fir, "@Ident", ident)
             SqlServer.Execute(db, "INSERT INTO SystemParameters (Id, positionfactor, ValidFrom, ValidTo, ProductionToolVersion) VALUES (1, 100, @From, @To, '7.1')",
                               "@From", Date.Today.AddDays(-3), "@To", Date.Today.AddDays(25))
+            Point(1, "EDDF", 50.033, 8.57, "EDGG") : Point(3, "EDDM", 48.354, 11.786, "EDMM")
             Point(10, "ANEKI", 49.9, 8.9, "EDGG") : Point(11, "TABUM", 49.5, 10.2, "EDMM")
             Point(12, "FFM", 50.054, 8.637, "EDGG") : Point(13, "MIQ", 48.57, 11.6, "EDMM") : Point(14, "FFM", 10.5, 100.2, "VTBB")
+            SqlServer.Execute(db, "INSERT INTO Airport (Id, Point, IFR, AirportOfEntry, LongestRunway, AirportType, AirportElevation, IATA) VALUES (1, 1, 1, 1, '130', 0, 364, 'FRA'), (2, 3, 1, 0, '131', 0, 1487, 'MUC')")
             SqlServer.Execute(db, "INSERT INTO Waypoint (Id, Point, WaypointType, UsageType) VALUES (1, 10, 'W', 2), (2, 11, 'W', 2)")
             SqlServer.Execute(db, "INSERT INTO VHFNavaid (Id, Point, VHFType, IsVOR) VALUES (1, 12, 6, 1), (2, 13, 6, 1), (3, 14, 6, 1)")
             SqlServer.Execute(db, "INSERT INTO Airway (Id, Identifier, AreaCode) VALUES (7, 'UL975', 'EUR'), (8, 'T161', 'EUR')")

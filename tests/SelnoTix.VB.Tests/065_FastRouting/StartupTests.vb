@@ -6,6 +6,8 @@ Namespace FastRoutingTests
     ' The start-up data that clsMain.Main takes from PPS: the command-line argument and the ini file.
     Public Class StartupTests
         Private Shared Function Invoke(ByVal name As String, ParamArray args As Object()) As Object
+            ' The view that Main gives the map before it reads the start-up data.
+            If Map.ViewHandler.CurrentView Is Nothing Then Map.ViewHandler.CurrentView = New PPSData.clsView
             Try
                 Return GetType(clsMain).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
             Catch ex As TargetInvocationException
