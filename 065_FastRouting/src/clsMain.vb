@@ -43,7 +43,9 @@ Public Class clsMain
     Public Shared Sub Main()
         Try
             ASConfiguration.EApplication.StartApplication(FastRoutingManagerFactory.Instance)
+            EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
             ConfigurationUtilities.ConfigurationHelper.ConfigInitialize()
+            SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterTokenService()
             SqlServerTypesIntegration.SqlServerTypes.Loader.LoadNativeAssemblies(AppDomain.CurrentDomain.BaseDirectory)
             ASLogManager.Instance.UseFileLog(
                 IO.Path.Combine(PPSFileSystem.GetHomepath(), "Fastrouting.log"), "All",
@@ -375,7 +377,7 @@ Public Class clsMain
             StartData.CurrentUser = PPS2CBSettings.GetUserByUserName(strValue)
             If StartData.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(StartData.ACFT) Then
                 'get only the ACType so we do not need a aircraft/performance/flightplandata license
-                Dim ac As New clsAcftData(StartData.CurrentUser)
+                Dim ac As New PPSData.clsAcftData(StartData.CurrentUser)
                 ac.Load(StartData.ACFT)
                 StartData.ACFTType = ac.GetACType()
             End If

@@ -66,4 +66,18 @@ Public Enum MapItemType As Integer
     AWY = 49
     GCTRACK = 50
     TRACK = 51
+    ' Names 065 uses: the kinds of a chosen point (airport, navaid, airway fix, track point, user
+    ' waypoint, oceanic or soft fix, reporting point) and the procedure items of a route.
+    Airport = APT
+    Navaid = VOR
+    TrackPoint = MNPSPoint
+    UserDefined = UDWP
+    Oceanic = SoftFix
+    Reporting = 52
+    mitSidData = Sid
+    mitStarData = Star
+    SID_ITEM = Sid
+    STAR_ITEM = Star
+    ItemSID = Sid
+    ItemRoutePoint = RoutePoint
 End Enum
