@@ -47,6 +47,14 @@ namespace SelnoTix.Domain.ASRoute
             return string.IsNullOrEmpty(connString) ? null : Instance(connString);
         }
 
+        /// <summary>
+        /// The manager of an installed NAV2 data set (033's IATA look-up passes the set it picked).
+        /// </summary>
+        public static NavigationManager Instance(SelnoTix.Domain.ASInterfaces.EntityInterfaces.INAVDataSet navDataSet)
+        {
+            return Instance(navDataSet.ConnectionString);
+        }
+
         private static object _ManagerLockObject = new object();
     }
 }

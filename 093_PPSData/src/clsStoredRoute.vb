@@ -73,6 +73,8 @@ Public Class clsStoredRoute
     Public Property SIDIdent As String = ""
     Public Property STARIdent As String = ""
     Public Property LastUsedDate As Date
+    ' Id of the optimized route that this route came from (047's optimized-route generator), 0 for any other route.
+    Public Property OptimizedRouteId As Integer
     Public Property UseSpecifiedATCRoutingForFiling As Boolean?
 
     Public Sub New()

@@ -258,5 +258,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             Register<IRiskAssessmentServiceFactory, RiskAssessmentServiceFactory>(url, "RiskAssessmentServiceEndpointAddress", "RiskAssessment");
         }
+
+        public static void RegisterUSRouteService(string url = null)
+        {
+            Register<IUSRouteServiceFactory, USRouteServiceFactory>(url, "USRouteServiceEndpointAddress", "US route");
+        }
+
+        public static IUSRouteService GetUSRouteService(ASInterfaces.UserInterfaces.IUser user)
+        {
+            return Factory<IUSRouteServiceFactory>().GetUSRouteService(user);
+        }
     }
 }

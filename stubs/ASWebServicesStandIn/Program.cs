@@ -59,6 +59,7 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.PPSDocumentUploadServiceReference.IPPSDocumentUpload>(new PPSDocumentUploadStandIn(data), baseAddress + "PPSDocumentUploadService");
             Host<SelnoTix.Foundation.ASWebServices.CrewBriefingUploadedDocumentsServiceReference.ICrewBriefingUploadedDocuments>(new CrewBriefingUploadedDocumentsStandIn(data), baseAddress + "CrewBriefingUploadedDocumentsService");
             Host<SelnoTix.Foundation.ASWebServices.WXDataServiceReference.IWXData>(new WXDataStandIn(data), baseAddress + "WXDataService");
+            Host<SelnoTix.Foundation.ASWebServices.USRouteServiceReference.IUSRoute>(new USRouteStandIn(data), baseAddress + "USRouteService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
 

@@ -409,9 +409,9 @@ namespace SelnoTix.Utility.ASUnits
 
 
         /// <summary>
-        /// The caller supplies epsilon, which is applied to base values.
+        /// Epsilon is applied to base values; without one the comparison is exact (047's route manager).
         /// </summary>
-        public bool SmallerThan(Measurement<UnitType> other, double epsilon)
+        public bool SmallerThan(Measurement<UnitType> other, double epsilon = 0)
         {
             return (valueCompare(toBase(), other.toBase(), epsilon) == -1);
         }

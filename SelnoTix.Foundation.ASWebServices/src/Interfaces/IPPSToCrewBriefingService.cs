@@ -12,5 +12,7 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         string GetAllMetarsExcludeInvalidChars();
         string GetAllTafs();
         string GetAllLtas();
+        /// <summary>The optimized route of the user's crew-briefing flight, or null when it has none.</summary>
+        PPSToCrewBriefingServiceReference.OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int crewBriefingId);
     }
 }

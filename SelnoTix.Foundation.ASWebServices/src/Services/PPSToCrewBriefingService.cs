@@ -12,5 +12,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public string GetAllMetarsExcludeInvalidChars() => Client.GetAllMetarsExcludeInvalidChars();
         public string GetAllTafs() => Client.GetAllTafs();
         public string GetAllLtas() => Client.GetAllLtas();
+        public OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int crewBriefingId) => Client.GetOptimizedRoute(user.UserName.UserName, user.Password, crewBriefingId);
     }
 }

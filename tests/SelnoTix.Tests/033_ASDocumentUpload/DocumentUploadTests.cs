@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using ASDocumentUpload.Adapter;
 using ASDocumentUpload.Entity;
@@ -17,6 +18,7 @@ using SelnoTix.Domain.Users;
 using SelnoTix.Legacy;
 using SelnoTix.Tests.ASWebServices;
 using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Tests.NavigationDataManager;
 using SelnoTix.Tests.SqlServerStandIn;
 using Xunit;
 
@@ -162,6 +164,36 @@ namespace SelnoTix.Tests.DocumentUpload
             client.DeleteDocument(guid);
             Assert.Equal("0", Count("GUID = @Guid", "@Guid", guid));
 
+        }
+
+        // J9: the manager of the logged-in user turns an IATA code into the ICAO code of the newest NAV2 data set, and
+        // uploads a document for that airport (J6) whose viewer URL it then gives (J7).
+        [Fact]
+        public void ManagerLooksUpIcaoAndUploadsForTheAirport()
+        {
+            using (var installation = Nav2.Install())
+            {
+                Server();
+                EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
+                SqlServer.Execute("CREWBRIEFING", "INSERT INTO cbusers (username, password, ppsname) VALUES (@Name, 'secret1', 'PPS-DEMO')", "@Name", installation.User.UserNameString);
+                // Mono shares one registry handle per key: reading the settings tree above closed the key that the
+                // legacy settings reader of an earlier test keeps open, so the reader is built anew.
+                typeof(MSettingsManager).GetField("m_Instance", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+                PPS2CBSettings.HTTPPath = "http://127.0.0.1:" + StandIn.Port;
+                var manager = new MDocumentUploadClientManager(installation.User);
+
+                string icao = manager.GetIcaoFromIata("CPH");
+                Assert.Equal("EKCH", icao);
+                Assert.Equal("", manager.GetIcaoFromIata("cph"));
+                Assert.Equal("", manager.GetIcaoFromIata(""));
+
+                string file = Path.GetTempFileName();
+                File.WriteAllBytes(file, new byte[] { 37, 80, 68, 70, 45, 49 });
+                Finish(manager.UploadDocument(new EDocumentUploadTypeAirport(), new EDocumentUploadItem { AirportIcao = icao }, false, "Deicing", file, new DateTime(2030, 1, 1), false));
+                var document = Manager.GetUploadedDocuments(installation.User.UserNameString, "secret1").Single(d => d.Description == "Deicing");
+                Assert.Equal((UploadType.Airport, "EKCH", DateTime.MaxValue.Date), (document.Type, document.TypeKey, document.ExpiresAt.Date));
+                Assert.Equal(PPS2CBSettings.HTTPPath + "/uploadeddocsviewer/file.pdf?GUID=" + document.Guid, manager.GetDocumentURL(document.Guid));
+            }
         }
 
         // J11: airport recipients are checked as IATA (three letters) or ICAO codes; wildcards pass.
