@@ -29,7 +29,8 @@ namespace ASWebServicesStandIn
         {
             if (!string.Equals(m_Data.User(userName, password)?[2], accountName, StringComparison.OrdinalIgnoreCase))
                 throw new FaultException("Unknown user name or wrong password for the account '" + accountName + "'.");
-            return m_Data.Rows("optimizedroutes").Where(r => string.Equals(r[0], accountName, StringComparison.OrdinalIgnoreCase)).Select(Route).ToArray();
+            // a route's id (OPS_ID) is its row's number in the file
+            return m_Data.Rows("optimizedroutes").Select((r, i) => new { r, id = i + 1 }).Where(x => string.Equals(x.r[0], accountName, StringComparison.OrdinalIgnoreCase)).Select(x => Route(x.r, x.id)).ToArray();
         }
 
         public OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId)
@@ -40,12 +41,13 @@ namespace ASWebServicesStandIn
         private System.Collections.Generic.IEnumerable<string[]> Codes(string kind) => m_Data.Rows("routeoptimization").Where(r => r[0] == kind);
 
         // account;flight log id;status id;result id;trigger id;ATC route;KPIs (type id:new value:original value:unit id, comma-separated)
-        private OptimizedRoute Route(string[] r)
+        private OptimizedRoute Route(string[] r, int id)
         {
             var units = GetRouteOptimizationUnits();
             var kpiTypes = Codes("kpi").Select(c => new RouteOptimizationKPIType { Id = int.Parse(c[1]), Description = c[2] }).ToArray();
             return new OptimizedRoute
             {
+                Id = id,
                 FlightLogId = int.Parse(r[1]),
                 Status = GetRouteOptimizationStatusCodes().FirstOrDefault(s => s.Id == int.Parse(r[2])),
                 Result = GetRouteOptimizationResultCodes().FirstOrDefault(s => s.Id == int.Parse(r[3])),

@@ -55,6 +55,7 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
     [DataContract]
     public class OptimizedRoute
     {
+        [DataMember] public int Id { get; set; }
         [DataMember] public int FlightLogId { get; set; }
         [DataMember] public RouteOptimizationStatusCode Status { get; set; }
         [DataMember] public RouteOptimizationResultCode Result { get; set; }
