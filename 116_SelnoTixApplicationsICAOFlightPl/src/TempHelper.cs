@@ -1,4 +1,4 @@
-using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -18,11 +18,11 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
             SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightSpecification inputFlightSpecification,
             SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightTimes inputFlightTimes)
         {
-            EDTOFlightLog edtoFlightLog = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightLog();
+            EDTOFlightLog edtoFlightLog = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightLog();
 
-            EDTOFlightSpecification edtoFlightSpecification = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightSpecification();
+            EDTOFlightSpecification edtoFlightSpecification = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightSpecification();
 
-            EDTOFlightTimes edtoFlightTimes = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightTimes();
+            EDTOFlightTimes edtoFlightTimes = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightTimes();
 
             //Flight specification
             if (inputFlightSpecification != null)
@@ -108,13 +108,13 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                     // The domain and service enums are separate types, so they are converted
                     // through their names. If a name has no match, the target keeps its default
                     // value.
-                    if (Enum.TryParse<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOATCFlightRules>(
+                    if (Enum.TryParse<SelnoTix.Domain.ServiceInterfaces.Entity.EDTOATCFlightRules>(
                         inputFlightSpecification.ATCData.FlightRules.ToString(), out var resultFlightRules))
                     {
                         edtoFlightSpecification.ATCData.FlightRules = resultFlightRules;
                     }
 
-                    if (Enum.TryParse<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOATCFlightType>(
+                    if (Enum.TryParse<SelnoTix.Domain.ServiceInterfaces.Entity.EDTOATCFlightType>(
                         inputFlightSpecification.ATCData.ATCFlightType.ToString(), out var resultATCFlightType))
                     {
                         edtoFlightSpecification.ATCData.ATCFlightType = resultATCFlightType;
@@ -126,7 +126,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                     {
                         int length = inputFlightSpecification.ATCData.ATCOtherItemFieldList.ATCOtherItemFields.Count;
                         edtoFlightSpecification.ATCData.ATCOtherItemFieldList = new EDTOATCOtherItemFieldList();
-                        edtoFlightSpecification.ATCData.ATCOtherItemFieldList.ATCOtherItemFields = new EDTOATCOtherItemField[length];
+                        edtoFlightSpecification.ATCData.ATCOtherItemFieldList.ATCOtherItemFields = new EDTOATCOtherItemField[length].ToList();
 
                         for (int i = 0; i < length; i++)
                         {
@@ -151,7 +151,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                     //Aircraft ATC Information
                     if (inputFlightSpecification.Aircraft.AircraftATCInfo != null)
                     {
-                        EDTOAircraftATCInfo edtoAircraftATCInfo = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOAircraftATCInfo();
+                        EDTOAircraftATCInfo edtoAircraftATCInfo = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOAircraftATCInfo();
 
                         edtoAircraftATCInfo.AircraftColorAndMarkings = inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftColorAndMarkings;
                         edtoAircraftATCInfo.DinghiesCapacity = inputFlightSpecification.Aircraft.AircraftATCInfo.DinghiesCapacity;
@@ -195,7 +195,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                             edtoAircraftATCInfo.AircraftEquipment = new EDTOAircraftEquipment();
 
                             //PBN
-                            var pbnEQ = from e in edtoFlightSpecification.ATCData?.ATCOtherItemFieldList?.ATCOtherItemFields ?? new EDTOATCOtherItemField[0]
+                            var pbnEQ = from e in edtoFlightSpecification.ATCData?.ATCOtherItemFieldList?.ATCOtherItemFields ?? new List<EDTOATCOtherItemField>()
                                         where e.Key.Contains("PBN")
                                         select e;
 
@@ -226,14 +226,14 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                             //SSR
                             if (inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment != null)
                             {
-                                EDTOSSREquipment edtoSSREquipment = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOSSREquipment();
+                                EDTOSSREquipment edtoSSREquipment = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOSSREquipment();
                                 edtoSSREquipment.ModeA = inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeA;
                                 edtoSSREquipment.ModeAC = inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeAC;
                                 edtoSSREquipment.NoEquipment = inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.NoEquipment;
 
                                 if (inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ADSCapabilities != null)
                                 {
-                                    edtoSSREquipment.ADSCapabilities = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOADSCapabilities();
+                                    edtoSSREquipment.ADSCapabilities = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTOADSCapabilities();
                                     // The source's compile-time type drives this copy. Every
                                     // public property it declares must exist with the same name
                                     // and a compatible type on the service type, or the copy
@@ -258,7 +258,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                             //Radio/Nav
                             if (inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.RadioAndNavEquipment != null)
                             {
-                                EDTORadioAndNavigationEquipment edtoReadioNavEquipment = new SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTORadioAndNavigationEquipment();
+                                EDTORadioAndNavigationEquipment edtoReadioNavEquipment = new SelnoTix.Domain.ServiceInterfaces.Entity.EDTORadioAndNavigationEquipment();
 
                                 if (inputFlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.RadioAndNavEquipment.ACARSEquipment != null)
                                 {
@@ -326,7 +326,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                         edtoFlightSpecification.Aircraft.AircraftTypeSpecification.AircraftType.AircraftICAOId = inputAircraftType.AircraftICAOId;
                         edtoFlightSpecification.Aircraft.AircraftTypeSpecification.AircraftType.AircraftTypeName = inputAircraftType.AircraftTypeName;
 
-                        if (Enum.TryParse<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.EDTOAircraftWakeTurbulenceCategory>(
+                        if (Enum.TryParse<SelnoTix.Domain.ServiceInterfaces.Entity.EDTOAircraftWakeTurbulenceCategory>(
                             inputAircraftType.WakeTurbulenceCategory.ToString(), out var resultwakeTurbulenceCategory))
                         {
                             edtoFlightSpecification.Aircraft.AircraftTypeSpecification.AircraftType.WakeTurbulenceCategory = resultwakeTurbulenceCategory;
@@ -343,9 +343,9 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                     edtoFlightTimes.ActualTime = new EDTOTime() { Value = inputFlightTimes.ActualTime.Value };
                     // A unit name that the service enum lacks falls back to minutes. The value is
                     // copied unchanged, so a different unit would not be converted.
-                    edtoFlightTimes.ActualTime.Unit = (Enum.TryParse<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.TimeUnit>(
+                    edtoFlightTimes.ActualTime.Unit = (Enum.TryParse<SelnoTix.Domain.ServiceInterfaces.Entity.TimeUnit>(
                         inputFlightTimes.ActualTime.Unit.ToString(),
-                        out var resultUnit)) ? (SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.TimeUnit)resultUnit : TimeUnit.Minutes;
+                        out var resultUnit)) ? (SelnoTix.Domain.ServiceInterfaces.Entity.TimeUnit)resultUnit : TimeUnit.Minutes;
                 }
 
                 if (inputFlightTimes.ATCEndurance != null)
@@ -353,9 +353,9 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                     edtoFlightTimes.ATCEndurance = new EDTOTime() { Value = inputFlightTimes.ATCEndurance.Value };
                     // Same rule as the actual time: an unmatched unit name becomes minutes while
                     // the value stays as given.
-                    edtoFlightTimes.ATCEndurance.Unit = (Enum.TryParse<SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.TimeUnit>(
+                    edtoFlightTimes.ATCEndurance.Unit = (Enum.TryParse<SelnoTix.Domain.ServiceInterfaces.Entity.TimeUnit>(
                         inputFlightTimes.ATCEndurance.Unit.ToString(),
-                        out var resultUnit)) ? (SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference.TimeUnit)resultUnit : TimeUnit.Minutes;
+                        out var resultUnit)) ? (SelnoTix.Domain.ServiceInterfaces.Entity.TimeUnit)resultUnit : TimeUnit.Minutes;
                 }
             }
 

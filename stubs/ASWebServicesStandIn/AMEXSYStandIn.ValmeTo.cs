@@ -170,7 +170,7 @@ namespace ASWebServicesStandIn
             var messages = Messages();
             var eobts = m_Data.Records("amexsy_eobt");
             var actions = m_Data.Records("amexsy_actions");
-            return m_Data.Rows("amexsy_flightplans").Select(r =>
+            return m_Data.Rows("amexsy_flightplans").Concat(m_Data.Records("amexsy_flightplans")).Select(r =>
             {
                 int id = int.Parse(r[0]);
                 var plan = new FPLListItem

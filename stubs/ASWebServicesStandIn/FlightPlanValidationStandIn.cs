@@ -1,8 +1,8 @@
 // Stand-in back-end (see Program.cs): the flight-plan validation service (NM/IFPS). It checks the ICAO
 // flight-plan message it receives, from the message itself: the form of items 7, 8, 9, 10, 13, 15, 16
 // and 18, the cruising speed and level, and how the route joins points, airways and DCT. An unknown
-// account is an input error. A flight log is written as the items of such a message (its equipment,
-// which a log does not carry, is not checked). Each validation is kept in data/records/flightplanvalidations.txt.
+// account is an input error. A flight log is written as the items of such a message (item 7 is its
+// callsign, else its tail number; its equipment, which a log does not carry, is not checked). Each validation is kept in data/records/flightplanvalidations.txt.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -64,16 +64,19 @@ namespace ASWebServicesStandIn
             if (flightLog.FlightTimes?.ActualTime?.Unit == TimeUnit.Hours) minutes *= 60;
             if (flightLog.FlightTimes?.ActualTime?.Unit == TimeUnit.Seconds) minutes /= 60;
             int level = spec.FlightRoute.FlightLevel > 0 ? spec.FlightRoute.FlightLevel : spec.Flightlevel;
-            var item18 = data.ATCOtherItemFieldList?.ATCOtherItemFields?.Select(f => f.Text).Where(f => !string.IsNullOrEmpty(f)).ToList();
+            // The ICAO form (116) sends the route with its cruising speed and level in front.
+            string route = spec.FlightRoute.ATCRoute.Trim().ToUpperInvariant();
+            var item18 = data.ATCOtherItemFieldList?.ATCOtherItemFields?.Where(f => !string.IsNullOrEmpty(f.Text)).Select(f => f.Key + "/" + f.Text).ToList();
             string[] items =
             {
                 "FPL",
-                (spec.Aircraft?.AircraftTailNumber ?? string.Empty).Replace("-", string.Empty).ToUpperInvariant(),
+                (string.IsNullOrWhiteSpace(spec.ATCCallsign) ? spec.Aircraft?.AircraftTailNumber ?? string.Empty : spec.ATCCallsign).Replace("-", string.Empty).ToUpperInvariant(),
                 "IVYZ"[(int)data.FlightRules].ToString() + "SNGMXXX"[(int)data.ATCFlightType],
                 type?.AircraftICAOId + "/" + "LMHJ"[(int)(type?.WakeTurbulenceCategory ?? EDTOAircraftWakeTurbulenceCategory.Medium)],
                 null,
                 spec.DepartureAirport?.Identifier + spec.DepartureTime.ToString("HHmm", CultureInfo.InvariantCulture),
-                string.Format(CultureInfo.InvariantCulture, "N{0:0000}F{1:000} {2}", spec.Aircraft?.TrueAirSpeed?.Value ?? 0, level, spec.FlightRoute.ATCRoute.Trim().ToUpperInvariant()),
+                s_SpeedLevel.IsMatch(route.Split(' ')[0]) ? route
+                    : string.Format(CultureInfo.InvariantCulture, "N{0:0000}F{1:000} {2}", spec.Aircraft?.TrueAirSpeed?.Value ?? 0, level, route),
                 spec.DestinationAirport?.Identifier + ((int)minutes / 60).ToString("00") + ((int)minutes % 60).ToString("00"),
                 item18 != null && item18.Any() ? string.Join(" ", item18).ToUpperInvariant() : "0"
             };

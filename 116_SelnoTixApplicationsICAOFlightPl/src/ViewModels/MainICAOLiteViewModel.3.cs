@@ -7,7 +7,6 @@ using System.Globalization;
 using System.Linq;
 using SelnoTix.Applications.ICAOFlightPlanningLite.Enums;
 using SelnoTix.Domain.Airport;
-using SelnoTix.Domain.Airport.Extensions;
 using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
@@ -20,7 +19,7 @@ using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.ASOtherInfoSelector;
 using SelnoTix.Utility.ASUnits.Length;
 using ASInterfaces.UserInterfaces;
-using Strings = SelnoTix.Applications.ICAOFlightPlanningLite.Resources.Strings;
+using Strings = SelnoTix.Applications.ICAOFlightPlanningLite.Strings;
 
 #endregion Usings
 

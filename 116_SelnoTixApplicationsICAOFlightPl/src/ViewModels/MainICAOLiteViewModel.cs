@@ -8,32 +8,24 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Media.Imaging;
 using SelnoTix.Applications.ICAOFlightPlanningLite.Enums;
-using SelnoTix.Applications.ICAOFlightPlanningLite.Strings;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
-using SelnoTix.Domain.ServiceInterfaces.Enum;
-using SelnoTix.FlightPlanning.ICAO;
 using SelnoTix.FlightPlanningViewBaseClasses;
-using SelnoTix.FlightPlanningViewBaseClasses.PreviewItems;
-using SelnoTix.Resources.Fonts;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.Ribbon;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.ASEquipmentsSelector;
 using SelnoTix.UIUtilities.ASOtherInfoSelector;
-using SelnoTix.UIUtilities.Components;
 using SelnoTix.UIUtilities.Preview_Control;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.Units;
-using SelnoTix.Utility.Units.Length.LengthSystems;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Ioc;
 using GalaSoft.MvvmLight.Threading;
 using Telerik.Windows.Controls;
-using Strings = SelnoTix.Applications.ICAOFlightPlanningLite.Strings.Strings;
+using Strings = SelnoTix.Applications.ICAOFlightPlanningLite.Strings;
 
 #endregion namespaces
 
@@ -246,7 +238,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels {
             }
         }
 
-        public string Title => ICAOFlightPlanningLite.Strings.Strings.MainICAOFPLView_Title;
+        public string Title => Strings.MainICAOFPLView_Title;
 
         /// <summary>
         /// A new collection is returned on every read. Anything added to it is lost, and a binding

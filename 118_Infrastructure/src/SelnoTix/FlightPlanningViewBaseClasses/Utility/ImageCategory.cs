@@ -90,6 +90,9 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         Color = RibbonImage,
         General = Default,
         ToolbarIcon = RibbonImage,
-        NavigationAids = Map
+        NavigationAids = Map,
+        // Names 116 uses: its ribbon launch logo and the validation result icons.
+        Logo24x24 = RibbonImage,
+        ValidationImages = Validation
     }
 }

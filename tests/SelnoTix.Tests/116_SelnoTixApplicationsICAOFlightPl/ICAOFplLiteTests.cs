@@ -1,0 +1,77 @@
+using System;
+using System.Collections.Generic;
+using SelnoTix.Applications.ICAOFlightPlanningLite;
+using SelnoTix.Domain.ServiceInterfaces.Entity;
+using SelnoTix.Foundation.ASWebServices;
+using SelnoTix.Tests.ASWebServices;
+using Xunit;
+
+namespace SelnoTix.Tests.ICAOFlightPlanningLite
+{
+    /// <summary>
+    /// 116's form data as J6 sends it for validation: TempHelper builds the flight log that the flight-plan
+    /// validation service (the stand-in) receives.
+    /// </summary>
+    [Collection("WebServiceFactories")]
+    public class ICAOFplLiteTests
+    {
+        private static EDTOFlightSpecification Form(string route, string item18)
+        {
+            return new EDTOFlightSpecification
+            {
+                ATCCallsign = "DEM101",
+                Flightlevel = 350,
+                FilingFlightLevelUnit = EDTOFlightLevelUnit.FlightLevel,
+                DepartureTime = new DateTime(2026, 12, 15, 12, 30, 0),
+                DepartureAirport = new EDTOAirport { Identifier = "EKCH" },
+                DestinationAirport = new EDTOAirport { Identifier = "ESSA" },
+                FlightRoute = new EDTORoute { ATCRoute = route },
+                User = new EDTOUser { UserName = "pilot1", Account = new EDTOAccount { AccountName = "PPS-DEMO" } },
+                ATCData = new EDTOFlightATCData
+                {
+                    FlightRules = EDTOATCFlightRules.IFR,
+                    ATCFlightType = EDTOATCFlightType.Scheduled,
+                    ATCOtherItemFieldList = new EDTOATCOtherItemFieldList
+                    {
+                        ATCOtherItemFields = new List<EDTOATCOtherItemField> { new EDTOATCOtherItemField { Key = "PBN", Text = item18 } }
+                    }
+                },
+                Aircraft = new EDTOAircraft
+                {
+                    TrueAirSpeed = new EDTOSpeed { Value = 450, Unit = SpeedUnit.Knots },
+                    AircraftTypeSpecification = new EDTOAircraftTypeSpecification
+                    {
+                        AircraftType = new EDTOAircraftType { AircraftICAOId = "B738", WakeTurbulenceCategory = EDTOAircraftWakeTurbulenceCategory.Medium }
+                    },
+                    AircraftATCInfo = new EDTOAircraftATCInfo { AircraftEquipment = new EDTOAircraftEquipment() }
+                }
+            };
+        }
+
+        [Fact]
+        public void J6_TheFormIsSentAsAFlightLogAndValidated()
+        {
+            var times = new EDTOFlightTimes { ActualTime = new EDTOTime { Value = 75, Unit = TimeUnit.Minutes } };
+            var log = TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D2"), times);
+
+            Assert.Equal("N0450F350 NEXEN DCT TOSLA", log.FlightSpecification.FlightRoute.ATCRoute);
+            var pbn = log.FlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.PerformanceBasedNavigation;
+            Assert.True(pbn.RNAV10 && pbn.RNAV1GNSS && !pbn.RNAV1All);
+
+            WebServiceFactoryFacade.RegisterFlightPlanValidationService(StandIn.Url("FlightPlanValidationService"));
+            using (var service = WebServiceFactoryFacade.GetFlightPlanValidationService())
+            {
+                Assert.True(service.ValidateViaFlightLog(log).IsValid);
+                var reply = service.ValidateViaFlightLog(TempHelper.CreateEDTOFlightLog(Form("NEXEN UL608", "A1"), times));
+                Assert.False(reply.IsValid);
+                Assert.Contains(reply.IfpsErrors, e => e.Code == "ROUTE49");
+            }
+        }
+
+        [Fact]
+        public void J6_AnOddPBNCodeStopsTheFlightLog()
+        {
+            Assert.Throws<ArgumentException>(() => TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D"), null));
+        }
+    }
+}
