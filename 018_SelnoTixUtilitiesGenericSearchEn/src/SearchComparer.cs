@@ -13,5 +13,8 @@ namespace SelnoTix.Utilities.GenericSearchEngine
         DoesNotContain,
         SmallerThan,
         GreaterThan,
+        // Names the route editor's search uses for Equals and Contains
+        EqualTo = Equals,
+        ContainsMatch = Contains,
     }
 }

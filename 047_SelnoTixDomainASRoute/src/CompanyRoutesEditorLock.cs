@@ -20,7 +20,9 @@ namespace SelnoTix.Domain.ASRoute
     {
         MenuOrHistory = 0,
         CompanyRoutesEditorInWindow = 1,
-        PPS8 = 2
+        PPS8 = 2,
+        Administration = 3,
+        RouteEditor = 4
     }
 
     public class CompanyRoutesEditorLock : IEquatable<CompanyRoutesEditorLock>

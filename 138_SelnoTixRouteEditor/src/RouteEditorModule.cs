@@ -2,7 +2,6 @@ using System.Windows.Controls;
 using Infrastructure.BaseClasses;
 using SelnoTix.RouteEditor.View;
 using SelnoTix.RouteEditor.ViewModel;
-using SelnoTix.OnScreenLogging;
 using System.Collections.ObjectModel;
 using SelnoTix.UIInfrastructure.Ribbon;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;

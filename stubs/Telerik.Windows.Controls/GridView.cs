@@ -22,7 +22,7 @@ namespace Telerik.Windows.Controls
         public double Value { get; }
     }
 
-    public class GridViewColumn : DataGridTemplateColumn
+    public partial class GridViewColumn : DataGridTemplateColumn
     {
         public string UniqueName { get; set; }
 
@@ -44,6 +44,10 @@ namespace Telerik.Windows.Controls
         public int SortingIndex { get; internal set; } = -1;
     }
 
+    public class GridViewDataColumn : GridViewColumn
+    {
+    }
+
     public class SelectionChangingEventArgs : CancelEventArgs
     {
     }
@@ -61,7 +65,7 @@ namespace Telerik.Windows.Controls
             HookEditing();
         }
 
-        public new ObservableCollection<GridViewColumn> Columns { get; private set; }
+        public new ObservableCollection<GridViewColumn> Columns { get; }
 
         public SortDescriptorCollection SortDescriptors { get; private set; }
 
@@ -109,6 +113,7 @@ namespace Telerik.Windows.Controls
                 return;
             }
             base.OnSelectionChanged(e);
+            RaiseSelectionChange(e);
         }
 
         private void SyncColumns()
@@ -186,16 +191,6 @@ namespace Telerik.Windows.Data
     }
 
     public class SortDescriptorCollection : ObservableCollection<ISortDescriptor>
-    {
-    }
-
-    public enum FilterOperator
-    {
-        IsEqualTo,
-        Contains
-    }
-
-    public class FilterDescriptor
     {
     }
 }

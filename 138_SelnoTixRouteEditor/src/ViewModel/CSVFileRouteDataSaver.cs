@@ -4,7 +4,6 @@ using System.Linq;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Entity;
-using SelnoTix.NavigationDatabase.Utility;
 using SelnoTix.RouteEditor.ViewModel.Converters;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.UserInterfaces;

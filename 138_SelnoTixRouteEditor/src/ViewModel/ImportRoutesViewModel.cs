@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 using SelnoTix.RouteEditor.ViewModel.Converters;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASStringUtility;
-using RouteEditor.ViewModel;
 using RouteImportExportUtility;
 using Telerik.Windows.Controls;
 using GalaSoft.MvvmLight.Command;

@@ -5,8 +5,7 @@ using System.ComponentModel;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Threading.Tasks;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
-using SelnoTix.RouteEditor.DataLayer;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.RouteEditor.SearchAndReplace;
 using SelnoTix.RouteEditor.ViewModel.Converters;
 using SelnoTix.UIInfrastructure.Interfaces;
@@ -246,7 +245,7 @@ namespace SelnoTix.RouteEditor.ViewModel
       return new List<RouteListViewItem>();
     }
 
-    private IEnumerable<RouteListViewItem> ConvertRoutes(IEnumerable<StoredRoutesFoundation.clsStoredRoute> routes)
+    private IEnumerable<RouteListViewItem> ConvertRoutes(IEnumerable<clsStoredRoute> routes)
     {
       if (routes == null)
         return new List<RouteListViewItem>();

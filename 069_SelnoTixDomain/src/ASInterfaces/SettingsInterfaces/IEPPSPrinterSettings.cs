@@ -74,5 +74,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         UserCodes,
         SelnoTixDirs,
         CUSTOMNAV,
+        ROUTE,
     }
 }

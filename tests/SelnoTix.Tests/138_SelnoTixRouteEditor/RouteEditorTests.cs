@@ -1,0 +1,138 @@
+using System;
+using System.IO;
+using System.Linq;
+using RouteImportExportUtility;
+using SelnoTix.Domain.ASRoute.Entity;
+using SelnoTix.Domain.ASNAV;
+using SelnoTix.RouteEditor.View;
+using SelnoTix.RouteEditor.ViewModel.ATCRouteParser;
+using SelnoTix.RouteEditor.ViewModel;
+using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Tests.NavigationDataManager;
+using SelnoTix.Utility.ASUnits.Pressure;
+using Xunit;
+
+namespace SelnoTix.Tests.RouteEditor
+{
+    [Collection(Installation.Collection)]
+    public class RouteEditorTests
+    {
+        // J5: each route validated through 047's CompanyRoutesEditorManager (135's validator over the NAV2 data set);
+        // the outcome and the cycle go back onto the grid row.
+        [Fact]
+        public void ValidatingRoutesMarksThemWithTheCycle()
+        {
+            using (var installation = Nav2.Install())
+            {
+                var navDataSet = NAVDataHelper.GetLatestValidNAV2DataSet(Nav2.ValidTime, true);
+                var good = new RouteListViewItem { Name = "FRAMUC", DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
+                var bad = new RouteListViewItem { Name = "FRAMUC2", DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI XQZ99 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
+
+                new RouteValidator().ValidateRoutes(installation.User, new[] { good, bad }, navDataSet);
+
+                Assert.True(good.IsValid);
+                Assert.Null(good.LastValidatedErrorString);
+                Assert.Equal(navDataSet.Name, good.LastValidatedWithNavCycle);
+                Assert.False(bad.IsValid);
+                Assert.Contains("XQZ99", bad.LastValidatedErrorString);
+            }
+        }
+
+        // J3, J11: the edited route's ATC text resolved through 135 for the route's fields and its map line.
+        [Fact]
+        public void TheRouteTextResolvesIntoPointsOrItsError()
+        {
+            using (var installation = Nav2.Install())
+            {
+                var route = new RouteListViewItem { DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
+                var result = RouteEditorATCRouteParser.ParseRoute(installation.User, route);
+                Assert.True(result.IsSuccess, result.Error);
+                Assert.Equal(new[] { "EDDF", "ANEKI", "TABUM", "EDDM" }, result.ResolvedAtcRoute.Route.Select(p => p.Identifier));
+
+                route.ATCRoute = "ANEKI XQZ99 TABUM";
+                result = RouteEditorATCRouteParser.ParseRoute(installation.User, route);
+                Assert.False(result.IsSuccess);
+                Assert.Contains("XQZ99", result.Error);
+            }
+        }
+
+        // J2: the route filters of the grid: valid routes are those validated with the chosen NAV cycle,
+        // routes to validate are the invalid ones and those validated with another cycle.
+        [Fact]
+        public void RouteFiltersSplitRoutesByTheChosenNavCycle()
+        {
+            var validNow = new RouteListViewItem { DepartureAirport = "EKCH", IsValid = true, LastValidatedWithNavCycle = "AIRAC 2612" };
+            var validBefore = new RouteListViewItem { DepartureAirport = "EKCH", IsValid = true, LastValidatedWithNavCycle = "AIRAC 2611" };
+            var invalid = new RouteListViewItem { DepartureAirport = "ESSA", IsValid = false, LastValidatedWithNavCycle = "AIRAC 2612" };
+            var routes = new[] { validNow, validBefore, invalid };
+
+            var factory = new RouteFilterDescriptorFactory();
+            var keys = factory.CreateRouteFilterDescriptorKeys();
+            Assert.Equal(new[] { "Valid routes", "Routes to validate", "All routes" }, keys);
+
+            var valid = factory.GetFilterDescriptor(keys[0], "airac 2612");
+            var toValidate = factory.GetFilterDescriptor(keys[1], "airac 2612");
+            var all = factory.GetFilterDescriptor(keys[2], "airac 2612");
+
+            Assert.Equal(new[] { validNow }, routes.Where(valid.SatisfiesFilter));
+            Assert.Equal(new[] { validBefore, invalid }, routes.Where(toValidate.SatisfiesFilter));
+            Assert.Equal(routes, routes.Where(all.SatisfiesFilter));
+        }
+
+        // J9: an export specification's delimited fields moved up and down in the specification editor.
+        [Fact]
+        public void ExportFieldsMoveUpAndDown()
+        {
+            var specification = new ExportSpecification { FileFormat = FileFormats.Delimited };
+            foreach (var name in new[] { "Adep", "Dest", "Route" })
+            {
+                specification.Fields.Add(new ImportExportSpecificationField { Id = specification.Fields.Count, FieldName = name, DestinationFieldName = name });
+            }
+            var viewModel = new ImportExportSpecificationViewModel(specification, null, new ImportExportSpecificationSettings());
+            Assert.True(viewModel.CanChangeFieldOrder);
+
+            viewModel.SelectedField = viewModel.Fields.Single(f => f.FieldName == "Route");
+            viewModel.MoveFieldUpCommand.Execute(null);
+            Assert.Equal(new[] { "Adep", "Route", "Dest" }, viewModel.Fields.Select(f => f.FieldName));
+            Assert.True(viewModel.MoveFieldDownCommand.CanExecute(null));
+
+            viewModel.SelectedField = viewModel.Fields.First();
+            Assert.False(viewModel.MoveFieldUpCommand.CanExecute(null));
+        }
+
+        // J7, J8: marked routes written with an export specification and read back with an import specification
+        // made from that file.
+        [Fact]
+        public void ExportedRoutesImportWithASpecificationFromTheFile()
+        {
+            var file = Path.Combine(Path.GetTempPath(), "k138-routes-" + Guid.NewGuid() + ".csv");
+            try
+            {
+                var export = new ExportSpecification { FileFormat = FileFormats.Delimited, FieldDelimiter = FieldDelimiters.Semicolon, DateOrder = DateOrders.DayMonthYear, DateDelimiter = "." };
+                foreach (var name in new[] { "Adep", "Dest", "Route", "Dist", "DOLF" })
+                {
+                    export.Fields.Add(new ImportExportSpecificationField { Id = export.Fields.Count, FieldName = name, DestinationFieldName = name });
+                }
+                Assert.Equal(string.Empty, ImportExportFieldHelper.ValidateFields(export.Fields, ImportExportType.Export, export.FileFormat));
+                var route = new ClsRouteListItem { Adep = "EDDF", Dest = "EDDM", Route = "ANEKI UL975; TABUM", Dist = 163.5, DOLF = new DateTime(2026, 3, 1) };
+                new RouteExportHandler().Export(file, export, new[] { route });
+                Assert.Equal("\"EDDF\";\"EDDM\";\"ANEKI UL975; TABUM\";\"163.5\";\"01.03.2026\"", File.ReadAllLines(file)[1]);
+
+                var import = new ImportSpecification();
+                import.InitializeSpecificationFromDataFile(file);
+                import.DateOrder = DateOrders.DayMonthYear;
+                import.DateDelimiter = ".";
+                var read = new RouteImportHandler().Import(file, import).Single();
+
+                Assert.Equal(FieldDelimiters.Semicolon, import.FieldDelimiter);
+                Assert.Equal("ANEKI UL975; TABUM", read.Route);
+                Assert.Equal(163.5, read.Dist);
+                Assert.Equal(route.DOLF, read.DOLF);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+    }
+}
