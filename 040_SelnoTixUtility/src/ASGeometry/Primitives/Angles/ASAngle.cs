@@ -203,8 +203,13 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
             {
                 return ConvertRadian2Degree(m_Angle, bModulus);
             }
+            else if (type == AngleSystemType.North)
+            {
+                // A course: degrees measured clockwise from north, as the spherical courses are kept.
+                return GetAngleValue(AngleSystemType.Degree, bModulus);
+            }
 
-            // This is reached only when the enum holds a value other than Degree or Radian.
+            // This is reached only when the enum holds a value other than Degree, Radian or North.
             throw new System.ArgumentException("Illegal angle system type " + type +
                                                " specified");
         }

@@ -1,0 +1,113 @@
+using System;
+using System.ComponentModel;
+using System.Linq;
+using ASConfiguration;
+using SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign;
+using SelnoTix.Domain.ASFlight.FlightSpecification;
+using SelnoTix.Domain.ASFlight.Ressources;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Tests.NavigationDataManager;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainASFlight
+{
+    /// <summary>
+    /// Jobs of 036 on a flight of an installed user: the flight specification and the company data of the account.
+    /// </summary>
+    [Collection(Installation.Collection)]
+    public class FlightCompanyDataTests
+    {
+        [Fact]
+        public void J1_AFlightOfTheUserValidatesAndNamesItself()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = new EFlightSpecification(installed.Installation.User, Guid.Empty);
+                Assert.NotEqual(Guid.Empty, flight.Gufi);
+                Assert.Equal(Strings.Flight_Error_MissingADEP, flight.GetValidationError("DepartureAirport"));
+
+                flight.DepartureTime = Nav2.ValidTime;
+                flight.DepartureAirport = installed.Airport("EDDF");
+                flight.DestinationAirport = installed.Airport("EDDM");
+                flight.FLTNumber = "SK12:3";
+
+                Assert.NotNull(flight.GetFlightRouteController(flight.DepartureAirport, flight.DestinationAirport));
+                Assert.Null(((IDataErrorInfo)flight)["DestinationAirport"]);
+                Assert.Equal(Strings.Flight_Error_FLTNumerContainsInvalidCharacters, flight.GetValidationError("FLTNumber"));
+                Assert.StartsWith("EDDF - EDDM - 20240301 - 1200 [", flight.CreateDefaultFilename());
+            }
+        }
+
+        [Fact]
+        public void J33_CallsignRowsMatchOnFlightNumberDayAndDeparture()
+        {
+            var rows = new[]
+            {
+                new EATCCallsign { CommercialFlightNumber = "SK123", ATCCallsign = "SAS9X", Weekdays = new System.Collections.Generic.List<DayOfWeek> { DayOfWeek.Monday } },
+                new EATCCallsign { CommercialFlightNumber = "SK123", ATCCallsign = "SAS7F", Weekdays = new System.Collections.Generic.List<DayOfWeek> { DayOfWeek.Friday } },
+                new EATCCallsign { CommercialFlightNumber = "SK999", ATCCallsign = "SAS1" },
+            };
+            var friday = new ATCCallSignSpecification("SK123", "EDDF", new DateTime(2024, 3, 1, 12, 0, 0), null);
+            Assert.Equal(new[] { "SAS7F" }, new EATCCallsignMatcher(rows).GetATCCallsigns(friday).Select(r => r.ATCCallsign));
+        }
+
+        [Fact]
+        public void J13_CallsignCsvReplacesTheFlightNumberPattern()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("callsign.csv", "FLTNO;CALLSIGN;DAYS;FROM;TO;ADEP;COMMENT", "$SK;$SAS;;;;EDDF;scandinavian");
+                var manager = EApplication.DefaultUserInstance.ATCCallsignManager;
+                Assert.Equal("SAS123", manager.GetATCCallsign(new ATCCallSignSpecification("SK123", "EDDF", Nav2.ValidTime, null)));
+                Assert.Equal("SK123", manager.GetATCCallsign(new ATCCallSignSpecification("SK123", "EDDM", Nav2.ValidTime, null)));
+            }
+        }
+    
+
+        [Fact]
+        public void J14_StandardAlternatesComeFromTheDestinationsActiveRow()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("stdalt.csv", "EDDM;EDDF egll;Y;;;;;;;;", "EDDM;EKCH;N;;;;;;;;", "EGLL;KJFK;Y;;;;;;;;");
+                var flight = installed.Flight();
+                var proposals = EApplication.DefaultUserInstance.StandardAlternateManager.GetStandardAlternateAirports(flight).ToList();
+                Assert.Equal(new[] { "EDDF", "EGLL" }, proposals.Single().AlternateAirports.Select(a => a.Identifier));
+            }
+        }
+
+        [Fact]
+        public void J15_TaxiRowsOfTheAirportsGiveTaxiOutAndIn()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("taxi.csv", "APT;TYPE;FUELOUT;TIMEOUT;FUELIN;TIMEIN;RWY;FROMTIME;TOTIME;FROMDATE;TODATE;LANDING;TAKEOFF",
+                    "EDDF;;300;15;120;6;;;;;;Y;Y", "EDDM;;250;12;100;5;;;;;;Y;Y", "EDDM;;999;99;999;99;;;;;;N;N");
+                var flight = installed.Flight();
+                var taxi = (SelnoTix.Domain.ASFlight.Mediator.MTaxiManager)EApplication.DefaultUserInstance.TaxiManager;
+                Assert.Equal(300, taxi.GetDepartureTaxi(flight).Single().FuelOut);
+                Assert.Equal(5, taxi.GetDestinationTaxi(flight).Single().TimeIn);
+            }
+        }
+    
+
+        [Fact]
+        public void J16_AircraftConfigurationOfTheTypeAndAirportsGivesTheDefaults()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("acconfig.csv", "TYPE;FLT;ADEP;ADES;DAYS;FROM;TO;CONFIG;PAX;CARGO;ROUTE;PAYLOAD;TEXT;MTOM;MLM;PROFILE;TAILS",
+                    "B738;;EGLL;EDDM;;;;7;90;;;;;;;;", "B738;;EDDF;EDDM;;;;8;150;;;;;;;;");
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                // as a program's manager factory makes it (113 FlightPlanningSystemManagerFactory)
+                var manager = SelnoTix.Domain.ASFlight.Mediator.MFlightDefaultAircraftConfigurationManager.CreateManagerInstance(
+                    EApplication.DefaultUserInstance, SelnoTix.Domain.ASFlight.FlightCalculation.PPSCalcUploadType.PPS8);
+                var configuration = manager.GetDefaultAircraftConfiguration(flight);
+                Assert.Equal(8, configuration.AircraftConfigurationId);
+                Assert.Equal(150, manager.GetStandardPax(configuration));
+            }
+        }
+    }
+}

@@ -1,0 +1,49 @@
+using System.Linq;
+using SelnoTix.Domain.ASFlight.FlightSpecification;
+using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
+using SelnoTix.Domain.ASFlight.Mediator;
+using SelnoTix.Tests.DomainASLocation;
+using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainASFlight
+{
+    /// <summary>
+    /// An FLT file (037) loaded into a flight of an installed user.
+    /// </summary>
+    [Collection(Installation.Collection)]
+    public class FlightLoadingTests
+    {
+        [Fact]
+        public void J3_AnFltFileBecomesAFlightOfTheAccount()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.Aircraft();
+                installed.WriteAccountFile("callsign.csv", "FLTNO;CALLSIGN;DAYS;FROM;TO;ADEP;COMMENT");
+                var flt = new FLTFileReader().GetFLTFileFromString(string.Join("\n",
+                    "DEP;EDDF", "DEST;EDDM", "DOF;20240301", "STD;1200", "ACFT;B737", "ACFTCONFIG;1", "FLT;SK123"));
+                var result = new MFlightFLTLoader(installed.Installation.User).ValidateFLTFile(flt, "Crew Briefing", out EFlightSpecification flight);
+                // Time, airports (NAV2), aircraft (the account's AC6 file), flight level and configuration are set;
+                // the load stops at the aircraft's cruise profile, which an AC6 file does not carry.
+                Assert.Equal(FlightSpecificationErrorCode.ErrorSettingAircraftCruiseProfile, result.ErrorCode);
+            }
+        }
+    
+
+        [Fact]
+        public void J29_TheLicenceCheckOfAFlightRefusesAnUnlicensedUser()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                flight.SetFlightLevel(350, SelnoTix.Domain.ASInterfaces.Enums.EFlightLevelSource.ByUserSelection);
+                Assert.True(flight.IsValid, flight.GetValidationError());
+                var refused = Assert.Throws<SelnoTix.Domain.Configurations.Exceptions.ASLicenseException>(
+                    () => new SelnoTix.Domain.ASFlight.Entity.FlightLicense_Validation.EFlightLicenseValidator().ValidateFlightSpecification(flight));
+                Assert.Contains("is not a licensed user", refused.Message);
+            }
+        }
+    }
+}
