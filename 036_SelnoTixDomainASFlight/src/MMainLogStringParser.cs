@@ -99,7 +99,8 @@ namespace SelnoTix.Domain.ASFlight
         {
             fuel = null;
             double value;
-            if (!PPSNumbers.TryParsePPSDouble(GetValueFromMainlog(code.ToString(), ResponseType.Value), out value))
+            string text = GetValueFromMainlog(code.ToString(), ResponseType.Value);
+            if (text == null || !PPSNumbers.TryParsePPSDouble(text, out value))
             {
                 return false;
             }

@@ -356,9 +356,16 @@ namespace PPSCalculationStandIn
             log.AppendLine(flight.Value("ATC") ?? "DCT");
             log.AppendLine("@@ENDROUTE");
             log.AppendLine("@@STARTWAYPOINTS");
-            foreach (var p in dest.Points)
+            // one waypoint a line in the field order 036 reads (MainlogWaypoint): index, ident, FL, wind direction,
+            // velocity and correction, leg minutes, 2 fields, leg distance, 1 field, info, lat, lon, variation,
+            // accumulated distance and minutes, 1 field, TAS, GS, fuel flow, 2 fields, temperature, remaining fuel
+            for (int i = 0; i < dest.Points.Count; i++)
             {
-                log.AppendLine(string.Join(";", p.Ident, F(p.Lat), F(p.Lon), Math.Round(p.AccDistance).ToString(Inv)));
+                var p = dest.Points[i];
+                double accMinutes = p.AccDistance / tas * 60;
+                log.AppendLine(string.Join(";", i.ToString(Inv), p.Ident, flight.FlightLevel.ToString(Inv), "0", "0", "0", R(p.LegDistance / tas * 60),
+                    "", "", R(p.LegDistance), "", p.Fir, F(p.Lat), F(p.Lon), "0", R(p.AccDistance), R(accMinutes), "", R(tas), R(tas),
+                    R(FuelFlow), "", "", "", R(actual - taxiFuel - accMinutes / 60 * FuelFlow)));
             }
             log.AppendLine("@@ENDWAYPOINTS");
             log.AppendLine("@@STARTFLT");

@@ -42,7 +42,7 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.True(flight.IsValid, flight.GetValidationError());
                 var refused = Assert.Throws<SelnoTix.Domain.Configurations.Exceptions.ASLicenseException>(
                     () => new SelnoTix.Domain.ASFlight.Entity.FlightLicense_Validation.EFlightLicenseValidator().ValidateFlightSpecification(flight));
-                Assert.Contains("is not a licensed user", refused.Message);
+                Assert.Equal("Airport 'EDDF' is within an unlicensed area for this user.", refused.Message);
             }
         }
     }
