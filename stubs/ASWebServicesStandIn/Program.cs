@@ -77,6 +77,16 @@ namespace ASWebServicesStandIn
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
             new UploadedDocumentsViewerStandIn(data, "http://*:" + port + "/UploadedDocumentsViewer/").Start();
 
+            // The hosts open their channels in the background, so the first request waits until they answer: it is
+            // made here, before the "listening" line that callers wait for.
+            try
+            {
+                using (var client = new System.Net.WebClient())
+                    client.DownloadString(baseAddress + "WXDataService");
+            }
+            catch (System.Net.WebException)
+            {
+            }
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);
         }
