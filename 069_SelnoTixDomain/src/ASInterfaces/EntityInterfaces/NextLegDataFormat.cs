@@ -6,6 +6,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     public enum NextLegDataFormat
     {
         LegacyUploadScheduleFlight,
-        FLTNextLegFlight
+        FLTNextLegFlight,
+        // 056's upload: the schedule's next-leg line, none, or the extended schedule line
+        Persistent,
+        NoData,
+        SchedNextLegExt
     }
 }

@@ -1,4 +1,4 @@
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 
 namespace SelnoTix.Controller.AutoUploadService.Interfaces
 {

@@ -1,14 +1,6 @@
 using System;
 using System.IO;
 
-using SelnoTix.DataObject;
-using SelnoTix.Framework.Enums;
-using SelnoTix.Common.Interface;
-using SelnoTix.Framework.Units;
-using SelnoTix.FlightPlan;
-using SelnoTix.Domain.ASUploadScheduleFlight.Model;
-using SelnoTix.Framework.Common;
-using ASNavDomain;
 
 namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
 {

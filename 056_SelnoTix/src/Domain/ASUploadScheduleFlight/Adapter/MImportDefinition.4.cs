@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Xml.Linq;
-using SelnoTix.Domain.ASUploadScheduleFlight.Constants;
 using SelnoTix.Domain.ASUploadScheduleFlight.Exceptions;
-using SelnoTix.Domain.ASUploadScheduleFlight.Properties;
 
 namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
 {

@@ -6,21 +6,15 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
     using System.Globalization;
     using System.Text;
     using System.Text.RegularExpressions;
-    using ASErrorhandling;
     using SelnoTix.Domain.ASFlight.Entity;
     using SelnoTix.Domain.ASFlight.Entity.FlightLoad;
-    using SelnoTix.Domain.ASFlight.Entity.FlightPlan;
     using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-    using SelnoTix.Domain.ASRoute.Entity.ASRoute;
     using SelnoTix.Domain.ASUploadScheduleFlight.Entity;
     using global::ASInterfaces.UserInterfaces;
     using SelnoTix.Foundation.ASWebServices;
     using SelnoTix.Utility.ASUnits.ASMass;
-    using SelnoTix.Utility.ASUnits.ASAltitude;
-    using SelnoTix.Utility.ASUnits.ASLength;
     using SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference;
-    using SelnoTix.Utility.ASUnits.ASSpeed;
     using VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation;
     using FlightRegistrationServiceReference = SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference;
     using RetrieveScheduledFlightServiceReference = SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference;
@@ -693,7 +687,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
                     {
                         case RetrieveScheduledFlightServiceReference.MassType.PayWeight:
                             {
-                                flightData.AircraftLoad = new EAircraftLoad(ELoadTypes.PayloadWeight, mass.Value, loadMassUnit);
+                                flightData.AircraftLoad = new EAircraftLoad(ELoadTypes.Payload, mass.Value, loadMassUnit);
                                 break;
                             }
                     }               
@@ -794,7 +788,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
                                 // Load entry wins.
                                 if (massEntry.Value > 0 && flightData.CbAircraftLoad == null)
                                 {
-                                    flightData.CbAircraftLoad = new EAircraftLoad(ELoadTypes.PayloadWeight, massEntry.Value, loadMassUnit);
+                                    flightData.CbAircraftLoad = new EAircraftLoad(ELoadTypes.Payload, massEntry.Value, loadMassUnit);
                                 }
                                 break;
                             }

@@ -36,12 +36,12 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
             if (string.IsNullOrEmpty(flight.Dep))
             {
                 reason = "Flight does not have departure";
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
             if (string.IsNullOrEmpty(flight.Dest))
             {
                 reason = "Flight does not have destination";
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
             if (string.IsNullOrEmpty(flight.Acft))
             {
@@ -58,21 +58,21 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                         reason);
                 }
 
-                return CalculationState.NO_CALCULATION;                
+                return CalculationState.NothingToDo;                
             }
             // Either the current or the previously calculated marker set to MAN blocks automatic
             // processing, compared case-insensitively.
             if ((!string.IsNullOrEmpty(flight.Automan) && String.Equals(flight.Automan.ToUpper(), "MAN")) || (!string.IsNullOrEmpty(flight.CbAutoMan) && String.Equals(flight.CbAutoMan.ToUpper(), "MAN")))
             {
                 reason = "Flight does not have status AUTO";
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
             
             if (flight.Std < utcNowTime)
             {
                 reason = string.Format("STD of flight {0} is earlier than current UTC time {1}", flight.Std.ToString(), 
                     utcNowTime.ToString());
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
 
             // Flights are considered only inside a window: STD no further ahead than
@@ -84,7 +84,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
             {
                 reason = string.Format("STD of flight {0} is later than earliest upload time {1}", flight.Std.ToString(),
                     earliestUploadTime.ToString());
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
 
             DateTime latestUploadTime = flight.Std.Add(-_scheduledFlightPlanningSettings.LatestUpload);
@@ -93,7 +93,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
             {
                 reason = string.Format("STD of flight {0} is older than latest allowed upload time {1}", flight.Std.ToString(),
                                        latestUploadTime.ToString());
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
 
             // Rejected flights are never recalculated automatically, regardless of other changes.
@@ -110,7 +110,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                                             reason);                  
                 }
 
-                return CalculationState.NO_CALCULATION;
+                return CalculationState.NothingToDo;
             }
 
             // Re-optimising only happens after a first optimised calculation and only when IsCALVELIA
@@ -127,7 +127,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                         if (!_scheduledFlightPlanningSettings.AlwaysOptimizeRoute && ((utcNowTime - flight.CbLastOptimizedRouteTime.Value).TotalMinutes < 60))
                         {
                             reason = "Flight has already been calculated with optimized route within the last 60 minutes";
-                            flight.CalculationOfFlight = CalculationState.NO_CALCULATION;
+                            flight.CalculationOfFlight = CalculationState.NothingToDo;
                             break;
                         }
                             
@@ -135,7 +135,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                         // is a route re-optimisation.
                         flight.ChangeRouteToDestination = true;
                         reason = "Time for re-optimizing route of flight";
-                        return CalculationState.CALCULATION;
+                        return CalculationState.Calculation;
                     }
                 }
             }            
@@ -155,12 +155,12 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                         if (killCalc)
                         {
                             reason = "Flight has already been calculated within the last 60 minutes";
-                            flight.CalculationOfFlight = CalculationState.NO_CALCULATION;
+                            flight.CalculationOfFlight = CalculationState.NothingToDo;
                         }
                         else
                         {
                             reason = "Time for re-calculation of flight";
-                            return CalculationState.RECALCULATION;
+                            return CalculationState.Recalculation;
                         }
                     }                    
                     break;
@@ -172,38 +172,38 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
             if (string.IsNullOrEmpty(flight.CbAcft))
             {
                 reason = "New flight - Not calculated before";
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             if (flight.HasAircraftChanged())
             {
                 reason = "Aircraft has changed";
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             if (!string.IsNullOrEmpty(flight.TypeOfFlight) && !flight.TypeOfFlight.Equals(flight.CbTypeOfFlight))
             {
                 reason = "Type of flight has changed";
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             if (flight.HasPaxChanged(flight.TotalPax, _scheduledFlightPlanningSettings.PaxDifferenceInt))
             {
                 reason = String.Format("Number of pax has changed above allowed threshold (Current: {0} New: - {1})",
                                        flight.TotalCbPax, flight.TotalPax);
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             if (flight.HasAircraftLoadTypeChanged)
             {
                 reason = string.Format("Load type of flight changed from {0} to {1}", flight.CbAircraftLoad.Type, flight.AircraftLoad.Type);
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             // Mass thresholds apply only when both loads are of the same type; a type change was
             // already caught above. Example: 10,000 lb against 10,400 lb with threshold 300
             // triggers calculation.
-            if (flight.IsAircraftLoadOfType(ELoadTypes.AC_CARGO) && flight.IsCbAircraftLoadOfType(ELoadTypes.AC_CARGO))
+            if (flight.IsAircraftLoadOfType(ELoadTypes.Cargo) && flight.IsCbAircraftLoadOfType(ELoadTypes.Cargo))
             {
                 double fltCargoInLbs = flight.AircraftLoad.Value.In<Pound>();
                 double cbCargoInLbs = flight.CbAircraftLoad.Value.In<Pound>();
@@ -213,11 +213,11 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                 if (Math.Abs(fltCargoInLbs - cbCargoInLbs) > cargoDifference)
                 {
                     reason = String.Format("Cargo has changed more than {2} (Current: {0} lbs - New: {1} lbs)", cbCargoInLbs, fltCargoInLbs, cargoDifference);
-                    return CalculationState.CALCULATION;
+                    return CalculationState.Calculation;
                 }
             }
 
-            if (flight.IsAircraftLoadOfType(ELoadTypes.ZERO_FUEL_MASS) && flight.IsCbAircraftLoadOfType(ELoadTypes.ZERO_FUEL_MASS))
+            if (flight.IsAircraftLoadOfType(ELoadTypes.ZeroFuelMass) && flight.IsCbAircraftLoadOfType(ELoadTypes.ZeroFuelMass))
             {
                 double fltZFMInLbs = flight.AircraftLoad.Value.In<Pound>();
                 double cbZFMInLbs = flight.CbAircraftLoad.Value.In<Pound>();
@@ -227,14 +227,14 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
                 if (Math.Abs(fltZFMInLbs - cbZFMInLbs) > zfmDifference)
                 {
                     reason = String.Format("Zero Fuel Mass has changed more than {2} (Current: {0} lbs - New: {1} lbs)", cbZFMInLbs, fltZFMInLbs, zfmDifference);
-                    return CalculationState.CALCULATION;
+                    return CalculationState.Calculation;
                 }
             }
 
             if (flight.HasCrewChanged())
             {
                 reason = "Crew has changed";
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
 
             // AlwaysUpload forces a calculation only after every change check has passed without
@@ -242,17 +242,17 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
             if (_scheduledFlightPlanningSettings.AlwaysUpload)
             {
                 reason = "Upload hour = <ALL>  - Allways calculating flight";
-                return CalculationState.CALCULATION;
+                return CalculationState.Calculation;
             }
             else
             {
                 // Keeps an earlier, more specific reason when a 60-minute check above already set
                 // CalculationOfFlight.
-                if (flight.CalculationOfFlight.Equals(CalculationState.UNKNOWN))
+                if (flight.CalculationOfFlight.Equals(CalculationState.Undefined))
                     reason = "Flight has not changed and no re-calculation of the flight is needed";
             }
 
-            return CalculationState.NO_CALCULATION;
+            return CalculationState.NothingToDo;
         }
     }
 }

@@ -351,19 +351,19 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Entity
 
             // UNKNOWN marks that the chooser has not set a state, which it checks before writing
             // its final reason.
-            CalculationOfFlight = CalculationState.UNKNOWN;            
+            CalculationOfFlight = CalculationState.Undefined;            
         }
 
         public CalculationState CalculationOfFlight { get; set; }
 
         public bool ReadyForCalculation
         {
-            get { return CalculationOfFlight.Equals(CalculationState.CALCULATION); }
+            get { return CalculationOfFlight.Equals(CalculationState.Calculation); }
         }
 
         public bool ReadyForRecalculation
         {
-            get { return CalculationOfFlight.Equals(CalculationState.RECALCULATION); }
+            get { return CalculationOfFlight.Equals(CalculationState.Recalculation); }
         }
 
         public bool HasCrewChanged()

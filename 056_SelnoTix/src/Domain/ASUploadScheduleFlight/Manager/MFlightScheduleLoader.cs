@@ -6,37 +6,18 @@ using System.Linq;
 using ASConfiguration;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Airport;
-using SelnoTix.Domain.ASAircraft.ExtensionMethods;
-using SelnoTix.Domain.ASCRew.Entity.TrainingControl;
-using SelnoTix.Domain.ASDocumentUpload.Manager;
-using SelnoTix.Domain.ASFlight.Entity.Air;
-using SelnoTix.Domain.ASFlight.Entity.Air.Configurability;
-using SelnoTix.Domain.ASFlight.Entity.FlightInformation;
 using SelnoTix.Domain.ASFlight.Entity.FlightLoad;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
-using SelnoTix.Domain.ASFlight.Entity.SectorWeightPayload;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
-using SelnoTix.Domain.ASFlight.FlightLevel;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASFlight.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.FlightSpecificationErrorHandling;
-using SelnoTix.Domain.ASFlight.FuelGeneric;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerAccessor;
-using SelnoTix.Domain.ASPaxConfiguration.Configurability;
-using SelnoTix.Domain.ASPaxConfiguration.PaxSettings;
-using SelnoTix.Domain.ASPaxConfiguration.PaxWeightHistory;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.Domain.ASRoute.ATCRoute;
-using SelnoTix.Domain.ASRoute.ATCRoute.Entity;
-using SelnoTix.Domain.ASRoute.CompanyRoute;
-using SelnoTix.Domain.ASRoute.CustomRoute;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.Mediator;
 using SelnoTix.Domain.Crew;
@@ -45,21 +26,10 @@ using SelnoTix.NavigationDatabase;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
-using SelnoTix.Persistence.Interface;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASExtension;
 using SelnoTix.Utility.ASUnits;
-using SelnoTix.Utility.ASUnits.ASLength;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASTemperature;
-using ASInterfaces.Crew.MDL_interfaces;
-using ASInterfaces.EntityInterfaces;
 using ASInterfaces.UserInterfaces;
-using ASCrew;
-using ASErrorhandling;
-using ASFlight;
-using ASFLTFileFoundation;
-using ASRoute.Control;
 using ConfigurationUtilities;
 using ASDocumentUpload;
 
@@ -195,7 +165,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 if (int.TryParse(flight.CbFl, out intFl))
                 {
                     ASLogManager.Instance.GetLogger(typeof(MFlightScheduleLoader)).Debug("Setting FL of flight to flightlevel specified in CrewBriefing");
-                    flightSpec.SetFlightLevel(intFl, EFlightLevelSource.Loadsheet_Input);
+                    flightSpec.SetFlightLevel(intFl, EFlightLevelSource.ByExternalData);
                 }
             }
 
@@ -208,7 +178,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 if (int.TryParse(flight.Fl, out intFl))
                 {
                     ASLogManager.Instance.GetLogger(typeof(MFlightScheduleLoader)).Debug("Setting FL of flight to flightlevel specified in the FLT file");
-                    flightSpec.SetFlightLevel(intFl, EFlightLevelSource.Loadsheet_Input);
+                    flightSpec.SetFlightLevel(intFl, EFlightLevelSource.ByExternalData);
                 }
             }
 
@@ -218,14 +188,14 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
             {
                 ASLogManager.Instance.GetLogger(typeof(MFlightScheduleLoader)).Debug("Setting FL of flight by invoking MFlightLevelCalculator.GetInitialFlightlevel");
                 int calculatedFl = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, flightSpec.DepartureAirport, flightSpec.DestinationAirport, false);
-                flightSpec.SetFlightLevel(calculatedFl, EFlightLevelSource.Automatic);
+                flightSpec.SetFlightLevel(calculatedFl, EFlightLevelSource.ByCalculator);
             }
 
             if (flightSpec.ALT1 != null)
             {
                 ASLogManager.Instance.GetLogger(typeof(MFlightScheduleLoader)).Debug("Setting FLAlt1 of flight by invoking MFlightLevelCalculator.GetInitialFlightlevel");
                 int calculatedFlAlt1 = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, flightSpec.DestinationAirport, flightSpec.ALT1, true);
-                flightSpec.SetFlightLevelAlt1(calculatedFlAlt1, EFlightLevelSource.Automatic);
+                flightSpec.SetFlightLevelAlt1(calculatedFlAlt1, EFlightLevelSource.ByCalculator);
             }
 
             if (flightSpec.ALT2 != null)
@@ -242,7 +212,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
 
                 int calculatedFlAlt2 = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, depAirport, flightSpec.ALT2, true);
 
-                flightSpec.SetFlightLevelAlt2(calculatedFlAlt2, EFlightLevelSource.Automatic);
+                flightSpec.SetFlightLevelAlt2(calculatedFlAlt2, EFlightLevelSource.ByCalculator);
             }
 
             ASLogManager.Instance.GetLogger(typeof(MFlightScheduleLoader)).DebugFormat("All flightlevels set. Flightlevel is {0}. FlightlevelAlt1 is {1}. FlightlevelAlt2 is {2}",
@@ -336,13 +306,13 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 // company route.
                 if (string.IsNullOrEmpty(flight.CbRouteId))
                 {
-                    flightRoute = flightSpec.CreateCustomFlightRoute(route, flight.CbSIDId, flight.CbSTARId, flight.CbRouteId,
+                    flightRoute = FlightRouteExtensionMethods.CreateCustomFlightRoute(flightSpec, route, flight.CbSIDId, flight.CbSTARId, flight.CbRouteId,
                                                                      flight.CbRouteName,
                                                                      routeKey, flight.CbRouteRemarks, flight.CbRouteSource);
                 }
                 else
                 {
-                    flightRoute = flightSpec.CreateCompanyFlightRoute(flight.UseSpecifiedATCRoutingForFiling, route, flight.CbRouteId, flight.CbRouteName,
+                    flightRoute = FlightRouteExtensionMethods.CreateCompanyFlightRoute(flightSpec, flight.UseSpecifiedATCRoutingForFiling, route, flight.CbRouteId, flight.CbRouteName,
                                                                       routeKey,
                                                                       flight.CbRouteRemarks, flight.CbSIDId, flight.CbSTARId, false);
                 }
@@ -350,7 +320,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 if (flightRoute != null)
                 {
                     // Must be set (again) since creating a FlightRoute (also) changes the FlightRules.
-                    flightRoute.FlightRules = EFlightRule.GetFlightRules(SpecificRouteType.AlternateRoute, flightSpec);
+                    flightRoute.FlightRules = EFlightRule.GetFlightRules(SpecificRouteType.DestinationAlternateRoute, flightSpec);
                 }
 
                 flightSpec.FlightRoute = flightRoute;
@@ -649,7 +619,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
             DateTime dateTime = flightSpec.DepartureTime == DateTime.MinValue ? DateTime.UtcNow : flightSpec.DepartureTime;
             var navigationDataManager = NavigationDataManagerAccessor.Instance(dateTime, true);
 
-            global::NavigationDatabase.Route.NavigationRepository repository = navigationDataManager.Repository;
+            SelnoTix.NavigationDatabase.Route.NavigationRepository repository = navigationDataManager.Repository;
 
             // First initialize departure RW
             if (flightSpec.DepartureAirport != null && !string.IsNullOrEmpty(flight.CbDepartureRunway))
@@ -781,14 +751,14 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                     case ELoadTypes.Cargo:
                         // For cargo, the whole given value becomes both cargo weight and payload,
                         // and the load type stays ECargoType.
-                        flightSpec.AircraftState.Structure.CargoCompartmentList.SetWeight(flight.AircraftLoad.Value, CargoType.All);
+                        flightSpec.AircraftState.Structure.CargoCompartmentList.SetWeight(flight.AircraftLoad.Value, CargoType.Cargo);
                         flightSpec.PayLoad = flight.AircraftLoad.Value;
                         break;
                     case ELoadTypes.Payload:
                         loadType = new EPayloadType();
                         flightSpec.PayLoad = ASMass.Create<Pound>(0);
                         break;
-                    case ELoadTypes.Zero_Fuel_Mass:
+                    case ELoadTypes.ZeroFuelMass:
 
                         loadType = new EZeroFuelMassType();
 
@@ -923,7 +893,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 {
                     logger = ASLogManager.Instance.GetLogger(typeof (MFlightFLTLoader));
                     logger.Debug("Setting adult pax");
-                    flightSpec.AircraftState.Structure.PaxCompartmentList.SetPax(totalPax, PaxTypes.A_D_Pax, true);
+                    flightSpec.AircraftState.Structure.PaxCompartmentList.SetPax(totalPax, PaxTypes.Adult, true);
                 }
                 else
                 {
@@ -931,10 +901,10 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                     logger.Debug("Setting specific pax");
                     flightSpec.AircraftState.Structure.PaxCompartmentList.ChangePaxCompartmentsToStandardLoad(true);
                     
-                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfMales, PaxTypes.M);
-                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfFemales, PaxTypes.F);
-                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfChildren, PaxTypes.C);
-                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfInfants, PaxTypes.I);
+                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfMales, PaxTypes.Male);
+                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfFemales, PaxTypes.Female);
+                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfChildren, PaxTypes.Child);
+                    flightSpec.AircraftState.Structure.PaxCompartmentList.AddPax(numberOfInfants, PaxTypes.Infant);
                 }
 
                 flightSpec.TotalPax = totalPax;
@@ -950,7 +920,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                         }
                         break;
                     case ((int)(ELoadTypes.Payload)):
-                    case ((int)(ELoadTypes.Zero_Fuel_Mass)):
+                    case ((int)(ELoadTypes.ZeroFuelMass)):
                         // Here we have to empty the paxcompartments of pax and luggage for figuring out
                         // the ZFW (payload/cargo)
                         // Therefore we have to empty the Mass of MFCI:
@@ -971,15 +941,15 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 // CrewCompartmentList.
                 var structure = flightSpec.AircraftState.Structure as EStructure;
 
-                SetCrewMember(flight.Cmd, CrewType.CMD, structure.CrewCompartmentList);
-                SetCrewMember(flight.Cop, CrewType.COP, structure.CrewCompartmentList);
-                SetCrewMember(flight.Ca1, CrewType.STUDENT, structure.CrewCompartmentList);
-                SetCrewMember(flight.Ca2, CrewType.STUDENT, structure.CrewCompartmentList);
-                SetCrewMember(flight.Ca3, CrewType.STUDENT, structure.CrewCompartmentList);
-                SetCrewMember(flight.Ca4, CrewType.STUDENT, structure.CrewCompartmentList);
-                SetCrewMember(flight.Ca5, CrewType.STUDENT, structure.CrewCompartmentList);
-                SetCrewMember(flight.Acm, CrewType.OBSERVER, structure.CrewCompartmentList);
-                SetCrewMember(flight.Acm2, CrewType.OBSERVER, structure.CrewCompartmentList);
+                SetCrewMember(flight.Cmd, CrewType.Pilot, structure.CrewCompartmentList);
+                SetCrewMember(flight.Cop, CrewType.FirstOfficer, structure.CrewCompartmentList);
+                SetCrewMember(flight.Ca1, CrewType.Trainee, structure.CrewCompartmentList);
+                SetCrewMember(flight.Ca2, CrewType.Trainee, structure.CrewCompartmentList);
+                SetCrewMember(flight.Ca3, CrewType.Trainee, structure.CrewCompartmentList);
+                SetCrewMember(flight.Ca4, CrewType.Trainee, structure.CrewCompartmentList);
+                SetCrewMember(flight.Ca5, CrewType.Trainee, structure.CrewCompartmentList);
+                SetCrewMember(flight.Acm, CrewType.ACM, structure.CrewCompartmentList);
+                SetCrewMember(flight.Acm2, CrewType.ACM, structure.CrewCompartmentList);
             }
 
             // Ca6 is used as the dispatcher's id, and the dispatcher is always created, even with
