@@ -75,5 +75,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         SelnoTixDirs,
         CUSTOMNAV,
         NDBData = 25,
+        ROUTE,
     }
 }
