@@ -51,6 +51,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
 
         public void Dispose()
         {
+            Config.ResetUserConfiguration(new User(user.UserNameString, user.Password, new Account("EDDF")));
             if (Directory.Exists(shared)) Directory.Delete(shared, true);
         }
 
@@ -73,7 +74,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
         }
 
         // J2: the new service's record and the crew briefing's plan become one flight; its next-leg
-        // line carries the schedule's date, times, airports and crew.
+        // line carries the schedule's date, times and airports.
         [Fact]
         public void ScheduleAndCrewBriefingAreMergedPerFlight()
         {
