@@ -24,6 +24,9 @@ namespace SelnoTix.Tests.DomainASLocation
         /// <param name="userName">Name of the user; airport managers and look-up data are kept per user for the run.</param>
         public Installation(string nav2402 = null, string userName = "pilot1")
         {
+            // Mono shares one registry handle per key: an earlier installation, read or removed, closes the key that
+            // the legacy settings reader (005) keeps open, so the reader is built anew on this one.
+            typeof(SelnoTix.Legacy.MSettingsManager).GetField("m_Instance", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
             SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(SharedPath, "EDDF"));
             using (RegistryKey key = Registry.CurrentUser.OpenSubKey(Vendor))
