@@ -49,6 +49,39 @@ namespace SelnoTix.Domain.BelvaTo
 			return flightPlan;
 		}
 
+		/// <summary>
+		/// Checks the XML against the ARINC 633 flight plan schema that the FlightPlan classes carry:
+		/// the root must be a FlightPlan, every element and attribute one of the schema's (xsi ones aside)
+		/// and every value of its type.
+		/// </summary>
+		public override bool ValidateXml(string xml)
+		{
+			var serializer = new System.Xml.Serialization.XmlSerializer(typeof(FlightPlan), Arinc633NameSpace);
+			bool valid = true;
+			serializer.UnknownElement += (sender, e) => valid = false;
+			serializer.UnknownAttribute += (sender, e) => valid &= e.Attr.NamespaceURI == System.Xml.Schema.XmlSchema.InstanceNamespace;
+			try
+			{
+				using (var reader = XmlReader.Create(new System.IO.StringReader(xml)))
+				{
+					if (!serializer.CanDeserialize(reader))
+					{
+						return false;
+					}
+					serializer.Deserialize(reader);
+				}
+			}
+			catch (InvalidOperationException)
+			{
+				return false;
+			}
+			catch (XmlException)
+			{
+				return false;
+			}
+			return valid;
+		}
+
 		#endregion MArinc633Adapter Override
 
 		#region Create FlightPlan

@@ -1,7 +1,5 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
-using SelnoTix.Domain.ASFlight.FlightSpecification.Area;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.Utility.EnumUtilities;
 using GalaSoft.MvvmLight.Command;
 using System;
 using System.Windows;

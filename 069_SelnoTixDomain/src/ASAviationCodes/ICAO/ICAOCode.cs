@@ -47,6 +47,10 @@ namespace SelnoTix.Utility.ASAviationCodes.ICAO
     {
         public ICAOFir(string code) : base(code) { }
 
+        /// <summary>The country part of the indicator: its first two letters, e.g. EH of EHAA.</summary>
+        public string FIRDenominator
+            => Code == null || Code.Length < 2 ? Code : Code.Substring(0, 2);
+
         public static bool VerifyICAOFirCode(string code)
             => Matches(code, "^[A-Z]{4}$");
     }
