@@ -49,6 +49,22 @@ namespace SelnoTix.Domain.BelvaTo
 			return flightPlan;
 		}
 
+		/// <summary>
+		/// A plan is valid when it reads back as an ARINC 633 flight plan; malformed XML or another
+		/// root is not.
+		/// </summary>
+		public override bool ValidateXml(string xml)
+		{
+			try
+			{
+				return ObjectFromXml<FlightPlan>(xml) != null;
+			}
+			catch (Exception)
+			{
+				return false;
+			}
+		}
+
 		#endregion MArinc633Adapter Override
 
 		#region Create FlightPlan

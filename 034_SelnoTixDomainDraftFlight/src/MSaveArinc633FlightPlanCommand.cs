@@ -29,7 +29,7 @@ namespace SelnoTix.Domain.DraftFlight {
 
             if (FlightLog != null) {
                 // A null or empty result counts as a flight plan error and nothing is written.
-                var xmlString = MArinc633Manager.Instance.CreateFlightPlan(FlightLog);
+                var xmlString = MArinc633Manager.Instance.CreateFlightPlan(FlightLog) as string;
 
                 if (!string.IsNullOrEmpty(xmlString)) {
                     // FileMode.Create overwrites any existing file at the target path.

@@ -21,7 +21,7 @@ using UglyToad.PdfPig.Writer;
 namespace ASWebServicesStandIn
 {
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
-    public class PPSToCrewBriefingStandIn : IPPSToCrewBriefing
+    public partial class PPSToCrewBriefingStandIn : IPPSToCrewBriefing
     {
         private readonly DataFiles m_Data;
 

@@ -26,7 +26,7 @@ using SelnoTix.Utility.ASUnits.Length;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using ConfigurationUtilities;

@@ -16,6 +16,13 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] short GetUniqueFspUploadNumberCounter(string accountName, string userName, string password);
         [OperationContract] void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem);
         [OperationContract] bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName);
+        [OperationContract] int UploadMainLog(string userName, string password, FlightInfo flightInfo, string mainLog);
+        [OperationContract] bool UploadRecalcRoute(string userName, string password, FlightInfo flightInfo, string recalcRoute);
+        [OperationContract] FlightStatus GetFlightStatus(FlightInfo flightInfo);
+        [OperationContract] UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText);
+        [OperationContract] void DeleteEtopsData(System.Guid flightGuid);
+        [OperationContract] void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
+        [OperationContract] void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
     }
 
     public class PPSToCrewBriefingClient : ClientBase<IPPSToCrewBriefing>, IPPSToCrewBriefing
@@ -32,5 +39,14 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         public void SaveUserInfo(string machineName, string windowsUserName, string operatingSystem) => Channel.SaveUserInfo(machineName, windowsUserName, operatingSystem);
         public bool SendEmailWithMachineAndAppName(string userName, string password, string toAddress, string returnAddress, string subject, string message, string machineName, string appName)
             => Channel.SendEmailWithMachineAndAppName(userName, password, toAddress, returnAddress, subject, message, machineName, appName);
+        public int UploadMainLog(string userName, string password, FlightInfo flightInfo, string mainLog) => Channel.UploadMainLog(userName, password, flightInfo, mainLog);
+        public bool UploadRecalcRoute(string userName, string password, FlightInfo flightInfo, string recalcRoute) => Channel.UploadRecalcRoute(userName, password, flightInfo, recalcRoute);
+        public FlightStatus GetFlightStatus(FlightInfo flightInfo) => Channel.GetFlightStatus(flightInfo);
+        public UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText) => Channel.PPS8UploadFMS(userName, password, uploadType, flightName, fmsText);
+        public void DeleteEtopsData(System.Guid flightGuid) => Channel.DeleteEtopsData(flightGuid);
+        public void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
+            => Channel.SetEtopsData(cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
+        public void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
+            => Channel.UploadTrayLog(account, user, uploaded, aircraft, aircraftType, tail, mtow, route, departure, destination, aircraftInUse, departureTime, cycle, appVersion, counter, uploadInfo);
     }
 }

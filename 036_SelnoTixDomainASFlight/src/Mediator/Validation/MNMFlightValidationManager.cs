@@ -213,7 +213,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Validation
                     EDTOATCOtherItemFields.Add(dtoATCOtherItemField);
                 }
             }
-            EDTOATCOtherItemFieldList.ATCOtherItemFields = EDTOATCOtherItemFields.ToArray();
+            EDTOATCOtherItemFieldList.ATCOtherItemFields = EDTOATCOtherItemFields.ToList();
             return EDTOATCOtherItemFieldList;
         }
 

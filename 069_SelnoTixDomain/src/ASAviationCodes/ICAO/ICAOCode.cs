@@ -47,6 +47,9 @@ namespace SelnoTix.Utility.ASAviationCodes.ICAO
     {
         public ICAOFir(string code) : base(code) { }
 
+        /// <summary>The country part of the FIR: its first two letters (EHAA gives EH).</summary>
+        public string FIRDenominator => Code != null && Code.Length > 2 ? Code.Substring(0, 2) : Code;
+
         public static bool VerifyICAOFirCode(string code)
             => Matches(code, "^[A-Z]{4}$");
     }

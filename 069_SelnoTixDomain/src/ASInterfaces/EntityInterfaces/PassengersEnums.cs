@@ -23,6 +23,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Standard,
         Adult,
         PaxCompartments = 2,
+        StandardPaxLoad = Standard,
+        AdultLoad = Adult,
     }
 
     /// <summary>

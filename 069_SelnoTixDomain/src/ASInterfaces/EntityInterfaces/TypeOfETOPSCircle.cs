@@ -12,5 +12,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         CriticalEngineOut = 4,
         Cruise = 5,
         Transition = 6,
+        CUSTOM = Custom,
+        EMERGENCY = Structual0,
+        OEI = Structual1,
+        LTE = Structual2,
     }
 }

@@ -23,5 +23,6 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         CalculatedInitialFlightlevel = 9,
         Lido = 10,
         PDPPlanning = 11,
+        User = ByUserSelection,
     }
 }

@@ -41,6 +41,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         AutoDispatch,
         ValmeTo,
         CBPlanning,
+        PPS,
     }
 
     /// <summary>

@@ -46,5 +46,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		Cockpit = 8,
 		SeniorCabin = 9,
 		Trainee = 10,
+		CBN = CabinAttendant,
 	}
 }

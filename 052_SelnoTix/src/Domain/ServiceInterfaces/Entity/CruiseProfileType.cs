@@ -9,6 +9,11 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         CostIndexedProfile,
         NonIndexedProfile,
         InterpolatedMachProfile,
-        InterpolatedIndexProfile
+        InterpolatedIndexProfile,
+        MachIndexed = MachIndexedProfile,
+        CostIndexed = CostIndexedProfile,
+        NonIndexed = NonIndexedProfile,
+        MachInterpolated = InterpolatedMachProfile,
+        CostInterpolated = InterpolatedIndexProfile
     }
 }

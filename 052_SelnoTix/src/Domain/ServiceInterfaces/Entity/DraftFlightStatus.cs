@@ -9,6 +9,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         InProgress = 1,
         Waiting = 2,
         NotReady = 3,
-        PermitMissing = 4
+        PermitMissing = 4,
+        Local = 5
     }
 }

@@ -24,6 +24,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         // The names 036's validation uses; off the wire as well.
         Visual = VFR,
         IFRFirst = IFR_THEN_VFR,
-        VFRFirst = VFR_THEN_IFR
+        VFRFirst = VFR_THEN_IFR,
+        IFRThenVFR = IFR_THEN_VFR,
+        VFRThenIFR = VFR_THEN_IFR
     }
 }
