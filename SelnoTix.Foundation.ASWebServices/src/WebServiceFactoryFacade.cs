@@ -306,5 +306,15 @@ namespace SelnoTix.Foundation.ASWebServices
             address.Port = server.Port;
             return address.Uri.ToString();
         }
+
+        public static void RegisterUSRouteService(string url = null)
+        {
+            Register<IUSRouteServiceFactory, USRouteServiceFactory>(url, "USRouteServiceEndpointAddress", "US route");
+        }
+
+        public static IUSRouteService GetUSRouteService(ASInterfaces.UserInterfaces.IUser user)
+        {
+            return Factory<IUSRouteServiceFactory>().GetUSRouteService(user);
+        }
     }
 }

@@ -72,6 +72,7 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference.IRetrieveScheduledFlight>(new RetrieveScheduledFlightStandIn(data), baseAddress + "RetrieveScheduledFlightService");
             Host<SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference.IFlightRegistration>(new FlightRegistrationStandIn(data), baseAddress + "FlightRegistrationService");
             new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
+            Host<SelnoTix.Foundation.ASWebServices.USRouteServiceReference.IUSRoute>(new USRouteStandIn(data), baseAddress + "USRouteService");
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
             new UploadedDocumentsViewerStandIn(data, "http://*:" + port + "/UploadedDocumentsViewer/").Start();

@@ -32,5 +32,17 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         void DeleteEtopsData(Guid flightGuid);
         void SetEtopsData(int cbFlightlogId, Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
         void UploadTrayLog(string account, string user, DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
+        PPSToCrewBriefingServiceReference.RouteOptimizationUnit[] GetRouteOptimizationUnits();
+        PPSToCrewBriefingServiceReference.RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
+        PPSToCrewBriefingServiceReference.RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();
+
+        /// <summary>The optimized routes of the user's account, one per uploaded flight (flight log) that was optimized.</summary>
+        PPSToCrewBriefingServiceReference.OptimizedRoute[] GetOptimizedRoutesList(ASInterfaces.UserInterfaces.IUser user);
+
+        /// <summary>The optimized route of the account's flight log, or null.</summary>
+        PPSToCrewBriefingServiceReference.OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int flightLogId);
+
+        /// <summary>Sets the automatic/manual dispatch flag ("AUTO", "MAN", ...) of an uploaded flight.</summary>
+        void SetCBAUTOMAN(int flightLogId, string autoMan);
     }
 }

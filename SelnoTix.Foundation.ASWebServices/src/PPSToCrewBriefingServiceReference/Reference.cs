@@ -23,6 +23,12 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] void DeleteEtopsData(System.Guid flightGuid);
         [OperationContract] void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
         [OperationContract] void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
+        [OperationContract] RouteOptimizationUnit[] GetRouteOptimizationUnits();
+        [OperationContract] RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
+        [OperationContract] RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();
+        [OperationContract] OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password);
+        [OperationContract] OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId);
+        [OperationContract] void SetCBAUTOMAN(int flightLogId, string autoMan);
     }
 
     public class PPSToCrewBriefingClient : ClientBase<IPPSToCrewBriefing>, IPPSToCrewBriefing
@@ -48,5 +54,11 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
             => Channel.SetEtopsData(cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
         public void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
             => Channel.UploadTrayLog(account, user, uploaded, aircraft, aircraftType, tail, mtow, route, departure, destination, aircraftInUse, departureTime, cycle, appVersion, counter, uploadInfo);
+        public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Channel.GetRouteOptimizationUnits();
+        public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Channel.GetRouteOptimizationStatusCodes();
+        public RouteOptimizationResultCode[] GetRouteOptimizationResultCodes() => Channel.GetRouteOptimizationResultCodes();
+        public OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password) => Channel.GetOptimizedRoutesList(accountName, userName, password);
+        public OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId) => Channel.GetOptimizedRoute(accountName, userName, password, flightLogId);
+        public void SetCBAUTOMAN(int flightLogId, string autoMan) => Channel.SetCBAUTOMAN(flightLogId, autoMan);
     }
 }

@@ -26,5 +26,11 @@ namespace SelnoTix.Foundation.ASWebServices.Services
             => Client.SetEtopsData(cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
         public void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
             => Client.UploadTrayLog(account, user, uploaded, aircraft, aircraftType, tail, mtow, route, departure, destination, aircraftInUse, departureTime, cycle, appVersion, counter, uploadInfo);
+        public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Client.GetRouteOptimizationUnits();
+        public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Client.GetRouteOptimizationStatusCodes();
+        public RouteOptimizationResultCode[] GetRouteOptimizationResultCodes() => Client.GetRouteOptimizationResultCodes();
+        public OptimizedRoute[] GetOptimizedRoutesList(ASInterfaces.UserInterfaces.IUser user) => Client.GetOptimizedRoutesList(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password);
+        public OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int flightLogId) => Client.GetOptimizedRoute(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password, flightLogId);
+        public void SetCBAUTOMAN(int flightLogId, string autoMan) => Client.SetCBAUTOMAN(flightLogId, autoMan);
     }
 }
