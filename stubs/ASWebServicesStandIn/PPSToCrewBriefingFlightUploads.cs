@@ -1,7 +1,7 @@
 // Stand-in for the crew-briefing back end's flight uploads (PPS-to-crew-briefing service): main logs, recalc/route
 // objects, FMS texts, ETOPS data and tray log lines are kept in data/records (flightlogs.txt, recalcroutes.txt,
 // fmsuploads.txt, etops.txt, traylogs.txt; line breaks as "\n"). A flight's status tells who downloaded it, from
-// data/records/downloads.txt ("<flight guid>;<user>").
+// data/records/downloads.txt ("<flight guid>;<user>"). The calls that store answer true.
 using System;
 using System.Linq;
 using System.ServiceModel;
@@ -57,19 +57,26 @@ namespace ASWebServicesStandIn
             return new UploadFMSResult { Result = 1, ResultDescription = "FMS " + uploadType + " upload of " + flightName + " queued" };
         }
 
-        public void DeleteEtopsData(Guid flightGuid)
+        public bool DeleteEtopsData(Guid flightGuid)
         {
             lock (m_Data)
             {
                 var kept = m_Data.Records("etops").Where(r => r[1] != flightGuid.ToString()).ToList();
                 System.IO.File.WriteAllLines(m_Data.RecordPath("etops.txt"), kept.Select(r => string.Join(";", r)));
             }
+            return true;
         }
 
-        public void SetEtopsData(int cbFlightlogId, Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
-            => m_Data.Record("etops", cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
+        public bool SetEtopsData(int cbFlightlogId, Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
+        {
+            m_Data.Record("etops", cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
+            return true;
+        }
 
-        public void UploadTrayLog(string account, string user, DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
-            => m_Data.Record("traylogs", account, user, aircraft, aircraftType, tail, mtow, route, departure, destination, departureTime, cycle, appVersion, counter);
+        public bool UploadTrayLog(string account, string user, DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
+        {
+            m_Data.Record("traylogs", account, user, aircraft, aircraftType, tail, mtow, route, departure, destination, departureTime, cycle, appVersion, counter);
+            return true;
+        }
     }
 }

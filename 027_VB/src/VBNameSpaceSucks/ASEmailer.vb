@@ -50,7 +50,7 @@ Public Class ASEmailer
             Dim username = SelnoTix.Legacy.PPS2CBSettings.Username(SelnoTix.Legacy.PPS2CBSettings.GetCurrentAccount())
             Dim password = SelnoTix.Legacy.PPS2CBSettings.Password(SelnoTix.Legacy.PPS2CBSettings.GetCurrentAccount())
             Using srv = SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.GetPPSToCrewBriefingService()
-               srv.SendEmailWithMachineAndAppName(username, password, sEmailTo, sEmailSubject, sEmailFrom, sEmailBody, senderMachine, senderProgram)
+               srv.SendEmailWithMachineAndAppName(username, password, sEmailTo, sEmailFrom, sEmailSubject, sEmailBody, senderMachine, senderProgram)
             End Using
          Catch ex As Exception
             Throw

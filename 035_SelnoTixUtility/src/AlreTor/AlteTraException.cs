@@ -10,5 +10,6 @@ namespace SelnoTix.Utility.ASErrorHandling
 		/// ProgramName.
 		/// </summary>
 		protected AlteTraException(SeverityLevel severityLevel, string message, Exception innerException, object sender) : base(severityLevel, message, innerException, sender) { }
+		protected AlteTraException(SeverityLevel severityLevel, string message, Exception innerException = null) : base(severityLevel, message, innerException) { }
 	}
 }

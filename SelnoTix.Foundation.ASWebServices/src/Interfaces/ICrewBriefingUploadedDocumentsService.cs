@@ -28,5 +28,6 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         Task<bool> UploadDocumentPartAsync(string documentGuid, string base64Chunk);
         bool AssembleUploadedDocument(DocumentUploadInfo documentUploadInfo);
         Task<bool> UploadStandardDocumentAsync(DocumentUploadInfo documentUploadInfo);
+        Task<bool> AssembleUploadedDocumentAsync(DocumentUploadInfo documentUploadInfo);
     }
 }

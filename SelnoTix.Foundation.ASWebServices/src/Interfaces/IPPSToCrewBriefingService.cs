@@ -29,9 +29,9 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
         bool UploadRecalcRoute(string userName, string password, PPSToCrewBriefingServiceReference.FlightInfo flightInfo, string recalcRoute);
         PPSToCrewBriefingServiceReference.FlightStatus GetFlightStatus(PPSToCrewBriefingServiceReference.FlightInfo flightInfo);
         PPSToCrewBriefingServiceReference.UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText);
-        void DeleteEtopsData(Guid flightGuid);
-        void SetEtopsData(int cbFlightlogId, Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
-        void UploadTrayLog(string account, string user, DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
+        bool DeleteEtopsData(Guid flightGuid);
+        bool SetEtopsData(int cbFlightlogId, Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
+        bool UploadTrayLog(string account, string user, DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
         PPSToCrewBriefingServiceReference.RouteOptimizationUnit[] GetRouteOptimizationUnits();
         PPSToCrewBriefingServiceReference.RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
         PPSToCrewBriefingServiceReference.RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();

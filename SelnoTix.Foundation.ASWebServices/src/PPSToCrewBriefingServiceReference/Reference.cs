@@ -20,9 +20,9 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] bool UploadRecalcRoute(string userName, string password, FlightInfo flightInfo, string recalcRoute);
         [OperationContract] FlightStatus GetFlightStatus(FlightInfo flightInfo);
         [OperationContract] UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText);
-        [OperationContract] void DeleteEtopsData(System.Guid flightGuid);
-        [OperationContract] void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
-        [OperationContract] void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
+        [OperationContract] bool DeleteEtopsData(System.Guid flightGuid);
+        [OperationContract] bool SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes);
+        [OperationContract] bool UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo);
         [OperationContract] RouteOptimizationUnit[] GetRouteOptimizationUnits();
         [OperationContract] RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes();
         [OperationContract] RouteOptimizationResultCode[] GetRouteOptimizationResultCodes();
@@ -49,10 +49,10 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         public bool UploadRecalcRoute(string userName, string password, FlightInfo flightInfo, string recalcRoute) => Channel.UploadRecalcRoute(userName, password, flightInfo, recalcRoute);
         public FlightStatus GetFlightStatus(FlightInfo flightInfo) => Channel.GetFlightStatus(flightInfo);
         public UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText) => Channel.PPS8UploadFMS(userName, password, uploadType, flightName, fmsText);
-        public void DeleteEtopsData(System.Guid flightGuid) => Channel.DeleteEtopsData(flightGuid);
-        public void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
+        public bool DeleteEtopsData(System.Guid flightGuid) => Channel.DeleteEtopsData(flightGuid);
+        public bool SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
             => Channel.SetEtopsData(cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
-        public void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
+        public bool UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
             => Channel.UploadTrayLog(account, user, uploaded, aircraft, aircraftType, tail, mtow, route, departure, destination, aircraftInUse, departureTime, cycle, appVersion, counter, uploadInfo);
         public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Channel.GetRouteOptimizationUnits();
         public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Channel.GetRouteOptimizationStatusCodes();

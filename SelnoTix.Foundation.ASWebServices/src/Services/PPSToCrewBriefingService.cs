@@ -21,10 +21,10 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public bool UploadRecalcRoute(string userName, string password, FlightInfo flightInfo, string recalcRoute) => Client.UploadRecalcRoute(userName, password, flightInfo, recalcRoute);
         public FlightStatus GetFlightStatus(FlightInfo flightInfo) => Client.GetFlightStatus(flightInfo);
         public UploadFMSResult PPS8UploadFMS(string userName, string password, string uploadType, string flightName, string fmsText) => Client.PPS8UploadFMS(userName, password, uploadType, flightName, fmsText);
-        public void DeleteEtopsData(System.Guid flightGuid) => Client.DeleteEtopsData(flightGuid);
-        public void SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
+        public bool DeleteEtopsData(System.Guid flightGuid) => Client.DeleteEtopsData(flightGuid);
+        public bool SetEtopsData(int cbFlightlogId, System.Guid flightGuid, string itemType, string airport, string pointName, string etpName, string lat, string lng, string time, double latitude, double longitude, int distance, int minutes)
             => Client.SetEtopsData(cbFlightlogId, flightGuid, itemType, airport, pointName, etpName, lat, lng, time, latitude, longitude, distance, minutes);
-        public void UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
+        public bool UploadTrayLog(string account, string user, System.DateTime uploaded, string aircraft, string aircraftType, string tail, int mtow, string route, string departure, string destination, string aircraftInUse, string departureTime, string cycle, string appVersion, int counter, string uploadInfo)
             => Client.UploadTrayLog(account, user, uploaded, aircraft, aircraftType, tail, mtow, route, departure, destination, aircraftInUse, departureTime, cycle, appVersion, counter, uploadInfo);
         public RouteOptimizationUnit[] GetRouteOptimizationUnits() => Client.GetRouteOptimizationUnits();
         public RouteOptimizationStatusCode[] GetRouteOptimizationStatusCodes() => Client.GetRouteOptimizationStatusCodes();

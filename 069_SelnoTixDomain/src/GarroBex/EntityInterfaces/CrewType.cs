@@ -47,5 +47,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		SeniorCabin = 9,
 		Trainee = 10,
 		CBN = CabinAttendant,
+		PIC = Pilot,
 	}
 }

@@ -10,9 +10,29 @@ namespace SelnoTix.Foundation.ASWebServices.Services.CrewBriefingUploadedDocumen
 {
     /// <summary>What is sent with an uploaded document: its Guid (the one its parts were sent under), text, file,
     /// expiry, account and recipient (MissionId is the recipient type's id; the fields of the other types are empty).</summary>
-    [DataContract(Namespace = "http://selnotix.aswebservices/crewbriefinguploadeddocuments")]
-    public class DocumentUploadInfo
+    public interface IDocumentUploadInfo
     {
+        string Guid { get; set; }
+        string Description { get; set; }
+        DateTime ExpiresAt { get; set; }
+        string FileName { get; set; }
+        string PPSName { get; set; }
+        int MissionId { get; set; }
+        string AirportIcaoIdentifier { get; set; }
+        string AircraftType { get; set; }
+        string FlightLogId { get; set; }
+        string TailNumber { get; set; }
+        string ScheduledDepartureTime { get; set; }
+        string UserName { get; set; }
+        string Password { get; set; }
+    }
+
+    [DataContract(Namespace = "http://selnotix.aswebservices/crewbriefinguploadeddocuments")]
+    public class DocumentUploadInfo : IDocumentUploadInfo
+    {
+        /// <summary>Not sent: the service knows the account by PPSName.</summary>
+        public string UserName { get; set; }
+        public string Password { get; set; }
         [DataMember] public string Guid { get; set; }
         [DataMember] public string Description { get; set; }
         [DataMember] public DateTime ExpiresAt { get; set; }
@@ -63,5 +83,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services.CrewBriefingUploadedDocumen
         public Task<bool> UploadDocumentPartAsync(string documentGuid, string base64Chunk) => Task.Run(() => Client.UploadDocumentPart(documentGuid, base64Chunk));
         public bool AssembleUploadedDocument(DocumentUploadInfo documentUploadInfo) => Client.AssembleUploadedDocument(documentUploadInfo);
         public Task<bool> UploadStandardDocumentAsync(DocumentUploadInfo documentUploadInfo) => Task.Run(() => Client.UploadStandardDocument(documentUploadInfo));
+        public Task<bool> AssembleUploadedDocumentAsync(DocumentUploadInfo documentUploadInfo) => Task.Run(() => Client.AssembleUploadedDocument(documentUploadInfo));
     }
 }
