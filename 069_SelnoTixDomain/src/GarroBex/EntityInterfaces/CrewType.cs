@@ -46,5 +46,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		Cockpit = 8,
 		SeniorCabin = 9,
 		Trainee = 10,
+		CBN = CabinAttendant,
+		PIC = Pilot,
 	}
 }
