@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using ASDocumentUpload.Adapter;
 using ASDocumentUpload.Entity;
@@ -149,7 +148,7 @@ namespace SelnoTix.Tests.DocumentUpload
         {
             Server();
             Flight(601, "PPS-DEMO", "DEM601", "EKCH", "ESSA", tail: "OY-KCC");
-            FreshSettingsReader();
+            Installation.FreshSettingsReader();
             PPS2CBSettings.HTTPPath = "http://127.0.0.1:" + StandIn.Port;
             var client = new MDocumentUploadClientAdapter("pilot1", "secret1");
             string file = Path.GetTempFileName();
@@ -167,13 +166,6 @@ namespace SelnoTix.Tests.DocumentUpload
 
         }
 
-        // Mono shares one registry handle per key: an earlier test's installation, read or removed, closes the key
-        // that the legacy settings reader keeps open, so the reader is built anew.
-        private static void FreshSettingsReader()
-        {
-            typeof(MSettingsManager).GetField("m_Instance", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
-        }
-
         // J9: the manager of the logged-in user turns an IATA code into the ICAO code of the newest NAV2 data set, and
         // uploads a document for that airport (J6) whose viewer URL it then gives (J7).
         [Fact]
@@ -184,7 +176,7 @@ namespace SelnoTix.Tests.DocumentUpload
                 Server();
                 EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
                 SqlServer.Execute("CREWBRIEFING", "INSERT INTO cbusers (username, password, ppsname) VALUES (@Name, 'secret1', 'PPS-DEMO')", "@Name", installation.User.UserNameString);
-                FreshSettingsReader();
+                Installation.FreshSettingsReader();
                 PPS2CBSettings.HTTPPath = "http://127.0.0.1:" + StandIn.Port;
                 var manager = new MDocumentUploadClientManager(installation.User);
 

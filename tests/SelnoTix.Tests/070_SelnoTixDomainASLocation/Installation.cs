@@ -20,13 +20,20 @@ namespace SelnoTix.Tests.DomainASLocation
         private const string Vendor = @"SOFTWARE\SELNOTIX";
         private readonly bool userVendorKeyExisted;
 
+        /// <summary>
+        /// Mono shares one registry handle per key: an earlier installation, read or removed, closes the key that the
+        /// legacy settings reader (005) keeps open, so the reader is built anew.
+        /// </summary>
+        public static void FreshSettingsReader()
+        {
+            typeof(SelnoTix.Legacy.MSettingsManager).GetField("m_Instance", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+        }
+
         /// <param name="nav2402">Connection string of data set 2 (valid 2024-02-22 to 2024-03-20), e.g. a database of the SQL Server stand-in.</param>
         /// <param name="userName">Name of the user; airport managers and look-up data are kept per user for the run.</param>
         public Installation(string nav2402 = null, string userName = "pilot1")
         {
-            // Mono shares one registry handle per key: an earlier installation, read or removed, closes the key that
-            // the legacy settings reader (005) keeps open, so the reader is built anew on this one.
-            typeof(SelnoTix.Legacy.MSettingsManager).GetField("m_Instance", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, null);
+            FreshSettingsReader();
             SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(SharedPath, "EDDF"));
             using (RegistryKey key = Registry.CurrentUser.OpenSubKey(Vendor))
