@@ -9,13 +9,11 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Data;
 using System.Windows.Input;
 using System.Windows.Media;
-using SelnoTix.UIUtilities.Common;
 using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using GalaSoft.MvvmLight.Command;
-using SelnoTix.UIUtilities.AirportSelectability;
 
 namespace SelnoTix.UIUtilities
 {

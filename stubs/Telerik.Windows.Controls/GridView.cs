@@ -44,7 +44,7 @@ namespace Telerik.Windows.Controls
         public int SortingIndex { get; internal set; } = -1;
     }
 
-    public class GridViewDataColumn : GridViewColumn
+    public partial class GridViewDataColumn : GridViewColumn
     {
     }
 

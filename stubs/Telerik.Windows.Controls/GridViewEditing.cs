@@ -74,8 +74,8 @@ namespace Telerik.Windows.Controls
         /// <summary>The current cell, in the grid's Telerik columns.</summary>
         public GridViewCellInfo CurrentCellInfo
         {
-            get { return new GridViewCellInfo(CurrentCell.Item, CurrentCell.Column as GridViewColumn); }
-            set { CurrentCell = new DataGridCellInfo(value.Item, value.Column); }
+            get { return new GridViewCellInfo(base.CurrentCell.Item, base.CurrentCell.Column as GridViewColumn); }
+            set { base.CurrentCell = new DataGridCellInfo(value.Item, value.Column); }
         }
 
         /// <summary>The row being edited, null when none is.</summary>
@@ -89,7 +89,7 @@ namespace Telerik.Windows.Controls
             if (row == null)
                 return;
             AddingNewDataItem?.Invoke(this, new GridViewAddingNewEventArgs());
-            CurrentCell = new DataGridCellInfo(row, base.Columns.FirstOrDefault());
+            base.CurrentCell = new DataGridCellInfo(row, base.Columns.FirstOrDefault());
             BeginEdit();
         }
 
@@ -211,7 +211,7 @@ namespace Telerik.Windows.Controls.GridView
         public GridViewColumn Column { get; set; }
     }
 
-    public class GridViewCell : GridViewCellBase
+    public partial class GridViewCell : GridViewCellBase
     {
         public object Value { get; set; }
     }

@@ -17,7 +17,7 @@ namespace Telerik.Windows.Controls
     /// <summary>
     /// A map: its layers are its items; Provider is the first of Providers.
     /// </summary>
-    public class RadMap : ItemsControl
+    public partial class RadMap : ItemsControl
     {
         public MapProviderBase Provider
         {
@@ -39,6 +39,7 @@ namespace Telerik.Windows.Controls
         public void SetView(LocationRect view)
         {
             View = view;
+            ZoomChanged?.Invoke(this, EventArgs.Empty);
         }
     }
 
@@ -86,7 +87,7 @@ namespace Telerik.Windows.Controls.Map
     }
 
     /// <summary>The area between a north-west and a south-east corner.</summary>
-    public struct LocationRect
+    public partial struct LocationRect
     {
         public LocationRect(Location northWest, Location southEast)
         {

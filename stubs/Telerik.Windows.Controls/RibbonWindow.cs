@@ -20,7 +20,7 @@ namespace Telerik.Windows.Controls
             new System.Collections.ObjectModel.Collection<RadRibbonContextualGroup>();
     }
 
-    public class RadTabControl : TabControl
+    public partial class RadTabControl : TabControl
     {
     }
 

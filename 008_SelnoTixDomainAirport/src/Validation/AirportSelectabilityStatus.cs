@@ -6,6 +6,10 @@ namespace SelnoTix.Domain.Airport.Validation
     public enum AirportSelectabilityStatus
     {
         Valid,
-        InvalidRunwayLength
+        InvalidRunwayLength,
+        // The names the airport pickers' callers (112, 116) give the valid status.
+        OK = Valid,
+        Selectable = Valid,
+        SELECTABLE = Valid
     }
 }

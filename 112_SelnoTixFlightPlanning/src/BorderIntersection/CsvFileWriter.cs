@@ -5,7 +5,6 @@ using System.Text;
 using SelnoTix.Domain.BorderIntersection.Entity;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.Utility.ASGeometry.Coordinates;
-using SelnoTix.Utility.ASUnits.ASDistance;
 
 namespace SelnoTix.FlightPlanning.BorderIntersection
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
-using SelnoTix.Utility.ASGeometry.Algorithms.Geodesy;
 using System.Xml;
 using System.Configuration;
 using System.Globalization;

@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Data;
-using SelnoTix.FlightPlanning.GuideItems.FlightSummary;
 using SelnoTix.FlightPlanning.Enums;
 
 namespace SelnoTix.FlightPlanning.Converters

@@ -5,8 +5,6 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using Telerik.Windows.Controls;
-using Telerik.Windows.Documents.Model;
-using Telerik.Windows.Controls.Charting;
 using SelnoTix.FlightPlanning.LoadManifest;
 using SelnoTix.FlightPlanning.Exceptions;
 using SelnoTix.Utility.ASErrorHandling;

@@ -1059,6 +1059,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// <param name="raisedEvent">the event enum that was raised</param>
         /// <param name="args">additional event arguments</param>
         /// <returns>returns true, just because...</returns>
+        public void OnExceptionoccurred(ASException ex)
+        {
+        }
+
         public bool Update(ISubject source, IEvent raisedEvent, EventArgs args = null)
         {
             if (raisedEvent.Equals(CFlightDataController.ATCPDFPathChanged))

@@ -1,13 +1,11 @@
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Controller.RouteDataController.Entity;
 using SelnoTix.Domain.ASFlight.Entity.AvoidCountry;
-using SelnoTix.Domain.ASFlight.Enums;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
-using SelnoTix.Domain.ASRouteGeneration;
 using SelnoTix.Domain.RouteGeneration.Entities;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;

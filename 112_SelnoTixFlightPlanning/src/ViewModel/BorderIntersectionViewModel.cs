@@ -15,7 +15,6 @@ using SelnoTix.Domain.BorderIntersection;
 using SelnoTix.Domain.BorderIntersection.Entity;
 using SelnoTix.Domain.BorderIntersection.Managers;
 using SelnoTix.Domain.BorderIntersection.Managers.PermitManager;
-using SelnoTix.Domain.ViaPoint;
 using SelnoTix.FlightPlanning.BorderIntersection;
 using SelnoTix.FlightPlanningViewBaseClasses.Enums;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;

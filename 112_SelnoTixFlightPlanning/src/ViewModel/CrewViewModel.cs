@@ -5,7 +5,6 @@ using SelnoTix.Domain.ASLocation;
 using SelnoTix.Domain.Crew;
 using SelnoTix.Domain.Crew.Entity;
 using SelnoTix.Domain.Crew.Exceptions;
-using SelnoTix.FlightPlanning.Helpers;
 using SelnoTix.FlightPlanningViewBaseClasses.Enums;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
 using SelnoTix.FlightPlanningViewBaseClasses.Validation;

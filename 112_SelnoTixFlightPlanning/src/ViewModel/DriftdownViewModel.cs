@@ -6,20 +6,15 @@ using System.ServiceModel;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Domain.ASCommunication;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Utility.Settings;
 
 using SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis;
-using SelnoTix.Environment.WebServices;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASEnrouteTerrainAnalysis;
 
-using SelnoTix.Domain.ASInterfaces.APIInterfaces;
 using static CErrorController.CInfoErrorController;
 
-using SelnoTix.ASUnits;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

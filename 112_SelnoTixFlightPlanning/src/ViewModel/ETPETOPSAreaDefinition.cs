@@ -7,7 +7,7 @@ using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.EtopsAreas.Mediator;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASInterfaces.EntityInterfaces;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using ASInterfaces.UserInterfaces;
 
 namespace SelnoTix.FlightPlanning.ViewModel

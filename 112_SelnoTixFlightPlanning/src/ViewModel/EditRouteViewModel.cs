@@ -9,14 +9,13 @@ using SelnoTix.Domain.ASRoute;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Controller.RouteDataController;
-using SelnoTix.Domain.ASRoute.Entity.ATCRouteItem;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
-using NavigationDatabase.Route;
+using SelnoTix.NavigationDatabase.Route;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

@@ -12,8 +12,6 @@ using SelnoTix.UIUtilities.Preview_Control;
 using SelnoTix.UIUtilities.Preview_Control.ASPreviewControl.SimpleMessageExpander;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASResource;
-using SelnoTix.Utility.ASSerialization.Xml;
 using SelnoTix.Utility.ASUnits.ASMass;
 using CErrorController;
 using GalaSoft.MvvmLight.CommandWpf;

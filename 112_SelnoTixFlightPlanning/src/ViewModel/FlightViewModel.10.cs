@@ -1,47 +1,23 @@
 using System;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using System.ComponentModel;
 using System.Windows;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightOptFlightlevel;
-using SelnoTix.Domain.ASInterfaces.Entity.A;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
-using SelnoTix.FlightPlanningViewBaseClasses.MainPage;
-using SelnoTix.FlightPlanningViewBaseClasses.Profile;
-using SelnoTix.OceanicFlightPlanning.Service.Entity;
-using SelnoTix.ServiceInterfaces.AllCommonServices;
-using SelnoTix.ServiceInterfaces.Service_Interfaces;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.RunwaySelector;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
-using SelnoTix.Utilities.PlanningUtilities;
-using SelnoTix.Utility.AstroUtilities;
-using SelnoTix.Utility.ASUnitValues;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASMassFlow;
-using SelnoTix.Utility.ASUnits.ASVolume;
-using SelnoTix.Utility.ASUnits.Diverse;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Speed;
-using SelnoTix.Utility.BestValueUnit;
-using SelnoTix.Utility.Weather;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
-using MvvmFoundation.Wpf.ModuleControl;
-using static SelnoTix.Domain.ASInterfaces.Entity.EEnumLoadTypes;
-using static SelnoTix.FlightPlanning.ViewModel.PlanningBaseViewModel;
 using static SelnoTix.Utility.ASUnits.ASMass.ASMass;
-using static SelnoTix.Utility.ASUnits.ASVolume.ASVolume;
 using static System.Diagnostics.Debug;
-using SelnoTix.FlightPlanning.OceanicFlightPlanning.View;
-using SelnoTix.FlightPlanning.OceanicFlightPlanning.ViewModel;
-using SelnoTix.FlightPlanning.Service.RunwayAnalysis;
-using SelnoTix.FlightPlanning.ViewModel.ChartQueue;
-using SelnoTix.FlightPlanningViewBaseClasses.StatusBar;
-using SelnoTix.UIUtilities.ComboBoxes;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

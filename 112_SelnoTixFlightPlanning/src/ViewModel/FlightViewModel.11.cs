@@ -1,10 +1,9 @@
 using SelnoTix.Controller.DataController;
-using SelnoTix.Controller.DataController.Interfaces;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Crewbriefing.Infrastructure;
 using SelnoTix.Domain;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis;
 using SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.APG;
@@ -20,7 +19,6 @@ using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.UIInfrastructure.Ribbon;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
 using Microsoft.Win32;
@@ -48,7 +46,6 @@ using System.Diagnostics;
 using SelnoTix.Utility;
 using System.ComponentModel;
 using GarneRixMessages = SelnoTix.FlightPlanning.ErrorStrings;
-using SelnoTix.Crewbriefing.Messages;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

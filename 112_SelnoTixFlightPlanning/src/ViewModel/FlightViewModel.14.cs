@@ -24,21 +24,17 @@ using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Length;
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.FlightPlanning;
 using SelnoTix.FlightPlanningViewBaseClasses;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
-using ConfigurationUtilities = Configuration.Utilities;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {
     public partial class FlightViewModel : ASMainViewModelBase, IDataErrorInfo, IObserver, IGuideEnabledViewModel
     {
-        private FlightPlanningCommonCommands m_FlightPlanningCommonCommands;
-        private ARibbonGroup m_FlightPlanDataGroup;
-        private ARibbonGroup m_ChartsDataGroup;
 
         /// <summary>
         /// The default units are static and shared by all instances: pounds for mass, nautical
@@ -50,42 +46,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
         private static ASLog m_log = ASLogManager.Instance.GetLogger(typeof(FlightViewModel));
 
-        public DispatchViewModel DispatchViewModel { get; set; }
-
-        public EFlightSpecification Flight { get; set; }
-
-        public IFlightLog FlightLog { get; }
-
-        public EAircraft Aircraft { get; set; }
-
-        public int Flightlevel { get; }
-
-        public int CBFlightlevel { get; set; }
-
-        public ObservableCollection<OptFlightlevel> OptFlightLevels { get; set; }
-        public bool FLSelectorIsEnabled { get; set; }
-
-        public EFlightRoute SelectedRoute { get; set; }
-
-        public ImageSource StatusMenuButtonImage { get; set; }
-
-        public bool IsStatusReadySelected { get; set; }
-
-        public bool IsStatusWaitingSelected { get; set; }
-
-        public bool IsStatusNotReadySelected { get; set; }
-
-        public RelayCommand CommandOpenPopupLoadLayout { get; }
-        public RelayCommand CommandOpenPopupSaveLayout { get; }
-        public RelayCommand CommandResetCurrentLayout { get; }
-        public RelayCommand CommandOpenPopupDeleteLayout { get; }
-        public RelayCommand LaunchEropsEtopsAltsCommand { get; }
-
-        public RelayCommand LaunchPDPPlanningCommand { get; }
-        public RelayCommand CreateNextLegCommand { get; }
-        public RelayCommand CreateRWASinglePointCommand { get; }
-        public RelayCommand CreateRWATLRCommand { get; }
-        public RelayCommand CreateAdvancedRWACommand { get; }
 
         private ARibbonGroup CreateCalculationGroup()
         {

@@ -1,44 +1,18 @@
 using System;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using System.ComponentModel;
 using Telerik.Windows.Controls;
 
-using SelnoTix.Climb.Interface;
-using SelnoTix.FlightPlanning.Interface.Flight;
 using SelnoTix.Utilities;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASModels.ModelInterfaces;
-using SelnoTix.DataController;
-using SelnoTix.Domain.ASFlight.EntityExtender.EntityExtenders;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.DataController.Interface.FlightClasses.Validation;
-using SelnoTix.Error;
 using SelnoTix.FlightPlanning.View;
-using SelnoTix.FlightPlanning.Interface.Route;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.Route.Entity;
-using SelnoTix.UIUtilities.ASAirportSelector;
-using SelnoTix.NavigationDatabase.Service;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
-using SelnoTix.Domain.ASRoute.EventArguments;
-using SelnoTix.RouteGeneration;
-using SelnoTix.DataController.Interface.RouteClasses;
-using SelnoTix.DataController.Interface.InergyClasses.DestinationLimitedAlternateSelection;
-using SelnoTix.DataController.Interface.InergyClasses.Validation;
-using SelnoTix.Route;
-using SelnoTix.RWAnalysis.Interface;
-using SelnoTix.Domain.ASModels.ASFlight.Entity;
-using Microsoft.Practices.ServiceLocation;
-using SelnoTix.Service.ServiceInterfaces.Drag;
-using SelnoTix.Interfaces.EntityInterfaces;
-using SelnoTix.Overflight.Service.Interface;
-using SelnoTix.RouteTester.Interface.Interface.TA;
-using SelnoTix.RWA.Service.Interface;
-using SelnoTix.FlightDataController.FlightStartData;
-using SelnoTix.PDFCreator.Tool.Interface.Service;
-using SelnoTix.PDFCreator.Tool.BLL.BL;
+using CommonServiceLocator;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

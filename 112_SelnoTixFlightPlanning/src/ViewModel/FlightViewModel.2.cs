@@ -12,23 +12,18 @@ using SelnoTix.Controller.FlightDataController.FlightPlanningUseCase;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
 
-using SelnoTix.Service.WebServiceProxy.PDFRenderService;
 
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.ViewModels;
 
 using SelnoTix.UIUtilities.ASMultiProgressBar;
-using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 
 using SelnoTix.FlightPlanning.Enums;
-using SelnoTix.FlightPlanning.Resources;
-using SelnoTix.FlightPlanning.Utilities;
 
 using SelnoTix.FlightPlanningViewBaseClasses;
-using SelnoTix.FlightPlanningViewBaseClasses.Banner;
 using SelnoTix.FlightPlanningViewBaseClasses.Enums;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
 
@@ -37,9 +32,8 @@ using GalaSoft.MvvmLight.Ioc;
 
 using Infrastructure.BaseClasses;
 
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 
-using VB.SelnoTix.FlightPlanning.FlightPlanningLS;
 using VB.SelnoTix.MassAndBalance.ViewModel;
 
 namespace SelnoTix.FlightPlanning.ViewModel

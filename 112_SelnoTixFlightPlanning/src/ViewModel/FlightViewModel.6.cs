@@ -1,5 +1,5 @@
-using SelnoTix.FlightPlanning.UI;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using System.ComponentModel;
 using System;
 using System.Linq.Expressions;
@@ -8,52 +8,31 @@ using System.Linq;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Entity;
 
-using ASInterfaces.System_Services.ErrorLogging;
 using ASInterfaces.UserInterfaces;
 
 using System.Collections.Generic;
 
-using SelnoTix.UIUtilities.ASAirportSelector;
 
-using ASInterfaces.FlightDataControllerInterfaces.WeatherReportInterfaces;
 
 
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
-using SelnoTix.Domain.ASFlightElementsEntity.TimedFlightElementInterfaces;
 using SelnoTix.UIInfrastructure.ViewModels;
 
-using ASOperationalStatus.AircraftCategorys;
 
-using SelnoTix.FlightDataController.DataObjects.Weather;
 
 using System.Collections;
 using SelnoTix.UIUtilities.RunwaySelector;
-using SelnoTix.FlightDataController.WeatherController;
-
-using SelnoTix.FlightDataController.WeatherController.MetarObservation;
-using SelnoTix.FlightDataController.WeatherController.TafForecast;
-
-using SelnoTix.Utility.ASException.Warning.AircraftLoading;
 
 
-using SelnoTix.Utility.ASException;
+
+
 
 using System.Windows;
-using SelnoTix.Domain.ASFlightElementsEntity.Route;
-using SelnoTix.UIUtilities.ASCalendarController;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.UIUtilities.Flight.FlightTime;
-using SelnoTix.Utility.ASUnits.Angle;
-using SelnoTix.UIUtilities.Aircraft.FlightLevel;
-using SelnoTix.Domain.ASFlight.ReclearanceEvent;
-using SelnoTix.FlightPlanning.ViewModel.AircraftViewModel;
-using SelnoTix.FlightDataController.WeatherControllerHistoric;
 
-using SelnoTix.FlightDataController.FlightController.DALT;
 
 using Meziantou.Framework.WPF.Collections;
-using SelnoTix.FlightDataController.DAO.AirportFAF;
 using SelnoTix.Utility.ASUnits.Time;
 using SelnoTix.Utility.ASUnits.Length;
 
@@ -61,14 +40,11 @@ using SelnoTix.Utility.ASUnits.Length;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using Telerik.Windows.Controls;
-using SelnoTix.Domain.Airport.EntityBuilders;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.Airport.Validation;
 using System.Runtime.InteropServices;
-using SelnoTix.FlightPlanning.ViewModel.FlightTimeViewModel;
-using SelnoTix.Domain.Airport.AirportsOnRouteCache;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

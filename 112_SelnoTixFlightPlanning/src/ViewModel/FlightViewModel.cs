@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
@@ -25,10 +26,8 @@ using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.Ribbon;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.ASMultiProgressBar;
 using SelnoTix.UIUtilities.Preview_Control;
-using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 using SelnoTix.UIUtilities.Route;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASUnits.ASMass;
@@ -77,11 +76,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// </summary>
         private const string CALCULATION_ERROR_ADDITIONALINFO = "Please contact technical support and provide them with the following information:\n\n\rSYSTEM ERROR:\n{0}";
 
-        /// <summary>
-        /// This is a plain auto-property with no change notification. Bindings are not told when
-        /// Flight is reassigned, unlike the child view models below.
-        /// </summary>
-        public EFlightSpecification Flight { get; set; }
         private CFlightDataController _flightDataController;
         /// <summary>
         /// The setter is private, so only this class can replace the controller. Views can bind to
@@ -615,15 +609,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// calculation turns one on.
         /// </summary>
         private bool m_TakeOffMassLimitDriftdownVisible = false;
-        private bool m_TakeOffMassLimitRunwayAnalysisVisible = false;
-        private bool m_TakeOffMassLimitACConfigVisible = false;
-        private bool m_TakeOffMassLimitMelVisible = false;
-        private bool m_TakeOffMassLimitCBUploadedVisible = false;
 
-        private bool m_LandingMassLimitRunwayAnalysisVisible = false;
-        private bool m_LandingMassLimitACConfigVisible = false;
-        private bool m_LandingMassLimitMelVisible = false;
-        private bool m_LandingMassLimitCBUploadedVisible = false;
 
         /// <summary>
         /// The 1f literal is widened to double. 1 is exactly representable, so the starting zoom is
@@ -637,7 +623,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
         private bool m_ShouldIncludeVFRAirportsInALT2List;
         private bool m_ShouldIncludeVFRAirportsInDALTList;
 
-        private AirportManager m_AirportManagerInstance;
         private AirportWeatherManager m_AirportWeatherManagerInstance;
         /// <summary>
         /// No in-flight reclearance decision point is selected at first, and readers must handle

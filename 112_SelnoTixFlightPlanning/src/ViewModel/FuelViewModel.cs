@@ -1,11 +1,8 @@
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Controller.DataController;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.CrewBriefing.CrewBriefingService;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.Aircraft.Entity.Profiles;
-using SelnoTix.Domain.Aircraft.Entity.Structure;
-using SelnoTix.Domain.ASFlight.BalanceMonitor;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightTaxi;
 using SelnoTix.Domain.ASFlight.FlightLog;
@@ -19,11 +16,9 @@ using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.FlightPlanning.Enums;
 using SelnoTix.FlightPlanning.EventArguments;
 using SelnoTix.FlightPlanning.Exceptions;
-using SelnoTix.FlightPlanning.Messages;
 using SelnoTix.FlightPlanningViewBaseClasses.Enums;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
 using SelnoTix.FlightPlanningViewBaseClasses.Validation;
-using SelnoTix.UIInfrastructure.DesignPatterns;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Utilities.ASDesignPatterns;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
@@ -39,7 +34,6 @@ using System.ComponentModel.DataAnnotations;
 using System.Linq;
 using System.Windows;
 using System.Windows.Input;
-using SelnoTix.UIInfrastructure.Behaviors.Dispose;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

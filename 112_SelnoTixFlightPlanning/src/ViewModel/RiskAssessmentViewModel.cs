@@ -9,7 +9,7 @@ using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Controller.FlightDataController.Exceptions;
 using ASConfiguration;
 
@@ -165,6 +165,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     m_FlightDataController.UpdateRiskAssesments();
                 }
             }
+        }
+
+        public void OnExceptionoccurred(ASException ex)
+        {
         }
 
         public bool Update(ISubject source, IEvent raisedEvent, EventArgs args = null)

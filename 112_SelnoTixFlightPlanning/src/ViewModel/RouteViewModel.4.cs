@@ -19,7 +19,6 @@ using SelnoTix.Utility.ASGeometry.Primitives;
 using SelnoTix.Utility.ASGeometry.Shapes;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Length;
-using AS.WPF;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,7 +1,6 @@
 using SelnoTix.Business.Logic.Aviation.Route;
 using SelnoTix.Business.Logic.Aviation.Route.RouteEntities;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.DraftFlight;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
 using SelnoTix.Domain.ASRoute;
@@ -23,16 +22,14 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
-using SelnoTix.Routing;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
-using SelnoTix.NavigationDatabase.Query;
 using Telerik.Windows.Controls.Map;
-using NavLookup = SelnoTix.Routing.NavLookup;
+using NavLookup = global::NavLookup;
+using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 using System.Diagnostics;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
-using SelnoTix.Routing.DataAccessHelpers;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {
@@ -43,51 +40,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
     /// </summary>
     public partial class RouteViewModel : ASViewModelBase, IGuideEnabledViewModel, IDisposable, IPreviewEnabledViewModel
     {
-        private CFlightDataController m_FlightDataController;
-        private static string RCF_ERA_IMAGE_NAME = "RCF_ERA";
-        private static string WAYPOINT_IMAGE_NAME = "Waypoint_full";
-        private static string RCF_DECISION_POINT_IMAGE_NAME = "RCF_decision_point";
-
-        /// <summary>
-        /// Zoom ranges run from these minimums up to MAX_ZOOM. A marker is shown only when the map
-        /// zoom lies within its range.
-        /// </summary>
-        private static int MAIN_AIRPORT_MIN_ZOOM = 0;
-        private static int SAME_AIRWAY_WAYPOINT_MIN_ZOOM = 12;
-        private static int WAYPOINT_MIN_ZOOM = 2;
-        private static int DESTINATION_ROUTE_MIN_ZOOM = 0;
-        private static int RCF_ERA_MIN_ZOOM = 0;
-        private static int MAX_ZOOM = 14;
-        private static int PDPPOINT_MIN_ZOOM = 5;
-        private static int ETOPS_AIRPORT_MIN_ZOOM = 7;
-
-        /// <summary>
-        /// Represent the maximum length of interpolated Route segments. Intermediate route points will be generated at this interval (in meters) within a segment.
-        /// </summary>
-        private static int INTERPOLATION_DISTANCE = 1852 * 5; //5nm in meter, .25 degree shall be covered
-
-        /// <summary>
-        /// Segment is only subject to interpolation if its distance exceeds this limit.
-        /// Otherwise just points of the route will be added.
-        /// </summary>
-        private static int INTERPOLATION_LOWER_LIMIT = 1852 * 25; //25nm in meter, 1.25 degree
-
-
-        /// <summary>
-        /// Represents the color string for main destination and alternates
-        /// </summary>
-        public static string DESTIONATION_COLOR = "Green";
-        public static string ALTERNATE_COLOR = "LightBlue";
-
-        public CFlightDataController FlightDataController { get; set; }
-
-        public bool ShowOnMapETPPoints { get; set; }
-
-        private List<ASMapPoint> WaypointsCache { get; set; }
-        /// <summary>
-        /// Represents Route waypoints on the screen
-        /// </summary>
-        public ObservableCollection<ASMapPoint> Waypoints { get; set; }
 
         private List<ASMapPoint> CreateRouteLine(EFlightRoute route, IPPS8NavLookupService navLookupService)
         {

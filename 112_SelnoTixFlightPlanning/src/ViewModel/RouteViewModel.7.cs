@@ -1,12 +1,9 @@
-using SelnoTix.FlightDataController.NAV;
-using SelnoTix.FlightPlanning.Helper;
 using SelnoTix.FlightPlanning.ViewModel.Map;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;
-using SelnoTix.Route;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.UIUtilities;
 using SelnoTix.UIUtilities.Preview_Control;
-using SelnoTix.UIUtilities.Preview_Control.ViewModel;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.GeoUtils;
 using GalaSoft.MvvmLight.Messaging;
@@ -20,10 +17,7 @@ using System.Windows;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.Map;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.FlightDataController;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.Domain.ASNAV.Entity.OrganizedTracks;
-using Route = SelnoTix.Route;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

@@ -1,22 +1,16 @@
+using SelnoTix.UIUtilities.ASAirportSelector;
 namespace SelnoTix.FlightPlanning.ViewModel
 {
     using SelnoTix.Controller.FlightDataController;
     using SelnoTix.Controller.RouteDataController;
     using SelnoTix.Domain.Airport;
     using SelnoTix.Domain.ASFlight.FlightEvent;
-    using SelnoTix.Domain.ASFlight.FlightHandling;
     using SelnoTix.Domain.ASFlight.FlightSpecification;
-    using SelnoTix.Domain.ASFlight.UserSpecification;
     using SelnoTix.Domain.ASRoute;
-    using SelnoTix.Domain.ASRoute.NAT;
-    using SelnoTix.Domain.Oceanic.NAT;
     using SelnoTix.FlightPlanning.ViewModel.PDPPlanning;
     using SelnoTix.FlightPlanningViewBaseClasses.Interface;
     using SelnoTix.UIInfrastructure;
-    using SelnoTix.UIInfrastructure.Messaging.Message;
     using SelnoTix.UIInfrastructure.ViewModels;
-    using SelnoTix.UIUtilities.ASAirportSelector;
-    using SelnoTix.UIUtilities.ASMapControl.Item;
     using SelnoTix.UIUtilities.Preview_Control;
     using SelnoTix.Utility.ASErrorHandling;
     using SelnoTix.Utility.ASGeometry.Coordinates;
@@ -28,7 +22,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
     using System.Linq;
     using System.Collections.ObjectModel;
     using System.Threading;
-    using SelnoTix.Domain.Aircraft.Variables;
 
     /// <summary>
     /// Provides information about destination and alternates and a view to enable the user to choose them.

@@ -1,16 +1,10 @@
 using SelnoTix.FlightPlanning.View;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.FlightPlanning.ViewModel.Map;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASIDS;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.Utility.Base;
-using SelnoTix.UIUtilities.Base.FocusableWindowBase;
-using SelnoTix.FlightPlanningViewBaseClasses.Base;
 using SelnoTix.Business.Configuration.Model;
-using SelnoTix.Business.Preview_Item;
-using SelnoTix.Business.Route;
-using SelnoTix.Controller.Waypoint;
 using SelnoTix.Controller.DataController;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Controller.RouteDataController;
@@ -22,19 +16,12 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.NavigationDatabase.Entity;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.Preview_Control;
-using AS.WPF;
 using CErrorController;
 using ConfigurationUtilities;
 using DevExpress.Xpf.Docking;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
-using Infrastructure.Visual.RibbonUtilities;
-using Infrastructure.Visual.RibbonUtilities.Base;
-using Infrastructure.Visual.VisualInfrastructure.Base;
-using Infrastructure.Visual.VisualInfrastructure.Interfaces;
-using MvvmFoundation.Wpf;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -45,7 +32,7 @@ using Telerik.Windows.Controls.Map;
 using ASRibbonContextPageGroup = SelnoTix.UIInfrastructure.Ribbon.ASRibbonContextPageGroup;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.Ribbon;
-using Microsoft.Practices.ServiceLocation;
+using CommonServiceLocator;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

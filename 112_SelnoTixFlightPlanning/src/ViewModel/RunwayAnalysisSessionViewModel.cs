@@ -15,10 +15,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.FlightPlanning.ViewModel.Runway_Analysis;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
-using SelnoTix.Domain.ASInterfaces.EntityInterfaces.ValueObjects;
 using SelnoTix.Domain.ASRWAnalysis.Entity;
-using SelnoTix.Common.Enums.UserInterfaces;
-using SelnoTix.Common.Enums.Contracts.Exceptions;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Controller.FlightDataController;
 

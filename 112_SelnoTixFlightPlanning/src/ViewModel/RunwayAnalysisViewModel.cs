@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Config.UserProfile;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft;
@@ -24,7 +23,6 @@ using System.Windows;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System.Linq;
 using System.Collections.Generic;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Core;
 using System.Threading;
 
 namespace SelnoTix.FlightPlanning.ViewModel

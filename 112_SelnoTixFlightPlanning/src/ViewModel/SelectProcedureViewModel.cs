@@ -8,7 +8,6 @@ using SelnoTix.FlightPlanning.ViewModel.SIDSTAR;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.Utility.Math;
 using GalaSoft.MvvmLight.Command;
 using ConfigurationUtilities;
 using SelnoTix.Business.Configuration.Model;

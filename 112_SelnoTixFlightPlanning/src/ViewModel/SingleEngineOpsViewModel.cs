@@ -104,6 +104,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
+        public void OnExceptionoccurred(ASException ex)
+        {
+        }
+
         public bool Update(ISubject source, IEvent raisedEvent, System.EventArgs args = null)
         {
             // Missing data takes priority over every event: the in-flight flag is cleared so a

@@ -7,7 +7,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Input;
 
-using AS.WPF;
 
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;

@@ -3,7 +3,7 @@ using System.Runtime.CompilerServices;
 using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASInterfaces.EntityInterfaces;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {

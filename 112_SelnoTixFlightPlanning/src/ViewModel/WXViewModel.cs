@@ -124,6 +124,24 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
+        public void OnExceptionoccurred(ASException ex)
+        {
+        }
+
+        public bool CanAcceptGuideChange(GuideItemChange guideChange)
+        {
+            return false;
+        }
+
+        public ValidationState GetValidationState()
+        {
+            return default(ValidationState);
+        }
+
+        public void SelectedGuideItemChanged(GuideItemTypes selectedGuideType)
+        {
+        }
+
         public bool Update(ISubject source, IEvent raisedEvent, EventArgs args = null)
         {
             // With incomplete inputs the busy flag is reset and the preview is marked unavailable.

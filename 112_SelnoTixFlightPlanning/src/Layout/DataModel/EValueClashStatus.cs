@@ -16,6 +16,10 @@ namespace SelnoTix.FlightPlanning.Layout.DataModel
         /// <summary>
         /// In case where there is a clash, and the decision on which version of a given item wins, is clearly not this item's version.
         /// </summary>
-        ClashCannotWrite
+        ClashCannotWrite,
+        /// <summary>
+        /// The name the save dialog gives ClashCanWrite: the existing item may be overwritten.
+        /// </summary>
+        ClashOverWritingPossible = ClashCanWrite
     }
 }

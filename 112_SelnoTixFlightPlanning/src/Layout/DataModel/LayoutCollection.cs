@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.FlightPlanning.Layout.Interface;
 
 namespace SelnoTix.FlightPlanning.Layout.DataModel
 {

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using SelnoTix.UIUtilities.ASListViewControl;
 using Telerik.Windows.Controls;
 
 namespace SelnoTix.FlightPlanning.View.ContingencyFuel

@@ -1,6 +1,6 @@
 using System;
-using System.Collections.ObjectModel;
 using SelnoTix.UIUtilities.ASAirportSelector;
+using System.Collections.ObjectModel;
 
 namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 {

@@ -1,13 +1,12 @@
 using SelnoTix.Controller.FlightDataController;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.Controller.FlightDataController.ReducedContingencyFuel;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.Airport.Validation;
-using SelnoTix.Domain.Entity.Settings.ContingencyFuelSettings;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;

@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.UIUtilities.ASAirportSelector;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
@@ -15,7 +16,6 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.NavLookup;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Route_entities;
-using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.UIUtilities.Route;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives;

@@ -1,10 +1,8 @@
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Controller.RunwayAnalysisController;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.Licensing;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.UIInfrastructure.ViewModels;
-using SelnoTix.Utility.ASDesignPatterns.ASObserverPattern;
+using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis

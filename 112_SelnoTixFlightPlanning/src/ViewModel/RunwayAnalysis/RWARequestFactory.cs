@@ -8,8 +8,6 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Time;
 using SelnoTix.NavigationDatabase;
-using SelnoTix.Controller.RouteController;
-using SelnoTix.Domain.ASInterfaces.StaticMet;
 using SelnoTix.Domain.ASRWAnalysis.Adapter;
 
 namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis

@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASUnits.Length;
 

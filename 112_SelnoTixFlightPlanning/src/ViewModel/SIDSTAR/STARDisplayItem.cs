@@ -2,9 +2,9 @@ using System;
 using System.ComponentModel;
 using System.Runtime.CompilerServices;
 
+using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASUnits.Length;
-using SelnoTix.Domain.ASRouteGeneration;
 
 namespace SelnoTix.FlightPlanning.ViewModel.SIDSTAR
 {

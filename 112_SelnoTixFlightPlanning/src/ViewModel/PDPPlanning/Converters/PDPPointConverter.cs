@@ -1,10 +1,8 @@
 using System;
-using SelnoTix.Domain.ASASDraft;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
 using SelnoTix.Domain.ASNAV;
-using SelnoTix.Infrastructure.ASConfiguration;
 using SelnoTix.Legacy.Navigation;
 using SelnoTix.NavigationDatabase.Entity;
 

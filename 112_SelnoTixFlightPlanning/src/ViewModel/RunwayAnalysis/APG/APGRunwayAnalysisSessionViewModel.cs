@@ -2,7 +2,6 @@ using System;
 using System.Threading.Tasks;
 using System.Windows;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.BaseClasses;
 using SelnoTix.NavigationDatabase.Interfaces;
 using ASInterfaces.UserInterfaces;
 using CErrorController;

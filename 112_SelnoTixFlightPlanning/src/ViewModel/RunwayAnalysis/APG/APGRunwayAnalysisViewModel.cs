@@ -2,8 +2,7 @@ using System;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
-using SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.BaseClasses;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.FlightPlanningViewBaseClasses.Messages;
 using GalaSoft.MvvmLight.Messaging;
 

@@ -5,7 +5,6 @@ using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRWAnalysis.Entity;
 using SelnoTix.Domain.ASRWAnalysis.Entity.Runway_Types;
-using SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.BaseClasses;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Length;
