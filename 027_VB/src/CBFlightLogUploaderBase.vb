@@ -60,8 +60,8 @@ End Class
 ''' <summary>The outcome of an upload: the main log's and that of every handler run after it.</summary>
 Public Class CBUploadFlightlogResult
     Inherits UploadHandlerResult
-    Public Property CBFlightlogId As Integer
-    Public Property HandlerResults As New List(Of ICBUploadHandlerResult)
+    Public Property FlightlogIdInt As Integer
+    Public Property UploadHandlerResults As New List(Of ICBUploadHandlerResult)
 End Class
 
 ''' <summary>
@@ -71,6 +71,15 @@ End Class
 Public MustInherit Class CBFlightLogUploaderBase
     Protected m_UploadHandlers As New UploadHandlerCollection()
     Protected m_CurrentUser As IUser
+
+    Public Property CurrentUser As IUser
+        Get
+            Return m_CurrentUser
+        End Get
+        Set(value As IUser)
+            m_CurrentUser = value
+        End Set
+    End Property
 
     ''' <summary>The main log's values by their codes (@@CODE value lines or @@STARTCODE ... @@END sections).</summary>
     Protected Function GetMainLogData(mainlog As String) As CBUploadMainLogData
@@ -110,12 +119,12 @@ Public MustInherit Class CBFlightLogUploaderBase
         Catch ex As ServiceModel.FaultException
             Throw New CBFlightUploadWebException(ex.Message, ex)
         End Try
-        result.CBFlightlogId = mainlogData.CBFlightlogId
+        result.FlightlogIdInt = mainlogData.CBFlightlogId
         result.Result = CBUploadResult.Success
         For Each handler In m_UploadHandlers.UploadHandlers
             handler.CurrentUser = m_CurrentUser
             Dim handlerResult = handler.DoWork(account, mainlogData)
-            result.HandlerResults.Add(handlerResult)
+            result.UploadHandlerResults.Add(handlerResult)
             If handler.IsCritical AndAlso handlerResult.Result <> CBUploadResult.Success Then
                 result.Result = CBUploadResult.Failure
                 result.ErrorDescription = handlerResult.ErrorDescription
@@ -124,7 +133,7 @@ Public MustInherit Class CBFlightLogUploaderBase
         Return result
     End Function
 
-    Protected Function GetFlightStatus(flightInfo As FlightInfo) As FlightStatus
+    Public Function GetFlightStatus(flightInfo As FlightInfo) As FlightStatus
         Using CB As IPPSToCrewBriefingService = WebServiceFactoryFacade.GetPPSToCrewBriefingService()
             Return CB.GetFlightStatus(flightInfo)
         End Using

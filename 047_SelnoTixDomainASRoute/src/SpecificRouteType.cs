@@ -23,5 +23,16 @@ namespace SelnoTix.Domain.ASRoute
         OATCr = 14,
         PDP = 15,
         StandardRoute = 16,
+        Normal = 17,
+        CheapestAlternateRoute1,
+        CheapestAlternateRoute2,
+        CheapestRouteToDestination,
+        StandardAlternate,
+        StandardAlternateRoute,
+        Alt1 = Alternate1,
+        Alt2 = Alternate2,
+        TakeoffAlternateRoute = TakeOffAlternate,
+        Dalternate = DaltRoute,
+        PrimaryRoute = DepartureToDestination,
     }
 }

@@ -7,6 +7,8 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
     public enum EnrouteTerrainAnalysisResultMessageTypes
     {
         EnrouteTerrainAnalysisResultMessage,
-        EnrouteTerrainAnalysisServiceMessage
+        EnrouteTerrainAnalysisServiceMessage,
+        EnrouteTerrains,
+        Takeoff,
     }
 }

@@ -10,5 +10,8 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
         Success = 2,
         Success_with_decreasing_TakeOffMassLimit = 3,
         old = 4,
+        NotRequired = NotUsed,
+        Failure = Error,
+        DecreaseTakeOffMassLimit = Success_with_decreasing_TakeOffMassLimit,
     }
 }

@@ -1,3 +1,5 @@
+using SignatureSettings = SelnoTix.Business.Configuration.Model.SignatureSettings;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Controller.AutoUploadService;
 using SelnoTix.Controller.AutoUploadService.Interfaces;
@@ -39,7 +41,6 @@ using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Time;
 using ConfigurationUtilities;
-using DataController;
 using System;
 using System.Collections.Generic;
 using System.Configuration;
@@ -179,7 +180,7 @@ namespace SelnoTix.Controller.FlightDataController
         /// <summary>
         /// 
         /// </summary>
-        SelnoTix.Domain.ASInterfaces.UserInterfaces.IUserLicense m_UserLicense = null;
+        global::ASInterfaces.UserInterfaces.IUserLicense m_UserLicense = null;
         /// <summary>
         /// 
         /// </summary>
@@ -267,7 +268,7 @@ namespace SelnoTix.Controller.FlightDataController
         /// <summary>
         /// 
         /// </summary>
-        private SelnoTix.Domain.ASInterfaces.UserInterfaces.IUserLicense UserLicense
+        private global::ASInterfaces.UserInterfaces.IUserLicense UserLicense
         {
             get { return m_UserLicense; }
         }
@@ -2566,7 +2567,7 @@ namespace SelnoTix.Controller.FlightDataController
 
                 step = "3";
                 var result = uploader.UploadFlightlog(log as EFlightLog);
-                if (result.Result.Equals(CBUploadResult.Error))
+                if (result.Result.Equals(CBUploadResult.Failure))
                 {
                     message = string.Format("Failed to upload flight to CrewBriefing (Step={0}).", step);
                     if (!string.IsNullOrEmpty(result.ResultMessage))

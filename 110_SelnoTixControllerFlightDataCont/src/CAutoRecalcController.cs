@@ -1,7 +1,8 @@
+using SignatureSettings = SelnoTix.Business.Configuration.Model.SignatureSettings;
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Controller.FlightDataController.FMSProvider;
 using SelnoTix.Controller.FlightDataController.NextLegFlightList;
-using SelnoTix.Domain.ASCBUploader.Uploader;
 using SelnoTix.Domain.ASFlight;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling;
@@ -15,15 +16,12 @@ using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASMediator.Exceptions;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASUploadScheduleFlight.AdditionalCalculations;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.Domain.Users;
-using SelnoTix.Foundation.ASConfiguration.ASConfiguration;
-using SelnoTix.Foundation.ASServiceInterfaces.CrewBriefingService.Exceptions;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -107,7 +105,7 @@ namespace SelnoTix.Controller.FlightDataController
                     // The stop file is deleted before the exception is raised, so one signal stops
                     // one run and the next run starts without it.
                     System.IO.File.Delete(this.m_StopController);
-                    this.m_log.Info((object)"Stopping of service requested.....");
+                    this.m_log.Info("Stopping of service requested.....");
                     flag = true;
                 }
             }
@@ -301,7 +299,7 @@ namespace SelnoTix.Controller.FlightDataController
         {
             if (log.Parrent.Aircraft.FMS != null && (log.Parrent as EFlightSpecification).ShouldUploadFMS)
             {
-                this.m_log.Info((object)"Fixing FMS upload ident");
+                this.m_log.Info("Fixing FMS upload ident");
                 using (IPPSToCrewBriefingService crewBriefingService = WebServiceFactoryFacade.GetPPSToCrewBriefingService())
                 {
                     // The placeholder must be replaced before the uploader reads
@@ -315,22 +313,22 @@ namespace SelnoTix.Controller.FlightDataController
             flightlogUploader.CurrentUser = this.m_User;
             if (log.Parrent.Aircraft.FMS != null && (log.Parrent as EFlightSpecification).ShouldUploadFMS)
             {
-                this.m_log.Debug((object)"Enabling FMS upload");
+                this.m_log.Debug("Enabling FMS upload");
                 flightlogUploader.IsFMSUploadEnabled = true;
             }
             else
             {
-                this.m_log.Debug((object)"Disabling FMS upload");
+                this.m_log.Debug("Disabling FMS upload");
                 flightlogUploader.IsFMSUploadEnabled = false;
             }
             // Only UploadFailure counts as a failed upload; any other result is reported as
             // success.
-            if (flightlogUploader.UploadFlightlog((object)(log as EFlightLog)).Result == CBUploadResult.UploadFailure)
+            if (flightlogUploader.UploadFlightlog(log as EFlightLog).Result == CBUploadResult.Failure)
             {
                 this.m_log.CriticalError("Failed to upload flight to CB");
                 return false;
             }
-            this.m_log.Info((object)"Succesfully uploaded flight to CB");
+            this.m_log.Info("Succesfully uploaded flight to CB");
             return true;
         }
 
@@ -403,7 +401,7 @@ namespace SelnoTix.Controller.FlightDataController
                 });
                 int initialFlightlevel = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, flightSpec.DepartureAirport, flightSpec.DestinationAirport, false);
                 flightSpec.SetFlightLevel(initialFlightlevel, EFlightLevelSource.Auto);
-                this.m_log.Debug((object)"Setting ShouldInitializeFlightlevel to true");
+                this.m_log.Debug("Setting ShouldInitializeFlightlevel to true");
                 flightSpec.ShouldInitializeFlightlevel = true;
             }
             if (!FMSProviderHandler.ValidateFMSProviderSettings(flightSpec, this.UserSettings))

@@ -20,9 +20,7 @@ using SelnoTix.Domain.Flight;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 
-using ASErrorhandling;
 using ASInterfaces.UserInterfaces;
-using ASUploadScheduleFlight;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
 using SelnoTix.Utility.ASErrorHandling;
@@ -34,7 +32,6 @@ using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
-using SelnoTix.Utility.ASUnits.ASVelocity;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASUnits.Pressure;
 using SelnoTix.Utility.ASUnits.Time;
@@ -693,7 +690,7 @@ namespace SelnoTix.Controller.FlightDataController
                 // Three outcomes: errors are reported, a flight that already exists online waits
                 // for the user to confirm overwriting, and otherwise the upload is committed at
                 // once.
-                if (m_PrepResult.Result == CBUploadResult.Error)
+                if (m_PrepResult.Result == CBUploadResult.Failure)
                 {
                     CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning, m_PrepResult.ErrorDescription, FlightSpec?.UniqueId);
                     m_log.CriticalError(string.Format("An error occurred during upload to CrewBriefing: {0}", m_PrepResult.ErrorDescription));
@@ -759,7 +756,7 @@ namespace SelnoTix.Controller.FlightDataController
                     text = m_CBFlightLogUploader.GetCBUploadValidationError(e2);
                 }
                 m_log.CriticalError($"An error occurred during upload to CrewBriefing. Code:{e.ErrorCode} Message:{e.Message}", e);
-                cBPrepareUploadFlightlogResult.Result = CBUploadResult.Error;
+                cBPrepareUploadFlightlogResult.Result = CBUploadResult.Failure;
                 cBPrepareUploadFlightlogResult.ErrorDescription = text;
                 return cBPrepareUploadFlightlogResult;
             }

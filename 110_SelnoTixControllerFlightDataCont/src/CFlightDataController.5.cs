@@ -6,33 +6,20 @@ using System.IO;
 
 using SelnoTix.Controller.FlightDataController.AmexsyUpload;
 using SelnoTix.Controller.DataController;
-using SelnoTix.Domain.ASCrew;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
-using SelnoTix.Domain.ASFlight.Entity.AircraftData;
-using SelnoTix.Domain.ASFLTFileFoundation.UploadFLT;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.Domain.ASUploadScheduleFlight.MediatorInterfaces;
-using SelnoTix.Domain.RaimPrediction.MediatorInterfaces;
-using SelnoTix.Domain.RaimPrediction;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Primitives;
-using SelnoTix.Utility.ASInteraction;
 using SelnoTix.Utility.ASUnits.Length;
 
-using ASFLTFileFoundation.FlightInformation.FlightPlan;
-using AMEXSYTextFileCreatorApp;
 using SelnoTix.Utility.ASUnits.ASMass;
 
 using CErrorController;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
-using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Enums;
-using SelnoTix.Domain.ASRWAnalysis;
-using SelnoTix.Domain.ASRWAnalysis.RWP;
-using SelnoTix.Domain.ASUploadSchedule.Enums;
 using SelnoTix.Configuration;
 
 namespace SelnoTix.Controller.FlightDataController
@@ -112,17 +99,17 @@ namespace SelnoTix.Controller.FlightDataController
             args.AdditionalInfo = "To turn on forced overwrite, please go to advanced settings and turn off the warning for overwriting downloaded flights.";
             args.Title = "Overwrite existing flight?";
             args.Severity = SelnoTix.Utility.ASErrorHandling.SeverityLevel.message;
-            args.Buttons = SelnoTix.Utility.ASInteraction.GeneralWarningDialogButtons.YesNo;
+            args.Buttons = GeneralWarningDialogButtons.YesNo;
             args.CallBack = CBFlightlogUploadAskUserIfAlreadyDownloadedFlightShouldBeOverwrittenCallBack;
 
             //send to upper layer
             OnShowDialogBox(args);
         }
 
-        public void CBFlightlogUploadAskUserIfAlreadyDownloadedFlightShouldBeOverwrittenCallBack(SelnoTix.Utility.ASInteraction.UserInteractionResults callBackResult)
+        public void CBFlightlogUploadAskUserIfAlreadyDownloadedFlightShouldBeOverwrittenCallBack(UserInteractionResults callBackResult)
         {
             // Only Yes continues the upload. No, or any other result, drops it without a message.
-            if (callBackResult == SelnoTix.Utility.ASInteraction.UserInteractionResults.Yes)
+            if (callBackResult == UserInteractionResults.Yes)
             {
                 // This finalizes m_PrepResult, not the prepResult given to
                 // askUserAboutOverwriteDownloadedFlight, so m_PrepResult must still hold that
@@ -247,7 +234,7 @@ namespace SelnoTix.Controller.FlightDataController
 
         #region " Events "
 
-        public void OnShowDialogBox(SelnoTix.Utility.ASInteraction.ShowDialogEventArgs args)
+        public void OnShowDialogBox(ShowDialogEventArgs args)
         {
             // With no subscriber the dialog is never shown, so the callback set in args never
             // runs, and an upload waiting for the overwrite answer never completes.

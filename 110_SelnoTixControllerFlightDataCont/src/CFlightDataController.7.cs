@@ -1,58 +1,33 @@
 namespace SelnoTix.Controller.FlightDataController
 {
-    using SelnoTix.Controller.CTTLPlanning;
     using SelnoTix.Controller.DataController;
     using SelnoTix.Controller.FlightDataController.EventArgClasses;
     using SelnoTix.Controller.FlightDataController.MinimumEquipmentList;
-    using SelnoTix.Controller.UserSettingsController;
     using SelnoTix.Domain.Aircraft;
-    using SelnoTix.Domain.ASAviationCodes;
-    using SelnoTix.Domain.ASCBUploader;
     using SelnoTix.Domain.ASFlight;
     using SelnoTix.Domain.ASFlight.Entity;
-    using SelnoTix.Domain.ASFlight.Entity.AircraftPerformance;
     using SelnoTix.Domain.ASFlight.Entity.FlightCalculation;
-    using SelnoTix.Domain.ASFlight.Entity.LandingAlternate;
-    using SelnoTix.Domain.ASFlight.Entity.MearTOMA.Mear;
-    using SelnoTix.Domain.ASFlight.Entity.MearTOMA.Toma;
-    using SelnoTix.Domain.ASFlight.Entity.RouteAmendments;
-    using SelnoTix.Domain.ASFlight.Entity.RWAnalysis;
-    using SelnoTix.Domain.ASFlight.Entity.RWAnalysis.RWOperationalLimits;
-    using SelnoTix.Domain.ASFlight.Entity.RWAnalysis.WindowsOverObstacles;
     using SelnoTix.Domain.ASFlight.FlightCalculation;
     using SelnoTix.Domain.ASFlight.FlightLog;
     using SelnoTix.Domain.ASFlight.FlightSpecification;
     using SelnoTix.Domain.ASInterfaces;
-    using SelnoTix.Domain.ASInterfaces.Entity.RunwayLengthAnalysis;
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-    using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PDP;
-    using SelnoTix.Domain.ASInterfaces.EntityInterfaces.RWAnalysisInterfaces;
-    using SelnoTix.Domain.ASInterfaces.FlightDataControllers;
     using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
     using SelnoTix.Domain.ASLocation;
-    using SelnoTix.Domain.ASMapEnabledItem;
     using SelnoTix.Domain.ASRoute;
-    using SelnoTix.Domain.CTTLPlanning.InitialFlightPlans;
     using SelnoTix.NavigationDatabase;
     using SelnoTix.NavigationDatabase.Entity;
     using SelnoTix.NavigationDatabase.Interfaces;
     using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
-    using SelnoTix.Utilities.ASDesignPatterns.Clone;
     using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
-    using SelnoTix.Utilities.ASIoUtility;
     using SelnoTix.Utility;
     using SelnoTix.Utility.ASErrorHandling;
-    using SelnoTix.Utility.TalraNor;
     using SelnoTix.Utility.ASUnits;
     using SelnoTix.Utility.ASUnits.Length;
-    using SelnoTix.Utility.ASWebservices;
     using ASRaimPrediction;
-    using ASRouteCalculator;
-    using ASServiceInterfaces.DataServices;
     using CErrorController;
     using ConfigurationUtilities;
     using NavLookup;
-    using NavLookup.Route;
     using System;
     using System.Collections;
     using System.Collections.Generic;
@@ -412,6 +387,11 @@ namespace SelnoTix.Controller.FlightDataController
         public virtual bool Update(ISubject source, IEvent raisedEvent, EventArgs args = null)
         {
             return true;
+        }
+
+        public void OnExceptionoccurred(ASException ex)
+        {
+            m_log.CriticalError("Exception raised by an observed subject", ex);
         }
         #endregion
 

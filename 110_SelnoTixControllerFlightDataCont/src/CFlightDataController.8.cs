@@ -1,38 +1,27 @@
+using ASInterfaces.UserInterfaces;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading;
 
 using SelnoTix.Controller.DataController;
-using SelnoTix.Domain.ASFlight.Entity.FlightNAV;
-using SelnoTix.Domain.ASFlight.Entity.FlightAdditionalProcedureDistances;
 using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
-using SelnoTix.Domain.ASFlight.Entity.FlightFuel;
-using SelnoTix.Domain.ASFlight.Entity.FlightLevel;
-using SelnoTix.Domain.ASFlight.Entity.FlightMEL;
-using SelnoTix.Domain.ASFlight.Entity.FlightRoute;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling;
-using SelnoTix.Domain.ASFlight.Entity.FlightTypeOfFlight;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utilities.ASDesignPatterns.TransactionControl;
-using SelnoTix.Utilities.ASPreferences.Resources;
 using SelnoTix.Utility.ASErrorHandling;
 using CErrorController;
-using OutputFileParser.Entity;
-using SelnoTix.Domain.ASFlight.Entity.FlightERA;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Utility.WelnoRex;
-using ConfigurationUtilities.ConfigModel;
 
 namespace SelnoTix.Controller.FlightDataController
 {

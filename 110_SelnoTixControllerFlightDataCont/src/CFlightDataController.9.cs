@@ -1,22 +1,17 @@
+using ASInterfaces.UserInterfaces;
 using SelnoTix.Controller.FlightDataController.Exceptions;
 using SelnoTix.Controller.FlightDataController.ReducedContingencyFuel;
-using SelnoTix.Controller.FlightDataController.States;
-using SelnoTix.Controller.Services;
 using SelnoTix.Domain.ASEnrouteTerrainAnalysis;
 using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.Exceptions;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
-using SelnoTix.Domain.ASFlight.FlightCalculation.CalculationManager;
-using SelnoTix.Domain.ASFlight.FlightCalculation.Interfaces;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASRoute;
-using SelnoTix.Domain.ASRWAnalysis.Exceptions;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
@@ -34,7 +29,6 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Threading;
 using SelnoTix.Controller.DataController;
-using SelnoTix.Controller.FlightDataController.Validation;
 using SelnoTix.Domain.ASInterfaces;
 
 namespace SelnoTix.Controller.FlightDataController

@@ -1,3 +1,5 @@
+using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
+using ASInterfaces.UserInterfaces;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -14,7 +16,6 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using CErrorController;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASUnits.ASMass;

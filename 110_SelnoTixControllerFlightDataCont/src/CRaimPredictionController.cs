@@ -1,14 +1,10 @@
 using ASConfiguration;
-using ASErrorhandling;
-using ASIoUtility;
 using ASRaimPrediction.Entity;
 using ASRaimPrediction.Mediator;
 using SelnoTix.Utility.ASErrorHandling;
 using Exception = System.Exception;
 using System.IO;
-using SelnoTix.Controller.Exceptions;
 using SelnoTix.NavigationDatabase.Interfaces;
-using ASDesignPatterns;
 using ASObserverPattern = SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 
 namespace SelnoTix.Controller.FlightDataController

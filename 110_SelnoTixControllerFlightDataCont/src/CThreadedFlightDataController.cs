@@ -10,14 +10,10 @@ using SelnoTix.Domain.ASFlight.FlightSpecification;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Domain.ASFlight.FlightCalculation.PPSFilesConverter;
 using SelnoTix.Domain.ASFlight.Exceptions;
-using SelnoTix.Domain.ASFlight.Extensions;
-using SelnoTix.Domain.ASFlight.FlightCalculation.PPS_EXEWrapper.Utility;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASFlight;
 using SelnoTix.Domain.ASFlight.Entity.FlightCalculation;
-using SelnoTix.Domain.ASFlight.FlightCalculation.PPS_EXEWrapper;
 using CErrorController;
 
 namespace SelnoTix.Controller.FlightDataController

@@ -7,7 +7,6 @@ using SelnoTix.Domain.ASRoute.FlightRouteController;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Utility.ASErrorHandling;
-using SelnoTix.Utility.ASIoUtility.CSVs.Interfaces;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -1,4 +1,3 @@
-using SelnoTix.Domain.ASEnrouteTerrainAnalysis.ETOPS;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Length;
 using System.Collections.Generic;

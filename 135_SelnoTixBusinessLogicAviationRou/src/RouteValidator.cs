@@ -21,6 +21,11 @@ namespace SelnoTix.Business.Logic.Aviation.Route
             m_Resolver = new ATCRouteResolverManager(navLookupService);
         }
 
+        /// <summary>Validates against the user's nav data valid at the departure time.</summary>
+        public RouteValidator(DateTime departureTime, IUser user) : this(new NavLookupService(departureTime, user))
+        {
+        }
+
         public IValidationResult ValidateRoute(DateTime departureTime, IUser user, string flightlevel, string depIcaoCode, string destIcaoCode, string atcRoute, bool onlySyntax = true, INAVDataSet navDataSet = null)
         {
             var resolved = m_Resolver.ResolveAtcRoute(depIcaoCode, destIcaoCode, atcRoute, flightlevel);

@@ -1,7 +1,7 @@
 // Stand-in for the crew-briefing back end's flight uploads (PPS-to-crew-briefing service): main logs, recalc/route
 // objects, FMS texts, ETOPS data and tray log lines are kept in data/records (flightlogs.txt, recalcroutes.txt,
 // fmsuploads.txt, etops.txt, traylogs.txt; line breaks as "\n"). A flight's status tells who downloaded it, from
-// data/records/downloads.txt ("<flight guid>;<user>"). The calls that store answer true.
+// data/records/downloads.txt ("<flight guid>;<user>;<time>"). The calls that store answer true.
 using System;
 using System.Linq;
 using System.ServiceModel;
@@ -43,7 +43,7 @@ namespace ASWebServicesStandIn
         {
             var id = m_Data.Records("flightlogs").LastOrDefault(r => r[1] == flightInfo?.GUIDid.ToString());
             var download = m_Data.Records("downloads").LastOrDefault(r => r[0] == flightInfo?.GUIDid.ToString());
-            return new FlightStatus { CBFlightlogId = id == null ? 0 : int.Parse(id[0]), DownloadedByUser = download?[1] };
+            return new FlightStatus { CBFlightlogId = id == null ? 0 : int.Parse(id[0]), DownloadedByUser = download?[1], DownloadedTime = download?.ElementAtOrDefault(2) };
         }
 
         /// <summary>Result 1 when the upload is kept; an empty text is refused (Result 0).</summary>

@@ -155,7 +155,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// </summary>
         /// <param name="flightLog">The flight log to search for a pilot.</param>
         /// <returns>The crew member who is the pilot, or null if none found.</returns>
-        public static ICrewMember GetCrewTypePilot(EFlightLog flightLog)
+        public static ICrewMember GetCrewTypePilot(this EFlightLog flightLog)
         {
             ICrewMember result = null;
             if (flightLog != null && flightLog.Parrent != null && flightLog.Parrent.AircraftState != null && flightLog.Parrent.AircraftState.Structure != null && flightLog.Parrent.AircraftState.Structure.CrewCompartmentList != null)

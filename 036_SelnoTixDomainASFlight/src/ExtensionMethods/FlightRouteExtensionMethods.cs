@@ -189,7 +189,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// Validate route
         /// </summary>
 
-        public static RouteValidationResult ValidateRoute(EFlightRoute selectedRoute, bool iUseSpecifiedATCRoutingForFilingFromRouteSetting, EFlightSpecification iFlightSpec, IAirport iDepartureAirport, IAirport iDestinationAirport, bool allowNonValidRoute)
+        public static RouteValidationResult ValidateRoute(this EFlightRoute selectedRoute, bool iUseSpecifiedATCRoutingForFilingFromRouteSetting, EFlightSpecification iFlightSpec, IAirport iDepartureAirport, IAirport iDestinationAirport, bool allowNonValidRoute)
         {
             bool lIsValid = true;
 
@@ -814,7 +814,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         #endregion
         #region Helper methods
 
-        public static Dictionary<string, List<string>> GetNoUseSidsForAirport(IUser user, string airportIcaoCode)
+        public static Dictionary<string, List<string>> GetNoUseSidsForAirport(this IUser user, string airportIcaoCode)
         {
             if (user == null || string.IsNullOrEmpty(airportIcaoCode))
             {
@@ -823,7 +823,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return Mediator.MSIDSTARAvailabilityManager.GetNoUseSids(user, airportIcaoCode);
         }
 
-        public static Dictionary<string, List<string>> GetNoUseStarsForAirport(IUser user, string airportIcaoCode)
+        public static Dictionary<string, List<string>> GetNoUseStarsForAirport(this IUser user, string airportIcaoCode)
         {
             if(user == null || string.IsNullOrEmpty(airportIcaoCode))
             {
@@ -1374,7 +1374,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return allUserNoUseStarList[airport.Identifier];
         }
 
-        public static Dictionary<string, List<string>> GetNoUseSids(EFlightSpecification flightSpec, IAirport airport)
+        public static Dictionary<string, List<string>> GetNoUseSids(this EFlightSpecification flightSpec, IAirport airport)
         {
             var outerDictionary = new Dictionary<string, Dictionary<string, List<string>>>();
 
@@ -1414,7 +1414,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return outerDictionary[airport.Identifier];
         }
             
-        public static Dictionary<string, List<string>> GetNoUseStars(EFlightSpecification flightSpec, IAirport airport)
+        public static Dictionary<string, List<string>> GetNoUseStars(this EFlightSpecification flightSpec, IAirport airport)
         {
             var outerDictionary = new Dictionary<string, Dictionary<string, List<string>>>();
             if (flightSpec == null)
@@ -2488,7 +2488,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
         }
 
-        public static List<IPoint> GetViaPoints(IEnumerable<IEViaNotVia> viaNotViaData, NavigationManager navManager)
+        public static List<IPoint> GetViaPoints(this IEnumerable<IEViaNotVia> viaNotViaData, NavigationManager navManager)
         {
             if (viaNotViaData == null)
             {
@@ -2515,7 +2515,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return viaPoints;
         }
 
-        public static List<IPoint> GetNotViaPoints(IEnumerable<IEViaNotVia> viaNotViaData, NavigationManager navManager)
+        public static List<IPoint> GetNotViaPoints(this IEnumerable<IEViaNotVia> viaNotViaData, NavigationManager navManager)
         {
             if (viaNotViaData == null)
             {

@@ -19,6 +19,11 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
 
         DispatchCalculation,
 
-        ForceCalculation
+        ForceCalculation,
+        Full = Main,
+        STANDARD = Main,
+        Mini_Route = RouteCompareSimple,
+        CompareRoute = RouteCompareSimple,
+        AutoUploadSchedule = Recalculate,
     }
 }

@@ -5,6 +5,8 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
     /// </summary>
     public enum FlightCalculatorType : int
     {
-        DefaultFlightCalculator
+        DefaultFlightCalculator,
+        PPS = DefaultFlightCalculator,
+        PPSRedirect = DefaultFlightCalculator,
     }
 }

@@ -28,5 +28,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         WebDispatch = 5,
         // 056: the auto-upload managers set this type
         USER,
+        AutoUploadSchedule = AutoDispatch,
+        AUTO = AutoDispatch,
     }
 }

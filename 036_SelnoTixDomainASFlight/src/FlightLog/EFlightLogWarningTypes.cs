@@ -7,6 +7,8 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
     {
         None,
         PaxOffLoad,
-        CargoOffLoad
+        CargoOffLoad,
+        PaxAutoOffloaded = PaxOffLoad,
+        LoadAutoOffloaded = CargoOffLoad,
     }
 }

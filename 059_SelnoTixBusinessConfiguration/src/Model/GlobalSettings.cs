@@ -113,7 +113,9 @@ namespace SelnoTix.Business.Configuration.Model
 
         [Description("Prompt for options")]
         Manual,
-        Callsign, Registration, BlankSignature
+        Callsign, Registration, BlankSignature,
+        Disabled = Off,
+        Hide = Off,
     }
 
     public enum MiniMapTypeSettings

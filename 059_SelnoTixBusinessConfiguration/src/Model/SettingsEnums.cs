@@ -49,6 +49,7 @@ namespace SelnoTix.Business.Configuration.Model
         FirstValidRoute,
         AllRoutes = 3,
         ValidRoutesAndValidCustomRoutes = 4,
+        OnlyValidAtcRoutesAllowed = 5,
     }
 
     /// <summary>
@@ -71,7 +72,9 @@ namespace SelnoTix.Business.Configuration.Model
         /// Exclude
         /// </summary>
         [Description("Exclude (noUpload)")]
-        Exclude
+        Exclude,
+        NoUploads = Exclude,
+        OnlyAutoUploads = Include,
     }
 
     /// <summary>
@@ -95,5 +98,6 @@ namespace SelnoTix.Business.Configuration.Model
         [Description("Dynamic and Company")]
         DynamicAndCompany,
         CompanyRouteAndOTS = 3,
+        Fpl = 4,
     }
 }

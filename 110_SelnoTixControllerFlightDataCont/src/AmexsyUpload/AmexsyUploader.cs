@@ -9,7 +9,6 @@ using ASConfiguration;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.UserInterfaces;
 using System.Configuration;
-using SelnoTix.Domain.ASInterfaces.FlightLog;
 
 namespace SelnoTix.Controller.FlightDataController.AmexsyUpload
 {
@@ -79,7 +78,7 @@ namespace SelnoTix.Controller.FlightDataController.AmexsyUpload
             }
             catch (Exception e)
             {
-                result.Result = CBUploadResult.Error;
+                result.Result = CBUploadResult.Failure;
                 result.ResultHeader = "Error filing via AMEXSY";
                 result.ResultMessage = e.Message;
             }

@@ -1,6 +1,7 @@
+using ASInterfaces.UserInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using System;
 

@@ -1,7 +1,6 @@
 using NavLookup;
 using System;
 using SelnoTix.NavigationDatabase.Interfaces;
-using GAirport = SelnoTix.Domain.Airport.GAirport;
 
 namespace SelnoTix.Controller.FlightDataController.ExtensionMethods
 {

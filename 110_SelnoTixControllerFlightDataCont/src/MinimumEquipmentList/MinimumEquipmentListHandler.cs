@@ -85,7 +85,7 @@ namespace SelnoTix.Controller.FlightDataController.MinimumEquipmentList
             {
                 oldGuid = flightSpec.MelSpecification.LastWarningMessageGuid;
             }
-            MMelManager manager = MMelManager.CreateManagerInstance(flightSpec.User);
+            MMelManager manager = (MMelManager)MMelManager.CreateManagerInstance(flightSpec.User);
             manager.Recalculate(flightSpec, keepAdjusted);
             if (oldGuid != Guid.Empty && flightSpec != null && flightSpec.MelSpecification == null)
             {

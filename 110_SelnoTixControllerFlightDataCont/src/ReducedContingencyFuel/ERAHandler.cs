@@ -5,7 +5,6 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Primitives;
 
-using SelnoTix.Utility.ASUnits.Length.Units;
 using SelnoTix.Utility.ASUnits.Length;
 using SelnoTix.Utility.ASGeometry.Shapes;
 using SelnoTix.Utility.ASGeometry.Coordinates;
@@ -53,7 +52,7 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             }
         }
 
-        public ERAHandler( IEFlightSpecification iFlightSpec, EFlightLog iFlightLog)
+        public ERAHandler( IEFlightSpecification iFlightSpec, EFlightLog iFlightLog = null)
             : base(iFlightSpec, iFlightLog)
         {}
 

@@ -12,6 +12,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 using SelnoTix.Utility.ASGeometry.Primitives;
+using SelnoTix.Utility.ASGeometry.Shapes;
 
 namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
 {
@@ -71,7 +72,7 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
                 // runway length are kept. The predicate runs lazily and reads Aircraft at
                 // enumeration time.
                 IEnumerable<IAirport> airports = AirportManagerInstance.GetAirports(searchString, false).Values.AsEnumerable().Where(
-                    a => Aircraft.Type.MinRunwayLength.BaseValue == 0 || (a.LongestRunwayLength() >= Aircraft.Type.MinRunwayLength)
+                    a => Aircraft.Type.MinRunwayLength.BaseValue == 0 || (SelnoTix.Domain.Airport.ConvertExtensionMethods.LongestRunwayLength(a) >= Aircraft.Type.MinRunwayLength)
                     );
 
                 t.PrintInterMediatePoint("Airports retrieved");
@@ -269,6 +270,12 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             return decPos;
         }
                
+        public override ASPoint GetDecisionPoint()
+        {
+            ASPolyline flightPath = GetFlightPathAsPolyLine();
+            return flightPath == null ? null : flightPath.CalculateIntermediatePoint(GetFlightPathFractionCenterPoint());
+        }
+
         private ICoordinate GetDecisionPointFromRCFWayPoint()
         {
             ISphericalCoordinate rcfWayPointDecisionPoint = null;

@@ -33,7 +33,8 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         Default,
         Longest,
         Shortest,
-        None
+        None,
+        SelectClosestToDepartureOrArrival
     }
 
 

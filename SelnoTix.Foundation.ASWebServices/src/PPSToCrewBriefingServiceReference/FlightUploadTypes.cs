@@ -25,5 +25,6 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
     {
         [DataMember] public int CBFlightlogId { get; set; }
         [DataMember] public string DownloadedByUser { get; set; }
+        [DataMember] public string DownloadedTime { get; set; }
     }
 }

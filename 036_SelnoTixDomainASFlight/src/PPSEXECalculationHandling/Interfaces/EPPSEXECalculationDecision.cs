@@ -8,6 +8,9 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces
         NotSet,
         Invoked,
         ReusedResult,
-        Aborted
+        Aborted,
+        DISPLAY,
+        LOAD_REFERENCE_FLIGHTLOG,
+        NOT_SET = NotSet,
     }
 }

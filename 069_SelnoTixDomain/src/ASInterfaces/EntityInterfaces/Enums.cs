@@ -44,6 +44,16 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         INFO = 36,
         TITLE = 37,
         RMK_Staying = 38,
+        COLE,
+        DARKNESS,
+        EETFIR,
+        FAIR,
+        NORM,
+        ON_DEMAND_FA,
+        PIC,
+        RIFF,
+        RVSM,
+        SIC,
     }
 
     /// <summary>

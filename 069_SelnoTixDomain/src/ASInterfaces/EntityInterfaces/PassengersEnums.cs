@@ -13,6 +13,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Infant,
         HalfAdult,
         BLUE = 7,
+        Total,
     }
 
     /// <summary>
@@ -25,6 +26,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         PaxCompartments = 2,
         StandardPaxLoad = Standard,
         AdultLoad = Adult,
+        Simple = Standard,
+        DividedAndDistributed = PaxCompartments,
     }
 
     /// <summary>

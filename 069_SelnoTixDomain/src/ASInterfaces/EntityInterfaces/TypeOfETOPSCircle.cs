@@ -16,5 +16,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         EMERGENCY = Structual0,
         OEI = Structual1,
         LTE = Structual2,
+        StructualCircle = 7,
+        MinimumCircle,
+        CustomCircle = Custom,
+        EngineCircle = CriticalEngineOut,
     }
 }

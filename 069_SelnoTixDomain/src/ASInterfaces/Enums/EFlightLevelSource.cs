@@ -24,5 +24,15 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Lido = 10,
         PDPPlanning = 11,
         User = ByUserSelection,
+        Auto,
+        Automatic,
+        FlightRouteFL,
+        Fpl,
+        MEL,
+        OptimumFL,
+        ReceommendedByFlight,
+        None = NotSet,
+        Route = ByRouteSelection,
+        COMPANY = ByCompanyRouteRestrictions,
     }
 }

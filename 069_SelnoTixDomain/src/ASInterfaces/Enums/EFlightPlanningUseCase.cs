@@ -16,6 +16,14 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         CopyFromPreviouslyFiled = 5 , //read-only = false, mainlog = false
         CreateFromScheduled = 6 , //read-only = false, mainlog = false
         CreateReclearanceInFlight = 7 , //read-only = false, mainlog = false
-        OpenAsManualATCSheet = 8 //read-only = false, mainlog = false
+        OpenAsManualATCSheet = 8, //read-only = false, mainlog = false
+        Antidote,
+        ContingencyFuel,
+        RouteLab,
+        RouteResearch,
+        Simulation,
+        SlideShow,
+        None = NotSet,
+        NextLeg = CreateNextLeg,
     }
 }

@@ -18,5 +18,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         UploadWithoutSignature = 3,
         CaptainSignatureType = 4,
         Daytime = 5,
+        AutoSignature,
+        PPS,
     }
 }

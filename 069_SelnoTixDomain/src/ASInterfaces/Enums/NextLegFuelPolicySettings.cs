@@ -29,5 +29,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         PerHour = 7,
         UseTankeringDependingNextLegMinReqFuel = 8,
         WithContingencyFuel = 9,
+        Appropriately,
+        TakeoffMissionPlusNextLeg,
+        None = NotDefined,
     }
 }

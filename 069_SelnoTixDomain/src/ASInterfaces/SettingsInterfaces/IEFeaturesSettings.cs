@@ -146,6 +146,7 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         [Description("First valid route")] FirstValidRoute,
         [Description("Strict")] Strict,
         [Description("Standard")] Standard,
+        OnlyValidAtcRoutesAllowed,
     }
     
     /// <summary>

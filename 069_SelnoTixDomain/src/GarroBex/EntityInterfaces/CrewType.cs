@@ -48,5 +48,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		Trainee = 10,
 		CBN = CabinAttendant,
 		PIC = Pilot,
+		CP = Pilot,
+		FO = FirstOfficer,
 	}
 }

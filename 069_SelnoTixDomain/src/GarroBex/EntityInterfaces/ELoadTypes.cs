@@ -11,5 +11,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Payload,
 
         ZeroFuelMass,
+        CargoLoadType1 = Cargo,
     }
 }

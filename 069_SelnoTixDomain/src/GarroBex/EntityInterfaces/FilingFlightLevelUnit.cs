@@ -13,5 +13,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         PlainAltitude,
         StandardMetric,
         VisualFlightRules,
+        M = StandardMetric,
 	}
 }

@@ -61,5 +61,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		PolicyAU = 27,
 		RampFuel = 28,
 		TLW_PERCENT = 29,
+		NextLeg,
+		NextLegUnknown,
+		TrueFuel,
+		Value,
+		None = NONE,
     }
 }

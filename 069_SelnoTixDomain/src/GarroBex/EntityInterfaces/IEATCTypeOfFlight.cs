@@ -33,5 +33,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		STATE = 9,
 		Special = 10,
 		SpecialMilitary = 11,
+		Lifeguard,
+		PrivateFlight,
+		VIP,
+		VitalFlight,
+		General = GeneralAviation,
 	}
 }

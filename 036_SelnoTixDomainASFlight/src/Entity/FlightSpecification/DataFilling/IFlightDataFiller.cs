@@ -35,7 +35,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
         Mainlog,
         Mel,
         FuelStatistics,
-        ChangeAircraftSettings
+        ChangeAircraftSettings,
+        ATCRemarksFiller,
+        CSVDataFiller,
+        CalculatedDataFiller,
+        CruiseProfiles,
+        ERAHandler,
+        FlightRouteFiller,
+        OFPFuel,
+        SelectableAirports,
     }
 
     /// <summary>

@@ -9,6 +9,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
         I,
         V,
         Y,
-        Z
+        Z,
+        IFR = I,
+        VFR = V,
+        IFRThenVFR = Y,
+        VFRThenIFR = Z,
     }
 }

@@ -26,6 +26,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         IFRFirst = IFR_THEN_VFR,
         VFRFirst = VFR_THEN_IFR,
         IFRThenVFR = IFR_THEN_VFR,
-        VFRThenIFR = VFR_THEN_IFR
+        VFRThenIFR = VFR_THEN_IFR,
+        YFlightsIFRfirst = IFR_THEN_VFR,
+        ZFlightsVFRfirst = VFR_THEN_IFR,
     }
 }

@@ -26,6 +26,10 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         SPECIALFLIGHT = Other,
         // 036's names of the flights that ICAO files as type X; off the wire.
         Special = Other,
-        Informational = Other
+        Informational = Other,
+        Lifeguard,
+        PrivateFlight,
+        VIP,
+        VitalFlight,
     }
 }

@@ -15,6 +15,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         Heavy, 
         [EnumMember]
-        Super
+        Super,
+        SuperHeavy = Super,
     }
 }
