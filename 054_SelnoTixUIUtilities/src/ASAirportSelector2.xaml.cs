@@ -1,4 +1,6 @@
 using System;
+using SelnoTix.UIUtilities.AirportSelectability;
+using SelnoTix.UIUtilities.Common;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;

@@ -9,5 +9,9 @@ namespace SelnoTix.Utility.ASErrorHandling
 		/// Constructing one logs it at once through ASException, even if it is never thrown.
 		/// </summary>
 		protected ASApplicationException(SeverityLevel severityLevel, string message, Exception innerException, object sender) : base(severityLevel, message, innerException, sender) { }
+		/// <summary>
+		/// The same, for exceptions that name no sender (112's flight planning exceptions).
+		/// </summary>
+		protected ASApplicationException(SeverityLevel severityLevel, string message, Exception innerException) : this(severityLevel, message, innerException, null) { }
 	}
 }

@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.Utility.ASGeometry.Algorithms.Geodesy;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;

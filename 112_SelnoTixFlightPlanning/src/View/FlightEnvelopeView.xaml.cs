@@ -1,4 +1,5 @@
 using System;
+using Telerik.Windows.Documents.Model;
 using System.IO;
 using System.Windows;
 using System.Windows.Controls;

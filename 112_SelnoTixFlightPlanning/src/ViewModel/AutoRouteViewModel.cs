@@ -857,7 +857,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			return !IsGeneratingRoute;
 		}
 
-		private SelnoTix.FlightPlanning.SpecificRouteTypeModel m_Parent;
+		private SelnoTix.FlightPlanning.ViewModel.SpecificRouteTypeModel m_Parent;
 		private SelnoTix.Controller.FlightDataController.CFlightDataController m_Controller;
 		private bool m_ShowConstrainedAirspaces;
 

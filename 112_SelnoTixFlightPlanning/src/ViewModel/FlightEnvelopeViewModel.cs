@@ -9,7 +9,6 @@ using static SelnoTix.FlightPlanning.Strings;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.UIUtilities.Preview_Control;
-using SelnoTix.UIUtilities.Preview_Control.ASPreviewControl.SimpleMessageExpander;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.ASMass;

@@ -2,7 +2,6 @@ using SelnoTix.Controller.FlightDataController;
 using SelnoTix.FlightPlanning.Exceptions;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.UIUtilities.Preview_Control;
-using SelnoTix.UIUtilities.Preview_Control.ASPreviewControl.SimpleMessageExpander;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 using CErrorController;

@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 using System.ComponentModel;
 using System.Configuration;
 using System.Windows;

@@ -435,7 +435,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                         displayItem.setDistanceCalculationDelegate(getLongestrunway);
                     }
 
-                    Func<ASLength> getNVP = () => airport.LongestRunwayLength();
+                    Func<ASLength> getNVP = () => ConvertExtensionMethods.LongestRunwayLength(airport);
 
                     displayItem.setLongestRunwayLengthDelegate(getNVP);
 

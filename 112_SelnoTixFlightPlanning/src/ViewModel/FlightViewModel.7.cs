@@ -1,4 +1,5 @@
 using SelnoTix.Domain.Airport;
+using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.Domain.ASFlight;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;

@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 using SelnoTix.UIUtilities.ASAirportSelector;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -665,8 +666,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// </summary>
         private ObservableCollection<OptFlightlevel> m_OptFlightLevels = null;
 
-        private string m_ADEPRunwaySearchString = "";
-        private string m_DESTRunwaySearchString = "";
         private string m_ALT1RunwaySearchString = "";
         private string m_ALT2RunwaySearchString = "";
         private string m_DALTRunwaySearchString = "";

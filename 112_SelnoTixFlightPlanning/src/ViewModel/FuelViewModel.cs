@@ -2735,7 +2735,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
         #region UserProperty
 
-        protected SelnoTix.Domain.ASInterfaces.UserInterfaces.IUser User => FlightDataController.User;
+        protected global::ASInterfaces.UserInterfaces.IUser User => FlightDataController.User;
 
         #endregion
 

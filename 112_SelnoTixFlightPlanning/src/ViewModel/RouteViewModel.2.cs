@@ -1,3 +1,4 @@
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.FlightPlanningViewBaseClasses.Interface;

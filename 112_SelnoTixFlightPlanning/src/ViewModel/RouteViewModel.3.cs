@@ -21,7 +21,6 @@ using SelnoTix.Utility.ASUnits.Currency;
 using System;
 using SelnoTix.Controller.RouteDataController.Model;
 using GalaSoft.MvvmLight.Command;
-using static CErrorController.CInfoErrorController.EndpointErrorVisualiser;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {
@@ -613,11 +612,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
-        public SelnoTix.FlightPlanning.ViewModel.RouteFinder.SpecificRouteTypeModel DestinationModel { get; set; }
-        public SelnoTix.FlightPlanning.ViewModel.RouteFinder.SpecificRouteTypeModel Alternate1Model { get; set; }
-        public SelnoTix.FlightPlanning.ViewModel.RouteFinder.SpecificRouteTypeModel Alternate2Model { get; set; }
-        public SelnoTix.FlightPlanning.ViewModel.RouteFinder.SpecificRouteTypeModel DepartureAlternateModel { get; set; }
-        public SelnoTix.FlightPlanning.ViewModel.RouteFinder.SpecificRouteTypeModel PDPModel { get; set; }
+        public SpecificRouteTypeModel DestinationModel { get; set; }
+        public SpecificRouteTypeModel Alternate1Model { get; set; }
+        public SpecificRouteTypeModel Alternate2Model { get; set; }
+        public SpecificRouteTypeModel DepartureAlternateModel { get; set; }
+        public SpecificRouteTypeModel PDPModel { get; set; }
 
 
         public IMassUnit DefaultMassUnit

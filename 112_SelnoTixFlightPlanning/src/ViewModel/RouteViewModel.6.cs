@@ -223,7 +223,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         }
 
         private IPPS8NavLookupService GetNavLookup(DateTime dateTime
-            , Domain.ASInterfaces.UserInterfaces.IUser user)
+            , global::ASInterfaces.UserInterfaces.IUser user)
         {
             return NavLookup.NavLookupService.Instance(dateTime, user);
         }

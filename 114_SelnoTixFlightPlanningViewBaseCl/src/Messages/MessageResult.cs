@@ -7,6 +7,12 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Messages
     {
         Cancel,
 
-        Save
+        Save,
+
+        // The answers of 112's confirmation dialogs (web views and their view models).
+        Yes,
+        No,
+        OK = Yes,
+        Ok = Yes
     }
 }

@@ -9,6 +9,11 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
         AwatingInput,
         Ok,
 
-        Error
+        Error,
+
+        // The names the guide items (112) give the states.
+        Default = NotSet,
+        NotCompleted = AwatingInput,
+        Completed = Ok
     }
 }

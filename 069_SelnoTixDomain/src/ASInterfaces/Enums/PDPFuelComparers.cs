@@ -9,6 +9,10 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         TripContingencyFinalReservesFuelComparer = 0, 
 
         ///used in strict mode
-        TotalFuelComparer = 1
+        TotalFuelComparer = 1,
+
+        // The names 112's PDP comparer factory gives them.
+        TripContingencyFinalReservesFuel = TripContingencyFinalReservesFuelComparer,
+        TotalFuel = TotalFuelComparer
     }
 }

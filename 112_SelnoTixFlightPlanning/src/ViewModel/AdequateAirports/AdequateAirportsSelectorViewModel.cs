@@ -311,7 +311,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.AdequateAirports
             // from destination scores 500, while 300 from departure and 100 from destination
             // scores 700, so airports near departure come first. ToList fixes the order once so
             // the sort is not run again each time the result is enumerated.
-            return airportList.Where(a => a.LongestRunwayLength() >= ASLength.Create(new Feet(), MinimumRunwayLength)).OrderBy(a => a.Position.CalcDistanceTo(departureAirport.Position) * 2 + a.Position.CalcDistanceTo(destinationAirport.Position)).ToList();
+            return airportList.Where(a => ConvertExtensionMethods.LongestRunwayLength(a) >= ASLength.Create(new Feet(), MinimumRunwayLength)).OrderBy(a => a.Position.CalcDistanceTo(departureAirport.Position) * 2 + a.Position.CalcDistanceTo(destinationAirport.Position)).ToList();
         }
         #endregion
 

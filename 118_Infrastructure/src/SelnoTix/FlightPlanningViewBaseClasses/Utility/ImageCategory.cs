@@ -93,6 +93,9 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         NavigationAids = Map,
         // Names 116 uses: its ribbon launch logo and the validation result icons.
         Logo24x24 = RibbonImage,
-        ValidationImages = Validation
+        ValidationImages = Validation,
+        // Names of the airport picker (054) and the route grid (112) for its icons.
+        LARGE_DAY_ICONS = AirportSelectorImage,
+        Airport = AirportSelectorImage
     }
 }
