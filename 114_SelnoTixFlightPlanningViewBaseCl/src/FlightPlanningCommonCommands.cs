@@ -481,7 +481,7 @@ namespace SelnoTix.FlightPlanningViewBaseClasses
 
             foreach (var doc in documents)
             {
-                byte[] data = doc.Data;
+                byte[] data = (byte[])doc.Data;
                 // Documents with zero-length data are skipped and produce no file.
                 if (data.Length != 0)
                 {
