@@ -12,6 +12,7 @@ using ASInterfaces.UserInterfaces;
 using PPSCodeVerify;
 using System;
 using Unity;
+using WebServiceFactory = SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 
 namespace SelnoTix.Domain.BorderIntersection.Managers
 {

@@ -1,12 +1,16 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
-using System.ServiceModel;
+using SelnoTix.Domain.BorderIntersection;
 using SelnoTix.Domain.BorderIntersection.Entity;
 using SelnoTix.Domain.BorderIntersection.Managers;
+using SelnoTix.Domain.Users;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using SelnoTix.Tests.ASWebServices;
+using SelnoTix.Tests.DomainASFlight;
+using SelnoTix.Tests.DomainASLocation;
 using Unity;
 using Xunit;
 using WS = SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference;
@@ -14,10 +18,11 @@ using WS = SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference;
 namespace SelnoTix.Tests.DomainBorderIntersection
 {
     /// <summary>
-    /// J2 from the request that RequestFactory builds to the service call the manager makes (the
-    /// manager and RequestFactory take 036's flight, which is not built yet).
+    /// The border intersection manager and the request it sends to the border service of stubs/ASWebServicesStandIn.
+    /// The manager's translation of an answer needs the flight log's events, which no flight log of 036 has yet (see
+    /// README), so J2 is followed up to the service's answer.
     /// </summary>
-    [Collection("WebServiceFactories")]
+    [Collection(Installation.Collection)]
     public class BorderIntersectionServiceTests
     {
         public BorderIntersectionServiceTests()
@@ -25,55 +30,66 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             WebServiceFactoryFacade.RegisterBorderIntersectionService(StandIn.Url("BorderIntersectionService"));
         }
 
-        private static BorderIntersectionRequest Request(string route, string destination) => new BorderIntersectionRequest
+        private static readonly User Dispatcher = new User { PPSName = "SNX", PPSUserName = "dispatch1" };
+
+        // The FIRs Langen (west of 10E) and Munich, as a caller may name them.
+        private static BorderIntersectionParameters Firs() => new BorderIntersectionParameters
         {
-            PPSName = "SNX",
-            PPSUserName = "dispatch1",
             CalculateCountryBorderIntersections = true,
-            CalculateAllFIRIntersections = true,
-            FirsToCalculateIntersections = new IAirspace[0],
-            FlightSpecification = new FlightSpecification
+            FirsToCalculateIntersections = new List<Airspace>
             {
-                DepartureAirport = "EDDM",
-                DestinationAirport = destination,
-                ATCRoute = route,
-                ScheduledTimeOfDeparture = new DateTime(2026, 5, 1, 8, 0, 0),
-                CalculationOptions = new FlightCalculationOptions { SIDSTAROptions = new FlightCalculationSIDSTAROptions { UseLongestSIDSTAR = true } }
+                new FIR { Name = "EDGG", Shape = "POLYGON((6 48, 10 48, 10 52, 6 52, 6 48))", UpperFLLimit = 660 },
+                new FIR { Name = "EDMM", Shape = "POLYGON((10 47, 13 47, 13 52, 10 52, 10 47))", UpperFLLimit = 660 }
             }
         };
 
-        private static WS.BorderIntersectionResponse Calculate(BorderIntersectionRequest request)
+        // J2: the request of the flight EDDF FFM UL975 MIQ EDDM is answered with its airports (in their FIRs), waypoints
+        // and the border of the FIRs asked for between them, in distance order.
+        [Fact]
+        public void J2_RequestOfAFlightIsAnsweredWithItsBordersInRouteOrder()
         {
-            using (var service = WebServiceFactoryContainer.WebServiceFactories.Resolve<IBorderIntersectionServiceFactory>().GetBorderIntersectionService())
-                return service.CalculateBorderIntersection(request);
+            using (var installed = new InstalledFlight())
+            {
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                flight.FlightRoute = flight.DestinationFlightRouteController.CreateFlightRoute(flight.FlightRules, "DCT FFM UL975 MIQ DCT",
+                    SelnoTix.Domain.ASRoute.ExtentionMethods.SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification());
+
+                var request = RequestFactory.CreateBorderIntersectionRequest(Dispatcher, flight, Firs());
+                WS.BorderIntersectionResponse response;
+                using (var service = WebServiceFactoryContainer.WebServiceFactories.Resolve<IBorderIntersectionServiceFactory>().GetBorderIntersectionService())
+                    response = service.CalculateBorderIntersection(request);
+
+                Assert.True(response.Success);
+                Assert.Equal(new[] { "EDGG", "FFM", "EDGG-EDMM", "MIQ", "EDMM" }, response.IntersectionPoints.Select(p =>
+                    p is WS.InputPoint input ? input.Id : p is WS.BorderIntersectionPoint border ? border.Exit.Name + "-" + border.Entry.Name : ((WS.StartEndPoint)p).FIR));
+                Assert.Equal(response.IntersectionPoints.Select(p => p.DistanceFromStart).OrderBy(d => d), response.IntersectionPoints.Select(p => p.DistanceFromStart));
+                Assert.Equal("UL975", response.IntersectionPoints.OfType<WS.InputPoint>().First().SegmentToNextPoint);
+            }
         }
 
-        // J2: Munich - Salzburg - Vienna - Bratislava crosses DE/AT and AT/SK and the FIRs between them, in route order.
+        // J2's error path: a flight the service can't place is refused with its fault, which the callback gets.
         [Fact]
-        public void RouteCrossesCountriesAndFirsInOrder()
+        public void J2_ServiceFaultGoesToTheCallback()
         {
-            var response = Calculate(Request("DCT SBG UL856 NATEX DCT", "LZIB"));
-
-            Assert.True(response.Success);
-            var crossings = response.IntersectionPoints.OfType<WS.BorderIntersectionPoint>().ToList();
-            var countries = crossings.Where(c => c.IntersectionNodeType == WS.IntersectionNodeType.CountryIntersection)
-                                     .Select(c => ((WS.NationalAirspace)c.Exit).CountryCode + "-" + ((WS.NationalAirspace)c.Entry).CountryCode);
-            Assert.Equal(new[] { "DE-AT", "AT-SK" }, countries);
-            Assert.Equal(new[] { "EDMM-LOVV", "LOVV-LZBB" }, crossings.Where(c => c.IntersectionNodeType == WS.IntersectionNodeType.FirIntersection)
-                                                                        .Select(c => ((WS.FIR)c.Exit).ICAOCode + "-" + ((WS.FIR)c.Entry).ICAOCode));
-            Assert.Equal(response.IntersectionPoints.Select(p => p.DistanceFromStart).OrderBy(d => d), response.IntersectionPoints.Select(p => p.DistanceFromStart));
-            var sbg = response.IntersectionPoints.OfType<WS.InputPoint>().First();
-            Assert.Equal("SBG", sbg.Id);
-            Assert.Equal("UL856", sbg.SegmentToNextPoint);
-            Assert.Equal(1.0, response.IntersectionPoints.Last().Fraction, 6);
+            using (var installed = new InstalledFlight())
+            {
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                flight.DestinationAirport = installed.Airport("EKCH");
+                Exception failure = null;
+                Assert.Null(BorderIntersectionManager.CalculateBorderIntersections(Dispatcher, flight, null, Firs(), e => failure = e));
+                Assert.Contains("EKCH", failure.Message);
+            }
         }
 
-        // J2's error path: the service's InvalidRequestFault is what the manager hands to its callback.
+        // J1: no licence is granted here (offline, and refused online), so no account is licensed; nor is a missing one.
         [Fact]
-        public void UnknownAirportIsAnInvalidRequestFault()
+        public void J1_AnAccountWithoutLicenceIsNotLicensed()
         {
-            var fault = Assert.Throws<FaultException<WS.InvalidRequestFault>>(() => Calculate(Request("DCT", "XXXX")));
-            Assert.Contains("XXXX", fault.Detail.ErrorMessage);
+            Assert.False(BorderIntersectionManager.IsLicensed(new EAccount { Name = "Nordic Air" }));
+            Assert.False(BorderIntersectionManager.IsLicensed((global::ASInterfaces.UserInterfaces.IUser)null));
+            Assert.False(BorderIntersectionManager.IsLicensed((global::ASInterfaces.UserInterfaces.IAccount)null));
         }
     }
 }

@@ -77,5 +77,6 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         CUSTOMNAV,
         NDBData = 25,
         ROUTE,
+        ASPermitConfig,
     }
 }
