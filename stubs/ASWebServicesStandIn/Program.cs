@@ -3,7 +3,8 @@
 // and 045's ReportingService: control panel, crew briefing user, customer code (licence), token (sign-in),
 // error feedback, telemetry, GarneRix runway analysis, crew-briefing feeds, charts, PDFs, RAIM, EROPS,
 // scheduled flights, terrain, border intersection, AMEXSY flight messages, route generation, MEL data,
-// flight-plan validation, runway selection, risk assessment, CFMU routes, flight registration, ...), and
+// flight-plan validation, runway selection, risk assessment, CFMU routes, flight registration, APG's runway-analysis
+// data and performance (PerfSVC) services, ...), and
 // the web configurations API, the routes-fetcher API and the risk assessment PDFs (plain HTTP, with the
 // settings providers' configuration API). It answers from the request and
 // from the data files in data/; what callers send is kept in data/records/. The licence server
@@ -73,6 +74,8 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference.IFlightRegistration>(new FlightRegistrationStandIn(data), baseAddress + "FlightRegistrationService");
             new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
             Host<SelnoTix.Foundation.ASWebServices.USRouteServiceReference.IUSRoute>(new USRouteStandIn(data), baseAddress + "USRouteService");
+            Host<SelnoTix.Foundation.ASWebServices.RunwayAnalysisDataServiceReference.IRunwayAnalysisData>(new RunwayAnalysisDataStandIn(data), baseAddress + "RunwayAnalysisDataService");
+            new APGPerformanceStandIn("http://*:" + port + "/MobilePerform4/").Start();
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
             new UploadedDocumentsViewerStandIn(data, "http://*:" + port + "/UploadedDocumentsViewer/").Start();

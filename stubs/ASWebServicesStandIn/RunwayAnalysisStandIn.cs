@@ -33,7 +33,8 @@ namespace ASWebServicesStandIn
         public RWACalculationResult GetRunwayAnalysisTLR(ReportRWARequest request)
         {
             var results = m_Data.Records("rwa-results").Where(r => r[0] == request.FlightSpecGuid.ToString())
-                                .Select(r => new AirportCalculationResult { AirportICAOId = r[1], Runway = r[2], Flap = r[3], LimitCode = r[4], SolutionID = r[5] });
+                                .Select(r => new AirportCalculationResult { AirportICAOId = r[1], Runway = r[2], Flap = r[3], LimitCode = r[4], SolutionID = r[5],
+                                    MaxWeight = r.Length > 7 && r[6].Length > 0 ? new Weight { Value = double.Parse(r[6], System.Globalization.CultureInfo.InvariantCulture), Unit = r[7] } : null });
             return new RWACalculationResult { FlightSpecGuid = request.FlightSpecGuid, AirportResultList = results.ToArray() };
         }
 
@@ -66,7 +67,8 @@ namespace ASWebServicesStandIn
                 return new AdvancedResultResponse { IsValid = false, Error = "No airport results for flight " + request.FlightSpecGuid };
 
             foreach (var airport in request.AirportResultList)
-                m_Data.Record("rwa-results", request.FlightSpecGuid, airport.AirportICAOId, airport.Runway, airport.Flap, airport.LimitCode, airport.SolutionID);
+                m_Data.Record("rwa-results", request.FlightSpecGuid, airport.AirportICAOId, airport.Runway, airport.Flap, airport.LimitCode, airport.SolutionID,
+                              airport.MaxWeight?.Value.ToString(System.Globalization.CultureInfo.InvariantCulture), airport.MaxWeight?.Unit);
             m_Data.Record("rwa-status", request.FlightSpecGuid, "Completed");
             return new AdvancedResultResponse { IsValid = true };
         }
@@ -84,6 +86,8 @@ namespace ASWebServicesStandIn
                 return new RWAResponse { Status = "Rejected", ErrorMessage = "The request names no flight specification." };
 
             m_Data.Record("rwa-status", flight, "Queued", kind);
+            var spec = request.FlightLog.FlightSpecification;
+            m_Data.Record("rwa-flights", flight, spec.DepartureAirport?.ICAO, spec.DestinationAirport?.ICAO, spec.ALT1?.ICAO, spec.ALT2?.ICAO, spec.DALT?.ICAO);
             return new RWAResponse { FlightSpecGuid = flight, Status = "Queued" };
         }
 

@@ -141,7 +141,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter
                 using (var wsRunwayAnalysisService = WebServiceFactoryFacade.GetRunwayAnalysisGarneRixService(usernameString, password))
                 {
                     log.InfoFormat("Created request for report Runway Analysis client for service at '{0}'.", wsRunwayAnalysisService.RunwayAnalysisGarneRixServiceEndpoint);
-                    Foundation.ASWebServices.RunwayAnalysisGarneRixServiceReference.RWAResponse rwaResponse;
+                    GarneRixWebService.RunwayAnalysisGarneRixServiceReference.RWAResponse rwaResponse;
                     // The call runs inside an OperationContextScope on the client's inner channel.
                     // The scope is closed before the response is translated, so the translation
                     // has no access to that operation context.

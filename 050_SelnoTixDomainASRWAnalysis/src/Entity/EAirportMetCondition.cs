@@ -120,7 +120,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
             // the angle is true-north referenced.
             if (iSlashIndex < 0)
             {
-                windDirection = new ASAngle(AngleSystemType.MagneticNorthReferenced);
+                windDirection = new ASAngle(AngleSystemType.Degree);
                 windSpeedInKnots = 0;
                 return true; //This is acceptable
             }
@@ -130,7 +130,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
             {
                 iWindDir = 0;
             }
-            windDirection = new ASAngle((double)iWindDir, AngleSystemType.TrueNorthReferenced);
+            windDirection = new ASAngle((double)iWindDir, AngleSystemType.Degree);
 
             int iWindSpeed;
 

@@ -5,11 +5,10 @@ using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using System;
-using ASAviationCodes;
+using SelnoTix.Utility.ASAviationCodes;
 using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
-using SelnoTix.UserModule.Constants;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.Domain.ASRWAnalysis.Entity

@@ -16,7 +16,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
         {
             get
             {
-                if (RuleSet == RWAnalysisRuleSet.FAA)
+                if (RuleSet == RWAnalysisRuleSet.FAA_CIRC)
                     return "FAA";
                 else
                     return "ICAO";

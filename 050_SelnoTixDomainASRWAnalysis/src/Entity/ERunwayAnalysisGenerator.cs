@@ -4,7 +4,6 @@ using SelnoTix.Domain.Airport;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASAviationCodes;
 using SelnoTix.Utility.ASErrorHandling;
-using ASConfigurations;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
 using System;

@@ -182,7 +182,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
                     {
                         Airport = this.Airport,
                         Aircraft = this.Aircraft,
-                        FlightPhase = RunwayAnalysisFlightPhase.Combined,
+                        FlightPhase = RunwayAnalysisFlightPhase.TakeoffLanding,
                         IncludedRunways = new HashSet<string>(groupedJobs[af].Select(rw => rw.LandingportName)),
                         FlapSetting = af
                     };
@@ -234,7 +234,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
                         bool bLanding = false;
                         bool bCombined = false;
 
-                        if (this.FlightPhases == RunwayAnalysisFlightPhase.Combined)
+                        if (this.FlightPhases == RunwayAnalysisFlightPhase.TakeoffLanding)
                         {
                             bCombined = true;
                         }
@@ -320,7 +320,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
                     {
                         Airport = this.Airport,
                         Aircraft = this.Aircraft,
-                        FlightPhase = RunwayAnalysisFlightPhase.Combined,
+                        FlightPhase = RunwayAnalysisFlightPhase.TakeoffLanding,
                         IncludedRunways = new HashSet<string>(kvp.Value.Select(rw => rw.LandingportName)),
                         FlapSetting = kvp.Key
                     };

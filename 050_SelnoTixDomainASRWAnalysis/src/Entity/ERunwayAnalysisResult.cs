@@ -1,7 +1,6 @@
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.UserModule.Constants;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.Domain.ASRWAnalysis.Entity

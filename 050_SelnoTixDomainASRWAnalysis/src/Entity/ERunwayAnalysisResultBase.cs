@@ -4,8 +4,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using ASAviationCodes;
-using SelnoTix.UserModule.Constants;
+using SelnoTix.Utility.ASAviationCodes;
 using SelnoTix.Utility.ASErrorHandling;
 
 namespace SelnoTix.Domain.ASRWAnalysis.Entity

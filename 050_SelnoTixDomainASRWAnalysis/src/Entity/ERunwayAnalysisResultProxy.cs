@@ -6,9 +6,8 @@ using SelnoTix.Domain.ASRWAnalysis.Entity.Aircraft_Extension;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using AASUnits = SelnoTix.Utility.ASUnits;
 using System;
-using ASAviationCodes;
+using SelnoTix.Utility.ASAviationCodes;
 using System.Linq;
-using SelnoTix.UserModule.Constants;
 using SelnoTix.Utility.ASErrorHandling;
 using System.Threading;
 

@@ -68,7 +68,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
             openRequest.FlightSpecification.Acft.TailNumber = request.FlightSpec.Aircraft.TailNumber;
             openRequest.FlightSpecification.Acft.Engine = request.FlightSpec.Aircraft.Type.EngineName;
 
-            openRequest.Times = new FlightTimes();
+            openRequest.Times = new OpenGarneRixUIServiceReference.FlightTimes();
             openRequest.Times.ScheduledTimeOfDeparture = request.FlightSpec.DepartureTime;
             if (request.FlightTimes != null)
             {
@@ -93,9 +93,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
                 if (request.FlightTimes.Alternate2Time != null)
                 {
                     var v = request.FlightTimes.Alternate2Time;
-                    // The value read from Alternate2Time is written to Alternate1Time, so when
-                    // both are present it replaces the Alternate1 time.
-                    openRequest.Times.Alternate1Time = new OpenGarneRixUIServiceReference.Time { Unit = v.Unit.GetTimeUnit(), Value = v.In(v.Unit, -1) };
+                    openRequest.Times.Alternate2Time = new OpenGarneRixUIServiceReference.Time { Unit = v.Unit.GetTimeUnit(), Value = v.In(v.Unit, -1) };
                 }
             }
 

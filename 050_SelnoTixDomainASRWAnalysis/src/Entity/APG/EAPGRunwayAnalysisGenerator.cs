@@ -1,7 +1,5 @@
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.UserModule.Constants;
-using SelnoTix.Utility.ASSystemConfiguration;
 using SelnoTix.Domain.ASRWAnalysis.Exceptions;
 using SelnoTix.Domain.ASRWAnalysis.Entity.Aircraft_Extension;
 using SelnoTix.Domain.ASRWAnalysis.Entity.Mediator.Adapter;

@@ -55,7 +55,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.GarneRix
         }
 
         /// <summary>
-        /// Both takes the takeoff path only. Any phase not matched gives a failed result with empty
+        /// TakeoffLanding takes the takeoff path only. Any phase not matched gives a failed result with empty
         /// ErrorText rather than null.
         /// </summary>
         public override IERWAResult CalculateRunwayAnalysis(IERWARequest request)
@@ -64,7 +64,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.GarneRix
             {
                 // request is dereferenced here, so a null request throws before the null checks
                 // further down.
-                if (request.FlightPhases == RunwayAnalysisFlightPhase.Takeoff || request.FlightPhases == RunwayAnalysisFlightPhase.Both)
+                if (request.FlightPhases == RunwayAnalysisFlightPhase.Takeoff || request.FlightPhases == RunwayAnalysisFlightPhase.TakeoffLanding)
                 {
                     return CalculateTakeoffRunwayAnalysis(request);
                 }
@@ -83,6 +83,20 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.GarneRix
         public override string ProviderType
         {
             get { return "GarneRix"; }
+        }
+
+        /// <summary>
+        /// The older request and the stored reports are APG's (EAPGRunwayAnalysisGenerator); GarneRix's
+        /// analyses go through IERWARequest.
+        /// </summary>
+        public override IERunwayAnalysisResult GenerateRunwayAnalysis(IERunwayAnalysisRequest request)
+        {
+            throw new NotSupportedException();
+        }
+
+        public override byte[] FetchReport(IUser user, Guid gufi, RunwayAnalysisReportType reportType)
+        {
+            throw new NotSupportedException();
         }
 
         // Check for the existence of the airport

@@ -58,10 +58,10 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.Runway_Types
         {
             m_Point = point;
             Airport = airport;
-            Bearing = new ASAngle(bearing, AngleSystemType.DegreesMagnetic);
+            Bearing = new ASAngle(bearing, AngleSystemType.Degree);
             // True bearing is the magnetic bearing plus the point's variation, e.g. 90 + 3 = 93.
             // The point must therefore be set before this line runs.
-            TrueBearing = new ASAngle(bearing + MagneticVariation, AngleSystemType.DegreesMagnetic);
+            TrueBearing = new ASAngle(bearing + MagneticVariation, AngleSystemType.Degree);
             Length = ASLength.Create<Feet>(length);
         }
 

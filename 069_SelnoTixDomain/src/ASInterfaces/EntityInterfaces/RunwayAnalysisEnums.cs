@@ -35,12 +35,13 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     }
 
     /// <summary>
-    /// TakeoffLanding covers both phases.
+    /// TakeoffLanding covers both phases; Null is a phase that is neither.
     /// </summary>
     public enum RunwayAnalysisFlightPhase
     {
         Takeoff,
         Landing,
-        TakeoffLanding
+        TakeoffLanding,
+        Null
     }
 }

@@ -39,6 +39,6 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.Aircraft_Extension.Flaps
         /// <summary>
         /// Any rule set other than FAA is shown as "ICAO".
         /// </summary>
-        public string RuleSetString { get { return RuleSet == RWAnalysisRuleSet.FAA ? "FAA" : "ICAO"; } }
+        public string RuleSetString { get { return RuleSet == RWAnalysisRuleSet.FAA_CIRC ? "FAA" : "ICAO"; } }
     }
 }

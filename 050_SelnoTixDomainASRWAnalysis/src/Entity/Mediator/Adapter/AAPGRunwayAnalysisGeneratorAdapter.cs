@@ -1,12 +1,12 @@
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
-using SelnoTix.Foundation.ASWebServices.MethodInput;
 using SelnoTix.Utility.ASErrorHandling;
 
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using ASInterfaces.UserInterfaces;
 using System;
 using Unity;
+using WebServiceFactory = SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 
 namespace SelnoTix.Domain.ASRWAnalysis.Entity.Mediator.Adapter
 {

@@ -5,7 +5,6 @@ using System.Web.Services.Protocols;
 using SelnoTix.Domain.ASRWAnalysis.APGServiceProxy;
 using SelnoTix.Domain.ASRWAnalysis.Entity.APG;
 using SelnoTix.Domain.ASRWAnalysis.Exceptions;
-using SelnoTix.UserModule.Constants;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits;
 using SelnoTix.Utility.ASUnits.Length;
