@@ -66,6 +66,25 @@ namespace SelnoTix.Tests.DomainAirport
             }
         }
 
+        // J7: the flight's pre-calculation filler (036) takes the SID/STAR rules and extra distances of its airports;
+        // a distance that is no number counts as 0.
+        [Fact]
+        public void J7_TheFlightTakesItsAirportsSidStarDistances()
+        {
+            using (var installed = new SelnoTix.Tests.DomainASFlight.InstalledFlight())
+            {
+                string dir = Directory.CreateDirectory(Path.Combine(installed.AccountPath, "AirportData")).FullName;
+                File.WriteAllText(Path.Combine(dir, "aptdata.csv"), "ICAO;SID;STAR;CAT;X;Y;SIDSTARINATC;COMMENT\r\nEDDF;12;15;B;;;Y;\r\nEDDM;7;9nm;A;;;N;\r\n");
+                File.WriteAllText(Path.Combine(installed.AccountPath, "addinfo.csv"), "ICAO;F1;T1;F2;T2;F3;T3;F4;T4;F5;T5\r\n");
+                var flight = installed.Flight();
+                new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.AptDataDataFiller(flight.User).FillData(flight, null);
+                Assert.True(flight.IncludeSIDInATCRoute);
+                Assert.False(flight.IncludeSTARInATCRoute);
+                Assert.Equal(12, flight.AdditionalSIDDistance);
+                Assert.Equal(0, flight.AdditionalSTARDistance);
+            }
+        }
+
         [Fact]
         public void J5_AMissingUserAirportFileIsReported()
         {

@@ -20,8 +20,8 @@ namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
     /// Flight routes made by the controller that the route layer creates for a flight (J12, J13), the route entity
-    /// (J16) and the SID/STAR specification helpers (J18). The controller gives procedures their extra distances
-    /// from 036's manager (not built yet), so routes are made between airports that have no procedures in NAV2.
+    /// (J16) and the SID/STAR specification helpers (J18). Procedures (J13, J14) take their extra distances from 036's
+    /// manager, which reads the account's flight plan data set.
     /// </summary>
     [Collection(Installation.Collection)]
     public class FlightRouteTests
@@ -60,8 +60,41 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J18: where a SID of NAV2 ends and where a STAR begins (the controller's own procedure lists, J14, carry the
-        // procedures' extra distances of 036's manager, not built yet).
+        // J13, J14: between airports with procedures, the controller lists the SID and STAR of NAV2 (less those the
+        // account does not use), finds them in the route text, and takes the SID out and back in.
+        [Fact]
+        public void ControllerFindsAndChangesTheRoutesProcedures()
+        {
+            using (var installation = Nav2.Install())
+            {
+                SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
+                // the account's flight plan data set, where 036 keeps the procedures' extra distances
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(installation.AccountPath, "FlightPlanDataset"));
+                var dep = Airport(installation, "EDDF");
+                var dest = Airport(installation, "EDDM");
+                var controller = new FlightRouteControllerFactory().CreateFlightRouteController(installation.User, Nav2.ValidTime, dep, dest);
+
+                var sid = Assert.Single(controller.GetSidCollection(dep).SIDCollection);
+                Assert.Equal("ANEK1A", sid.Identifier);
+                Assert.Equal("MIQ1A", Assert.Single(controller.GetStarCollection(dest).STARCollection).Identifier);
+                Assert.True(controller.DoesATCRouteContainSID("ANEK1A ANEKI UL975 TABUM MIQ1A", dep, dest));
+                Assert.False(controller.DoesATCRouteContainSTAR("ANEKI UL975 TABUM", dep, dest));
+
+                var route = controller.CreateFlightRoute(Ifr(), "ANEK1A ANEKI UL975 TABUM MIQ1A", SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification());
+                Assert.Equal("ANEK1A", route.SID.Identifier);
+                controller.UpdateATCRouteItemsWithDepartureProcedure(route, null, new SidStarSource(ProcedureSourceType.NotSelected));
+                Assert.Null(route.SID);
+                Assert.Equal("DCT ANEKI UL975 TABUM MIQ1A", route.ATCRouteItems.GetATCRouteFromATCRouteItems().Trim());
+                controller.UpdateATCRouteItemsWithDepartureProcedure(route, sid, new SidStarSource(ProcedureSourceType.ManuallySelected));
+                Assert.Equal(ProcedureSourceType.ManuallySelected, route.SidSource.ProcedureType);
+                Assert.Equal("ANEK1A ANEKI UL975 TABUM MIQ1A", controller.GetATCRouteFromATCRouteItems(route, true, true).Trim());
+
+                controller.SetNoUseSids(new Dictionary<string, Dictionary<string, List<string>>> { { "EDDF", new Dictionary<string, List<string>> { { "RW25C", new List<string> { "ANEK1A" } } } } });
+                Assert.False(controller.DoesATCRouteContainSID("ANEK1A ANEKI UL975 TABUM MIQ1A", dep, dest));
+            }
+        }
+
+        // J18: where a SID of NAV2 ends and where a STAR begins.
         [Fact]
         public void SidEndsAndStarBeginsAtTheirPoints()
         {

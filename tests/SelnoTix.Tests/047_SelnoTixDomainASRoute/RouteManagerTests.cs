@@ -163,6 +163,28 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
+        // J4: the route generation service's routes of the city pair, at most the number asked, at the requested level;
+        // a reply that names an error becomes the route layer's CFMU validation error.
+        [Fact]
+        public void CfmuRoutesComeFromTheRouteGenerationService()
+        {
+            using (var installation = Nav2.Install())
+            {
+                var manager = Manager(installation);
+                WebServiceFactoryFacade.RegisterGenerateRouteService(StandIn.Url("GenerateRouteService"));
+                var aircraft = Mock.Of<IEAircraft>(a => a.TailNumber == "OYKAA" && a.Type == Mock.Of<IEAircraftType>(t => t.ICAOId == "B738"));
+                IAirport Arlanda(string icao) => new SelnoTix.NavigationDatabase.Entity.EAirport(
+                    new SelnoTix.NavigationDatabase.Entity.EPoint(1, 59.65, 17.92, "ESAA", "", icao, icao, "", "", "Arlanda"), true, "3300", AirportTypeEnum.AIRPORT, "137", true, "ARN");
+
+                var routes = manager.GetCFMURoutes(Airport(installation, "EKCH"), Arlanda("ESSA"), aircraft, Ifr(), null, 310, Nav2.ValidTime, 2);
+
+                Assert.Equal(new[] { "DCT NEXEN DCT", "SVD1C SVD DCT" }, routes.Select(r => Stored(r).Route.Trim()));
+                Assert.All(routes, r => Assert.Equal(("EKCH", "ESSA", "310"), (Stored(r).Adep, Stored(r).Dest, Stored(r).FL)));
+                var error = Assert.Throws<ASCFMUValidationException>(() => manager.GetCFMURoutes(Airport(installation, "EKCH"), Arlanda(""), aircraft, Ifr(), null, 310, Nav2.ValidTime));
+                Assert.Equal("The departure and the destination airport must be given.", error.Message);
+            }
+        }
+
         // J5, J6, J7: recently filed, US preferred and optimized routes from the back-end stand-in.
         [Fact]
         public void SuggestedRoutesComeFromTheServices()

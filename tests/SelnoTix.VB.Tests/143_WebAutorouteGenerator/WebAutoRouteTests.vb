@@ -8,8 +8,9 @@ Namespace WebAutoroute
     ' The engine on a small NAV2 data set: Frankfurt and Munich, VORs FFM and MIQ, waypoints ANEKI
     ' and TABUM on airway UL975 FFM-ANEKI-TABUM-MIQ.
     Public Class WebAutoRouteTests
-        Private Shared ReadOnly s_Nav2 As New Lazy(Of String)(AddressOf CreateNav2)
+        Private Shared ReadOnly s_Nav2 As New Lazy(Of String)(Function() SqlServer.ConnectionString(CreateNav2()))
 
+        ' Makes the data set's database and returns its name.
         Private Shared Function CreateNav2() As String
             Dim db = SqlServer.NewDatabase("NAV2", "009_SelnoTixNavigationDatabase/database/NAV2.sql")
             Dim Point = Sub(id As Integer, ident As String, lat As Double, lon As Double, fir As String) SqlServer.Execute(db,
@@ -29,18 +30,33 @@ Namespace WebAutoroute
             ' UL975 ANEKI-TABUM is a conditional route (category 2, no hours of its own) from FL100 to FL460.
             SqlServer.Execute(db, "INSERT INTO CDR (Id, Air_Route_Id, From_Point_Id, To_Point_Id, Min, Max, Monday, Tuesday, Wednesday, Thursday, Friday, Saturday, Sunday, CDR_Cat, Route) VALUES " &
                 "(1, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', 'UL975'), (2, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', '/ANEKI/TABUM/')")
-            Return SqlServer.ConnectionString(db)
+            Return db
         End Function
 
-        Private Shared Function StartData() As clsAutorouteStartData
-            Dim data As New clsAutorouteStartData(s_Nav2.Value, New clsAPT(New clsPosition(50.033, 8.57), "EDDF"),
+        ' The same data set with a direct leg FFM-TABUM of a VOR direct-leg type in EDGG, and the standard
+        ' route EDDF-EDDM FFM UL975 MIQ.
+        Private Shared ReadOnly s_Nav2WithDirectAndStandardRoutes As New Lazy(Of String)(
+            Function()
+                Dim db = CreateNav2()
+                SqlServer.Execute(db, "INSERT INTO DCTSegmentCategory (CategoryId, DCTSegmentsCategory) VALUES (1, 'VOR')")
+                SqlServer.Execute(db, "INSERT INTO DCTSegmentsTypes (DCTTrackType, DCTTrackTypeName, Description, DCTSegmentCategory) VALUES (5, 'VORDCT', 'VOR direct legs', 1)")
+                SqlServer.Execute(db, "INSERT INTO DCTSegmentsFIR (Id, DCTSegmentTypeId, DCTSegmentFIR) VALUES (1, 5, 'EDGG')")
+                SqlServer.Execute(db, "INSERT INTO DCTSegments (Id, Type, [From], [To], MinFlightLevel, MaxFlightLevel) VALUES (1, 5, 12, 11, 100, 460)")
+                SqlServer.Execute(db, "INSERT INTO SRS (Id, From_pkt, To_pkt, From_FL, To_FL, SRS_route, Type, First_ptid, FirstPoint_Id, Last_ptid, LastPoint_Id, Weekend) " &
+                    "VALUES (1, 'EDDF', 'EDDM', '100', '460', 'FFM UL975 MIQ', 'APTAPT', 'FFM', 12, 'MIQ', 13, 0)")
+                SqlServer.Execute(db, "INSERT INTO SRS_RouteItems (Id, SRSId, Number, PointId) VALUES (1, 1, 1, 12), (2, 1, 2, 10), (3, 1, 3, 11), (4, 1, 4, 13)")
+                Return SqlServer.ConnectionString(db)
+            End Function)
+
+        Private Shared Function StartData(Optional nav2 As String = Nothing) As clsAutorouteStartData
+            Dim data As New clsAutorouteStartData(If(nav2, s_Nav2.Value), New clsAPT(New clsPosition(50.033, 8.57), "EDDF"),
                                                   New clsAPT(New clsPosition(48.354, 11.786), "EDDM"), AutorouteCalcMethod.Distance, 450, False, False)
             data.Flightlevel = 350
             data.STD = New Date(2024, 3, 1, 12, 0, 0)
             Return data
         End Function
 
-        ' J1, J3, J7: a route from EDDF to EDDM computed from the data set.
+        ' J1, J2, J3, J7: a route from EDDF to EDDM computed from the data set.
         <Fact>
         Public Sub WebAutoRouteFindsTheShortestRoute()
             Dim data = StartData()
@@ -78,6 +94,28 @@ Namespace WebAutoroute
             generator.WebAutoRoute(data)
             Assert.False(data.AutoRouteSegments.ContainsKey("ANEKI-TABUM"))
             Assert.True(data.AutoRouteSegments.ContainsKey("FFM-ANEKI"))
+        End Sub
+
+        ' J4, J5: the direct legs of NAV2 and the standard routes of the city pair join the network.
+        <Fact>
+        Public Sub DirectLegsAndStandardRoutesJoinTheNetwork()
+            Dim data = StartData(s_Nav2WithDirectAndStandardRoutes.Value)
+            Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
+            generator.WebAutoRoute(data)
+            Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
+            Assert.Equal(ASType.DCT, data.AutoRouteSegments("FFM-TABUM").Type)
+            ' The standard route is one leg from its first to its last point, named by its id.
+            Assert.Equal((ASType.SRS, "1"), (data.AutoRouteSegments("FFM-MIQ").Type, data.AutoRouteSegments("FFM-MIQ").Airway))
+        End Sub
+
+        ' J6: from a searched position, temporary legs lead to the waypoints of NAV2 around it.
+        <Fact>
+        Public Sub SearchPointGetsLegsToTheWaypointsAround()
+            Dim data = StartData()
+            data.FromItem = New AutorouteStartItem(New SelnoTix.NavigationDatabase.Entity.EPoint(0, 49.7, 9.5, "EDGG", "", "SEARCH", "", "", "", "SEARCH")) With {.Type = AutorouteItemType.itSearchpoint}
+            Dim segments = New AutorouteUDWPSegmentsFactory(data, New AutorouteNAVDataHelper(s_Nav2.Value)).CreateUDWPAutorouteSegments()
+            Assert.Equal({"SEARCH-ANEKI", "SEARCH-FFM", "SEARCH-MIQ", "SEARCH-TABUM"}, segments.Keys.OrderBy(Function(k) k))
+            Assert.All(segments.Values, Sub(s) Assert.Equal(ASType.atAUTOROUTEWaypointTemp, s.Type))
         End Sub
     End Class
 End Namespace

@@ -6,6 +6,7 @@ using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.GenerateRouteServiceReference;
 using GeneratedRoute = SelnoTix.Foundation.ASWebServices.GenerateRouteServiceReference.Route;
 using RequestAirport = SelnoTix.Foundation.ASWebServices.GenerateRouteServiceReference.Airport;
+using RequestAircraft = SelnoTix.Foundation.ASWebServices.GenerateRouteServiceReference.Aircraft;
 using SelnoTix.NavigationDatabase.Interfaces;
 using static SelnoTix.Business.Logic.Aviation.Route.Parsing;
 
@@ -35,7 +36,7 @@ namespace SelnoTix.Domain.ASRoute.Mediator.Adapters
             {
                 NumberOfRoutes = maxNumberOfRoutes,
                 Credentials = new Credentials { CustomerName = m_User.CurrentAccount.Name },
-                Aircraft = new Aircraft { TailNumber = aircraft.TailNumber, TypeOfAircraft = aircraft.Type.ICAOId },
+                Aircraft = new RequestAircraft { TailNumber = aircraft.TailNumber, TypeOfAircraft = aircraft.Type.ICAOId },
                 DepartureAirport = new RequestAirport { Icao = departureAirport.Identifier, Latitude = departureAirport.Position.Latitude, Longitude = departureAirport.Position.Longitude },
                 DestinationAirport = new RequestAirport { Icao = destinationAirport.Identifier, Latitude = destinationAirport.Position.Latitude, Longitude = destinationAirport.Position.Longitude },
                 FlightTime = new FlightTime { ScheduledTimeOfDeparture = departureTime },
