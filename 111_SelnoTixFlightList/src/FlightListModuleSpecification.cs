@@ -57,14 +57,14 @@ namespace SelnoTix.FlightList
         public override IEnumerable<IEnviromenteCheck> GenerateEnviromenteChecks(IUser user)
         {
             // user.CurrentAccount is read while the list is built, so a null user throws here
-            // before any check runs. The corporate data check demands alternates, reqDynDB and
-            // restricted data all at once.
+            // before any check runs. The corporate data check demands its GIS, Assets and
+            // Configuration folders all at once.
             return new List<IEnviromenteCheck>
             {
                 new IsUserValidCheck(user),
                 new IsCSVDataValidCheck(user),
                 new NavConnectionCheck(),
-                new CoroporateDataIsAvailableCheck(user.CurrentAccount, reqAlternates: true, reqDynDB: true, reqRestricted: true),
+                new CoroporateDataIsAvailableCheck(user.CurrentAccount, true, true, true),
                 new AccountClosedCheck(user.CurrentAccount)
             };
         }

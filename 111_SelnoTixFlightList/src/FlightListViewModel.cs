@@ -159,6 +159,13 @@ namespace SelnoTix.FlightList
             get { return m_URFIdVisible; }
         }
 
+        // The unique names of the grid columns whose visibility the view forces (FlightListView.OverwriteColumnVisibility).
+        public string URFIdUniqueName => nameof(URFIdUniqueName);
+
+        public string MilitaryIdUniqueName => nameof(MilitaryIdUniqueName);
+
+        public string CommercialFlightNumberUniqueName => nameof(CommercialFlightNumberUniqueName);
+
         public string URFIdFieldName
         {
             get { return m_URFIdFieldName; }
@@ -274,7 +281,7 @@ namespace SelnoTix.FlightList
                         paxListFlight.StructuralItems[i].PaxLoad = EPaxLoad.CreateCopy(paxList.StructuralItems[i], paxListFlight.StructuralItems[i]);
                         // CustomWeight is rebuilt from its value in its own unit, so the number
                         // and unit stay the same as in the original.
-                        paxListFlight.StructuralItems[i].CustomWeight = ASMass.Create(paxList.StructuralItems[i].CustomWeight.In(paxList.StructuralItems[i].CustomWeight.Unit), paxList.StructuralItems[i].CustomWeight.Unit);
+                        paxListFlight.StructuralItems[i].CustomWeight = ASMass.Create(paxList.StructuralItems[i].CustomWeight.In(paxList.StructuralItems[i].CustomWeight.Unit), (IMassUnit)paxList.StructuralItems[i].CustomWeight.Unit);
                     }
                     paxListFlight.StandardLuggageEnabled = paxList.StandardLuggageEnabled;
                 }

@@ -118,7 +118,7 @@ namespace ASWebServicesStandIn
     }
 
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
-    public class FlightRegistrationStandIn : IFlightRegistration
+    public partial class FlightRegistrationStandIn : IFlightRegistration
     {
         private readonly DataFiles m_Data;
 
@@ -153,7 +153,7 @@ namespace ASWebServicesStandIn
             {
                 FlightPlan = new FlightPlan
                 {
-                    FlightIdentification = new FlightIdentification { CommercialFlightNumber = r[3], ScheduledTimeOfDeparture = std, DepartureAirport = airports[0], ArrivalAirport = airports[1] },
+                    FlightIdentification = new FlightIdentification { Gufi = Gufi(r[0], r[1]), IcaoFlightNumber = r[3], CommercialFlightNumber = r[3], ScheduledTimeOfDeparture = std, DepartureAirport = airports[0], ArrivalAirport = airports[1] },
                     ScheduleFlightInformation = new ScheduleFlightInformation { ScheduledFlightId = int.Parse(r[1]), AutomaticProcessing = true },
                     RecalculationInformation = new RecalculationInformation { IsRecalculated = bool.Parse(r[16]) },
                     AircraftInformation = new AircraftInformation { AircraftRegistration = r[2] },
@@ -165,7 +165,7 @@ namespace ASWebServicesStandIn
                         PassengerInformation = new PassengerInformation { PassengerTotal = int.Parse(r[13]), PassengerList = new[] { new Passenger { Type = PassengerType.Unknown, Quantity = int.Parse(r[13]) } } }
                     },
                     RouteInformation = new RouteInformation { InitialFlightLevel = int.Parse(r[10]), RouteDescription = r[11], RouteName = r[12], ASRouteKey = r[4] + r[5] + r[10], RouteOptimization = new RouteOptimization() },
-                    FuelInformation = new FuelInformation { FuelList = new[] { new Fuel { Type = FuelType.Total, Unit = FuelUnit.Kilograms, EstimatedWeight = double.Parse(r[14], CultureInfo.InvariantCulture), DurationInMinutes = minutes } } },
+                    FuelInformation = new FuelInformation { FuelUnit = FuelUnit.Kilograms, FuelTotal = double.Parse(r[14], CultureInfo.InvariantCulture), FuelList = new[] { new Fuel { Type = FuelType.Total, Unit = FuelUnit.Kilograms, EstimatedWeight = double.Parse(r[14], CultureInfo.InvariantCulture), DurationInMinutes = minutes } } },
                     CrewInformation = new CrewInformation { CrewList = r[17].Split(new[] { ',' }, StringSplitOptions.RemoveEmptyEntries).Select(c => new FR.Crew { Type = c.Split(':')[0], Code = c.Split(':')[1] }).ToArray() },
                     LoadList = new FR.Load[0],
                     MassList = new FR.Mass[0]

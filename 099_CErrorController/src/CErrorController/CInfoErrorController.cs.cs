@@ -24,7 +24,7 @@ namespace CErrorController
             // The other names the callers post under.
             Info = Information, INFO = Information, information = Information, Inform = Information, Message = Information, Normal = Information, NONE = Information,
             WARNING = Warning, warning = Warning, WARN = Warning, UserWarning = Warning, eWarning = Warning, eWarningMessage = Warning,
-            Error = Critical, ERROR = Critical, High = Critical, HIGH = Critical, Grave = Critical, CriticalException = Critical, CRITICAL = Critical, critical = Critical, CEFATAL = Critical
+            Error = Critical, ERROR = Critical, High = Critical, HIGH = Critical, Grave = Critical, CriticalException = Critical, CRITICAL = Critical, critical = Critical, CEFATAL = Critical, FLIGHTERROR = Critical
         };
 
         /// <summary>

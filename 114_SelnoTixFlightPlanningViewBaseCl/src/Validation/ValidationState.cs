@@ -9,6 +9,12 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
         AwatingInput,
         Ok,
 
-        Error
+        Error,
+        // The names of the mass-and-balance page (121).
+        StopWarning,
+        None = NotSet,
+        Success = Ok,
+        // 116's name.
+        Valid = Ok
     }
 }

@@ -37,7 +37,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             : base()
         {
             this.m_FlightLog = dtoFlightLog;
-            var user = ASConfigurations.ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetCurrentUser();
+            var user = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetCurrentUser();
             this.m_documentMananger = new MFlightDocumentManager(user);
 
             // Signals the preview item straight away so the form is rendered once without waiting

@@ -455,7 +455,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 // A non-success result is shown to the user together with the service's message. A
                 // thrown exception is reported without detail, and its message goes only to the
                 // log.
-                if (uploadResult.Result == CBUploadResult.Succeeded)
+                if (uploadResult.Result == CBUploadResult.Success)
                 {
                     CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Information, "The flight has successfully been uploaded to AMEXSY.", null); 
                 }

@@ -126,7 +126,7 @@ Namespace ViewModel
 
             Dim eTransSet As New List(Of EFuelTank)
             For Each tank In FuelTanks
-                eTransSet.Add(tank.ETrank)
+                eTransSet.Add(tank.ab)
             Next
             FlightDataController.SetFuelDistribution(eTransSet)
         End Sub
@@ -733,13 +733,13 @@ Namespace ViewModel
 
         End Function
 
-        Public Sub OnCompleted() Implements IObserver.OnCompleted
+        Public Sub OnCompleted()
         End Sub
 
-        Public Sub OnError([error] As Exception) Implements IObserver.OnError
+        Public Sub OnError([error] As Exception)
         End Sub
 
-        Public Sub OnNext(value As Tuple(Of IEvent, ISubject)) Implements IObserver.OnNext
+        Public Sub OnNext(value As Tuple(Of IEvent, ISubject))
         End Sub
 
 #End Region
@@ -1039,7 +1039,7 @@ Namespace ViewModel
 
 #Region "IGuideEnabledViewmodel"
 
-        Public Sub OnExceptionoccurred(ex As ASException)
+        Public Sub OnExceptionoccurred(ex As ASException) Implements IObserver.OnExceptionoccurred
         End Sub
 
         ''' <summary>

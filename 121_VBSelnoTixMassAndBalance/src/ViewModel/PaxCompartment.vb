@@ -196,7 +196,7 @@ Public Class PaxCompartment
                 ' The check is strict: a weight equal to RemainingPayload is rejected. A rejected
                 ' value is not stored, only reported.
                 If Value < RemainingPayload Then
-                    pLoadItem.CustomWeight = ASMass.ASMass.Create(Value, pWeightUnit)
+                    pLoadItem.CustomWeight = ASMass.Create(Value, pWeightUnit)
                 Else
                     Dim errorString As String = My.Resources.ErrorStringResources.MassAndBalance_PayloadLimitExceeded
                     CErrorController.CInfoErrorController.Instance.SendMessage(CErrorController.CInfoErrorController.ErrorLevel.FLIGHTERROR,

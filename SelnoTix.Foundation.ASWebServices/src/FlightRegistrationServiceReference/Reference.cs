@@ -7,13 +7,18 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
     using System.Runtime.Serialization;
     using System.ServiceModel;
     using System.ServiceModel.Channels;
-    using LoadUnit = SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference.LoadUnit;
 
     [ServiceContract(Namespace = "http://selnotix.aswebservices/flightregistration")]
     public interface IFlightRegistration
     {
         [OperationContract]
         RegisteredFlight[] GetRegisteredFlights(string accountName, string userName, string password, DateTime from, DateTime to);
+
+        [OperationContract]
+        FlightListItem[] GetSlimRegisteredFlights(string accountName, string userName, string password, DateTime from, DateTime to);
+
+        [OperationContract]
+        RegisteredFlight GetRegisteredFlight(string accountName, string userName, string password, string ppsName, Guid gufi);
     }
 
     public class FlightRegistrationClient : ClientBase<IFlightRegistration>, IFlightRegistration
@@ -24,6 +29,12 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
 
         public RegisteredFlight[] GetRegisteredFlights(string accountName, string userName, string password, DateTime from, DateTime to)
             => Channel.GetRegisteredFlights(accountName, userName, password, from, to);
+
+        public FlightListItem[] GetSlimRegisteredFlights(string accountName, string userName, string password, DateTime from, DateTime to)
+            => Channel.GetSlimRegisteredFlights(accountName, userName, password, from, to);
+
+        public RegisteredFlight GetRegisteredFlight(string accountName, string userName, string password, string ppsName, Guid gufi)
+            => Channel.GetRegisteredFlight(accountName, userName, password, ppsName, gufi);
     }
 
     [DataContract]
@@ -58,6 +69,8 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
         [DataMember] public DateTime ScheduledTimeOfDeparture { get; set; }
         [DataMember] public Airport DepartureAirport { get; set; }
         [DataMember] public Airport ArrivalAirport { get; set; }
+        [DataMember] public Guid Gufi { get; set; }
+        [DataMember] public string IcaoFlightNumber { get; set; }
     }
 
     [DataContract]
@@ -71,15 +84,17 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
     public class RecalculationInformation
     {
         [DataMember] public bool IsRecalculated { get; set; }
+        [DataMember] public DateTime RecalculationTime { get; set; }
     }
 
     [DataContract]
     public class AircraftInformation
     {
         [DataMember] public string AircraftRegistration { get; set; }
+        [DataMember] public int AircraftConfigurationId { get; set; }
     }
 
-    public enum AirportType { Origin, Destination, Alternate1, Alternate2, Enroute }
+    public enum AirportType { Origin, Destination, Alternate1, Alternate2, Enroute, DivertAlternate = Enroute }
 
     [DataContract]
     public class Airport
@@ -129,6 +144,8 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
     public class RouteOptimization
     {
         [DataMember] public string OptimizedRoute { get; set; }
+        [DataMember] public int StatusId { get; set; }
+        [DataMember] public int ResultId { get; set; }
     }
 
     [DataContract]
@@ -143,6 +160,8 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
         [DataMember] public string RouteName { get; set; }
         [DataMember] public string RouteRemarks { get; set; }
         [DataMember] public string RouteSource { get; set; }
+        [DataMember] public int CruiseProfileId { get; set; }
+        [DataMember] public string CruiseProfileType { get; set; }
     }
 
     public enum FilingStatus { Undefined, Filed, Acknowledged, Rejected, Cancelled }
@@ -156,9 +175,9 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
         [DataMember] public Airport[] FilingAirports { get; set; }
     }
 
-    public enum FuelType { Total, Mgross, Taxi, Fuel, Taski, Fatw, Fapw, Decomp, Mre, Center, TaxiA, Fpbu, STARTFUEL, LANDINGFUEL, ZEROFUELWEIGHT, EXTRAFUEL }
+    public enum FuelType { Total, Mgross, Taxi, Fuel, Taski, Fatw, Fapw, Decomp, Mre, Center, TaxiA, Fpbu, STARTFUEL, LANDINGFUEL, ZEROFUELWEIGHT, EXTRAFUEL, Alternate, CompanyDefault }
 
-    public enum FuelUnit { Pounds, Kilograms, Tons }
+    public enum FuelUnit { Pounds, Kilograms, Tons, Lb = Pounds, Kg = Kilograms, TKg = Tons }
 
     [DataContract]
     public class Fuel
@@ -173,6 +192,9 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
     public class FuelInformation
     {
         [DataMember] public Fuel[] FuelList { get; set; }
+        [DataMember] public FuelPolicy FuelPolicy { get; set; }
+        [DataMember] public FuelUnit FuelUnit { get; set; }
+        [DataMember] public double FuelTotal { get; set; }
     }
 
     /// <summary>A crew member: the duty code (PIC/CMD, FO/COP, ACM, ACM2, CA1..CA6) and the person's code.</summary>
@@ -189,24 +211,24 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
         [DataMember] public Crew[] CrewList { get; set; }
     }
 
-    public enum LoadType { Seats, DeadheadSeats, Male, Female, Child, Infant, Load }
+    public enum LoadType { Seats, DeadheadSeats, Male, Female, Child, Infant, Load, Payload, Cargo = Load }
 
     /// <summary>A load of the plan; its unit is the one the scheduled-flight service uses too.</summary>
     [DataContract]
     public class Load
     {
         [DataMember] public LoadType Type { get; set; }
-        [DataMember] public LoadUnit Unit { get; set; }
+        [DataMember] public RetrieveScheduledFlightServiceReference.LoadUnit Unit { get; set; }
         [DataMember] public double Value { get; set; }
     }
 
-    public enum MassType { Standard, PayWeight, EstZeroFuel, Pax }
+    public enum MassType { Standard, PayWeight, EstZeroFuel, Pax, ActualZeroFuelWeight }
 
     [DataContract]
     public class Mass
     {
         [DataMember] public MassType Type { get; set; }
-        [DataMember] public LoadUnit Unit { get; set; }
+        [DataMember] public RetrieveScheduledFlightServiceReference.LoadUnit Unit { get; set; }
         [DataMember] public double Value { get; set; }
     }
 
@@ -214,5 +236,58 @@ namespace SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference
     public class CrewBriefingInformation
     {
         [DataMember] public DateTime UploadTime { get; set; }
+        [DataMember] public DateTime DownloadTime { get; set; }
+        [DataMember] public string DownloadedBy { get; set; }
+        [DataMember] public string FlightLogId { get; set; }
+        [DataMember] public int Id { get; set; }
+    }
+
+    /// <summary>The fuel policy of a plan: its code (1 flight time plus .. 7 manual) and value.</summary>
+    [DataContract]
+    public class FuelPolicy
+    {
+        [DataMember] public string Code { get; set; }
+        [DataMember] public string Value { get; set; }
+    }
+
+    public enum MassUnit { Lb, Kg, TKg }
+
+    public enum LoadUnit { Lb, Kg }
+
+    /// <summary>A registered flight in short, as the flight list (111) shows it.</summary>
+    [DataContract]
+    public class FlightListItem
+    {
+        [DataMember] public Guid Gufi { get; set; }
+        [DataMember] public int CrewBriefingId { get; set; }
+        [DataMember] public bool IsRecalculated { get; set; }
+        [DataMember] public bool AutomaticProcessing { get; set; }
+        [DataMember] public string CommercialFlightNumber { get; set; }
+        [DataMember] public string IcaoFlightNumber { get; set; }
+        [DataMember] public string URFId { get; set; }
+        [DataMember] public string URFMilitaryId { get; set; }
+        [DataMember] public string AircraftRegistration { get; set; }
+        [DataMember] public int AircraftConfigurationId { get; set; }
+        [DataMember] public int CruiseProfileId { get; set; }
+        [DataMember] public string CruiseProfileType { get; set; }
+        [DataMember] public DateTime ScheduledTimeOfDeparture { get; set; }
+        [DataMember] public string Departure { get; set; }
+        [DataMember] public string Destination { get; set; }
+        [DataMember] public string Alternate1 { get; set; }
+        [DataMember] public string Alternate2 { get; set; }
+        [DataMember] public string ATCRoute { get; set; }
+        [DataMember] public string RouteName { get; set; }
+        [DataMember] public int InitialFlightLevel { get; set; }
+        [DataMember] public string CMD { get; set; }
+        [DataMember] public string COP { get; set; }
+        [DataMember] public int PassengerTotal { get; set; }
+        [DataMember] public string FuelPolicyCode { get; set; }
+        [DataMember] public string FuelPolicyValue { get; set; }
+        [DataMember] public FuelUnit FuelUnit { get; set; }
+        [DataMember] public double FuelTotal { get; set; }
+        [DataMember] public double CompanyFuelTotal { get; set; }
+        [DataMember] public DateTime UploadTime { get; set; }
+        [DataMember] public DateTime DownloadTime { get; set; }
+        [DataMember] public string DownloadedBy { get; set; }
     }
 }

@@ -14,5 +14,11 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
     {
         /// <summary>The flights registered for the user's account with a departure in the window.</summary>
         RegisteredFlight[] GetRegisteredFlights(DateTime from, DateTime to);
+
+        /// <summary>The user's registered flights in the window, in short.</summary>
+        FlightListItem[] GetSlimRegisteredFlights(DateTime from, DateTime to);
+
+        /// <summary>One registered flight of the named PPS by its gufi, or null.</summary>
+        RegisteredFlight GetRegisteredFlight(string ppsName, Guid gufi);
     }
 }

@@ -59,7 +59,7 @@ namespace SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceRefere
         [DataMember] public string RefID { get; set; }
     }
 
-    public enum ATCFlightType { NotSet, Schedule, NotScheduled, General, Military, NotDefined }
+    public enum ATCFlightType { NotSet, Schedule, NotScheduled, General, Military, NotDefined, Unknown = NotSet, Scheduled = Schedule, NonScheduled = NotScheduled, Other = NotDefined }
 
     [DataContract]
     public class AdditionalFlightPlanInfo
@@ -67,7 +67,7 @@ namespace SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceRefere
         [DataMember] public ATCFlightType AirTrafficControlTypeOfFlight { get; set; }
     }
 
-    public enum AirportType { Origin, Destination, Alternate1, Alternate2, Enroute }
+    public enum AirportType { Origin, Destination, Alternate1, Alternate2, Enroute, DepartureAirport = Origin, ArrivalAirport = Destination, DivertAlternate = Enroute }
 
     [DataContract]
     public class Airport
@@ -84,9 +84,9 @@ namespace SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceRefere
         [DataMember] public string Value { get; set; }
     }
 
-    public enum LoadType { Load, Baggage, Mail }
+    public enum LoadType { Load, Baggage, Mail, Cargo = Load }
 
-    public enum LoadUnit { KG, LB }
+    public enum LoadUnit { KG, LB, Kg = KG, Lb = LB }
 
     [DataContract]
     public class Load
@@ -96,9 +96,9 @@ namespace SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceRefere
         [DataMember] public double Value { get; set; }
     }
 
-    public enum MassType { PayWeight, ZeroFuel, TakeOff }
+    public enum MassType { PayWeight, ZeroFuel, TakeOff, ActualZeroFuelWeight = ZeroFuel }
 
-    public enum MassUnit { KG, LB }
+    public enum MassUnit { KG, LB, Kg = KG, Lb = LB }
 
     [DataContract]
     public class Mass
@@ -108,7 +108,7 @@ namespace SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceRefere
         [DataMember] public double Value { get; set; }
     }
 
-    public enum PaxType { Male, Female, Child, Infant, Unknown }
+    public enum PaxType { Male, Female, Child, Infant, Unknown, Adult, Man = Male, Woman = Female }
 
     [DataContract]
     public class Pax

@@ -19,5 +19,11 @@ namespace SelnoTix.Foundation.ASWebServices.Services
 
         public RegisteredFlight[] GetRegisteredFlights(DateTime from, DateTime to)
             => Client.GetRegisteredFlights(m_User?.CurrentAccount?.Name, m_User?.UserNameString, m_User?.Password, from, to) ?? new RegisteredFlight[0];
+
+        public FlightListItem[] GetSlimRegisteredFlights(DateTime from, DateTime to)
+            => Client.GetSlimRegisteredFlights(m_User?.CurrentAccount?.Name, m_User?.UserNameString, m_User?.Password, from, to);
+
+        public RegisteredFlight GetRegisteredFlight(string ppsName, Guid gufi)
+            => Client.GetRegisteredFlight(m_User?.CurrentAccount?.Name, m_User?.UserNameString, m_User?.Password, ppsName, gufi);
     }
 }

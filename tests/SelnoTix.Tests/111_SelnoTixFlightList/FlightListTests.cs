@@ -37,6 +37,18 @@ namespace SelnoTix.Tests.FlightList
             Assert.IsType<TimeKPIFormatConverter>(KPIValueFormatConverter.CreateFormatConverter(Domain.ASInterfaces.EntityInterfaces.RouteOptimization.KPIType.FlightTime));
         }
 
+        // J2: the period filter's named periods become STD windows of the grid; a name it doesn't know is refused.
+        [Fact]
+        public void J2_ThePeriodFilterTurnsANamedPeriodIntoAnSTDWindow()
+        {
+            DateTime tomorrow = DateTime.UtcNow.Date.AddDays(1);
+            var filter = new DateTimeFilterItem(Strings.FlightListView_PeriodFilterDescriptor_Tomorrow);
+            Assert.Equal(tomorrow, filter.FromTime);
+            Assert.Equal(tomorrow.AddDays(1).AddSeconds(-1), filter.ToTime);
+            Assert.Equal(new object[] { filter.FromTime, filter.ToTime }, filter.FilterDescriptors.Cast<Telerik.Windows.Data.FilterDescriptor>().Select(f => f.Value));
+            Assert.Throws<NotSupportedException>(() => new DateTimeFilterItem("Yesterday"));
+        }
+
         [Fact]
         public void J10_UploadedFlightsOfTheAccountBecomeFLTText()
         {

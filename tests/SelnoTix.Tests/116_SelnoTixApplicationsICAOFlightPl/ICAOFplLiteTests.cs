@@ -1,6 +1,9 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using SelnoTix.Applications.ICAOFlightPlanningLite;
+using SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels;
+using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Tests.ASWebServices;
@@ -10,7 +13,8 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
 {
     /// <summary>
     /// 116's form data as J6 sends it for validation: TempHelper builds the flight log that the flight-plan
-    /// validation service (the stand-in) receives.
+    /// validation service (the stand-in) receives; J9's AMEXSY dispatch list (the upload itself runs under WPF's wait
+    /// cursor).
     /// </summary>
     [Collection("WebServiceFactories")]
     public class ICAOFplLiteTests
@@ -72,6 +76,29 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
         public void J6_AnOddPBNCodeStopsTheFlightLog()
         {
             Assert.Throws<ArgumentException>(() => TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D"), null));
+        }
+
+        // J9: typed AFTN addresses join the dispatch list; dispatch is offered while one of them is marked for filing.
+        [Fact]
+        public void J9_DispatchIsOfferedWhileAnAFTNAddressIsMarkedForFiling()
+        {
+            var dispatch = new DispatchViewModel(new EDTOFlightLog { FlightSpecification = new EDTOFlightSpecification { FLTNumber = "DEM123" } });
+            Assert.False(dispatch.DispatchFlightToAmexsyCommand.CanExecute(null));
+
+            dispatch.CustomAFTN = "EKCHZPZX EKCHYFYX";
+            Assert.True(dispatch.AddAFTNAddressCommand.CanExecute(null));
+            dispatch.AddAFTNAddressCommand.Execute(null);
+
+            var addresses = dispatch.AFTNAddresses.Cast<EAFTNAddress>().ToList();
+            Assert.Equal(new[] { "EKCHZPZX", "EKCHYFYX" }, addresses.Select(a => a.Code));
+            Assert.Equal("", dispatch.CustomAFTN);
+            Assert.True(dispatch.DispatchFlightToAmexsyCommand.CanExecute(null));
+
+            addresses.ForEach(a => a.ShouldFileTo = false);
+            Assert.False(dispatch.DispatchFlightToAmexsyCommand.CanExecute(null));
+
+            dispatch.CustomAFTN = "EKCH";
+            Assert.False(dispatch.AddAFTNAddressCommand.CanExecute(null));
         }
     }
 }

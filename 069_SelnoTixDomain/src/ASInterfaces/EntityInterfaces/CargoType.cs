@@ -7,5 +7,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     {
         Luggage, Cargo,
         Load = 2,
+        // The mass-and-balance page's (121) names: a compartment's weight as entered, heavy cargo and luggage.
+        Precise = Load,
+        CargoHeavy = Cargo,
+        CargoLuggage = Luggage,
     }
 }

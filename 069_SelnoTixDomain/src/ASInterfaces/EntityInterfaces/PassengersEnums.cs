@@ -14,6 +14,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         HalfAdult,
         BLUE = 7,
         Total,
+        Children = Child,
+        Infants = Infant,
     }
 
     /// <summary>
@@ -28,6 +30,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         AdultLoad = Adult,
         Simple = Standard,
         DividedAndDistributed = PaxCompartments,
+        STANDARD_PAXLOAD = Standard,
+        ADULT_PAXLOAD = Adult,
     }
 
     /// <summary>

@@ -34,5 +34,6 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         None = NotSet,
         Route = ByRouteSelection,
         COMPANY = ByCompanyRouteRestrictions,
+        System = CalculatedInitialFlightlevel,
     }
 }

@@ -25,5 +25,10 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         SlideShow,
         None = NotSet,
         NextLeg = CreateNextLeg,
+        // Names the flight list (111) uses.
+        CloneFlight = CopyFromPreviouslyFiled,
+        OpenExistingCrewBriefingFlight = OpenPreviouslyFiled,
+        OpenExistingScheduledFlight = CreateFromScheduled,
+        ReclearanceInFlight = CreateReclearanceInFlight,
     }
 }

@@ -32,5 +32,6 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Appropriately,
         TakeoffMissionPlusNextLeg,
         None = NotDefined,
+        NotConsidered = NotDefined,
     }
 }

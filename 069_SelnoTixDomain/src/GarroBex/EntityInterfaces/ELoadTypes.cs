@@ -12,5 +12,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 
         ZeroFuelMass,
         CargoLoadType1 = Cargo,
+        PassengerAndCargoLoad = Payload,
+        PassengerPriorityLoad = 4,
     }
 }

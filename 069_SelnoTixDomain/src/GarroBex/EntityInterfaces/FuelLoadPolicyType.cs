@@ -66,5 +66,22 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		TrueFuel,
 		Value,
 		None = NONE,
+		// Names the flight list (111) uses: the policies by their short names, the crew-briefing codes' policies and the
+		// predicted fuel of a re-clearance in flight.
+		Minimum = MinimumRequiredPolicy,
+		TakeOffMass = TakeoffMassPolicy,
+		TakeOffWeight = TakeoffMassPolicy,
+		Manual = ManuallySpecifiedPolicy,
+		LandingMass = LandingMassPolicy,
+		ExtraAtDestination = ExtraFuelAtDestinationPolicy,
+		LandingFuel = LandingFuelPolicy,
+		Company = CompanyFuelPolicy,
+		Maximum = MaximumCapacityPolicy,
+		Unknown = 34,
+		FlightTimePlus = 35,
+		AlternateTimePlus = 36,
+		TotalFuel = 37,
+		RampWeight = 38,
+		Predicted = 39,
     }
 }

@@ -14,5 +14,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
         VFR = V,
         IFRThenVFR = Y,
         VFRThenIFR = Z,
+        // Special and defense VFR, which 116's dispatch maps to the DTO's flight rules.
+        SVFR = 4,
+        DVFR = 5,
     }
 }

@@ -29,5 +29,11 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         VFRThenIFR = VFR_THEN_IFR,
         YFlightsIFRfirst = IFR_THEN_VFR,
         ZFlightsVFRfirst = VFR_THEN_IFR,
+        // The names 116's ATC form uses, off the wire; its dispatch also maps special and defense VFR, which no ICAO
+        // plan holds.
+        IFRToVFR = IFR_THEN_VFR,
+        VFRToIFR = VFR_THEN_IFR,
+        SVFR = 4,
+        DVFR = 5,
     }
 }

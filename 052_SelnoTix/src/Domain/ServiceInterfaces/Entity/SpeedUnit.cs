@@ -20,6 +20,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Kilometers = KilometersHour,
         // Names 139 uses, off the wire.
         MachNumber = Mach,
-        KilometersPerHour = KilometersHour
+        KilometersPerHour = KilometersHour,
+        // Names 116 uses, off the wire.
+        KTS = Knots,
+        MACH = Mach
     }
 }

@@ -93,6 +93,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         NavigationAids = Map,
         // Names 116 uses: its ribbon launch logo and the validation result icons.
         Logo24x24 = RibbonImage,
-        ValidationImages = Validation
+        ValidationImages = Validation,
+        // 111's ribbon and grid icons.
+        ColoredBitmap24x24 = RibbonImage
     }
 }

@@ -1,0 +1,34 @@
+using System.Collections.Generic;
+using System.Linq;
+using SelnoTix.Domain.Aircraft;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Utility.ASUnits.ASMass;
+
+namespace SelnoTix.Controller.FlightDataController
+{
+    // Added for the mass-and-balance page (121): its fuel commit hands the tanks' fuel and ballast to the flight.
+    public partial class CFlightDataController
+    {
+        /// <summary>
+        /// Puts the given tanks' fuel and ballast into the flight's tanks of the same name, makes their fuel the
+        /// manually set fuel load and calculates the flight anew.
+        /// </summary>
+        public void SetFuelDistribution(List<EFuelTank> fuelTanks)
+        {
+            var flightTanks = FlightSpec.AircraftState.Structure.FuelTankList as EFuelTankList;
+            foreach (var tank in fuelTanks)
+            {
+                var flightTank = flightTanks?.GetFuelTankByName(tank.Name);
+                if (flightTank == null || ReferenceEquals(flightTank, tank))
+                {
+                    continue;
+                }
+                flightTank.CurrentBallastAmount = ASMass.Create();
+                flightTank.CurrentFuelAmount = tank.CurrentFuelAmount;
+                flightTank.CurrentBallastAmount = tank.CurrentBallastAmount;
+            }
+            SetFuelPolicy(FuelLoadPolicyType.ManuallySpecifiedPolicy, fuelTanks.Aggregate(ASMass.Create(), (total, tank) => total + tank.CurrentFuelAmount));
+            PerformCalculation();
+        }
+    }
+}
