@@ -309,8 +309,9 @@ namespace SelnoTix.Domain.Aircraft
         public bool DisableAutomaticETOPSAddFuel { get; set; }
 
         /// <summary>
-        /// Only code in the same assembly can set this value.
+        /// Only code in the same assembly can set this value. No aircraft file read here carries
+        /// these overrides, so an aircraft lists none.
         /// </summary>
-        public string AircraftCode42Settings { get; internal set; }
+        public string AircraftCode42Settings { get; internal set; } = string.Empty;
     }
 }

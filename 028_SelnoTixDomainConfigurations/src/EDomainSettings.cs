@@ -162,12 +162,15 @@ namespace SelnoTix.Domain.Configurations
         }
 
         /// <summary>
-        /// The default configuration templates stand in the installation's System folder.
+        /// The default configuration templates stand in the installation's System folder; the PPS
+        /// calculation program in "PPS Console", where 005 and 070 look for it.
         /// </summary>
         public ASDirectory GetProgramFilesDir(PPSPrograms Program)
         {
             if (Program == PPSPrograms.PPSDefaultConfig)
                 return new ASDirectory(new ASDirectory(ProgramFilesPath, PPSPrograms.System.ToString()), "PPS Default Config");
+            if (Program == PPSPrograms.PPSConsole)
+                return new ASDirectory(ProgramFilesPath, "PPS Console");
             return new ASDirectory(ProgramFilesPath, Program.ToString());
         }
 

@@ -109,5 +109,66 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.Equal(150, manager.GetStandardPax(configuration));
             }
         }
+    
+        [Fact]
+        public void J12_PreFillersCompleteTheFlightFromTheAccountsFiles()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("callsign.csv", "FLTNO;CALLSIGN;DAYS;FROM;TO;ADEP;COMMENT", "$SK;$SAS;;;;EDDF;scandinavian");
+                installed.WriteAccountFile("stdalt.csv", "EDDM;EDDF egll;Y;;;;;;;;");
+                var flight = CalculatedFlight.Flight(installed);
+                var engine = new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FlightDataCompletionEngine(installed.Installation.User);
+                engine.AddFiller(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.CallSign);
+                engine.AddFiller(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.StandardAlternate);
+                engine.PreFillData(flight);
+                Assert.Equal("SAS123", flight.ATCCallsign);
+                Assert.Equal("EDDF", flight.ALT1.Identifier);
+            }
+        }
+
+        [Fact]
+        public void J12_AFillerWhoseCompanyDataIsMissingIsReportedAndLeftOut()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var engine = new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FlightDataCompletionEngine(installed.Installation.User);
+                var errors = new System.Collections.Generic.List<string>();
+                engine.DataLoadError += (sender, e) => errors.Add(e.DataType.ToString());
+                // no stdfuel.csv in the account
+                engine.AddFiller(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.FuelPolicy);
+                Assert.Equal(new[] { "FuelPolicy" }, errors);
+                engine.PreFillData(installed.Flight());
+            }
+        }
+
+        [Fact]
+        public void J17_AnActiveMelItemOfTheTailLimitsTheFlightLevel()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var row = new string[27];
+                row[0] = "21-1"; row[1] = "Y"; row[4] = "OY-FBO"; row[5] = "250"; row[25] = "pack inop"; row[26] = "Air pack 1";
+                var other = (string[])row.Clone();
+                other[0] = "30-2"; other[4] = "OY-KAA"; other[5] = "100";
+                installed.WriteAccountFile("mel.csv", string.Join(";", Enumerable.Range(0, 27).Select(i => "C" + i)), string.Join(";", row), string.Join(";", other));
+                var flight = CalculatedFlight.Flight(installed);
+                EApplication.DefaultUserInstance.MelManager.Recalculate(flight, false);
+                Assert.Equal(250, flight.MelSpecification.MaxFlightLevel.Value);
+                Assert.Equal(new[] { "21-1" }, flight.MelSpecification.MelLimitations.Select(l => l.MelItemNo));
+            }
+        }
+
+        [Fact]
+        public void J18_StandardViaAndNotViaPointsOfTheCityPair()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("FlightPlanDataset/stdvianotvia.csv", "ADEP;ADES;VIA;NOTVIA", "EDDF;EDDM;ANEKI;TABUM", "EGLL;EDDM;FFM;MIQ");
+                var viaNotVia = EApplication.DefaultUserInstance.ViaNotViaManager.GetStandardViaNotVia(installed.Flight()).Single();
+                Assert.Equal(new[] { "ANEKI" }, viaNotVia.ViaPointIdentifiers);
+                Assert.Equal(new[] { "TABUM" }, viaNotVia.NotViaPointIdentifiers);
+            }
+        }
     }
 }

@@ -22,11 +22,11 @@ namespace SelnoTix.Tests.DomainASFlight
                 installed.Aircraft();
                 installed.WriteAccountFile("callsign.csv", "FLTNO;CALLSIGN;DAYS;FROM;TO;ADEP;COMMENT");
                 var flt = new FLTFileReader().GetFLTFileFromString(string.Join("\n",
-                    "DEP;EDDF", "DEST;EDDM", "DOF;20240301", "STD;1200", "ACFT;B737", "ACFTCONFIG;1", "FLT;SK123"));
+                    "DEP;EDDF", "DEST;EDDM", "DOF;20240301", "STD;1200", "ACFT;B737", "ACFTCONFIG;1", "CRUISEPROFILE;2", "FLT;SK123"));
                 var result = new MFlightFLTLoader(installed.Installation.User).ValidateFLTFile(flt, "Crew Briefing", out EFlightSpecification flight);
-                // Time, airports (NAV2), aircraft (the account's AC6 file), flight level and configuration are set;
-                // the load stops at the aircraft's cruise profile, which an AC6 file does not carry.
-                Assert.Equal(FlightSpecificationErrorCode.ErrorSettingAircraftCruiseProfile, result.ErrorCode);
+                // Time, airports (NAV2), aircraft (the account's AC6 file), flight level, configuration and the cruise
+                // profile (2 of the type) are set; the load stops at the fuel policy, which the account has no file for.
+                Assert.Equal(FlightSpecificationErrorCode.ErrorInitializingFuelAndFuelPolicy, result.ErrorCode);
             }
         }
     

@@ -1,3 +1,4 @@
+using System;
 using System.Linq;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Tests.ASWebServices;
@@ -25,6 +26,95 @@ namespace SelnoTix.Tests.DomainASFlight
                 // the service's 25C and 07L; NAV2 of the test knows RW25C only
                 Assert.Equal(new[] { "RW25C" }, departure.Runways.Select(r => r.Identifier));
                 Assert.Equal(new[] { "TOBAK1F" }, departure.NoUseSids.SelectMany(s => s.Value));
+            }
+        }
+    
+        [Fact]
+        public void J20_J28_ACustomRouteIsCalculatedAndItsWaypointsGetARiskAssessment()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                WebServiceFactoryFacade.RegisterRiskAssessmentService(StandIn.Url("RiskAssessmentService"));
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                Assert.IsType<SelnoTix.Domain.ASRoute.ECustomFlightRoute>(route);
+                Assert.Equal("FFM UL975 TABUM", route.ATCRoute);
+                Assert.Equal(350, route.FlightLevel);
+
+                // without the waypoints of a calculation there is nothing to assess
+                var refused = SelnoTix.Domain.ASFlight.Mediator.Adapters.RiskAssessment.MRiskAssessmentAdapter.GetRiskAssessmentUri(flight, route, TimeSpan.FromMinutes(30));
+                Assert.False(refused.Status);
+
+                CalculatedFlight.Calculate(flight, route);
+                Assert.NotEmpty(route.RouteWaypoints);
+                var link = SelnoTix.Domain.ASFlight.Mediator.Adapters.RiskAssessment.MRiskAssessmentAdapter.GetRiskAssessmentUri(flight, route, TimeSpan.FromMinutes(30));
+                Assert.True(link.Status, link.Message);
+                Assert.EndsWith("embed_key=" + flight.RiskAssessment_Embed_key, link.Value.ToString());
+                string pdf = SelnoTix.Domain.ASFlight.Mediator.Adapters.RiskAssessment.MRiskAssessmentAdapter.GetRiskAssessmentPdf(flight, route, TimeSpan.FromMinutes(30));
+                Assert.StartsWith("%PDF", System.IO.File.ReadAllText(pdf));
+                System.IO.File.Delete(pdf);
+            }
+        }
+
+        [Fact]
+        public void J22_TheNetworkManagerValidatesTheFlightItIsSent()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                WebServiceFactoryFacade.RegisterFlightPlanValidationService(StandIn.Url("FlightPlanValidationService"));
+                // as the shell sets it (113 Bootstrapper.InitializeDomainServiceLocators)
+                SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationManagerLocator.ValidationManager = new SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationManager(
+                    new SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationCaller(), 600000);
+                var flight = CalculatedFlight.Flight(installed);
+                var manager = SelnoTix.Domain.ASFlight.Mediator.Validation.MNMFlightValidationManager.Instance();
+                var distance = SelnoTix.Utility.ASUnits.Length.ASLength.Create<SelnoTix.Utility.ASUnits.Length.NauticalMile>(166);
+                var time = SelnoTix.Utility.ASUnits.Time.ASTime.Create<SelnoTix.Utility.ASUnits.Time.Minute>(30);
+
+                var dto = manager.GetDTOFlightLog(flight, 350, flight.DepartureAirport, flight.DestinationAirport, flight.DepartureTime, "FFM UL975 TABUM", "", distance, time, flight.FlightRules);
+                Assert.Equal("EDDM", dto.FlightSpecification.DestinationAirport.ICAOCode);
+                var result = manager.ValidateFlight(flight, 350, flight.DepartureAirport, flight.DestinationAirport, flight.DepartureTime, "FFM UL975 TABUM", "", distance, time, flight.FlightRules);
+                // the stand-in checks the items it was sent: the FBO aircraft has no ICAO type
+                Assert.False(result.IsNMValid);
+                Assert.Contains(result.NMValidationErrors, e => e.Code == "SYN109");
+                // no route, nothing to validate
+                Assert.Null(manager.ValidateFlight(flight, 350, flight.DepartureAirport, flight.DestinationAirport, flight.DepartureTime, "", "", distance, time, flight.FlightRules));
+            }
+        }
+
+        [Fact]
+        public void J23_TheCalculatedFlightIsWrittenAsAnICAOFlightPlan()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                string fpl = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightLogExtensionMethods.GenerateShortATC(log, false);
+                Assert.StartsWith("(FPL-SK123-IS", fpl);
+                Assert.Contains("-EDDF1200", fpl);
+                Assert.StartsWith("N0450F350 ", SelnoTix.Domain.ASFlight.ExtensionMethods.FlightLogExtensionMethods.GetAtcRouteString(log));
+            }
+        }
+
+        [Fact]
+        public void J27_ACruiseBelowTheGridMoraOfItsCellIsWarned()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                // the cell N49 E009 (ANEKI-TABUM at FL350) with a grid MORA of FL400, as NAV2 holds it
+                var provider = new SelnoTix.Domain.ASFlight.Mediator.GridMora.MGridMoraDataProvider(new[] { new SelnoTix.NavigationDatabase.Entity.EGridMora(49, 9, "400") });
+                var gridMora = new SelnoTix.Domain.ASFlight.Mediator.GridMora.MGridMoraCalculator(flight, log, provider);
+                Assert.True(gridMora.ShouldPerformGridMoraCalculation(flight, log));
+                gridMora.Calculate();
+                Assert.True(flight.IsFlightBelowGridMora);
+                Assert.Contains("400", flight.GridMoraWarning);
+                // unchanged flight, no second calculation
+                Assert.False(gridMora.ShouldPerformGridMoraCalculation(flight, log));
             }
         }
     }

@@ -23,10 +23,20 @@ namespace SelnoTix.Tests.DomainASFlight
         public InstalledFlight()
         {
             Installation = Nav2.Install();
-            // the company's files of the account: no corporate settings, PPS station data all zero
+            // the company's files of the account: corporate settings with the printer layouts and the risk assessment
+            // login only (the back end knows no user of the test), PPS station data all zero
             string configuration = Directory.CreateDirectory(Path.Combine(Installation.AccountPath, "Configuration")).FullName;
-            File.WriteAllText(Path.Combine(configuration, "CorporateSettings.xml"), "<CorporateSettings/>");
+            File.WriteAllText(Path.Combine(configuration, "CorporateSettings.xml"), "<CorporateSettings><SettingsDivision Name=\"Printing\">" +
+                string.Concat(new[] { "Portrait", "Landscape", "PriceOffer" }.Select(p => $"<Setting Key=\"{p}:FontSize\" Value=\"10\"/><Setting Key=\"{p}:MarginLeft\" Value=\"4\"/>" +
+                    $"<Setting Key=\"{p}:PageLengthLines\" Value=\"66\"/><Setting Key=\"{p}:PageWidthChar\" Value=\"80\"/>")) + "</SettingsDivision>" +
+                "<SettingsDivision Name=\"RiskAssessment\"><Setting Key=\"User\" Value=\"ops\"/><Setting Key=\"Password\" Value=\"secret\"/></SettingsDivision></CorporateSettings>");
             Directory.CreateDirectory(Path.Combine(Installation.AccountPath, "FlightPlanDataset"));
+            // no additional airport data (008's aptdata.csv and addinfo.csv, header only)
+            File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(Installation.AccountPath, "AirportData")).FullName, "aptdata.csv"),
+                "ICAO;SID;STAR;CAT;X;Y;SIDSTARINATC;COMMENT\r\n");
+            File.WriteAllText(Path.Combine(Installation.AccountPath, "addinfo.csv"), "ICAO;F1;T1;F2;T2;F3;T3;F4;T4;F5;T5\r\n");
+            // no dry operating index rows (index.csv, header only)
+            File.WriteAllText(Path.Combine(Installation.AccountPath, "index.csv"), "TYPE;TAIL;UNIT;REF;DIV;ADD\r\n");
             // one aircraft (024's AC6 file): B737, OY-KAA, type B738
             string assets = Directory.CreateDirectory(Path.Combine(Installation.AccountPath, "Assets")).FullName;
             var ac6 = new byte[2000];
@@ -43,6 +53,7 @@ namespace SelnoTix.Tests.DomainASFlight
             SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteControllerFactoryLocator.ControllerFactory = new SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteControllerFactory();
             SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper.FlightRouteHelperLocator.Helper = new SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper.FlightRouteHelper();
             SelnoTix.Domain.ASFlight.MainLogDataHelper.MainLogDataHelperLocator.MainLogDataHelper = new SelnoTix.Domain.ASFlight.MainLogDataHelper.MainLogDataHelper();
+            SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper = new SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.PPSEXECalculationDataHelper();
             SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterTokenService(StandIn.Url("TokenService"));
             Config.Initialize(new ConfigurationPrerequisites(new DirectoryInfo(Installation.SharedPath), StandIn.Url("WebConfigurations"),
                 Directory.CreateDirectory(Path.Combine(Installation.SharedPath, "cache"))));
@@ -60,12 +71,23 @@ namespace SelnoTix.Tests.DomainASFlight
             return AirportManager.GetInstance(Nav2.ValidTime, Installation.User).GetAirportByICAO(icao);
         }
 
-        /// <summary>The account's aircraft B737 (type B738).</summary>
+        /// <summary>
+        /// The account's aircraft B737 (type B738) with the type's performance that the AC6 file of 024 does not carry:
+        /// cruise profiles 1 (LRC, the default, weight limit 180000 lb up to FL410) and 2 (M78).
+        /// </summary>
         public SelnoTix.Domain.ASInterfaces.EntityInterfaces.IEAircraft Aircraft()
         {
             var aircraft = ASConfiguration.EApplication.DefaultUserInstance.AircraftManager.GetAircraftRepository().GetAircraft("B737");
-            // the type's performance limit, which the AC6 file of 024 does not carry
-            ((SelnoTix.Domain.Aircraft.EAircraftType)aircraft.Type).MaxFlightLevel = new SelnoTix.Utility.ASUnits.Pressure.ASFeetFlightLevel(410);
+            var type = (SelnoTix.Domain.Aircraft.EAircraftType)aircraft.Type;
+            if (!type.CruiseProfileList.Any())
+            {
+                var levels = new SelnoTix.Domain.Aircraft.ISAPointSet();
+                levels.AddFlightLevel(new SelnoTix.Utility.ASUnits.Pressure.ASFeetFlightLevel(410));
+                var limits = new SelnoTix.Domain.Aircraft.EWeightLimitationList { ISAPointSet = levels };
+                limits.AddWeightLimit(levels.CreateISAPointList().Single(), SelnoTix.Utility.ASUnits.ASMass.ASMass.Create<SelnoTix.Utility.ASUnits.ASMass.Pound>(180000));
+                type.CruiseProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftNonIndexedCruiseProfile { Id = 1, Name = "LRC", IsDefault = true, WeightLimits = limits });
+                type.CruiseProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftNonIndexedCruiseProfile { Id = 2, Name = "M78", WeightLimits = limits });
+            }
             return aircraft;
         }
 

@@ -15,7 +15,6 @@ namespace SelnoTix.Tests.DomainASFlight
     [Collection(Installation.Collection)]
     public class PPSCalculationTests
     {
-        private static string PPSConsole => Path.Combine(Path.GetDirectoryName(typeof(PPSCalculationTests).Assembly.Location), "PPS Console");
 
         [Fact]
         public void J5_TheLaunchedProgramAnswersItsAliveCheck()
@@ -23,7 +22,7 @@ namespace SelnoTix.Tests.DomainASFlight
             using (var installed = new InstalledFlight())
             using (var process = new FPPSProcess(EFlightCalculationType.Main))
             {
-                Assert.True(process.Launch(PPSConsole));
+                Assert.True(process.Launch(CalculatedFlight.PPSConsole));
                 try
                 {
                     Assert.True(process.IsPPSAlive(20));
@@ -64,7 +63,7 @@ namespace SelnoTix.Tests.DomainASFlight
             using (var installed = new InstalledFlight())
             using (var process = new FPPSProcess(EFlightCalculationType.Main))
             {
-                Assert.True(process.Launch(PPSConsole));
+                Assert.True(process.Launch(CalculatedFlight.PPSConsole));
                 try
                 {
                     var flight = installed.Flight();

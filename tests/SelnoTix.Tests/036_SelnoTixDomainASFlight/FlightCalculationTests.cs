@@ -1,0 +1,119 @@
+using System;
+using System.Collections.Concurrent;
+using System.Linq;
+using SelnoTix.Domain.ASFlight.FlightCalculation;
+using SelnoTix.Domain.ASFlight.PPSEXECalculation;
+using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling;
+using SelnoTix.Domain.ASFlight.PPSEXECalculationHandling.Interfaces;
+using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
+using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Utility.ASUnits.ASMass;
+using Xunit;
+
+namespace SelnoTix.Tests.DomainASFlight
+{
+    /// <summary>
+    /// 036's calculation of a flight: the calculator of the factory, the queued calculations, the FLT input.
+    /// </summary>
+    [Collection(Installation.Collection)]
+    public class FlightCalculationTests
+    {
+        [Fact]
+        public void J4_TheFactorysCalculatorStartsThePPSProgramFromTheInstallationsPPSConsoleFolder()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var programDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.PPSConsole);
+                Assert.Equal("PPS Console", new System.IO.DirectoryInfo(programDir.Name).Name);
+
+                var calculator = MFlightCalculatorFactory.Instance.CreateCalculator(FlightCalculatorType.DefaultFlightCalculator, flight);
+                Assert.IsType<EPPSFlightCalculator>(calculator);
+                // The test host's folder (the running program's) holds no "PPS Console": the calculation stops at the start
+                var refused = Assert.Throws<ApplicationException>(() => calculator.CalculateFlightLog(flight, null, EFlightCalculationType.Main));
+                Assert.Contains(SelnoTix.Domain.ASFlight.Ressources.Strings.ERR_PPS_WIN_PROGRAM_NOT_FOUND, refused.Message);
+            }
+        }
+
+        [Fact]
+        public void J7_TheFLTInputCarriesTheFlightAndTheSettingCodesAndIsSanitizedOfItsIds()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var helper = PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper;
+                var flt = helper.GetFLTFileData(flight, null, EFlightCalculationType.Main, Guid.NewGuid());
+                Assert.Equal(new[] { "EDDF", "EDDM", "SK123", "S" }, new[] { flt.ADEP, flt.DEST, flt.Ident, flt.ATCTypeOfFlight });
+                string text = new VB.SelnoTix.LegacyFoundation.ASFLTFileFoundation.FLTFileSaver().GetFLTText(flt);
+                // the account's printer layout (corporate settings) is among the PPS settings
+                Assert.Contains("PortraitPrinterPageWidthCharacters;80", text);
+
+                // Two inputs of one flight differ only by their ids, which sanitizing drops (the performer's reuse)
+                var again = helper.GetFLTFileData(flight, null, EFlightCalculationType.ForceCalculation, Guid.NewGuid());
+                Assert.Equal(helper.SanitizeFLTDataAsText(flt), helper.SanitizeFLTDataAsText(again));
+            }
+        }
+
+        [Fact]
+        public void J7_InputWithoutAircraftIsRefusedBeforeTheMainChecks()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var result = new PPSExeCalculationInputDataValidator().ValidatePPSExeCalculationInput(installed.Flight(), null, EFlightCalculationType.Main, ASMass.Create<Pound>(0));
+                Assert.False(result.IsValid);
+                Assert.Equal(PPSExeCalculationInputDataValidationErrorCode.MissingAircraft, result.ValidationErrorCode);
+            }
+        }
+
+        [Fact]
+        public void J6_AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                // as the shell builds and starts it (113 Bootstrapper.InitializeDomainServiceLocators)
+                var manager = new PPSEXECalculationManager(new PPSEXECalculationPrioritizedQueue(), new PPSEXECalculationConsumer(),
+                    new PPSEXECalculationPerformer(new PPSExeCalculationInputDataValidator()));
+                manager.Start();
+                var done = new BlockingCollection<IPPSEXECalculation>();
+                var flight = CalculatedFlight.Flight(installed);
+                int calculations = 0;
+                Func<SelnoTix.Domain.ASInterfaces.EntityInterfaces.IEFlightSpecification, SelnoTix.Domain.ASRoute.EFlightRoute, EFlightCalculationType, SelnoTix.Domain.ASInterfaces.EntityInterfaces.IFlightLog> calculate =
+                    (spec, route, type) => { calculations++; return new PPSDraftFlightCalculatorAdapter().CalculateDraftFlightLog((SelnoTix.Domain.ASFlight.FlightSpecification.EFlightSpecification)spec, route, type); };
+
+                Assert.True(manager.RequestMainCalculation(flight, calculate, done.Add));
+                Assert.True(done.TryTake(out var first, 30000));
+                Assert.True(manager.RequestMainCalculation(flight, calculate, done.Add));
+                Assert.True(done.TryTake(out var second, 30000));
+
+                Assert.Null(first.Exception);
+                Assert.Equal(EPPSEXECalculationDecision.Invoked, first.CalculationDecision);
+                Assert.Equal(EPPSEXECalculationDecision.ReusedResult, second.CalculationDecision);
+                Assert.Same(first.Output.FlightLog, second.Output.FlightLog);
+                Assert.Equal(1, calculations);
+            }
+        }
+
+        [Fact]
+        public void J6_AForcedCalculationGoesFirstAndAbortsTheModulesQueuedMainCalculations()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var helper = PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper;
+                var aborted = new ConcurrentBag<IPPSEXECalculation>();
+                IPPSEXECalculation Request(EFlightCalculationType type) => helper.CreatePPSEXECalculationObject(flight, null, type, null, aborted.Add);
+                var queue = new PPSEXECalculationPrioritizedQueue();
+                var main = Request(EFlightCalculationType.Main);
+                var compare = Request(EFlightCalculationType.RouteCompareSimple);
+                var force = Request(EFlightCalculationType.ForceCalculation);
+                foreach (var request in new[] { main, compare, force })
+                    queue.PushCalculation(request);
+
+                Assert.Same(force, queue.PopCalculation());
+                Assert.Equal(new[] { main }, aborted.ToArray());
+                Assert.Equal(EPPSEXECalculationDecision.Aborted, main.CalculationDecision);
+                Assert.Same(compare, queue.PopCalculation());
+            }
+        }
+    }
+}
