@@ -8,6 +8,8 @@ namespace SelnoTix.Business.Logic.Aviation.Route
         DoNothing,
         Append,
         ReplaceLast,
-        ReplaceAll
+        ReplaceAll,
+        // The name the ATC route box (054) checks for the resulting text.
+        Replace = ReplaceAll
     }
 }

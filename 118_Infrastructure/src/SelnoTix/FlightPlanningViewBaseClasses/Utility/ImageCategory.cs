@@ -93,6 +93,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         NavigationAids = Map,
         // Names 116 uses: its ribbon launch logo and the validation result icons.
         Logo24x24 = RibbonImage,
-        ValidationImages = Validation
+        ValidationImages = Validation,
+        // The airport picker's (054) weather and airport-of-entry icons.
+        LARGE_DAY_ICONS = AirportSelectorImage
     }
 }
