@@ -95,6 +95,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         Logo24x24 = RibbonImage,
         ValidationImages = Validation,
         // 111's ribbon and grid icons.
-        ColoredBitmap24x24 = RibbonImage
+        ColoredBitmap24x24 = RibbonImage,
+        // The airport picker's (054) weather and airport-of-entry icons.
+        LARGE_DAY_ICONS = AirportSelectorImage
     }
 }
