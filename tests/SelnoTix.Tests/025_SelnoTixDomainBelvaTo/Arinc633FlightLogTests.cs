@@ -4,7 +4,6 @@ using System.Xml.Linq;
 using SelnoTix.Domain.BelvaTo;
 using SelnoTix.Tests.DomainASFlight;
 using SelnoTix.Tests.DomainASLocation;
-using SelnoTix.Tests.RaimPrediction;
 using Xunit;
 
 namespace SelnoTix.Tests.Arinc633

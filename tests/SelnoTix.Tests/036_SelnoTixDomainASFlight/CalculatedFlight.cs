@@ -39,15 +39,40 @@ namespace SelnoTix.Tests.DomainASFlight
 
         public static EFlightLog Calculate(EFlightSpecification flight, EFlightRoute route)
         {
+            return Run(flight, route, (process, guid) =>
+            {
+                FLTFile flt = PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper.GetFLTFileData(flight, route, EFlightCalculationType.Main, guid);
+                string fltFile = Path.Combine(process.GetInputDataDir().Name, "Flight.flt");
+                File.WriteAllText(fltFile, new FLTFileSaver().GetFLTText(flt), Encoding.Unicode);
+                return fltFile;
+            });
+        }
+
+        /// <summary>
+        /// The flight EDDF FFM UL975 MIQ EDDM (FL350, SKY123) of the FBO aircraft OYKAA at 450 kt with climb and descent
+        /// profiles, from an FLT input written out by hand, parsed without a route.
+        /// </summary>
+        public static EFlightLog Calculate(InstalledFlight installed)
+        {
+            var flight = installed.Flight();
+            flight.ATCCallsign = "SKY123";
+            var aircraft = new SelnoTix.Domain.Aircraft.Entity.EFBOAircraft { Name = "FBO450", TailNumber = "OYKAA", TrueAirSpeed = 450 };
+            var type = (SelnoTix.Domain.Aircraft.EAircraftType)aircraft.Type;
+            type.ClimbProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftClimbProfile { Name = "CLB250", IsDefault = true });
+            type.DescendProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftDescendProfile { Name = "DES280", IsDefault = true });
+            flight.AircraftState = aircraft.CreateStateObject();
+            return Run(flight, null, (process, guid) => WriteFlight(process, flight.UniqueId));
+        }
+
+        private static EFlightLog Run(EFlightSpecification flight, EFlightRoute route, Func<FPPSProcess, Guid, string> writeInput)
+        {
             using (var process = new FPPSProcess(EFlightCalculationType.Main))
             {
                 Assert.True(process.Launch(PPSConsole));
                 try
                 {
                     var guid = Guid.NewGuid();
-                    FLTFile flt = PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper.GetFLTFileData(flight, route, EFlightCalculationType.Main, guid);
-                    string fltFile = Path.Combine(process.GetInputDataDir().Name, "Flight.flt");
-                    File.WriteAllText(fltFile, new FLTFileSaver().GetFLTText(flt), Encoding.Unicode);
+                    string fltFile = writeInput(process, guid);
                     string outputDir = process.GetOutputDataDirName(guid.ToString()).Name;
                     Assert.True(process.SendPPSCommand("Action;CalculateFlight\r\nInputDataFile;" + fltFile + "\r\nOutputDataDir;" + outputDir + "\r\n"));
                     Assert.True(process.WaitForSignal(60, guid));
@@ -61,6 +86,23 @@ namespace SelnoTix.Tests.DomainASFlight
                     process.Kill();
                 }
             }
+        }
+
+        /// <summary>The FLT input (UTF-16) of EDDF FFM ANEKI TABUM MIQ EDDM at FL350.</summary>
+        private static string WriteFlight(FPPSProcess process, Guid uniqueId)
+        {
+            var points = new[] { "EDDF;50.033;8.570", "FFM;50.054;8.637", "ANEKI;49.900;8.900", "TABUM;49.500;10.200", "MIQ;48.570;11.600", "EDDM;48.354;11.786" };
+            var lines = new System.Collections.Generic.List<string> { "DEP;EDDF", "DEST;EDDM", "DOF;20240301", "STD;1200", "FL;350", "FLT;SKY123",
+                "ATC;FFM UL975 MIQ", "FBOTRUEAIRSPEED;450", "TAXIFUEL;300", "UNIQUEID;" + uniqueId, "STARTCOMPLETEROUTEPATH;" };
+            for (int i = 0; i < points.Length; i++)
+            {
+                string[] p = points[i].Split(';');
+                lines.Add(string.Join(";", i, "W", "EE", p[0], p[1], p[2], p[0], i < 3 ? "EDGG" : "EDMM", "UL975", "0", "350"));
+            }
+            lines.Add("ENDCOMPLETEROUTEPATH;");
+            string flt = Path.Combine(process.GetInputDataDir().Name, "Flight.flt");
+            File.WriteAllText(flt, string.Join("\r\n", lines), Encoding.Unicode);
+            return flt;
         }
     }
 }
