@@ -311,6 +311,6 @@ namespace SelnoTix.Domain.Aircraft
         /// <summary>
         /// Only code in the same assembly can set this value.
         /// </summary>
-        public string AircraftCode42Settings { get; internal set; }
+        public string AircraftCode42Settings { get; internal set; } = string.Empty;
     }
 }

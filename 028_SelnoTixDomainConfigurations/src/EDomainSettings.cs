@@ -162,12 +162,15 @@ namespace SelnoTix.Domain.Configurations
         }
 
         /// <summary>
-        /// The default configuration templates stand in the installation's System folder.
+        /// The default configuration templates stand in the installation's System folder; the PPS
+        /// calculation program in its "PPS Console" folder (as 070's PPSProgramLocator has it).
         /// </summary>
         public ASDirectory GetProgramFilesDir(PPSPrograms Program)
         {
             if (Program == PPSPrograms.PPSDefaultConfig)
                 return new ASDirectory(new ASDirectory(ProgramFilesPath, PPSPrograms.System.ToString()), "PPS Default Config");
+            if (Program == PPSPrograms.PPSConsole)
+                return new ASDirectory(ProgramFilesPath, "PPS Console");
             return new ASDirectory(ProgramFilesPath, Program.ToString());
         }
 

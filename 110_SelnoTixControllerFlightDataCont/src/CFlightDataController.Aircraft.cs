@@ -93,6 +93,10 @@ namespace SelnoTix.Controller.FlightDataController
 
         public ASMass AircraftContingencyFuel => OrZero(FuelPackage?.ContingencyFuel);
 
+        public ASMass AircraftAdditionalFuel => OrZero(FuelPackage?.AdditionalFuel);
+
+        public ASMass AircraftDepartureAlternateFuel => OrZero(FuelPackage?.DAltFuel);
+
         public ASMass AircraftHoldingFuel => OrZero(FuelPackage?.HoldingFuel);
 
         public ASMass AircraftFinalReserveFuel => OrZero(FuelPackage?.FinalReserve);

@@ -36,14 +36,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
         Mel,
         FuelStatistics,
         ChangeAircraftSettings,
-        ATCRemarksFiller,
         CSVDataFiller,
-        CalculatedDataFiller,
-        CruiseProfiles,
-        ERAHandler,
         FlightRouteFiller,
-        OFPFuel,
-        SelectableAirports,
+        ATCRemarksFiller = ATCRemark,
+        CalculatedDataFiller = Mainlog,
+        CruiseProfiles = ChangeAircraftSettings,
+        ERAHandler = EnrouteAlternate,
+        OFPFuel = Fuel,
+        SelectableAirports = AptData,
     }
 
     /// <summary>

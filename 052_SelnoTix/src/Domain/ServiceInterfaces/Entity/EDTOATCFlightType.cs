@@ -27,7 +27,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         // 036's names of the flights that ICAO files as type X; off the wire.
         Special = Other,
         Informational = Other,
-        Lifeguard,
+        Lifeguard = 7,
         PrivateFlight,
         VIP,
         VitalFlight,
