@@ -24,10 +24,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Lido = 10,
         PDPPlanning = 11,
         User = ByUserSelection,
-        Auto,
-        Automatic,
-        FlightRouteFL,
-        Fpl,
+        FlightRouteFL = 12,
         MEL,
         OptimumFL,
         ReceommendedByFlight,
@@ -35,5 +32,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Route = ByRouteSelection,
         COMPANY = ByCompanyRouteRestrictions,
         System = CalculatedInitialFlightlevel,
+        Auto = ByCalculator,
+        Automatic = ByCalculator,
+        Fpl = ByExternalData,
     }
 }
