@@ -1,14 +1,9 @@
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Domain.ApplicationCommunication;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRoute.Entity;
-using SelnoTix.Domain.ASRoute.Factory;
-using SelnoTix.Domain.DomainInterfaces.UserRelated.EntityInterfaces;
-using SelnoTix.Domain.Events.HistoricEvents.Entities;
 using ASInterfaces.UserInterfaces;
-using SelnoTix.Domain.Exceptions.EntityFlight;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASGeometry.Coordinates;

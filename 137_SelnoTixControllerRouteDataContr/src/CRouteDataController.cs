@@ -1,6 +1,4 @@
 using ASInterfaces.UserInterfaces;
-using ASInterfaces.DatabaseInterfaces;
-using SelnoTix.Business.Configuration.Controller;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Business.Logic.Aviation.Route;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
@@ -10,7 +8,6 @@ using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Controller.RouteDataController.Exceptions;
 using SelnoTix.Controller.RouteDataController.Resources;
 using SelnoTix.Controller.RouteDataController.RouteFactories;
-using SelnoTix.Domain.ASFlight.CFMU;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.FlightSpecification;

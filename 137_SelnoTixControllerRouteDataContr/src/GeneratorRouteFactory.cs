@@ -1,22 +1,11 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.DomainInterfaces.UserRelated.EntityInterfaces;
-using SelnoTix.Domain.Events.HistoricEvents.Entities;
 using SelnoTix.NavigationDatabase.Entity;
-using ASDesignPatterns;
-using ASConfigurations;
-using ASUnits.Time;
-using SelnoTix.Domain.ASWebServices;
-using SelnoTix.Domain.RouteGenerator.Concrete;
 using SelnoTix.Utility.ASErrorHandling;
-using FlightDataController_v_0_2;
-using RouteDataController_v_0_2;
-using SelnoTix.Controller.AircraftDataController;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Utility.ASIoUtility;
 using SelnoTix.Controller.RouteDataController;
-using SelnoTix.Controller.RouteDataController.Concrete;
 
 namespace SelnoTix.Controller.RouteDataController
 {

@@ -316,5 +316,20 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IUSRouteServiceFactory>().GetUSRouteService(user);
         }
+
+        private static string s_RoutesFetcherServiceAddress;
+
+        public static void RegisterRoutesFetcherService(string url = null)
+        {
+            s_RoutesFetcherServiceAddress = CreateSpecification(url, "RoutesFetcherServiceEndpointAddress", "RoutesFetcher").Url;
+        }
+
+        /// <summary>
+        /// The root address of the routes-fetcher REST service (the route service routes of 137).
+        /// </summary>
+        public static string GetRoutesFetcherServiceAddress()
+        {
+            return s_RoutesFetcherServiceAddress ?? CreateSpecification(null, "RoutesFetcherServiceEndpointAddress", "RoutesFetcher").Url;
+        }
     }
 }

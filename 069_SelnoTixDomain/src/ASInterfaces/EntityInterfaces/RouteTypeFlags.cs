@@ -35,6 +35,16 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         /// FastRouting or AutoRoute.
         /// </summary>
         [Description("All")]
-        AllUserSelectable = 0x9
+        AllUserSelectable = 0x9,
+
+        [Description("CFMU Routes")]
+        CFMU = 32,
+
+        // The names the route data controllers (137) give the same flags
+        None = Inapplicable,
+        StandardRoute = Company,
+        DirectRoute = RouteService,
+        Auto = AutoRoute,
+        P = FastRouting
     }
 }
