@@ -22,7 +22,10 @@ namespace SelnoTix.Domain.ASRoute
         CompanyRoutesEditorInWindow = 1,
         PPS8 = 2,
         Administration = 3,
-        RouteEditor = 4
+        RouteEditor = 4,
+        // the planning program under the names the route data controllers (137) give it
+        PlanningClient = PPS8,
+        SpaceAppsClient = PPS8
     }
 
     public class CompanyRoutesEditorLock : IEquatable<CompanyRoutesEditorLock>

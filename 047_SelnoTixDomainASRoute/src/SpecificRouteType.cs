@@ -10,15 +10,10 @@ namespace SelnoTix.Domain.ASRoute
         Alternate1 = 1,
         Alternate2 = 2,
         TakeOffAlternate = 3,
-        BADA = 4,
-        DCTDepartureRoute = 5,
         DaltRoute = 6,
-        DepartureRoute = 7,
         DepartureToDestination = 8,
         DepartureToDestinationReversed = 9,
         Destination = 10,
-        DestinationAlternateRoute = 11,
-        DestinationRoute = 12,
         DestinationToAlternate = 13,
         OATCr = 14,
         PDP = 15,
@@ -34,5 +29,11 @@ namespace SelnoTix.Domain.ASRoute
         TakeoffAlternateRoute = TakeOffAlternate,
         Dalternate = DaltRoute,
         PrimaryRoute = DepartureToDestination,
+        // 036's flight (FlightRouteExtensionMethods) names the legs of the route data controllers (137) so
+        DepartureRoute = Destination,
+        DestinationRoute = Alternate1,
+        DestinationAlternateRoute = Alternate2,
+        BADA = TakeOffAlternate,
+        DCTDepartureRoute = PDP,
     }
 }

@@ -98,7 +98,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 // Throws when FlightDataController is null; the "as" cast gives null for a
                 // non-EAirport result.
-                EAirport retVal = FlightDataController.FlightSpec.DepartureAirport(SpecificRouteType.Alternate1) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DepartureAirport(FlightDataController.FlightSpec, SpecificRouteType.Alternate1) as EAirport;
                 return retVal;
             }
         }
@@ -109,7 +109,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DepartureRunway(SpecificRouteType.Alternate1);
+                return FlightRouteExtensionMethods.DepartureRunway(FlightDataController.FlightSpec, SpecificRouteType.Alternate1);
             }
         }
         #endregion Departure information
@@ -118,7 +118,7 @@ namespace SelnoTix.Controller.RouteDataController
         {
             get
             {
-                EAirport retVal = FlightDataController.FlightSpec.DestinationAirport(SpecificRouteType.Alternate1) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DestinationAirport(FlightDataController.FlightSpec, SpecificRouteType.Alternate1) as EAirport;
                 return retVal;
             }
         }
@@ -129,7 +129,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DestinationRunway(SpecificRouteType.Alternate1);
+                return FlightRouteExtensionMethods.DestinationRunway(FlightDataController.FlightSpec, SpecificRouteType.Alternate1);
             }
         }
         #endregion Destination information

@@ -1,11 +1,6 @@
 using SelnoTix.Business.Configuration.Model;
-using SelnoTix.Controller.AircraftDataController;
-using SelnoTix.Controller.DataController.FlightDataController;
-using SelnoTix.Controller.EventController;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Domain.ApplicationCommunication;
 using SelnoTix.Domain.Aircraft;
-using SelnoTix.Domain.Airport.Entity;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
@@ -17,11 +12,6 @@ using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASRoute.ExtentionMethods;
 using SelnoTix.Domain.ASRoute.FlightRouteController;
 using SelnoTix.Domain.ASRoute.Mediator;
-using SelnoTix.Domain.Company.ConcreteCompanies;
-using SelnoTix.Domain.Domain.OceanicTrack.Service.BusinessLogic.Route;
-using SelnoTix.Domain.DomainInterfaces.UserRelated;
-using SelnoTix.Domain.DomainInterfaces.UserRelated.EntityInterfaces;
-using SelnoTix.Domain.Events.HistoricEvents.Entities;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Utility.ASUnits.Length;
@@ -116,7 +106,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 // Returns null instead of throwing while no flight specification is loaded.
                 if (FlightDataController.FlightSpec == null) return null;
-                return FlightDataController.FlightSpec.DepartureAirport(SpecificRouteType.Alternate2) as EAirport;
+                return FlightRouteExtensionMethods.DepartureAirport(FlightDataController.FlightSpec, SpecificRouteType.Alternate2) as EAirport;
             }
         }
 
@@ -130,14 +120,14 @@ namespace SelnoTix.Controller.RouteDataController
                 if (FlightDataController.FlightSpec == null) return null;
                 // The cast requires the flight specification to implement IEFlightSpecification;
                 // any other type throws InvalidCastException.
-                return ((IEFlightSpecification)FlightDataController.FlightSpec).DepartureRunway(SpecificRouteType.Alternate2);
+                return FlightRouteExtensionMethods.DepartureRunway(FlightDataController.FlightSpec, SpecificRouteType.Alternate2);
             }
         }
 
         /// <summary>
         /// Gets the specific route type's destination airport.
         /// </summary>
-        public override IAirport DestinationAirport => FlightDataController.FlightSpec.DestinationAirport(SpecificRouteType.Alternate2) as EAirport;
+        public override IAirport DestinationAirport => FlightRouteExtensionMethods.DestinationAirport(FlightDataController.FlightSpec, SpecificRouteType.Alternate2) as EAirport;
 
         /// <summary>
         /// Gets the destination runway.
@@ -149,7 +139,7 @@ namespace SelnoTix.Controller.RouteDataController
                 // Only the controller is null-checked here, so a missing flight specification is
                 // not guarded as it is in DepartureRunway.
                 if (FlightDataController == null) return null;
-                return ((IEFlightSpecification)FlightDataController.FlightSpec).DestinationRunway(SpecificRouteType.Alternate2);
+                return FlightRouteExtensionMethods.DestinationRunway(FlightDataController.FlightSpec, SpecificRouteType.Alternate2);
             }
         }
 
@@ -186,7 +176,7 @@ namespace SelnoTix.Controller.RouteDataController
                 // applies.
                 if (FlightDataController == null || FlightDataController.FlightSpec == null ||
                     FlightDataController.FlightSpec.MelSpecification == null ||
-                    !FlightDataController.FlightSpec.MelSpecification.MaxFlightLevel.HasValue) return null;
+                    FlightDataController.FlightSpec.MelSpecification.MaxFlightLevel?.Value == null) return null;
                 return FlightDataController.FlightSpec.MelSpecification.MaxFlightLevel.Value;
             }
         }

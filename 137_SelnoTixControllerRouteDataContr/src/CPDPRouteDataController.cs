@@ -8,6 +8,7 @@ using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASInterfaces.Enums;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
+using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Domain.ASRoute.FlightRouteController;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
@@ -35,7 +36,7 @@ namespace SelnoTix.Controller.RouteDataController
                 // No null check on FlightDataController here, unlike the runway getters, so a
                 // missing controller throws instead of returning null. The "as" cast yields null
                 // when the airport is not an EAirport.
-                EAirport retVal = FlightDataController.FlightSpec.DepartureAirport(SpecificRouteType.PDP) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DepartureAirport(FlightDataController.FlightSpec, SpecificRouteType.PDP) as EAirport;
                 return retVal;
             }
         }
@@ -47,7 +48,7 @@ namespace SelnoTix.Controller.RouteDataController
                 // Guards only the controller; a null FlightSpec still throws.
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DepartureRunway(SpecificRouteType.PDP);
+                return FlightRouteExtensionMethods.DepartureRunway(FlightDataController.FlightSpec, SpecificRouteType.PDP);
             }
         }
         #endregion Departure information
@@ -57,7 +58,7 @@ namespace SelnoTix.Controller.RouteDataController
         {
             get
             {
-                EAirport retVal = FlightDataController.FlightSpec.DestinationAirport(SpecificRouteType.PDP) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DestinationAirport(FlightDataController.FlightSpec, SpecificRouteType.PDP) as EAirport;
                 return retVal;
             }
         }
@@ -68,7 +69,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DestinationRunway(SpecificRouteType.PDP);
+                return FlightRouteExtensionMethods.DestinationRunway(FlightDataController.FlightSpec, SpecificRouteType.PDP);
             }
         }
         #endregion Destination information

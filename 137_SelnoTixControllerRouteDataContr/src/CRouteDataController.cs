@@ -658,8 +658,8 @@ namespace SelnoTix.Controller.RouteDataController
                         {
                             if (specification.DepartureRunwayIdentifier != recreatedSid.RunwayIdentifier)
                             {
-                                ERunway runway = FlightDataController.FlightSpec.GetRunway(DepartureAirport, recreatedSid.RunwayIdentifier);
-                                FlightDataController.FlightSpec.SetDepartureRunway(flightRoute.SpecificRuteType, runway);
+                                ERunway runway = FlightRouteExtensionMethods.GetRunway(FlightDataController.FlightSpec, DepartureAirport, recreatedSid.RunwayIdentifier);
+                                FlightRouteExtensionMethods.SetDepartureRunway(FlightDataController.FlightSpec, flightRoute.SpecificRuteType, runway);
                             }
                             flightRoute.SetSID(customCloneOfFlightRoute.SID, flightRoute.SidSource);
                         }
@@ -694,8 +694,8 @@ namespace SelnoTix.Controller.RouteDataController
                         {
                             if (specification.DestinationRunwayIdentifier != recreatedStar.RunwayIdentifier)
                             {
-                                ERunway runwayInfo = FlightDataController.FlightSpec.GetRunway(DestinationAirport, recreatedStar.RunwayIdentifier);
-                                FlightDataController.FlightSpec.SetDestinationRunway(flightRoute.SpecificRuteType, runwayInfo);
+                                ERunway runwayInfo = FlightRouteExtensionMethods.GetRunway(FlightDataController.FlightSpec, DestinationAirport, recreatedStar.RunwayIdentifier);
+                                FlightRouteExtensionMethods.SetDestinationRunway(FlightDataController.FlightSpec, flightRoute.SpecificRuteType, runwayInfo);
                             }
                             flightRoute.SetSTAR(customCloneOfFlightRoute.STAR, flightRoute.StarSource);
                         }

@@ -30,7 +30,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 // Throws when FlightDataController is null; the "as" cast gives null for a
                 // non-EAirport result.
-                EAirport retVal = FlightDataController.FlightSpec.DepartureAirport(SpecificRouteType.TakeOffAlternate) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DepartureAirport(FlightDataController.FlightSpec, SpecificRouteType.TakeOffAlternate) as EAirport;
                 return retVal;
             }
         }
@@ -42,7 +42,7 @@ namespace SelnoTix.Controller.RouteDataController
                 // Guards only the controller; a null FlightSpec still throws.
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DepartureRunway(SpecificRouteType.TakeOffAlternate);
+                return FlightRouteExtensionMethods.DepartureRunway(FlightDataController.FlightSpec, SpecificRouteType.TakeOffAlternate);
             }
         }
         #endregion Departure information
@@ -51,7 +51,7 @@ namespace SelnoTix.Controller.RouteDataController
         {
             get
             {
-                EAirport retVal = FlightDataController.FlightSpec.DestinationAirport(SpecificRouteType.TakeOffAlternate) as EAirport;
+                EAirport retVal = FlightRouteExtensionMethods.DestinationAirport(FlightDataController.FlightSpec, SpecificRouteType.TakeOffAlternate) as EAirport;
                 return retVal;
             }
         }
@@ -62,7 +62,7 @@ namespace SelnoTix.Controller.RouteDataController
             {
                 if (FlightDataController == null)
                     return null;
-                return FlightDataController.FlightSpec.DestinationRunway(SpecificRouteType.TakeOffAlternate);
+                return FlightRouteExtensionMethods.DestinationRunway(FlightDataController.FlightSpec, SpecificRouteType.TakeOffAlternate);
             }
         }
         #endregion Destination information

@@ -180,7 +180,7 @@ namespace SelnoTix.Controller.RouteDataController
                 runwayIdentifier = Parent.DepartureRunway.Identifier;
             }
 
-            ISidStarWrapper sid = flightSpec.DepartureAirport.GetSID(Parent.DepartureTime, flightSpec.FlightRoute, sidId, runwayIdentifier);
+            ISidStarWrapper sid = FlightRouteExtensionMethods.GetSID(flightSpec.DepartureAirport, Parent.DepartureTime, flightSpec.FlightRoute, sidId, runwayIdentifier);
             return sid;
         }
 
@@ -196,7 +196,7 @@ namespace SelnoTix.Controller.RouteDataController
             // When no arrival estimate is set yet, the value is DateTime.MinValue, so the
             // procedure is looked up for the departure time instead.
             DateTime dateTime = flightSpec.EstimatedArrivalTime == DateTime.MinValue ? flightSpec.DepartureTime : flightSpec.EstimatedArrivalTime;
-            ISidStarWrapper star = flightSpec.DestinationAirport.GetSTAR(dateTime, flightSpec.FlightRoute, starId, runwayIdentifier);
+            ISidStarWrapper star = FlightRouteExtensionMethods.GetSTAR(flightSpec.DestinationAirport, dateTime, flightSpec.FlightRoute, starId, runwayIdentifier);
             return star;
         }
 

@@ -65,10 +65,10 @@ namespace SelnoTix.Controller.RouteDataController
                     // during the run.
                     if (e != null && e.Result != null)
                     {
-                        var serviceResponse = e.Result as ConcurrentBag<EFlightRoute>;
+                        var serviceResponse = e.Result as IEnumerable<EFlightRoute>;
                         if (serviceResponse != null)
                         {
-                            Routes = serviceResponse;
+                            Routes = new ConcurrentBag<EFlightRoute>(serviceResponse);
                         }
                         else
                         {
@@ -225,7 +225,7 @@ namespace SelnoTix.Controller.RouteDataController
                 {
                     var validationResult = routeValidator.ValidateRoute(Parent.DepartureTime, Parent.FlightSpecification.User, newRoute.FlightLevel.ToString(CultureInfo.InvariantCulture),
                                                                         newRoute.DepartureAirport.Airport.Identifier, newRoute.DestinationAirport.Airport.Identifier, newRoute.ATCRoute,
-                                                                        shouldCalculateDistance: true, archiveInUse: null);
+                                                                        true, null);
                     // A null IsValid is treated as a failure.
                     isValid = validationResult.IsValid.HasValue && validationResult.IsValid.Value;
 

@@ -14,5 +14,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
         Database = 6,
         FlightPlan = 7,
         Unknown = 8,
+        // the procedure as the ATC route (the flight plan) has it (137)
+        AtcRoute = FlightPlan,
     }
 }

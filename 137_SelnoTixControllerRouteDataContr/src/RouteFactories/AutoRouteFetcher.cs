@@ -99,8 +99,8 @@ namespace SelnoTix.Controller.RouteDataController.RouteFactories
                 flightProfile = "CALVELIA";
             }
 
-            var avoidFirs = user.GetAvoidFIRs();
-            var avoidCountries = user.GetAvoidCountries();
+            var avoidFirs = FlightRouteExtensionMethods.GetAvoidFIRs(user);
+            var avoidCountries = FlightRouteExtensionMethods.GetAvoidCountries(user);
 
             // The no-use lists are indexed by airport identifier; if the returned lookups throw on
             // a missing key, an airport with no entries would fail here and end up as a null

@@ -34,5 +34,9 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         None = NotSet,
         Route = ByRouteSelection,
         COMPANY = ByCompanyRouteRestrictions,
+        // a level the user sets on a leg's route view (137's route data controllers)
+        UserInput = ByUserSelection,
+        Manual = ByUserSelection,
+        Destination = ByUserSelection,
     }
 }

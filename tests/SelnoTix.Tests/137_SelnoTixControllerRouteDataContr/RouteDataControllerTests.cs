@@ -1,0 +1,309 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using ConfigurationUtilities;
+using SelnoTix.Controller.FlightDataController;
+using SelnoTix.Controller.RouteDataController;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Domain.ASInterfaces.Enums;
+using SelnoTix.Domain.ASRoute;
+using SelnoTix.Domain.ASRoute.Entity;
+using SelnoTix.Tests.DomainASFlight;
+using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Tests.NavigationDataManager;
+using Xunit;
+
+namespace SelnoTix.Tests.RouteDataController
+{
+    /// <summary>
+    /// The route data controllers of a flight EDDF-EDDM (FL350, the account's B737, Nav2's data set) as the flight
+    /// planning view models own them, over the flight data controller (110) that holds the flight.
+    /// </summary>
+    [Collection(Installation.Collection)]
+    public class RouteDataControllerTests
+    {
+        internal sealed class Flight : IDisposable
+        {
+            public readonly InstalledFlight Installed = new InstalledFlight();
+            public readonly CFlightDataController FlightDataController;
+
+            public Flight(Action<SelnoTix.Domain.ASFlight.FlightSpecification.EFlightSpecification> configure = null)
+            {
+                ForgetAccounts();
+                Directory.CreateDirectory(Path.Combine(Installed.AccountPath, "CompanyRouteDataset"));
+                FlightDataController = new CFlightDataController(Installed.Installation.User, "8.0", false);
+                Assert.True(FlightDataController.dataAccess());
+                // the flight as the flight list opens it: made, then handed to the controller
+                var spec = Installed.Flight();
+                spec.AircraftState = Installed.Aircraft().CreateStateObject();
+                spec.SetFlightLevel(350, EFlightLevelSource.User);
+                spec.ATCTypeOfFlight = new SelnoTix.Domain.Aircraft.EATCTypeOfFlight("S");
+                spec.ALT1 = Installed.Airport("EKCH");
+                spec.DALT = Installed.Airport("EGLL");
+                configure?.Invoke(spec);
+                FlightDataController.FlightSpec = spec;
+            }
+
+            public ASInterfaces.UserInterfaces.IUser User => Installed.Installation.User;
+
+            public CDestinationRouteDataController Destination() =>
+                new CDestinationRouteDataController(User, FlightDataController, ConfigurationHelper.GetConfiguration(User).Features);
+
+            public void Dispose()
+            {
+                FlightDataController.Dispose();
+                ForgetAccounts();
+                Installed.Dispose();
+            }
+        }
+
+        /// <summary>The route editor manager keeps each account's route folder for the life of the program.</summary>
+        private static void ForgetAccounts()
+        {
+            foreach (var field in typeof(CompanyRoutesEditorManager).GetFields(System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance))
+                (field.GetValue(CompanyRoutesEditorManager.Instance) as System.Collections.IDictionary)?.Clear();
+        }
+
+        // J1: the destination leg's controller reads the flight's airports, level and time; the route types to fetch
+        // follow the automatic loading settings.
+        [Fact]
+        public void DestinationControllerFollowsTheFlight()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                Assert.Equal("EDDF", controller.DepartureAirport.Identifier);
+                Assert.Equal("EDDM", controller.DestinationAirport.Identifier);
+                Assert.Equal(350, controller.Flightlevel);
+                Assert.Equal(Nav2.ValidTime, controller.DepartureTime);
+                Assert.Equal(350, controller.GetFlightRules().Flightlevel);
+                Assert.True(controller.IsDestinationRoutes);
+            }
+        }
+
+        // J8: an ATC route is resolved against NAV2 between the leg's airports; an unknown airway is an error.
+        [Fact]
+        public void AtcRouteIsParsedAndChecked()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                var result = controller.ParseAtcRoute("FFM UL975 TABUM", 350);
+                Assert.True(result.ResolveSuccess, result.ResolveError);
+                Assert.Contains(result.ResolvedRoute.Route, p => p.Identifier == "ANEKI");
+                Assert.False(controller.ParseAtcRoute("FFM UL999 TABUM", 350).ResolveSuccess);
+
+                var route = controller.CreateCustomRoute();
+                Assert.True(controller.IsAtcRouteValid(route, "FFM UL975 TABUM", out string error), error);
+                Assert.NotNull(route.ResolvedAtcRoute);
+            }
+        }
+
+        // J10, J9: a custom route takes the leg's level and the custom source; added, it is announced and its NAV
+        // validity set (a route inside Germany is subject to NM validation).
+        [Fact]
+        public void CustomRouteIsAnnouncedAndValidated()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                var announced = new List<EFlightRoute>();
+                controller.RoutesAvailable += routes => announced.AddRange(routes);
+                ECustomFlightRoute custom = controller.CreateCustomRoute();
+                Assert.Equal(350, custom.FlightLevel);
+                Assert.Equal(ERouteSource.CustomRouteSource, custom.RouteSource);
+                controller.UpdateATCRouteItems(custom, "FFM UL975 TABUM", false);
+                controller.AddCustomRoute(custom);
+                Assert.Same(custom, Assert.Single(announced));
+
+                // as the shell (113) sets it up: the NM validation through the flight-plan validation service
+                SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationManagerLocator.ValidationManager =
+                    new SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationManager(new SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationCaller(), 600000);
+                SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterFlightPlanValidationService(SelnoTix.Tests.ASWebServices.StandIn.Url("FlightPlanValidationService"));
+                controller.ValidateRoute(custom);
+                Assert.True(custom.ValidationState.IsNAVValid);
+                Assert.True(custom.ValidationState.IsSubjectToNMValidation);
+                Assert.NotNull(custom.ValidationState.IsRegionValid);
+            }
+        }
+
+        // J11: a route saved as a company route lands in the account's route file; the next one of the pair gets the
+        // next variant.
+        [Fact]
+        public void RouteIsSavedAsCompanyRoute()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                var route = controller.CreateCustomRoute();
+                controller.UpdateATCRouteItems(route, "FFM UL975 TABUM", false);
+                Assert.False(controller.DoesCityPairRouteExist(route));
+                controller.SaveRouteWithTypeAndVariant(route, "A", "1", "test route");
+                Assert.Contains("FFM UL975 TABUM", File.ReadAllText(Path.Combine(flight.Installed.AccountPath, "CompanyRouteDataset", "PPSRoute.pps")));
+                Assert.True(controller.DoesCityPairRouteExist(route));
+                Assert.Equal("2", controller.GetNextRouteVariant(route));
+            }
+        }
+
+        // J2, J3: a refresh fetches the company routes of the city pair in the background and announces them.
+        [Fact]
+        public void RefreshFetchesTheCompanyRoutes()
+        {
+            using (var flight = new Flight())
+            {
+                CompanyRoutesEditorManager.CreateRoute(flight.User, CompanyRoutesEditorProgramAccessTypes.CompanyRoutesEditorInWindow,
+                    new ClsRouteListItem { Adep = "EDDF", Dest = "EDDM", RouteName = "FRAMUC", RouteType = "", RouteVariant = "1", Flightlevel = "350", Route = "FFM UL975 TABUM" });
+                using (var controller = flight.Destination())
+                {
+                    var announced = new List<EFlightRoute>();
+                    var done = new ManualResetEventSlim();
+                    controller.RoutesAvailable += routes => { lock (announced) announced.AddRange(routes); };
+                    controller.RouteUpdateCompleted += (s, e) => done.Set();
+                    controller.RouteTypeFlags = RouteTypeFlags.Company;
+                    controller.ForceRouteRefresh(true);
+                    Assert.True(done.Wait(60000));
+                    var route = Assert.Single(announced.Distinct());
+                    Assert.Equal(ERouteSource.CompanyRouteSource, route.RouteSource);
+                    Assert.Contains("UL975", route.ATCRoute);
+                }
+            }
+        }
+
+        /// <summary>A refresh of the given route types; the routes announced until the controller reports it done.</summary>
+        private static List<EFlightRoute> Refresh(CRouteDataController controller, RouteTypeFlags types)
+        {
+            var announced = new List<EFlightRoute>();
+            var done = new ManualResetEventSlim();
+            controller.RoutesAvailable += routes => { lock (announced) announced.AddRange(routes); };
+            controller.RouteUpdateCompleted += (s, e) => done.Set();
+            controller.RouteTypeFlags = types;
+            controller.ForceRouteRefresh(true);
+            Assert.True(done.Wait(60000));
+            lock (announced)
+                return announced.Distinct().ToList();
+        }
+
+        /// <summary>A route the back-end stand-in keeps for EDDF-EDDM (its CFMU and route services answer the stored routes).</summary>
+        private static void StoreCityRoute(string atcRoute)
+        {
+            string records = Directory.CreateDirectory(Path.Combine(SelnoTix.Tests.ASWebServices.StandIn.Folder, "data", "records")).FullName;
+            if (!File.Exists(Path.Combine(records, "cityroutes.txt")) || !File.ReadAllText(Path.Combine(records, "cityroutes.txt")).Contains("EDDF;EDDM;" + atcRoute + ";"))
+                File.AppendAllText(Path.Combine(records, "cityroutes.txt"), "EDDF;EDDM;" + atcRoute + ";120.0" + Environment.NewLine);
+        }
+
+        // J2, J12: the route service routes of the city pair come from the routes-fetcher service, asked with the
+        // flight's request (the stand-in keeps who asked).
+        [Fact]
+        public void RefreshFetchesTheRouteServiceRoutes()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterRoutesFetcherService(SelnoTix.Tests.ASWebServices.StandIn.Url("RoutesFetcher/"));
+                StoreCityRoute("FFM UL975 TABUM");
+                var route = Assert.Single(Refresh(controller, RouteTypeFlags.RouteService));
+                Assert.Equal(ERouteSource.RouteServiceRouteSource, route.RouteSource);
+                Assert.Contains("UL975", route.ATCRoute);
+                Assert.Contains(SelnoTix.Tests.ASWebServices.StandIn.Records("routesfetcher-requests"), r => r.StartsWith("EDDF;EDDM;OY-KAA;"));
+            }
+        }
+
+        // J5: the AutoRoute service's routes of the leg (the route generation service), stamped with the leg's rules.
+        [Fact]
+        public void AutoRouteFetcherGeneratesRoutes()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterGenerateRouteService(SelnoTix.Tests.ASWebServices.StandIn.Url("GenerateRouteService"));
+                var announced = new List<EFlightRoute>();
+                var done = new ManualResetEventSlim();
+                controller.RoutesAvailable += routes => { lock (announced) announced.AddRange(routes); };
+                controller.RouteUpdateCompleted += (s, e) => done.Set();
+                var fetcher = new SelnoTix.Controller.RouteDataController.RouteFactories.AutoRouteFetcher(controller, 3);
+                fetcher.GenerateRoutes(RouteTypeFlags.Auto);
+                Assert.True(done.Wait(60000));
+                // the routes the service keeps for the pair (other tests may have stored some) and the one it generates
+                Assert.NotEmpty(announced);
+                Assert.All(announced, route => Assert.Equal((ERouteSource.AutoRouteSource, "I"), (route.RouteSource, route.FlightRules.ShortName)));
+                Assert.Contains(SelnoTix.Tests.ASWebServices.StandIn.Records("generateroute-requests"), r => r.Contains(";EDDF;EDDM;"));
+            }
+        }
+
+        // J4: a reclearance-in-flight destination fetches only CFMU routes (047's generator asks the route generation
+        // service); company routes are not asked for.
+        [Fact]
+        public void ReclearanceFlightFetchesCfmuRoutes()
+        {
+            using (var flight = new Flight(spec => spec.IsReclearenceFlight = true))
+            using (var controller = flight.Destination())
+            {
+                SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterGenerateRouteService(SelnoTix.Tests.ASWebServices.StandIn.Url("GenerateRouteService"));
+                StoreCityRoute("FFM UL975 TABUM");
+                var routes = Refresh(controller, RouteTypeFlags.CFMU | RouteTypeFlags.Company);
+                Assert.Contains(routes, r => r.ATCRoute.Contains("UL975"));
+                Assert.DoesNotContain(routes, r => r.RouteSource == ERouteSource.CompanyRouteSource);
+            }
+        }
+
+        // J6: FastRouting is started in this process on an ini file of the flight in the user's FastRouting folder.
+        // It takes an ini file only on a drive-qualified path, which Mono's paths are not, so no route comes back here.
+        [Fact]
+        public void FastroutingGeneratorStartsFastRoutingOnTheFlight()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                var generator = new FastroutingGenerator(controller);
+                generator.GenerateRoutes(RouteTypeFlags.P);
+                var lines = File.ReadAllLines(Path.Combine(generator.OutputDir.Path, "Fastrouting.ini"));
+                Assert.Equal("UniqueId;" + flight.FlightDataController.FlightSpec.UniqueId, lines[0]);
+                Assert.Contains("ADEP;EDDF", lines);
+                Assert.Contains("DEST;EDDM", lines);
+                Assert.Contains("ACFT;B737", lines);
+                Assert.Contains("FLIGHTLEVEL;350", lines);
+                Assert.Contains("USER;" + flight.User.UserName.UserName, lines);
+                Assert.Empty(generator.GetRoutes());
+                Assert.False(generator.IsRouteGenerationInProgress);
+            }
+        }
+
+        // J1: each leg's controller takes its own airports from the flight: alternate 1 from the destination to
+        // ALT1, the take-off alternate from the departure to the take-off alternate; a custom route of a leg carries
+        // the leg's level.
+        [Fact]
+        public void EachLegHasItsAirports()
+        {
+            using (var flight = new Flight())
+            {
+                var features = ConfigurationHelper.GetConfiguration(flight.User).Features;
+                using (var alternate1 = new CAlternate1RouteDataController(flight.User, flight.FlightDataController, features))
+                using (var takeOff = new CTakeOffAlternateRouteDataController(flight.User, flight.FlightDataController, features))
+                {
+                    Assert.Equal(("EDDM", "EKCH"), (alternate1.DepartureAirport.Identifier, alternate1.DestinationAirport.Identifier));
+                    Assert.Equal(("EDDF", "EGLL"), (takeOff.DepartureAirport.Identifier, takeOff.DestinationAirport.Identifier));
+                    Assert.False(alternate1.IsDestinationRoutes);
+                    Assert.Equal(alternate1.Flightlevel, alternate1.CreateCustomRoute().FlightLevel);
+                }
+                // the flight agenda's (109) controller has no flight: it fetches nothing
+                var agenda = new CFlightAgendaRouteDataController(flight.User);
+                Assert.Equal(RouteTypeFlags.None, agenda.RouteTypeFlags);
+                Assert.False(agenda.IsRouteGenerationInProgress());
+            }
+        }
+
+        // J9: a VFR flight is never subject to NM validation, nor is a route without airports.
+        [Fact]
+        public void VfrFlightIsNotSubjectToNmValidation()
+        {
+            using (var flight = new Flight(spec => spec.FlightRules = new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EVisualFlightRules()))
+            using (var controller = flight.Destination())
+            {
+                Assert.False(controller.IsRouteSubjectToNMValidation(controller.CreateCustomRoute()));
+                Assert.False(controller.IsRouteSubjectToNMValidation(null));
+            }
+        }
+    }
+}
