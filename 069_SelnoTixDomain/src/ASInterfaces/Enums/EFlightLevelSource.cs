@@ -35,5 +35,9 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Auto = ByCalculator,
         Automatic = ByCalculator,
         Fpl = ByExternalData,
+        // a level the user sets on a leg's route view (137's route data controllers)
+        UserInput = ByUserSelection,
+        Manual = ByUserSelection,
+        Destination = ByUserSelection,
     }
 }
