@@ -1,110 +1,118 @@
 using System;
 using System.Threading.Tasks;
-using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Airport.Validation;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
+using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASUnits.Length;
 
 namespace SelnoTix.UIUtilities.ASAirportSelector
 {
     /// <summary>
-    /// An airport as the airport picker lists it: the airport, its runway-length selectability, whether it is one of
-    /// the priority airports, its weather, and the values that are costly to get (distance, longest runway, NOTAMs,
-    /// category, important information), each read through the delegate its creator sets, once, when first asked.
+    /// One airport of the airport picker (ASAirportSelector2). Distance, longest runway, category,
+    /// important info and NOTAM come from delegates that the list's builder sets and are read only
+    /// when the item asks for them; the NOTAM is fetched on a background task.
     /// </summary>
     public class NewAirportDisplayItem : AirportValidator
     {
-        private Func<ASLength> m_DistanceCalculation;
-        private Func<ASLength> m_LongestRunwayLengthCalculation;
-        private Func<string> m_NotamLookup;
-        private Func<string> m_AirportCategoryLookup;
-        private Func<string> m_ImportantInfoLookup;
-        private ASLength m_Distance;
-        private ASLength m_LongestRunwayLength;
-        private string m_AirportCategory;
-        private string m_ImportantInfo;
-        private string m_Notam;
-        private bool m_IsNotamInitialised;
-        private EAirportWX m_WeatherData;
+        private Func<ASLength> m_distanceDelegate;
+        private Func<ASLength> m_longestRunwayLengthDelegate;
+        private Func<string> m_notamDelegate;
+        private Func<string> m_airportCategoryDelegate;
+        private Func<string> m_importantInfoDelegate;
+        private bool m_isPriority;
+        private IEAirportWX m_weatherData;
+        private string m_notam;
 
-        public bool IsPriority { get; set; }
-
-        /// <summary>The code and the name of the airport, as the picker's text box shows it.</summary>
-        public string DisplayText => Airport == null ? string.Empty : (Airport.Identifier + " " + Airport.Name).Trim();
-
-        public EAirportWX WeatherData
+        public bool IsPriority
         {
-            get => m_WeatherData;
-            set
-            {
-                m_WeatherData = value;
-                NotifyPropertyChanged(nameof(WeatherData));
-            }
+            get { return m_isPriority; }
+            set { m_isPriority = value; NotifyPropertyChanged(nameof(IsPriority)); }
         }
 
-        /// <summary>The distance to the picker's reference point; null when the creator gave none.</summary>
-        public ASLength Distance => m_Distance ?? (m_Distance = m_DistanceCalculation?.Invoke());
-
-        public ASLength LongestRunwayLength => m_LongestRunwayLength ?? (m_LongestRunwayLength = m_LongestRunwayLengthCalculation?.Invoke());
-
-        public string AirportCategory => m_AirportCategory ?? (m_AirportCategory = m_AirportCategoryLookup?.Invoke());
-
-        public string ImportantInfo => m_ImportantInfo ?? (m_ImportantInfo = m_ImportantInfoLookup?.Invoke());
-
-        public string Notam => m_Notam;
-
-        public bool IsNotamInitialised
+        public string DisplayText
         {
-            get => m_IsNotamInitialised;
-            private set
-            {
-                m_IsNotamInitialised = value;
-                NotifyPropertyChanged(nameof(IsNotamInitialised));
-            }
+            get { return Airport == null ? string.Empty : Airport.Identifier; }
         }
 
-        public void setDistanceCalculationDelegate(Func<ASLength> distanceCalculation)
+        public IEAirportWX WeatherData
         {
-            m_DistanceCalculation = distanceCalculation;
-            m_Distance = null;
+            get { return m_weatherData; }
+            set { m_weatherData = value; NotifyPropertyChanged(nameof(WeatherData)); }
         }
 
-        public void setLongestRunwayLengthDelegate(Func<ASLength> longestRunwayLengthCalculation)
+        public ASLength Distance
         {
-            m_LongestRunwayLengthCalculation = longestRunwayLengthCalculation;
-            m_LongestRunwayLength = null;
+            get { return m_distanceDelegate?.Invoke(); }
         }
 
-        public void setNotamDelegate(Func<string> notamLookup)
+        public ASLength LongestRunwayLength
         {
-            m_NotamLookup = notamLookup;
-            m_Notam = null;
+            get { return m_longestRunwayLengthDelegate?.Invoke(); }
+        }
+
+        public string AirportCategory
+        {
+            get { return m_airportCategoryDelegate?.Invoke() ?? string.Empty; }
+        }
+
+        public string ImportantInfo
+        {
+            get { return m_importantInfoDelegate?.Invoke() ?? string.Empty; }
+        }
+
+        public bool IsNotamInitialised { get; private set; }
+
+        public string Notam
+        {
+            get { return m_notam; }
+            private set { m_notam = value; NotifyPropertyChanged(nameof(Notam)); }
+        }
+
+        public void setDistanceCalculationDelegate(Func<ASLength> distanceDelegate)
+        {
+            m_distanceDelegate = distanceDelegate;
+        }
+
+        public void setLongestRunwayLengthDelegate(Func<ASLength> longestRunwayLengthDelegate)
+        {
+            m_longestRunwayLengthDelegate = longestRunwayLengthDelegate;
+        }
+
+        public void setNotamDelegate(Func<string> notamDelegate)
+        {
+            m_notamDelegate = notamDelegate;
             IsNotamInitialised = false;
         }
 
-        public void setAirportCategoryDelegate(Func<string> airportCategoryLookup)
+        public void setAirportCategoryDelegate(Func<string> airportCategoryDelegate)
         {
-            m_AirportCategoryLookup = airportCategoryLookup;
-            m_AirportCategory = null;
+            m_airportCategoryDelegate = airportCategoryDelegate;
         }
 
-        public void setImportantInfoDelegate(Func<string> importantInfoLookup)
+        public void setImportantInfoDelegate(Func<string> importantInfoDelegate)
         {
-            m_ImportantInfoLookup = importantInfoLookup;
-            m_ImportantInfo = null;
+            m_importantInfoDelegate = importantInfoDelegate;
         }
 
         /// <summary>
-        /// Reads the NOTAMs through the NOTAM delegate off the caller's thread; Notam and IsNotamInitialised are
-        /// announced when they are in.
+        /// Fetches the NOTAM through its delegate on a background task and raises "Notam" when
+        /// done, also when the fetch fails (the failure is logged and the NOTAM stays empty).
         /// </summary>
         public Task updateNotamDataAsync()
         {
-            Func<string> lookup = m_NotamLookup;
             return Task.Run(() =>
             {
-                m_Notam = lookup?.Invoke();
-                NotifyPropertyChanged(nameof(Notam));
+                string notam = null;
+                try
+                {
+                    notam = m_notamDelegate?.Invoke();
+                }
+                catch (Exception ex)
+                {
+                    ASLogManager.Instance.GetLogger(typeof(NewAirportDisplayItem)).Warning("Could not load the NOTAM of " + DisplayText, ex);
+                }
                 IsNotamInitialised = true;
+                Notam = notam;
             });
         }
     }

@@ -5,8 +5,9 @@ using System.Windows.Data;
 namespace SelnoTix.UIUtilities.Common
 {
     /// <summary>
-    /// A list view of items grouped by its group descriptions, whose group header rows are marked with the attached
-    /// IsHeader property, so that a list box can style them apart from the items.
+    /// The collection view of the airport picker's list: its items in one list, grouped by the
+    /// view's group descriptions (priority airports first). IsHeader marks an element as a group
+    /// header, so styles can tell headers from items.
     /// </summary>
     public class FlatGroupListCollectionView : ListCollectionView
     {
@@ -17,8 +18,14 @@ namespace SelnoTix.UIUtilities.Common
         {
         }
 
-        public static bool GetIsHeader(DependencyObject element) => (bool)element.GetValue(IsHeaderProperty);
+        public static bool GetIsHeader(DependencyObject element)
+        {
+            return (bool)element.GetValue(IsHeaderProperty);
+        }
 
-        public static void SetIsHeader(DependencyObject element, bool value) => element.SetValue(IsHeaderProperty, value);
+        public static void SetIsHeader(DependencyObject element, bool value)
+        {
+            element.SetValue(IsHeaderProperty, value);
+        }
     }
 }

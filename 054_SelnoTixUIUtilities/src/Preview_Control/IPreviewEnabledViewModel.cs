@@ -1,7 +1,8 @@
 namespace SelnoTix.UIUtilities.Preview_Control
 {
     /// <summary>
-    /// A view model that shows a document as one of the shell's preview tabs through its preview item.
+    /// A view model that offers a preview (116's ATC form and flight log, 112's pages): the item whose content the
+    /// preview control shows.
     /// </summary>
     public interface IPreviewEnabledViewModel
     {

@@ -2,139 +2,121 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Domain.ASInterfaces.NavLookup;
+using NavLookup;
+using SelnoTix.UIInfrastructure.ViewModels;
+using SelnoTix.UIUtilities.ASNAVSelector;
 using SelnoTix.Utility.ASGeometry.Coordinates;
 
 namespace SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints
 {
     /// <summary>
-    /// How the user gives the decision point of an in-flight reclearance: a waypoint of the navigation data, or a
-    /// position (typed, or picked on the map, which fills the same latitude and longitude).
+    /// The dialog that defines an in-flight decision point: a NAV point found by its identifier in
+    /// the NAV data valid at the flight's departure time, or a coordinate in decimal degrees.
+    /// The flight view model sets OkCommand and Show.
     /// </summary>
-    public enum WaypointSelection
+    public class ReclearanceInFlightUserDefinedRouteWaypointsViewModel : ASViewModelBase
     {
-        Waypoint,
-        Coordinate,
-        PickedOnMap = Coordinate
-    }
-
-    /// <summary>A waypoint of the navigation data as the waypoint list shows it.</summary>
-    public class NAVDisplayItem
-    {
-        public string Identifier { get; set; }
-
-        public string Name { get; set; }
-
-        public ICoordinate Coordinate { get; set; }
-
-        public override string ToString() => string.IsNullOrEmpty(Name) ? Identifier : Identifier + " " + Name;
-    }
-
-    /// <summary>
-    /// The dialog in which the user adds a decision point of his own to the in-flight reclearance: a waypoint found
-    /// by its identifier in the navigation data valid at the flight's departure, or a latitude and longitude in
-    /// decimal degrees (north and east positive). The flight view model sets the OK command and reads the choice.
-    /// </summary>
-    public class ReclearanceInFlightUserDefinedRouteWaypointsViewModel : ViewModelBase
-    {
-        private readonly CFlightDataController m_FlightDataController;
-        private bool m_Show;
-        private WaypointSelection m_SelectedWaypointSelection;
-        private string m_Latitude;
-        private string m_Longitude;
-        private string m_WaypointSearchText;
-        private List<NAVDisplayItem> m_Waypoints = new List<NAVDisplayItem>();
-        private NAVDisplayItem m_SelectedWaypoint;
+        private readonly CFlightDataController m_flightDataController;
+        private bool m_show;
+        private RelayCommand m_okCommand;
+        private WaypointSelection m_selectedWaypointSelection;
+        private string m_waypointSearchText;
+        private NAVDisplayItem m_selectedWaypoint;
+        private string m_latitude;
+        private string m_longitude;
 
         public ReclearanceInFlightUserDefinedRouteWaypointsViewModel(CFlightDataController flightDataController)
         {
-            m_FlightDataController = flightDataController;
-            CancelCommand = new RelayCommand(() => Show = false);
+            m_flightDataController = flightDataController;
         }
 
         public bool Show
         {
-            get => m_Show;
-            set => Set(ref m_Show, value);
+            get { return m_show; }
+            set { m_show = value; RaisePropertyChanged(() => Show); }
         }
 
-        public RelayCommand OkCommand { get; set; }
-
-        public RelayCommand CancelCommand { get; }
+        public RelayCommand OkCommand
+        {
+            get { return m_okCommand; }
+            set { m_okCommand = value; RaisePropertyChanged(() => OkCommand); }
+        }
 
         public WaypointSelection SelectedWaypointSelection
         {
-            get => m_SelectedWaypointSelection;
-            set => Set(ref m_SelectedWaypointSelection, value);
+            get { return m_selectedWaypointSelection; }
+            set { m_selectedWaypointSelection = value; RaisePropertyChanged(() => SelectedWaypointSelection); }
         }
 
-        public string Latitude
-        {
-            get => m_Latitude;
-            set => Set(ref m_Latitude, value);
-        }
-
-        public string Longitude
-        {
-            get => m_Longitude;
-            set => Set(ref m_Longitude, value);
-        }
-
-        /// <summary>The identifier typed in the waypoint box; the waypoints of that identifier are looked up.</summary>
         public string WaypointSearchText
         {
-            get => m_WaypointSearchText;
+            get { return m_waypointSearchText; }
             set
             {
-                if (Set(ref m_WaypointSearchText, value))
-                {
-                    Waypoints = FindWaypoints(value);
-                    SelectedWaypoint = Waypoints.FirstOrDefault();
-                }
+                m_waypointSearchText = value;
+                RaisePropertyChanged(() => WaypointSearchText);
+                RaisePropertyChanged(() => Waypoints);
             }
         }
 
-        public List<NAVDisplayItem> Waypoints
+        /// <summary>
+        /// The NAV points whose identifier is the search text.
+        /// </summary>
+        public IEnumerable<NAVDisplayItem> Waypoints
         {
-            get => m_Waypoints;
-            private set => Set(ref m_Waypoints, value);
+            get
+            {
+                if (string.IsNullOrWhiteSpace(WaypointSearchText) || m_flightDataController == null)
+                {
+                    return Enumerable.Empty<NAVDisplayItem>();
+                }
+                var navLookup = new NavLookupService(m_flightDataController.DepartureTime);
+                return navLookup.GetNavPoint(WaypointSearchText.Trim().ToUpperInvariant()).Select(p => new NAVDisplayItem(p)).ToList();
+            }
         }
 
         public NAVDisplayItem SelectedWaypoint
         {
-            get => m_SelectedWaypoint;
-            set => Set(ref m_SelectedWaypoint, value);
+            get { return m_selectedWaypoint; }
+            set { m_selectedWaypoint = value; RaisePropertyChanged(() => SelectedWaypoint); }
+        }
+
+        public string Latitude
+        {
+            get { return m_latitude; }
+            set { m_latitude = value; RaisePropertyChanged(() => Latitude); }
+        }
+
+        public string Longitude
+        {
+            get { return m_longitude; }
+            set { m_longitude = value; RaisePropertyChanged(() => Longitude); }
         }
 
         public bool AreInputsValid()
         {
-            return SelectedWaypointSelection == WaypointSelection.Waypoint ? SelectedWaypoint != null : GetCoordinate() != null;
+            if (SelectedWaypointSelection == WaypointSelection.Waypoint)
+            {
+                return SelectedWaypoint != null;
+            }
+            return GetCoordinate() != null;
         }
 
-        /// <summary>The typed position; null when either value is missing or outside its range.</summary>
+        /// <summary>
+        /// The typed coordinate, or null when either value is no number or out of range.
+        /// </summary>
         public ICoordinate GetCoordinate()
         {
-            if (!double.TryParse(Latitude, NumberStyles.Float, CultureInfo.InvariantCulture, out double latitude)
-                || !double.TryParse(Longitude, NumberStyles.Float, CultureInfo.InvariantCulture, out double longitude)
+            double latitude, longitude;
+            if (!double.TryParse(Latitude, NumberStyles.Float, CultureInfo.InvariantCulture, out latitude)
+                || !double.TryParse(Longitude, NumberStyles.Float, CultureInfo.InvariantCulture, out longitude)
                 || Math.Abs(latitude) > 90 || Math.Abs(longitude) > 180)
             {
                 return null;
             }
             return new ASSphereCoord2D(latitude, longitude);
-        }
-
-        private List<NAVDisplayItem> FindWaypoints(string identifier)
-        {
-            if (string.IsNullOrWhiteSpace(identifier) || m_FlightDataController?.FlightSpec == null)
-                return new List<NAVDisplayItem>();
-
-            IPPS8NavLookupService navLookup = global::NavLookup.NavLookupService.Instance(m_FlightDataController.FlightSpec.DepartureTime, m_FlightDataController.User);
-            return navLookup.GetNavPoint(identifier.Trim().ToUpperInvariant())
-                .Select(point => new NAVDisplayItem { Identifier = point.Identifier, Name = point.Name, Coordinate = new ASSphereCoord2D(point.Lat, point.Lon) })
-                .ToList();
         }
     }
 }

@@ -11,6 +11,12 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
 
         Error,
 
+        // The names of the mass-and-balance page (121).
+        StopWarning,
+        None = NotSet,
+        Success = Ok,
+        // 116's name.
+        Valid = Ok,
         // The names the guide items (112) give the states.
         Default = NotSet,
         NotCompleted = AwatingInput,

@@ -126,7 +126,7 @@ Namespace ViewModel
 
             Dim eTransSet As New List(Of EFuelTank)
             For Each tank In FuelTanks
-                eTransSet.Add(tank.ETrank)
+                eTransSet.Add(tank.ab)
             Next
             FlightDataController.SetFuelDistribution(eTransSet)
         End Sub

@@ -94,8 +94,11 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         // Names 116 uses: its ribbon launch logo and the validation result icons.
         Logo24x24 = RibbonImage,
         ValidationImages = Validation,
-        // Names of the airport picker (054) and the route grid (112) for its icons.
+        // 111's ribbon and grid icons.
+        ColoredBitmap24x24 = RibbonImage,
+        // The airport picker's (054) weather and airport-of-entry icons.
         LARGE_DAY_ICONS = AirportSelectorImage,
+        // The route grid (112) for its airport icons.
         Airport = AirportSelectorImage
     }
 }
