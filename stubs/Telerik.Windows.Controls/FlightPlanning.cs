@@ -19,8 +19,6 @@ using Telerik.Windows.Controls.GridView;
 using Telerik.Windows.Controls.Map;
 using Telerik.Windows.Data;
 
-[assembly: System.Windows.Markup.XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Data")]
-
 namespace Telerik.Windows.Controls.Map
 {
     /// <summary>The zoom levels from Min to Max at which a map item shows.</summary>
@@ -128,20 +126,6 @@ namespace Telerik.Windows.Controls
     {
         private GroupDescriptorCollection _groupDescriptors;
 
-        public bool ShowGroupPanel { get; set; }
-
-        public bool CanUserFreezeColumns { get; set; }
-
-        /// <summary>The aggregates of the grid's items that its footer shows.</summary>
-        public AggregateFunctionCollection AggregateFunctions { get; } = new AggregateFunctionCollection();
-
-        /// <summary>The value of each aggregate function, in their order, as CalculateAggregates last computed them.</summary>
-        public IList<object> AggregateResults { get; private set; } = new List<object>();
-
-        public void CalculateAggregates()
-        {
-            AggregateResults = AggregateFunctions.Select(function => function.Calculate(Items)).ToList();
-        }
 
         public new event EventHandler<GridViewRowDetailsEventArgs> RowDetailsVisibilityChanged;
 
@@ -326,38 +310,10 @@ namespace Telerik.Windows.Data
         }
     }
 
-    /// <summary>A value computed over the items of a group.</summary>
-    public abstract class AggregateFunction
-    {
-        public string Caption { get; set; }
-
-        public string SourceField { get; set; }
-
-        public DataTemplate ResultTemplate { get; set; }
-
-        public string ResultFormatString { get; set; }
-
-        public HorizontalAlignment HorizontalContentAlignment { get; set; }
-
-        public abstract object Calculate(IEnumerable items);
-
-        protected IEnumerable<object> Values(IEnumerable items) =>
-            items.Cast<object>().Select(item => item?.GetType().GetProperty(SourceField)?.GetValue(item)).Where(value => value != null);
-    }
-
-    public class CountFunction : AggregateFunction
-    {
-        public override object Calculate(IEnumerable items) => items.Cast<object>().Count();
-    }
-
+    /// <summary>The smallest value of the source field among the items.</summary>
     public class MinFunction : AggregateFunction
     {
-        public override object Calculate(IEnumerable items) => Values(items).Min();
-    }
-
-    public class SumFunction : AggregateFunction
-    {
-        public override object Calculate(IEnumerable items) => Values(items).Sum(value => Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture));
+        protected override object Aggregate(IList<object> items) => items.Select(FieldValue).DefaultIfEmpty().Min();
     }
 }
 

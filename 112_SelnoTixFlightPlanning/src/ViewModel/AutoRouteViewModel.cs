@@ -1,5 +1,4 @@
 using SelnoTix.Controller.FlightDataController;
-using SelnoTix.Controller.RouteDataController.Entity;
 using SelnoTix.Domain.ASFlight.Entity.AvoidCountry;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;

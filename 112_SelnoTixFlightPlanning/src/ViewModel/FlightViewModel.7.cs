@@ -1,4 +1,5 @@
 using SelnoTix.Domain.Airport;
+using SelnoTix.UIUtilities.ASNAVSelector;
 using SelnoTix.UIUtilities.ReclearanceInFlightUserDefinedRouteWaypoints;
 using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.Domain.ASFlight;

@@ -19,7 +19,6 @@ using SelnoTix.Utility.ASGeometry.Shapes;
 using SelnoTix.Utility.ASUnits.ASMass;
 using SelnoTix.Utility.ASUnits.Currency;
 using System;
-using SelnoTix.Controller.RouteDataController.Model;
 using GalaSoft.MvvmLight.Command;
 
 namespace SelnoTix.FlightPlanning.ViewModel

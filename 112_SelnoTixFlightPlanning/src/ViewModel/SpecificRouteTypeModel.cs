@@ -823,7 +823,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// <summary>
         /// Get the DtoFlightLog from our Route
         /// </summary>
-        private FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightLog GetDtoFlightLog(EFlightRoute route, CRouteDataController routeDataController)
+        private SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightLog GetDtoFlightLog(EFlightRoute route, CRouteDataController routeDataController)
         {
             if (route == null)
             {

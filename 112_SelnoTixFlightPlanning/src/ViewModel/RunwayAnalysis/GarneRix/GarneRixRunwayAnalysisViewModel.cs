@@ -13,7 +13,6 @@ using ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASRWAnalysis.Adapter;
 using SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix;
 using SelnoTix.Domain.ASRWAnalysis.Entity.Aircraft_Extension;
-using SelnoTix.Domain.ASRWAnalysis.Repositories;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.UIUtilities.ASMultiProgressBar;
 using SelnoTix.Utility.ASErrorHandling;

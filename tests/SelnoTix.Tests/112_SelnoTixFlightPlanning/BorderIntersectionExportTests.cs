@@ -1,0 +1,46 @@
+using System;
+using System.IO;
+using System.Text;
+using SelnoTix.Domain.BorderIntersection.Entity;
+using SelnoTix.FlightPlanning.BorderIntersection;
+using SelnoTix.Utility.ASGeometry.Coordinates;
+using Xunit;
+
+namespace SelnoTix.Tests.FlightPlanning
+{
+    /// <summary>
+    /// J14: the border crossings of a route exported as CSV, as the border intersection view model's export
+    /// writes them: one row per crossing (EET, ETA, waypoint or its position, airway, position, country, FIR,
+    /// quoted distance, permit), in UTF-16.
+    /// </summary>
+    public class BorderIntersectionExportTests
+    {
+        [Fact]
+        public void EachCrossingIsOneCsvRowAndAnUnnamedWaypointShowsItsPosition()
+        {
+            var named = new BorderIntersectionItem
+            {
+                BorderIntersectionItemType = BorderIntersectionItemType.WayPoint, WayPoint = "TABUM", ConnectionToNextItem = "UL975",
+                Position = new ASSphereCoord2D(49.5, 10.0), EET = new TimeSpan(1, 5, 0), CountryISO = "DE", CountryName = "Germany",
+                FIRICAOCode = "EDMM", FIRName = "MUENCHEN", Permit = "none"
+            };
+            var unnamed = new BorderIntersectionItem
+            {
+                BorderIntersectionItemType = BorderIntersectionItemType.WayPoint, Position = new ASSphereCoord2D(48.0, 11.5), EET = new TimeSpan(1, 40, 0)
+            };
+            string file = Path.Combine(Path.GetTempPath(), "k112-border-" + Guid.NewGuid().ToString("N") + ".csv");
+
+            CsvFileWriter.WriteCsvFile(file, new[] { named, unnamed });
+
+            string[] rows = File.ReadAllText(file, Encoding.Unicode).Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            File.Delete(file);
+            Assert.Equal(2, rows.Length);
+            Assert.StartsWith("01:05,", rows[0]);
+            Assert.Contains(",TABUM,UL975,", rows[0]);
+            Assert.Contains(",DE,Germany,EDMM,MUENCHEN,\"", rows[0]);
+            Assert.EndsWith(",none,", rows[0]);
+            Assert.StartsWith("01:40,", rows[1]);
+            Assert.Contains("," + unnamed.Position.ToIcaoString() + ",", rows[1]);
+        }
+    }
+}
