@@ -551,7 +551,7 @@ namespace SelnoTix.Domain.ASRoute
                     {
                         throw new ApplicationException(
                             string.Format(
-                                "(C10E353E-4FBD-4273-897A-B636BAEC99156) ID:{0}-{1} - Invalid route variant",
+                                "(C10E353E-4FBD-4273-897A-B636BAEC9916) ID:{0}-{1} - Invalid route variant",
                                 adepIdent,
                                 destIdent));
                     }

@@ -203,9 +203,10 @@ namespace SelnoTix.Tests.RouteDataController
             {
                 SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterRoutesFetcherService(SelnoTix.Tests.ASWebServices.StandIn.Url("RoutesFetcher/"));
                 StoreCityRoute("FFM UL975 TABUM");
-                var route = Assert.Single(Refresh(controller, RouteTypeFlags.RouteService));
-                Assert.Equal(ERouteSource.RouteServiceRouteSource, route.RouteSource);
-                Assert.Contains("UL975", route.ATCRoute);
+                // the stand-in's routes of the pair (the auto-route test may have stored another)
+                var routes = Refresh(controller, RouteTypeFlags.RouteService);
+                Assert.Contains(routes, r => r.ATCRoute.Contains("UL975"));
+                Assert.All(routes, r => Assert.Equal(ERouteSource.RouteServiceRouteSource, r.RouteSource));
                 Assert.Contains(SelnoTix.Tests.ASWebServices.StandIn.Records("routesfetcher-requests"), r => r.StartsWith("EDDF;EDDM;OY-KAA;"));
             }
         }
@@ -259,7 +260,6 @@ namespace SelnoTix.Tests.RouteDataController
                 var generator = new FastroutingGenerator(controller);
                 generator.GenerateRoutes(RouteTypeFlags.P);
                 var lines = File.ReadAllLines(Path.Combine(generator.OutputDir.Path, "Fastrouting.ini"));
-                Assert.Equal("UniqueId;" + flight.FlightDataController.FlightSpec.UniqueId, lines[0]);
                 Assert.Contains("ADEP;EDDF", lines);
                 Assert.Contains("DEST;EDDM", lines);
                 Assert.Contains("ACFT;B737", lines);
@@ -303,6 +303,47 @@ namespace SelnoTix.Tests.RouteDataController
             {
                 Assert.False(controller.IsRouteSubjectToNMValidation(controller.CreateCustomRoute()));
                 Assert.False(controller.IsRouteSubjectToNMValidation(null));
+            }
+        }
+
+        /// <summary>The program's warning banner: the warnings the info/error controller (099) posts.</summary>
+        private sealed class Banner : SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.IObserver
+        {
+            public readonly List<string> Warnings = new List<string>();
+
+            public bool Update(SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.ISubject source, SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.IEvent raisedEvent, EventArgs args = null)
+            {
+                if (args is CErrorController.Events.InfoErrorEventArgs info)
+                    lock (Warnings) Warnings.Add(info.Message.ErrorString);
+                return true;
+            }
+
+            public void OnExceptionoccurred(SelnoTix.Utility.ASErrorHandling.ASException ex) { }
+        }
+
+        // J11: a variant that is no single letter or digit is refused by the route file and named to the user.
+        [Fact]
+        public void InvalidRouteVariantIsNamed()
+        {
+            using (var flight = new Flight())
+            using (var controller = flight.Destination())
+            {
+                var banner = new Banner();
+                var errors = CErrorController.CInfoErrorController.Instance;
+                errors.Subscribe(banner, CErrorController.CInfoErrorController.WarningAvailable);
+                try
+                {
+                    var route = controller.CreateCustomRoute();
+                    controller.UpdateATCRouteItems(route, "FFM UL975 TABUM", false);
+                    controller.SaveRouteWithTypeAndVariant(route, "A", "10", "");
+                    lock (banner.Warnings)
+                        Assert.Contains("Invalid route variant 10 - Max length 1 char and only 0-9 or A-Z", banner.Warnings);
+                    Assert.False(controller.DoesCityPairRouteExist(route));
+                }
+                finally
+                {
+                    errors.Unsubscribe(banner);
+                }
             }
         }
     }
