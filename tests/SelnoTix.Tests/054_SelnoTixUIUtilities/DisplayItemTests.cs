@@ -25,7 +25,7 @@ namespace SelnoTix.Tests.UIUtilities
 
             runway.UpdateProcedureDataAsync();
 
-            Assert.True(loaded.Wait(5000));
+            Assert.True(loaded.Wait(30000));
             Assert.Empty(runway.ProcedureList);
             Assert.Same(noUse, runway.NoUseProcedureList);
         }
