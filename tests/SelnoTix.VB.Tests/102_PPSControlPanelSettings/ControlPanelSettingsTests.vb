@@ -1,0 +1,45 @@
+Imports SelnoTix.VB.Tests.SuitePrograms
+
+Namespace ControlPanelSettingsTests
+    ' PPSControlPanelSettings.exe as the tray starts it, with the page to open as its argument, on an
+    ' installation of its own under Xvfb with the stand-in back-end; after 25 seconds the window
+    ' titles on the display are listed (xwininfo) and the program is stopped.
+    <Collection("SuitePrograms")>
+    Public Class ControlPanelSettingsTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+        End Sub
+
+        Private Function Run(ByVal page As String) As String
+            Dim settings As New List(Of String)
+            For Each service In {"ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"}
+                settings.AddRange({service & "EndpointAddress", StandIn.Url(service)})
+            Next
+            Using program = New ProgramRun("102_PPSControlPanelSettings", "PPSControlPanelSettings.exe", settings.ToArray())
+                Dim installation As New PpsInstallation(program, "secret1")
+                Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; kill $!", program.Exe, page)
+                Using p = program.Start("xvfb-run", "-a sh -c '" & script & "'")
+                    Assert.True(p.WaitForExit(90000), "the program was not stopped")
+                End Using
+                Return program.Text("windows.txt")
+            End Using
+        End Function
+
+        ' J1, J3: the page named on the command line (the credentials) opens inside the main
+        ' window for the installation's user, online; no message is shown.
+        <Fact>
+        Public Sub CredentialsPageOpens()
+            Dim windows = Run("CREDENTIALS")
+
+            Assert.Contains("""SELNOTIX Control Panel Settings - [CrewBriefing Credentials]""", windows)
+            Assert.Contains("""Username""", windows)
+            Assert.Contains("""PPS Path""", windows)
+            Assert.DoesNotContain("must be", windows)
+            Assert.DoesNotContain("not valid", windows)
+        End Sub
+    End Class
+End Namespace
