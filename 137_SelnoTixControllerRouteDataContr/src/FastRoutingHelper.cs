@@ -35,6 +35,8 @@ namespace SelnoTix.Controller.RouteDataController
             Normal = 0,
             ShowRoute = 1,
             ShowAirway = 2,
+            // 138's route editor opens FastRouting in this mode; the file is written as in Normal (k138).
+            FileExtendsionBasedOnParentForm = 3,
         }
         
         private ASLog m_logger = ASLogManager.Instance.GetLogger(typeof(FastRoutingHelper));

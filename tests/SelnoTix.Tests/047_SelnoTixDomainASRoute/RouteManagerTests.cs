@@ -46,7 +46,7 @@ namespace SelnoTix.Tests.DomainASRoute
 
         private static PPSData.clsStoredRoute Stored(IELegacyRoute route) => ((ELegacyRoute)route).OldRoute;
 
-        private static MRouteManager Manager(Installation installation)
+        internal static MRouteManager Manager(Installation installation)
         {
             FlightRouteHelperLocator.Helper = new FlightRouteHelper();
             SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
@@ -119,7 +119,7 @@ namespace SelnoTix.Tests.DomainASRoute
         }
 
         /// <summary>The account's route folder and corporate settings as the installation leaves them, and its configuration.</summary>
-        private static void WithCompanyRouteFolder(Installation installation, Action test)
+        internal static void WithCompanyRouteFolder(Installation installation, Action test)
         {
             var user = installation.User;
             Directory.CreateDirectory(Path.Combine(installation.AccountPath, "CompanyRouteDataset"));

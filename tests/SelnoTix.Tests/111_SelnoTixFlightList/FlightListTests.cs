@@ -77,5 +77,14 @@ namespace SelnoTix.Tests.FlightList
                 Network.IsConnected = false;
             }
         }
+
+        // J12: the crew-briefing fuel policy code and value of a flight row; a zero value falls back to the alternate.
+        [Fact]
+        public void J12_FuelPolicyCodeAndValueOfAFlightRow()
+        {
+            Assert.Equal(Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.TotalFuel, FlightListItemHandler.getFuelPolicyType("3"));
+            Assert.Equal(Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.Unknown, FlightListItemHandler.getFuelPolicyType("x"));
+            Assert.Equal(4200, FlightListItemHandler.getFuelPolicyValue("0", new Utility.ASUnits.ASMass.Kilogram(), "4200").In<Utility.ASUnits.ASMass.Kilogram>());
+        }
     }
 }

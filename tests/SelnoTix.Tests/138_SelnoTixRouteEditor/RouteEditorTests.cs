@@ -11,6 +11,7 @@ using SelnoTix.Tests.DomainASLocation;
 using SelnoTix.Tests.NavigationDataManager;
 using SelnoTix.Utility.ASUnits.Pressure;
 using Xunit;
+using static SelnoTix.Tests.DomainASRoute.RouteManagerTests;
 
 namespace SelnoTix.Tests.RouteEditor
 {
@@ -132,6 +133,24 @@ namespace SelnoTix.Tests.RouteEditor
             finally
             {
                 File.Delete(file);
+            }
+        }
+
+        // J4, J2: the grid's routes saved to the account's company route file through 047 and read back by the loader.
+        [Fact]
+        public void SavedRoutesLoadBackFromTheCompanyRouteFile()
+        {
+            using (var installation = Nav2.Install())
+            {
+                Manager(installation);
+                WithCompanyRouteFolder(installation, () =>
+                {
+                    var route = new RouteListViewItem { Name = "FRAMUC", DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
+                    var result = new CSVFileRouteDataSaver(installation.User).SaveRoutes(new[] { route });
+                    Assert.True(result.IsSuccess, result.Error);
+                    var stored = new CSVFileRouteDataLoader(installation.User).LoadRoutes().Single();
+                    Assert.Equal(new[] { "FRAMUC", "EDDF", "EDDM", "ANEKI UL975 TABUM" }, new[] { stored.Name, stored.Adep, stored.Dest, stored.Route });
+                });
             }
         }
     }
