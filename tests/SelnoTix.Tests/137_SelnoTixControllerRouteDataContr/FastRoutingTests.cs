@@ -22,7 +22,7 @@ namespace SelnoTix.Tests.RouteDataController
 
         private static ASDirectory Folder()
         {
-            var folder = new ASDirectory(Path.Combine(Path.GetTempPath(), "k137-fastrouting-" + Guid.NewGuid().ToString("N")));
+            var folder = new ASDirectory(Path.Combine(Path.GetTempPath(), "fastrouting-" + Guid.NewGuid().ToString("N")));
             folder.Create(false);
             return folder;
         }

@@ -106,7 +106,7 @@ namespace SelnoTix.Tests.RouteEditor
         [Fact]
         public void ExportedRoutesImportWithASpecificationFromTheFile()
         {
-            var file = Path.Combine(Path.GetTempPath(), "k138-routes-" + Guid.NewGuid() + ".csv");
+            var file = Path.Combine(Path.GetTempPath(), "routes-" + Guid.NewGuid() + ".csv");
             try
             {
                 var export = new ExportSpecification { FileFormat = FileFormats.Delimited, FieldDelimiter = FieldDelimiters.Semicolon, DateOrder = DateOrders.DayMonthYear, DateDelimiter = "." };
