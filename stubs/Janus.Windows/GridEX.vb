@@ -458,6 +458,8 @@ Namespace Janus.Windows.GridEX
             Dim rows = items.Select(Function(o, i) New GridEXRow(RootTable, o, i)).ToList()
             For Each key In RootTable.SortKeys.Reverse()
                 Dim k = key
+                ' a key made before its column existed sorts nothing
+                If k.Column Is Nothing Then Continue For
                 Dim sorted = rows.OrderBy(Function(r) TryCast(r.Cells(k.Column.Key)?.Value, IComparable)).ToList()
                 If k.SortOrder = SortOrder.Descending Then sorted.Reverse()
                 rows = sorted
