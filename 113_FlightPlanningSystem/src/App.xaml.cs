@@ -2,14 +2,11 @@ using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Utility.MelneVo;
 using SelnoTix.Utility.ASErrorHandling;
 using ASConfiguration;
-using ASConfiguration.Tools;
 using ASInterfaces.ManagerInterfaces;
 using ASInterfaces.UserInterfaces;
-using ASUIUtilities_v_0_6;
 using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using GalaSoft.MvvmLight.Threading;
 using ConfigurationUtilities;
-using FlightPlanningSystem.NavDatabaseGUIForms;
 using FlightPlanningSystem.Properties;
 using System;
 using System.Configuration;
@@ -20,8 +17,6 @@ using System.Runtime.InteropServices;
 using System.Security.Principal;
 using System.Windows;
 using System.Threading.Tasks;
-using FlightPlanningSystem.NavDatabaseGUI.Tools;
-using FlightPlanningSystem.Views.Shared.DatabaseEdit;
 using SelnoTix.FlightPlanningSystem.IPC;
 using System.Diagnostics;
 using System.Linq;
@@ -76,7 +71,7 @@ namespace FlightPlanningSystem
         private void CurrentDomain_UnhandledException(object sender, UnhandledExceptionEventArgs e)
         {
             var exception = (Exception)e.ExceptionObject;
-            LogException(nameof(CurrentDomain), exception);
+            LogException(nameof(AppDomain.CurrentDomain), exception);
 
             // DON'T touch! Most of the unhandled exceptions are native and cannot be localized properly.
             showCrashBox();
@@ -383,7 +378,7 @@ namespace FlightPlanningSystem
 
                 AppDomain.CurrentDomain.UnhandledException += new UnhandledExceptionEventHandler(CurrentDomain_UnhandledException);
 
-                TaskScheduler.UnobservedTaskException += TaskScheduler_UnhandledException;
+                System.Threading.Tasks.TaskScheduler.UnobservedTaskException += TaskScheduler_UnhandledException;
             }
 
             base.OnStartup(e);

@@ -26,13 +26,17 @@ using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using SelnoTix.Foundation.ASWebServices.WebServiceSpecification;
+#if PART111
 using SelnoTix.FlightList;
+#endif
 using SelnoTix.FlightPlanning;
+#if PART112
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.CalculationLog;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.FuelComparers;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.Interfaces;
+#endif
 using FlightPlanningSystem.ViewModel;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using SelnoTix.Legacy;
@@ -44,29 +48,36 @@ using SelnoTix.UIUtilities.PDFViewer;
 using SelnoTix.UIUtilities.TelerikExtensions;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
+#if PART116
 using SelnoTix.Applications.ICAOFlightPlanningLite;
-using SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteCalculator;
-using SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteStatus;
+#endif
 using ASConfiguration;
 using ASInterfaces;
 using ASInterfaces.UserInterfaces;
 using SelnoTix.AcuKwikViewer;
 using SelnoTix.DataEditor;
 using SelnoTix.EtopsAreaManager;
+#if PART109
 using FlightAgenda;
+#endif
 using FlowInformationAndTracks;
 using GalaSoft.MvvmLight.Threading;
 using Infrastructure;
 using Infrastructure.BaseClasses;
 using NavDatabaseViewer;
 using RouteCalculation;
+#if PART138
 using SelnoTix.RouteEditor;
+#endif
 using Telerik.Windows.Controls;
 using UploadDocuments;
 using WPFModule.AirportInformation.Resources;
 using Xceed.Wpf.Toolkit;
 using PPSToCrewBriefingSrv = SelnoTix.Foundation.ASWebServices.Interfaces.IPPSToCrewBriefingService;
+using Unity;
 using Unity.Injection;
+using ASWebServices = SelnoTix.Foundation.ASWebServices;
+using TelerikPdfViewer = SelnoTix.UIUtilities.PDFViewer.TelerikPdfViewer;
 
 namespace FlightPlanningSystem
 {
@@ -203,17 +214,23 @@ namespace FlightPlanningSystem
             {
                 user = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetAllInstalledUsers().FirstOrDefault();
             }
+#if PART112
             new SelnoTix.FlightPlanning.View.PreviewItem_MapView(user);
+#endif
         }
 
         private void PreloadFlightEnvelopeView()
         {
+#if PART112
             new FlightEnvelopeView();
+#endif
         }
 
         private void PreloadATCSheetView()
         {
+#if PART112
             new FlightATCInfoView();
+#endif
         }
 
         /// <summary>
@@ -227,7 +244,9 @@ namespace FlightPlanningSystem
 
         private void PreloadAirportSelector()
         {
+#if AIRPORTSELECTOR2
             new ASAirportSelector2();
+#endif
         }
 
         private void PreloadAircraftSelector()
@@ -237,12 +256,16 @@ namespace FlightPlanningSystem
 
         private void PreloadEditRouteView()
         {
+#if PART112
             new EditRouteView();
+#endif
         }
 
         private void PreloadBasicFlightView()
         {
+#if PART112
             new BasicDataView();
+#endif
         }
         #endregion
 
@@ -279,7 +302,7 @@ namespace FlightPlanningSystem
                 string fileName = "flt_sum.txt";
                 // The source is the configuration folder under the program files directory. The
                 // destination is each account's shared configuration data folder.
-                var srcFilePath = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.PPS_CONFIGURATION);
+                var srcFilePath = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.PPSDefaultConfig);
                 string srcFileFullPath = Path.Combine(new ASDirectory(srcFilePath, @"Configuration", false).Path, fileName);
 
                 foreach (IAccount account in accounts)
@@ -288,7 +311,7 @@ namespace FlightPlanningSystem
                     // get file path where it has to be copied
                     // if file does not exists in destination copy it from source
 
-                    string desFileFullPath = Path.Combine(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.CONFIGURATION, account).Path, fileName);
+                    string desFileFullPath = Path.Combine(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(PPSDataType.Configuration, account).Path, fileName);
                     // An existing file is never overwritten. If the source file is missing,
                     // nothing is copied and nothing is logged.
                     if (!File.Exists(desFileFullPath))
@@ -503,17 +526,29 @@ namespace FlightPlanningSystem
         {
             // Each module is registered under its own name. Unity keeps named registrations of the
             // same interface separate, so a duplicate name would replace an earlier module.
+#if PART112
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightPlanningModuleSpecification), "FlightPlanning");
+#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(UploadDocumentsModuleSpecification), "UploadDocuments");
+#if PART111
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightListModuleSpecification), "FlightList");
+#endif
 
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(DataEditorModuleSpecification), "DataEditor");
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(AcuKwikViewerModuleSpecification), "AcuKwik");
+#if PART138
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(RouteEditorModuleSpecification), "Route Editor");
+#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(NavDatabaseViewerModuleSpecification), "Databases");
+#if PART064
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(EtopsAreaModuleSpecification), "EtopsAreas");
+#endif
+#if PART109
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightAgendaModuleSpecification), "Flight Agenda");
+#endif
+#if PART116
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(ICAOFplLiteModuleSpecification), "ICAOFplLiteModuleSpecification");
+#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(WPFModule.AirportInformation.ModuleSpecification), LocalizedText.ModuleName);
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlowInformationAndTracks.ModuleSpecification), FlowInformationAndTracks.Resources.TextResources.ModuleName);
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(AircraftConfiguration.ModuleSpecification), AircraftConfiguration.Resources.TextResources.ModuleName);
@@ -558,8 +593,10 @@ namespace FlightPlanningSystem
 
                 // Registered as a singleton, so every resolve shares one factory built with the
                 // chosen comparer type.
+#if PART112
                 Infrastructure.ServiceLocator.Services.RegisterSingleton<IPDPFuelComparerFactory, PDPFuelComparerFactory>(new InjectionConstructor(comparerType));
                 Infrastructure.ServiceLocator.Services.RegisterType<ICalculationLogAppender, CalculationLogAppender>();
+#endif
             }
             catch (Exception ex)
             {

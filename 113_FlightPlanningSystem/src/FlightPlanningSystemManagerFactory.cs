@@ -1,24 +1,21 @@
-using SelnoTix.ASGeography.IMediator.Interfaces.Managers;
 using SelnoTix.ASGeography.Mediator;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASFlight.Mediator.AircraftResolvers;
-using SelnoTix.Domain.ASFlight.Mediator.Flight;
 using SelnoTix.Domain.ASInterfaces.DependencyInjection;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository.Managers;
 using SelnoTix.Domain.ASRoute;
 using SelnoTix.Domain.ASRWAnalysis.Manager;
-using SelnoTix.Domain.ASRWAnalysis.Manager.impl;
 using SelnoTix.Domain.Crew;
-using SelnoTix.Domain.Crew.Manager;
 using SelnoTix.Domain.ManagerFactory;
 
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Mediator.Managers;
 
+#if PART109
 using ASFlightAgenda.Mediator;
+#endif
 using ASInterfaces.ManagerInterfaces;
 using Unity;
 
@@ -74,7 +71,7 @@ namespace FlightPlanningSystem
 		public IMFlightDefaultAircraftConfigurationManager CreateFlightDefaultAircraftConfigurationManager(IManagersRepository owner)
         {
             return MFlightDefaultAircraftConfigurationManager.CreateManagerInstance(
-                (IUserSpecificManagersRepository)owner, SelnoTix.Domain.ASFlight.FlightCalculation.PPSCalcUploadType.FPS);
+                (IUserSpecificManagersRepository)owner, SelnoTix.Domain.ASFlight.FlightCalculation.PPSCalcUploadType.PPS8);
         }
 
         public ICrewManager CreateCrewManager(IManagersRepository owner)
@@ -127,10 +124,12 @@ namespace FlightPlanningSystem
             return MStandardFuelpolicyManager.CreateManagerInstance((IUserSpecificManagersRepository)owner);
         }
         
+#if PART109
         public IMFlightAgendaManager CreateFlightAgendaManager(IManagersRepository owner)
         {
             return MFlightAgendaManager.CreateManagerInstance((IUserSpecificManagersRepository)owner);
         }
+#endif
 
         public IMRWAnalysisManager CreateRunwayAnalysisManager(IManagersRepository owner)
         {

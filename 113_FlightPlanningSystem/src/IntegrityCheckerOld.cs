@@ -33,7 +33,7 @@ namespace FlightPlanningSystem
 		{
 			m_Users = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetAllInstalledUsers();
 			m_TemplateDir = new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.PPS8));
-			m_ConfigurationDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(PPSDataType.Configurations);
+			m_ConfigurationDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(PPSDataType.Configuration);
 		}
 
 		/// <summary>

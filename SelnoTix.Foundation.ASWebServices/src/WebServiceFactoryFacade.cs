@@ -316,5 +316,23 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IUSRouteServiceFactory>().GetUSRouteService(user);
         }
+
+        /// <summary>
+        /// Route assistance is the flight-plan validation and route assistance service: its factory on that endpoint.
+        /// </summary>
+        public static void RegisterRouteAssistanceService(string url = null)
+        {
+            RegisterFlightPlanValidationService(url);
+        }
+
+        public static void RegisterGoogleEarthFlightService(string url = null)
+        {
+            Register<IGoogleEarthFlightServiceFactory, GoogleEarthFlightServiceFactory>(url, "GoogleEarthFlightServiceEndpointAddress", "Google Earth flight");
+        }
+
+        public static IGoogleEarthFlightService GetGoogleEarthFlightService()
+        {
+            return Factory<IGoogleEarthFlightServiceFactory>().GetGoogleEarthFlightService();
+        }
     }
 }

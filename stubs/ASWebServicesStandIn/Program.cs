@@ -74,6 +74,7 @@ namespace ASWebServicesStandIn
             Host<SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference.IFlightRegistration>(new FlightRegistrationStandIn(data), baseAddress + "FlightRegistrationService");
             new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
             Host<SelnoTix.Foundation.ASWebServices.USRouteServiceReference.IUSRoute>(new USRouteStandIn(data), baseAddress + "USRouteService");
+            Host<SelnoTix.Foundation.ASWebServices.GoogleEarthFlightServiceReference.IGoogleEarthFlight>(new GoogleEarthFlightStandIn(data), baseAddress + "GoogleEarthFlightService");
             Host<SelnoTix.Foundation.ASWebServices.RunwayAnalysisDataServiceReference.IRunwayAnalysisData>(new RunwayAnalysisDataStandIn(data), baseAddress + "RunwayAnalysisDataService");
             new APGPerformanceStandIn("http://*:" + port + "/MobilePerform4/").Start();
             new WebConfigurationsStandIn(data, tokens, "http://*:" + port + "/WebConfigurations/").Start();

@@ -7,6 +7,6 @@ namespace SelnoTix.Domain.Configurations.UserRights
         /// </summary>
         AdminRights, CompanySettingsAdminRights,
         // Rights that the modules ask for and the user service does not grant.
-        ScpuEditor, eChangeAircraftConfiguration, UR_CHG_BASE_DATA, GenericEditor
+        ScpuEditor, eChangeAircraftConfiguration, UR_CHG_BASE_DATA, GenericEditor, FlightLogLayout
     }
 }

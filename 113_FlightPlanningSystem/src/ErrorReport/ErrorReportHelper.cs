@@ -3,7 +3,6 @@ using System.IO;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
 using ASConfiguration;
-using ASCrew.Domain;
 using System.Reflection;
 using System.Diagnostics;
 using System.Globalization;

@@ -899,8 +899,10 @@ namespace FlightPlanningSystem.ViewModel
                 // The module is resolved through the container with the specification passed as
                 // the "constructorArgument" override, so that parameter name must match the
                 // FlightPlanningModule constructor.
+#if PART112
                 var r = (FlightPlanningModule)Infrastructure.ServiceLocator.Services.Resolve(typeof(FlightPlanningModule), new ParameterOverride("constructorArgument", spec));
                 OpenModule(r);
+#endif
             }
         }
 
@@ -1108,10 +1110,12 @@ namespace FlightPlanningSystem.ViewModel
                 dfspec.ApplicationVersion = ApplicationVersionString;
                 dfspec.FlightPlanningUseCase = EFlightPlanningUseCase.DraftFlight;
 
+#if PART112
                 var flightPlanningModule = new FlightPlanningModule(new FlightPlanningModuleSpecification(), dfspec);
                 (flightPlanningModule.Content.DataContext as SelnoTix.FlightPlanning.ViewModel.FlightViewModel).SetDraftFlightMetaData(dftMetaData);
 
                 OpenModule(flightPlanningModule);
+#endif
             }
             catch (ASAircraftDataLoadException aircraftDataLoadException)
             {
@@ -2752,7 +2756,7 @@ namespace FlightPlanningSystem.ViewModel
                 // The ini path is quoted, so paths containing spaces reach the external program as
                 // a single argument.
                 var processArguments = string.Format(@"""{0}""", GenerateAMEXSYIniFile(user, combined));
-                var workingDirectory = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.FlightPlanningDirectory).Path;
+                var workingDirectory = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.PPS8).Path;
                 SelnoTix.Legacy.Programs.StartProgram(Path.Combine(workingDirectory, "ValmeTo.exe"), workingDirectory, processArguments, false);
              }
              catch (Exception ex)
@@ -3104,7 +3108,7 @@ namespace FlightPlanningSystem.ViewModel
 
             foreach (var error in result.Result)
             {
-                if (error.Severity >= Infrastructure.Interfaces.SeverityLevel.Error)
+                if (error.Severity >= SeverityLevel.Error)
                 {
                     // A repair is offered only when a check object is supplied and the error asks
                     // for it. Answering No fails the check.

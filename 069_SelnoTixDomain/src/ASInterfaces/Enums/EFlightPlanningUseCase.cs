@@ -25,5 +25,6 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         SlideShow,
         None = NotSet,
         NextLeg = CreateNextLeg,
+        DraftFlight = CreateFromDraft,
     }
 }

@@ -9,6 +9,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         TripContingencyFinalReservesFuelComparer = 0, 
 
         ///used in strict mode
-        TotalFuelComparer = 1
+        TotalFuelComparer = 1,
+
+        Default = TripContingencyFinalReservesFuelComparer
     }
 }

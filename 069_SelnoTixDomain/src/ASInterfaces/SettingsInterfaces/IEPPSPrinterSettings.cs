@@ -78,5 +78,8 @@ namespace SelnoTix.Domain.ASInterfaces.SettingsInterfaces
         NDBData = 25,
         ROUTE,
         ASPermitConfig,
+        // the shared folders that the shell checks per account
+        Users,
+        CompanyData,
     }
 }

@@ -1,6 +1,5 @@
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using ASConfiguration;
-using ASInterfaces.ManagerInterfaces.FlightPlanningInterfaces;
 using ASInterfaces.UserInterfaces;
 using System;
 using System.Collections.Generic;
@@ -62,7 +61,7 @@ namespace SelnoTix.FlightPlanning
         {
             // Manuals are looked up under the program data folder rather than the program files
             // folder used by the tools below.
-            var manualDir = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSDataType.PROGRAMDATA_ETC).Path);
+            var manualDir = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSDataType.Manuals).Path);
 
             if (!manualDir.Exists)
             {
@@ -140,7 +139,7 @@ namespace SelnoTix.FlightPlanning
 
         public void StartPPSSettingsManager()
         {
-            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PROGRAM_SETTINGS_MANAGER).Path);
+            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.SettingsManager).Path);
 
             if (!directory.Exists)
             {
@@ -160,7 +159,7 @@ namespace SelnoTix.FlightPlanning
 
         public void StartPPSWizard(string xmlConfigName)
         {
-            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PROGRAM_WIZARDS).Path);
+            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.Wizards).Path);
 
             if (!directory.Exists)
             {
@@ -183,7 +182,7 @@ namespace SelnoTix.FlightPlanning
         /// </summary>
         public void StartElevatedPPSWizards(string xmlConfigName)
         {
-            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PROGRAM_WIZARDS).Path);
+            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.Wizards).Path);
 
             if (!directory.Exists)
             {
@@ -203,7 +202,7 @@ namespace SelnoTix.FlightPlanning
 
         public void StartPPSTray()
         {
-            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PROGRAM_TRAY).Path);
+            var directory = new DirectoryInfo(EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(SelnoTix.Domain.ASInterfaces.SettingsInterfaces.PPSPrograms.PPS8).Path);
 
             if (!directory.Exists)
             {

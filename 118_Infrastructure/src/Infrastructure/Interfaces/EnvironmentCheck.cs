@@ -13,7 +13,11 @@ namespace Infrastructure.Interfaces
         /// <summary>
         /// Ignore and continue
         /// </summary>
-        Success = 1
+        Success = 1,
+        // the shell's names
+        WantRepair = Repair,
+        Failed = Error,
+        Succeeded = Success
     }
     /// <summary>
     /// A check that can be run and, if it fails, attempted to be repaired.

@@ -68,13 +68,6 @@ namespace SelnoTix.UIInfrastructure.ViewModels
             return true;
         }
 
-        /// <summary>
-        /// Called when the main window is closing.
-        /// </summary>
-        public virtual void OnClosing()
-        {
-        }
-
         public virtual void Save()
         {
         }

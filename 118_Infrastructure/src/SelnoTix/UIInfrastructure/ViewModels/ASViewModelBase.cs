@@ -11,5 +11,12 @@ namespace SelnoTix.UIInfrastructure.ViewModels
         public virtual void OnClose()
         {
         }
+
+        /// <summary>
+        /// Called when the main window is closing.
+        /// </summary>
+        public virtual void OnClosing()
+        {
+        }
     }
 }

@@ -1,0 +1,6 @@
+namespace SelnoTix.Foundation.ASWebServices.Interfaces
+{
+    public interface IAirportInformationServiceFactory
+    {
+    }
+}
