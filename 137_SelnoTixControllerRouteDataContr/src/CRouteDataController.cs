@@ -1,6 +1,4 @@
 using ASInterfaces.UserInterfaces;
-using ASInterfaces.DatabaseInterfaces;
-using SelnoTix.Business.Configuration.Controller;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Business.Logic.Aviation.Route;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
@@ -10,7 +8,6 @@ using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Controller.RouteDataController.Exceptions;
 using SelnoTix.Controller.RouteDataController.Resources;
 using SelnoTix.Controller.RouteDataController.RouteFactories;
-using SelnoTix.Domain.ASFlight.CFMU;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules;
 using SelnoTix.Domain.ASFlight.ExtensionMethods;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
@@ -661,8 +658,8 @@ namespace SelnoTix.Controller.RouteDataController
                         {
                             if (specification.DepartureRunwayIdentifier != recreatedSid.RunwayIdentifier)
                             {
-                                ERunway runway = FlightDataController.FlightSpec.GetRunway(DepartureAirport, recreatedSid.RunwayIdentifier);
-                                FlightDataController.FlightSpec.SetDepartureRunway(flightRoute.SpecificRuteType, runway);
+                                ERunway runway = FlightRouteExtensionMethods.GetRunway(FlightDataController.FlightSpec, DepartureAirport, recreatedSid.RunwayIdentifier);
+                                FlightRouteExtensionMethods.SetDepartureRunway(FlightDataController.FlightSpec, flightRoute.SpecificRuteType, runway);
                             }
                             flightRoute.SetSID(customCloneOfFlightRoute.SID, flightRoute.SidSource);
                         }
@@ -697,8 +694,8 @@ namespace SelnoTix.Controller.RouteDataController
                         {
                             if (specification.DestinationRunwayIdentifier != recreatedStar.RunwayIdentifier)
                             {
-                                ERunway runwayInfo = FlightDataController.FlightSpec.GetRunway(DestinationAirport, recreatedStar.RunwayIdentifier);
-                                FlightDataController.FlightSpec.SetDestinationRunway(flightRoute.SpecificRuteType, runwayInfo);
+                                ERunway runwayInfo = FlightRouteExtensionMethods.GetRunway(FlightDataController.FlightSpec, DestinationAirport, recreatedStar.RunwayIdentifier);
+                                FlightRouteExtensionMethods.SetDestinationRunway(FlightDataController.FlightSpec, flightRoute.SpecificRuteType, runwayInfo);
                             }
                             flightRoute.SetSTAR(customCloneOfFlightRoute.STAR, flightRoute.StarSource);
                         }

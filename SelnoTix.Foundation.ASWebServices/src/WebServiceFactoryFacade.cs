@@ -334,5 +334,20 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return Factory<IGoogleEarthFlightServiceFactory>().GetGoogleEarthFlightService();
         }
+
+        private static string s_RoutesFetcherServiceAddress;
+
+        public static void RegisterRoutesFetcherService(string url = null)
+        {
+            s_RoutesFetcherServiceAddress = CreateSpecification(url, "RoutesFetcherServiceEndpointAddress", "RoutesFetcher").Url;
+        }
+
+        /// <summary>
+        /// The root address of the routes-fetcher REST service (the route service routes of 137).
+        /// </summary>
+        public static string GetRoutesFetcherServiceAddress()
+        {
+            return s_RoutesFetcherServiceAddress ?? CreateSpecification(null, "RoutesFetcherServiceEndpointAddress", "RoutesFetcher").Url;
+        }
     }
 }

@@ -26,5 +26,10 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         None = NotSet,
         NextLeg = CreateNextLeg,
         DraftFlight = CreateFromDraft,
+        // Names the flight list (111) uses.
+        CloneFlight = CopyFromPreviouslyFiled,
+        OpenExistingCrewBriefingFlight = OpenPreviouslyFiled,
+        OpenExistingScheduledFlight = CreateFromScheduled,
+        ReclearanceInFlight = CreateReclearanceInFlight,
     }
 }
