@@ -26,9 +26,7 @@ using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
 using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using SelnoTix.Foundation.ASWebServices.WebServiceSpecification;
-#if PART111
 using SelnoTix.FlightList;
-#endif
 using SelnoTix.FlightPlanning;
 #if PART112
 using SelnoTix.FlightPlanning.View;
@@ -48,9 +46,7 @@ using SelnoTix.UIUtilities.PDFViewer;
 using SelnoTix.UIUtilities.TelerikExtensions;
 using SelnoTix.Utility.ASErrorHandling;
 using SelnoTix.Utility.ASIoUtility;
-#if PART116
 using SelnoTix.Applications.ICAOFlightPlanningLite;
-#endif
 using ASConfiguration;
 using ASInterfaces;
 using ASInterfaces.UserInterfaces;
@@ -244,9 +240,7 @@ namespace FlightPlanningSystem
 
         private void PreloadAirportSelector()
         {
-#if AIRPORTSELECTOR2
             new ASAirportSelector2();
-#endif
         }
 
         private void PreloadAircraftSelector()
