@@ -62,9 +62,7 @@ using Infrastructure;
 using Infrastructure.BaseClasses;
 using NavDatabaseViewer;
 using RouteCalculation;
-#if PART138
 using SelnoTix.RouteEditor;
-#endif
 using Telerik.Windows.Controls;
 using UploadDocuments;
 using WPFModule.AirportInformation.Resources;
@@ -524,15 +522,11 @@ namespace FlightPlanningSystem
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightPlanningModuleSpecification), "FlightPlanning");
 #endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(UploadDocumentsModuleSpecification), "UploadDocuments");
-#if PART111
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightListModuleSpecification), "FlightList");
-#endif
 
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(DataEditorModuleSpecification), "DataEditor");
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(AcuKwikViewerModuleSpecification), "AcuKwik");
-#if PART138
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(RouteEditorModuleSpecification), "Route Editor");
-#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(NavDatabaseViewerModuleSpecification), "Databases");
 #if PART064
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(EtopsAreaModuleSpecification), "EtopsAreas");
