@@ -25,6 +25,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         SlideShow,
         None = NotSet,
         NextLeg = CreateNextLeg,
+        DraftFlight = CreateFromDraft,
         // Names the flight list (111) uses.
         CloneFlight = CopyFromPreviouslyFiled,
         OpenExistingCrewBriefingFlight = OpenPreviouslyFiled,

@@ -13,6 +13,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
 
         // The names 112's PDP comparer factory gives them.
         TripContingencyFinalReservesFuel = TripContingencyFinalReservesFuelComparer,
-        TotalFuel = TotalFuelComparer
+        TotalFuel = TotalFuelComparer,
+        Default = TripContingencyFinalReservesFuelComparer
     }
 }
