@@ -18,22 +18,15 @@ Namespace EROPSAlternatesTests
 
         ' Runs the program and gives the window titles and the flight's EROPSAlt list file.
         Private Function Run(ByVal password As String, ByRef list As String) As String
-            Dim settings As New List(Of String)
-            For Each service In {"EROPSAltsSpecifierService", "WXDataService", "CrewBriefingUserService"}
-                settings.AddRange({service & "EndpointAddress", StandIn.Url(service)})
-            Next
-            Using program = New ProgramRun("073_UsableEROPSAlternatesSpecifier", "UsableEROPSAlternatesSpecifier.exe", settings.ToArray())
+            Using program = New ProgramRun("073_UsableEROPSAlternatesSpecifier", "UsableEROPSAlternatesSpecifier.exe", StandIn.Endpoints("EROPSAltsSpecifierService", "WXDataService", "CrewBriefingUserService"))
                 Dim installation As New PpsInstallation(program, password)
                 Dim flight = Path.Combine(program.Folder, "C:")
                 Directory.CreateDirectory(flight)
                 File.WriteAllLines(Path.Combine(flight, "flt.ini"), {"OUTPUTDIR;" & flight, "CURRENTAPTLIST;EGLL,KJFK"})
-                Dim script = String.Format("mono ""{0}"" ""{1}/C:\flt.ini"" & sleep 25; xwininfo -root -tree > windows.txt; kill $!", program.Exe, program.Folder)
-                Using p = program.Start("xvfb-run", "-a sh -c '" & script & "'")
-                    Assert.True(p.WaitForExit(90000), "the program was not stopped")
-                End Using
+                Dim windows = program.WindowsAfter("""" & program.Folder & "/C:\flt.ini""")
                 Dim files = Directory.GetFiles(flight).Where(Function(f) Not f.EndsWith("flt.ini")).ToList()
                 list = If(files.Count = 1, File.ReadAllText(files(0)), String.Join(",", files))
-                Return program.Text("windows.txt")
+                Return windows
             End Using
         End Function
 

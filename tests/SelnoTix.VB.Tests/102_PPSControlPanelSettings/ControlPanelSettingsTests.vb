@@ -15,17 +15,9 @@ Namespace ControlPanelSettingsTests
         End Sub
 
         Private Function Run(ByVal page As String) As String
-            Dim settings As New List(Of String)
-            For Each service In {"ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"}
-                settings.AddRange({service & "EndpointAddress", StandIn.Url(service)})
-            Next
-            Using program = New ProgramRun("102_PPSControlPanelSettings", "PPSControlPanelSettings.exe", settings.ToArray())
+            Using program = New ProgramRun("102_PPSControlPanelSettings", "PPSControlPanelSettings.exe", StandIn.Endpoints("ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"))
                 Dim installation As New PpsInstallation(program, "secret1")
-                Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; kill $!", program.Exe, page)
-                Using p = program.Start("xvfb-run", "-a sh -c '" & script & "'")
-                    Assert.True(p.WaitForExit(90000), "the program was not stopped")
-                End Using
-                Return program.Text("windows.txt")
+                Return program.WindowsAfter(page)
             End Using
         End Function
 

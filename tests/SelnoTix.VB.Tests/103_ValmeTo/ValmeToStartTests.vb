@@ -19,20 +19,11 @@ Namespace ValmeToTests
         ' AMEXSY subscription is blocked and the monitor is not loaded.
         <Fact>
         Public Sub StartWithTheIniUserStopsAtTheLicenceRefusal()
-            Dim settings As New List(Of String)
-            For Each service In {"ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"}
-                settings.AddRange({service & "EndpointAddress", StandIn.Url(service)})
-            Next
-            Using program = New ProgramRun("103_ValmeTo", "ValmeTo.exe", settings.ToArray())
+            Using program = New ProgramRun("103_ValmeTo", "ValmeTo.exe", StandIn.Endpoints("ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"))
                 Dim installation As New PpsInstallation(program, "secret1")
                 Dim ini = Path.Combine(program.Folder, "AMEXSY.ini")
                 File.WriteAllLines(ini, {"USER;pilot1"})
-                Dim script = String.Format("mono ""{0}"" ""{1}"" & sleep 25; xwininfo -root -tree > windows.txt; kill $!", program.Exe, ini)
-                Using p = program.Start("xvfb-run", "-a sh -c '" & script & "'")
-                    Assert.True(p.WaitForExit(90000), "ValmeTo was not stopped")
-                End Using
-
-                Dim windows = program.Text("windows.txt")
+                Dim windows = program.WindowsAfter("""" & ini & """")
                 Assert.Contains("""Access blocked""", windows)
                 Assert.DoesNotContain("""AMEXSY - ", windows)
                 Dim log = File.ReadAllText(Directory.GetFiles(program.Folder, "AMEXSY.log", SearchOption.AllDirectories).Single())

@@ -41,6 +41,11 @@ Namespace SuitePrograms
             Return "http://127.0.0.1:" & Port & "/" & service
         End Function
 
+        ' A program's settings that point the endpoints of the services at the stand-in.
+        Public Function Endpoints(ByVal ParamArray services As String()) As String()
+            Return services.SelectMany(Function(service) {service & "EndpointAddress", Url(service)}).ToArray()
+        End Function
+
         ' The file in which the stand-in keeps what it was sent under the name.
         Public Function Record(ByVal name As String) As String
             Return Path.Combine(DataFolder, "records", name)

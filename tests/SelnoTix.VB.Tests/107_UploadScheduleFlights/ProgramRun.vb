@@ -51,6 +51,16 @@ Namespace SuitePrograms
             End Using
         End Function
 
+        ' Starts the exe with the arguments under Xvfb, lists the window titles on the display
+        ' (xwininfo) after 25 seconds, stops the program and gives that list.
+        Public Function WindowsAfter(ByVal args As String) As String
+            Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; kill $!", Exe, args)
+            Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
+                Assert.True(p.WaitForExit(90000), Path.GetFileName(Exe) & " was not stopped")
+            End Using
+            Return Text("windows.txt")
+        End Function
+
         Public Function Text(ByVal name As String) As String
             Dim file = Path.Combine(Folder, name)
             Return If(IO.File.Exists(file), IO.File.ReadAllText(file), Nothing)
