@@ -39,7 +39,7 @@ namespace SelnoTix.Tests.DomainASFlight
 
         public static EFlightLog Calculate(EFlightSpecification flight, EFlightRoute route)
         {
-            return Run(flight, route, (process, guid) =>
+            return Run(flight, route, out _, (process, guid) =>
             {
                 FLTFile flt = PPSEXECalculationDataHelperLocator.PPSEXECalculationDataHelper.GetFLTFileData(flight, route, EFlightCalculationType.Main, guid);
                 string fltFile = Path.Combine(process.GetInputDataDir().Name, "Flight.flt");
@@ -52,7 +52,10 @@ namespace SelnoTix.Tests.DomainASFlight
         /// The flight EDDF FFM UL975 MIQ EDDM (FL350, SKY123) of the FBO aircraft OYKAA at 450 kt with climb and descent
         /// profiles, from an FLT input written out by hand, parsed without a route.
         /// </summary>
-        public static EFlightLog Calculate(InstalledFlight installed)
+        public static EFlightLog Calculate(InstalledFlight installed) => Calculate(installed, out _);
+
+        /// <summary>The same, with the folder that holds the program's output files.</summary>
+        public static EFlightLog Calculate(InstalledFlight installed, out string outputDir)
         {
             var flight = installed.Flight();
             flight.ATCCallsign = "SKY123";
@@ -61,10 +64,10 @@ namespace SelnoTix.Tests.DomainASFlight
             type.ClimbProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftClimbProfile { Name = "CLB250", IsDefault = true });
             type.DescendProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftDescendProfile { Name = "DES280", IsDefault = true });
             flight.AircraftState = aircraft.CreateStateObject();
-            return Run(flight, null, (process, guid) => WriteFlight(process, flight.UniqueId));
+            return Run(flight, null, out outputDir, (process, guid) => WriteFlight(process, flight.UniqueId));
         }
 
-        private static EFlightLog Run(EFlightSpecification flight, EFlightRoute route, Func<FPPSProcess, Guid, string> writeInput)
+        private static EFlightLog Run(EFlightSpecification flight, EFlightRoute route, out string outputDir, Func<FPPSProcess, Guid, string> writeInput)
         {
             using (var process = new FPPSProcess(EFlightCalculationType.Main))
             {
@@ -73,7 +76,7 @@ namespace SelnoTix.Tests.DomainASFlight
                 {
                     var guid = Guid.NewGuid();
                     string fltFile = writeInput(process, guid);
-                    string outputDir = process.GetOutputDataDirName(guid.ToString()).Name;
+                    outputDir = process.GetOutputDataDirName(guid.ToString()).Name;
                     Assert.True(process.SendPPSCommand("Action;CalculateFlight\r\nInputDataFile;" + fltFile + "\r\nOutputDataDir;" + outputDir + "\r\n"));
                     Assert.True(process.WaitForSignal(60, guid));
                     var content = new MFlightFileContentLoader().GetFlightFileContent(new SelnoTix.Utility.ASIoUtility.ASDirectory(outputDir));
