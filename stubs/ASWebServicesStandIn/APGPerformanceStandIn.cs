@@ -12,31 +12,17 @@ using System.Xml.Linq;
 
 namespace ASWebServicesStandIn
 {
-    public class APGPerformanceStandIn
+    public class APGPerformanceStandIn : HttpStandIn
     {
         private static readonly XNamespace s_Soap = "http://schemas.xmlsoap.org/soap/envelope/";
         private static readonly XNamespace s_APG = "http://atlas.apg.aero/MobilePerform/";
-        private readonly HttpListener m_Listener = new HttpListener();
 
         public APGPerformanceStandIn(string prefix)
+            : base(prefix)
         {
-            m_Listener.Prefixes.Add(prefix);
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             XElement body;
             using (var reader = new StreamReader(context.Request.InputStream, Encoding.UTF8))

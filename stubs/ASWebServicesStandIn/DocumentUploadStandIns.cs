@@ -231,31 +231,17 @@ namespace ASWebServicesStandIn
         }
     }
 
-    public class UploadedDocumentsViewerStandIn
+    public class UploadedDocumentsViewerStandIn : HttpStandIn
     {
         private readonly DataFiles m_Data;
-        private readonly HttpListener m_Listener = new HttpListener();
 
         public UploadedDocumentsViewerStandIn(DataFiles data, string prefix)
+            : base(prefix)
         {
             m_Data = data;
-            m_Listener.Prefixes.Add(prefix);
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             string guid = context.Request.Url.AbsolutePath.Split('/').Last();
             string file = Guid.TryParse(guid, out _) ? m_Data.RecordPath("cbdocument_" + guid + ".pdf") : null;

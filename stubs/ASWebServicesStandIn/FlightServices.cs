@@ -100,18 +100,17 @@ namespace ASWebServicesStandIn
     }
 
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
-    public class RiskAssessmentStandIn : IRiskAssessment
+    public class RiskAssessmentStandIn : HttpStandIn, IRiskAssessment
     {
         private readonly DataFiles m_Data;
         private readonly string m_BaseAddress;
-        private readonly HttpListener m_Listener = new HttpListener();
 
         /// <param name="baseAddress">The stand-in's own address, e.g. http://127.0.0.1:8740/</param>
         public RiskAssessmentStandIn(DataFiles data, string baseAddress, string prefix)
+            : base(prefix)
         {
             m_Data = data;
             m_BaseAddress = baseAddress;
-            m_Listener.Prefixes.Add(prefix);
         }
 
         /// <summary>
@@ -151,22 +150,9 @@ namespace ASWebServicesStandIn
             return m_BaseAddress + "RiskAssessmentFiles/" + request.Token + ".pdf";
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
         // GET .../RiskAssessmentFiles/<token>.pdf answers the PDF written for the token, <token>.html
         // the page of the assessment opened under the token.
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             string name = Path.GetFileName(context.Request.Url.AbsolutePath);
             string path = m_Data.RecordPath("riskassessment_" + name);

@@ -15,31 +15,17 @@ using Newtonsoft.Json;
 
 namespace ASWebServicesStandIn
 {
-    public class LiveUpdateStandIn
+    public class LiveUpdateStandIn : HttpStandIn
     {
         private readonly DataFiles m_Data;
-        private readonly HttpListener m_Listener = new HttpListener();
 
         public LiveUpdateStandIn(DataFiles data, string prefix)
+            : base(prefix)
         {
             m_Data = data;
-            m_Listener.Prefixes.Add(prefix);
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             string[] path = context.Request.Url.AbsolutePath.Split('/').SkipWhile(p => p != "api" && p != "LiveUpdateFiles").ToArray();
             string root = Path.Combine(m_Data.Folder, "liveupdate");

@@ -164,31 +164,17 @@ namespace ASWebServicesStandIn
     /// The routes-fetcher REST service: POST .../api/routes with a JSON RoutesRequest answers a JSON
     /// RoutesResponse of the stored routes of its city pair (404 with a message when there are none).
     /// </summary>
-    public class RoutesFetcherStandIn
+    public class RoutesFetcherStandIn : HttpStandIn
     {
         private readonly DataFiles m_Data;
-        private readonly HttpListener m_Listener = new HttpListener();
 
         public RoutesFetcherStandIn(DataFiles data, string prefix)
+            : base(prefix)
         {
             m_Data = data;
-            m_Listener.Prefixes.Add(prefix);
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             int status = 200;
             object answer;

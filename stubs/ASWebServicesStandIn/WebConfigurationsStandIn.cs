@@ -22,7 +22,7 @@ using SelnoTix.Configuration.Contracts.PPS.ScheduledFlightPlanning;
 
 namespace ASWebServicesStandIn
 {
-    public class WebConfigurationsStandIn
+    public class WebConfigurationsStandIn : HttpStandIn
     {
         private static readonly Dictionary<string, Tuple<string, Type>> s_Configurations = new Dictionary<string, Tuple<string, Type>>
         {
@@ -32,29 +32,15 @@ namespace ASWebServicesStandIn
 
         private readonly DataFiles m_Data;
         private readonly TokenStandIn m_Tokens;
-        private readonly HttpListener m_Listener = new HttpListener();
 
         public WebConfigurationsStandIn(DataFiles data, TokenStandIn tokens, string prefix)
+            : base(prefix)
         {
             m_Data = data;
             m_Tokens = tokens;
-            m_Listener.Prefixes.Add(prefix);
         }
 
-        public void Start()
-        {
-            m_Listener.Start();
-            Task.Run(() =>
-            {
-                while (true)
-                {
-                    HttpListenerContext context = m_Listener.GetContext();
-                    Task.Run(() => Answer(context));
-                }
-            });
-        }
-
-        private void Answer(HttpListenerContext context)
+        protected override void Answer(HttpListenerContext context)
         {
             HttpListenerResponse response = context.Response;
             string body;
