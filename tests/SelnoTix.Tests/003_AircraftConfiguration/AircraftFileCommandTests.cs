@@ -10,8 +10,9 @@ namespace SelnoTix.Tests.AircraftConfiguration
     [Collection(Installation.Collection)]
     public class AircraftFileCommandTests
     {
-        // J4, J5, J6: copying, renaming and deleting an aircraft file need the editor right (ScpuEditor), which the
-        // user rights manager (028) grants to nobody, so the commands stay disabled and the file stays.
+        // J3-J6: editing (in the stand-alone editor), copying, renaming and deleting an aircraft file need the editor
+        // right (ScpuEditor), which the user rights manager (028) grants to nobody, so the commands stay disabled and
+        // the file stays.
         [Fact]
         public void FileCommandsNeedTheEditorRight()
         {
@@ -24,6 +25,7 @@ namespace SelnoTix.Tests.AircraftConfiguration
                 viewModel.BuildUpViewModel();
                 var item = viewModel.DataItems.Single();
 
+                Assert.False(viewModel.EditAircraftCommand.CanExecute(item));
                 Assert.False(viewModel.CopyAircraftCommand.CanExecute(item));
                 Assert.False(viewModel.RenameAircraftCommand.CanExecute(item));
                 Assert.False(viewModel.DeleteAircraftCommand.CanExecute(item));
