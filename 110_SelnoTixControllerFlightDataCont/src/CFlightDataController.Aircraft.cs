@@ -41,7 +41,7 @@ namespace SelnoTix.Controller.FlightDataController
             NotifyObservers(m_AircraftChangedEvent, EventArgs.Empty);
         }
 
-        private IMassUnit getACMassUnit()
+        public IMassUnit getACMassUnit()
         {
             return Aircraft != null && Aircraft.Type != null && Aircraft.Type.WeightUnit != null ? Aircraft.Type.WeightUnit : new Pound();
         }

@@ -70,5 +70,13 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
             // True for an empty composite. Proxy results block here until every worker finishes.
             get { return m_CompositeResults.All(r => r.Value.Succeeded); }
         }
+
+        /// <summary>
+        /// The first report among the jobs' results.
+        /// </summary>
+        public byte[] RWAnalysisPDFReport
+        {
+            get { return m_CompositeResults.Values.Select(r => r.RWAnalysisPDFReport).FirstOrDefault(r => r != null); }
+        }
     }
 }

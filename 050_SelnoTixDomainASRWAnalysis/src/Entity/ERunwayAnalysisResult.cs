@@ -32,7 +32,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
             get { return m_RWAnalysisReport != null; }
         }
 
-        public virtual byte[] RWAnalysisPDFReport
+        public override byte[] RWAnalysisPDFReport
         {
             get { return m_RWAnalysisReport; }
             protected set { m_RWAnalysisReport = value; }

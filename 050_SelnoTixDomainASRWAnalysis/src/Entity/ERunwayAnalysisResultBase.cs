@@ -27,5 +27,10 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
         /// Each subclass decides what counts as success.
         /// </summary>
         public abstract bool Succeeded { get; }
+
+        /// <summary>
+        /// Null here: a result without a report, such as a failed analysis.
+        /// </summary>
+        public virtual byte[] RWAnalysisPDFReport { get; protected set; }
     }
 }

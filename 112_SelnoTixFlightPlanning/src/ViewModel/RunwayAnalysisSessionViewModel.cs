@@ -1758,7 +1758,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
           // For a single-phase session, only flap settings for that phase are kept. The Both phase
           // keeps them all.
-          if (r_FlightPhase != RunwayAnalysisFlightPhase.BothLandingAndTakeoff)
+          if (r_FlightPhase != RunwayAnalysisFlightPhase.TakeoffLanding)
           {
             viewItems = viewItems.Where(i => i.OriginalItem.FlightPhase == r_FlightPhase).ToList();
           }
@@ -1863,11 +1863,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
       HashSet<int> options = new HashSet<int>();
       // A contamination ID selected for both takeoff and landing appears only once in the result,
       // because the HashSet removes duplicates.
-      if (r_FlightPhase == RunwayAnalysisFlightPhase.TakeoffOnly || r_FlightPhase == RunwayAnalysisFlightPhase.BothLandingAndTakeoff)
+      if (r_FlightPhase == RunwayAnalysisFlightPhase.Takeoff || r_FlightPhase == RunwayAnalysisFlightPhase.TakeoffLanding)
       {
         options.UnionWith(m_TakeoffAircraftContaminationOptionItems.Where(item => item.IsSelected).Select(item => item.ID));
       }
-      if (r_FlightPhase == RunwayAnalysisFlightPhase.LandingOnly || r_FlightPhase == RunwayAnalysisFlightPhase.BothLandingAndTakeoff)
+      if (r_FlightPhase == RunwayAnalysisFlightPhase.Landing || r_FlightPhase == RunwayAnalysisFlightPhase.TakeoffLanding)
       {
         options.UnionWith(m_LandingAircraftContaminationOptionItems.Where(item => item.IsSelected).Select(item => item.ID));
       }

@@ -208,13 +208,13 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
             DepAnalysis = CreateRunwayAnalysisSessionViewModel(
                 this,
-                RunwayAnalysisFlightPhase.Departure,
+                RunwayAnalysisFlightPhase.Takeoff,
                 RunwayAnalysisSessionType.Departure);
             DepAnalysis.RWACalculationCompleted += (object o, EventArgs e) => { OnRWACalculationCompleted(); };
 
             DestAnalysis = CreateRunwayAnalysisSessionViewModel(
                 this,
-                RunwayAnalysisFlightPhase.Arrival,
+                RunwayAnalysisFlightPhase.Landing,
                 RunwayAnalysisSessionType.Destination);
             // Arrival sessions analyse landings only, so takeoff adjustments are switched off for
             // each of them.
@@ -223,21 +223,21 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
             Alt1Analysis = CreateRunwayAnalysisSessionViewModel(
                 this,
-                RunwayAnalysisFlightPhase.Arrival,
+                RunwayAnalysisFlightPhase.Landing,
                 RunwayAnalysisSessionType.Alt1);
             Alt1Analysis.EnableTakeOffAdjustments = false;
             Alt1Analysis.RWACalculationCompleted += (object o, EventArgs e) => { OnRWACalculationCompleted(); };
 
             Alt2Analysis = CreateRunwayAnalysisSessionViewModel(
                 this,
-                RunwayAnalysisFlightPhase.Arrival,
+                RunwayAnalysisFlightPhase.Landing,
                 RunwayAnalysisSessionType.Alt2);
             Alt2Analysis.EnableTakeOffAdjustments = false;
             Alt2Analysis.RWACalculationCompleted += (object o, EventArgs e) => { OnRWACalculationCompleted(); };
 
             DaltAnalysis = CreateRunwayAnalysisSessionViewModel(
                 this,
-                RunwayAnalysisFlightPhase.Arrival,
+                RunwayAnalysisFlightPhase.Landing,
                 RunwayAnalysisSessionType.DAlt);
             // The alternate at departure is always analysed at maximum landing weight, whatever
             // the flight's planned landing mass.

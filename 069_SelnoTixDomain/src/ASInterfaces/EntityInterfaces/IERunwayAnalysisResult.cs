@@ -6,5 +6,8 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     public interface IERunwayAnalysisResult : IERunwayAnalysisBase
     {
         bool Succeeded { get; }
+
+        /// <summary>The PDF report of the analysis; null when there is none.</summary>
+        byte[] RWAnalysisPDFReport { get; }
     }
 }

@@ -41,6 +41,37 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.APG
         }
 
         /// <summary>
+        /// Called by no APG path: the session loads no runways or weather locally.
+        /// </summary>
+        protected override void loadRunways(IAirport airport)
+        {
+        }
+
+        protected override void loadConditions(IAirport airport)
+        {
+        }
+
+        /// <summary>
+        /// Opening the session fetches its airport's report.
+        /// </summary>
+        public override void OnOpen()
+        {
+            FetchReport();
+        }
+
+        /// <summary>
+        /// The analysis was made in the provider's web page; there is nothing to pass to the flight.
+        /// </summary>
+        public override void OnClose()
+        {
+        }
+
+        public override void SetSessionStatusText()
+        {
+            Text = (Airport == null) ? "" : sr_None;
+        }
+
+        /// <summary>
         /// These get-only properties are never assigned, so they always return false or null.
         /// </summary>
         public override bool CloseIsClickable
@@ -130,15 +161,15 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.APG
             switch (sessionType)
             {
                 case RunwayAnalysisSessionType.Departure:
-                    return RunwayAnalysisReportType.Dep;
+                    return RunwayAnalysisReportType.Departure;
                 case RunwayAnalysisSessionType.Destination:
-                    return RunwayAnalysisReportType.Dest;
+                    return RunwayAnalysisReportType.Destination;
                 case RunwayAnalysisSessionType.Alt1:
-                    return RunwayAnalysisReportType.Alt1;
+                    return RunwayAnalysisReportType.Alternate1;
                 case RunwayAnalysisSessionType.Alt2:
-                    return RunwayAnalysisReportType.Alt2;
+                    return RunwayAnalysisReportType.Alternate2;
                 case RunwayAnalysisSessionType.DAlt:
-                    return RunwayAnalysisReportType.DAlt;
+                    return RunwayAnalysisReportType.TakeoffAlternate;
                 default:
                     throw new ArgumentOutOfRangeException(nameof(sessionType), sessionType, null);
             }

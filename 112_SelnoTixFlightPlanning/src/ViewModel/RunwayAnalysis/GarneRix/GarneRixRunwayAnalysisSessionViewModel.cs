@@ -185,6 +185,14 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.GarneRix
             AreMetConditionsValid = true;
         }
 
+        /// <summary>
+        /// The GarneRix report is the flight's takeoff and landing report, which the view model
+        /// requests (CreateTLReport); a session fetches none of its own.
+        /// </summary>
+        public override void FetchReport()
+        {
+        }
+
         public override bool CloseIsClickable
         {
             get
@@ -231,13 +239,13 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.GarneRix
                 return;
             }
 
-            if ((r_FlightPhase == RunwayAnalysisFlightPhase.DepartureLanding) ||
-                (r_FlightPhase == RunwayAnalysisFlightPhase.DestinationTakeOff))
+            if ((r_FlightPhase == RunwayAnalysisFlightPhase.Takeoff) ||
+                (r_FlightPhase == RunwayAnalysisFlightPhase.TakeoffLanding))
             {
                 Parent.UpdateTakeOffMassLimit(CalculatedTakeoffLimit);
             }
 
-            if ((r_FlightPhase == RunwayAnalysisFlightPhase.DestinationLanding) &&
+            if ((r_FlightPhase == RunwayAnalysisFlightPhase.Landing) &&
                 (Airport != null) && (!string.IsNullOrEmpty(ChildWindowLabel)))
             {
                 Parent.FlightDataController.getACMassUnit();

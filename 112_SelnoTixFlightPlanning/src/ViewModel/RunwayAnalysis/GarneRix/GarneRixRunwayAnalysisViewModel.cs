@@ -45,7 +45,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.GarneRix
 
         public GarneRixRunwayAnalysisViewModel(CFlightDataController parent) : base(parent)
         {
-            r_rwAnalysisManager = ((IManagersRepository)SelnoTix.Domain.ASConfiguraiton.ASConfiguration.EApplication.UserInstance(FlightDataController.User))
+            r_rwAnalysisManager = ((IManagersRepository)ASConfiguration.EApplication.UserInstance(FlightDataController.User))
                 .ResolveManager(typeof(IMRWAnalysisManager)) as IMRWAnalysisManager;
 
             // Removed again in OnClose. Without that, the controller keeps calling this handler on
@@ -247,7 +247,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.GarneRix
 
             var metConditions = new MetConditions();
 
-            var request = RWARequestFactory.GetTLRRequest(FlightDataController, metConditions, RunwayAnalysisFlightPhase.Actual, r_rwAnalysisManager.GetProviderType);
+            var request = RWARequestFactory.GetTLRRequest(FlightDataController, metConditions, RunwayAnalysisFlightPhase.TakeoffLanding, r_rwAnalysisManager.GetProviderType);
             var result = r_rwAnalysisManager.CalculateTLRRunwayAnalysis(request);
 
             // A message alone is only a warning and polling still starts. Only ErrorText stops the
@@ -282,7 +282,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis.GarneRix
                 DALTMetCondition = DaltAnalysis.GetSessionMetCondition()
             };
 
-            var request = RWARequestFactory.GetRWARequest(FlightDataController, metConditions, RunwayAnalysisFlightPhase.Actual, null);
+            var request = RWARequestFactory.GetRWARequest(FlightDataController, metConditions, RunwayAnalysisFlightPhase.TakeoffLanding, null);
 
             var response = UIOpenAdapter.OpenAdvanceGarneRixUI(request);
 
