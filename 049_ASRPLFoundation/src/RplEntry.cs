@@ -1,4 +1,5 @@
 using System;
+using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 
 namespace ASRPLFoundation
 {
@@ -6,7 +7,7 @@ namespace ASRPLFoundation
     /// One scheduled flight plan. Route and Remarks stay null unless a following continuation line
     /// supplies them.
     /// </summary>
-    public class RplEntry
+    public class RplEntry : IERPLItem
     {
         public DateTime ValidFrom { get; set; }
 
@@ -36,5 +37,10 @@ namespace ASRPLFoundation
         public string Route { get; set; }
 
         public string Remarks { get; set; }
+
+        /// <summary>The flight and the first day of its period: one RPL line.</summary>
+        public string GetIdentifier() => AircraftIdentification + " " + ValidFrom.ToString("yyMMdd") + " " + DaysOfOperation;
+
+        public bool Equals(IERPLItem other) => other != null && other.GetIdentifier() == GetIdentifier();
     }
 }

@@ -4,7 +4,6 @@ using SelnoTix.UIInfrastructure.Interfaces;
 using FlightAgenda.ViewModels;
 using FlightAgenda.Views;
 using Infrastructure.BaseClasses;
-using MediatorLib;
 
 namespace FlightAgenda
 {

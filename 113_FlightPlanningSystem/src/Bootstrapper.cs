@@ -636,6 +636,8 @@ namespace FlightPlanningSystem
             WebServiceFactoryFacade.RegisterPPSDocumentUploadService();
             WebServiceFactoryFacade.RegisterTokenService();
             WebServiceFactoryFacade.RegisterWebConfigurationsService();
+            WebServiceFactoryFacade.RegisterLegacyScheduledFlightService();
+            WebServiceFactoryFacade.RegisterScheduledFlightService();
         }
 
         protected override void InitializeDomainServiceLocators()

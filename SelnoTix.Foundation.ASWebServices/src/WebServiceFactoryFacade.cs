@@ -349,5 +349,15 @@ namespace SelnoTix.Foundation.ASWebServices
         {
             return s_RoutesFetcherServiceAddress ?? CreateSpecification(null, "RoutesFetcherServiceEndpointAddress", "RoutesFetcher").Url;
         }
+
+        public static void RegisterScheduledFlightService(string url = null)
+        {
+            Register<IScheduledFlightServiceFactory, ScheduledFlightServiceFactory>(url, "ScheduledFlightServiceEndpointAddress", "ScheduledFlight");
+        }
+
+        public static IScheduledFlightService GetScheduledFlightService()
+        {
+            return Factory<IScheduledFlightServiceFactory>().GetScheduledFlightService();
+        }
     }
 }

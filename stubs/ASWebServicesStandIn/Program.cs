@@ -71,6 +71,7 @@ namespace ASWebServicesStandIn
             riskAssessment.Start();
             Host<SelnoTix.Foundation.ASWebServices.CFMURouteServiceReference.ICFMURouteService>(new CFMURouteStandIn(data), baseAddress + "CFMURouteService");
             Host<SelnoTix.Foundation.ASWebServices.RetrieveScheduledFlightServiceReference.IRetrieveScheduledFlight>(new RetrieveScheduledFlightStandIn(data), baseAddress + "RetrieveScheduledFlightService");
+            Host<SelnoTix.Foundation.ASWebServices.ScheduledFlightServiceReference.IScheduledFlight>(new ScheduledFlightUploadStandIn(data), baseAddress + "ScheduledFlightService");
             Host<SelnoTix.Foundation.ASWebServices.FlightRegistrationServiceReference.IFlightRegistration>(new FlightRegistrationStandIn(data), baseAddress + "FlightRegistrationService");
             new RoutesFetcherStandIn(data, "http://*:" + port + "/RoutesFetcher/").Start();
             Host<SelnoTix.Foundation.ASWebServices.USRouteServiceReference.IUSRoute>(new USRouteStandIn(data), baseAddress + "USRouteService");

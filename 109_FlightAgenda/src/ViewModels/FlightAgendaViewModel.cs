@@ -12,11 +12,10 @@ using System.Windows.Input;
 using System.Windows.Media;
 using SelnoTix.Controller.RouteDataController;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
-using SelnoTix.Domain.ASInterfaces.ManagerInterfaces;
+using ASInterfaces.ManagerInterfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.ManagerRepository;
 using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
-using SelnoTix.Domain.ASInterfaces.UserInterfaces;
 using SelnoTix.Domain.ASMediator;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Foundation.ASWebServices.Interfaces;
@@ -31,6 +30,7 @@ using ASConfiguration;
 using ASFlightAgenda;
 using ASFlightAgenda.Entity;
 using ASFlightAgenda.Mediator;
+using ASUploadScheduleFlightsLegacy;
 using ASInterfaces.UserInterfaces;
 using ConfigurationUtilities;
 using GalaSoft.MvvmLight.Command;
@@ -96,7 +96,7 @@ namespace FlightAgenda.ViewModels
 
             try
             {
-                ASDirectory dir = EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.ASAutoDispatcher);
+                ASDirectory dir = EApplication.GenericInstance.ApplicationSettings.GetProgramFilesDir(PPSPrograms.AutoDispatch);
 
                 // In debug mode - try to find out application
                 if (System.Configuration.ConfigurationManager.AppSettings["UseASAutoDispatchWorkerFromTFS"] != null)

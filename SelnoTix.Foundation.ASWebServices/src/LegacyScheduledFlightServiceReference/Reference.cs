@@ -93,11 +93,20 @@ namespace SelnoTix.Foundation.ASWebServices.LegacyScheduledFlightServiceReferenc
 
         public clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights) => Channel.UploadFlights(ppsName, flights);
 
+        public System.Threading.Tasks.Task<UploadFlightsResponse> UploadFlightsAsync(string ppsName, ArrayOfClsUploadFlight flights)
+            => System.Threading.Tasks.Task.Run(() => new UploadFlightsResponse { UploadFlightsResult = UploadFlights(ppsName, flights) });
+
         public clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName) => Channel.RetrieveLegacyScheduledFlights(ppsName);
 
         public clsUploadFlight[] GetUploadedFlights(string ppsName) => Channel.GetUploadedFlights(ppsName);
 
         public void SetAutoMan(int id, string autoMan) => Channel.SetAutoMan(id, autoMan);
+    }
+
+    /// <summary>The reply of an upload made with UploadFlightsAsync.</summary>
+    public class UploadFlightsResponse
+    {
+        public clsResponse UploadFlightsResult { get; set; }
     }
 
     /// <summary>

@@ -14,6 +14,7 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         }
 
         public clsResponse UploadFlights(string ppsName, ArrayOfClsUploadFlight flights) => Client.UploadFlights(ppsName, flights);
+        public System.Threading.Tasks.Task<UploadFlightsResponse> UploadFlightsAsync(string ppsName, ArrayOfClsUploadFlight flights) => Client.UploadFlightsAsync(ppsName, flights);
         public clsFlightInfoPPS[] RetrieveLegacyScheduledFlights(string ppsName) => Client.RetrieveLegacyScheduledFlights(ppsName);
         public clsUploadFlight[] GetUploadedFlights(string ppsName) => Client.GetUploadedFlights(ppsName);
         public void SetAutoMan(int id, string autoMan) => Client.SetAutoMan(id, autoMan);

@@ -99,6 +99,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         // The airport picker's (054) weather and airport-of-entry icons.
         LARGE_DAY_ICONS = AirportSelectorImage,
         // The route grid (112) for its airport icons.
-        Airport = AirportSelectorImage
+        Airport = AirportSelectorImage,
+        // 109's ribbon launch image.
+        XLarge32 = RibbonImage
     }
 }
