@@ -345,6 +345,9 @@ namespace PPSCalculationStandIn
             Code("ATCEET", Time(dest.Minutes));
             Code("ATCEET2", string.Join(" ", dest.Points.Where((p, i) => i > 0 && p.Fir != dest.Points[i - 1].Fir && !string.IsNullOrEmpty(p.Fir))
                                                      .Select(p => p.Fir + Time(p.AccDistance / tas * 60))));
+            // the FIRs the route crosses, and its adequate airports: the stand-in knows none but the flight's own
+            Code("NFIR", string.Concat(dest.Points.Select(p => p.Fir).Where(f => !string.IsNullOrEmpty(f)).Distinct()));
+            Code("ADEQUATE", flight.Value("DEP") + flight.Value("DEST"));
             Code("ROUTEKEY", string.Join("-", dest.Points.Select(p => p.Ident)));
             Code("AVERAGEWIND", "0");
             Code("GL", "GL: 0000");
@@ -378,6 +381,11 @@ namespace PPSCalculationStandIn
 
             File.WriteAllText(Path.Combine(outputDir, FileName(action, "MainLogFile", "Mainlog.pps")), log.ToString(), OutputEncoding);
             File.WriteAllText(Path.Combine(outputDir, "Route.pps"), RouteFile(dest, flight, actual - taxiFuel), OutputEncoding);
+            // recalculation file, layout VER002 of 005's RecalcRoute: ATC ident, PPS name, aircraft, route, FL, fuel, pax,
+            // STD, route distance
+            File.WriteAllText(Path.Combine(outputDir, "Recalc.pps"), string.Join(",", "VER002", flight.Value("ATCCALLSIGN") ?? flight.Value("FLT"),
+                flight.Value("CBUSER"), flight.Value("ACFT"), flight.Value("DEP") + " " + flight.Value("DEST"), flight.FlightLevel.ToString(Inv),
+                R(actual), "0", flight.Value("STD"), R(dest.Distance)) + "\r\n", OutputEncoding);
             File.WriteAllText(Path.Combine(outputDir, FileName(action, "DestinationFlightLogFile", "Destination.pps")),
                               SequenceFile("DESTINATION", dest, flight, true), OutputEncoding);
             if (alt1 != null)

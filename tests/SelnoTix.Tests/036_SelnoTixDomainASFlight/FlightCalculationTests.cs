@@ -65,6 +65,30 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // J11: with offloading off, the calculated flight keeps its log, and its fuel is recorded for the next offload
+        // check; the payload path recalculates first, through the calculator adapter, which starts the PPS program from
+        // the running program's folder: the test host's holds none, so it stops at the program start.
+        [Fact]
+        public void J11_WithoutOffloadingTheCalculatedLogIsKept_AndThePayloadPathRecalculates()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                flight.AllowCargoOffLoad = false;
+                var handler = new SelnoTix.Domain.ASFlight.Entity.LoadOffload.LoadOffloadHandler(
+                    EFlightCalculatorAdaptorFactory.GetAdapter(FlightCalculatorAdapterType.PPSFlightCalculatorAdapter, EFlightCalculationType.Main));
+
+                Assert.Same(log, handler.TryToOffload_CARGO(flight, route, log, EFlightCalculationType.Main));
+                Assert.Equal(log.TripPackage.FuelPackage.ActualFuel.In(flight.Aircraft.Type.WeightUnit), flight.LastActualFuel);
+                var refused = Assert.Throws<ApplicationException>(() => handler.TryToOffload_Payload(flight, route, log, EFlightCalculationType.Main));
+                Assert.Contains(SelnoTix.Domain.ASFlight.Ressources.Strings.ERR_PPS_WIN_PROGRAM_NOT_FOUND, refused.ToString());
+            }
+        }
+
+
         [Fact]
         public void J6_AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()
         {

@@ -142,6 +142,38 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // J12 (after the calculation, as 110's auto-dispatch asks for them): the route filler checks the flight's
+        // routes against the MEL's maximum flight level, and the CSV data filler writes the flight's FMS upload choice
+        // into the main log.
+        [Fact]
+        public void J12_TheRouteFillerChecksTheRoutesAgainstTheMel_AndTheCSVDataFillerSetsTheFMSFlag()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var row = new string[27];
+                row[0] = "21-1"; row[1] = "Y"; row[4] = "OY-FBO"; row[5] = "250"; row[25] = "pack inop"; row[26] = "Air pack 1";
+                installed.WriteAccountFile("mel.csv", string.Join(";", Enumerable.Range(0, 27).Select(i => "C" + i)), string.Join(";", row));
+                var flight = CalculatedFlight.Flight(installed);
+                var engine = new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FlightDataCompletionEngine(installed.Installation.User);
+                engine.AddFiller(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.Mel);
+                engine.PreFillData(flight);
+                Assert.Equal(250, flight.MelSpecification.MaxFlightLevel.Value);
+                Assert.Null(flight.MelSpecification.MaxDestRouteFlightLevel);
+
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                engine.GetAndFillData(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.FlightRouteFiller, flight);
+                Assert.Equal("FFM UL975 TABUM", flight.MelSpecification.MaxDestRouteFlightLevel.Value);
+                Assert.False(flight.MelSpecification.MaxDestRouteFlightLevel.Valid);
+
+                log.MainLogContent.MainlogFileContent += "FMSUPLOAD;0\r\n";
+                flight.ShouldUploadFMS = true;
+                engine.GetAndFillData(SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling.FillerDataTypes.CSVDataFiller, flight, log);
+                Assert.EndsWith("FMSUPLOAD;1\r\n", log.MainLogContent.MainlogFileContent);
+            }
+        }
+
         [Fact]
         public void J17_AnActiveMelItemOfTheTailLimitsTheFlightLevel()
         {

@@ -76,6 +76,8 @@ namespace SelnoTix.Tests.NavigationDataManager
             Sql("INSERT INTO SIDSTARPartRunwayComposite (Id, SIDSTARPart, Runway) VALUES (1, 1, 1), (2, 2, 2)");
             Sql("INSERT INTO DepPoints (Id, Airport, Point) VALUES (1, 1, 10)");
             Sql("INSERT INTO ArrPoints (Id, Airport, Point) VALUES (1, 2, 11)");
+            // grid MORA (hundreds of feet) of the cells N48-N50 E008-E011, 5000 ft each
+            Sql("INSERT INTO GridMora (Id, Coordinate, Height) VALUES (1, 'N48E008', '050050050050'), (2, 'N49E008', '050050050050'), (3, 'N50E008', '050050050050')");
             // FIRs Langen (EDGG, west of 10E) and Munich (EDMM, east of it)
             SqlParameter Shape(string wkt) => new SqlParameter { SqlDbType = SqlDbType.Udt, UdtTypeName = "geography", Value = SqlGeography.Parse(wkt) };
             void Fir(int id, string icao, string name, string wkt) =>

@@ -25,19 +25,26 @@ namespace SelnoTix.Tests.ControllerFlightDataController
         private class StoredMessages : SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.IObserver
         {
             public readonly System.Collections.Generic.List<Guid> Ids = new System.Collections.Generic.List<Guid>();
+            public readonly System.Collections.Generic.List<string> Texts = new System.Collections.Generic.List<string>();
             public bool Update(SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.ISubject source, SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern.IEvent raisedEvent, EventArgs args = null)
             {
-                if (args is CErrorController.Events.InfoErrorEventArgs message) lock (Ids) Ids.Add(message.Message.InfoErrorIdent);
+                if (args is CErrorController.Events.InfoErrorEventArgs message) lock (Ids) { Ids.Add(message.Message.InfoErrorIdent); Texts.Add(message.Message.ErrorString); }
                 return true;
             }
             public void OnExceptionoccurred(SelnoTix.Utility.ASErrorHandling.ASException ex) { }
         }
 
-        public void Dispose()
+        private static StoredMessages Stored()
         {
             var stored = new StoredMessages();
             CErrorController.CInfoErrorController.Instance.Subscribe(stored);
             CErrorController.CInfoErrorController.Instance.Unsubscribe(stored);
+            return stored;
+        }
+
+        public void Dispose()
+        {
+            var stored = Stored();
             foreach (Guid id in stored.Ids.ToList())
                 CErrorController.CInfoErrorController.Instance.RemoveNotification(id);
         }
@@ -52,6 +59,297 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             installed.WriteAccountFile("fuel.csv");
             return new CFlightDataController(installed.Installation.User, "8.0", false);
         }
+
+        /// <summary>The installation's user as the crew briefing back end knows it (the stand-in's users, in its account).</summary>
+        private static void KnownToTheBackEnd(InstalledFlight installed)
+        {
+            var user = installed.Installation.User;
+            File.AppendAllText(Path.Combine(ASWebServices.StandIn.Folder, "data", "users.txt"),
+                string.Join(";", user.UserNameString, user.Password, user.CurrentAccount.Name, "Test", "Pilot", "false", "false", "Ops") + Environment.NewLine);
+        }
+
+        /// <summary>
+        /// The controller of a flight EDDF FFM UL975 TABUM EDDM that the PPS calculation stand-in calculated (036's
+        /// calculated-flight helper), its flight log handed to the controller as a finished calculation hands it.
+        /// </summary>
+        private static CFlightDataController CalculatedController(InstalledFlight installed)
+        {
+            var flight = CalculatedFlight.Flight(installed);
+            var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+            flight.FlightRoute = route;
+            var log = CalculatedFlight.Calculate(flight, route);
+            // the account's ATC remarks (none)
+            File.WriteAllText(Path.Combine(installed.AccountPath, "Assets", "rmk18.csv"), "");
+            var controller = Controller(installed);
+            controller.DisableMainCalulation = true;
+            controller.FlightSpec = flight;
+            controller.FlightLog = log;
+            return controller;
+        }
+
+        // J3: a calculated flight log ends the calculation cycle: listeners hear of it, and its main log's FMS upload
+        // flag follows the flight's own choice, made after the calculation.
+        [Fact]
+        public void J3_ACalculatedFlightLogIsTakenAndItsMainLogProcessed()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                Assert.True(controller.HasInitialCalculationFinished);
+                var log = controller.FlightLog;
+                log.MainLogContent.MainlogFileContent += "FMSUPLOAD;0\r\n";
+                int changed = 0;
+                controller.FlightLogChanged += (s, e) => changed++;
+                controller.FlightSpec.ShouldUploadFMS = true;
+                controller.FlightLog = log;
+                Assert.Equal(1, changed);
+                Assert.EndsWith("FMSUPLOAD;1\r\n", log.MainLogContent.MainlogFileContent);
+            }
+        }
+
+        // J8: the PDF flight log of a calculated flight is made from its log's PDF specification, which no calculation
+        // sets: generation stops there (036 J24). The route analysis needs the route's overflight costs: none, no PDF.
+        [Fact]
+        public void J8_ThePDFFlightLogNeedsThePDFSpecificationOfItsLog()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                Assert.Equal("Flight log does not contain a PDF specification object!", Assert.Throws<ArgumentException>(() => controller.UpdatePDFFlightLog()).Message);
+                Assert.Null(controller.PDFFlightLogPath);
+                Assert.Null(controller.UpdateRouteAnalysisPDF());
+            }
+        }
+
+        // J9: the briefing documents (NOTAMs, weather, route charts) of a calculated flight come from the briefing
+        // services as PDF files.
+        [Fact]
+        public void J9_BriefingDocumentsOfACalculatedFlightArePDFs()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                KnownToTheBackEnd(installed);
+                WebServiceFactoryFacade.RegisterRSChartsService(ASWebServices.StandIn.Url("RSChartsService"));
+                WebServiceFactoryFacade.RegisterFlightInfoPDFService(ASWebServices.StandIn.Url("FlightInfoPDFService"));
+                controller.GenerateNOTAMS(controller);
+                controller.GenerateWX(controller);
+                controller.GenerateRsCharts(controller);
+                foreach (string pdf in new[] { controller.NOTAMSPDFPath, controller.WXPDFPath, controller.RsChartsPDFPath })
+                {
+                    Assert.StartsWith("%PDF", File.ReadAllText(pdf));
+                    File.Delete(pdf);
+                }
+            }
+        }
+
+        // J11: a load sheet is there once its file is; it goes to the flight on the crew briefing as its load sheet.
+        [Fact]
+        public void J11_TheLoadSheetIsUploadedToTheFlight()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = Controller(installed))
+            {
+                KnownToTheBackEnd(installed);
+                WebServiceFactoryFacade.RegisterPPSDocumentUploadService(ASWebServices.StandIn.Url("PPSDocumentUploadService"));
+                controller.DisableMainCalulation = true;
+                controller.FlightSpec = installed.Flight();
+                string sheet = Path.Combine(installed.AccountPath, "Loadsheet.pdf");
+                controller.LoadSheetFilePath = sheet;
+                Assert.False(controller.LoadSheetCreated);
+                File.WriteAllBytes(sheet, new byte[] { 37, 80, 68, 70, 45 });
+                Assert.True(controller.LoadSheetCreated);
+                controller.UploadLoadSheetToCrewBriefing();
+                var stored = Assert.Single(ASWebServices.StandIn.Records("ppsdocuments").Select(l => l.Split(';')).Where(r => r[3] == controller.FlightSpec.Gufi.ToString()));
+                Assert.Equal(("LoadSheet", "Loadsheet"), (stored[2], stored[4]));
+            }
+        }
+
+        // J13: one PDP (isolated aerodrome) warning at a time, and none once no new PDP calculation is needed; the
+        // PDP point calculation is awaited between its start and its end.
+        [Fact]
+        public void J13_OnePDPWarningAtATime_AndThePDPCalculationIsAwaited()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = Controller(installed))
+            {
+                controller.DisableMainCalulation = true;
+                controller.FlightSpec = installed.Flight();
+                controller.FlightSpec.IsPDPPlanningFlight = true;
+                controller.FlightSpec.NeedPDPPlanningReCalc = true;
+                controller.SetPDPWarning("Route changed");
+                controller.SetPDPWarning("Flight level changed");
+                var warning = Assert.Single(Stored().Texts.Where(t => t.StartsWith("Isolated Aerodrome PNR")));
+                Assert.Contains("Flight level changed", warning);
+                controller.FlightSpec.NeedPDPPlanningReCalc = false;
+                controller.SetPDPWarning("Fuel changed");
+                Assert.DoesNotContain(Stored().Texts, t => t.StartsWith("Isolated Aerodrome PNR"));
+
+                controller.RaisePDPPointCalculationStarted();
+                Assert.True(controller.IsAwaitingPDPPointCalculation);
+                controller.RaisePDPPointCalculationEnded();
+                Assert.False(controller.IsAwaitingPDPPointCalculation);
+            }
+        }
+
+        // J14: the RAIM prediction stays off behind its licence (refused here); a prediction file goes to the flight on
+        // the crew briefing only once the flight is there.
+        [Fact]
+        public void J14_RaimPredictionBehindItsLicence_AndItsFileGoesToAnUploadedFlight()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = Controller(installed))
+            {
+                KnownToTheBackEnd(installed);
+                WebServiceFactoryFacade.RegisterPPSDocumentUploadService(ASWebServices.StandIn.Url("PPSDocumentUploadService"));
+                controller.DisableMainCalulation = true;
+                controller.FlightSpec = installed.Flight();
+                var raim = new CRaimPredictionController(controller);
+                Assert.False(raim.FlightReadyForRaimPrediction);
+                Assert.Null(raim.GetRaimPrediction());
+
+                string pdf = Path.Combine(installed.AccountPath, "Raim.pdf");
+                File.WriteAllBytes(pdf, new byte[] { 37, 80, 68, 70, 45 });
+                Func<int> uploaded = () => ASWebServices.StandIn.Records("ppsdocuments").Count(l => l.Split(';')[3] == controller.FlightSpec.Gufi.ToString());
+                controller.UploadRaimPredictionToCrewBriefing(pdf);
+                Assert.Equal(0, uploaded());
+                controller.FlightSpec.WasUploadedToCrewbriefing = true;
+                controller.UploadRaimPredictionToCrewBriefing(pdf);
+                Assert.Equal(1, uploaded());
+            }
+        }
+
+        // J16: the risk assessment of the calculated flight's route, once made, is fetched as a PDF on a worker.
+        [Fact]
+        public void J16_TheRiskAssessmentOfTheRouteIsAPDF()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                WebServiceFactoryFacade.RegisterRiskAssessmentService(ASWebServices.StandIn.Url("RiskAssessmentService"));
+                Func<string> pdf = () =>
+                {
+                    controller.RiskAssessmentPdfPath = null;
+                    controller.UpdateRiskAssesments();
+                    for (int i = 0; i < 300 && controller.RiskAssessmentPdfPath == null; i++) System.Threading.Thread.Sleep(100);
+                    return controller.RiskAssessmentPdfPath;
+                };
+                // the assessment is made when the user opens it (112's risk assessment view); before that, no PDF
+                Assert.Equal("", pdf());
+                Assert.True(SelnoTix.Domain.ASFlight.Mediator.Adapters.RiskAssessment.MRiskAssessmentAdapter.GetRiskAssessmentUri(controller.FlightSpec, controller.SelectedRoute, controller.RouteTime).Status);
+                pdf();
+                Assert.StartsWith("%PDF", File.ReadAllText(controller.RiskAssessmentPdfPath));
+                File.Delete(controller.RiskAssessmentPdfPath);
+            }
+        }
+
+
+        // J21: the auto-dispatch worker's run over the account's scheduled flights: the flight inside the upload window
+        // is chosen and loaded into a flight specification; the test's aircraft (024's AC6 file) has no structure
+        // profile to seat the flight's crew in, so the flight is skipped there and the run goes on.
+        [Fact]
+        public void J21_TheScheduledFlightIsChosenAndLoaded_AndOneThatCannotBeLoadedIsSkipped()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var user = installed.Installation.User;
+                KnownToTheBackEnd(installed);
+                WebServiceFactoryFacade.RegisterLegacyScheduledFlightService(ASWebServices.StandIn.Url("LegacyScheduledFlightService"));
+                WebServiceFactoryFacade.RegisterRetrieveScheduledFlightService(ASWebServices.StandIn.Url("RetrieveScheduledFlightService"));
+                WebServiceFactoryFacade.RegisterFlightRegistrationService(ASWebServices.StandIn.Url("FlightRegistrationService"));
+                WebServiceFactoryFacade.RegisterPPSToCrewBriefingService(ASWebServices.StandIn.Url("PPSToCrewBriefingService"));
+                string flt = "D" + Guid.NewGuid().ToString("N").Substring(0, 5).ToUpper();
+                var std = DateTime.UtcNow.AddHours(5);
+                std = new DateTime(std.Year, std.Month, std.Day, std.Hour, std.Minute, 0);
+                using (var client = WebServiceFactoryFacade.GetLegacyScheduledFlightService())
+                    Assert.True(client.UploadFlights(user.CurrentAccount.Name, new ASUploadScheduleFlightsLegacy.ArrayOfClsUploadFlight { new ASUploadScheduleFlightsLegacy.clsUploadFlight {
+                        FLT = flt, ACFT = "B737", DEP = "EDDF", DEST = "EDDM", STD = std, STA = std.AddMinutes(50), PAX = 120, CARGO = 800, FL = "350", CMD = "ABE", COP = "CDA" } }).SUCCEED);
+                // no flights barred from upload, no auto-upload rules, no aircraft configurations
+                installed.WriteAccountFile("NoUpload.csv");
+                installed.WriteAccountFile("autoupload.csv");
+                installed.WriteAccountFile("acconfig.csv", "TYPE;FLT;ADEP;ADES;DAYS;FROM;TO;CONFIG;PAX;CARGO;ROUTE;PAYLOAD;TEXT;MTOM;MLM;PROFILE;TAILS");
+                var progress = new System.Collections.Generic.List<string>();
+                // as the auto-dispatch worker (not in the repository) starts: 056's manager set of the unattended upload
+                ASConfiguration.EApplication.StartApplication(new SelnoTix.Domain.ASUploadScheduleFlight.Manager.MAutoUploadManagerFactory());
+                try
+                {
+                    // the account's aircraft B737 with its type's cruise performance
+                    installed.Aircraft();
+                    var emails = new SelnoTix.Domain.ASUploadScheduleFlight.ASEmailHandler.MSendEmailManager(user, "AutoDispatch");
+                    var settings = new SelnoTix.Business.Configuration.Model.ScheduledFlightPlanningSettings { UploadHours = "6,12", LatestUpdateMinutes = "30", PaxDifference = "10", CargoDifference = "500", ZeroFuelMassDifference = "500" };
+                    var source = new SelnoTix.Controller.AutoUploadService.Configuration.WebserviceScheduledFlightSource(new SelnoTix.Domain.ASUploadScheduleFlight.Entity.EDefaultAutoUploadFlightChooser(settings, null), emails);
+                    var dispatch = new CAutoDispatchController(user, "8.0", ASConfiguration.EApplication.UserInstance(user).UserSettings, source, emails, null);
+                    dispatch.ProgressUpdated += (s, e) => progress.Add(e.FlightId + ": " + e.Message);
+                    dispatch.CalculateAndUploadFlights();
+                }
+                finally
+                {
+                    ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance);
+                }
+                string magic = flt + "-" + std.ToString("yyyyMMdd-HHmm") + "-EDDF-EDDM";
+                Assert.Contains(progress, p => p.StartsWith(": Found ") && p.EndsWith(" will be calculated"));
+                Assert.Contains(progress, p => p.StartsWith(magic + ": Loading data - Flight "));
+                Assert.Contains(progress, p => p.StartsWith(magic + ": Skip flight: "));
+            }
+        }
+
+        // J4: the flight's ATC route between its airports is resolved on the NAV data of its time.
+        [Fact]
+        public void J4_TheFlightsATCRouteIsResolved()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = Controller(installed))
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                var result = controller.ResolveRoute(flight, route, SelnoTix.Tests.NavigationDataManager.Nav2.ValidTime, 350);
+                Assert.True(result.ResolveSuccess, result.ResolveError);
+            }
+        }
+
+        // J6: the calculated flight's route and waypoint distances agree with its log.
+        [Fact]
+        public void J6_TheCalculatedFlightsDistancesAreValid()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                Assert.True(controller.IsFlightLogDestinationRouteDistanceValid());
+                Assert.True(controller.IsFlightLogDestinationWaypointDistancesValid());
+            }
+        }
+
+        // J10: the AFTN addresses of a new calculation become the flight's; an address the user added stays, and one
+        // the user stopped filing to stays off.
+        [Fact]
+        public void J10_TheUsersAFTNAddressChoicesSurviveANewCalculation()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = CalculatedController(installed))
+            {
+                Func<SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.AFTNAddressesCollection> calculated = () =>
+                {
+                    var addresses = new SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.AFTNAddressesCollection();
+                    addresses.Add(new SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress("EDGGZQZX"));
+                    addresses.Add(new SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress("EDMMZQZX"));
+                    return addresses;
+                };
+                var log = controller.FlightLog;
+                var flight = controller.FlightSpec;
+                log.AFTNAddresses = calculated();
+                controller.MergeAFTNAddresses(log);
+                Assert.Same(log.AFTNAddresses, flight.UserSpecifiedAFTNAdresses);
+
+                ((SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress)flight.UserSpecifiedAFTNAdresses.AllItems[1]).ShouldFileTo = false;
+                flight.UserSpecifiedAFTNAdresses.Add(new SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress("EDDFZPZX"));
+                log.AFTNAddresses = calculated();
+                controller.MergeAFTNAddresses(log);
+                var merged = flight.UserSpecifiedAFTNAdresses.AllItems.Cast<SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress>().ToList();
+                Assert.Equal(new[] { "EDGGZQZX", "EDMMZQZX", "EDDFZPZX" }, merged.Select(a => a.Code));
+                Assert.Equal(new[] { true, false, true }, merged.Select(a => a.ShouldFileTo));
+            }
+        }
+
 
         // J1: the controller loads the account's aircraft and its calculator, and waits idle.
         [Fact]

@@ -291,6 +291,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
                 case FillerDataTypes.ChangeAircraftSettings:
                     filler = CreateChangeAircraftSettingsFiller();
                     break;
+                case FillerDataTypes.CSVDataFiller:
+                    filler = new CSVDataFiller(m_User);
+                    break;
+                case FillerDataTypes.FlightRouteFiller:
+                    filler = new FlightRouteFiller(m_User);
+                    break;
                 default:
                     throw new System.Exception("Unknown default data type");
             }

@@ -1,0 +1,34 @@
+using System.IO;
+using System.Xml.Linq;
+using SelnoTix.Domain.DraftFlight;
+using SelnoTix.Domain.ServiceInterfaces.Entity;
+using SelnoTix.Tests.DomainASFlight;
+using SelnoTix.Tests.DomainASLocation;
+using Xunit;
+
+namespace SelnoTix.Tests.DraftFlight
+{
+    [Collection(Installation.Collection)]
+    public class Arinc633FlightPlanTests
+    {
+        // J3: a calculated flight is written as an ARINC 633 flight plan (025); its schema is then copied beside it from
+        // the PPS folder of the running program, which the test host's folder does not hold, so the copy fails after
+        // the plan is written. Without a flight log nothing is written.
+        [Fact]
+        public void J3_ACalculatedFlightIsSavedAsAnArinc633FlightPlan()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                string file = Path.Combine(installed.AccountPath, "SKY123.xml");
+                Assert.Equal(ESaveCommandReturnType.FlightLogNull, new MSaveArinc633FlightPlanCommand(null, file, DraftFlightStatus.Ready, "").Execute());
+                Assert.False(File.Exists(file));
+
+                var command = new MSaveArinc633FlightPlanCommand(CalculatedFlight.Calculate(installed), file, DraftFlightStatus.Ready, "note");
+                Assert.ThrowsAny<IOException>(() => command.Execute());
+                var plan = XElement.Parse(File.ReadAllText(file));
+                Assert.Equal("SKY123", plan.Element(plan.Name.Namespace + "FlightInfo").Attribute("aTCCallsign").Value);
+                Assert.False(File.Exists(Path.Combine(installed.AccountPath, "FlightPlan.xsd")));
+            }
+        }
+    }
+}
