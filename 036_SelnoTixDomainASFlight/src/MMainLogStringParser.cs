@@ -83,6 +83,7 @@ namespace SelnoTix.Domain.ASFlight
             if (ParseTime("TIMECOMP", out time)) flightTimes.CompanyTime = time;
             if (ParseTime("TIMEMIN", out time)) flightTimes.MinimumRequiredTime = time;
             if (ParseTime("TIMEACT", out time)) flightTimes.ActualTime = time;
+            if (ParseTime("ATCENDU", out time)) flightTimes.EnduranceTime = time;
             return true;
         }
 

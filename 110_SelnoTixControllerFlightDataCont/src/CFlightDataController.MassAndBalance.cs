@@ -10,15 +10,15 @@ namespace SelnoTix.Controller.FlightDataController
     public partial class CFlightDataController
     {
         /// <summary>
-        /// Puts the given tanks' fuel and ballast into the flight's tanks of the same name, makes their fuel the
-        /// manually set fuel load and calculates the flight anew.
+        /// Puts the given tanks' fuel and ballast into the flight's tanks of the same specification id (as a new aircraft
+        /// state takes them over), makes their fuel the manually set fuel load and calculates the flight anew.
         /// </summary>
         public void SetFuelDistribution(List<EFuelTank> fuelTanks)
         {
             var flightTanks = FlightSpec.AircraftState.Structure.FuelTankList as EFuelTankList;
             foreach (var tank in fuelTanks)
             {
-                var flightTank = flightTanks?.GetFuelTankByName(tank.Name);
+                var flightTank = flightTanks?.FirstOrDefault(f => f.Specification.Id == tank.Specification.Id);
                 if (flightTank == null || ReferenceEquals(flightTank, tank))
                 {
                     continue;
@@ -27,7 +27,7 @@ namespace SelnoTix.Controller.FlightDataController
                 flightTank.CurrentFuelAmount = tank.CurrentFuelAmount;
                 flightTank.CurrentBallastAmount = tank.CurrentBallastAmount;
             }
-            SetFuelPolicy(FuelLoadPolicyType.ManuallySpecifiedPolicy, fuelTanks.Aggregate(ASMass.Create(), (total, tank) => total + tank.CurrentFuelAmount));
+            FlightSpec.ManualFuel = fuelTanks.Aggregate(ASMass.Create(), (total, tank) => total + tank.CurrentFuelAmount);
             PerformCalculation();
         }
     }

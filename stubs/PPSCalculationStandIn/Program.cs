@@ -345,6 +345,7 @@ namespace PPSCalculationStandIn
             Code("ATCEET", Time(dest.Minutes));
             Code("ATCEET2", string.Join(" ", dest.Points.Where((p, i) => i > 0 && p.Fir != dest.Points[i - 1].Fir && !string.IsNullOrEmpty(p.Fir))
                                                      .Select(p => p.Fir + Time(p.AccDistance / tas * 60))));
+            Code("ATCENDU", Time((actual - taxiFuel) / FuelFlow * 60));
             Code("ROUTEKEY", string.Join("-", dest.Points.Select(p => p.Ident)));
             Code("AVERAGEWIND", "0");
             Code("GL", "GL: 0000");

@@ -7,8 +7,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     {
         Luggage, Cargo,
         Load = 2,
-        // The mass-and-balance page's (121) names: a compartment's weight as entered, heavy cargo and luggage.
-        Precise = Load,
+        // The mass-and-balance page's (121) names: a compartment's weight as entered, heavy cargo and luggage. The
+        // weight entered is the hold's cargo: the page then turns standard luggage off, which clears all luggage.
+        Precise = Cargo,
         CargoHeavy = Cargo,
         CargoLuggage = Luggage,
     }
