@@ -348,6 +348,7 @@ namespace PPSCalculationStandIn
             // the FIRs the route crosses, and its adequate airports: the stand-in knows none but the flight's own
             Code("NFIR", string.Concat(dest.Points.Select(p => p.Fir).Where(f => !string.IsNullOrEmpty(f)).Distinct()));
             Code("ADEQUATE", flight.Value("DEP") + flight.Value("DEST"));
+            Code("ATCENDU", Time((actual - taxiFuel) / FuelFlow * 60));
             Code("ROUTEKEY", string.Join("-", dest.Points.Select(p => p.Ident)));
             Code("AVERAGEWIND", "0");
             Code("GL", "GL: 0000");
