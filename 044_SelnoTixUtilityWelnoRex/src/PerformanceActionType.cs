@@ -49,5 +49,9 @@ namespace SelnoTix.Utility.WelnoRex
         SingleEngineOps = PerformSingleEngineCalculation,
         GridMoraCheck = PerformGridMoreCalculation,
         UploadFlightToAMEXSY = ATCFiling,
+        // 112's module names.
+        NewFlight = NewFlightPlan,
+        CloneFlight = CloneFlightPlan,
+        UploadToCrewBriefing = UploadToCrewbriefing
     }
 }

@@ -51,6 +51,12 @@ namespace SelnoTix.Domain.ASNAV
             return point == null ? 0 : point.PointId;
         }
 
+        /// <summary>Of the points with this identifier, the one nearest to the position (112's PDP points).</summary>
+        public IPoint FindClosestWaypoint(string id, clsPosition referencePosition, bool shouldIncludeTerminalPoints)
+        {
+            return Legacy.FindClosestWaypoint(id, referencePosition, shouldIncludeTerminalPoints);
+        }
+
         public IEnumerable<IPoint> LoadAllNavaidsByIdentifier(string identifier, bool shouldIncludeTerminalPoints)
         {
             return GetAllWaypointsByIdentifier(identifier, shouldIncludeTerminalPoints).ToList();

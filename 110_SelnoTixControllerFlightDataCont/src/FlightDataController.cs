@@ -17,7 +17,8 @@ namespace SelnoTix.Controller.FlightDataController
 		Ok,
 		OkCancel,
 		YesNo,
-		YesNoCancel
+		YesNoCancel,
+		NoOkCancel
 	}
 
 	/// <summary>
@@ -33,8 +34,11 @@ namespace SelnoTix.Controller.FlightDataController
 		Yes,
 		No,
 		Ok,
-		Cancel
-		
+		Cancel,
+		// 112's warning dialog's name.
+		NotSet = Undetermined,
+		// 112's name of the calculation error dialog's Close/Cancel.
+		DialogCancel = Cancel
 	}
 	#endregion Enums
 

@@ -14,6 +14,15 @@ namespace SelnoTix.Domain.BorderIntersection.Entity
         /// crossed together.
         /// </summary>
         CountryAndFirIntersection,
-        Airport
+        Airport,
+        // A waypoint where the route enters another country (112's country filter).
+        WayPointCountryCrossing,
+        // The names 112's exports and permits give the item types.
+        Country = CountryIntersection,
+        FirCrossing = FirIntersection,
+        CountryFirCrossing = CountryAndFirIntersection,
+        BorderPoint = CountryIntersection,
+        StartPoint = Airport,
+        EndPoint = Airport
     }
 }

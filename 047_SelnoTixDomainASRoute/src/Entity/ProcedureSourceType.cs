@@ -16,5 +16,8 @@ namespace SelnoTix.Domain.ASRoute.Entity
         Unknown = 8,
         // the procedure as the ATC route (the flight plan) has it (137)
         AtcRoute = FlightPlan,
+        // 112's route names.
+        AutoSelect = AutoSelected,
+        Manual = ManuallySelected
     }
 }

@@ -173,7 +173,7 @@ namespace SelnoTix.FlightPlanning.BorderIntersection
         private static PdfPCell CreateHorizontalLine(int colSpan)
         {
             // A black cell one point high, spanning the columns, draws the rule under the header.
-            PdfPCell cell = new PdfPCell() { Colspan = colSpan, BackgroundColor = BaseColor.BLACK, FixedHeight = 1 };
+            PdfPCell cell = new PdfPCell() { Colspan = colSpan, BackgroundColor = BaseColor.Black, FixedHeight = 1 };
             
             return cell;
         }

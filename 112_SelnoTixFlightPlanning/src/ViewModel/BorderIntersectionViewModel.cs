@@ -23,12 +23,14 @@ using SelnoTix.UIInfrastructure.Ribbon;
 using SelnoTix.UIInfrastructure.ViewModels;
 using SelnoTix.Utility.ASErrorHandling;
 using ASInterfaces.UserInterfaces;
-using Configuration=System.Configuration.ConfigurationManager;
 using GalaSoft.MvvmLight.Command;
 using SelnoTix.Controller.FlightDataController;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {
+	// Inside the namespace, so that it is not hidden by the namespace SelnoTix.Configuration.
+	using Configuration=System.Configuration.ConfigurationManager;
+
 	public class BorderIntersectionViewModel : ASViewModelBase, IGuideEnabledViewModel
 	{
 		#region Fields

@@ -13,5 +13,16 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Enums
         MassAndBalance,
         BorderIntersection,
         Dispatch,
+        // The border intersection step under the name its view model (112) gives it.
+        Map = BorderIntersection,
+        // The names 112's flight view model registers and switches on.
+        FlightPlanning_Flight = FlightData,
+        FlightPlanning_Route = Route,
+        FlightPlanning_Crew = Crew,
+        FlightPlanning_Fuel = Fuel,
+        FlightPlanning_MassAndBalance = MassAndBalance,
+        FlightPlanning_BorderIntersection = BorderIntersection,
+        FlightPlanning_FlightLog = Dispatch,
+        BoarderIntersection = BorderIntersection
     }
 }

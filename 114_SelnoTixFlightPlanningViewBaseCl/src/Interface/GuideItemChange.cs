@@ -7,5 +7,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Interface
     {
         Next,
         Previous,
+        // 112's guide names.
+        NextItem = Next,
+        PreviousItem = Previous
     }
 }

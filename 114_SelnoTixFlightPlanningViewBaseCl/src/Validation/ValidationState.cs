@@ -20,6 +20,9 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
         // The names the guide items (112) give the states.
         Default = NotSet,
         NotCompleted = AwatingInput,
-        Completed = Ok
+        Completed = Ok,
+        // The names of the guide and the border intersection page (112).
+        Invalid = Error,
+        InProgress = AwatingInput
     }
 }

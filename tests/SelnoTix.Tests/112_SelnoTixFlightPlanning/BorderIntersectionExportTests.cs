@@ -42,5 +42,35 @@ namespace SelnoTix.Tests.FlightPlanning
             Assert.StartsWith("01:40,", rows[1]);
             Assert.Contains("," + unnamed.Position.ToIcaoString() + ",", rows[1]);
         }
+
+        [Fact]
+        public void KmlExportDrawsThePathAndNamesEachPlacemarkByItsKind()
+        {
+            var waypoint = new BorderIntersectionItem
+            {
+                BorderIntersectionItemType = BorderIntersectionItemType.WayPoint, WayPoint = "ANEKI", Position = new ASSphereCoord2D(49.9, 8.9), Elevation = 1000
+            };
+            var border = new BorderIntersectionItem
+            {
+                BorderIntersectionItemType = BorderIntersectionItemType.CountryIntersection, CountryName = "Germany", CountryISO = "DE",
+                Position = new ASSphereCoord2D(49.5, 10.2), DistanceFromStart = 60, Elevation = 1000
+            };
+            string file = Path.Combine(Path.GetTempPath(), "k112-border-" + Guid.NewGuid().ToString("N") + ".kml");
+
+            KmlFileWriter.WriteKMLFile(file, new[] { waypoint, border });
+
+            // the writer keeps the file open (it is never closed), so it is read beside it
+            System.Xml.Linq.XDocument kml;
+            using (var reader = new StreamReader(new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                kml = System.Xml.Linq.XDocument.Load(reader);
+            File.Delete(file);
+            System.Xml.Linq.XNamespace ns = "http://www.opengis.net/kml/2.2";
+            var names = System.Linq.Enumerable.ToList(System.Linq.Enumerable.Select(kml.Descendants(ns + "Placemark"), p => (string)p.Element(ns + "name")));
+            Assert.Equal(new[] { "path", "ANEKI - Way point", "Germany - Country intersection" }, names);
+            // the 1.1 degrees between the two are laid as a geodesic with a helper point every 100 km
+            string path = (string)System.Linq.Enumerable.First(kml.Descendants(ns + "coordinates"));
+            Assert.StartsWith("8.9,49.9,1000", path.Trim());
+            Assert.True(path.Trim().Split(new[] { ' ', '\n' }, StringSplitOptions.RemoveEmptyEntries).Length >= 3);
+        }
     }
 }

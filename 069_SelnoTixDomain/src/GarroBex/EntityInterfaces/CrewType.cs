@@ -50,5 +50,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		PIC = Pilot,
 		CP = Pilot,
 		FO = FirstOfficer,
+		// 112's crew page names.
+		PILOT = Pilot,
+		CABIN_ATTENDANT = CabinAttendant,
+		CrewAttendant = CabinAttendant,
+		AdditionalCrewMember = ACM
 	}
 }

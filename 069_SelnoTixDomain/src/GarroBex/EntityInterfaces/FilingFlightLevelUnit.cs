@@ -14,5 +14,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         StandardMetric,
         VisualFlightRules,
         M = StandardMetric,
+        // 112's name of the metric level.
+        FLM = StandardMetric,
 	}
 }

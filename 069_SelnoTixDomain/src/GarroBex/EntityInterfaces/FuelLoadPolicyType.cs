@@ -83,5 +83,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		TotalFuel = 37,
 		RampWeight = 38,
 		Predicted = 39,
+		// The names of 112's fuel page.
+		ManualFuelPolicy = ManuallySpecifiedPolicy,
+		MinimumFuelPolicy = MinimumRequiredPolicy,
+		ExtraAtDestinationPolicy = ExtraFuelAtDestinationPolicy,
+		MaximumFuelPolicy = MaximumCapacityPolicy
     }
 }

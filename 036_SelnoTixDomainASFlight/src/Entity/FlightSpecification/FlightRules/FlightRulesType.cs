@@ -17,5 +17,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
         // Special and defense VFR, which 116's dispatch maps to the DTO's flight rules.
         SVFR = 4,
         DVFR = 5,
+        // 112's ATC info names.
+        IFR_Then_VFR = Y,
+        VFR_Then_IFR = Z,
+        // 112's flight data names.
+        Ifr = I,
+        Vfr = V,
+        IfrThenVfr = Y,
+        VfrThenIfr = Z
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using ASConfiguration;
 using SelnoTix.Domain.ASFlight.Entity.FlightSpecification;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.PPSEXE;

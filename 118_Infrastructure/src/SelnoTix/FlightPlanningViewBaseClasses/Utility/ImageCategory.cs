@@ -99,6 +99,13 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         // The airport picker's (054) weather and airport-of-entry icons.
         LARGE_DAY_ICONS = AirportSelectorImage,
         // The route grid (112) for its airport icons.
-        Airport = AirportSelectorImage
+        Airport = AirportSelectorImage,
+        // The error, info and warning icons of 112's warning dialog.
+        ApplicationImages = InfoErrorWarning,
+        // 112's guide step colours (red error, amber warning, grey unfilled, blue validated).
+        RedImage = GuideErrorImage,
+        AmberImage = GuideWarningImage,
+        GreyscaleImage = GuideUnfilledImage,
+        BlueImage = GuideValidatedImage
     }
 }
