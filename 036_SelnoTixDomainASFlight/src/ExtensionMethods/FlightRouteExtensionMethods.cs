@@ -469,7 +469,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
         }
 
-        public static void UpdateRouteWithMissedApproach(IEFlightSpecification iFlightSpec, EFlightRoute route, bool shouldUseMissedApproachForAlternateRoutes)
+        public static void UpdateRouteWithMissedApproach(this IEFlightSpecification iFlightSpec, EFlightRoute route, bool shouldUseMissedApproachForAlternateRoutes)
         {
             if (iFlightSpec == null || route == null)
             {
@@ -561,7 +561,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return result;
         }
 
-        public static MissedApproachWrapper GetSpecificMissedApproach(IEFlightSpecification iFlightSpec, EFlightRoute alternateRoute, string destinationRouteApproachIdentifier)
+        public static MissedApproachWrapper GetSpecificMissedApproach(this IEFlightSpecification iFlightSpec, EFlightRoute alternateRoute, string destinationRouteApproachIdentifier)
         {
             MissedApproachWrapper lResult = null;
             List<MissedApproachWrapper> lMapList = GetAllMissedApproaches(iFlightSpec, alternateRoute).ToList();
@@ -572,7 +572,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return lResult;
         }
 
-        public static IEnumerable<MissedApproachWrapper> GetAllMissedApproaches(IEFlightSpecification iFlightSpec, EFlightRoute selectedRoute)
+        public static IEnumerable<MissedApproachWrapper> GetAllMissedApproaches(this IEFlightSpecification iFlightSpec, EFlightRoute selectedRoute)
         {
             if (iFlightSpec == null || selectedRoute == null)
             {
@@ -690,7 +690,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// <summary
         /// Sets <paramref name="runway"/> on the flightSpec that is associciated with the <paramref name="specificRouteType"/>
         /// </summary
-        public static void SetDepartureRunway(EFlightSpecification flightSpec, SpecificRouteType specificRouteType, ERunway runway)
+        public static void SetDepartureRunway(this EFlightSpecification flightSpec, SpecificRouteType specificRouteType, ERunway runway)
         {
             if (flightSpec == null)
                 return;
@@ -722,7 +722,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         /// <summary
         /// Sets <paramref name="runway"/> on the flightSpec that is associciated with the <paramref name="specificRouteType"/>
         /// </summary
-        public static void SetDestinationRunway(EFlightSpecification flightSpec, SpecificRouteType specificRouteType, ERunway runway)
+        public static void SetDestinationRunway(this EFlightSpecification flightSpec, SpecificRouteType specificRouteType, ERunway runway)
         {
             if (flightSpec == null)
                 return;
@@ -1304,7 +1304,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return wrapperList;
         }
 
-        public static void UpdateAdditionalProcedureDistance(IUser user, EFlightRoute route)
+        public static void UpdateAdditionalProcedureDistance(this IUser user, EFlightRoute route)
         {
             if (route == null)
             {
@@ -1322,7 +1322,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
         }
 
-        public static void UpdateAdditionalProcedureDistance(IUser user, ISidStarWrapper airportProcedure)
+        public static void UpdateAdditionalProcedureDistance(this IUser user, ISidStarWrapper airportProcedure)
         {
             if (airportProcedure == null)
             {
@@ -1354,7 +1354,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
         }
     
-        public static Dictionary<string, List<string>> GetNoUseSIDListForAirport(IAirport airport, IUser user)
+        public static Dictionary<string, List<string>> GetNoUseSIDListForAirport(this IAirport airport, IUser user)
         {
             var allUserNoUseSidList = Mediator.MSIDSTARAvailabilityManager.GetAllNoUseSidsForUser(user);
             if (allUserNoUseSidList == null || !allUserNoUseSidList.ContainsKey(airport.Identifier))
@@ -1364,7 +1364,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return allUserNoUseSidList[airport.Identifier];
         }
 
-        public static Dictionary<string, List<string>> GetNoUseSTARListForAirport(IAirport airport, IUser user)
+        public static Dictionary<string, List<string>> GetNoUseSTARListForAirport(this IAirport airport, IUser user)
         {
             var allUserNoUseStarList = Mediator.MSIDSTARAvailabilityManager.GetAllNoUseStarsForUser(user);
             if (allUserNoUseStarList == null || !allUserNoUseStarList.ContainsKey(airport.Identifier))
@@ -1462,7 +1462,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return availabilities;
         }
 
-        public static void UpdateRunwaysFromFlightRoute(EFlightSpecification flightSpec, EFlightRoute flightRoute)
+        public static void UpdateRunwaysFromFlightRoute(this EFlightSpecification flightSpec, EFlightRoute flightRoute)
         {
             if (flightSpec == null || flightRoute == null)
             {
@@ -1516,7 +1516,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             SetResolvedRoute(flightSpec.DepartureTime, flightSpec.User, flightRoute, ref lResult);
         }
 
-        public static ERunway GetRunway(EFlightSpecification flightSpec, IAirport airport, string runway)
+        public static ERunway GetRunway(this EFlightSpecification flightSpec, IAirport airport, string runway)
         {
             if (airport == null)
             {
@@ -1525,7 +1525,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return GetRunway(flightSpec, airport.Identifier, runway);
         }
 
-        public static ERunway GetRunway(EFlightSpecification flightSpec, string airportICAOIdentifier, string runway)
+        public static ERunway GetRunway(this EFlightSpecification flightSpec, string airportICAOIdentifier, string runway)
         {
             if (string.IsNullOrEmpty(airportICAOIdentifier) || string.IsNullOrEmpty(runway))
             {
@@ -2441,7 +2441,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return modeS;
         }
 
-        public static List<string> GetAvoidCountries(IUser user)
+        public static List<string> GetAvoidCountries(this IUser user)
         {
             string avoidCountries = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(user).Features.AvoidCountryCommaSeparated;
 
@@ -2453,7 +2453,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return avoidCountries.Split(new[] { ',' }).Where(x => !string.IsNullOrWhiteSpace(x)).ToList();
         }
 
-        public static List<string> GetAvoidFIRs(IUser user)
+        public static List<string> GetAvoidFIRs(this IUser user)
         {
             string avoidFIRs = ConfigurationUtilities.ConfigurationHelper.GetConfiguration(user).Features.AvoidFIRCommaSeparated;
 
@@ -2582,7 +2582,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             return pointListForIcao.Count == 1 ? pointListForIcao.First() : null;
         }
 
-        public static List<IPoint> GetPointsByIdentifier(NavigationManager navManager, string pointIdentifier)
+        public static List<IPoint> GetPointsByIdentifier(this NavigationManager navManager, string pointIdentifier)
         {
             global::SelnoTix.NavigationDatabase.Route.NavigationRepository repo = navManager.Repository;
             if (string.IsNullOrEmpty(pointIdentifier))

@@ -24,7 +24,9 @@ namespace SelnoTix.Business.Configuration.Model
         /// </summary>
         [Description("Fuel type 2")]
         FaaVariant1,
-        CommercialOperation, DeadHeadFlight, Nothing
+        CommercialOperation, DeadHeadFlight, Nothing,
+        // The fuel rule is set for the user and not chosen (112's fuel page).
+        AUTOMATED
     }
 
     /// <summary>

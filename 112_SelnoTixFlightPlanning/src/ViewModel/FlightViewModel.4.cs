@@ -1,3 +1,4 @@
+using LoadTypeEnum = SelnoTix.Domain.ASInterfaces.EntityInterfaces.ELoadTypes;
 using System;
 using SelnoTix.UIUtilities.ASAirportSelector;
 using System.Linq;

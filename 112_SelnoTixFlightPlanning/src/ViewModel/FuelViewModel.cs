@@ -1,3 +1,4 @@
+using TypeOfETPInput = SelnoTix.Business.Configuration.Model.TypeOfOperationSettings;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.Controller.DataController;
 using SelnoTix.Controller.FlightDataController;

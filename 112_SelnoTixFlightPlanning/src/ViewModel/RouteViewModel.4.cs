@@ -1,3 +1,4 @@
+using AS.WPF;
 using SelnoTix.Controller.FlightDataController;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;

@@ -1,3 +1,4 @@
+using AS.WPF;
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.UIUtilities.ASAirportSelector;
 using SelnoTix.FlightPlanning.ViewModel.Map;

@@ -1,3 +1,4 @@
+using AS.WPF;
 using System;
 using System.Collections.Generic;
 using System.Collections.Immutable;

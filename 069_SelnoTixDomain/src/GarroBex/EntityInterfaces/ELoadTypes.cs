@@ -14,5 +14,10 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         CargoLoadType1 = Cargo,
         PassengerAndCargoLoad = Payload,
         PassengerPriorityLoad = 4,
+        // 112's names of the load types (NOZFW: the zero fuel mass that the user enters).
+        CargoType = Cargo,
+        PayloadType = Payload,
+        ZeroFuelMassType = ZeroFuelMass,
+        NOZFW = ZeroFuelMass
     }
 }
