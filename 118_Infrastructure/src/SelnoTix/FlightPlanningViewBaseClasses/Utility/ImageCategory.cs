@@ -101,6 +101,13 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         // The route grid (112) for its airport icons.
         Airport = AirportSelectorImage,
         // 109's ribbon launch image.
-        XLarge32 = RibbonImage
+        XLarge32 = RibbonImage,
+        // The error, info and warning icons of 112's warning dialog.
+        ApplicationImages = InfoErrorWarning,
+        // 112's guide step colours (red error, amber warning, grey unfilled, blue validated).
+        RedImage = GuideErrorImage,
+        AmberImage = GuideWarningImage,
+        GreyscaleImage = GuideUnfilledImage,
+        BlueImage = GuideValidatedImage
     }
 }
