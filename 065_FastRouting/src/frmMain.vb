@@ -44,15 +44,22 @@ Public Class frmMain
         End If
     End Sub
 
-    ''' <summary>Creates the map for the user and loads the basic data; the map spans departure to destination.</summary>
+    ''' <summary>Creates the map for the user and loads the basic data; the map spans departure to destination, or the airway to show.</summary>
     Public Sub LoadForm()
         MainMap = New Map.clsMap(StartData.CurrentUser, Me)
         MainMap.Dock = DockStyle.Fill
         MainMap.PBox.BringToFront()
         MainMap.LoadStam()
         MainMap.LoadStartup()
+        Dim Airway As clsAirWay = Nothing
+        If StartData.StartUpMode = FastroutingMode.ShowAirway AndAlso Not String.IsNullOrEmpty(StartData.AirwayId) Then Airway = MainMap.FindAirway(StartData.AirwayId, 0, True)
         If StartData.ADEP IsNot Nothing AndAlso StartData.DEST IsNot Nothing Then
             MainMap.Initialize(StartData.ADEP.Position, StartData.DEST.Position)
+        ElseIf Airway IsNot Nothing AndAlso Airway.AwySegments.Count > 0 Then
+            ' The airway to show spans the map.
+            Dim Points = Airway.AwySegments.Select(Function(s) s.Position).ToList()
+            MainMap.Initialize(New clsPosition(Points.Min(Function(p) p.Latitude), Points.Min(Function(p) p.Longitude)),
+                               New clsPosition(Points.Max(Function(p) p.Latitude), Points.Max(Function(p) p.Longitude)))
         Else
             MainMap.Initialize()
         End If

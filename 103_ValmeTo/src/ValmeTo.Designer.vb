@@ -195,6 +195,7 @@ Partial Class ValmeTo
         Me.MessageGrid.Dock = System.Windows.Forms.DockStyle.Fill
         Me.MessageGrid.ContextMenuStrip = Me.MsgGridMenuStrip2
         Me.MessageGrid.DesignTimeLayout = New Janus.Windows.GridEX.GridEXLayout With {.LayoutString = "Type;MsgDate;Address;UnitName;Text;FPL_Id;Id"}
+        Me.MessageGrid.RootTable.SortKeys.Add(New Janus.Windows.GridEX.GridEXSortKey(New Janus.Windows.GridEX.GridEXColumn("MsgDate"), Janus.Windows.GridEX.SortOrder.Ascending))
         Me.MessageGrid.GroupByBoxVisible = False
         Me.lblMessages.Name = "lblMessages"
         Me.lblMessages.Text = "Messages"

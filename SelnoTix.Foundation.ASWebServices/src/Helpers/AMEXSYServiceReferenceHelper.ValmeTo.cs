@@ -18,7 +18,8 @@ namespace SelnoTix.Foundation.ASWebServices.Helpers
 
         /// <summary>
         /// The latest FPL message sent, to any address (allAddresses) or to the given one; with unwrap the copy
-        /// returned has the AFTN line breaks taken out of its text.
+        /// returned has the AFTN line wraps taken out of its text: a line break stays only where a field ("-") begins,
+        /// so that each field of the FPL stands on a line of its own.
         /// </summary>
         public FPLMessage GetLatestFPLMsgItem(IUser user, List<FPLMessage> messages, bool allAddresses, string address, bool unwrap)
         {
@@ -33,7 +34,7 @@ namespace SelnoTix.Foundation.ASWebServices.Helpers
             {
                 Id = latest.Id, FPL_Id = latest.FPL_Id, Type = latest.Type, OrigType = latest.OrigType, Address = latest.Address,
                 UnitName = latest.UnitName, MsgDate = latest.MsgDate, Outgoing = latest.Outgoing,
-                Text = (latest.Text ?? string.Empty).Replace("\r\n-", "-").Replace("\n-", "-").Replace("\r\n", " ").Replace("\n", " ")
+                Text = System.Text.RegularExpressions.Regex.Replace(latest.Text ?? string.Empty, @"\r?\n(?!-)", " ")
             };
         }
 

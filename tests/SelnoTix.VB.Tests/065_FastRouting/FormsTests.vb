@@ -115,6 +115,33 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
+        ' J14: the selected actions copied to the clipboard, one a line; a double-clicked action
+        ' (the first selected) shown in full in the text window. (Printing needs a printer, which this machine has not.)
+        <Fact>
+        Public Sub ActionsDialogCopiesAndShowsTheActions()
+            ValneMexTests.Display.Ensure()
+            clsMain.MainForm = New frmMain
+            Using frm As New frmShowActions
+                Dim list = Find(Of ListBox)(frm, "lstActions")
+                list.DataSource = New List(Of String) From {"Loading Basic Data", "Startup info loaded.", "Drawing SIDs"}
+                frm.Show()
+                list.ClearSelected()
+                list.SetSelected(1, True)
+                list.SetSelected(2, True)
+                Dim copy = DirectCast(frm.GetType().GetProperty("MenuEditCopy", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), MenuItem)
+                copy.PerformClick()
+                Assert.Equal("Startup info loaded." & vbCrLf & "Drawing SIDs" & vbCrLf, Clipboard.GetText())
+                Dim shown As String = Nothing
+                Using answers As New SuitePrograms.Dialogs(Function(dialog)
+                                                               shown = Find(Of TextBox)(dialog, "TextBox1").Text
+                                                               Return False
+                                                           End Function)
+                    list.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
+                End Using
+                Assert.Equal("Startup info loaded.", shown)
+            End Using
+        End Sub
+
         ' J15: the XML navigator visits every node of a path at any depth; the program's manager factory.
         <Fact>
         Public Sub XmlNavigatorIteratesThePath()

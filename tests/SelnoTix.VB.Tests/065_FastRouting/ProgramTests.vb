@@ -15,19 +15,26 @@ Namespace FastRoutingTests
             StandIn = backEnd
         End Sub
 
+        ' The program on an installation of its own: the NAV2 data set valid now is the navigation
+        ' tests' database, and the account's corporate settings, whose features the map's basic
+        ' data reads.
+        Private Function NewRun() As ProgramRun
+            Dim program = New ProgramRun("065_FastRouting", "FastRouting.exe", "WebConfigurationsEndpointAddress", StandIn.Url("WebConfigurations"),
+                                         "TokenServiceEndpointAddress", StandIn.Url("TokenService"))
+            Dim installation As New PpsInstallation(program, "secret1")
+            Dim machine = Path.Combine(program.Folder, "registry", "LocalMachine")
+            ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\Common\NAV2\1", "Name", "2612", "ConnectionString", NavigationTests.Nav2ConnectionString,
+                                        "ValidFrom", Date.Today.AddDays(-3).ToString("yyyy-MM-dd"), "ValidTo", Date.Today.AddDays(25).ToString("yyyy-MM-dd"), "Created", Date.Today.AddDays(-10).ToString("yyyy-MM-dd"))
+            File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(installation.Share, "EKCH", "Configuration")).FullName, "CorporateSettings.xml"),
+                              "<CorporateSettings><SettingsDivision Name=""Features""><Setting Key=""AvoidFIR"" Value=""""/></SettingsDivision></CorporateSettings>")
+            Return program
+        End Function
+
         ' J3, J4: the data sets valid at the STD are chosen and the map window opens in normal mode with
         ' the user's basic data.
         <Fact>
         Public Sub StartsFromPpsArgumentsAndOpensTheMap()
-            Using program = New ProgramRun("065_FastRouting", "FastRouting.exe", "WebConfigurationsEndpointAddress", StandIn.Url("WebConfigurations"),
-                                          "TokenServiceEndpointAddress", StandIn.Url("TokenService"))
-                Dim installation As New PpsInstallation(program, "secret1")
-                Dim machine = Path.Combine(program.Folder, "registry", "LocalMachine")
-                ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\Common\NAV2\1", "Name", "2612", "ConnectionString", NavigationTests.Nav2ConnectionString,
-                                            "ValidFrom", Date.Today.AddDays(-3).ToString("yyyy-MM-dd"), "ValidTo", Date.Today.AddDays(25).ToString("yyyy-MM-dd"), "Created", Date.Today.AddDays(-10).ToString("yyyy-MM-dd"))
-                ' The account's corporate settings, whose features the map's basic data reads.
-                File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(installation.Share, "EKCH", "Configuration")).FullName, "CorporateSettings.xml"),
-                                  "<CorporateSettings><SettingsDivision Name=""Features""><Setting Key=""AvoidFIR"" Value=""""/></SettingsDivision></CorporateSettings>")
+            Using program = NewRun()
                 Dim std = Date.Today.AddDays(1).ToString("yyyyMMdd") & "1200"
                 Using p = program.Start("timeout", "40 xvfb-run -a mono """ & program.Exe & """ /ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/" & std & "/ATCROUTE/FFM_UL975_TABUM/")
                     Assert.True(p.WaitForExit(90000), "FastRouting was not stopped")
@@ -39,6 +46,17 @@ Namespace FastRoutingTests
                 ' The main form's map has loaded the user's basic data (its actions are logged).
                 Assert.Contains("Basic Data loaded", log)
                 Assert.Contains("Fastrouting started", log)
+            End Using
+        End Sub
+
+        ' J4: started to show an airway, the map window opens over the airway, titled with it.
+        <Fact>
+        Public Sub ShowsTheAirwayItWasStartedFor()
+            Using program = NewRun()
+                Dim windows = program.WindowsAfter("ShowAirwayUL975")
+                Dim titles = String.Join(" ", Text.RegularExpressions.Regex.Matches(windows, """[^""]+""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value).Distinct())
+                Assert.True(titles.Contains(" - UL975"""), titles)
+                Assert.DoesNotContain("""LOADING ", windows)
             End Using
         End Sub
     End Class

@@ -185,6 +185,19 @@ Namespace ValneMexTests
             End Try
         End Sub
 
+        ' J9 error path: a report request without its aircraft type is answered with the report's
+        ' id, the bad-parameter status and the reason, without a database lookup. (The report's
+        ' lookups, J8's release and J10's unit lookups go to SQL Server with Integrated Security,
+        ' which Mono's SqlClient does only through Kerberos.)
+        <Fact>
+        Public Sub ReportRequestWithoutAircraftTypeIsRefused()
+            basMain.xmlRequest = Xml("<RetrieveReport><report id=""r7""/></RetrieveReport>")
+            Dim reply = Xml(basMain.fMain.RetrieveReportIn())
+            Assert.Equal("r7", reply.DocumentElement.GetAttribute("id"))
+            Assert.Equal(CStr(CInt(EagleInteropServices.ErrCodes.BadParm)), reply.DocumentElement.GetAttribute("status"))
+            Assert.NotEmpty(reply.GetElementsByTagName("summary")(0).InnerText)
+        End Sub
+
         ' J11: the engine wrapper hands the runways on, and the takeoff calculation ranks each.
         <Fact>
         Public Sub EngineWrapperRanksTheRunwaysItWasGiven()

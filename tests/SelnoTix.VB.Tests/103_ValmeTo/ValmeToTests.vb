@@ -211,5 +211,133 @@ Namespace ValmeToTests
                 Assert.Contains(service.GetMsgsForArcId(Demo, "DLH400", True, New Date(2024, 1, 1)), Function(m) m.Type = "FPL")
             End Using
         End Sub
+
+        Private Shared Function Control(Of T As Windows.Forms.Control)(ByVal dialog As Form, ByVal name As String) As T
+            Return CType(dialog.Controls.Find(name, True).Single(), T)
+        End Function
+
+        ' J7: CHG for the selected flight: item 18 of its last FPL, edited in the dialog, goes after
+        ' the confirmation to the addresses of its FPL.
+        <Fact>
+        Public Sub ChangeSendsChgWithTheEditedItem18()
+            Dim viewer = Open()
+            [Select](viewer, "DEM101")
+            Using answers As New Dialogs(Function(dialog)
+                                             If TypeOf dialog Is ValmeTo.AMEXSYCHGMsg Then
+                                                 Dim item18 = Control(Of TextBox)(dialog, "txtRmkField18")
+                                                 Assert.Contains("DOF/261215", item18.Text)
+                                                 item18.Text &= " RMK/NEW CREW"
+                                             End If
+                                             Return False
+                                         End Function)
+                [Call](viewer, "ChangeSelectedFlights")
+                Assert.Contains(answers.Seen, Function(s) s.StartsWith("Send Change message(s)"))
+            End Using
+            Assert.Contains(Sent(), Function(l) l.Contains(";1;CHG;EUCHZMFP EKCHZPZX;") AndAlso l.Contains(";(CHG-DEM101-EKCH1230-ESSA-DOF/261215-18/PBN/") AndAlso l.EndsWith(" RMK/NEW CREW)"))
+        End Sub
+
+        ' J8: CNL and refile of the test flight: the CNL goes first; the FPL with the EOBT of the
+        ' dialog follows once the minute after the CNL has passed, and the new EOBT is kept.
+        <Fact>
+        Public Sub CancelAndRefileSendsCnlThenTheNewFpl()
+            Dim viewer = Open()
+            Field(Of TabControl)(viewer, "TabControl1").SelectedTab = Field(Of TabPage)(viewer, "tabTest")
+            Application.DoEvents()
+            [Select](viewer, "DEM202")
+            Using answers As New Dialogs(Function(dialog)
+                                             If TypeOf dialog Is ValmeTo.AMEXSYNewEOBT Then
+                                                 ' typed in: the preview follows the text
+                                                 Dim eobt = Control(Of MaskedTextBox)(dialog, "txtNewEOBT")
+                                                 eobt.Text = "1715"
+                                                 [Call](eobt, "OnTextChanged", EventArgs.Empty)
+                                             End If
+                                             Return False
+                                         End Function)
+                [Call](viewer, "CancelRefileSelectedFlights")
+                Dim progress = Application.OpenForms.OfType(Of ValmeTo.AMEXSYCNLRefile)().Single()
+                Dim deadline = Now.AddSeconds(150)
+                While Not Sent().Any(Function(l) l.Contains(";2;FPL;")) AndAlso Now < deadline
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(100)
+                End While
+                progress.Close()
+            End Using
+            ' The windows are put away here, on their thread: after the wait the class's Dispose
+            ' may run on another one.
+            Dispose()
+            m_Opened.Clear()
+            Dim cnl = Array.FindIndex(Sent(), Function(l) l.Contains(";2;CNL;EUCHZMFP;") AndAlso l.EndsWith(";(CNL-DEM202-ESSA1600-ENGM-DOF/261215)"))
+            Dim fpl = Array.FindIndex(Sent(), Function(l) l.Contains(";2;FPL;EUCHZMFP;") AndAlso l.Contains(";(FPL-DEM202-IN\n-B738/M-SDFG/LB1\n-ESSA1715\n"))
+            Assert.True(cnl >= 0 AndAlso fpl > cnl, String.Join(Environment.NewLine, Sent()))
+            Assert.Contains("2;1715;", File.ReadAllText(StandIn.Record("amexsy_eobt.txt")))
+        End Sub
+
+        ' J9: the FPL resent to its address after the question whether it goes there again.
+        <Fact>
+        Public Sub ResendSendsTheFplAgain()
+            Dim viewer = Open()
+            [Select](viewer, "DLH400")
+            ' The dialog is seen while its Load asks whether the FPL goes there again; it is
+            ' confirmed once it is shown.
+            Using answers As New Dialogs(Function(dialog)
+                                             If Not TypeOf dialog Is ValmeTo.AMEXSYResendFPL Then Return False
+                                             If Control(Of TextBox)(dialog, "txtTo").Text = "" Then
+                                                 AddHandler dialog.Shown, Sub() dialog.BeginInvoke(New Action(Sub() Dialogs.Press(dialog, "OK")))
+                                                 Return True
+                                             End If
+                                             Return False
+                                         End Function)
+                [Call](viewer, "ResendSelectedFPLs")
+                Assert.Contains(answers.Seen, Function(s) s.StartsWith("Resend FPL: This message has already been sent to this address"))
+                Assert.Contains(answers.Seen, Function(s) s.StartsWith("Resend FPL message: "))
+            End Using
+            Assert.Contains(Sent(), Function(l) l.Contains(";4711;FPL;EDDFZPZX;") AndAlso l.Contains(";(FPL-DLH400-IS\n") AndAlso l.Contains("REG/DAIBA EET/EDWW0030"))
+        End Sub
+
+        ' J13 up to the PDF: the history of each selected flight, its messages with their times, a
+        ' page of its own each. (The program's own call writes the PDF into My Documents and opens
+        ' it in the default reader; here 016's PDF engine, which that call runs, writes it into a
+        ' folder of the test's.)
+        <Fact>
+        Public Sub HistoryPrintHasAPagePerFlight()
+            Dim viewer = Open()
+            [Select](viewer, "DEM101")
+            Grid(viewer).SelectedItems.Add(Grid(viewer).GetRows().First(Function(r) CStr(r.Cells("ATCId").Value) = "DLH400").Position)
+            Dim text As String
+            Using errors As New Dialogs()
+                text = CStr([Call](viewer, "GetAMEXSYHistoryText"))
+                Assert.True(errors.Seen.Count = 0, String.Join(Environment.NewLine, errors.Seen))
+            End Using
+            Assert.StartsWith("Start ServerPdfMaker Page Properties", text)
+            Assert.Contains("15-12-2026 09:00" & vbCrLf & "(FPL-DEM101", text)
+            Assert.Contains("01-01-2024 06:00" & vbCrLf & "(FPL-DLH400", text)
+            Dim folder = Path.Combine(Path.GetTempPath(), "p103", Guid.NewGuid().ToString("N"))
+            Try
+                Dim file As String
+                Using engine As New SELNOTIX.ZALDEDORToPdf(text, "", "", "", True)
+                    file = engine.CreatePdfFile(folder)
+                End Using
+                Using doc = UglyToad.PdfPig.PdfDocument.Open(file.Replace("\", "/"))
+                    Assert.Equal(2, doc.NumberOfPages)
+                    Assert.Contains("DLH400", doc.GetPage(2).Text)
+                End Using
+            Finally
+                If Directory.Exists(folder) Then Directory.Delete(folder, True)
+            End Try
+        End Sub
+
+        ' J14: after a change of the display settings a window that is no longer on the display it
+        ' was last on moves to the top-left corner of the first screen, whose name is kept.
+        <Fact>
+        Public Sub WindowMovesToTheFirstScreenWhenItsDisplayIsGone()
+            Dim settings = CType(GetType(ValmeTo.Form1).Assembly.GetType("ValmeTo.My.MySettings").GetProperty("Default").GetValue(Nothing), System.Configuration.SettingsBase)
+            Using window As New ValmeTo.Form1 With {.StartPosition = FormStartPosition.Manual, .Location = New Drawing.Point(300, 200)}, errors As New Dialogs()
+                settings("CurrentDisplay") = "gone"
+                [Call](window, "SystemEvents_DisplaySettingsChanged", Nothing, EventArgs.Empty)
+                Assert.True(errors.Seen.Count = 0, String.Join(Environment.NewLine, errors.Seen))
+                Assert.Equal(Screen.AllScreens.First().Bounds.Location, window.Location)
+                Assert.Equal(Screen.FromControl(window).DeviceName, settings("CurrentDisplay"))
+            End Using
+        End Sub
     End Class
 End Namespace

@@ -144,5 +144,55 @@ Namespace MapTests
             Assert.True(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 2), adep, dest, "ANEK1A", "ANEKI", "A320"))
             Assert.True(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 1), adep, dest, "TOBA2B", "TOBAK", "A320"))
         End Sub
+
+        Private Shared Sub Mouse(ByVal map As clsMap, ByVal name As String, ByVal button As Windows.Forms.MouseButtons, ByVal x As Integer, ByVal y As Integer)
+            GetType(Windows.Forms.Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(map.PBox, {New Windows.Forms.MouseEventArgs(button, 1, x, y, 0)})
+        End Sub
+
+        ' J2: once the map has loaded, a press and release is a click at the position under the
+        ' pointer; a press, a move beyond the drag box with the button down and a release is a drop
+        ' at the release point, and no click.
+        <Fact>
+        Public Sub ClickAndDropOnTheMap()
+            Dim map = NewMap()
+            ' loaded, as its first update leaves it
+            map.Loading = False
+            Dim clicked As New List(Of clsPosition), dropped As New List(Of clsPosition)
+            AddHandler map.Map_Clicked, Sub(pos, e) clicked.Add(pos)
+            AddHandler map.Map_DragDrop, Sub(pos) dropped.Add(pos)
+            Mouse(map, "OnMouseMove", Windows.Forms.MouseButtons.None, 200, 150)
+            Mouse(map, "OnMouseDown", Windows.Forms.MouseButtons.Left, 200, 150)
+            Mouse(map, "OnMouseUp", Windows.Forms.MouseButtons.Left, 200, 150)
+            Dim under = MapData.NewMapPoint(New clsPoint(200, map.MapHeight - 150)).Position
+            Assert.Equal(under.Latitude, clicked.Single().Latitude, 6)
+            Assert.Equal(under.Longitude, clicked.Single().Longitude, 6)
+            Assert.InRange(under.Latitude, 46, 54)
+
+            Mouse(map, "OnMouseDown", Windows.Forms.MouseButtons.Left, 100, 100)
+            Mouse(map, "OnMouseMove", Windows.Forms.MouseButtons.Left, 160, 100)
+            Mouse(map, "OnMouseUp", Windows.Forms.MouseButtons.Left, 160, 100)
+            Assert.Single(clicked)
+            Assert.Equal(MapData.NewMapPoint(New clsPoint(160, map.MapHeight - 100)).Position.Longitude, dropped.Single().Longitude, 6)
+        End Sub
+
+        ' J11: the airports are found in NAV2 by their ids (an unknown id gives none); with both
+        ' given, the start lays the great circle between them on the map and keeps its course.
+        <Fact>
+        Public Sub StartupDrawsTheGreatCircleBetweenTheAirports()
+            Dim map = NewMap()
+            Dim eddf = map.FindAPT("EDDF"), eddm = map.FindAPT("EDDM")
+            Assert.Equal(48.354, eddm.Position.Latitude, 3)
+            Assert.Null(map.FindAPT("XXXX"))
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            StartData.ADEP = eddf
+            StartData.DEST = eddm
+            MapData.GCRouteCourse = 0
+            map.CreateStartup()
+            map.Refresh()
+            Assert.Equal(eddf.Position.CourseTo(eddm.Position), MapData.GCRouteCourse, 6)
+            Dim onTrack = Enumerable.Range(1, 9).Select(Function(i) eddf.Position.FindIntermediateGCPosition(eddm.Position, i, 10))
+            Dim drawn = onTrack.Count(Function(p) Pixel(map, p.Latitude, p.Longitude).ToArgb() <> water)
+            Assert.True(drawn > 5, drawn & " of 9 points on the great circle drawn")
+        End Sub
     End Class
 End Namespace
