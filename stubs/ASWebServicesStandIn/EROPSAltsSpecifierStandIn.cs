@@ -26,6 +26,12 @@ namespace ASWebServicesStandIn
         {
             var table = new DataTable("Areas");
             table.Columns.Add("AreaName");
+            // The specifier form takes its first two entries as the current list and no area.
+            if (boForm_SpecifyApts)
+            {
+                table.Rows.Add("[ Current list (from file) ]");
+                table.Rows.Add("[ None ]");
+            }
             lock (m_Areas)
                 foreach (string name in Areas(userName, password).Keys.OrderBy(n => n, StringComparer.OrdinalIgnoreCase))
                     table.Rows.Add(name);

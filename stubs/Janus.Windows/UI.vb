@@ -88,12 +88,14 @@ Namespace Janus.Windows.UI.Tab
 
     Public Delegate Sub TabEventHandler(ByVal sender As Object, ByVal e As TabEventArgs)
 
-    ''' <summary>Pages of which one shows at a time; choosing another raises SelectedTabChanged.</summary>
+    ''' <summary>Pages of which one shows at a time; choosing another raises SelectedTabChanged (a
+    ''' page chosen while the designer initializes the tab raises it at EndInit, once the pages are named).</summary>
     Public Class UITab
         Inherits Control
         Implements ISupportInitialize
 
         Private m_Selected As UITabPage
+        Private m_Initializing As Boolean
 
         Public Sub New()
             TabPages = New UITabPageCollection(Me)
@@ -104,9 +106,12 @@ Namespace Janus.Windows.UI.Tab
         Public ReadOnly Property TabPages As UITabPageCollection
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            m_Initializing = True
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
+            m_Initializing = False
+            If m_Selected IsNot Nothing Then RaiseEvent SelectedTabChanged(Me, New TabEventArgs(m_Selected, Nothing))
         End Sub
 
         Public Property SelectedTab As UITabPage
@@ -120,7 +125,7 @@ Namespace Janus.Windows.UI.Tab
                 m_Selected = value
                 If value IsNot Nothing Then
                     value.Visible = True
-                    RaiseEvent SelectedTabChanged(Me, New TabEventArgs(value, previous))
+                    If Not m_Initializing Then RaiseEvent SelectedTabChanged(Me, New TabEventArgs(value, previous))
                 End If
             End Set
         End Property

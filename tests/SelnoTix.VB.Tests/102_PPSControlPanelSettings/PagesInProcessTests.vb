@@ -1,0 +1,105 @@
+Imports System.Windows.Forms
+Imports SelnoTix.Foundation.ASWebServices
+Imports SelnoTix.VB.Tests.EROPSAlternatesTests
+Imports SelnoTix.VB.Tests.SuitePrograms
+
+Namespace ControlPanelSettingsTests
+    ' Pages of the control panel settings that save no legacy settings, shown on the test's display
+    ' as Form1 loads them, for the user of the installation that the application is started on
+    ' (account London Air, user LONanna), with the AMEXSY service of a stand-in back-end of its own.
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
+    Public Class PagesInProcessTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+            Dim users = Path.Combine(backEnd.DataFolder, "users.txt")
+            If Not File.ReadAllText(users).Contains("LONanna;") Then
+                File.AppendAllText(users, Environment.NewLine & "LONanna;pw;London Air;Lena;Olsen;false;true;Ops" & Environment.NewLine)
+            End If
+            ValneMexTests.Display.Ensure()
+            WebServiceFactoryFacade.RegisterAMEXSYService(backEnd.Url("AMEXSYService"))
+            WebServiceFactoryFacade.RegisterCustomerCodeService(backEnd.Url("CustomerCodeService"))
+        End Sub
+
+        ' J7: the PPS program page shows the account's program settings file (ppsstam.dat of its
+        ' configuration folder) in its property grid; Save writes what was changed back.
+        <Fact>
+        Public Sub ProgramSettingsAreLoadedAndSaved()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 Dim user = SelnoTix.Legacy.PPS2CBSettings.GetCurrentUser()
+                                                 Dim file = Path.Combine(SelnoTix.Legacy.MFileLocationsManager.Instance().CompanyConfigurationDir(user.CurrentAccount), "ppsstam.dat")
+                                                 Directory.CreateDirectory(Path.GetDirectoryName(file))
+                                                 IO.File.WriteAllText(file, String.Join(",", Enumerable.Range(0, 30).Select(Function(i) If(i = 1, "15", "0"))) & vbCrLf)
+                                                 Using page As New PPSControlPanelSettings.PPSProgramSettings() With {.CurrentUser = user}
+                                                     page.Show()
+                                                     Dim settings = OnlineSpecifyAptsTests.Member(Of PropertyGrid)(page, "PropertyGrid1").SelectedObject
+                                                     Assert.Equal("15", CStr(settings.GetType().GetProperty("AirportTemperature").GetValue(settings)))
+                                                     settings.GetType().GetProperty("AirportTemperature").SetValue(settings, "20")
+                                                     OnlineSpecifyAptsTests.Member(Of Button)(page, "btnSavePPSSettings").PerformClick()
+                                                 End Using
+                                                 Assert.Single(errors.Seen)
+                                                 Assert.EndsWith(": Settings saved", errors.Seen(0))
+                                                 errors.Seen.Clear()
+                                                 Dim values = IO.File.ReadAllText(file).Trim().Split({",", vbCrLf}, StringSplitOptions.None)
+                                                 Assert.Equal(30, values.Length)
+                                                 Assert.Equal({"0", "20", "0"}, values.Take(3).ToArray())
+                                             End Sub)
+        End Sub
+
+        ' J8: the AMEXSY page lists the message types the service notifies of and the account's
+        ' settings (the SMS tab stays out: the licence grants no AMEXSY SMS); the e-mail types chosen
+        ' with the address are saved with the service by OK.
+        <Fact>
+        Public Sub AMEXSYNotificationsAreChosenAndSaved()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 Dim user = SelnoTix.Legacy.PPS2CBSettings.GetCurrentUser()
+                                                 Using page As New PPSControlPanelSettings.AMEXSYSettings() With {.CurrentUser = user}
+                                                     page.Show()
+                                                     Dim available = OnlineSpecifyAptsTests.Member(Of ListBox)(page, "lstEmailAvailMsg")
+                                                     Assert.Contains("FPL", available.Items.Cast(Of String)())
+                                                     OnlineSpecifyAptsTests.Member(Of CheckBox)(page, "CheckBoxNotifyEmail").Checked = True
+                                                     OnlineSpecifyAptsTests.Member(Of TextBox)(page, "txtEmailAddress").Text = "ops@londonair.example"
+                                                     OnlineSpecifyAptsTests.Member(Of Button)(page, "btnEmailSelectAll").PerformClick()
+                                                     Assert.Empty(available.Items)
+                                                     OnlineSpecifyAptsTests.Member(Of Button)(page, "UiButtonOK").PerformClick()
+                                                 End Using
+                                                 Using service = WebServiceFactoryFacade.GetAMEXSYService()
+                                                     Dim saved = service.GetAMEXSYSettings(user)
+                                                     Assert.True(saved.EmailActive)
+                                                     Assert.Equal("ops@londonair.example", saved.EmailAddress)
+                                                     Assert.Contains("FPL", saved.EmailMessageTypes)
+                                                     Assert.Empty(saved.SMSMessageTypes)
+                                                 End Using
+                                             End Sub)
+        End Sub
+
+        ' J10: the database manager lists the PPS database files (pn/pf/pc .mdf and .ldf) of the PPS
+        ' temp folder and deletes them; the local SQL Server instance is no Windows service here, which
+        ' it tells in its messages.
+        <Fact>
+        Public Sub DatabaseManagerDeletesThePPSDatabaseFiles()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 Dim temp = SelnoTix.Legacy.PPS2CBSettings.PPSTempDir
+                                                 Directory.CreateDirectory(temp)
+                                                 Dim files = {"pn2401.mdf", "pn2401.ldf", "pf77.mdf", "pc5.ldf", "notes.mdf"}.Select(Function(f) Path.Combine(temp, f)).ToArray()
+                                                 For Each f In files
+                                                     File.WriteAllText(f, "db")
+                                                 Next
+                                                 Using manager As New PPSControlPanelSettings.frmDbMngr()
+                                                     manager.Show()
+                                                     Dim listed = OnlineSpecifyAptsTests.Member(Of ListBox)(manager, "lstFiles")
+                                                     Assert.Equal(files.Take(4).OrderBy(Function(f) f), listed.Items.Cast(Of String)().OrderBy(Function(f) f))
+                                                     Assert.Contains(errors.Seen, Function(m) m.Contains("doesn't exist or is not running"))
+                                                     OnlineSpecifyAptsTests.Member(Of Button)(manager, "btnDeleteFiles").PerformClick()
+                                                     Assert.Empty(listed.Items)
+                                                 End Using
+                                                 Assert.Equal({files(4)}, files.Where(Function(f) File.Exists(f)).ToArray())
+                                                 File.Delete(files(4))
+                                                 errors.Seen.Clear()
+                                             End Sub)
+        End Sub
+    End Class
+End Namespace

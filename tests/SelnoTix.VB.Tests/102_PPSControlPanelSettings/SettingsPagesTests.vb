@@ -1,0 +1,105 @@
+Imports SelnoTix.VB.Tests.SuitePrograms
+
+Namespace ControlPanelSettingsTests
+    ' PPSControlPanelSettings.exe as the tray starts it with a page, on an installation of its own under
+    ' Xvfb with the stand-in back-end; a user's clicks and keys reach it through xdotool (Debian's
+    ' xdotool): Mono's X driver gives each control a window named by its text.
+    <Collection("SuitePrograms")>
+    Public Class SettingsPagesTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+        End Sub
+
+        Private Function Program() As ProgramRun
+            Return New ProgramRun("102_PPSControlPanelSettings", "PPSControlPanelSettings.exe", StandIn.Endpoints("ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"))
+        End Function
+
+        ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
+        ' apart, clicks the window named by the step's text, or presses keys ("key:End BackSpace") or
+        ' types text ("type:8080") into the window with the focus; then the window titles on the
+        ' display are listed (xwininfo) and the program is stopped, all within two and a half minutes.
+        Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
+            Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
+            For Each [step] In steps
+                If [step].StartsWith("key:") Then
+                    script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
+                ElseIf [step].StartsWith("type:") Then
+                    script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
+                Else
+                    script.AppendFormat("w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
+                End If
+            Next
+            script.Append("xwininfo -root -tree > windows.txt; kill $!")
+            Using p = run.Start("timeout", "150 xvfb-run -a sh -c '" & script.ToString() & "'")
+                Assert.True(p.WaitForExit(160000), "the program was not stopped")
+            End Using
+            Return run.Text("windows.txt")
+        End Function
+
+        ' The values of the user's legacy settings (HKCU) that the program wrote, one "name=value" a line.
+        Friend Shared Function UserSettings(ByVal installation As PpsInstallation) As String
+            Dim store = Path.Combine(installation.Home, ".mono", "registry", "CurrentUser")
+            Return String.Join(vbLf, Directory.GetFiles(store, "values.xml", SearchOption.AllDirectories).SelectMany(
+                Function(f) Xml.Linq.XDocument.Load(f).Root.Elements("value").Select(Function(v) v.Attribute("name").Value & "=" & v.Value)))
+        End Function
+
+        ' J4: the proxy page tests the connection to the control panel service when it opens and
+        ' shows the service's endpoint; a specific proxy server with the port typed in is kept in
+        ' the user's settings by "Test settings and apply".
+        <Fact>
+        Public Sub ProxyPageTestsTheConnectionAndAppliesTheSettings()
+            Using run = Program()
+                Dim installation As New PpsInstallation(run, "secret1")
+                Dim windows = WindowsAfterSteps(run, "PROXY", "OK", "OK", "Specific proxy server", "80", "key:End BackSpace BackSpace", "type:8080",
+                                                "Test settings and apply if successful", "OK")
+
+                Assert.Contains("""" & StandIn.Url("ControlPanelService") & """", windows)
+                Assert.Contains("""You are currently connected.  Your proxy settings seems to be correct""", windows)
+                Dim settings = UserSettings(installation)
+                Assert.Contains("USEPROXY=YES", settings)
+                Assert.Contains("PROXYPORT=8080", settings)
+            End Using
+        End Sub
+
+        ' J9: the advanced settings save the tabs that were opened: "Force Silent-mode", ticked by an
+        ' admin on the flight-log upload tab (the first, opened with the page), is kept in the
+        ' user's settings by OK.
+        <Fact>
+        Public Sub AdvancedSettingsKeepForceSilent()
+            Using run = Program()
+                Dim installation As New PpsInstallation(run, "secret1")
+                ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "SOFTWARE\SELNOTIX\Users\1", "UserName", "admin1", "CurrentAccount", "1",
+                                            "Password", "#" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("secret2")))
+                WindowsAfterSteps(run, "ADVANCEDSETTINGS", "Force Silent-mode", "OK")
+
+                Assert.Contains("ForceSilent=YES", UserSettings(installation))
+            End Using
+        End Sub
+        ' J6: an installation that uploads its group (group.srv in the account's assets, as the group
+        ' mode "Group Server" leaves it, and 066's GroupUpload.exe in the PPS8 program folder) shows
+        ' the uploader's buttons behind the confirmation of the implications; "Create Group Upload
+        ' Schedule" makes the 30-minute task that starts GroupUpload.
+        <Fact>
+        Public Sub GroupServerCreatesTheUploadSchedule()
+            Using run = Program()
+                Dim installation As New PpsInstallation(run, "secret1")
+                File.WriteAllText(Path.Combine(installation.Assets, "group.srv"), "OPSGROUP")
+                Directory.CreateDirectory(Path.Combine(run.Folder, "PPS8"))
+                Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(SettingsPagesTests).Assembly.Location))
+                While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
+                    root = root.Parent
+                End While
+                File.Copy(Path.Combine(root.FullName, "066_GroupUpload", "src", "bin", "Debug", "net48", "GroupUpload.exe"), Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"))
+                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK")
+
+                Dim task = File.ReadAllText(Path.Combine(installation.Home, ".local", "share", "TaskScheduler", "Tasks", "PPS Group Upload.job"))
+                Assert.Contains(Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"), task)
+                Assert.Contains("GROUP", task)
+            End Using
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,99 @@
+Imports System.Windows.Forms
+Imports SelnoTix.VB.Tests.EROPSAlternatesTests
+Imports SelnoTix.VB.Tests.SuitePrograms
+
+Namespace ControlPanelSettingsTests
+    ' The control panel settings' main window (Form1) shown on the test's display, in an application
+    ' domain whose configuration points its services at a stand-in back-end of its own, as the
+    ' program's .exe.config does, on the installation the Fastrouting tests run on (account London
+    ' Air, user LONanna); its commands are clicked as the user clicks them. Its calls run without a
+    ' synchronization context, as on the program's own start before its first form.
+    Public Class ShellRunner
+        Inherits MarshalByRefObject
+
+        Private m_Shell As PPSControlPanelSettings.Form1
+
+        Private Function Member(Of T)(ByVal name As String) As T
+            Return OnlineSpecifyAptsTests.Member(Of T)(m_Shell, name)
+        End Function
+
+        Public Sub Start()
+            ValneMexTests.Display.Ensure()
+            WindowsFormsSynchronizationContext.AutoInstall = False
+            Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+            m_Shell = New PPSControlPanelSettings.Form1()
+            m_Shell.Show()
+            Application.DoEvents()
+        End Sub
+
+        ' The accounts to switch to and the PPS name shown, after a switch to the account of the user.
+        Public Function SwitchTo(ByVal userName As String) As String
+            Dim accounts = Member(Of Janus.Windows.Ribbon.DropDownCommand)("dcmdPPSName")
+            Dim names = String.Join(",", accounts.Commands.Select(Function(c) c.Text))
+            accounts.Text = ""
+            accounts.Commands.Single(Function(c) c.Text = userName).PerformClick()
+            Return names & "|" & accounts.Text
+        End Function
+
+        ' Clicks the button bar's item and gives the messages shown.
+        Public Function ClickItem(ByVal key As String) As String()
+            Using messages As New Dialogs()
+                Dim bar = Member(Of Janus.Windows.ButtonBar.ButtonBar)("ButtonBar1")
+                bar.PerformClick(bar.Groups.SelectMany(Function(g) g.Items).Single(Function(i) i.Key = key))
+                Application.DoEvents()
+                Return messages.Seen.ToArray()
+            End Using
+        End Function
+    End Class
+
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
+    Public Class ShellTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private Shared s_Shell As ShellRunner
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+            Dim users = Path.Combine(backEnd.DataFolder, "users.txt")
+            If Not File.ReadAllText(users).Contains("LONanna;") Then
+                File.AppendAllText(users, Environment.NewLine & "LONanna;pw;London Air;Lena;Olsen;false;true;Ops" & Environment.NewLine)
+            End If
+        End Sub
+
+        Private Function Shell() As ShellRunner
+            If s_Shell Is Nothing Then
+                Dim bin = Path.GetDirectoryName(GetType(ShellRunner).Assembly.Location)
+                Dim config = Path.Combine(Path.GetTempPath(), "p102-" & Guid.NewGuid().ToString("N") & ".config")
+                File.WriteAllText(config, "<configuration><appSettings>" & String.Join("", {"ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"}.Select(
+                    Function(s) "<add key=""" & s & "EndpointAddress"" value=""" & StandIn.Url(s) & """/>")) & "</appSettings></configuration>")
+                Dim domain = AppDomain.CreateDomain("PPSControlPanelSettings", Nothing, New AppDomainSetup With {.ApplicationBase = bin, .ConfigurationFile = config})
+                s_Shell = CType(domain.CreateInstanceAndUnwrap(GetType(ShellRunner).Assembly.FullName, GetType(ShellRunner).FullName), ShellRunner)
+                OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors) s_Shell.Start())
+            End If
+            Return s_Shell
+        End Function
+
+        ' J2: the ribbon lists the installed accounts by their users; switching to one validates its
+        ' user with the control panel service and shows the account's PPS name.
+        <Fact>
+        Public Sub SwitchingAccountValidatesItsUser()
+            Dim shown As String = Nothing
+            Dim shell = Me.Shell()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors) shown = shell.SwitchTo("LONanna"))
+
+            Assert.Equal("LONanna|PPS: London Air", shown)
+        End Sub
+
+        ' J11: PPS Miscellaneous starts the PPS32 program for the user; not installed here, its start
+        ' is refused with a message.
+        <Fact>
+        Public Sub PPSMiscellaneousStartsTheProgram()
+            Dim seen As String() = Nothing
+            Dim shell = Me.Shell()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors) seen = shell.ClickItem("ItemPPSMisc"))
+
+            Assert.Contains(seen, Function(m) m.StartsWith("Unable to start"))
+        End Sub
+    End Class
+End Namespace
