@@ -13,10 +13,7 @@ Namespace EROPSAlternatesTests
         Implements IClassFixture(Of BackEnd)
 
         Public Sub New(ByVal backEnd As BackEnd)
-            Dim users = Path.Combine(backEnd.DataFolder, "users.txt")
-            If Not File.ReadAllText(users).Contains("LONanna;") Then
-                File.AppendAllText(users, Environment.NewLine & "LONanna;pw;London Air;Lena;Olsen;false;true;Ops" & Environment.NewLine)
-            End If
+            backEnd.AddUser("LONanna", "pw", "London Air", "Lena", "Olsen", "false", "true", "Ops")
             ValneMexTests.Display.Ensure()
             WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService(backEnd.Url("EROPSAltsSpecifierService"))
             WebServiceFactoryFacade.RegisterWXDataService(backEnd.Url("WXDataService"))

@@ -15,10 +15,7 @@ Namespace ControlPanelSettingsTests
 
         Public Sub New(ByVal backEnd As BackEnd)
             StandIn = backEnd
-            Dim users = Path.Combine(backEnd.DataFolder, "users.txt")
-            If Not File.ReadAllText(users).Contains("LONanna;") Then
-                File.AppendAllText(users, Environment.NewLine & "LONanna;pw;London Air;Lena;Olsen;false;true;Ops" & Environment.NewLine)
-            End If
+            backEnd.AddUser("LONanna", "pw", "London Air", "Lena", "Olsen", "false", "true", "Ops")
             ValneMexTests.Display.Ensure()
             WebServiceFactoryFacade.RegisterAMEXSYService(backEnd.Url("AMEXSYService"))
             WebServiceFactoryFacade.RegisterCustomerCodeService(backEnd.Url("CustomerCodeService"))

@@ -37,10 +37,7 @@ Namespace ValmeToTests
         Private Shared Function User(ByVal backEnd As BackEnd, ByVal id As Integer, ByVal name As String, ByVal ppsName As String) As SelnoTix.Legacy.LegacyPPSUser
             Dim account As New SelnoTix.Legacy.LegacyPPSAccount(id, "EKCH", True, ppsName, New ASDirectory(Path.GetTempPath()))
             Dim legacy As New SelnoTix.Legacy.LegacyPPSUser(id, name, "pw-" & name, account, True)
-            Dim users = Path.Combine(backEnd.DataFolder, "users.txt")
-            If Not File.ReadAllText(users).Contains(name & ";") Then
-                File.AppendAllText(users, Environment.NewLine & name & ";" & legacy.Password & ";" & ppsName & ";A;B;false;false;Ops" & Environment.NewLine)
-            End If
+            backEnd.AddUser(name, legacy.Password, ppsName, "A", "B", "false", "false", "Ops")
             Return legacy
         End Function
 

@@ -46,6 +46,14 @@ Namespace SuitePrograms
             Return services.SelectMany(Function(service) {service & "EndpointAddress", Url(service)}).ToArray()
         End Function
 
+        ' A user of the stand-in's users.txt (login;password;account;first name;last name;...), added once.
+        Public Sub AddUser(ByVal ParamArray fields As String())
+            Dim users = Path.Combine(DataFolder, "users.txt")
+            If Not File.ReadAllText(users).Contains(fields(0) & ";") Then
+                File.AppendAllText(users, Environment.NewLine & String.Join(";", fields) & Environment.NewLine)
+            End If
+        End Sub
+
         ' The file in which the stand-in keeps what it was sent under the name.
         Public Function Record(ByVal name As String) As String
             Return Path.Combine(DataFolder, "records", name)
