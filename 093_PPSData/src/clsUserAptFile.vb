@@ -11,7 +11,7 @@ Public Class clsUserAptFile
     ''' </summary>
     Public Function Load() As List(Of Legacy.MapItems.clsMapItem)
         Dim myCSVFile As New CSVFile
-        Dim uap As Foundation.Legacy.UserAirports.clsUserAptData
+        Dim uap As Legacy.NavItems.clsUserAptData
         Dim uapList As New List(Of Legacy.MapItems.clsMapItem)
         Try
             Dim LatText As String
@@ -52,7 +52,7 @@ Public Class clsUserAptFile
                         Id = row.Item(1).ToString().ToUpperInvariant
                         myName = row.Item(2)
                         iata = row.Item(8).ToString().ToUpperInvariant
-                        uap = New Foundation.Legacy.UserAirports.clsUserAptData() With {
+                        uap = New Legacy.NavItems.clsUserAptData() With {
                             .Id = Id, .Position = Position, .var = VarText, .RwyL = RwyLText, .Iata = iata, .Remarks = row.Item(9), .Name = myName}
                         ' Position was just set, so GetMapItem never returns Nothing here and
                         ' the list holds no Nothing entries.
@@ -67,7 +67,7 @@ Public Class clsUserAptFile
         End Try
     End Function
 
-    Public Function GetMapItem(ByVal UserAptData As Foundation.Legacy.UserAirports.clsUserAptData) As Legacy.MapItems.clsMapItem
+    Public Function GetMapItem(ByVal UserAptData As Legacy.NavItems.clsUserAptData) As Legacy.MapItems.clsMapItem
         Try
             If UserAptData IsNot Nothing Then
                 If UserAptData.Position IsNot Nothing Then

@@ -4,4 +4,5 @@
 ''' </summary>
 Public Class clsUserAptData
     Inherits clsAPT
+    Public Property Remarks As String = ""
 End Class

@@ -11,7 +11,7 @@ Namespace MapTests
     ' is installed for the day of the flight (MapNav2's, valid in March 2024).
     <Collection(InstalledSuite.Name)>
     Public Class MapRouteTests
-        Private Shared ReadOnly s_Installed As New Lazy(Of Boolean)(Function()
+        Friend Shared ReadOnly s_Installed As New Lazy(Of Boolean)(Function()
                                                                         CType(ASConfiguration.EApplication.GenericInstance.ApplicationSettings, SelnoTix.Domain.Configurations.EDomainSettings).AddNAV2DataSet(MapNav2.DataSet())
                                                                         Return True
                                                                     End Function)
@@ -67,6 +67,31 @@ Namespace MapTests
             Assert.Same(munich, objects.Items.Single())
             Assert.Same(munich, added.Single())
             Assert.Equal(CInt(Math.Round(StartData.ADEP.Position.GCDistanceTo(munich.Position))), map.CalcRouteDistance(objects))
+        End Sub
+
+        ' J11: the start-up airports by their ids: a user airport of the installed user-airport list (before NAV2),
+        ' the other from NAV2.
+        <Fact>
+        Public Sub StartupAirportsComeFromTheUserAirportList()
+            Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(Installation.SharedFolder, "EGLL")))
+            Dim user As New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
+            Using New InstalledUserAirports(user, "xusr;Home Field;N49.25;E9.5;2;600;2500;xus;strip")
+                NewMap()
+                Dim map As New clsMap(user)
+                Dim mode = StartData.StartUpMode
+                StartData.StartUpMode = PPSData.FastroutingMode.Regular
+                StartData.StrAdep = "XUSR"
+                StartData.StrDest = "EDDM"
+                Try
+                    map.LoadStartup()
+                Finally
+                    StartData.StartUpMode = mode
+                End Try
+                Assert.Equal("XUSR", StartData.ADEP.Id)
+                Assert.Equal("Home Field", StartData.ADEP.Name)
+                Assert.Equal(9.5, StartData.ADEP.Position.Longitude, 6)
+                Assert.Equal(48.354, StartData.DEST.Position.Latitude, 3)
+            End Using
         End Sub
     End Class
 End Namespace

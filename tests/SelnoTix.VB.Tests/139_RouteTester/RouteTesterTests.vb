@@ -33,8 +33,7 @@ Namespace RouteTesterTests
             End Using
         End Function
 
-        ' The message GetATCFPL makes for an A320 from EDDF to EDDM at FL350 (J2 is not run here: it reads the
-        ' installed CSV configuration under the machine's common application data, which a test may not write).
+        ' The message GetATCFPL makes for an A320 from EDDF to EDDM at FL350.
         Private Const Fpl As String = "(FPL-TST01-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S" & vbCrLf & "-EDDF0930" & vbCrLf & "-N0460F350 ANEKI UL975 TABUM" & vbCrLf &
                                       "-EDDM0115" & vbCrLf & "-DOF/240301" & vbCrLf & ")"
 
@@ -78,6 +77,40 @@ Namespace RouteTesterTests
         Public Sub ElapsedTimeAsHoursAndMinutes()
             Assert.Equal("0115", RouteTester.RouteTester.GetEET(New EDTOTime With {.Value = 75, .Unit = TimeUnit.Minute}))
             Assert.Equal("0045", RouteTester.RouteTester.GetEET(New EDTOTime With {.Value = 45, .Unit = TimeUnit.Minute}))
+        End Sub
+
+    End Class
+
+    ' The route tester on the installation of the collection.
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
+    Public Class RouteTesterInstalledTests
+        ' J2: the message from the flight's data: the destination is a user airport of the installed
+        ' user-airport list, the departure is NAV2's; an airport found in neither gives no message.
+        <Fact>
+        Public Sub AtcFlightPlanNamesTheUserAirport()
+            Dim folder = Path.Combine(Path.GetTempPath(), "p139", Guid.NewGuid().ToString("N"))
+            Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(folder))
+            Dim user As New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
+            ' The aircraft file: 1000-byte blocks, the level table in block 10, the speeds in block 12.
+            Dim blocks(12 * 1000 - 1) As Byte
+            Text.Encoding.ASCII.GetBytes("A320").CopyTo(blocks, 99)
+            BitConverter.GetBytes(CShort(350)).CopyTo(blocks, 9 * 1000 + 99)
+            BitConverter.GetBytes(CShort(460)).CopyTo(blocks, 11 * 1000 + 99)
+            File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(SelnoTix.Legacy.PPS2CBSettings.AssetsDir(account)).FullName, "A320.ac6"), blocks)
+            Dim aircraft As New PPSData.clsAcftData()
+            aircraft.Load(user, "A320")
+            Try
+                Using New InstalledUserAirports(user, "XUSR;Home Field;N49.25;E9.5;2;600;2500;;")
+                    Dim fpl = RouteTester.RouteTester.Instance(MapNav2.DataSet()).GetATCFPL(user, aircraft, "EDDF", "XUSR", 350, "ANEKI UL975 TABUM",
+                                                                                            New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), "TST01", EDTOATCFlightRules.I)
+                    Assert.Contains("-EDDF0930" & vbCrLf, fpl)
+                    Assert.Contains("-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-XUSR0115", fpl)
+                    Assert.Null(RouteTester.RouteTester.Instance(MapNav2.DataSet()).GetATCFPL(user, aircraft, "EDDF", "XNON", 350, "ANEKI UL975 TABUM",
+                                                                                              New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), "TST01", EDTOATCFlightRules.I))
+                End Using
+            Finally
+                Directory.Delete(folder, True)
+            End Try
         End Sub
     End Class
 End Namespace
