@@ -5,7 +5,7 @@
 // of mean earth radius; polygon tests run on edges densified along their great circles.
 // Simplifications: ring orientation is only read by EnvelopeAngle (a clockwise ring stands for the
 // rest of the globe there, 180°) and turned by ReorientObject; the other tests take the smaller
-// region. A Null instance counts as empty in STUnion.
+// region. A Null or empty instance adds nothing in STUnion.
 using System;
 using System.Collections.Generic;
 using System.Data.SqlTypes;
@@ -285,9 +285,9 @@ namespace Microsoft.SqlServer.Types
 
         public SqlGeography STUnion(SqlGeography other)
         {
-            if (other == null || other.IsNull)
+            if (other == null || other.IsNull || other.m_Geometry.IsEmpty)
                 return this;
-            if (IsNull)
+            if (IsNull || m_Geometry.IsEmpty)
                 return other;
             Geometry a = Spherical.ToPlane(m_Geometry), b = Spherical.ToPlane(other.m_Geometry);
             return result(a.Union(nearest(a, b)));

@@ -372,6 +372,16 @@ namespace PPSCalculationStandIn
                     R(FuelFlow), "", "", "", R(actual - taxiFuel - accMinutes / 60 * FuelFlow)));
             }
             log.AppendLine("@@ENDWAYPOINTS");
+            // the printed flight log (the PDF text): the flight, its fuel and one line a waypoint
+            log.AppendLine("@@STARTPDF");
+            log.AppendLine("FLIGHT LOG " + (flight.Value("ATCCALLSIGN") ?? flight.Value("FLT")) + " " + flight.Value("DEP") + "-" + flight.Value("DEST"));
+            log.AppendLine("TRIP FUEL " + Fuel(dest.Fuel) + "  TIME " + Time(dest.Minutes) + "  DIST " + Dist(dest));
+            log.AppendLine("MIN REQ " + Fuel(minRequired) + "  ACTUAL " + Fuel(actual) + "  SIGNOFF *SIGNOFFDAYTIME");
+            foreach (var p in dest.Points)
+            {
+                log.AppendLine(p.Ident.PadRight(8) + R(p.AccDistance).PadLeft(6) + Time(p.AccDistance / tas * 60).PadLeft(6));
+            }
+            log.AppendLine("@@ENDPDF");
             log.AppendLine("@@STARTFLT");
             foreach (var line in flight.Lines.Where(l => l.Trim().Length > 0))
             {
@@ -430,17 +440,20 @@ namespace PPSCalculationStandIn
         }
 
         // Flight sequence file: "<type>;PPS <version>" and one line a state, 41 ';'-separated fields
-        // as 036's FFlightLogElementData reads them. State ids as 036's PPSCalcFlightLog maps them:
-        // 0 ramp, 1 take-off, 2 climb, 3 cruise, 6 descent, 7 landing, 8 on block; fuel burnt and fuel
+        // as 036's FFlightLogElementData reads them. State ids as 036's sequence parser reads them (069's
+        // FlightPhaseCode): 0 ramp, 1 take-off, 2 climb, 3 cruise, 6 descent, 8 landing, 9 on block; fuel burnt and fuel
         // still needed to the end of the leg in lb.
         private static string SequenceFile(string type, Leg leg, Flight flight, bool fromRamp)
         {
             var text = new StringBuilder(type + ";" + SequenceVersion + "\n");
             int index = 0;
             double tas = flight.TrueAirSpeed;
-            void State(int state, RoutePoint p, int flightLevel)
+            // taxi time as given, else from the taxi fuel at the fuel flow; take-off and landing take a minute each
+            double taxi = fromRamp ? Math.Max(1, flight.Number("TAXITIME") > 0 ? flight.Number("TAXITIME") : flight.Number("TAXIFUEL") / FuelFlow * 60) : 0;
+            double airborne = taxi + (fromRamp ? 1 : 0);
+            void State(int state, RoutePoint p, int flightLevel, double minutes)
             {
-                double minutes = p.AccDistance / tas * 60, burnt = minutes / 60 * FuelFlow;
+                double burnt = minutes / 60 * FuelFlow;
                 var f = new string[41];
                 for (int i = 0; i < f.Length; i++)
                 {
@@ -458,17 +471,18 @@ namespace PPSCalculationStandIn
             var last = leg.Points[leg.Points.Count - 1];
             if (fromRamp)
             {
-                State(0, first, 0);
-                State(1, first, 0);
+                State(0, first, 0, 0);
+                State(1, first, 0, taxi);
             }
-            State(2, first, 0);
+            State(2, first, 0, airborne);
             for (int i = 1; i < leg.Points.Count - 1; i++)
             {
-                State(3, leg.Points[i], flight.FlightLevel);
+                State(3, leg.Points[i], flight.FlightLevel, airborne + leg.Points[i].AccDistance / tas * 60);
             }
-            State(6, last, 0);
-            State(7, last, 0);
-            State(8, last, 0);
+            double arrival = airborne + leg.Minutes;
+            State(6, last, 0, arrival);
+            State(8, last, 0, arrival + 1);
+            State(9, last, 0, arrival + 1 + taxi);
             return text.ToString();
         }
 

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Text;
+using SelnoTix.Domain.ASFlight.Entity.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightLog;
 using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Domain.ASFlight.Mediator;
@@ -58,6 +59,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
             command.AppendLine(string.Format("{0};{1}", Strings.ActionPrefix, Strings.PPSActionCalculateFlight));
             command.AppendLine(string.Format("{0};{1}", Strings.InputDataFilePrefix, fltFile));
             command.AppendLine(string.Format("{0};{1}", Strings.OutputDataDirPrefix, outputDir.Name));
+            command.AppendLine(string.Format("{0};{1}", Strings.PPSDestinationFlightlogPrefix, Strings.PPSDestinationFlightlogFileName));
             if (!Process.SendPPSCommand(command.ToString()))
             {
                 throw new PPSFlightCalculatorAdapterException(Strings.ERR_RUNNING_PPS_WIN);
@@ -68,6 +70,17 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
             }
             RaiseProgress(80);
 
+            IFlightLog flightLog = ReadFlightLog(flightSpec, route, outputDir);
+            RaiseProgress(100);
+            return flightLog;
+        }
+
+        /// <summary>
+        /// Builds the flight log from the output folder of a calculation: the main log parsed with the route, its
+        /// file content, the PDF flight log of the main log and the flight sequence of the destination file.
+        /// </summary>
+        public static IFlightLog ReadFlightLog(EFlightSpecification flightSpec, EFlightRoute route, ASDirectory outputDir)
+        {
             IEFlightLogFileContent content = new MFlightFileContentLoader().GetFlightFileContent(outputDir);
             IFlightLog flightLog;
             if (!new MFlightLogParser().DoParse(content.MainlogFileContent, flightSpec, route, out flightLog) || flightLog == null)
@@ -76,7 +89,16 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
             }
             flightLog.MainLogPath = new DirectoryInfo(outputDir.Name);
             flightLog.MainLogContent = content;
-            RaiseProgress(100);
+            flightLog.PDFSpecficiation = new ELegacyPDFFlightLogSpecification(content);
+            string sequenceFile = Path.Combine(outputDir.Name, Strings.PPSDestinationFlightlogFileName);
+            if (File.Exists(sequenceFile) && flightLog is EFlightLog eFlightLog)
+            {
+                string sequence = File.ReadAllText(sequenceFile, Encoding.GetEncoding("iso-8859-1"));
+                if (MFlightSequenceParserFactory.Instance.CreateParser(sequence, flightSpec, flightLog).DoParse(sequence, out EFlightSequence destination, PPSCalcFlightLogType.Destination))
+                {
+                    eFlightLog.SetFlightSequence((EBasicFlightSequence)destination, eFlightLog.TripPackage.TimePackage);
+                }
+            }
             return flightLog;
         }
 

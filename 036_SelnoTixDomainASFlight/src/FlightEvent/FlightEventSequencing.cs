@@ -520,12 +520,12 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
     {
         #region Constructor(s)
         /// <summary>
-        /// A ramp event is always recorded as an airport departure in the climb phase, whatever the
+        /// A ramp event is always recorded as an airport departure in the ramp phase, whatever the
         /// caller's state.
         /// </summary>
         public EFlightRampEvent(DateTime eventTime, ASSphereCoord3D<double, int> rampPosition, EFuelState rampFuelState,
                                 ICAOAirport airportID) : base(eventTime, rampPosition, rampFuelState,
-                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.ClimbPhase))
+                                FlightEventProcedure.AIRPORT_DEPARTURE, new SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase.EFlightPhase(FlightPhaseCode.RampPhase))
         {
             m_DepartureAirport = airportID;
         }

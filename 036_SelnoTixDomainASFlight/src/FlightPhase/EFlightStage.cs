@@ -72,6 +72,7 @@ namespace SelnoTix.Domain.ASFlight.FlightPhase
         public static bool IsTakeoffPhase(IEFlightPhase phase)
         {
             return (phase.PhaseCode == FlightPhaseCode.TakeOffPhase
+                || phase.PhaseCode == FlightPhaseCode.ClimbPhase
                 || phase.PhaseCode == FlightPhaseCode.Initial_Climb_TO
                 || phase.PhaseCode == FlightPhaseCode.Initial_Climb_TO_Climb2);
         }
@@ -85,7 +86,10 @@ namespace SelnoTix.Domain.ASFlight.FlightPhase
 
         public static bool IsLandingPhase(IEFlightPhase phase)
         {
-            return (phase.PhaseCode == FlightPhaseCode.Initial_Climb_TT
+            return (phase.PhaseCode == FlightPhaseCode.DescendPhase
+                || phase.PhaseCode == FlightPhaseCode.LandingPhase
+                || phase.PhaseCode == FlightPhaseCode.OnBlockPhase
+                || phase.PhaseCode == FlightPhaseCode.Initial_Climb_TT
                 || phase.PhaseCode == FlightPhaseCode.Go_Around
                 || phase.PhaseCode == FlightPhaseCode.TouchAndGo);
         }

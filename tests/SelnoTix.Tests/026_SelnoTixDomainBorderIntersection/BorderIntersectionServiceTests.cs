@@ -18,9 +18,8 @@ using WS = SelnoTix.Foundation.ASWebServices.BorderIntersectionServiceReference;
 namespace SelnoTix.Tests.DomainBorderIntersection
 {
     /// <summary>
-    /// The border intersection manager and the request it sends to the border service of stubs/ASWebServicesStandIn.
-    /// The manager's translation of an answer needs the flight log's events, which no flight log of 036 has yet (see
-    /// README), so J2 is followed up to the service's answer.
+    /// The border intersection manager and the request it sends to the border service of stubs/ASWebServicesStandIn;
+    /// the manager translates the answer along the nav events of the calculated flight log.
     /// </summary>
     [Collection(Installation.Collection)]
     public class BorderIntersectionServiceTests
@@ -65,6 +64,28 @@ namespace SelnoTix.Tests.DomainBorderIntersection
                     p is WS.InputPoint input ? input.Id : p is WS.BorderIntersectionPoint border ? border.Exit.Name + "-" + border.Entry.Name : ((WS.StartEndPoint)p).FIR));
                 Assert.Equal(response.IntersectionPoints.Select(p => p.DistanceFromStart).OrderBy(d => d), response.IntersectionPoints.Select(p => p.DistanceFromStart));
                 Assert.Equal("UL975", response.IntersectionPoints.OfType<WS.InputPoint>().First().SegmentToNextPoint);
+            }
+        }
+
+        // J2 to its end: the calculated flight (PPS calculation stand-in) gets its items in route order, from EDDF to
+        // EDDM, each with the time and level of the flight log's nav events at its distance.
+        [Fact]
+        public void J2_TheBordersOfACalculatedFlightGetTheTimesOfItsLog()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+
+                var items = BorderIntersectionManager.CalculateBorderIntersections(Dispatcher, flight, log, Firs(), e => throw e).Items;
+                Assert.StartsWith("EDDF", items.First().WayPoint);
+                Assert.StartsWith("EDDM", items.Last().WayPoint);
+                var border = items.Single(i => i.BorderIntersectionItemType == BorderIntersectionItemType.FirIntersection);
+                Assert.InRange(border.EET, items.First().EET, items.Last().EET);
+                Assert.Equal(items.Select(i => i.EET).OrderBy(t => t), items.Select(i => i.EET));
+                Assert.Equal(flight.DepartureTime + items.Last().EET, items.Last().ETA);
             }
         }
 

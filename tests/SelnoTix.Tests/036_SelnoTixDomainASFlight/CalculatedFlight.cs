@@ -79,10 +79,7 @@ namespace SelnoTix.Tests.DomainASFlight
                     outputDir = process.GetOutputDataDirName(guid.ToString()).Name;
                     Assert.True(process.SendPPSCommand("Action;CalculateFlight\r\nInputDataFile;" + fltFile + "\r\nOutputDataDir;" + outputDir + "\r\n"));
                     Assert.True(process.WaitForSignal(60, guid));
-                    var content = new MFlightFileContentLoader().GetFlightFileContent(new SelnoTix.Utility.ASIoUtility.ASDirectory(outputDir));
-                    Assert.True(new MFlightLogParser().DoParse(content.MainlogFileContent, flight, route, out var log));
-                    log.MainLogContent = content;
-                    return Assert.IsType<EFlightLog>(log);
+                    return Assert.IsType<EFlightLog>(PPSFlightCalculatorAdapter.ReadFlightLog(flight, route, new SelnoTix.Utility.ASIoUtility.ASDirectory(outputDir)));
                 }
                 finally
                 {

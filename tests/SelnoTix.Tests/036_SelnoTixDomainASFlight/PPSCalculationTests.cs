@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using SelnoTix.Domain.ASFlight;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
 using SelnoTix.Domain.ASFlight.Mediator.Adapters;
@@ -49,14 +50,51 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.InRange(flightLog.FlightDestinationTime.In<SelnoTix.Utility.ASUnits.Time.Minute>(), 21, 23);
 
                 // J9: the destination sequence file (version PPS 11, the default major version of the app setting
-                // ppsConsoleMajorVersion, which the test host does not set) gets its parser by content and version
-                string sequence = File.ReadAllText(Path.Combine(outputDir, "Destination.pps"));
-                var parser = MFlightSequenceParserFactory.Instance.CreateParser(sequence, (SelnoTix.Domain.ASFlight.FlightSpecification.EFlightSpecification)flightLog.Parrent, flightLog);
-                Assert.True(parser.DoParse(sequence, out var destinationSequence, PPSCalcFlightLogType.Destination));
-                Assert.NotEmpty(destinationSequence.NavEvents);
+                // ppsConsoleMajorVersion, which the test host does not set) gets its parser by content and version, and
+                // the flight log takes its sequence: nav events, the landing state and the flight path along the points
+                Assert.NotEmpty(flightLog.NavEvents);
+                Assert.True(flightLog.IsLandingStateDefined);
+                Assert.Equal(6, flightLog.Route.FlightPath.Count);
             }
         }
     
+
+        // J24: the PDF flight log of a calculated flight is the printed log of its main log (the log's PDF specification)
+        [Fact]
+        public void J24_ThePDFFlightLogOfACalculatedFlightPrintsItsMainLog()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flightLog = CalculatedFlight.Calculate(installed);
+                var flight = (SelnoTix.Domain.ASFlight.FlightSpecification.EFlightSpecification)flightLog.Parrent;
+                string pdf = new MFlightDocumentManager(installed.Installation.User).GeneratePDFFlightLog(flightLog, flight);
+                Assert.Contains("FLIGHT LOG SKY123 EDDF-EDDM", PdfUtilitiesTests.PdfUtilitiesTests.PdfText(pdf));
+                File.Delete(pdf);
+            }
+        }
+
+        // J26: the single-engine glide ranges of a calculated flight: the adequate airports within glide range of the
+        // route, from the flight log's nav events
+        [Fact]
+        public void J26_TheSingleEngineOpsOfACalculatedFlightFindTheAirportsInGlideRange()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                flight.FlightRoute = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                var log = CalculatedFlight.Calculate(flight, flight.FlightRoute);
+                var aircraft = (SelnoTix.Domain.Aircraft.EAircraft)flight.Aircraft;
+                aircraft.ShouldPrintSingleEngineOpsReport = true;
+                aircraft.SingleEngineOpsGlideRatio = 15;
+                flight.UserDefinedAdequateAirportList = new[] { installed.Airport("EDDM"), installed.Airport("EGLL") };
+
+                var calculator = MSingleEngineOpsCalculator.Instance(flight, log);
+                Assert.Equal("", calculator.Calculate());
+                // the departure and EDDM; EGLL is out of range
+                Assert.Equal(new[] { "EDDF", "EDDM" }, flight.DestinationSingleEngineOpsData.SingleEngineOpsAirportList.Select(a => a.Airport.Identifier).OrderBy(i => i));
+                Assert.Contains("Generating nav events from the flight sequence", calculator.GetCalculationLog());
+            }
+        }
 
         [Fact]
         public void J10_ADraftEstimateTakesTheDistanceAtCruiseSpeed()

@@ -107,16 +107,17 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J8: the PDF flight log of a calculated flight is made from its log's PDF specification, which no calculation
-        // sets: generation stops there (036 J24). The route analysis needs the route's overflight costs: none, no PDF.
+        // J8: the PDF flight log of a calculated flight is made from its log's PDF specification (the printed log of the
+        // main log). The route analysis needs the route's overflight costs: none, no PDF.
         [Fact]
-        public void J8_ThePDFFlightLogNeedsThePDFSpecificationOfItsLog()
+        public void J8_ThePDFFlightLogIsMadeFromThePrintedLogOfTheCalculation()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
             {
-                Assert.Equal("Flight log does not contain a PDF specification object!", Assert.Throws<ArgumentException>(() => controller.UpdatePDFFlightLog()).Message);
-                Assert.Null(controller.PDFFlightLogPath);
+                controller.UpdatePDFFlightLog();
+                Assert.StartsWith("%PDF", File.ReadAllText(controller.PDFFlightLogPath));
+                File.Delete(controller.PDFFlightLogPath);
                 Assert.Null(controller.UpdateRouteAnalysisPDF());
             }
         }
@@ -234,7 +235,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
                     for (int i = 0; i < 300 && controller.RiskAssessmentPdfPath == null; i++) System.Threading.Thread.Sleep(100);
                     return controller.RiskAssessmentPdfPath;
                 };
-                // the assessment is made when the user opens it (112's risk assessment view); before that, no PDF
+                // the assessment is made when the user opens it (112's risk assessment view); before that, no PDF.
+                // It spans the route time, from off-block to on-block of the calculated sequence
+                Assert.InRange(controller.RouteTime.TotalMinutes, 20, 40);
                 Assert.Equal("", pdf());
                 Assert.True(SelnoTix.Domain.ASFlight.Mediator.Adapters.RiskAssessment.MRiskAssessmentAdapter.GetRiskAssessmentUri(controller.FlightSpec, controller.SelectedRoute, controller.RouteTime).Status);
                 pdf();
@@ -522,16 +525,23 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J12: the en-route alternates (ERA) are searched around a point of the calculated flight path; a flight not yet
-        // calculated has none.
+        // J12: the en-route alternates (ERA) are searched around a point of the calculated flight path, three quarters
+        // along it (between TABUM and EDDM); a flight not yet calculated has none.
         [Fact]
-        public void J12_NoEnrouteAlternatesWithoutAFlightPath()
+        public void J12_TheEnrouteAlternatesDecisionPointLiesOnTheCalculatedFlightPath()
         {
             using (var installed = new InstalledFlight())
             {
                 var handler = new SelnoTix.Controller.FlightDataController.ReducedContingencyFuel.ERAHandler(installed.Flight());
                 Assert.Null(handler.GetDecisionPosition());
                 Assert.Empty(handler.GetERAAirports(""));
+                using (var controller = CalculatedController(installed))
+                {
+                    var position = new SelnoTix.Controller.FlightDataController.ReducedContingencyFuel.ERAHandler(controller.FlightSpec,
+                        (SelnoTix.Domain.ASFlight.FlightLog.EFlightLog)controller.FlightLog).GetDecisionPosition();
+                    Assert.InRange(position.Latitude, 48.35, 49.5);
+                    Assert.InRange(position.Longitude, 10.2, 11.79);
+                }
             }
         }
 
