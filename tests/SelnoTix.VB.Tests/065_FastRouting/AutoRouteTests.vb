@@ -17,7 +17,7 @@ Namespace FastRoutingTests
         ' closes; the shortest route found runs from Frankfurt to Munich.
         <Fact>
         Public Sub AutoRouteDialogFindsTheRoute()
-            Assert.True(MapRouteTests.s_Installed.Value)
+            Assert.True(MapRouteTests.Installed())
             MapTests.MapTests.NewMap()
             Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(Installation.SharedFolder, "EGLL")))
             Dim user As New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)

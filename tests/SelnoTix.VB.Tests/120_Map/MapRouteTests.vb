@@ -11,13 +11,20 @@ Namespace MapTests
     ' is installed for the day of the flight (MapNav2's, valid in March 2024).
     <Collection(InstalledSuite.Name)>
     Public Class MapRouteTests
-        Friend Shared ReadOnly s_Installed As New Lazy(Of Boolean)(Function()
-                                                                        CType(ASConfiguration.EApplication.GenericInstance.ApplicationSettings, SelnoTix.Domain.Configurations.EDomainSettings).AddNAV2DataSet(MapNav2.DataSet())
-                                                                        Return True
-                                                                    End Function)
+        Private Shared s_InstalledIn As Object
+
+        ' The data set is added to the application's settings in use; another class may start the application anew.
+        Friend Shared Function Installed() As Boolean
+            Dim settings = CType(ASConfiguration.EApplication.GenericInstance.ApplicationSettings, SelnoTix.Domain.Configurations.EDomainSettings)
+            If settings IsNot s_InstalledIn Then
+                settings.AddNAV2DataSet(MapNav2.DataSet())
+                s_InstalledIn = settings
+            End If
+            Return True
+        End Function
 
         Private Shared Function NewMap() As clsMap
-            Assert.True(s_Installed.Value)
+            Assert.True(Installed())
             StartData.STDDate = New Date(2024, 3, 1, 9, 30, 0)
             StartData.ADEP = New clsAPT(New clsPosition(50.033, 8.57), "EDDF")
             StartData.DEST = New clsAPT(New clsPosition(48.354, 11.786), "EDDM")
