@@ -23,14 +23,15 @@ Namespace FlightUpload
             ' as the shell starts (113 App.xaml.cs): the company configuration of the web configurations service
             WebServiceFactoryFacade.RegisterTokenService(backEnd.Url("TokenService"))
             Dim sharedFolder = New DirectoryInfo(FastroutingSharedData.Installation.SharedFolder)
-            ' the company's files of the account: corporate settings with no division, PPS station data all zero
+            ' the company's files of the account: corporate settings with no division, PPS station data all zero (written
+            ' each time: another class of the installation may have left a ppsstam.dat of its own that lacks fields)
             Dim configuration = Directory.CreateDirectory(Path.Combine(sharedFolder.FullName, user.CurrentAccount.ICAO_ID, "Configuration")).FullName
-            If Not File.Exists(Path.Combine(configuration, "ppsstam.dat")) Then
-                File.WriteAllText(Path.Combine(configuration, "CorporateSettings.xml"), "<CorporateSettings></CorporateSettings>")
-                Dim fields = Enumerable.Repeat("0", SelnoTix.Business.Configuration.Providers.PPSStamDataProvider.PPSStamDataFields.ReferenceAirport + 1)
-                File.WriteAllText(Path.Combine(configuration, "ppsstam.dat"), String.Join(vbCrLf, fields.Select(Function(f, i) New With {f, i}).GroupBy(Function(x) x.i \ 10).Select(Function(g) String.Join(",", g.Select(Function(x) x.f)))))
-            End If
+            File.WriteAllText(Path.Combine(configuration, "CorporateSettings.xml"), "<CorporateSettings></CorporateSettings>")
+            Dim fields = Enumerable.Repeat("0", SelnoTix.Business.Configuration.Providers.PPSStamDataProvider.PPSStamDataFields.ReferenceAirport + 1)
+            File.WriteAllText(Path.Combine(configuration, "ppsstam.dat"), String.Join(vbCrLf, fields.Select(Function(f, i) New With {f, i}).GroupBy(Function(x) x.i \ 10).Select(Function(g) String.Join(",", g.Select(Function(x) x.f)))))
             SelnoTix.Business.Configuration.Config.Initialize(New SelnoTix.Business.Configuration.ConfigurationPrerequisites(sharedFolder, backEnd.Url("WebConfigurations"), sharedFolder.CreateSubdirectory("cache")))
+            ' as a program starts: nothing read before of the user's company configuration
+            RemoveUser()
             SelnoTix.Utility.MelneVo.MelneVoLocator.Helper = New SelnoTix.Utility.MelneVo.MelneVo()
             SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteControllerFactoryLocator.ControllerFactory = New SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteControllerFactory()
         End Sub
