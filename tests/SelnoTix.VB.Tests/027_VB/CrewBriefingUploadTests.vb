@@ -68,7 +68,9 @@ Namespace FlightUpload
         ' crew briefing is uploaded again; a flight nobody downloaded is not asked about.
         <Fact>
         Public Sub J2_AFlightThatWasDownloadedIsAskedAbout()
+            Dim before As Object
             Using legacy = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\SELNOTIX\Legacy")
+                before = legacy.GetValue("CheckIfFlightsWereDownloadedBeforeUpload")
                 legacy.SetValue("CheckIfFlightsWereDownloadedBeforeUpload", "True")
             End Using
             Try
@@ -82,7 +84,11 @@ Namespace FlightUpload
                 Assert.True(uploader.ShouldAskUserAboutOverwriteDownloadedFlight(downloaded))
                 Assert.False(uploader.ShouldAskUserAboutOverwriteDownloadedFlight(notDownloaded))
             Finally
-                Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\SELNOTIX\Legacy", False)
+                ' The Legacy key stays: 005's settings reader keeps it open, and Mono's registry reads nothing through a
+                ' key that was deleted.
+                Using legacy = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\SELNOTIX\Legacy")
+                    If before Is Nothing Then legacy.DeleteValue("CheckIfFlightsWereDownloadedBeforeUpload", False) Else legacy.SetValue("CheckIfFlightsWereDownloadedBeforeUpload", before)
+                End Using
                 ASConfiguration.EApplication.StartApplication(New SelnoTix.Domain.ManagerFactory.MManagerFactory())
                 SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
             End Try
