@@ -64,6 +64,22 @@ Namespace FlightUpload
             Assert.Equal(count, Records("flightlogs").Length)
         End Sub
 
+        ' J1: the back end refuses the main log of a user whose account has no crew-briefing login (an account not
+        ' installed here); its fault comes out as the web exception, and the validation text shown is the fault's
+        ' message (under Mono's WCF the server's generic text, not the stand-in's own).
+        <Fact>
+        Public Sub J1_AMainLogTheBackEndRefusesGivesItsValidationError()
+            Dim uploader As New PPS8CBFlightlogUploader() With {
+                .CurrentUser = New SelnoTix.Domain.Users.EUser(New SelnoTix.Domain.Users.EAccount With {.AccountId = 990001, .ICAO_ID = "UNK", .Name = "Unknown Air"})}
+            Dim count = Records("flightlogs").Length
+            Dim refused = Assert.Throws(Of CBFlightUploadWebException)(Function() uploader.UploadFlightlog(ComputedFlight.Log(ComputedFlight.Flight())))
+            Dim fault = Assert.IsAssignableFrom(Of ServiceModel.FaultException)(refused.InnerException)
+            Assert.False(String.IsNullOrEmpty(fault.Message))
+            Assert.Equal(fault.Message, refused.Message)
+            Assert.Equal(fault.Message, uploader.GetCBUploadValidationError(fault))
+            Assert.Equal(count, Records("flightlogs").Length)
+        End Sub
+
         ' J2: with the user's legacy setting on, the user is asked before a flight that someone downloaded from the
         ' crew briefing is uploaded again; a flight nobody downloaded is not asked about.
         <Fact>
