@@ -789,7 +789,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             RouteTester.RouteTester routeTester = RouteTester.RouteTester.Instance(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetMostRecentValidNAVDataSet(departureTime, false));
 
             // Get the DTO
-            FlightPlanValidationAndRouteAssistanceServiceReference.EDTOFlightLog dtoFlightLog = this.GetDtoFlightLog(route, routeDataController);
+            SelnoTix.Domain.ServiceInterfaces.Entity.EDTOFlightLog dtoFlightLog = this.GetDtoFlightLog(route, routeDataController);
             // A null flight log reports an error and leaves the validation window closed.
             if (dtoFlightLog == null)
             {
