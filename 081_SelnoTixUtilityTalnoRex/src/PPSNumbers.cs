@@ -3,7 +3,7 @@ using System.Globalization;
 
 namespace SelnoTix.Utility.TalnoRex
 {
-    public class PPSNumbers
+    public static class PPSNumbers
     {
         public static bool TryParsePPSDouble(string inputString, out double returnValue)
         {
@@ -14,7 +14,7 @@ namespace SelnoTix.Utility.TalnoRex
             return !double.IsNaN(returnValue);
         }
 
-        public static double ParsePPSDouble(string inputString, double returnValueOnFailure = 0)
+        public static double ParsePPSDouble(this string inputString, double returnValueOnFailure = 0)
         {
             // Commas and dots both become the decimal mark, so grouped text like "1.234,5" fails
             // to parse; null input throws here.

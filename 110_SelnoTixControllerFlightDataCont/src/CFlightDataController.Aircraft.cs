@@ -1,4 +1,5 @@
 using SelnoTix.Domain.Aircraft;
+using SelnoTix.Domain.ASFlight;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.Domain.ASFlight.FlightCalculation;
 using SelnoTix.Domain.ASFlight.FlightLog;
@@ -15,9 +16,9 @@ namespace SelnoTix.Controller.FlightDataController
     /// </summary>
     public partial class CFlightDataController
     {
-        public IEAircraftState AircraftState
+        public EAircraftState AircraftState
         {
-            get { return FlightSpec?.AircraftState; }
+            get { return FlightSpec?.AircraftState as EAircraftState; }
             set { FlightSpec.AircraftState = value; }
         }
 
@@ -26,9 +27,9 @@ namespace SelnoTix.Controller.FlightDataController
         /// <summary>The aircraft of the user's account, loaded with the controller's data.</summary>
         public ObservableCollection<EAircraft> AircraftList => m_AircraftList.Instance;
 
-        private IEAircraftState createAircraftState(EAircraft aircraft)
+        private EAircraftState createAircraftState(EAircraft aircraft)
         {
-            return aircraft.CreateStateObject();
+            return aircraft.CreateStateObject() as EAircraftState;
         }
 
         /// <summary>
@@ -70,6 +71,9 @@ namespace SelnoTix.Controller.FlightDataController
 
         public ASMass AircraftDryOperatingMass => OrZero(FlightSpec?.DryOperatingMass);
 
+        /// <summary>The dry operating mass in use: the user's, when given, else the aircraft's.</summary>
+        public ASMass DryOperatingMass => OrZero(FlightSpec?.DryOperatingMass);
+
         /// <summary>The payload: zero fuel mass less the dry operating mass.</summary>
         public ASMass AircraftTrafficLoad => AircraftZeroFuelMass - AircraftDryOperatingMass;
 
@@ -106,6 +110,25 @@ namespace SelnoTix.Controller.FlightDataController
         public ASMass AircraftMinimumRequiredFuel => OrZero(FuelPackage?.MinimumRequiredFuel);
 
         public ASMass AircraftTotalFuel => OrZero(FuelPackage?.TotalFuel);
+
+        /// <summary>The ballast fuel in the aircraft's tanks.</summary>
+        public ASMass AircraftTotalBallastFuel => OrZero(FlightSpec?.BallastFuel);
+
+        /// <summary>True when the aircraft has a tank specified as a ballast tank.</summary>
+        public bool AircraftUseBallastTank => AircraftState?.Structure?.FuelTankList?.UseBallastTank() == true;
+
+        /// <summary>The fuel left on landing at the destination, from the flight log.</summary>
+        public ASMass AircraftDestFuel
+        {
+            get
+            {
+                ELandingFuelState landing = null;
+                return FlightLog != null && FlightLog.GetLandingFuelState(ref landing) ? OrZero(landing.LandingFuelMass) : Zero;
+            }
+        }
+
+        /// <summary>Whether the flight is re-planned in the air (a reclearance in flight).</summary>
+        public bool IsMidAirPlanning => FlightSpec?.IsReclearenceFlight == true;
 
 
 

@@ -447,7 +447,7 @@ namespace SelnoTix.Controller.FlightDataController
         /// third the minimum circle. Any further certificates are counted but produce no circle, so
         /// with five certificates the dictionary holds keys 0, 1 and 2 only.
         /// </summary>
-        private void SetETOPSCircles(EAircraft aircraft)
+        public void SetETOPSCircles(EAircraft aircraft)
         {
             if (aircraft != null)
             {
@@ -517,6 +517,12 @@ namespace SelnoTix.Controller.FlightDataController
                 // listeners also see the circles being cleared.
                 this.RaiseCustomETOPSChangedEvent("SetETOPSCircles");
             }
+        }
+
+        /// <summary>Shows the flight's own ETOPS circles again in place of a temporary preview.</summary>
+        public void EnableETOPSCircles()
+        {
+            this.RaiseCustomETOPSChangedEvent(nameof(EnableETOPSCircles));
         }
 
         public virtual EAirport DepartureAirport

@@ -1,5 +1,5 @@
 // Stand-in back-end (see Program.cs): the PPS-to-crew-briefing weather feeds (with its password
-// check, FMS upload counters, user info and e-mails, kept in data/records/), the route-specific
+// check, FMS upload counters, user info and e-mails, kept in data/records/, and its version), the route-specific
 // charts service and the flight information PDF service. The feeds answer from data/metars.txt,
 // tafs.txt and ltas.txt; the charts are drawn from the route the request holds, the NOTAM and
 // weather PDFs list, for each airport and FIR of the request, its rows of data/notams.txt or its
@@ -41,6 +41,17 @@ namespace ASWebServicesStandIn
         public string GetAllLtas() => Feed("ltas");
 
         public string ValidatePassword(string userName, string password) => m_Data.User(userName, password)?[2] ?? string.Empty;
+
+        /// <summary>
+        /// This back end's version, the stand-in's own assembly version ("major.minor.build"); the user must be
+        /// known and belong to the account.
+        /// </summary>
+        public string GetCBVersion(string accountName, string userName, string password)
+        {
+            if (!string.Equals(m_Data.User(userName, password)?[2], accountName, StringComparison.OrdinalIgnoreCase))
+                throw new FaultException("Unknown user name or wrong password for the account '" + accountName + "'.");
+            return typeof(PPSToCrewBriefingStandIn).Assembly.GetName().Version.ToString(3);
+        }
 
         /// <summary>
         /// One more than the account's last number in data/records/fmscounters.txt, from 1 again after

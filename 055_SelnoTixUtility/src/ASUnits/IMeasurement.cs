@@ -6,6 +6,6 @@ namespace SelnoTix.Utility.ASUnits
     public interface IMeasurement
     {
         IUnit Unit { get; }
-        double In(IUnit unit, int precision = -1);
+        double In(IUnit unit, int roundingDecimals = -1);
     }
 }

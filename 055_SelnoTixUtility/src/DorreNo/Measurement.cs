@@ -76,15 +76,15 @@ namespace SelnoTix.Utility.ASUnits
 
 
         /// <summary>
-        /// A precision of -1 means no rounding. Any other value goes to Math.Round as the number of
+        /// A roundingDecimals of -1 means no rounding. Any other value goes to Math.Round as the number of
         /// decimals, so it must be between 0 and 15.
         /// </summary>
-        public double In(IUnit unit, int precision = -1)
+        public double In(IUnit unit, int roundingDecimals = -1)
         {
             if (!isCompatible(m_Unit, unit)) throw new Exception(TextResources.ERR_IMPOSSIBLE_CONVERSION);
 
-            if (precision == -1) return toBase()*unit.BaseRatio;
-            else return Math.Round(toBase()*unit.BaseRatio, precision);
+            if (roundingDecimals == -1) return toBase()*unit.BaseRatio;
+            else return Math.Round(toBase()*unit.BaseRatio, roundingDecimals);
         }
 
         public double In<T>(int precision) where T : UnitType, new()

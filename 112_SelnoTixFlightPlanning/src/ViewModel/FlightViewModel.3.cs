@@ -364,7 +364,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			}
 			catch (Exception ex)
 			{
-				this.m_log.Warning("Unhandled exception on closing flight planning", ex);
+				m_log.Warning("Unhandled exception on closing flight planning", ex);
 			}
 		}
 

@@ -522,7 +522,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         {
             get
             {
-                return singleRunwayToDisplayItem(user, FlightDataController.DepartureTime, FlightDataController.DepartureRunway, isDestination: false);
+                return singleRunwayToDisplayItem(user, FlightDataController.DepartureTime, FlightDataController.DepartureRunway, isLandingAirport: false);
             }
             set
             {
@@ -595,9 +595,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                 return ToRunwayDisplayItems(
                     user: user,
-                    depTime: FlightDataController.DepartureTime,
+                    departureDateTime: FlightDataController.DepartureTime,
                     runways: runways,
-                    isDestination: false);
+                    isLandingAirport: false);
             }
         }
 
@@ -615,7 +615,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             {
                 // The destination runway is also shown using the departure time, like the
                 // departure runway.
-                return singleRunwayToDisplayItem(user, FlightDataController.DepartureTime, FlightDataController.DestinationRunway, isDestination: true);
+                return singleRunwayToDisplayItem(user, FlightDataController.DepartureTime, FlightDataController.DestinationRunway, isLandingAirport: true);
             }
             set
             {

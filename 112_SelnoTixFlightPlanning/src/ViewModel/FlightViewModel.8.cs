@@ -321,7 +321,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         {
             // The refresh is queued on the UI dispatcher, so it runs after the caller returns, not
             // inline.
-            DispatcherHelper.UIDispatcher.BeginInvoke(new Action(RefreshFlightLevelsOnUIThread));
+            DispatcherHelper.UIDispatcher.BeginInvoke(new Action(InitializeFlightLevel));
         }
 
 

@@ -22,11 +22,13 @@ using System.Windows.Media;
 using System.Windows.Controls;
 using Telerik.Windows.Controls.Map;
 using Route = SelnoTix.Domain.ASRoute.Route;
-using Configuration = ASConfiguration.EApplication;
 using SelnoTix.Utility;
 
 namespace SelnoTix.FlightPlanning.ViewModel
 {
+    // Inside the namespace, so that it is not hidden by the namespace SelnoTix.Configuration.
+    using Configuration = ASConfiguration.EApplication;
+
     public partial class RouteViewModel : ASViewModelBase, IGuideEnabledViewModel, IDisposable, IPreviewEnabledViewModel
     {
         /// <summary>
@@ -497,7 +499,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                 // Falls back to the first route when no default exists; with an empty result
                 // nothing is selected and the flight keeps its earlier route.
-                var selectedRoute = model.DefaultRoute ?? model.AllRoutes.FirstOrDefault();
+                var selectedRoute = model.DefaultRoute ?? model.AvailableRoutes.FirstOrDefault();
 
                 if (selectedRoute != null && isMidAirPlanning==false)
                 {

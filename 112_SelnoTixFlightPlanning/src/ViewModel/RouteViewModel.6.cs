@@ -24,7 +24,6 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver;
 using Telerik.Windows.Controls.Map;
-using NavLookup = global::NavLookup;
 using IAirport = SelnoTix.NavigationDatabase.Interfaces.IAirport;
 using System.Diagnostics;
 using SelnoTix.Domain.ASFlight.FlightLog;
@@ -142,7 +141,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                             ASPoint p1 = new ASPoint((ISphericalCoordinate)previousposition);
                             ASPoint p2 = new ASPoint((ISphericalCoordinate)position);
 
-                            List<ISphericalCoordinate> extra_points = new ASSegment(p1, p2).CalculateGCIntermediatePoints(interpolationSteps);
+                            List<ISphericalCoordinate> extra_points = new ASSegment(p1, p2).CalculateGCIntermediatePoints(interpolationSteps).ToList();
                             foreach (ISphericalCoordinate coord in extra_points)
                             {
                                 route_line.Add(new ASMapPoint() { RealLocation = coord, Description = coord.ToIcaoString() });
@@ -292,7 +291,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 {
                     ASPoint origin = new ASPoint(departureLocation);
                     ASPoint destination = new ASPoint(destinationLocation);
-                    List<ISphericalCoordinate> intermediates = new ASSegment(origin, destination).CalculateGCIntermediatePoints(interpolationSteps);
+                    List<ISphericalCoordinate> intermediates = new ASSegment(origin, destination).CalculateGCIntermediatePoints(interpolationSteps).ToList();
                     foreach (ISphericalCoordinate coord in intermediates)
                     {
                         maingcdroute.Add(new ASMapPoint() { RealLocation = coord, Description = coord.ToIcaoString() });
@@ -344,7 +343,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 ASPoint p1 = new ASPoint(from);
                 ASPoint p2 = new ASPoint(to);
 
-                List<ISphericalCoordinate> intermediates = new ASSegment(p1, p2).CalculateGCIntermediatePoints(interpolationSteps);
+                List<ISphericalCoordinate> intermediates = new ASSegment(p1, p2).CalculateGCIntermediatePoints(interpolationSteps).ToList();
 
                 foreach (var item in intermediates)
                 {

@@ -1950,6 +1950,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
+        /// <summary>The city pair's default company route (the one with no type and no variant), or null.</summary>
+        public EFlightRoute DefaultRoute => AvailableRoutes.OfType<ECompanyFlightRoute>().FirstOrDefault(r => string.IsNullOrEmpty(r.RouteType) && string.IsNullOrEmpty(r.RouteVariant));
+
         public void OnSelectRoute(EFlightRoute selectedRoute)
         {
             Parent.OnSelectRoute(selectedRoute, this);

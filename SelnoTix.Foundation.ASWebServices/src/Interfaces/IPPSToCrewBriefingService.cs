@@ -44,5 +44,8 @@ namespace SelnoTix.Foundation.ASWebServices.Interfaces
 
         /// <summary>Sets the automatic/manual dispatch flag ("AUTO", "MAN", ...) of an uploaded flight.</summary>
         void SetCBAUTOMAN(int flightLogId, string autoMan);
+
+        /// <summary>The crew-briefing server's version ("major.minor.build") as the user's account sees it.</summary>
+        string GetCBVersion(ASInterfaces.UserInterfaces.IUser user);
     }
 }

@@ -29,6 +29,7 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         [OperationContract] OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password);
         [OperationContract] OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId);
         [OperationContract] void SetCBAUTOMAN(int flightLogId, string autoMan);
+        [OperationContract] string GetCBVersion(string accountName, string userName, string password);
     }
 
     public class PPSToCrewBriefingClient : ClientBase<IPPSToCrewBriefing>, IPPSToCrewBriefing
@@ -60,5 +61,6 @@ namespace SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
         public OptimizedRoute[] GetOptimizedRoutesList(string accountName, string userName, string password) => Channel.GetOptimizedRoutesList(accountName, userName, password);
         public OptimizedRoute GetOptimizedRoute(string accountName, string userName, string password, int flightLogId) => Channel.GetOptimizedRoute(accountName, userName, password, flightLogId);
         public void SetCBAUTOMAN(int flightLogId, string autoMan) => Channel.SetCBAUTOMAN(flightLogId, autoMan);
+        public string GetCBVersion(string accountName, string userName, string password) => Channel.GetCBVersion(accountName, userName, password);
     }
 }

@@ -32,5 +32,6 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         public OptimizedRoute[] GetOptimizedRoutesList(ASInterfaces.UserInterfaces.IUser user) => Client.GetOptimizedRoutesList(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password);
         public OptimizedRoute GetOptimizedRoute(ASInterfaces.UserInterfaces.IUser user, int flightLogId) => Client.GetOptimizedRoute(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password, flightLogId);
         public void SetCBAUTOMAN(int flightLogId, string autoMan) => Client.SetCBAUTOMAN(flightLogId, autoMan);
+        public string GetCBVersion(ASInterfaces.UserInterfaces.IUser user) => Client.GetCBVersion(user?.CurrentAccount?.Name, user?.UserNameString, user?.Password);
     }
 }

@@ -108,6 +108,19 @@ namespace SelnoTix.Tests.DomainASRoute
             Assert.Throws<Exception>(() => star.DoesSIDEndInPoint("TABUM"));
         }
 
+        // J14 (112's STAR selection): the paths of an airport's STAR by its identifier, for the runway given.
+        [Fact]
+        public void ConverterGivesTheStarsPathsForTheRunway()
+        {
+            using (Nav2.Install())
+            {
+                var munich = NavigationDataManagerAccessor.Instance(Nav2.ValidTime, true).Repository.Airports.Single(a => a.Identifier == "EDDM");
+                var path = Assert.Single(SelnoTix.Domain.ASRoute.Entity.Converters.Converter.GetPossibleStars(munich, "MIQ1A", munich.Runways.Single(), Nav2.ValidTime));
+                Assert.Equal(("MIQ1A", "RW26R"), (path.Identifier, path.RunwayIdentifier));
+                Assert.Empty(SelnoTix.Domain.ASRoute.Entity.Converters.Converter.GetPossibleStars(munich, "ANEK1A", null, Nav2.ValidTime));
+            }
+        }
+
         // J16: route messages grouped by type, distance order, and the STAY item of item 18.
         [Fact]
         public void RouteEntityKeepsMessagesAndOrdersByDistance()
