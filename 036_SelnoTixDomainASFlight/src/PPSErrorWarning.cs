@@ -13,6 +13,7 @@ namespace SelnoTix.Domain.ASFlight
         WARN_TAKEOFF_OVER_LIMIT = 105,
         WARN_FLIGHTPLAN_UNDERFUELED = 250,
         WARN_ETOPS_FUEL = 251,
-        SPECIFIC_SID_STAR_FAILED = 310
+        SPECIFIC_SID_STAR_FAILED = 310,
+        Route_Probably_Not_Usable_SID_STAR = SPECIFIC_SID_STAR_FAILED
     }
 }

@@ -42,6 +42,12 @@ namespace SelnoTix.Utility.WelnoRex
         SelectTotalPax,
         UploadFlight,
         UploadFlightToCB_Total,
+        // 112's actions; the report prints the name, so they are not aliases of the older ones.
+        General,
+        Other,
+        EditFlight,
+        SelectStatusChangeDestinationAirportFlightData,
+        MassAndBalance,
         UploadFlightToCB = UploadToCrewbriefing,
         CrewBriefingUploadLoadSheet = UploadLoadSheedData,
         CrewBriefingUploadSingleEngineOps = UploadSingleEngineData,
@@ -52,6 +58,8 @@ namespace SelnoTix.Utility.WelnoRex
         // 112's module names.
         NewFlight = NewFlightPlan,
         CloneFlight = CloneFlightPlan,
-        UploadToCrewBriefing = UploadToCrewbriefing
+        UploadToCrewBriefing = UploadToCrewbriefing,
+        // the dispatch's crew briefing upload, which 110 stops when the upload is done
+        Upload = UploadFlightToCB_Total
     }
 }

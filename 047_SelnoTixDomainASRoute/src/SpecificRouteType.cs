@@ -24,6 +24,8 @@ namespace SelnoTix.Domain.ASRoute
         CheapestRouteToDestination,
         StandardAlternate,
         StandardAlternateRoute,
+        // the reclearance-in-flight leg (112's route view)
+        RCFRoute,
         Alt1 = Alternate1,
         Alt2 = Alternate2,
         TakeoffAlternateRoute = TakeOffAlternate,
@@ -35,5 +37,16 @@ namespace SelnoTix.Domain.ASRoute
         DestinationAlternateRoute = Alternate2,
         BADA = TakeOffAlternate,
         DCTDepartureRoute = PDP,
+        // 112's flight and route views (a changed runway names the leg whose routes it updates)
+        Original = Destination,
+        Alt1LandingRoute = Alternate1,
+        Alt2LandingRoute = Alternate2,
+        DaltLandingRoute = TakeOffAlternate,
+        DepartureAlternate = TakeOffAlternate,
+        Takeoff = TakeOffAlternate,
+        Alternative1 = Alternate1,
+        Alternative2 = Alternate2,
+        PDPRoute = PDP,
+        RCFDestination = RCFRoute,
     }
 }

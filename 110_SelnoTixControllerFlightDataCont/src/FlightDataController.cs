@@ -18,7 +18,9 @@ namespace SelnoTix.Controller.FlightDataController
 		OkCancel,
 		YesNo,
 		YesNoCancel,
-		NoOkCancel
+		NoOkCancel,
+		// 112's calculation error dialog: one Close button, which cancels
+		Close
 	}
 
 	/// <summary>

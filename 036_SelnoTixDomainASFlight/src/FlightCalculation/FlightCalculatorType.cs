@@ -8,5 +8,6 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         DefaultFlightCalculator,
         PPS = DefaultFlightCalculator,
         PPSRedirect = DefaultFlightCalculator,
+        BEST = DefaultFlightCalculator,
     }
 }

@@ -18,6 +18,10 @@ namespace SelnoTix.Domain.ASRoute.Entity
         AtcRoute = FlightPlan,
         // 112's route names.
         AutoSelect = AutoSelected,
-        Manual = ManuallySelected
+        Manual = ManuallySelected,
+        // 112's procedure selection: the user's pick, the user's "no SID/STAR", none given
+        USER = ManuallySelected,
+        USER_REMOVED = NotSelected,
+        NOT_SET = Unassigned
     }
 }

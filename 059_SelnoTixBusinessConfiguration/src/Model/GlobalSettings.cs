@@ -13,7 +13,8 @@ namespace SelnoTix.Business.Configuration.Model
 
         [Description("After First Login")]
         AfterFirstLogIn,
-        Fastfuel, ASSelect, None
+        Fastfuel, ASSelect, None,
+        Disabled = NoAutoLogIn,
     }
 
     /// <summary>
@@ -116,6 +117,7 @@ namespace SelnoTix.Business.Configuration.Model
         Callsign, Registration, BlankSignature,
         Disabled = Off,
         Hide = Off,
+        Required = Automatic,
     }
 
     public enum MiniMapTypeSettings

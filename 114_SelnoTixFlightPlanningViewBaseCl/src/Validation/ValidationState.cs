@@ -13,6 +13,8 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
 
         // The names of the mass-and-balance page (121).
         StopWarning,
+        // The guide's mass-and-balance step when the load type has none (112).
+        Skip,
         None = NotSet,
         Success = Ok,
         // 116's name.
@@ -23,6 +25,16 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
         Completed = Ok,
         // The names of the guide and the border intersection page (112).
         Invalid = Error,
-        InProgress = AwatingInput
+        InProgress = AwatingInput,
+        // The names of 112's crew, route, fuel, dispatch and flight pages.
+        NO_INPUT = NotSet,
+        Unset = NotSet,
+        NotValidated = NotSet,
+        SOME_INPUT = AwatingInput,
+        ActionNeeded = AwatingInput,
+        ALL_OK = Ok,
+        RouteValid = Ok,
+        RouteInvalid = Error,
+        Warning = StopWarning
     }
 }

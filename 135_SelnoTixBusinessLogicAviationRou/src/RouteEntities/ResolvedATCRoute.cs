@@ -34,7 +34,12 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         Longest,
         Shortest,
         None,
-        SelectClosestToDepartureOrArrival
+        SelectClosestToDepartureOrArrival,
+        // 112's route views; the resolver (020) takes them, as any strategy but these four, as Homebrew
+        PreferFms,
+        FirstAccessible,
+        USE_SID_IDS,
+        USE_STAR_IDS
     }
 
 

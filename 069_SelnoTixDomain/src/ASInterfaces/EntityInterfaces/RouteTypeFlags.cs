@@ -40,11 +40,17 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         [Description("CFMU Routes")]
         CFMU = 32,
 
+        [Description("AIRAC Routes")]
+        AIRACRoutes = 64,
+
         // The names the route data controllers (137) give the same flags
         None = Inapplicable,
         StandardRoute = Company,
         DirectRoute = RouteService,
         Auto = AutoRoute,
-        P = FastRouting
+        P = FastRouting,
+        // 112's route type selector
+        CompanyRoute = Company,
+        SavedRoute = Custom
     }
 }

@@ -39,5 +39,15 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         UserInput = ByUserSelection,
         Manual = ByUserSelection,
         Destination = ByUserSelection,
+        // 112's flight view: the level a user picks there, the selected route's level (110 sets it
+        // as FlightRouteFL), the optimum and the level of a flight already filed to crew briefing
+        FlightPlanningView = ByUserSelection,
+        FlightPlanning = ByUserSelection,
+        UserChanged = ByUserSelection,
+        SelectedRoute = FlightRouteFL,
+        Optimal = OptimumFL,
+        OptimalWithinCompanyRouteRestrictions = ByCompanyRouteRestrictions,
+        AlreadyFiled = ByExternalData,
+        CrewBriefingData = ByExternalData,
     }
 }

@@ -31,5 +31,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         OpenExistingCrewBriefingFlight = OpenPreviouslyFiled,
         OpenExistingScheduledFlight = CreateFromScheduled,
         ReclearanceInFlight = CreateReclearanceInFlight,
+        // 112's names: a new flight planning module's flight, a next leg flight
+        FLIGHT_PLANNING = CreateEmpty,
+        LegFlight = CreateNextLeg,
     }
 }

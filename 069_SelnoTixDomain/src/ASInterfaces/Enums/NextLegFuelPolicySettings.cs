@@ -33,5 +33,8 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         TakeoffMissionPlusNextLeg,
         None = NotDefined,
         NotConsidered = NotDefined,
+        // 112: the fuel view's policy (as 110's SetFuelPolicy) and a next leg flight's fuel on board
+        Carry = Appropriately,
+        NextLegFuel = FuelOnBoartd,
     }
 }

@@ -46,6 +46,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		Cockpit = 8,
 		SeniorCabin = 9,
 		Trainee = 10,
+		// 112's crew page
+		PAYLOAD_SPECIALIST = 11,
+		SYSTEM_OPERATOR = 12,
 		CBN = CabinAttendant,
 		PIC = Pilot,
 		CP = Pilot,

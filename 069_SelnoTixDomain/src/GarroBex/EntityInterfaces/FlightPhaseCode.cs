@@ -37,5 +37,6 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
 		Taxiing = 25,
 		TouchAndGo = 26,
 		Unknown = 27,
+		TakeoffPhase = TakeOffPhase,
 	}
 }

@@ -13,6 +13,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         FlightList,
         [EnumMember]
-        None
+        None,
+        // 112's names (no EnumMember: they go out as the member they stand for)
+        Database = FlightList,
+        StandAlone = None
     }
 }

@@ -10,6 +10,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Waiting = 2,
         NotReady = 3,
         PermitMissing = 4,
-        Local = 5
+        Local = 5,
+        STATUS_WAITING = Waiting
     }
 }

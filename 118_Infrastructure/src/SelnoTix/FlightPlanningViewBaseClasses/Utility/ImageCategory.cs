@@ -108,6 +108,11 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         RedImage = GuideErrorImage,
         AmberImage = GuideWarningImage,
         GreyscaleImage = GuideUnfilledImage,
-        BlueImage = GuideValidatedImage
+        BlueImage = GuideValidatedImage,
+        // 112's draft status icons (the Images folder itself) and its route map's symbols.
+        ApplicationGraphics = Default,
+        MapIcon = Map,
+        Route = Map,
+        RouteView = Map
     }
 }
