@@ -1,13 +1,10 @@
 using SelnoTix.Domain.Airport;
-using SelnoTix.Domain.Airport.Repository;
 using SelnoTix.Domain.EtopsAreas;
 using SelnoTix.Domain.EtopsAreas.Entity;
 using SelnoTix.Domain.EtopsAreas.Mediator;
-using SelnoTix.FlightPlannerView.Common.Model;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using SelnoTix.FlightPlanning;
 using SelnoTix.FlightPlanning.ViewModel;
-using SelnoTix.Infrastructure;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.UIInfrastructure.Interfaces;
 using SelnoTix.UIInfrastructure.Ribbon;

@@ -113,6 +113,9 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         ApplicationGraphics = Default,
         MapIcon = Map,
         Route = Map,
-        RouteView = Map
+        RouteView = Map,
+        // 064's launch button and its ribbon buttons.
+        Toolbar = RibbonImage,
+        PngLarge = RibbonImage
     }
 }
