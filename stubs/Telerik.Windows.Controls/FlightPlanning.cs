@@ -66,6 +66,9 @@ namespace Telerik.Windows.Controls
     public class WindowClosedEventArgs : EventArgs
     {
         public bool? DialogResult { get; set; }
+
+        /// <summary>The text a prompt took; null when it was cancelled.</summary>
+        public string PromptResult { get; set; }
     }
 
     public partial class RadMap : IDisposable

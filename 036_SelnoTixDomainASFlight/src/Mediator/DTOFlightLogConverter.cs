@@ -186,6 +186,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         /// </summary>
         private static IEATCTypeOfFlight ToATCTypeOfFlight(EDTOATCFlightType typeOfFlight)
         {
+            if (typeOfFlight == EDTOATCFlightType.General) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.GeneralAviation);
+            if (typeOfFlight == EDTOATCFlightType.NonScheduled) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.NonScheduledTransport);
             if (typeOfFlight == EDTOATCFlightType.CALL) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.CALL);
             if (typeOfFlight == EDTOATCFlightType.FERRY) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.FERRY);
             if (typeOfFlight == EDTOATCFlightType.Military) return new Aircraft.EATCTypeOfFlight(IEATCTypeOfFlightEnum.Military);

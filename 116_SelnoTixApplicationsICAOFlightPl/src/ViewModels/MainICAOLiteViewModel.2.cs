@@ -60,7 +60,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 // OfType keeps only EAirport results, so other IAirport implementations never
                 // reach the list.
                 IEnumerable<IAirport> orderedAirports = AirportManagerInstance.SortAirports(DepAirportSearchString, alt1Airports.Values.OfType<EAirport>());   
-                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength();
+                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength(null);
                 m_adepairports = ConvertAirportListToAirportDisplayItems(AssociatedUser, orderedAirports, null, null, minRwyLength);
                 // The placeholder is appended after the runway-length filter, so it is always the
                 // last entry and is present even when no airport matches.
@@ -88,7 +88,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             {
                 IDictionary<string, IAirport> alt1airports = GetAirports(DestAirportSearchString, ShouldIncludeVFRAirportsInDestAirportList);
                 IEnumerable<IAirport> orderedAirports=AirportManagerInstance.SortAirports(DestAirportSearchString, alt1airports.Values.OfType<EAirport>());
-                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength();
+                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength(null);
                 
                 // Once a departure is chosen, each destination shows its distance from the
                 // departure airport. Without a departure no distance is shown.
@@ -130,7 +130,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 // With a null distance, SortRefAirports applies no distance limit.
                 ASLength refFlightRouteDist = null;
                 IEnumerable<EAirport> orderedAirports = SortRefAirports(ALT1AirportSearchString, altnairports.Values, destAirport, refFlightRouteDist);
-                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength();
+                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength(null);
                 
                 if (SelectedDestAirport == null)
                 {
@@ -257,7 +257,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                     ShouldIncludeVFRAirportsInALT2AirportList);
                 ASLength refFlightRouteDist = null;
                 IEnumerable<EAirport> orderedAirports = SortRefAirports(ALT2AirportSearchString, airports.Values, refAirport, refFlightRouteDist);
-                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength();
+                ASLength minRwyLength = FlightViewModel.GetMinimumRunwayLength(null);
 
                 if (SelectedDestAirport == null)
                 {
@@ -359,7 +359,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                                 ASLength.Create<NauticalMile>(nonReassignAirport.Position.CalcDistanceTo(
                                     referencePoint, false)));
                     }
-                    tempItem.setLongestRunwayLengthDelegate(() => airport.LongestRunwayLength());
+                    tempItem.setLongestRunwayLengthDelegate(() => ConvertExtensionMethods.LongestRunwayLength(airport));
                     tempItem.WeatherData = AirportWeatherManagerInstance.GetWXForAirportICAO(airport.Identifier);
                     tempItem.setNotamDelegate(() => AirportWeatherManagerInstance.GetNotamForAirport(user, nonReassignAirport.Identifier));
                     allItemsList.Add(tempItem);

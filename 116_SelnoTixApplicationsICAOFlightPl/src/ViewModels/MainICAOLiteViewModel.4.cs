@@ -290,7 +290,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             {
                 TrueAirSpeed = new EDTOSpeed
                 {
-                    Unit = SpeedUnit.knots,
+                    Unit = SpeedUnit.Knots,
                     Value = 0
                 }
             };

@@ -10,6 +10,7 @@ using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.ASFlight.Entity.FlightValidation;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASFlight.Mediator.Validation;
+using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistanceServiceReference;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Interfaces;

@@ -1,4 +1,5 @@
 using SelnoTix.Applications.ICAOFlightPlanningLite.Enums;
+using SelnoTix.Domain.Airport;
 using SelnoTix.Domain.Airport.Validation;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
@@ -145,13 +146,13 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 switch (wtc)
                 {
                     case WakeTurbulenceCategory.H:
-                        return EDTOAircraftWakeTurbulenceCategory.HEAVY;
+                        return EDTOAircraftWakeTurbulenceCategory.Heavy;
                     case WakeTurbulenceCategory.L:
-                        return EDTOAircraftWakeTurbulenceCategory.LIGHT;
+                        return EDTOAircraftWakeTurbulenceCategory.Light;
                     case WakeTurbulenceCategory.M:
-                        return EDTOAircraftWakeTurbulenceCategory.MEDIUM;
+                        return EDTOAircraftWakeTurbulenceCategory.Medium;
                     default:
-                        return EDTOAircraftWakeTurbulenceCategory.SUPER;
+                        return EDTOAircraftWakeTurbulenceCategory.Super;
                 }
             }
 
@@ -163,11 +164,11 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             {
                 switch (wtc)
                 {
-                    case EDTOAircraftWakeTurbulenceCategory.HEAVY:
+                    case EDTOAircraftWakeTurbulenceCategory.Heavy:
                         return WakeTurbulenceCategory.H;
-                    case EDTOAircraftWakeTurbulenceCategory.LIGHT:
+                    case EDTOAircraftWakeTurbulenceCategory.Light:
                         return WakeTurbulenceCategory.L;
-                    case EDTOAircraftWakeTurbulenceCategory.MEDIUM:
+                    case EDTOAircraftWakeTurbulenceCategory.Medium:
                         return WakeTurbulenceCategory.M;
                     default:
                         return WakeTurbulenceCategory.M;
@@ -223,11 +224,11 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                     case TypeOfFlight.G:
                         return EDTOATCFlightType.GENERAL_AVIATION;
                     case TypeOfFlight.M:
-                        return EDTOATCFlightType.MILITARY;
+                        return EDTOATCFlightType.Military;
                     case TypeOfFlight.N:
                         return EDTOATCFlightType.NON_SCHEDULED;
                     case TypeOfFlight.S:
-                        return EDTOATCFlightType.SCHEDULED;
+                        return EDTOATCFlightType.Scheduled;
                     case TypeOfFlight.X:
                         return EDTOATCFlightType.INVALID;
                     default:
@@ -241,13 +242,13 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 {
                     case EDTOATCFlightType.GENERAL_AVIATION:
                         return TypeOfFlight.G;
-                    case EDTOATCFlightType.MILITARY:
+                    case EDTOATCFlightType.Military:
                         return TypeOfFlight.M;
                     case EDTOATCFlightType.NON_SCHEDULED:
                         return TypeOfFlight.N;
                     case EDTOATCFlightType.INVALID:
                         return TypeOfFlight.X;
-                    case EDTOATCFlightType.SCHEDULED:
+                    case EDTOATCFlightType.Scheduled:
                         return TypeOfFlight.S;
                     default:
                         return TypeOfFlight.G;

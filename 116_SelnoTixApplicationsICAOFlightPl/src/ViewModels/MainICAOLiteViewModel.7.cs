@@ -230,7 +230,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             System.Collections.Generic.List<string> result = new System.Collections.Generic.List<string>();
 
             //Process Item18
-            if (indicator == SelnoTix.Domain.ASInterfaces.EntityInterfaces.Item18Fields.N)
+            if (indicator == SelnoTix.Domain.ASInterfaces.EntityInterfaces.Item18Fields.PBN)
             {
                 SelnoTix.UIUtilities.ASEquipmentsSelector.ASEquipSelectorItem SurveillanceTransponder = Equipments_A.SingleOrDefault(e => e.Code == "R");
                 if (!SurveillanceTransponder.IsSelected)
@@ -334,7 +334,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             }
 
             // The code string is regenerated on every call, even when nothing was ticked or the
-            // indicator is neither N nor C.
+            // indicator is neither PBN nor C.
             Equipments_A_Code = SelnoTix.UIUtilities.ASEquipmentsSelector.ASEquipmentsUtility.Instance.GenerateEquipmentsCode(Equipments_A, false);
             return result;
         }

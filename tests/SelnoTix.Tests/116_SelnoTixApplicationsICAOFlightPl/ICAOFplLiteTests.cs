@@ -4,6 +4,7 @@ using System.Linq;
 using SelnoTix.Applications.ICAOFlightPlanningLite;
 using SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels;
 using SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses;
+using SelnoTix.Domain.ASFlight.Mediator.Validation;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Tests.ASWebServices;
@@ -62,14 +63,12 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
             var pbn = log.FlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.PerformanceBasedNavigation;
             Assert.True(pbn.RNAV10 && pbn.RNAV1GNSS && !pbn.RNAV1All);
 
+            // As the view model's validation worker calls it.
             WebServiceFactoryFacade.RegisterFlightPlanValidationService(StandIn.Url("FlightPlanValidationService"));
-            using (var service = WebServiceFactoryFacade.GetFlightPlanValidationService())
-            {
-                Assert.True(service.ValidateViaFlightLog(log).IsValid);
-                var reply = service.ValidateViaFlightLog(TempHelper.CreateEDTOFlightLog(Form("NEXEN UL608", "A1"), times));
-                Assert.False(reply.IsValid);
-                Assert.Contains(reply.IfpsErrors, e => e.Code == "ROUTE49");
-            }
+            Assert.True(MNMDTOFlightValidationManager.Instance.ValidateFlight(log).IsNMValid);
+            var result = MNMDTOFlightValidationManager.Instance.ValidateFlight(TempHelper.CreateEDTOFlightLog(Form("NEXEN UL608", "A1"), times));
+            Assert.False(result.IsNMValid);
+            Assert.Contains("ROUTE49", result.NMValidationError);
         }
 
         [Fact]

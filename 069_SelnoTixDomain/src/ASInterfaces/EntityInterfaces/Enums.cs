@@ -54,6 +54,9 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         RIFF,
         RVSM,
         SIC,
+        // Keys of 116's item-18 rules that no indicator names: its equipment rule's C branch and a DOF case of its own.
+        C,
+        DOF_STUB,
     }
 
     /// <summary>

@@ -31,5 +31,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         PrivateFlight,
         VIP,
         VitalFlight,
+        // 116's names, off the wire; INVALID is its ICAO type X.
+        GENERAL_AVIATION = General,
+        NON_SCHEDULED = NonScheduled,
+        INVALID = Other,
     }
 }

@@ -15,6 +15,12 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         /// These two lack EnumMember, so serializing either value fails under this data contract.
         /// </summary>
         StandardMetricLevel,
-        PlaintAltitude_M
+        PlaintAltitude_M,
+        // 116's ICAO unit letters, off the wire.
+        F = FlightLevel,
+        V = VisualFlightRules,
+        A = PlainAltitude,
+        S = StandardMetricLevel,
+        M = PlaintAltitude_M
     }
 }

@@ -23,6 +23,8 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         KilometersPerHour = KilometersHour,
         // Names 116 uses, off the wire.
         KTS = Knots,
-        MACH = Mach
+        MACH = Mach,
+        KT = Knots,
+        KM = KilometersHour
     }
 }
