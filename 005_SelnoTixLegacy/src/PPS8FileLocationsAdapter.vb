@@ -43,7 +43,7 @@ Public Class PPS8FileLocationsAdapter
     '   Sixth, Seventh, Eighth (should be used as the default when user code is not there), Ninth, or Tenth
     Public Property PPSDir(account As IAccount) As String Implements IFileLocationsAdapter.PPSDir
         Get
-            Throw New NotImplementedException()
+            Return m_Settings.GetLocalProfileDataDir(PPSDataType.UserCodes, account).Path
         End Get
         Set(value As String)
             Throw New NotImplementedException()

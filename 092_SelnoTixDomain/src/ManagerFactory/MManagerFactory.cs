@@ -61,7 +61,8 @@ namespace SelnoTix.Domain.ManagerFactory
             }
             try
             {
-                return create.Invoke(create.IsStatic ? null : this, new object[] { owner }) as IManager;
+                // Parameters after the owner are optional ones and take their defaults.
+                return create.Invoke(create.IsStatic ? null : this, create.GetParameters().Select((p, i) => i == 0 ? owner : Type.Missing).ToArray()) as IManager;
             }
             catch (TargetInvocationException e)
             {
@@ -143,10 +144,7 @@ namespace SelnoTix.Domain.ManagerFactory
                 }
                 MethodInfo creator = types
                     .Where(t => isManagerClass(t, entityType))
-                    .Select(t => t.GetMethod("CreateManagerInstance", BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly,
-                        null, new[] { typeof(IUserSpecificManagersRepository) }, null)
-                        ?? t.GetMethod("CreateManagerInstance", BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly,
-                        null, new[] { typeof(IManagersRepository) }, null))
+                    .Select(t => creatorOf(t, typeof(IUserSpecificManagersRepository)) ?? creatorOf(t, typeof(IManagersRepository)))
                     .FirstOrDefault(m => m != null);
                 if (creator != null)
                 {
@@ -155,6 +153,13 @@ namespace SelnoTix.Domain.ManagerFactory
             }
             return null;
         }
+
+        /// <summary>
+        /// The class's CreateManagerInstance(owner), whose further parameters, if any, are optional.
+        /// </summary>
+        private static MethodInfo creatorOf(Type t, Type ownerType)
+            => t.GetMethods(BindingFlags.Public | BindingFlags.Static | BindingFlags.DeclaredOnly).FirstOrDefault(m => m.Name == "CreateManagerInstance"
+                && m.GetParameters().Length > 0 && m.GetParameters()[0].ParameterType == ownerType && m.GetParameters().Skip(1).All(p => p.IsOptional));
 
         /// <summary>
         /// The assemblies the loaded ones reference, directly or further down, loaded now.
