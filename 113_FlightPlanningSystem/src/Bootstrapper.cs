@@ -598,6 +598,10 @@ namespace FlightPlanningSystem
             // later resolves get the same objects that are wired here.
             Infrastructure.ServiceLocator.Services.RegisterType(typeof(MainWindow), new Unity.Lifetime.ContainerControlledLifetimeManager());
             Infrastructure.ServiceLocator.Services.RegisterType(typeof(MainViewModel), new Unity.Lifetime.ContainerControlledLifetimeManager());
+#if PART112
+            // MainViewModel.EditFlight resolves the flight planning module from this container: its specification.
+            Infrastructure.ServiceLocator.Services.RegisterType<IModuleSpecification, FlightPlanningModuleSpecification>();
+#endif
 
             MainWindow = Infrastructure.ServiceLocator.Services.Resolve<MainWindow>();
             MainWindow.DataContext = Infrastructure.ServiceLocator.Services.Resolve<MainViewModel>();
