@@ -10,8 +10,8 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
         EnrouteTerrainAnalysisServiceMessage,
         EnrouteTerrains,
         Takeoff,
-        // The log message that 112's driftdown page hints at; the service's message is its Message.
+        // The log message that 112's driftdown page hints at; its Message is the analysis' result message.
         LogMessage,
-        Message = EnrouteTerrainAnalysisServiceMessage,
+        Message = EnrouteTerrainAnalysisResultMessage,
     }
 }

@@ -1,4 +1,6 @@
 using System;
+using System.Linq;
+using SelnoTix.FlightPlanning.ViewModel.PDPPlanning;
 using SelnoTix.Domain.ASFlight.Entity;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.Converters;
 using SelnoTix.Tests.DomainASLocation;
@@ -30,6 +32,28 @@ namespace SelnoTix.Tests.FlightPlanning
                 Assert.Equal(-1, unknown.Point.PointId);
                 Assert.Equal("XUNKN", unknown.Point.Identifier);
                 Assert.Equal(0, unknown.Flightlevel);
+            }
+        }
+
+        // J17: the PDP calculation's initial route is the calculated route's en-route waypoints, each with the ATC
+        // route flown up to it and its distance along the route; the whole route ends at the destination.
+        [Fact]
+        public void TheInitialRouteHoldsTheATCRouteAndDistanceToEachWaypoint()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                CalculatedFlight.Calculate(flight, route);
+
+                var initial = new PDPRouteFactory(flight, null).CreatePDPInitialRoute(route);
+
+                var waypoints = initial.GetWaypoints();
+                Assert.Equal(new[] { "FFM", "ANEKI", "TABUM" }, waypoints.Select(w => w.Waypoint.WaypointId).Take(3));
+                Assert.Equal("FFM UL975 TABUM", waypoints.Single(w => w.Waypoint.WaypointId == "TABUM").ATCRoute);
+                Assert.True(waypoints.Zip(waypoints.Skip(1), (a, b) => a.DistanceToWaypoint < b.DistanceToWaypoint).All(x => x));
+                Assert.InRange(initial.CalculateRoutedistance(), waypoints.Last().DistanceToWaypoint + 1, 250);
             }
         }
     }
