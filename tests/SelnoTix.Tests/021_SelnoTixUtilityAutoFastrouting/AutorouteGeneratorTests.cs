@@ -17,7 +17,9 @@ namespace SelnoTix.Tests.AutoFastrouting
 {
     // The façade over the auto-route engine (143), run on the shared NAV2 data set: EDDF to EDDM over
     // FFM, ANEKI, TABUM and MIQ (airway UL975, and the airport-to-airport route 1 "FFM UL975 MIQ").
-    [Collection("Auto-route engine")]
+    // In the installation tests' collection: the SID/STAR entities of the shared NAV2 data set cache their paths
+    // unguarded, and the installation tests read the same airports' procedures.
+    [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
     public class AutorouteGeneratorTests
     {
         internal static AutoFastroutingInput Input() => new AutoFastroutingInput

@@ -1,5 +1,6 @@
 using System.IO;
 using System.Xml.Linq;
+using System.Xml.Schema;
 using SelnoTix.Domain.DraftFlight;
 using SelnoTix.Domain.ServiceInterfaces.Entity;
 using SelnoTix.Tests.DomainASFlight;
@@ -11,9 +12,9 @@ namespace SelnoTix.Tests.DraftFlight
     [Collection(Installation.Collection)]
     public class Arinc633FlightPlanTests
     {
-        // J3: a calculated flight is written as an ARINC 633 flight plan (025); its schema is then copied beside it from
-        // the PPS folder of the running program, which the test host's folder does not hold, so the copy fails after
-        // the plan is written. Without a flight log nothing is written.
+        // J3: a calculated flight is written as an ARINC 633 flight plan (025), valid by the schema that the programs
+        // ship in their folder "PPS"; the schema is then copied beside it from the running program's folder, which is
+        // the SDK's test host here, so the copy fails after the plan is written. Without a flight log nothing is written.
         [Fact]
         public void J3_ACalculatedFlightIsSavedAsAnArinc633FlightPlan()
         {
@@ -28,6 +29,9 @@ namespace SelnoTix.Tests.DraftFlight
                 var plan = XElement.Parse(File.ReadAllText(file));
                 Assert.Equal("SKY123", plan.Element(plan.Name.Namespace + "FlightInfo").Attribute("aTCCallsign").Value);
                 Assert.False(File.Exists(Path.Combine(installed.AccountPath, "FlightPlan.xsd")));
+                var schemas = new XmlSchemaSet();
+                schemas.Add(null, Path.Combine(Path.GetDirectoryName(typeof(Arinc633FlightPlanTests).Assembly.Location), "PPS", "FlightPlan.xsd"));
+                XDocument.Load(file).Validate(schemas, (o, e) => Assert.Fail(e.Message));
             }
         }
     }

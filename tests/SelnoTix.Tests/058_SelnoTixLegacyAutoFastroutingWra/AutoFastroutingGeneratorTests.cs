@@ -14,7 +14,9 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
 {
     // Fastrouting's auto-route search (065 frmStartAutoRoute) through the wrapper, the façade (021) and the
     // engine (143) on the shared NAV2 data set, EDDF to EDDM.
-    [Collection("Auto-route engine")]
+    // In the installation tests' collection: the SID/STAR entities of the shared NAV2 data set cache their paths
+    // unguarded, and the installation tests read the same airports' procedures.
+    [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
     public class AutoFastroutingGeneratorTests
     {
         private static readonly clsAPT Eddf = new clsAPT(new clsPosition(50.033, 8.57), "EDDF"), Eddm = new clsAPT(new clsPosition(48.354, 11.786), "EDDM");
