@@ -28,13 +28,11 @@ using SelnoTix.Foundation.ASWebServices.WebServiceFactory;
 using SelnoTix.Foundation.ASWebServices.WebServiceSpecification;
 using SelnoTix.FlightList;
 using SelnoTix.FlightPlanning;
-#if PART112
 using SelnoTix.FlightPlanning.View;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.CalculationLog;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.FuelComparers;
 using SelnoTix.FlightPlanning.ViewModel.PDPPlanning.Interfaces;
-#endif
 using FlightPlanningSystem.ViewModel;
 using SelnoTix.FlightPlanningViewBaseClasses.Utility;
 using SelnoTix.Legacy;
@@ -53,9 +51,7 @@ using ASInterfaces.UserInterfaces;
 using SelnoTix.AcuKwikViewer;
 using SelnoTix.DataEditor;
 using SelnoTix.EtopsAreaManager;
-#if PART109
 using FlightAgenda;
-#endif
 using FlowInformationAndTracks;
 using GalaSoft.MvvmLight.Threading;
 using Infrastructure;
@@ -208,23 +204,17 @@ namespace FlightPlanningSystem
             {
                 user = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetAllInstalledUsers().FirstOrDefault();
             }
-#if PART112
             new SelnoTix.FlightPlanning.View.PreviewItem_MapView(user);
-#endif
         }
 
         private void PreloadFlightEnvelopeView()
         {
-#if PART112
             new FlightEnvelopeView();
-#endif
         }
 
         private void PreloadATCSheetView()
         {
-#if PART112
             new FlightATCInfoView();
-#endif
         }
 
         /// <summary>
@@ -248,16 +238,12 @@ namespace FlightPlanningSystem
 
         private void PreloadEditRouteView()
         {
-#if PART112
             new EditRouteView();
-#endif
         }
 
         private void PreloadBasicFlightView()
         {
-#if PART112
             new BasicDataView();
-#endif
         }
         #endregion
 
@@ -518,9 +504,7 @@ namespace FlightPlanningSystem
         {
             // Each module is registered under its own name. Unity keeps named registrations of the
             // same interface separate, so a duplicate name would replace an earlier module.
-#if PART112
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightPlanningModuleSpecification), "FlightPlanning");
-#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(UploadDocumentsModuleSpecification), "UploadDocuments");
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightListModuleSpecification), "FlightList");
 
@@ -528,15 +512,9 @@ namespace FlightPlanningSystem
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(AcuKwikViewerModuleSpecification), "AcuKwik");
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(RouteEditorModuleSpecification), "Route Editor");
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(NavDatabaseViewerModuleSpecification), "Databases");
-#if PART064
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(EtopsAreaModuleSpecification), "EtopsAreas");
-#endif
-#if PART109
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlightAgendaModuleSpecification), "Flight Agenda");
-#endif
-#if PART116
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(ICAOFplLiteModuleSpecification), "ICAOFplLiteModuleSpecification");
-#endif
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(WPFModule.AirportInformation.ModuleSpecification), LocalizedText.ModuleName);
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(FlowInformationAndTracks.ModuleSpecification), FlowInformationAndTracks.Resources.TextResources.ModuleName);
             Infrastructure.ModuleContainer.Modules.RegisterType(typeof(IModuleSpecification), typeof(AircraftConfiguration.ModuleSpecification), AircraftConfiguration.Resources.TextResources.ModuleName);
@@ -581,10 +559,8 @@ namespace FlightPlanningSystem
 
                 // Registered as a singleton, so every resolve shares one factory built with the
                 // chosen comparer type.
-#if PART112
                 Infrastructure.ServiceLocator.Services.RegisterSingleton<IPDPFuelComparerFactory, PDPFuelComparerFactory>(new InjectionConstructor(comparerType));
                 Infrastructure.ServiceLocator.Services.RegisterType<ICalculationLogAppender, CalculationLogAppender>();
-#endif
             }
             catch (Exception ex)
             {
@@ -598,10 +574,8 @@ namespace FlightPlanningSystem
             // later resolves get the same objects that are wired here.
             Infrastructure.ServiceLocator.Services.RegisterType(typeof(MainWindow), new Unity.Lifetime.ContainerControlledLifetimeManager());
             Infrastructure.ServiceLocator.Services.RegisterType(typeof(MainViewModel), new Unity.Lifetime.ContainerControlledLifetimeManager());
-#if PART112
             // MainViewModel.EditFlight resolves the flight planning module from this container: its specification.
             Infrastructure.ServiceLocator.Services.RegisterType<IModuleSpecification, FlightPlanningModuleSpecification>();
-#endif
 
             MainWindow = Infrastructure.ServiceLocator.Services.Resolve<MainWindow>();
             MainWindow.DataContext = Infrastructure.ServiceLocator.Services.Resolve<MainViewModel>();

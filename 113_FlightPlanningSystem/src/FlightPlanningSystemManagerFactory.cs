@@ -13,9 +13,7 @@ using SelnoTix.Domain.ManagerFactory;
 using SelnoTix.Domain.Aircraft;
 using SelnoTix.Domain.ASFlight.Mediator.Managers;
 
-#if PART109
 using ASFlightAgenda.Mediator;
-#endif
 using ASInterfaces.ManagerInterfaces;
 using Unity;
 
@@ -124,12 +122,10 @@ namespace FlightPlanningSystem
             return MStandardFuelpolicyManager.CreateManagerInstance((IUserSpecificManagersRepository)owner);
         }
         
-#if PART109
         public IMFlightAgendaManager CreateFlightAgendaManager(IManagersRepository owner)
         {
             return MFlightAgendaManager.CreateManagerInstance((IUserSpecificManagersRepository)owner);
         }
-#endif
 
         public IMRWAnalysisManager CreateRunwayAnalysisManager(IManagersRepository owner)
         {

@@ -899,10 +899,8 @@ namespace FlightPlanningSystem.ViewModel
                 // The module is resolved through the container with the specification passed as
                 // the "constructorArgument" override, so that parameter name must match the
                 // FlightPlanningModule constructor.
-#if PART112
                 var r = (FlightPlanningModule)Infrastructure.ServiceLocator.Services.Resolve(typeof(FlightPlanningModule), new ParameterOverride("constructorArgument", spec));
                 OpenModule(r);
-#endif
             }
         }
 
@@ -1110,12 +1108,10 @@ namespace FlightPlanningSystem.ViewModel
                 dfspec.ApplicationVersion = ApplicationVersionString;
                 dfspec.FlightPlanningUseCase = EFlightPlanningUseCase.DraftFlight;
 
-#if PART112
                 var flightPlanningModule = new FlightPlanningModule(new FlightPlanningModuleSpecification(), dfspec);
                 (flightPlanningModule.Content.DataContext as SelnoTix.FlightPlanning.ViewModel.FlightViewModel).SetDraftFlightMetaData(dftMetaData);
 
                 OpenModule(flightPlanningModule);
-#endif
             }
             catch (ASAircraftDataLoadException aircraftDataLoadException)
             {
