@@ -5,6 +5,7 @@ Imports SelnoTix.Foundation.ASWebServices.FlightPlanValidationAndRouteAssistance
 Imports SelnoTix.Legacy.Navigation
 Imports SelnoTix.Legacy.NavItems
 Imports SelnoTix.VB.Tests.MapTests
+Imports System.Windows.Forms
 
 Namespace RouteTesterTests
     ' The route tester on the NAV2 data set of MapNav2; the flight-plan validation service of the
@@ -18,7 +19,7 @@ Namespace RouteTesterTests
             m_BackEnd = backEnd
         End Sub
 
-        Private Shared Function Apt(ByVal id As String) As clsAPT
+        Friend Shared Function Apt(ByVal id As String) As clsAPT
             Return NavigationDataManagerHelper().FindApt(id)
         End Function
 
@@ -84,19 +85,34 @@ Namespace RouteTesterTests
     ' The route tester on the installation of the collection.
     <Collection(FastroutingSharedData.InstalledSuite.Name)>
     Public Class RouteTesterInstalledTests
+        Implements IClassFixture(Of SuitePrograms.BackEnd)
+
+        Private ReadOnly m_BackEnd As SuitePrograms.BackEnd
+
+        Public Sub New(ByVal backEnd As SuitePrograms.BackEnd)
+            m_BackEnd = backEnd
+        End Sub
+
+        ' A user of an account in the folder (the flight-plan validation service knows PPS-DEMO), with an
+        ' A320 aircraft file: 1000-byte blocks, the type of flight, type, WTC, equipment and SSR in block 2,
+        ' the level table in block 10, the speeds in block 12.
+        Private Shared Function UserWithAircraft(ByVal folder As String, Optional ByVal accountName As String = "London Air") As SelnoTix.Legacy.LegacyPPSUser
+            Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, accountName, New SelnoTix.Utility.ASIoUtility.ASDirectory(folder))
+            Dim blocks(12 * 1000 - 1) As Byte
+            Text.Encoding.ASCII.GetBytes("A320").CopyTo(blocks, 99)
+            Text.Encoding.ASCII.GetBytes("SA320MSDFGHIRWY   S").CopyTo(blocks, 1000 + 8)
+            BitConverter.GetBytes(CShort(350)).CopyTo(blocks, 9 * 1000 + 99)
+            BitConverter.GetBytes(CShort(460)).CopyTo(blocks, 11 * 1000 + 99)
+            File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(SelnoTix.Legacy.PPS2CBSettings.AssetsDir(account)).FullName, "A320.ac6"), blocks)
+            Return New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
+        End Function
+
         ' J2: the message from the flight's data: the destination is a user airport of the installed
         ' user-airport list, the departure is NAV2's; an airport found in neither gives no message.
         <Fact>
         Public Sub AtcFlightPlanNamesTheUserAirport()
             Dim folder = Path.Combine(Path.GetTempPath(), "p139", Guid.NewGuid().ToString("N"))
-            Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "LON", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(folder))
-            Dim user As New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
-            ' The aircraft file: 1000-byte blocks, the level table in block 10, the speeds in block 12.
-            Dim blocks(12 * 1000 - 1) As Byte
-            Text.Encoding.ASCII.GetBytes("A320").CopyTo(blocks, 99)
-            BitConverter.GetBytes(CShort(350)).CopyTo(blocks, 9 * 1000 + 99)
-            BitConverter.GetBytes(CShort(460)).CopyTo(blocks, 11 * 1000 + 99)
-            File.WriteAllBytes(Path.Combine(Directory.CreateDirectory(SelnoTix.Legacy.PPS2CBSettings.AssetsDir(account)).FullName, "A320.ac6"), blocks)
+            Dim user = UserWithAircraft(folder)
             Dim aircraft As New PPSData.clsAcftData()
             aircraft.Load(user, "A320")
             Try
@@ -108,6 +124,69 @@ Namespace RouteTesterTests
                     Assert.Null(RouteTester.RouteTester.Instance(MapNav2.DataSet()).GetATCFPL(user, aircraft, "EDDF", "XNON", 350, "ANEKI UL975 TABUM",
                                                                                               New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), "TST01", EDTOATCFlightRules.I))
                 End Using
+            Finally
+                Directory.Delete(folder, True)
+            End Try
+        End Sub
+
+        ' The test window's thread as the program's message loop runs it: what is posted to it (the
+        ' Test button's worker completion) runs between its messages. (Mono's own Windows Forms
+        ' context posts to the thread that first made one in the process.)
+        Private Class WindowThread
+            Inherits Threading.SynchronizationContext
+            Public ReadOnly Posted As New Concurrent.ConcurrentQueue(Of Action)
+
+            Public Overrides Sub Post(ByVal d As Threading.SendOrPostCallback, ByVal state As Object)
+                Posted.Enqueue(Sub() d(state))
+            End Sub
+        End Class
+
+        ' J1: TestRoute builds the flight's message and opens the test window with it, without waiting
+        ' (so it returns an empty text); the window's Test button has the service validate it. The
+        ' window runs on a thread of its own, which pumps its messages and closes it.
+        <Fact>
+        Public Sub TestRouteOpensTheWindowOnTheMessage()
+            ValneMexTests.Display.Ensure()
+            WebServiceFactoryFacade.RegisterFlightPlanValidationService(m_BackEnd.Url("FlightPlanValidationService"))
+            SelnoTix.Legacy.Connectivity.Network.IsConnected = True
+            Dim folder = Path.Combine(Path.GetTempPath(), "p139", Guid.NewGuid().ToString("N"))
+            Dim user = UserWithAircraft(folder, "PPS-DEMO")
+            Dim failure As Exception = Nothing
+            Dim thread As New Threading.Thread(
+                Sub()
+                    Try
+                        Using New InstalledUserAirports(user)
+                            Assert.Equal("", RouteTester.RouteTester.Instance(MapNav2.DataSet()).TestRoute(user, "A320", 350, RouteTesterTests.Apt("EDDF"), RouteTesterTests.Apt("EDDM"),
+                                "ANEKI UL975 TABUM", New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), EDTOATCFlightRules.I))
+                        End Using
+                        Using window = Application.OpenForms.OfType(Of WebTestRoute)().Single()
+                            Assert.Contains("(FPL-A320-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S", window.Controls.Find("txtFPLText", True).Single().Text)
+                            Assert.Contains("-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-EDDM0115", window.Controls.Find("txtFPLText", True).Single().Text)
+                            Dim messages As New WindowThread()
+                            Threading.SynchronizationContext.SetSynchronizationContext(messages)
+                            CType(window.Controls.Find("btnTest", True).Single(), Button).PerformClick()
+                            Dim response = window.Controls.Find("txtResponse", True).Single()
+                            Dim deadline = Date.UtcNow.AddSeconds(30)
+                            Dim posted As Action = Nothing
+                            While response.Text = "" AndAlso Date.UtcNow < deadline
+                                While messages.Posted.TryDequeue(posted)
+                                    posted()
+                                End While
+                                Application.DoEvents()
+                                Threading.Thread.Sleep(20)
+                            End While
+                            Assert.Equal("FPL validation succeeded", response.Text)
+                            window.Close()
+                        End Using
+                    Catch ex As Exception
+                        failure = ex
+                    End Try
+                End Sub) With {.IsBackground = True}
+            thread.SetApartmentState(Threading.ApartmentState.STA)
+            thread.Start()
+            Try
+                Assert.True(thread.Join(120000), "the test window did not close within two minutes")
+                If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
             Finally
                 Directory.Delete(folder, True)
             End Try
