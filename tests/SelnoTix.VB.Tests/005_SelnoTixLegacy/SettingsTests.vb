@@ -6,6 +6,12 @@ Namespace LegacySettings
     Public Class SettingsTests
         Private Const Base As String = "Software\SELNOTIX\Legacy\"
 
+        ' Mono shares one registry handle per key: another class that removed or rewrote the vendor key closes the key
+        ' that the settings reader keeps open, so each test builds the reader anew.
+        Public Sub New()
+            GetType(MSettingsManager).GetField("m_Instance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        End Sub
+
         ' J1: a setting is written under App\Section and read back; a missing one gives the default.
         <Fact>
         Public Sub SavedSettingIsReadBackAndUpdated()
