@@ -71,8 +71,8 @@ namespace SelnoTix.Controller.FlightDataController
 
         public ASMass AircraftDryOperatingMass => OrZero(FlightSpec?.DryOperatingMass);
 
-        /// <summary>The dry operating mass in use: the user's, when given, else the aircraft's.</summary>
-        public ASMass DryOperatingMass => OrZero(FlightSpec?.DryOperatingMass);
+        /// <summary>112's name of AircraftDryOperatingMass: the user's, when given, else the aircraft's.</summary>
+        public ASMass DryOperatingMass => AircraftDryOperatingMass;
 
         /// <summary>The payload: zero fuel mass less the dry operating mass.</summary>
         public ASMass AircraftTrafficLoad => AircraftZeroFuelMass - AircraftDryOperatingMass;
