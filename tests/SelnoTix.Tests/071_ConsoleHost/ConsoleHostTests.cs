@@ -6,8 +6,7 @@ using Xunit;
 namespace SelnoTix.Tests.ConsoleHost
 {
     /// <summary>
-    /// ConsoleHost.exe, the GarneRix UI launcher, as a user starts it. (J2, a client on the pipe, is
-    /// not run: Mono has no client channel for the named-pipe binding.)
+    /// ConsoleHost.exe, the GarneRix UI launcher, as a user starts it, and 050's client of its pipe.
     /// </summary>
     public class ConsoleHostTests
     {
@@ -39,6 +38,17 @@ namespace SelnoTix.Tests.ConsoleHost
                     if (!host.HasExited) host.Kill();
                 }
             }
+        }
+
+        // J2: 050's client reaches the host at the user's pipe address over the named-pipe binding;
+        // Mono's WCF has no client channel for that binding (README), so the call stops there.
+        [Fact]
+        public void ClientStopsAtMonosMissingNamedPipeChannel()
+        {
+            var address = new System.ServiceModel.EndpointAddress("net.pipe://localhost/GarneRixUIWrapper/service/" + System.Environment.UserName);
+            var client = new SelnoTix.Domain.ASRWAnalysis.OpenGarneRixUIServiceReference.CallUIServiceClient(new System.ServiceModel.NetNamedPipeBinding(), address);
+            var error = Assert.Throws<System.InvalidOperationException>(() => client.AliveGarneRixUI());
+            Assert.Contains("IDuplexSessionChannel", error.Message);
         }
     }
 }
