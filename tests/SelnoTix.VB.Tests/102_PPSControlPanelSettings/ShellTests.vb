@@ -44,6 +44,17 @@ Namespace ControlPanelSettingsTests
                 Return messages.Seen.ToArray()
             End Using
         End Function
+
+        ' Clicks the button of the page that the main window shows and gives the messages shown,
+        ' then "shown" or "hidden" for the page.
+        Public Function ClickOnPage(ByVal button As String) As String()
+            Using messages As New Dialogs()
+                Dim page = m_Shell.MdiChildren.Last()
+                OnlineSpecifyAptsTests.Member(Of Button)(page, button).PerformClick()
+                Application.DoEvents()
+                Return messages.Seen.Concat({If(page.Visible, "shown", "hidden")}).ToArray()
+            End Using
+        End Function
     End Class
 
     <Collection(FastroutingSharedData.InstalledSuite.Name)>
@@ -91,6 +102,27 @@ Namespace ControlPanelSettingsTests
             OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors) seen = shell.ClickItem("ItemPPSMisc"))
 
             Assert.Contains(seen, Function(m) m.StartsWith("Unable to start"))
+        End Sub
+
+        ' J5: the live update page, opened from its item, stops where PPS8 keeps no live update
+        ' folder: Reset, answered Yes, tells nothing more; OK tells that the old files were not
+        ' cleaned up and the choice not saved, then "Settings saved", and hides the page; the
+        ' choice (UpdateItems.txt) is not written.
+        <Fact>
+        Public Sub LiveUpdateSettingsStopAtPPS8()
+            Dim opened, reset, ok As String()
+            Dim shell = Me.Shell()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 opened = shell.ClickItem("ItemLiveSettings")
+                                                 reset = shell.ClickOnPage("ButtonReset")
+                                                 ok = shell.ClickOnPage("ButtonOk")
+                                             End Sub)
+
+            Assert.Empty(opened)
+            Assert.Equal({"Are you sure?: Everything will be re-downloaded by the next live-update connection.", "shown"}, reset)
+            Assert.Equal({"Error cleaning up old files: Error deleting old files.. Please manually delete ppsmet*.zip files in pps directory. Error:" & New NotImplementedException().Message,
+                          "Error saving settings: PPSTempDir not supported in PPS8", "Settings saved: ok", "hidden"}, ok)
+            Assert.False(File.Exists(Path.Combine(SelnoTix.Legacy.PPS2CBSettings.PPSTempDir, "UpdateItems.txt")))
         End Sub
     End Class
 End Namespace
