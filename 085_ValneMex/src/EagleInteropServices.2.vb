@@ -30,12 +30,10 @@ Partial Friend Class EagleInteropServices
         Return CType(fpc.CalcLandingWeight(mode), ErrCodes)
     End Function
 
-    ''' <summary>The report of the last calculation.</summary>
-    Public ReadOnly Property RequestReport As String
-        Get
-            Return fpc.RequestReport
-        End Get
-    End Property
+    ''' <summary>Submits the flight's report request (release data) to the engine.</summary>
+    Public Function RequestReport() As ErrCodes
+        Return CType(fpc.RequestReport(), ErrCodes)
+    End Function
 
     Public Property CostIndex As Integer
         Get

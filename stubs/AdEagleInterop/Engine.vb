@@ -380,7 +380,7 @@ Namespace AdEagleInterop
         ''' <summary>
         ''' Takeoff weight: 0 when done, 2 when the origin or a weight is missing (the codes of the
         ''' caller's ErrCodes). MRTW is the structural MTOW, else the planned weight UserWeight; each
-        ''' added runway gets it, ranked in the order added.
+        ''' added runway gets it, ranked in the order added. The wind of the calculation is the wind set.
         ''' </summary>
         Public Function CalcTakeoffWeight(mode As Integer) As Integer
             ErrorMessage = String.Empty
@@ -390,6 +390,7 @@ Namespace AdEagleInterop
                 Return 2
             End If
             MRTW = limit
+            windDir = WindDirSet : windSpeed = WindSpeedSet
             LimitCode = "S" : LimitText = "Structural"
             SolutionID = ApCodeOrigin & "-" & Runway
             For i As Integer = 1 To MultiRwys.Count
@@ -416,12 +417,16 @@ Namespace AdEagleInterop
             Return 0
         End Function
 
-        ''' <summary>The report of the last calculation.</summary>
-        Public ReadOnly Property RequestReport As String
-            Get
-                Return "<Report RequestID=""" & RequestID & """ Origin=""" & ApCodeOrigin & """ MRTW=""" & MRTW & """ LimitCode=""" & LimitCode & """/>"
-            End Get
-        End Property
+        ''' <summary>
+        ''' Takes the flight's report request (the release data): 0 when taken, -1 (takeoff parameters
+        ''' missing) without origin or planned takeoff weight, -2 (landing parameters missing) without
+        ''' destination or planned landing weight.
+        ''' </summary>
+        Public Function RequestReport() As Integer
+            If ApCodeOrigin.Trim = String.Empty OrElse PTOW <= 0 Then Return -1
+            If ApCodeDest.Trim = String.Empty OrElse PLDW <= 0 Then Return -2
+            Return 0
+        End Function
 
         ''' <summary>Forgets every input and result.</summary>
         Public Sub Clear()

@@ -6,7 +6,9 @@
 //   <statements separated by ';', in the SQL that this stand-in runs (T-SQL forms of Translator.cs, SQLite otherwise)>
 // Its text is kept in the table StandInProcedure; a call runs its statements with the call's parameters (and the
 // declared defaults). An OUTPUT parameter gets the first column of the last row that a statement
-// "SELECT <value> AS @Result [FROM ...]" returns (that statement gives no result set).
+// "SELECT <value> AS @Result [FROM ...]" returns (that statement gives no result set). A batch calls one with
+// EXEC [[catalog].[dbo].]Name <value>, @Second = <value>, ... (literals, NULL or the batch's parameters; unnamed ones
+// by position); a procedure of another catalog runs in that catalog.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -119,6 +121,12 @@ namespace SqlServerStandIn
                     Detach(detach.Groups["name"].Value);
                     continue;
                 }
+                Match exec = Regex.Match(statement, @"^\s*EXEC(UTE)?\s+(?<name>(\[?\w+\]?\s*\.\s*){0,2}\[?\w+\]?)(?<args>.*)$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+                if (exec.Success)
+                {
+                    results.AddRange(ExecuteProcedure(exec.Groups["name"].Value, Arguments(exec.Groups["args"].Value, parameters)));
+                    continue;
+                }
                 Match ifElse = Translator.IfElse.Match(statement);
                 if (ifElse.Success)
                 {
@@ -159,9 +167,38 @@ namespace SqlServerStandIn
             File.Delete(file);
         }
 
-        /// <summary>Runs a stored procedure kept by CREATE PROCEDURE; output parameters are set in <paramref name="parameters"/>.</summary>
+        /// <summary>
+        /// The arguments of EXEC name a, @p = b, ...: literals, NULL or the batch's parameters; an unnamed one is
+        /// @p0, @p1, ... by its position.
+        /// </summary>
+        private static Dictionary<string, object> Arguments(string text, IDictionary<string, object> parameters)
+        {
+            var values = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
+            int position = 0;
+            foreach (Match a in Regex.Matches(text, @"\G\s*,?\s*((?<name>@\w+)\s*=\s*)?(N?'(?<text>(?:[^']|'')*)'|(?<value>[^,\s]+))", RegexOptions.IgnoreCase))
+            {
+                string v = a.Groups["value"].Value;
+                object value = a.Groups["text"].Success ? a.Groups["text"].Value.Replace("''", "'")
+                    : v.Equals("NULL", StringComparison.OrdinalIgnoreCase) ? DBNull.Value
+                    : v.StartsWith("@") ? (parameters.TryGetValue(v, out object p) ? p : DBNull.Value)
+                    : long.TryParse(v, NumberStyles.Integer, CultureInfo.InvariantCulture, out long l) ? l
+                    : double.TryParse(v, NumberStyles.Float, CultureInfo.InvariantCulture, out double d) ? (object)d : v;
+                values[a.Groups["name"].Success ? a.Groups["name"].Value : "@p" + position] = value;
+                position++;
+            }
+            return values;
+        }
+
+        /// <summary>
+        /// Runs a stored procedure kept by CREATE PROCEDURE; output parameters are set in <paramref name="parameters"/>.
+        /// A procedure named [catalog].[dbo].[name] of another catalog runs in that catalog.
+        /// </summary>
         public List<Result> ExecuteProcedure(string name, IDictionary<string, object> parameters)
         {
+            string[] parts = Regex.Split(name.Trim(), @"\s*\.\s*").Select(part => part.Trim('[', ']')).ToArray();
+            if (parts.Length == 3 && parts[0].Length > 0 && !parts[0].Equals(Database, StringComparison.OrdinalIgnoreCase))
+                using (var other = new Engine(m_Folder, parts[0]))
+                    return other.ExecuteProcedure(parts[2], parameters);
             name = Regex.Replace(name, @"^(\[?\w+\]?\.)*\[?|\]$", "");
             var found = Run("SELECT Text FROM StandInProcedure WHERE Name = @Name", new Dictionary<string, object> { { "@Name", name } });
             if (found.Rows.Count == 0)
@@ -170,9 +207,14 @@ namespace SqlServerStandIn
             Match head = Regex.Match(text, @"^\s*CREATE\s+PROC(EDURE)?\s+\S+(?<params>.*?)\bAS\b(?<body>.*)$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
             var values = new Dictionary<string, object>(parameters, StringComparer.OrdinalIgnoreCase);
             var outputs = new List<string>();
+            int position = 0;
             foreach (Match p in Regex.Matches(head.Groups["params"].Value, @"(?<name>@\w+)\s+[\w\.]+(\s*\([^)]*\))?(\s*=\s*(?<def>'[^']*'|[-\w\.]+))?(?<out>\s+OUT(PUT)?)?", RegexOptions.IgnoreCase))
             {
                 string pname = p.Groups["name"].Value;
+                // an argument given by position
+                if (!values.ContainsKey(pname) && values.TryGetValue("@p" + position, out object given))
+                    values[pname] = given;
+                position++;
                 if (!values.ContainsKey(pname))
                     values[pname] = !p.Groups["def"].Success || p.Groups["def"].Value.Equals("NULL", StringComparison.OrdinalIgnoreCase) ? (object)DBNull.Value : p.Groups["def"].Value.Trim('\'');
                 if (p.Groups["out"].Success)

@@ -14,7 +14,7 @@ Namespace ValneMexTests
             Display.Ensure()
         End Sub
 
-        Private Shared Function Xml(ByVal text As String) As XmlDocument
+        Friend Shared Function Xml(ByVal text As String) As XmlDocument
             Dim doc As New XmlDocument
             doc.LoadXml(text)
             Return doc
@@ -83,7 +83,7 @@ Namespace ValneMexTests
 
 
         ' Writes a settings file the way the program reads it: each byte is 255 less the character.
-        Private Shared Sub WriteInverted(ByVal name As String, ByVal text As String)
+        Friend Shared Sub WriteInverted(ByVal name As String, ByVal text As String)
             Dim path As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), name)
             IO.File.WriteAllBytes(path, text.Select(Function(c) CByte(255 - AscW(c))).ToArray())
         End Sub
@@ -186,9 +186,7 @@ Namespace ValneMexTests
         End Sub
 
         ' J9 error path: a report request without its aircraft type is answered with the report's
-        ' id, the bad-parameter status and the reason, without a database lookup. (The report's
-        ' lookups, J8's release and J10's unit lookups go to SQL Server with Integrated Security,
-        ' which Mono's SqlClient does only through Kerberos.)
+        ' id, the bad-parameter status and the reason, without a database lookup.
         <Fact>
         Public Sub ReportRequestWithoutAircraftTypeIsRefused()
             basMain.xmlRequest = Xml("<RetrieveReport><report id=""r7""/></RetrieveReport>")
