@@ -10,8 +10,9 @@ Namespace ValmeToTests
     ' granted, so these tests start behind that check) on the display of the tests, with the AMEXSY
     ' service of a stand-in back-end of its own. Its users are accounts PPS-DEMO and PPS-CARGO;
     ' their passwords go to the service as the legacy user gives them (Base64), so the back-end's
-    ' copy of users.txt gets them in that form.
-    <Collection("SuitePrograms")>
+    ' copy of users.txt gets them in that form. The application runs on the installation of the
+    ' Fastrouting tests, as Form1 starts it on a PPS installation (the print reads its folders).
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
     Public Class ValmeToTests
         Implements IClassFixture(Of BackEnd), IDisposable
 
@@ -291,35 +292,36 @@ Namespace ValmeToTests
             Assert.Contains(Sent(), Function(l) l.Contains(";4711;FPL;EDDFZPZX;") AndAlso l.Contains(";(FPL-DLH400-IS\n") AndAlso l.Contains("REG/DAIBA EET/EDWW0030"))
         End Sub
 
-        ' J13 up to the PDF: the history of each selected flight, its messages with their times, a
-        ' page of its own each. (The program's own call writes the PDF into My Documents and opens
-        ' it in the default reader; here 016's PDF engine, which that call runs, writes it into a
-        ' folder of the test's.)
+        ' J13: the Print preview button prints the history of each selected flight, its messages with
+        ' their times, a page of its own each: 016's creator writes the PDF into My Documents\PPSToPdf
+        ' (under Mono the HOME that the process started with), then opens it in the default reader,
+        ' which Mono 6.8 can't start here, so the program tells of an unknown launch error.
         <Fact>
-        Public Sub HistoryPrintHasAPagePerFlight()
+        Public Sub HistoryPrintIsAPdfWithAPagePerFlight()
             Dim viewer = Open()
             [Select](viewer, "DEM101")
             Grid(viewer).SelectedItems.Add(Grid(viewer).GetRows().First(Function(r) CStr(r.Cells("ATCId").Value) = "DLH400").Position)
-            Dim text As String
-            Using errors As New Dialogs()
-                text = CStr([Call](viewer, "GetAMEXSYHistoryText"))
-                Assert.True(errors.Seen.Count = 0, String.Join(Environment.NewLine, errors.Seen))
-            End Using
-            Assert.StartsWith("Start ServerPdfMaker Page Properties", text)
-            Assert.Contains("15-12-2026 09:00" & vbCrLf & "(FPL-DEM101", text)
-            Assert.Contains("01-01-2024 06:00" & vbCrLf & "(FPL-DLH400", text)
-            Dim folder = Path.Combine(Path.GetTempPath(), "p103", Guid.NewGuid().ToString("N"))
+            Dim folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "PPSToPdf")
+            Dim made = Not Directory.Exists(folder)
+            Dim before = If(made, New String() {}, Directory.GetFiles(folder))
             Try
-                Dim file As String
-                Using engine As New SELNOTIX.ZALDEDORToPdf(text, "", "", "", True)
-                    file = engine.CreatePdfFile(folder)
+                Using errors As New Dialogs()
+                    Field(Of Button)(viewer, "btnPrintPreview").PerformClick()
+                    Assert.Equal("PPSToPdf - Pdf File Launch Error: An unknown pdf file launch error occurred", String.Join(Environment.NewLine, errors.Seen))
                 End Using
-                Using doc = UglyToad.PdfPig.PdfDocument.Open(file.Replace("\", "/"))
+                Using doc = UglyToad.PdfPig.PdfDocument.Open(Directory.GetFiles(folder).Except(before).Single())
                     Assert.Equal(2, doc.NumberOfPages)
-                    Assert.Contains("DLH400", doc.GetPage(2).Text)
+                    Assert.Contains("15-12-2026 09:00", doc.GetPage(1).Text)
+                    Assert.Contains("(FPL-DEM101", doc.GetPage(1).Text)
+                    Assert.Contains("(FPL-DLH400", doc.GetPage(2).Text)
                 End Using
             Finally
-                If Directory.Exists(folder) Then Directory.Delete(folder, True)
+                If Directory.Exists(folder) Then
+                    For Each written In Directory.GetFiles(folder).Except(before)
+                        File.Delete(written)
+                    Next
+                    If made Then Directory.Delete(folder)
+                End If
             End Try
         End Sub
 
