@@ -23,6 +23,8 @@ Public Class frmMain
     Private WithEvents MainMap As Map.clsMap
     Private Actions As New List(Of String)
     Private PickViaNotVia As Boolean
+    ''' <summary>The airway of the route line being drawn, "" for a direct one; kept with each route point.</summary>
+    Private Airway As String = ""
 
     Private ReadOnly Property NavHelper As NavigationDataHelper
         Get
@@ -46,6 +48,8 @@ Public Class frmMain
 
     ''' <summary>Creates the map for the user and loads the basic data; the map spans departure to destination, or the airway to show.</summary>
     Public Sub LoadForm()
+        StartData.RouteObjects = New PPSData.clsRouteObjects
+        StartData.RouteDataSet = RouteData.CreateRouteDataSet()
         MainMap = New Map.clsMap(StartData.CurrentUser, Me)
         MainMap.Dock = DockStyle.Fill
         MainMap.PBox.BringToFront()
@@ -55,6 +59,9 @@ Public Class frmMain
         If StartData.StartUpMode = FastroutingMode.ShowAirway AndAlso Not String.IsNullOrEmpty(StartData.AirwayId) Then Airway = MainMap.FindAirway(StartData.AirwayId, 0, True)
         If StartData.ADEP IsNot Nothing AndAlso StartData.DEST IsNot Nothing Then
             MainMap.Initialize(StartData.ADEP.Position, StartData.DEST.Position)
+            ' The map keeps the navaids near each airport (DepDestNAVList) around these positions.
+            StartData.ADEPAirwayRefPosition = StartData.ADEP.Position
+            StartData.DESTAirwayRefPosition = StartData.DEST.Position
         ElseIf Airway IsNot Nothing AndAlso Airway.AwySegments.Count > 0 Then
             ' The airway to show spans the map.
             Dim Points = Airway.AwySegments.Select(Function(s) s.Position).ToList()
@@ -93,7 +100,7 @@ Public Class frmMain
         If String.IsNullOrEmpty(ATCRoute) OrElse ATCRoute = "NEWROUTE" OrElse StartData.ADEP Is Nothing Then Exit Sub
         Dim Objects As PPSData.clsRouteObjects = StartData.RouteObjects
         Dim LastItem As New clsMapItem(StartData.ADEP)
-        Dim Airway As String = ""
+        Airway = ""
         For Each Token As String In ATCRoute.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             If Token = "DCT" OrElse Token = StartData.ADEP.Id OrElse (StartData.DEST IsNot Nothing AndAlso Token = StartData.DEST.Id) Then Continue For
             If NavHelper.IsAirway(Token) Then
@@ -113,6 +120,7 @@ Public Class frmMain
             Airway = ""
             LastItem = Item
         Next
+        Airway = ""
         If StartData.DEST IsNot Nothing Then MainMap.NewRouteLine(Objects, LastItem.Position, New clsMapItem(StartData.DEST), True)
         MainMap.UpdateMap(Objects)
     End Sub
@@ -132,6 +140,7 @@ Public Class frmMain
     ''' <summary>Draws an auto-route's result in place of the route on the map: its legs' end points, along their airways.</summary>
     Public Sub DrawRoute(ByVal Route As clsRoute)
         StartData.RouteObjects = New PPSData.clsRouteObjects
+        RouteData.ClearRouteDataSet(StartData.RouteDataSet)
         BuildRoute(String.Join(" ", Route.RouteStart.Concat(Route.RouteSegments).Select(Function(s) (s.Airway & " " & s.SlutId).Trim)))
         MainMap.Refresh()
     End Sub
@@ -210,6 +219,12 @@ Public Class frmMain
         OnMapAction(Action)
     End Sub
 
+    ''' <summary>Each point added to the route gets its row in the route data set: the airway to it ("DCT" for a direct line) and its level.</summary>
+    Private Sub MainMap_Map_RouteObjectAdded(ByVal Item As clsMapItem) Handles MainMap.Map_RouteObjectAdded
+        RouteData.AddToRouteDS(StartData.RouteDataSet, If(Airway = "", "DCT", Airway), Item.Id, CStr(If(Item.Flightlevel > 0, Item.Flightlevel, StartData.FlightLevel)),
+                               CStr(If(Item.ATCFlightlevel > 0, Item.ATCFlightlevel, StartData.ATCFlightLevel)), 0, Item.CurrentCruiseTable)
+    End Sub
+
     Private Sub MainMap_Map_Clicked(ByVal Pos As clsPosition, ByVal e As MouseEventArgs) Handles MainMap.Map_Clicked
         Try
             If Not PickViaNotVia Then Exit Sub
@@ -220,7 +235,36 @@ Public Class frmMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Closing the window in normal mode hands the route on the map back to the program that started
+    ''' FastRouting: OutputDir\ATCOUT.PPS, one line "ATC route, level, SID, STAR, distance, target level
+    ''' reached" (the level is still the one FastRouting was started with). An airway's points are
+    ''' written as the airway and the point where it is left; the airports are left out.
+    ''' </summary>
+    Private Sub WriteATCOut()
+        Dim DS As DataSet = StartData.RouteDataSet
+        Dim Tokens As New List(Of String)
+        For i As Integer = 0 To RouteData.GetRouteObjectsCount(DS) - 1
+            Dim Awy As String = RouteData.GetRouteListAWY(DS, i)
+            Dim Point As String = RouteData.GetRouteListName(DS, i)
+            If Point = StartData.StrAdep OrElse Point = StartData.StrDest OrElse (Awy <> "DCT" AndAlso RouteData.GetRouteListAWY(DS, i + 1) = Awy) Then Continue For
+            Tokens.Add(If(Awy = "DCT", Point, Awy & " " & Point))
+        Next
+        Dim Sid As clsMapItem = RouteData.GetRouteListItem(DS, StartData.RouteObjects, "first")
+        Dim Star As clsMapItem = RouteData.GetRouteListItem(DS, StartData.RouteObjects, "lastbutone")
+        IO.File.WriteAllText(IO.Path.Combine(StartData.OutputDir, "ATCOUT.PPS"), String.Join(", ", String.Join(" ", Tokens), StartData.FlightLevel,
+                             If(Sid.Type = MapItemType.Sid, Sid.Id, ""), If(Star IsNot Nothing AndAlso Star.Type = MapItemType.Star, Star.Id, ""),
+                             MainMap.CalcRouteDistance(StartData.RouteObjects), (StartData.FlightLevel = StartData.OrigFlightLevel).ToString.ToUpper))
+    End Sub
+
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Application.Exit below raises this event again for this window, which is closing already.
+        If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub
+        Try
+            If StartData.StartUpMode = FastroutingMode.Normal AndAlso StartData.RouteObjects.Count() > 0 AndAlso Not String.IsNullOrEmpty(StartData.OutputDir) Then WriteATCOut()
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
         If Me.WindowState = FormWindowState.Normal Then
             My.Settings.MainFormSize = Me.Size
             My.Settings.MainFormLocation = Me.Location

@@ -80,7 +80,8 @@ Public Enum FastroutingMode
     Direct = 4
     Viewer = 5
     PriceCalc = 6
-    Regular = 7
+    ' The map's name for the normal start, in which it loads the departure and destination.
+    Regular = Normal
     ETOfromPPS_CIPOffset_And_CIP = 8
     PlanningModeUseAirwayId = 9
 End Enum

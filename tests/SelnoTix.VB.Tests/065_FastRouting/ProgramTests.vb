@@ -18,7 +18,7 @@ Namespace FastRoutingTests
         ' The program on an installation of its own: the NAV2 data set valid now is the navigation
         ' tests' database, and the account's corporate settings, whose features the map's basic
         ' data reads.
-        Private Function NewRun() As ProgramRun
+        Friend Shared Function NewRun(ByVal StandIn As BackEnd) As ProgramRun
             Dim program = New ProgramRun("065_FastRouting", "FastRouting.exe", "WebConfigurationsEndpointAddress", StandIn.Url("WebConfigurations"),
                                          "TokenServiceEndpointAddress", StandIn.Url("TokenService"))
             Dim installation As New PpsInstallation(program, "secret1")
@@ -34,7 +34,7 @@ Namespace FastRoutingTests
         ' the user's basic data.
         <Fact>
         Public Sub StartsFromPpsArgumentsAndOpensTheMap()
-            Using program = NewRun()
+            Using program = NewRun(StandIn)
                 Dim std = Date.Today.AddDays(1).ToString("yyyyMMdd") & "1200"
                 Using p = program.Start("timeout", "40 xvfb-run -a mono """ & program.Exe & """ /ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/" & std & "/ATCROUTE/FFM_UL975_TABUM/")
                     Assert.True(p.WaitForExit(90000), "FastRouting was not stopped")
@@ -52,11 +52,50 @@ Namespace FastRoutingTests
         ' J4: started to show an airway, the map window opens over the airway, titled with it.
         <Fact>
         Public Sub ShowsTheAirwayItWasStartedFor()
-            Using program = NewRun()
+            Using program = NewRun(StandIn)
                 Dim windows = program.WindowsAfter("ShowAirwayUL975")
                 Dim titles = String.Join(" ", Text.RegularExpressions.Regex.Matches(windows, """[^""]+""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value).Distinct())
                 Assert.True(titles.Contains(" - UL975"""), titles)
                 Assert.DoesNotContain("""LOADING ", windows)
+            End Using
+        End Sub
+    End Class
+
+    ' The route handed back: the run's user airports come through the installed CSV configuration in the
+    ' common application data (/usr/share under Mono), which the installed collection's tests share.
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
+    Public Class RouteHandBackTests
+        Implements IClassFixture(Of BackEnd)
+
+        Private ReadOnly StandIn As BackEnd
+
+        Public Sub New(ByVal backEnd As BackEnd)
+            StandIn = backEnd
+        End Sub
+
+        ' J1, J4: the route given on the command line is built on the map; closing the window (Route,
+        ' Exit) ends the program and hands the route back in OUTPUTDIR's ATCOUT.PPS as 137's FastroutingGenerator reads it: the
+        ' airway with the point where it is left, the direct point after it, the level, no SID/STAR,
+        ' the distance and the target level reached.
+        <Fact>
+        Public Sub ClosingTheWindowWritesTheRouteToTheOutputFolder()
+            Using program = ProgramTests.NewRun(StandIn)
+                Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "EKCH", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(program.Folder, "share", "EKCH")))
+                Using New MapTests.InstalledUserAirports(New SelnoTix.Legacy.LegacyPPSUser(1, "pilot1", "pw", account, True))
+                    Dim std = Date.Today.AddDays(1).ToString("yyyyMMdd") & "1200"
+                    Directory.CreateDirectory(Path.Combine(program.Folder, "out"))
+                    Dim script = String.Format("mono ""{0}"" /ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/{1}/OUTPUTDIR/out/ATCROUTE/FFM_UL975_TABUM_DCT_MIQ/ & sleep 30; " &
+                                               "w=$(xdotool search --name "" - EDDF EDDM$"" | head -1); xdotool mousemove --window $w 20 12 click 1; sleep 2; " &
+                                               "xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1; wait $!", program.Exe, std)
+                    Using p = program.Start("timeout", "90 xvfb-run -a sh -c '" & script & "'")
+                        Assert.True(p.WaitForExit(100000), "FastRouting was not stopped")
+                        Assert.Equal(0, p.ExitCode)
+                    End Using
+                End Using
+                Dim fields = program.Text(Path.Combine("out", "ATCOUT.PPS")).Split(","c)
+                Assert.Equal({"FFM UL975 TABUM MIQ", " 350", " ", " "}, fields.Take(4))
+                Assert.InRange(CInt(fields(4)), 150, 250)
+                Assert.Equal(" TRUE", fields(5))
             End Using
         End Sub
     End Class
