@@ -43,7 +43,11 @@ Namespace MapTests
             ' and put back after.
             Dim settings = {"CreateInitDep", "LoadTACANRoutes", "DrawFIR", "DrawGridMora", "DrawAWYLabels", "ShowWaypointInfo", "DistCalcMethod", "MapAreaBuffer", "MaxDepDestAwyDist",
                             "UseNATTracks", "CDR2Closed", "UseLowerAwyNearDest", "MaxRouteDistFactor", "MaxCourseDiff", "STARARRStopDistance", "ARRStopDistance"}.Select(Function(n) GetType(FastRoutingSettings).GetProperty(n))
-            Dim stored = settings.ToDictionary(Function(p) p, Function(p) p.GetValue(Nothing))
+            ' The start data that the load sets are the map's shared state: the other map tests draw with them.
+            Dim loaded = {"AvoidFIR", "UseHomepath", "CreateInitDep", "LoadTacanRoutes", "LoadFIR", "DrawFIR", "ShowAirwayLabels", "ShowWaypointInfo", "DistCalcMethod",
+                             "GCRouteDistanceBuffer", "MaxDepDestAirwayDist", "LoadNAT", "CDR2Closed", "AutorouteUseLowerAwysNearDest", "AutorouteMaxRouteDistFactor",
+                             "AutorouteMaxCourseDiff", "AutorouteStarArrDist", "AutorouteArrDist", "NewStoredRoutes"}.Select(Function(n) GetType(StartData).GetProperty(n))
+            Dim stored = settings.Concat(loaded).ToDictionary(Function(p) p, Function(p) p.GetValue(Nothing))
             For Each setting In settings
                 setting.SetValue(Nothing, "")
             Next
