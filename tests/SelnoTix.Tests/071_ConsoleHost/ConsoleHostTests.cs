@@ -31,7 +31,10 @@ namespace SelnoTix.Tests.ConsoleHost
                     host.StandardInput.Write("x");
                     host.StandardInput.Flush();
                     Assert.True(host.WaitForExit(30000), "the host did not stop on a key");
-                    Assert.DoesNotContain("Exception", host.StandardOutput.ReadToEnd());
+                    // The program's own failures print "Exception:"; Mono at times aborts after Main has
+                    // closed the host, on the pipe listener's pending accept (an assertion naming
+                    // ThreadAbortException), which is the runtime's, not the host's.
+                    Assert.DoesNotContain("Exception:", host.StandardOutput.ReadToEnd());
                 }
                 finally
                 {

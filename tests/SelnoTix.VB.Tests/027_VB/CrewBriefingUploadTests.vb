@@ -101,10 +101,12 @@ Namespace FlightUpload
                 Assert.False(uploader.ShouldAskUserAboutOverwriteDownloadedFlight(notDownloaded))
             Finally
                 ' The Legacy key stays: 005's settings reader keeps it open, and Mono's registry reads nothing through a
-                ' key that was deleted.
+                ' key that was deleted, nor through the reader's handle once another handle on that key is closed, so the
+                ' reader is built anew for the tests after this one.
                 Using legacy = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\SELNOTIX\Legacy")
                     If before Is Nothing Then legacy.DeleteValue("CheckIfFlightsWereDownloadedBeforeUpload", False) Else legacy.SetValue("CheckIfFlightsWereDownloadedBeforeUpload", before)
                 End Using
+                GetType(SelnoTix.Legacy.MSettingsManager).GetField("m_Instance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
                 ASConfiguration.EApplication.StartApplication(New SelnoTix.Domain.ManagerFactory.MManagerFactory())
                 SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
             End Try
