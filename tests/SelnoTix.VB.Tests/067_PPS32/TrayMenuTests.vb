@@ -113,6 +113,27 @@ Namespace TrayTests
             Assert.Contains("Notify Error PPS FlightPlanningSystem not found Error", Click("PPS"))
         End Sub
 
+        ' J5: the CrewBriefing entry starts the link that the control panel service gives for the current user.
+        ' Mono starts no browser for a URL (README), so the test's back-end gives as the link a program of the
+        ' test's, named for the user, that marks that it was started.
+        <Fact>
+        Public Sub CrewBriefingStartsTheUsersLink()
+            StandIn.AddUser("LONanna", "pw", "London Air", "Lena", "Olsen", "false", "true", "Ops")
+            Dim browser = Directory.CreateDirectory(Path.Combine(StandIn.DataFolder, "browser")).FullName
+            Dim opened = Path.Combine(browser, "opened")
+            File.WriteAllText(Path.Combine(browser, "LONanna"), "#!/bin/sh" & vbLf & "touch '" & opened & "'" & vbLf)
+            Process.Start("chmod", "+x """ & Path.Combine(browser, "LONanna") & """").WaitForExit()
+            Dim links = Path.Combine(StandIn.DataFolder, "links.txt")
+            File.WriteAllText(links, File.ReadAllText(links).Replace("https://crewbriefing.invalid/flights?user={user}", browser & "/{user}"))
+
+            Click("CrewBriefing")
+            Dim until = Date.Now.AddSeconds(10)
+            While Not File.Exists(opened) AndAlso Date.Now < until
+                Threading.Thread.Sleep(100)
+            End While
+            Assert.True(File.Exists(opened), "the user's crew briefing link was not started")
+        End Sub
+
         ' J6: price calc for the user stops at its missing program, which the balloon tells.
         <Fact>
         Public Sub MissingPriceCalcIsNotified()
