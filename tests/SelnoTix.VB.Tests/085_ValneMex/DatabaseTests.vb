@@ -35,18 +35,6 @@ Namespace ValneMexTests
             IO.File.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RIF.DAT"))
         End Sub
 
-        Private Shared Function Scalar(ByVal database As String, ByVal sql As String, ParamArray parameters As Object()) As Object
-            Using connection As New SqlClient.SqlConnection(SqlServer.ConnectionString(database))
-                Using command As New SqlClient.SqlCommand(sql, connection)
-                    For i = 0 To parameters.Length - 1 Step 2
-                        command.Parameters.AddWithValue(CStr(parameters(i)), parameters(i + 1))
-                    Next
-                    connection.Open()
-                    Return command.ExecuteScalar()
-                End Using
-            End Using
-        End Function
-
         Private Const Flight As String = "<ATCCode>X1</ATCCode><TrkNum>LH400</TrkNum><FltDate>20261215</FltDate><EtopStartTime>1200</EtopStartTime>" &
             "<Ac>A320</Ac><EngType>CFM</EngType><Orig>EDDF</Orig><Dest>KJFK</Dest><TOLDW>70000</TOLDW><DestLDW>62000</DestLDW><MFPTOW>73500</MFPTOW>" &
             "<MaxTakeoffWt>73500</MaxTakeoffWt><TaxiFuel>200</TaxiFuel><TripFuel>5000</TripFuel><MinTotalFuel>6000</MinTotalFuel><MaxTotalFuel>18000</MaxTotalFuel>"
@@ -57,11 +45,11 @@ Namespace ValneMexTests
         Public Sub OutboundReleaseReplyIsWrittenToItsEventLogRow()
             SqlServer.Execute("PULSAR", "INSERT INTO tblEventLog (SEQ) VALUES (@Seq)", "@Seq", 41)
             basMain.TcpAfterReceive("<ReleaseData Seq=""41""><NewARData Version=""1"" Direction=""Outbound"" RequestID=""rq41"">" & Flight & "<Jet>DABCD</Jet></NewARData></ReleaseData>", New clsTcpData)
-            Dim reply = ValneMexTests.Xml(CStr(Scalar("PULSAR", "SELECT EventReply FROM tblEventLog WHERE SEQ = @Seq", "@Seq", 41))).DocumentElement
+            Dim reply = ValneMexTests.Xml(CStr(SqlServer.Scalar("PULSAR", "SELECT EventReply FROM tblEventLog WHERE SEQ = @Seq", "@Seq", 41))).DocumentElement
             Assert.Equal("NewARDataStatus", reply.Name)
             Assert.Equal("rq41", reply.GetAttribute("RequestID"))
             Assert.Equal("1", reply.GetAttribute("status"))
-            Assert.Equal(Environment.MachineName, Scalar("PULSAR", "SELECT MachineName FROM tblEventLog WHERE SEQ = @Seq", "@Seq", 41))
+            Assert.Equal(Environment.MachineName, SqlServer.Scalar("PULSAR", "SELECT MachineName FROM tblEventLog WHERE SEQ = @Seq", "@Seq", 41))
         End Sub
 
         ' J8: a release-sent report (as the COM interface takes it) marks the release of its serial
@@ -72,7 +60,7 @@ Namespace ValneMexTests
             Dim reply = ValneMexTests.Xml(New AdInterface().Execute("<ReleaseSent msgNumber=""42""><pdtg tid=""t42""/><TagValid>Y</TagValid><SerialTo>9001</SerialTo></ReleaseSent>")).DocumentElement
             Assert.Equal("t42", reply.GetAttribute("tid"))
             Assert.Equal("ok", reply.GetAttribute("result"))
-            Assert.Equal("Y", Scalar("PULSAR", "SELECT TagValid FROM tblRelease WHERE SerialTo = @Serial", "@Serial", 9001))
+            Assert.Equal("Y", SqlServer.Scalar("PULSAR", "SELECT TagValid FROM tblRelease WHERE SerialTo = @Serial", "@Serial", 9001))
         End Sub
 
         ' J8 error paths: an inbound release without its aircraft is not submitted, and its reply names

@@ -63,13 +63,22 @@ Namespace SqlServerStandIn
 
         ' Parameters as name, value pairs ("@Id", 1, "@Name", "EDDF", ...).
         Public Function Execute(ByVal database As String, ByVal sql As String, ParamArray parameters As Object()) As Integer
+            Return Run(database, sql, parameters, Function(command) command.ExecuteNonQuery())
+        End Function
+
+        ' The first column of the first row, parameters as for Execute.
+        Public Function Scalar(ByVal database As String, ByVal sql As String, ParamArray parameters As Object()) As Object
+            Return Run(database, sql, parameters, Function(command) command.ExecuteScalar())
+        End Function
+
+        Private Function Run(Of T)(ByVal database As String, ByVal sql As String, ByVal parameters As Object(), ByVal action As Func(Of SqlCommand, T)) As T
             Using connection As New SqlConnection(ConnectionString(database))
                 Using command As New SqlCommand(sql, connection)
                     For i = 0 To parameters.Length - 1 Step 2
                         command.Parameters.AddWithValue(CStr(parameters(i)), If(parameters(i + 1), DBNull.Value))
                     Next
                     connection.Open()
-                    Return command.ExecuteNonQuery()
+                    Return action(command)
                 End Using
             End Using
         End Function
