@@ -123,8 +123,6 @@ namespace ceTe.DynamicPDF
         public bool AllowPrint { get; set; } = true;
         public bool AllowEdit { get; set; } = true;
         public bool AllowCopy { get; set; } = true;
-        public string OwnerPassword { get; set; }
-        public string UserPassword { get; set; }
     }
 
     public abstract class Color
@@ -187,7 +185,6 @@ namespace ceTe.DynamicPDF
         public static FormFont HelveticaBoldOblique { get; } = new FormFont(Standard14Font.HelveticaBoldOblique);
         public static FormFont Courier { get; } = new FormFont(Standard14Font.Courier);
         public static FormFont CourierBold { get; } = new FormFont(Standard14Font.CourierBold);
-        public static FormFont TimesRoman { get; } = new FormFont(Standard14Font.TimesRoman);
         public static FormFont ZapfDingbats { get; } = new FormFont(Standard14Font.ZapfDingbats);
 
         internal double Ascent => Standard14.GetAdobeFontMetrics(Standard).Ascender / 1000.0;

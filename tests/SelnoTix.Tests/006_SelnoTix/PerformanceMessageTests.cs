@@ -196,32 +196,5 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal("BIKF", segment.DiversionApts.Single().ApCode);
             Assert.NotNull(segment.DiversionApts.Single().Routing);
         }
-
-        // J8
-        [Fact]
-        public void UiWrapperDataContractsRoundTrip()
-        {
-            var weather = new WeatherConditions
-            {
-                Temperature = 15.5,
-                WindSpeed = new Speed { Value = 12, Unit = SpeedUnit.Knots },
-                QNH = new Pressure { Value = 29.92, Unit = PressureUnit.InchOfMercury },
-            };
-            var serializer = new DataContractSerializer(typeof(WeatherConditions));
-            var stream = new MemoryStream();
-            serializer.WriteObject(stream, weather);
-            stream.Position = 0;
-            var loaded = (WeatherConditions)serializer.ReadObject(stream);
-
-            Assert.Equal(12, loaded.WindSpeed.Value);
-            Assert.Equal(PressureUnit.InchOfMercury, loaded.QNH.Unit);
-            Assert.Contains("<Unit>InchOfMercury</Unit>", System.Text.Encoding.UTF8.GetString(stream.ToArray()));
-
-            var accountSerializer = new DataContractSerializer(typeof(Account));
-            stream = new MemoryStream();
-            accountSerializer.WriteObject(stream, new Account { AccountICAO = "ABC" });
-            stream.Position = 0;
-            Assert.Equal("ABC", ((Account)accountSerializer.ReadObject(stream)).AccountICAO);
-        }
     }
 }

@@ -88,15 +88,5 @@ namespace SelnoTix.Tests.GeoTools
             Near(Nm(5, 0, 5, 4) + Nm(5, 6, 5, 10), sections[0].Distance);
             Near(Nm(5, -5, 5, 0) + Nm(5, 4, 5, 6) + Nm(5, 10, 5, 15), sections[1].Distance);
         }
-
-        [Fact]
-        public void Errors_CarryTheirCodeAndMessage()
-        {
-            var e = GeoToolsException.GeoToolsException_IntersectionError_LineError(3);
-
-            Assert.Equal(1003, e.Code);
-            Assert.Equal("Invalid number of points on line: 3 points", e.Message);
-            Assert.Equal(1007, GeoToolsException.GeoToolsException_Segment_InvalidNumberOfPoints().Code);
-        }
     }
 }

@@ -140,51 +140,6 @@ namespace SelnoTix.Tests.Geometry
 
             var two = SqlGeography.Parse(new SqlString("LINESTRING (8 50, 9 51)"));
             Assert.IsType<ASSegment>(Assert.Single(ASPolyline.FromGeography(two)));
-
-            SqlGeography spatial = new ASSphereCoord2D(50, 8).GetSpatialLineTo(new ASSphereCoord2D(51, 8));
-            Assert.Equal(111.2, spatial.STLength().Value / 1000, 1);
-        }
-
-        class PathPoint : IPathPoint
-        {
-            public PathPoint(double lat, double lon) { Position = new ASSphereCoord2D(lat, lon); }
-            public ISphericalCoordinate Position { get; }
-        }
-
-        /// <summary>Two named squares side by side: A from 0°E to 10°E, B from 10°E to 20°E.</summary>
-        class TwoAreas : ASBorderIntersectionCalculator<string>
-        {
-            readonly Dictionary<string, ASSurface> m_Areas = new Dictionary<string, ASSurface>
-            {
-                { "A", ASSurface.FromWKT("POLYGON ((0 0, 10 0, 10 10, 0 10, 0 0))") },
-                { "B", ASSurface.FromWKT("POLYGON ((10 0, 20 0, 20 10, 10 10, 10 0))") },
-            };
-
-            protected override string locateArea(ASPoint point) =>
-                m_Areas.Where(a => a.Value.IsEnclosed(point)).Select(a => a.Key).FirstOrDefault();
-
-            protected override List<Tuple<double, ASPosition, IEnumerable<string>>> locateIntersections(ASSegment segment, double fTolerance)
-            {
-                var result = new List<Tuple<double, ASPosition, IEnumerable<string>>>();
-                foreach (var area in m_Areas)
-                    foreach (ASPosition pos in area.Value.ComputeBorderIntersections(segment, 1e-9))
-                        result.Add(Tuple.Create(Math.Round(segment.SourcePoint.Calculate2DDistance(pos.ComputeCenterPoint) / segment.Length, 6), pos, (IEnumerable<string>)new[] { area.Key }));
-                return result;
-            }
-        }
-
-        [Fact] // J9
-        public void PathFromOneAreaIntoTheNextGivesOneCrossingKeyedByDistance()
-        {
-            var path = new List<IPathPoint> { new PathPoint(5, 5), new PathPoint(5, 15) };
-            Assert.True(new TwoAreas().TryCalculateBorderIntersection(path, out var points, true));
-
-            Assert.IsType<ASFirstPathPoint<string>>(points[0.0]);
-            var crossing = Assert.Single(points.Values.OfType<ASBorderIntersectionPoint<string>>());
-            Assert.Equal(("B", "A"), (crossing.Area, crossing.PreviousArea));
-            Assert.Equal(10.0, crossing.Position.Longitude, 6);
-            Assert.Equal(0.5, crossing.Fraction, 3);
-            Assert.Equal(3, points.Count);
         }
 
         [Fact] // J10

@@ -4,10 +4,9 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using ASConfiguration;
-using Microsoft.Win32;
-using SelnoTix.Domain.ManagerFactory;
 using SelnoTix.Foundation.LegacyPDFCreator;
 using SelnoTix.Legacy;
+using SelnoTix.Tests.DomainASLocation;
 using Xunit;
 
 namespace SelnoTix.Tests.LegacyPdfCreatorTests
@@ -17,55 +16,14 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
     /// application: the installation is written to the registry as the installer leaves it and the application
     /// started as the program starts it; the form template is put where the installer puts it.
     /// </summary>
-    [Collection("Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests")]
+    [Collection(Installation.Collection)]
     public class InstalledPdfCreatorTests : IDisposable
     {
-        private const string Vendor = @"SOFTWARE\SELNOTIX";
-        private readonly string m_Shared = Path.Combine(Path.GetTempPath(), "p079i", Guid.NewGuid().ToString("N"));
+        private readonly Installation m_Installation = new Installation();
         private readonly string m_Path = Path.Combine(Path.GetTempPath(), "p079i", Guid.NewGuid().ToString("N"));
-        private readonly bool m_UserKeyExisted;
 
         public InstalledPdfCreatorTests()
         {
-            using (var key = Registry.CurrentUser.OpenSubKey(Vendor)) m_UserKeyExisted = key != null;
-            Directory.CreateDirectory(Path.Combine(m_Shared, "EKCH"));
-            using (var root = Registry.LocalMachine.CreateSubKey(Vendor))
-            {
-                root.SetValue("CurrentVersion", "8.0");
-                using (var install = root.CreateSubKey(@"8.0\InstallRoot")) install.SetValue("SharedDataPath", m_Shared);
-                using (var nav = root.CreateSubKey(@"8.0\Common\NAV2\1"))
-                {
-                    nav.SetValue("Name", "2401");
-                    nav.SetValue("ConnectionString", "Data Source=.");
-                    nav.SetValue("ValidFrom", "2024-01-25");
-                    nav.SetValue("ValidTo", "2024-02-21");
-                }
-                using (var border = root.CreateSubKey(@"8.0\Common\Border\1"))
-                {
-                    border.SetValue("Name", "World");
-                    border.SetValue("ConnectionString", "Data Source=.");
-                    border.SetValue("ValidFrom", "2020-01-01");
-                }
-                using (var account = root.CreateSubKey(@"Accounts\1"))
-                {
-                    account.SetValue("Name", "Nordic Wings");
-                    account.SetValue("ICAO_ID", "EKCH");
-                }
-            }
-            using (var users = Registry.CurrentUser.CreateSubKey(Vendor + @"\Users"))
-            {
-                users.SetValue("CurrentUser", "1");
-                using (var user = users.CreateSubKey("1"))
-                {
-                    user.SetValue("UserName", "NWLanna");
-                    user.SetValue("Password", "#cHc=");
-                    user.SetValue("CurrentAccount", "1");
-                }
-            }
-            // The program has its settings manager's assembly (028) loaded when it starts the application.
-            Assert.NotNull(typeof(SelnoTix.Domain.Configurations.EDomainSettings).Assembly);
-            EApplication.StartApplication(new MManagerFactory());
-            EApplication.StartApplication(MManagerFactory.Instance);
             EApplicationAccessor.SetApplicationInstance(EApplication.Instance);
         }
 
@@ -121,9 +79,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
 
         public void Dispose()
         {
-            Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
-            Registry.CurrentUser.DeleteSubKeyTree(m_UserKeyExisted ? Vendor + @"\Users" : Vendor, false);
-            Directory.Delete(m_Shared, true);
+            m_Installation.Dispose();
         }
     }
 }

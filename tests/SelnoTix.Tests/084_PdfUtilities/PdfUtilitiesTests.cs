@@ -12,6 +12,13 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
     {
         private static readonly string Dir = Path.Combine(Path.GetTempPath(), "p084", Guid.NewGuid().ToString("N"));
 
+        // The PDFs in the program's output folder, %TEMP%\SELNOTIX\PPS8.
+        private static string[] OutputPdfs()
+        {
+            var outDir = Path.Combine(Path.GetTempPath(), "SELNOTIX", "PPS8");
+            return Directory.Exists(outDir) ? Directory.GetFiles(outDir, "*.pdf") : new string[0];
+        }
+
         internal static string PdfText(string file)
         {
             using (var doc = UglyToad.PdfPig.PdfDocument.Open(file))
@@ -28,15 +35,14 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
         [Fact]
         public void MainWritesThePdfOfTheTextFile()
         {
-            var outDir = Path.Combine(Path.GetTempPath(), "SELNOTIX", "PPS8");
-            var before = Directory.Exists(outDir) ? Directory.GetFiles(outDir, "*.pdf") : new string[0];
+            var before = OutputPdfs();
             Directory.CreateDirectory(Dir);
             var input = Path.Combine(Dir, "report.txt");
             File.WriteAllText(input, "ROUTE ANALYSIS EKCH ESSA\r\nDIST 0341 NM\r\n");
 
             typeof(Pdf).Assembly.EntryPoint.Invoke(null, new object[] { new[] { input } });
 
-            var made = Directory.GetFiles(outDir, "*.pdf").Except(before).ToList();
+            var made = OutputPdfs().Except(before).ToList();
             Assert.Single(made);
             Assert.Contains("0341", PdfText(made[0]));
         }
@@ -45,9 +51,12 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
         [Fact]
         public void MainWithoutAnExistingFileDoesNothing()
         {
+            var before = OutputPdfs();
             var main = typeof(Pdf).Assembly.EntryPoint;
             main.Invoke(null, new object[] { new string[0] });
             main.Invoke(null, new object[] { new[] { Path.Combine(Dir, "missing.txt") } });
+
+            Assert.Equal(before, OutputPdfs());
         }
 
         // J2: the text becomes a PDF under a fresh GUID name in the folder given.

@@ -4,12 +4,9 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
-using ASConfiguration;
 using CErrorController;
 using CErrorController.Events;
-using Microsoft.Win32;
-using SelnoTix.Domain.Configurations.Mediator.Settings;
-using SelnoTix.Domain.ManagerFactory;
+using SelnoTix.Tests.DomainASLocation;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utility.ASErrorHandling;
 using Xunit;
@@ -24,47 +21,14 @@ namespace SelnoTix.Tests.ErrorController
     /// </summary>
     public class BannerHubStart
     {
-        private const string Vendor = @"SOFTWARE\SELNOTIX";
-
         public BannerHubStart()
         {
-            bool userVendorKeyExisted;
-            using (RegistryKey key = Registry.CurrentUser.OpenSubKey(Vendor))
-                userVendorKeyExisted = key != null;
-            string shared = Path.Combine(Path.GetTempPath(), "p099", Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(shared);
-            using (RegistryKey root = Registry.LocalMachine.CreateSubKey(Vendor))
-            {
-                root.SetValue("CurrentVersion", "8.0");
-                using (RegistryKey install = root.CreateSubKey(@"8.0\InstallRoot"))
-                    install.SetValue("SharedDataPath", shared);
-                using (RegistryKey border = root.CreateSubKey(@"8.0\Common\Border\1"))
-                {
-                    border.SetValue("Name", "World");
-                    border.SetValue("ConnectionString", "Data Source=.;Initial Catalog=Border");
-                    border.SetValue("ValidFrom", "2020-01-01");
-                }
-            }
-            Registry.CurrentUser.CreateSubKey(Vendor + @"\Users").Dispose();
-            try
-            {
-                // The factory finds the settings manager among the loaded assemblies; its walk of the
-                // referenced ones misses an assembly that the first scan loaded on the way.
-                typeof(MSettingsManager).Assembly.GetName();
-                EApplication.StartApplication(new MManagerFactory());
+            using (new Installation())
                 Assert.NotNull(Instance);
-            }
-            finally
-            {
-                EApplication.StartApplication(MManagerFactory.Instance);
-                Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
-                Registry.CurrentUser.DeleteSubKeyTree(userVendorKeyExisted ? Vendor + @"\Users" : Vendor, false);
-                Directory.Delete(shared, true);
-            }
         }
     }
 
-    [Collection("Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests")]
+    [Collection(Installation.Collection)]
     public class InfoErrorControllerTests : IClassFixture<BannerHubStart>
     {
         // A banner of the program's views; the sweep notifies it from its own thread.

@@ -70,50 +70,33 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
     /// J4: the newest grid wind file in the MET folder of the installation that the program's
     /// application settings describe (a minimal one in the registry, removed afterwards).
     /// </summary>
-    [Collection("Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests")]
+    [Collection(DomainASLocation.Installation.Collection)]
     public class WindDataAvailabilityTests
     {
-        private const string Vendor = @"SOFTWARE\SELNOTIX";
-
         [Fact]
         public void NewestGridWindFileGivesTheDate()
         {
-            using (var root = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Vendor))
-            {
-                root.SetValue("CurrentVersion", "8.0");
-                using (var install = root.CreateSubKey(@"8.0\InstallRoot"))
-                {
-                    install.SetValue("AppName", "FlightPlanning");
-                    install.SetValue("SharedDataPath", System.IO.Path.GetTempPath());
-                }
-                using (var nav = root.CreateSubKey(@"8.0\Common\NAV2\1"))
-                    nav.SetValue("Name", "2401");
-                using (var border = root.CreateSubKey(@"8.0\Common\Border\1"))
-                    border.SetValue("Name", "World");
-            }
             string[] files = { "d2026121418.dmi", "dQ121512.dmi", "d2026121506.dmi", "x2027010100.dmi" };
             string metDir = null;
             try
             {
-                // The settings manager is found in the loaded assemblies: 028's, as in the program.
-                new SelnoTix.Domain.Users.EUser();
-                ASConfiguration.EApplication.StartApplication(new SelnoTix.Domain.ManagerFactory.MManagerFactory());
-                ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance);
-                SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
-                metDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.METDataPath.Path;
-                System.IO.Directory.CreateDirectory(metDir);
-                foreach (string file in files)
-                    System.IO.File.WriteAllText(System.IO.Path.Combine(metDir, file), "");
+                using (new DomainASLocation.Installation())
+                {
+                    SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
+                    metDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.METDataPath.Path;
+                    System.IO.Directory.CreateDirectory(metDir);
+                    foreach (string file in files)
+                        System.IO.File.WriteAllText(System.IO.Path.Combine(metDir, file), "");
 
-                // "Q" is 2026 in the short names; x... is no grid wind file.
-                Assert.Equal(new DateTime(2026, 12, 15, 12, 0, 0), WX_NOTAM_Fetcher.GetWindDataAvailability());
+                    // "Q" is 2026 in the short names; x... is no grid wind file.
+                    Assert.Equal(new DateTime(2026, 12, 15, 12, 0, 0), WX_NOTAM_Fetcher.GetWindDataAvailability());
+                }
             }
             finally
             {
                 foreach (string file in files)
                     if (metDir != null)
                         System.IO.File.Delete(System.IO.Path.Combine(metDir, file));
-                Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Vendor, false);
             }
         }
     }

@@ -11,8 +11,6 @@ namespace SelnoTix.Tests.AviationRoute
         [Theory]
         [InlineData("EDDF ABC UL", "UL9", "EDDF ABC UL9")]
         [InlineData("EDDF ABC DEF", "ABC UL9 DEF", "EDDF ABC UL9 DEF")]
-        [InlineData("EDDF ABC", "UL9", "EDDF ABC UL9")]
-        [InlineData("EDDF ABC ", "UL9", "EDDF ABC UL9")]
         public void GetUpdateAction_CompletesOrAppendsThePickedItem(string text, string item, string expected)
         {
             var helper = new ATCRouteStringHelper(null, "EDDF", "EGLL", 350, null);

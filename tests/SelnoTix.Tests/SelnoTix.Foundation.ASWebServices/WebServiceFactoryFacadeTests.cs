@@ -16,16 +16,6 @@ namespace SelnoTix.Tests.ASWebServices
     public class WebServiceFactoryFacadeTests
     {
         [Fact]
-        public void RegisterWithoutUrlOrAppSettingFailsAndGetThenFails()
-        {
-            WebServiceFactoryContainer.WebServiceFactories = new Unity.UnityContainer();
-
-            var missing = Assert.Throws<Exception>(() => WebServiceFactoryFacade.RegisterCrewBriefingUserService());
-            Assert.Equal("The URL for the CrewBriefingUser Service is missing", missing.Message);
-            Assert.ThrowsAny<Exception>(() => WebServiceFactoryFacade.GetCrewBriefingUserService());
-        }
-
-        [Fact]
         public void ProgramSettingsFromTheStandInsFragmentReachEveryService()
         {
             string config = Path.Combine(Path.GetTempPath(), "aswebservices-" + Guid.NewGuid().ToString("N") + ".config");

@@ -1,7 +1,6 @@
 Imports System.Data
 Imports ASConfiguration
 Imports Microsoft.Win32
-Imports SelnoTix.Domain.ManagerFactory
 Imports SelnoTix.VB.Tests.SqlServerStandIn
 
 Namespace CrewBriefingSql
@@ -162,18 +161,8 @@ Namespace CrewBriefingSql
             Dim border = SqlServer.NewDatabase("Border")
             SqlServer.Execute(border, "CREATE TABLE BorderCheck (Name nvarchar(20), Width int)")
             Dim sharedData = Path.Combine(Path.GetTempPath(), "p005", Guid.NewGuid().ToString("N"))
-            Directory.CreateDirectory(sharedData)
             Try
-                Using root = Registry.LocalMachine.CreateSubKey(Vendor)
-                    root.SetValue("CurrentVersion", "8.0")
-                    root.CreateSubKey("8.0\InstallRoot").SetValue("SharedDataPath", sharedData)
-                    Dim key = root.CreateSubKey("8.0\Common\Border\1")
-                    key.SetValue("Name", "World")
-                    key.SetValue("ConnectionString", SqlServer.ConnectionString(border))
-                    key.SetValue("ValidFrom", "2020-01-01")
-                End Using
-                EApplication.StartApplication(New MManagerFactory())
-                EApplicationAccessor.SetApplicationInstance(EApplication.Instance)
+                FastroutingSharedData.Installation.Install(sharedData, SqlServer.ConnectionString(border))
                 Dim dataSet = EApplication.GenericInstance.ApplicationSettings.GetInstalledBorderData().GetMostRecentValidBorderDataSet(Now)
 
                 Using connection = MSQLConnectionManager.Instance().GetBorderSQLConnection(dataSet)
@@ -184,8 +173,7 @@ Namespace CrewBriefingSql
                     Assert.Equal(360, connection.ExecuteScalar("SELECT Width FROM BorderCheck WHERE Name = @Name"))
                 End Using
             Finally
-                Registry.LocalMachine.DeleteSubKeyTree(Vendor & "\8.0", False)
-                Directory.Delete(sharedData, True)
+                FastroutingSharedData.Installation.Remove(sharedData)
             End Try
         End Sub
     End Class

@@ -1,7 +1,5 @@
 Imports ASConfiguration
-Imports Microsoft.Win32
 Imports PPSCodeVerify
-Imports SelnoTix.Domain.ManagerFactory
 Imports SelnoTix.Foundation.ASWebServices
 
 Namespace CodeVerify
@@ -11,13 +9,12 @@ Namespace CodeVerify
     ' tests write below it, so the two classes run one after the other.
     <Collection("HKCU SELNOTIX")>
     Public Class VerifyTests
-        Implements IClassFixture(Of StandIn), IDisposable
+        Implements IClassFixture(Of SuitePrograms.BackEnd), IDisposable
 
-        Private Const Vendor As String = "SOFTWARE\SELNOTIX"
         Private ReadOnly m_Shared As String = Path.Combine(Path.GetTempPath(), "p072", Guid.NewGuid().ToString("N"))
-        Private ReadOnly StandIn As StandIn
+        Private ReadOnly StandIn As SuitePrograms.BackEnd
 
-        Public Sub New(ByVal backEnd As StandIn)
+        Public Sub New(ByVal backEnd As SuitePrograms.BackEnd)
             StandIn = backEnd
         End Sub
 
@@ -26,9 +23,7 @@ Namespace CodeVerify
         ' file is written.
         <Fact>
         Public Sub ModuleCheckIsRefusedByTheLicenceServer()
-            Install()
-            EApplication.StartApplication(New MManagerFactory())
-            EApplicationAccessor.SetApplicationInstance(EApplication.Instance)
+            FastroutingSharedData.Installation.Install(m_Shared)
             Assert.IsType(Of SelnoTix.Domain.Configurations.EDomainSettings)(EApplication.GenericInstance.ApplicationSettings)
             WebServiceFactoryFacade.RegisterCustomerCodeService(StandIn.Url("CustomerCodeService"))
             Connectivity.Network.IsConnected = True
@@ -62,39 +57,8 @@ Namespace CodeVerify
             Assert.False(codes.Succeded)
         End Sub
 
-        Private Sub Install()
-            Directory.CreateDirectory(Path.Combine(m_Shared, "EGLL"))
-            Using root = Registry.LocalMachine.CreateSubKey(Vendor)
-                root.SetValue("CurrentVersion", "8.0")
-                root.CreateSubKey("8.0\InstallRoot").SetValue("SharedDataPath", m_Shared)
-                Dim nav = root.CreateSubKey("8.0\Common\NAV2\1")
-                nav.SetValue("Name", "2401")
-                nav.SetValue("ConnectionString", "Data Source=.")
-                nav.SetValue("ValidFrom", "2024-01-25")
-                nav.SetValue("ValidTo", "2024-02-21")
-                Dim border = root.CreateSubKey("8.0\Common\Border\1")
-                border.SetValue("Name", "World")
-                border.SetValue("ConnectionString", "Data Source=.")
-                border.SetValue("ValidFrom", "2020-01-01")
-                Dim account = root.CreateSubKey("Accounts\1")
-                account.SetValue("Name", "London Air")
-                account.SetValue("ICAO_ID", "EGLL")
-            End Using
-            Using users = Registry.CurrentUser.CreateSubKey(Vendor & "\Users")
-                users.SetValue("CurrentUser", "1")
-                Dim user = users.CreateSubKey("1")
-                user.SetValue("UserName", "LONanna")
-                user.SetValue("Password", "#cHc=")
-                user.SetValue("CurrentAccount", "1")
-            End Using
-        End Sub
-
         Public Sub Dispose() Implements IDisposable.Dispose
-            If Directory.Exists(m_Shared) Then
-                Registry.LocalMachine.DeleteSubKeyTree(Vendor, False)
-                Registry.CurrentUser.DeleteSubKeyTree(Vendor & "\Users", False)
-                Directory.Delete(m_Shared, True)
-            End If
+            FastroutingSharedData.Installation.Remove(m_Shared)
         End Sub
     End Class
 End Namespace

@@ -10,11 +10,11 @@ Namespace FastroutingSharedData
     ' which the AMEXSY stand-in holds for flight 4711 (stubs/ASWebServicesStandIn/data/amexsy_messages.txt).
     <Collection(InstalledSuite.Name)>
     Public Class FlightListTests
-        Implements IClassFixture(Of CodeVerify.StandIn)
+        Implements IClassFixture(Of SuitePrograms.BackEnd)
 
         Private ReadOnly m_User As New EUser(1, New EUserName("pilot1"), "secret1", New EAccount(1, "EDDF", "Frankfurt Air", New ASDirectory(Path.GetTempPath()), False))
 
-        Public Sub New(ByVal backEnd As CodeVerify.StandIn)
+        Public Sub New(ByVal backEnd As SuitePrograms.BackEnd)
             WebServiceFactoryFacade.RegisterAMEXSYService(backEnd.Url("AMEXSYService"))
         End Sub
 

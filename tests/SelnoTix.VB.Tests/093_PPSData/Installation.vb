@@ -12,7 +12,7 @@ Namespace FastroutingSharedData
 
         Private Const Vendor As String = "SOFTWARE\SELNOTIX"
 
-        Public Sub Install(ByVal sharedFolder As String)
+        Public Sub Install(ByVal sharedFolder As String, Optional ByVal borderConnection As String = "Data Source=.")
             Directory.CreateDirectory(Path.Combine(sharedFolder, "EGLL"))
             Using root = Registry.LocalMachine.CreateSubKey(Vendor)
                 root.SetValue("CurrentVersion", "8.0")
@@ -25,7 +25,7 @@ Namespace FastroutingSharedData
                 nav.SetValue("Created", DateTime.UtcNow.AddDays(-10).ToString("yyyy-MM-dd"))
                 Dim border = root.CreateSubKey("8.0\Common\Border\1")
                 border.SetValue("Name", "World")
-                border.SetValue("ConnectionString", "Data Source=.")
+                border.SetValue("ConnectionString", borderConnection)
                 border.SetValue("ValidFrom", "2020-01-01")
                 Dim account = root.CreateSubKey("Accounts\1")
                 account.SetValue("Name", "London Air")

@@ -89,11 +89,7 @@ Namespace ControlPanelSettingsTests
                 Dim installation As New PpsInstallation(run, "secret1")
                 File.WriteAllText(Path.Combine(installation.Assets, "group.srv"), "OPSGROUP")
                 Directory.CreateDirectory(Path.Combine(run.Folder, "PPS8"))
-                Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(SettingsPagesTests).Assembly.Location))
-                While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
-                    root = root.Parent
-                End While
-                File.Copy(Path.Combine(root.FullName, "066_GroupUpload", "src", "bin", "Debug", "net48", "GroupUpload.exe"), Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"))
+                File.Copy(Path.Combine(SqlServerStandIn.SqlServer.RepoRoot, "066_GroupUpload", "src", "bin", "Debug", "net48", "GroupUpload.exe"), Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"))
                 WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK")
 
                 Dim task = File.ReadAllText(Path.Combine(installation.Home, ".local", "share", "TaskScheduler", "Tasks", "PPS Group Upload.job"))

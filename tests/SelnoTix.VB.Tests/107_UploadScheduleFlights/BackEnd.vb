@@ -14,11 +14,7 @@ Namespace SuitePrograms
         Public ReadOnly DataFolder As String = Path.Combine(Path.GetTempPath(), "backend-" & Guid.NewGuid().ToString("N"))
 
         Public Sub New()
-            Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(BackEnd).Assembly.Location))
-            While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
-                root = root.Parent
-            End While
-            Dim folder = Path.Combine(root.FullName, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48")
+            Dim folder = Path.Combine(SqlServerStandIn.SqlServer.RepoRoot, "stubs", "ASWebServicesStandIn", "bin", "Debug", "net48")
             Directory.CreateDirectory(DataFolder)
             For Each file In Directory.GetFiles(Path.Combine(folder, "data"))
                 IO.File.Copy(file, Path.Combine(DataFolder, Path.GetFileName(file)))

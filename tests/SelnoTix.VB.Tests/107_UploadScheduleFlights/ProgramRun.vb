@@ -13,11 +13,7 @@ Namespace SuitePrograms
         Public ReadOnly Environment As New Dictionary(Of String, String)
 
         Public Sub New(ByVal part As String, ByVal exeName As String, ByVal ParamArray settings As String())
-            Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(ProgramRun).Assembly.Location))
-            While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
-                root = root.Parent
-            End While
-            Dim output = Path.Combine(root.FullName, part, "src", "bin", "Debug", "net48")
+            Dim output = Path.Combine(SqlServerStandIn.SqlServer.RepoRoot, part, "src", "bin", "Debug", "net48")
             Directory.CreateDirectory(Folder)
             For Each file In Directory.GetFiles(output)
                 IO.File.Copy(file, Path.Combine(Folder, Path.GetFileName(file)))
