@@ -124,14 +124,25 @@ namespace ConfigurationUtilities
         }
 
         /// <summary>
-        /// Maps the model enum to the settings enum member by member. Any value without a case,
-        /// including one added to the model later, becomes None, so a new map type must get a case
-        /// here.
+        /// Maps the model enum to the settings enum member by member, the web configuration's map
+        /// types (Fir ... Streets) among them. Any value without a case, including one added to the
+        /// model later, becomes None, so a new map type must get a case here.
         /// </summary>
         public static MiniMapTypeSettings ConvertMiniMapType(SelnoTix.Business.Configuration.Model.MiniMapTypeSettings miniMapType)
         {
             switch (miniMapType)
             {
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Fir: return MiniMapTypeSettings.Fir;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.DefaultFIR: return MiniMapTypeSettings.DefaultFIR;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Default: return MiniMapTypeSettings.Default;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.TerritoriesFIR: return MiniMapTypeSettings.TerritoriesFIR;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Territories: return MiniMapTypeSettings.Territories;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.OutdoorsFir: return MiniMapTypeSettings.OutdoorsFir;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Outdoors: return MiniMapTypeSettings.Outdoors;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SatelliteFir: return MiniMapTypeSettings.SatelliteFir;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Satellite: return MiniMapTypeSettings.Satellite;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.StreetsFir: return MiniMapTypeSettings.StreetsFir;
+                case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.Streets: return MiniMapTypeSettings.Streets;
                 case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDefaultV2_unicode:
                     return MiniMapTypeSettings.SelnoTixDefaultV2_unicode;
                 case SelnoTix.Business.Configuration.Model.MiniMapTypeSettings.SelnoTixDefaultV2_ascii:
@@ -162,6 +173,9 @@ namespace ConfigurationUtilities
         {
             switch (typeOfOperation)
             {
+                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.Classic: return TypeOfOperationSettings.Classic;
+                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.FaaBasic: return TypeOfOperationSettings.FaaBasic;
+                case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.FaaVariant1: return TypeOfOperationSettings.FaaVariant1;
                 case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.CommercialOperation:
                     return TypeOfOperationSettings.CommercialOperation;
                 case SelnoTix.Business.Configuration.Model.TypeOfOperationSettings.DeadHeadFlight:
@@ -178,6 +192,9 @@ namespace ConfigurationUtilities
         {
             switch (signatureSetting)
             {
+                case SelnoTix.Business.Configuration.Model.SignatureSettings.Off: return SignatureSettings.Off;
+                case SelnoTix.Business.Configuration.Model.SignatureSettings.Automatic: return SignatureSettings.Automatic;
+                case SelnoTix.Business.Configuration.Model.SignatureSettings.Manual: return SignatureSettings.Manual;
                 case SelnoTix.Business.Configuration.Model.SignatureSettings.Callsign:
                     return SignatureSettings.Callsign;
                 case SelnoTix.Business.Configuration.Model.SignatureSettings.Registration:
@@ -194,6 +211,9 @@ namespace ConfigurationUtilities
         {
             switch (autoLogInSettings)
             {
+                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.AllowAutoLogIn: return AutoLogInSettings.AllowAutoLogIn;
+                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.NoAutoLogIn: return AutoLogInSettings.NoAutoLogIn;
+                case SelnoTix.Business.Configuration.Model.AutoLogInSettings.AfterFirstLogIn: return AutoLogInSettings.AfterFirstLogIn;
                 case SelnoTix.Business.Configuration.Model.AutoLogInSettings.Fastfuel:
                     return AutoLogInSettings.Fastfuel;
                 case SelnoTix.Business.Configuration.Model.AutoLogInSettings.ASSelect:
@@ -204,12 +224,15 @@ namespace ConfigurationUtilities
         }
 
         /// <summary>
-        /// Values other than Optional and Mandatory become None.
+        /// Values without a case become None.
         /// </summary>
         public static TypeOfFuelCheckSettings ConvertTypeOfFuelCheck(SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings typeOfFuelCheck)
         {
             switch (typeOfFuelCheck)
             {
+                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.DisabledFuelCheck: return TypeOfFuelCheckSettings.DisabledFuelCheck;
+                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.FuelCheckNM: return TypeOfFuelCheckSettings.FuelCheckNM;
+                case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.FuelCheckMinutes: return TypeOfFuelCheckSettings.FuelCheckMinutes;
                 case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.Optional: return TypeOfFuelCheckSettings.Optional;
                 case SelnoTix.Business.Configuration.Model.TypeOfFuelCheckSettings.Mandatory: return TypeOfFuelCheckSettings.Mandatory;
                 default: return TypeOfFuelCheckSettings.None;

@@ -1,11 +1,13 @@
-using System;
+using System.Text;
 using ASInterfaces.UserInterfaces;
+using SelnoTix.Foundation.ASWebServices;
+using SelnoTix.Foundation.ASWebServices.Interfaces;
 
 namespace ASNotamData.Mediator
 {
     /// <summary>
-    /// The NOTAM data manager that 008 and 112 ask for the NOTAMs of airports. The NOTAM service
-    /// behind it is not part of the suite and has no stand-in, so a request stops here with that reason.
+    /// The NOTAM data manager that 008 and 112 ask for the NOTAMs of airports. It asks the back-end's
+    /// airport NOTAM call (of the EROPS alternates service) with the user's credentials.
     /// </summary>
     public class MNotamDataManager
     {
@@ -18,10 +20,20 @@ namespace ASNotamData.Mediator
             get { return s_Instance; }
         }
 
-        /// <summary>The NOTAM text of the airports, leaving out flight-related NOTAMs.</summary>
+        /// <summary>The NOTAM text of the airports, each airport's under a line with its code when a header is asked for.</summary>
         public string GetNonFlightAirfieldNotams(IUser user, string[] airportICAOCodes, bool includeHeader)
         {
-            throw new NotSupportedException("The NOTAM service is not available here: no NOTAMs for " + string.Join(", ", airportICAOCodes));
+            var notams = new StringBuilder();
+            using (IEROPSAltsSpecifierService service = WebServiceFactoryFacade.GetEROPSAltsSpecifierService())
+            {
+                foreach (string airportICAOCode in airportICAOCodes)
+                {
+                    if (includeHeader)
+                        notams.AppendLine(airportICAOCode);
+                    notams.AppendLine(service.LoadNOTAMsForAptICAO(airportICAOCode, user));
+                }
+            }
+            return notams.ToString();
         }
     }
 }

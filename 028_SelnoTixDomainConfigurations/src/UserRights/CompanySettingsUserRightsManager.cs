@@ -51,9 +51,14 @@ namespace SelnoTix.Domain.Configurations.UserRights
             }
 
             if (userRights.ContainsKey(key)) {
-                // Any right type not listed here yields false.
+                // The editing rights that the modules ask for are the administrator's.
                 switch (right) {
                     case EUserRightType.AdminRights:
+                    case EUserRightType.ScpuEditor:
+                    case EUserRightType.eChangeAircraftConfiguration:
+                    case EUserRightType.UR_CHG_BASE_DATA:
+                    case EUserRightType.GenericEditor:
+                    case EUserRightType.FlightLogLayout:
                         isRight = userRights[key].AdminRights;
                         break;
                     case EUserRightType.CompanySettingsAdminRights:

@@ -6,7 +6,7 @@ namespace SelnoTix.Domain.Configurations.UserRights
         /// CompanySettingsAdminRights is a separate value from AdminRights.
         /// </summary>
         AdminRights, CompanySettingsAdminRights,
-        // Rights that the modules ask for and the user service does not grant.
+        // Rights that the modules ask for: the user service grants them with the administrator's rights.
         ScpuEditor, eChangeAircraftConfiguration, UR_CHG_BASE_DATA, GenericEditor, FlightLogLayout
     }
 }

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using ASNotamData.Mediator;
 using SelnoTix.Domain.Airport;
 using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.Tests.DomainASLocation;
@@ -91,12 +90,6 @@ namespace SelnoTix.Tests.DomainAirport
             string dir = Path.Combine(Path.GetTempPath(), "p008", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             Assert.Throws<AirportUserAirportFileNotFoundException>(() => new MUserAirportCSVAdapter(dir));
-        }
-
-        [Fact]
-        public void J9_NotamsStopAtTheMissingNotamService()
-        {
-            Assert.Throws<NotSupportedException>(() => MNotamDataManager.Instance.GetNonFlightAirfieldNotams(null, new[] { "EDDF" }, true));
         }
 
         [Theory]

@@ -1,5 +1,8 @@
+using System;
 using System.Threading;
 using SelnoTix.Domain.Airport;
+using SelnoTix.Domain.Configurations.Entity.Users;
+using SelnoTix.Domain.Users;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Legacy.Connectivity;
 using SelnoTix.Tests.ASWebServices;
@@ -32,6 +35,17 @@ namespace SelnoTix.Tests.DomainAirport
             {
                 Network.IsConnected = false;
             }
+        }
+
+        // J9: an airport's NOTAMs, as the airport pickers (112, 116) ask the weather manager for them, come from the
+        // back-end's airport NOTAM call with the user's credentials, under a line with the airport's code.
+        [Fact]
+        public void J9_TheNotamsOfAnAirportFromTheBackEnd()
+        {
+            WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService(StandIn.Url("EROPSAltsSpecifierService"));
+            var user = new EUser(1, new EUserName("pilot1"), "secret1", null);
+            string[] lines = AirportWeatherManager.GetInstance().GetNotamForAirport(user, "EDDF").Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            Assert.Equal(new[] { "EDDF", "A1234/26 RWY 07C/25C CLSD 2200-0400 DAILY", "A1240/26 TWY N7 CLSD" }, lines);
         }
     }
 }

@@ -130,13 +130,17 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Contains("expected number of values", error.Message);
         }
 
-        // J10: rights come from the crew briefing user service; a user it does not know gets none.
+        // J10: rights come from the crew briefing user service; the modules' editing rights are the administrator's;
+        // a user it does not know gets none.
         [Fact]
         public void UserRightsComeFromTheCrewBriefingUserService()
         {
             WebServiceFactoryFacade.RegisterCrewBriefingUserService(ASWebServices.StandIn.Url("CrewBriefingUserService"));
             Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.AdminRights));
             Assert.True(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.CompanySettingsAdminRights));
+            var editing = new[] { EUserRightType.ScpuEditor, EUserRightType.eChangeAircraftConfiguration, EUserRightType.UR_CHG_BASE_DATA, EUserRightType.GenericEditor, EUserRightType.FlightLogLayout };
+            Assert.All(editing, right => Assert.True(MUserRightsManager.Instance.IsRight("admin1", "secret2", right)));
+            Assert.All(editing, right => Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", right)));
             Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "wrong", EUserRightType.CompanySettingsAdminRights));
             Assert.Throws<ArgumentNullException>(() => MUserRightsManager.Instance.IsRight(null, "pw", EUserRightType.AdminRights));
         }

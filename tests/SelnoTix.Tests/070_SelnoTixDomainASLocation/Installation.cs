@@ -31,7 +31,8 @@ namespace SelnoTix.Tests.DomainASLocation
 
         /// <param name="nav2402">Connection string of data set 2 (valid 2024-02-22 to 2024-03-20), e.g. a database of the SQL Server stand-in.</param>
         /// <param name="userName">Name of the user; airport managers and look-up data are kept per user for the run.</param>
-        public Installation(string nav2402 = null, string userName = "pilot1")
+        /// <param name="password">The user's password (the back-end stand-in's users: pilot1/secret1, admin1/secret2).</param>
+        public Installation(string nav2402 = null, string userName = "pilot1", string password = "secret1")
         {
             FreshSettingsReader();
             SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
@@ -67,7 +68,7 @@ namespace SelnoTix.Tests.DomainASLocation
                 using (RegistryKey user = users.CreateSubKey("1"))
                 {
                     user.SetValue("UserName", userName);
-                    user.SetValue("Password", "secret1");
+                    user.SetValue("Password", password);
                     user.SetValue("CurrentAccount", "1");
                 }
             }

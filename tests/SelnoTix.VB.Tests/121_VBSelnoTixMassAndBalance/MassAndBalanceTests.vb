@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports SelnoTix.Controller.FlightDataController
 Imports SelnoTix.Domain.Aircraft
 Imports SelnoTix.Foundation.ASWebServices
@@ -155,6 +156,21 @@ Namespace MassAndBalance
             m_Controller.SetTotalAdultPax(150)
             m_Controller.TotalLoad = Kg(5000)
             Assert.False(m_Controller.AreAircraftMassesWithinLimits())
+        End Sub
+    End Class
+
+    Public Class MassAndBalanceViewTests
+        ' J1, J3, J4: WPF doesn't run here and Mono can't load the view model's type (a WPF field), so the view's
+        ' bindings are read from its XAML and the view model's properties from its source: each binding names one
+        ' (the total cargo and fuel boxes had named members of no class).
+        <Fact>
+        Public Sub J1_TheViewBindsTheViewModelsProperties()
+            Dim part = Path.Combine(SqlServerStandIn.SqlServer.RepoRoot, "121_VBSelnoTixMassAndBalance", "src")
+            Dim xaml = File.ReadAllText(Path.Combine(part, "View", "MassAndBalanceView.xaml"))
+            Dim paths = Regex.Matches(xaml, "\{Binding ([\w.]+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+            Dim properties = Regex.Matches(File.ReadAllText(Path.Combine(part, "ViewModel", "MassAndBalanceViewModel.vb")), "Public (?:ReadOnly )?Property (\w+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+            Assert.Equal(6, paths.Count)
+            Assert.All(paths, Sub(p) Assert.Contains(p, properties))
         End Sub
     End Class
 End Namespace
