@@ -618,7 +618,20 @@ Public Class AS_FltInfoPdf
 
 #Region " Messages PDF doc specific "
 
+    ''' <summary>
+    ''' The messages of the item's flights: the filed flight-plan messages that AMEXSY holds for
+    ''' each, found by its AMEXSY flight log id (from ATC id and flight name), STD and airports.
+    ''' </summary>
     Protected Overridable Sub CreateMsgsPdfDoc(ByVal boUseICAOFlightLogPrefixOnMainPg As Boolean)
+        AddBriefingHeading("Messages")
+        For Each oDataRow As DataRow In g_dtFlightsData.Rows
+            Dim sMsgs As String = Flight.GetAnyAmexsyFplMsgs_SingleFlt(
+                TextFxs.GetAmexsyFlightLogIDFromCBFlightNameAndATCID(CStr(oDataRow("ATCID")), CStr(oDataRow("FlightLogID"))),
+                CStr(oDataRow("SchTimeDep")), g_sPPSName, CStr(oDataRow("DepApt")), CStr(oDataRow("DestApt")))
+            If sMsgs = "" Then sMsgs = "No messages found"
+            g_oFlightInfoDoc.AddFixedWidthFontTextArea_PgBreakHandled(sMsgs, False, 10, False)
+            g_sbLogText.Append(sMsgs & vbCrLf & vbCrLf)
+        Next
     End Sub
 
 #End Region
@@ -1202,14 +1215,81 @@ Public Class AS_FltInfoPdf
 #Region " WX briefing specific "
 
     Protected Sub CreateWXBriefingPdfDoc(ByVal boNoCompanyICAOPrefix As Boolean)
+        AddBriefingHeading("WX Briefing")
+        For Each oApt In GetFlightsAirports()
+            g_sbLogText.Append(g_oFlightInfoDoc.AddWXByAptType(oApt.Key, oApt.Value))
+        Next
     End Sub
+
+    ''' <summary>
+    ''' The main heading of a briefing item of the flight: its type, the flight and its STD.
+    ''' </summary>
+    Private Sub AddBriefingHeading(ByVal sItemTypeText As String)
+        With g_oFlightInfoDoc
+            .AddMainHeadingBackgroundBeam()
+            .AddMainHeadingTextPart(sItemTypeText, AS_PdfDoc.MainHeadingFontStyle.HelveticaBold12pt)
+            .AddMainHeadingTextPart(" for flight", AS_PdfDoc.MainHeadingFontStyle.Helvetica10pt)
+            .AddMainHeadingTextPart(" " & g_sFlightLogID & " ", AS_PdfDoc.MainHeadingFontStyle.HelveticaBold12pt)
+            .AddMainHeadingTextPart("(STD " & Right(g_sSTD, 6) & ")", AS_PdfDoc.MainHeadingFontStyle.Helvetica10pt)
+            .LineSpace(2, 10.0F)
+        End With
+        g_sbLogText.Append(sItemTypeText & " for flight " & g_sFlightLogID & vbCrLf)
+    End Sub
+
+    ''' <summary>
+    ''' The airports of the item's flights, each with its section heading type: departure,
+    ''' destination, alternates, EXOPS alternates and adequate airports. An ad hoc flight is made
+    ''' from the values of its row, any other from its flight log.
+    ''' </summary>
+    Private Function GetFlightsAirports() As List(Of KeyValuePair(Of AS_PdfDoc.SectionHeadingType, Airport))
+        Dim lstAirports As New List(Of KeyValuePair(Of AS_PdfDoc.SectionHeadingType, Airport))
+        Dim AddAll = Sub(eType As AS_PdfDoc.SectionHeadingType, oAirports As IEnumerable)
+                         For Each oApt As Airport In oAirports
+                             lstAirports.Add(New KeyValuePair(Of AS_PdfDoc.SectionHeadingType, Airport)(eType, oApt))
+                         Next
+                     End Sub
+        For Each oDataRow As DataRow In g_dtFlightsData.Rows
+            Dim oFlight As Flight
+            If AdHocFlight Then
+                oFlight = New Flight(g_sPPSName, CStr(oDataRow("FlightLogID")), CStr(oDataRow("DepApt")), CStr(oDataRow("SchTimeDep")), CStr(oDataRow("DestApt")),
+                                     CStr(oDataRow("CurAlternApt")), CStr(oDataRow("CurFIR")), CStr(oDataRow("MinFL")), CStr(oDataRow("MaxFL")), g_boHideFIRNOTAMs,
+                                     False, False, CStr(oDataRow("EXOPSAltApts")), CStr(oDataRow("CurAdeqApt")))
+            Else
+                oFlight = New Flight(CInt(oDataRow("ID")), g_boHideFIRNOTAMs)
+            End If
+            AddAll(AS_PdfDoc.SectionHeadingType.DepartureAirport, {oFlight.DepartureAirport})
+            AddAll(AS_PdfDoc.SectionHeadingType.DestinationAirport, {oFlight.DestinationAirport})
+            AddAll(AS_PdfDoc.SectionHeadingType.AlternateAirport, oFlight.AlternateAirports)
+            AddAll(AS_PdfDoc.SectionHeadingType.EROPSAltApt, oFlight.c_oEXOPSAltApts)
+            AddAll(AS_PdfDoc.SectionHeadingType.AdequateAirport, oFlight.AdequateAirports)
+        Next
+        Return lstAirports
+    End Function
 
 #End Region
 
 #Region " NOTAMs specific "
 
     Protected Sub CreateNOTAMBriefingPdfDoc(ByVal boNoCompanyICAOPrefix As Boolean)
+        AddBriefingHeading("NOTAM Briefing")
+        For Each oApt In GetFlightsAirports()
+            g_sbLogText.Append(g_oFlightInfoDoc.AddNOTAMsByAptType(oApt.Key, oApt.Value, GetAirportNOTAMs(oApt.Value.ICAO)))
+        Next
     End Sub
+
+    ''' <summary>
+    ''' The NOTAMs of an airport, in the columns that AddNOTAMsByAptType reads: id, location, text
+    ''' and Q code.
+    ''' </summary>
+    Private Function GetAirportNOTAMs(ByVal sICAO As String) As DataRow()
+        Dim dt As New DataTable
+        Using cn As New SqlConnection(SelnoTix.Legacy.DataBase.SqlConnStr(SelnoTix.Legacy.DataBases.DrasaVia)),
+              da As New SqlDataAdapter("SELECT ID, ICAO, TEXT, QCODE FROM NOTAM WHERE ICAO = @ICAO ORDER BY ID", cn)
+            da.SelectCommand.Parameters.AddWithValue("@ICAO", If(sICAO, ""))
+            da.Fill(dt)
+        End Using
+        Return dt.Select()
+    End Function
 
 #End Region
 

@@ -9,6 +9,8 @@ CREATE TABLE METAR (ICAO varchar(4) NOT NULL, TEXT nvarchar(max));
 CREATE TABLE TAF (ICAO varchar(4) NOT NULL, TEXT nvarchar(max));
 CREATE TABLE LTA (ICAO varchar(4) NOT NULL, TEXT nvarchar(max));
 CREATE TABLE EXTRA (ICAO varchar(4) NOT NULL PRIMARY KEY, COUNTRY nvarchar(100));
+-- Database DrasaVia: NOTAMs by location (AS_FltInfoPdf's NOTAM briefing)
+CREATE TABLE NOTAM (ID nvarchar(20) NOT NULL, ICAO varchar(4) NOT NULL, TEXT nvarchar(max) NOT NULL, QCODE varchar(5) NOT NULL);
 
 -- Database AS_DB (DataBases.AS_DB)
 CREATE TABLE PPSCustomers (PPSName nvarchar(100) NOT NULL PRIMARY KEY, LogoFile varbinary(max));

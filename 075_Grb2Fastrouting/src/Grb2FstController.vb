@@ -54,8 +54,9 @@ Public Class Grb2FstController
         Dim pointInfo As PointData
 
         Try
-            ' Clamps to 50-530, the lowest and highest standard levels in the tables.
-            If fl > 530 Then fl = 530
+            ' Clamps to 50-529: the tables' levels run from 50 to 530, and a level is read between
+            ' the two standard levels around it, so it stays below the top one.
+            If fl > 529 Then fl = 529
             If fl < 50 Then fl = 50  '850mb FL on wind winder files don't cover 0 elev points, e.g. Halifax, Gusto
             pointInfo = New PointData(lat, lon, fl, timeDT, fileNames, _grbReader)
             result.WindDirection = pointInfo.WindDirection

@@ -203,12 +203,13 @@ Public Class PointData
 
 #Region "Public Methods"
     ''' <summary>
-    ''' Builds two more PointData at fl + 20 and fl − 20 (at least FL50), each reading its files in
-    ''' full, so fl must be below 510.
+    ''' Builds two more PointData at fl + 20 (at most FL529) and fl − 20 (at least FL50), each
+    ''' reading its files in full.
     ''' </summary>
     Public Sub FindEllrodIndex()
-        ' The lower neighbour stays at or above FL50, the lowest level of the files.
-        Dim WPAboveFL = New PointData(_lat, _lon, _fl + 20, _currentDT, pFileNames, _grbReader)
+        ' The neighbours stay inside the files' levels: the lower at or above FL50, the lowest, the
+        ' upper below FL530, the highest.
+        Dim WPAboveFL = New PointData(_lat, _lon, Math.Min(_fl + 20, 529), _currentDT, pFileNames, _grbReader)
         Dim WPBelowFL = New PointData(_lat, _lon, Math.Max(_fl - 20, 50), _currentDT, pFileNames, _grbReader)
         Dim WP = New GrbPackage(_windDir, _windSpeed, _temperature)
         Dim WPAbove As New GrbPackage(WPAboveFL.WindDirection, WPAboveFL.WindSpeed, WPAboveFL.Temperature)

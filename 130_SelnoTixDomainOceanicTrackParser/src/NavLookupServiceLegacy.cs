@@ -9,7 +9,8 @@ namespace SelnoTix.Domain.OceanicTrackParser
     
 
     /// <summary>
-    /// Adapts NavLookupService, fixed to the date given at construction, to INavLookupService by
+    /// Adapts NavLookupService, fixed to the date given at construction and the application's
+    /// current user, to INavLookupService by
     /// converting its results into ATCRoute types. The Is* checks pass straight through.
     /// </summary>
     public class NavLookupServiceLegacy : INavLookupService
@@ -18,7 +19,7 @@ namespace SelnoTix.Domain.OceanicTrackParser
 
         public NavLookupServiceLegacy(DateTime dateTime)
         {
-            navLookupService = new NavLookupService(dateTime);
+            navLookupService = new NavLookupService(dateTime, ASConfiguration.EApplication.GenericInstance.ApplicationSettings.CurrentUser);
         }
 
         public IATCRoutePoint GetAirport(string airport)

@@ -223,7 +223,7 @@ Namespace SELNOTIX
             Return True
         End Function
         Public Shared Function DBWriteBuffer(ByVal b() As Byte, ByVal FileId As String, ByVal Description As String) As Boolean
-            Dim fileinfo As New FileInfoClass(FileId)
+            Dim fileinfo As New FileInfoClass With {.FileID = FileId}
             fileinfo.FileDescription = Description
             Return FileIO.DBWriteBuffer(b, fileinfo)
         End Function

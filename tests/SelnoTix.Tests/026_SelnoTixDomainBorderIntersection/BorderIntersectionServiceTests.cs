@@ -67,23 +67,26 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J2 to its end: the calculated flight (PPS calculation stand-in) gets its items in route order, from EDDF to
-        // EDDM, each with the time and level of the flight log's nav events at its distance.
+        // J2 to its end: the calculated flight EDDF MIQ EDDM (PPS calculation stand-in) gets its items in route order, from
+        // EDDF to EDDM, each with the time and level of the flight log's nav events at its distance; the border (10E) lies
+        // before the first route point and takes its time from the departure in proportion to distance.
         [Fact]
         public void J2_TheBordersOfACalculatedFlightGetTheTimesOfItsLog()
         {
             using (var installed = new InstalledFlight())
             {
                 var flight = CalculatedFlight.Flight(installed);
-                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "MIQ", null, null, null, "Custom 1", null, "", "Custom");
                 flight.FlightRoute = route;
                 var log = CalculatedFlight.Calculate(flight, route);
 
                 var items = BorderIntersectionManager.CalculateBorderIntersections(Dispatcher, flight, log, Firs(), e => throw e).Items;
                 Assert.StartsWith("EDDF", items.First().WayPoint);
                 Assert.StartsWith("EDDM", items.Last().WayPoint);
-                var border = items.Single(i => i.BorderIntersectionItemType == BorderIntersectionItemType.FirIntersection);
-                Assert.InRange(border.EET, items.First().EET, items.Last().EET);
+                var (border, miq) = (items.Single(i => i.BorderIntersectionItemType == BorderIntersectionItemType.FirIntersection), items[2]);
+                Assert.Equal("MIQ", miq.WayPoint);
+                Assert.Equal(miq.EET.TotalSeconds * border.DistanceFromStart / miq.DistanceFromStart, border.EET.TotalSeconds, 0);
+                Assert.Equal(flight.DepartureTime + border.EET, border.ETA);
                 Assert.Equal(items.Select(i => i.EET).OrderBy(t => t), items.Select(i => i.EET));
                 Assert.Equal(flight.DepartureTime + items.Last().EET, items.Last().ETA);
             }

@@ -45,16 +45,19 @@ namespace SelnoTix.Tests.OceanicTrackParser
             }
         }
 
+        // J5, with the user waypoints of the application's current user
         [Fact]
         public void J5_TheLegacyLookupAnswersIn019sTypes()
         {
-            using (Nav2.Install())
+            using (Nav2.Install(userWaypoints: "MYWP1;ED;0;N49:55;E008:57;2;U;My point;;\r\n"))
             {
                 var lookup = new NavLookupServiceLegacy(Nav2.ValidTime);
                 Assert.Equal(NavPointType.Airport, lookup.GetAirport("EDDF").Type);
                 Assert.Equal(49.9, lookup.GetNavPoint("ANEKI").Single().Lat, 6);
                 Assert.True(lookup.IsAirway("UL975"));
                 Assert.NotEmpty(lookup.GetAirway("UL975"));
+                Assert.True(lookup.IsUserDefinedWaypoint("MYWP1"));
+                Assert.Equal(8.95, lookup.GetUserDefinedWaypoint("MYWP1").Single().Lon, 6);
             }
         }
     }

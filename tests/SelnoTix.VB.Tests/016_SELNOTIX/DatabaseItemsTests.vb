@@ -44,6 +44,12 @@ Namespace PdfEngineTests
             SqlServer.Execute(db, logo, "@PPS", PPS, "@Uploaded", New DateTime(2024, 5, 1), "@Logo", Png(37))
             SqlServer.Execute(db, logo, "@PPS", PPS, "@Uploaded", New DateTime(2023, 5, 1), "@Logo", Png(11))
             SqlServer.Execute(db, "INSERT INTO AmexsyFlight (PPSName, FlightLogId, SchTimeDep, EOBT, CTOT) VALUES (@PPS, 'NWL123', '20240520 1200', '1150', '1210')", "@PPS", PPS)
+            SqlServer.Execute(db, "INSERT INTO NOTAM (ID, ICAO, TEXT, QCODE) VALUES ('A0001/24', 'EKCH', 'A0001/24 RWY 12/30 CLSD', 'QMRLC')")
+            ' flight 20, whose AMEXSY flight log id is its ATC id and the last ten characters of its name: two filed messages
+            SqlServer.Execute(db, "INSERT INTO FlightLogs (ID, FlightLogID, PPSName, DepApt, DestApt, SchTimeDep, ATCID) VALUES (20, 'NWL7892405201200', @PPS, 'EKCH', 'ENGM', '20240520 1200', 'NWL789')", "@PPS", PPS)
+            Dim message = "INSERT INTO AmexsyFplMsg (PPSName, FlightLogId, SchTimeDep, ADEP, DEST, Received, text) VALUES (@PPS, 'NWL7892405201200', '20240520 1200', 'EKCH', 'ENGM', @Received, @Text)"
+            SqlServer.Execute(db, message, "@PPS", PPS, "@Received", New DateTime(2024, 5, 20, 9, 0, 0), "@Text", "(FPL-NWL789-IN" & vbLf & vbLf & "-EKCH1200-ENGM0105)")
+            SqlServer.Execute(db, message, "@PPS", PPS, "@Received", New DateTime(2024, 5, 20, 11, 0, 0), "@Text", "(DLA-NWL789-EKCH1230-ENGM)")
             Return db
         End Function
 
@@ -98,6 +104,61 @@ Namespace PdfEngineTests
                 Assert.Contains("HANSEN", text)
             End Using
         End Sub
+
+        ' J3 with J7: the WX and NOTAM items of a flight list its airports (departure, destination, alternates) with their
+        ' reports and NOTAMs, or that there are none; an ad hoc flight's WX item lists the airports it names.
+        <Fact>
+        Public Sub WxAndNotamItemsListTheFlightsAirports()
+            UseBriefingDatabase()
+            Dim wx As New SELNOTIX.AS_FltInfoPdf_WinDB(PPS, "NWL123", "20240520 1200", "17", "", "")
+            Dim notams As New SELNOTIX.AS_FltInfoPdf_WinDB(PPS, "NWL123", "20240520 1200", "17", False, False, "")
+            Dim adHoc As New SELNOTIX.AS_FltInfoPdf_WinDB(PPS, "ADHOC1", "ENGM", "20240520 1200", "EKCH", "####", "", "050", "370")
+
+            Dim wxText = PdfText(wx)
+            Assert.Contains("WXBriefingforflightNWL123", wxText)
+            Assert.Contains("Q1015", wxText)
+            Assert.Contains("ENGM-OSL-GARDERMOEN", wxText)
+            Assert.Contains("ESSA-ARN-ARLANDA", wxText)
+            Assert.Contains("NoSA,FCorFTfound", wxText)
+            Dim notamText = PdfText(notams)
+            Assert.Contains("A0001/24RWY12/30CLSD", notamText)
+            Assert.Contains("[Runway]", notamText)
+            Assert.Contains("ENGM-OSL-GARDERMOEN", notamText)
+            Assert.Contains("NorelevantNOTAMsfound", notamText)
+            Assert.Matches("ADHOC1.*ENGM-OSL-GARDERMOEN.*Q1015", PdfText(adHoc))
+        End Sub
+
+        ' J3: the messages item of a flight holds its filed flight-plan messages in the order received. No constructor
+        ' makes a messages item, so the test's item sets its type as the constructors of AS_FltInfoPdf_WinDB set theirs.
+        <Fact>
+        Public Sub MessagesItemHoldsTheFlightsFiledMessages()
+            UseBriefingDatabase()
+            Dim text = PdfText(New MessagesItem(PPS, "NWL7892405201200", "20240520 1200", "20"))
+
+            Assert.Contains("MessagesforflightNWL7892405201200", text)
+            Assert.Contains("(FPL-NWL789-IN-EKCH1200-ENGM0105)(DLA-NWL789-EKCH1230-ENGM)", text)
+        End Sub
+
+        Private Class MessagesItem
+            Inherits SELNOTIX.AS_FltInfoPdf
+
+            Public Sub New(ByVal sPPSName As String, ByVal sFltName As String, ByVal sSTD As String, ByVal sFltIDInt As String)
+                g_oFlightInfoDoc = New SELNOTIX.AS_PdfDoc()
+                g_sFlightLogID = sFltName
+                g_enCBInfType = ItemTypes.Messages
+                g_sFlightIDInts = sFltIDInt
+                g_sPPSName = sPPSName
+                g_sSTD = sSTD
+                GetDataNeeded()
+                CreateItemType()
+            End Sub
+        End Class
+
+        Private Shared Function PdfText(ByVal item As SELNOTIX.AS_FltInfoPdf) As String
+            Using doc = PdfDocument.Open(item.OutputByteArray())
+                Return String.Join("", doc.GetPages().Select(Function(p) p.Text)).Replace(" ", "")
+            End Using
+        End Function
 
         ' J8: a flight's airports with name, elevation, runways and country, its alternates (four letters each,
         ' an unknown one kept with placeholders), FIRs and levels; an IATA code is turned into ICAO; the AMEXSY

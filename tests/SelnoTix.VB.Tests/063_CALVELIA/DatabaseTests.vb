@@ -8,7 +8,7 @@ Namespace CalveliaWindTests
     Public Class CalveliaDatabaseTests
         Private Shared ReadOnly s_Loaded As New Lazy(Of Boolean)(
             Function()
-                For Each catalog In {"SELNOTIX", "SMS", "WX"}
+                For Each catalog In {"SELNOTIX", "SMS", "WX", "FILES"}
                     SqlServer.LoadDatabase(catalog, "063_CALVELIA/src/Schema.sql")
                 Next
                 SqlServer.Execute("WX", "INSERT INTO APTUPD (ICAO, IATA, NAME, VAR, ELEV, RUNW, LAT, LON) VALUES ('EKCH', 'CPH', 'KASTRUP', 3, 17, 3, 55.62, 12.65)")
@@ -25,6 +25,21 @@ Namespace CalveliaWindTests
         Private Shared Sub UseStandIn()
             Settings("DataBaseServer") = "127.0.0.1," & SqlServer.Port
             Assert.True(s_Loaded.Value)
+        End Sub
+
+        ' J6: a file is written to the FILES database of the local server by its id and description, and read back with
+        ' them (FileIO names the server "localhost").
+        <Fact>
+        Public Sub FileIsWrittenToTheFilesDatabaseByItsId()
+            UseStandIn()
+            SqlServer.ServeOnLocalhost()
+            Dim id = "WINDTABLE-" & Guid.NewGuid().ToString("N")
+            Dim data = Text.Encoding.ASCII.GetBytes("FL340 270/45")
+
+            Assert.True(CALVELIA.SELNOTIX.FileIO.DBWriteBuffer(data, id, "Wind table"))
+            Dim info As New CALVELIA.SELNOTIX.FileInfoClass With {.FileID = id}
+            Assert.Equal(data, CALVELIA.SELNOTIX.FileIO.DBReadBuffer(info))
+            Assert.Equal("Wind table", info.FileDescription)
         End Sub
 
         ' J6: settings are saved and read back through ADODB (a second save replaces the first, an unknown key gives

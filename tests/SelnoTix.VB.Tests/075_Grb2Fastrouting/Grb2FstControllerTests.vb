@@ -66,7 +66,9 @@ Namespace Grb2FastroutingTests
             Assert.Equal(60.2, CType(result(2), MetPoint).LAT)
         End Sub
 
-        ' J1 clamp and vertical interpolation: FL20 is read at FL50; FL320 lies between FL300 (35 kt) and FL340 (40 kt).
+        ' J1 clamp and vertical interpolation: FL20 is read at FL50; FL320 lies between FL300 (35 kt) and FL340 (40 kt);
+        ' FL510 (the max-wind level, 70 kt) and FL550 stay inside the levels of the file, FL550 read just below
+        ' the top one, FL530 (55 kt), and neither gives 999.
         <Fact>
         Public Sub LevelsAreClampedAndInterpolated()
             Dim controller As New Grb2FstController(m_Dir)
@@ -75,6 +77,12 @@ Namespace Grb2FastroutingTests
 
             controller.ProcessMetData_OnePosition(55.6, 12.6, 320, m_Noon)
             Assert.InRange(controller.MetPointData.WindSpeed, 36, 39)
+
+            controller.ProcessMetData_OnePosition(55.6, 12.6, 510, m_Noon)
+            Assert.Equal(70, controller.MetPointData.WindSpeed)
+            controller.ProcessMetData_OnePosition(55.6, 12.6, 550, m_Noon)
+            Assert.InRange(controller.MetPointData.WindSpeed, 55, 57)
+            Assert.Equal(-40, controller.MetPointData.Temperature)
         End Sub
 
         ' J3: the file names for a time, the coverage judged from the file size, and what it covers.

@@ -12,6 +12,8 @@ Namespace SqlServerStandIn
         Private ReadOnly s_Lock As New Object()
         Private s_Process As Process
         Private s_Port As Integer
+        Private s_Folder As String
+        Private s_LocalhostProcess As Process
 
         Public ReadOnly Property RepoRoot As String
             Get
@@ -31,17 +33,34 @@ Namespace SqlServerStandIn
                         free.Start()
                         s_Port = CType(free.LocalEndpoint, IPEndPoint).Port
                         free.Stop()
-                        Dim exe = Path.Combine(RepoRoot, "stubs", "SqlServerStandIn", "bin", "Debug", "net48", "SqlServerStandIn.exe")
-                        Dim folder = Path.Combine(Path.GetTempPath(), "SqlServerStandIn-" & Guid.NewGuid().ToString("N"))
-                        ' it stops with this test process and removes its folder
-                        Dim arguments = """" & exe & """ " & s_Port & " """ & folder & """ " & Process.GetCurrentProcess().Id
-                        s_Process = Process.Start(New ProcessStartInfo("mono", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-                        s_Process.StandardOutput.ReadLine()
+                        s_Folder = Path.Combine(Path.GetTempPath(), "SqlServerStandIn-" & Guid.NewGuid().ToString("N"))
+                        s_Process = Start(s_Port)
                     End If
                     Return s_Port
                 End SyncLock
             End Get
         End Property
+
+        ' For code that names its server "localhost" without a port: a second stand-in on SQL Server's own port 1433,
+        ' over the same databases.
+        Public Sub ServeOnLocalhost()
+            SyncLock s_Lock
+                If s_LocalhostProcess Is Nothing Then
+                    Dim first = Port ' the first stand-in makes the folder
+                    s_LocalhostProcess = Start(1433)
+                End If
+            End SyncLock
+        End Sub
+
+        ' The stand-in on a port over the databases of s_Folder; it stops with this test process, and the one that made the
+        ' folder removes it.
+        Private Function Start(ByVal onPort As Integer) As Process
+            Dim exe = Path.Combine(RepoRoot, "stubs", "SqlServerStandIn", "bin", "Debug", "net48", "SqlServerStandIn.exe")
+            Dim arguments = """" & exe & """ " & onPort & " """ & s_Folder & """ " & Process.GetCurrentProcess().Id
+            Dim started = Process.Start(New ProcessStartInfo("mono", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            started.StandardOutput.ReadLine()
+            Return started
+        End Function
 
         Public Function ConnectionString(ByVal database As String) As String
             Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & database & ";User ID=standin;Password=standin"

@@ -94,14 +94,14 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.Translation
         public IEnumerable<BorderIntersectionItem> Items { get; }
 
         /// <summary>
-        /// Fills in items whose EET is zero by interpolating from the first item with a positive
-        /// EET, in proportion to distance. Example: first at 100 with EET 600 s, a span of 200 over
-        /// 1200 s, and an item at 150 gives an EET of 900 s.
+        /// Fills in items whose EET is zero by interpolating from the first item of the run (in the
+        /// first run, the departure), in proportion to distance. Example: first at 100 with EET
+        /// 600 s, a span of 200 over 1200 s, and an item at 150 gives an EET of 900 s.
         /// </summary>
         public void UpdateEETETA()
         {
             var items = Items.ToList();
-            var first = items.FirstOrDefault(i => i.EET > TimeSpan.Zero);
+            var first = items.FirstOrDefault();
             var last = items.LastOrDefault();
             if (first == null || last == null)
                 return;
