@@ -616,6 +616,13 @@ namespace FlightPlanningSystem
             WebServiceFactoryFacade.RegisterWebConfigurationsService();
             WebServiceFactoryFacade.RegisterLegacyScheduledFlightService();
             WebServiceFactoryFacade.RegisterScheduledFlightService();
+            WebServiceFactoryFacade.RegisterAMEXSYService();
+            WebServiceFactoryFacade.RegisterPPSToCrewBriefingService();
+            WebServiceFactoryFacade.RegisterFlightRegistrationService();
+            WebServiceFactoryFacade.RegisterRetrieveScheduledFlightService();
+            WebServiceFactoryFacade.RegisterWXDataService();
+            WebServiceFactoryFacade.RegisterErrorFeedbackService();
+            WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService();
         }
 
         protected override void InitializeDomainServiceLocators()

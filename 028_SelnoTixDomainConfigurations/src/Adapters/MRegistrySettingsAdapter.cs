@@ -1265,8 +1265,8 @@ namespace SelnoTix.Domain.Configurations.Adapters
 
 			FSettingsTree commonNode = platFormVersion.FindNode("Common");
 
-			// The Common node must exist and have children. Within it, NAV2 is optional, Border is
-			// required, and GIS is read without checks.
+			// The Common node must exist and have children. Within it, NAV2 is optional, Border and
+			// BorderIntersection are required, and GIS is read without checks.
 			if (commonNode == null || commonNode.Items.Count == 0)
 			{
                 throw new SolroTecException(String.Format("Unable to read the 'Common' node in the local machine registry settings. Please repair the application installation."));
@@ -1274,6 +1274,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
 
 			initialiseNAVCommonSettings(commonNode, ref settings);
 			initialiseBorderCommonSettings(commonNode, ref settings);
+			InitializeBorderIntersectionCommonSettings(commonNode, ref settings);
 			initialiseGisDataVersioner(commonNode);
 		}
 

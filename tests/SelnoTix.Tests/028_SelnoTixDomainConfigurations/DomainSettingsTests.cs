@@ -71,6 +71,12 @@ namespace SelnoTix.Tests.DomainConfigurations
                     border.SetValue("ConnectionString", "Data Source=.;Initial Catalog=Border");
                     border.SetValue("ValidFrom", "2020-01-01");
                 }
+                using (RegistryKey intersection = root.CreateSubKey(@"8.0\Common\BorderIntersection\1"))
+                {
+                    intersection.SetValue("Name", "World");
+                    intersection.SetValue("Directory", "GIS");
+                    intersection.SetValue("ConnectionString", "Data Source=.;Initial Catalog=GIS");
+                }
                 using (RegistryKey account = root.CreateSubKey(@"Accounts\1"))
                 {
                     account.SetValue("Name", "Frankfurt Air");
@@ -144,6 +150,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal("Data Source=.;AttachDbFilename=/data/nav2402.mdf", settings.GetNAV2ConnectionString(null, new DateTime(2024, 3, 1)));
             Assert.Equal("/data/nav2401.mdf", settings.GetNAVDatabaseFilename(settings.GetInstalledNAV2Data().GetMostRecentValidNAVDataSet(new DateTime(2024, 2, 1))).Path);
             Assert.Equal("Data Source=.;Initial Catalog=Border", settings.GetBorderConnectionString());
+            Assert.Equal("Data Source=.;Initial Catalog=GIS", settings.BorderIntersectionConnectionString);
 
             settings.AddUser(new EUser(0, new EUserName("FRAbert"), "pw", account));
             settings.UpdateRegistryUsers();

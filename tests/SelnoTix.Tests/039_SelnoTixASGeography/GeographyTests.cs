@@ -9,8 +9,6 @@ using SelnoTix.ASGeography.Mediator;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces.GIS;
 using SelnoTix.Domain.ASInterfaces.ManagerInterfaces.Manager_interfaces;
 using SelnoTix.Domain.ASLocation;
-using SelnoTix.Domain.Configurations;
-using SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data;
 using SelnoTix.Utility.ASGeometry.Shapes;
 using SelnoTix.Tests.DomainASLocation;
 using SelnoTix.Tests.GISFoundation;
@@ -49,14 +47,7 @@ namespace SelnoTix.Tests.ASGeography
         static readonly GISData s_World = World();
 
         /// <summary>The installation with the border-intersection data set on the given database, the application started on it.</summary>
-        static Installation Install(GISData gis)
-        {
-            var installation = new Installation();
-            // The registry's Common\BorderIntersection node is read by no settings step (see the note of issue 14),
-            // so its data set is added to the running application's settings as that step would add it.
-            ((EDomainSettings)EApplication.GenericInstance.ApplicationSettings).AddBorderInterSectionDataSet(new EBorderIntersectionDataSet("World", "GIS", gis.ConnectionString));
-            return installation;
-        }
+        static Installation Install(GISData gis) => new Installation(gis: gis.ConnectionString);
 
         static MGISManager Manager() => (MGISManager)EApplication.GenericInstance.ResolveManager(typeof(IMGISManager));
 

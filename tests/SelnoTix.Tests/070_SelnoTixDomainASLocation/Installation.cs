@@ -31,7 +31,8 @@ namespace SelnoTix.Tests.DomainASLocation
 
         /// <param name="nav2402">Connection string of data set 2 (valid 2024-02-22 to 2024-03-20), e.g. a database of the SQL Server stand-in.</param>
         /// <param name="userName">Name of the user; airport managers and look-up data are kept per user for the run.</param>
-        public Installation(string nav2402 = null, string userName = "pilot1")
+        /// <param name="gis">Connection string of the border-intersection (GIS) data set, e.g. a database of the SQL Server stand-in.</param>
+        public Installation(string nav2402 = null, string userName = "pilot1", string gis = null)
         {
             FreshSettingsReader();
             SharedPath = Path.Combine(Path.GetTempPath(), "p070", Guid.NewGuid().ToString("N"));
@@ -54,6 +55,12 @@ namespace SelnoTix.Tests.DomainASLocation
                     border.SetValue("Name", "World");
                     border.SetValue("ConnectionString", "Data Source=127.0.0.1;Initial Catalog=Border");
                     border.SetValue("ValidFrom", "2020-01-01");
+                }
+                using (RegistryKey intersection = root.CreateSubKey(@"8.0\Common\BorderIntersection\1"))
+                {
+                    intersection.SetValue("Name", "World");
+                    intersection.SetValue("Directory", "GIS");
+                    intersection.SetValue("ConnectionString", gis ?? "Data Source=127.0.0.1;Initial Catalog=GIS");
                 }
                 using (RegistryKey account = root.CreateSubKey(@"Accounts\1"))
                 {

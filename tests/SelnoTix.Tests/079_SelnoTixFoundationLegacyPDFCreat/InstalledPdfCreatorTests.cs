@@ -46,6 +46,12 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
                     border.SetValue("ConnectionString", "Data Source=.");
                     border.SetValue("ValidFrom", "2020-01-01");
                 }
+                using (var intersection = root.CreateSubKey(@"8.0\Common\BorderIntersection\1"))
+                {
+                    intersection.SetValue("Name", "World");
+                    intersection.SetValue("Directory", "GIS");
+                    intersection.SetValue("ConnectionString", "Data Source=.");
+                }
                 using (var account = root.CreateSubKey(@"Accounts\1"))
                 {
                     account.SetValue("Name", "Nordic Wings");

@@ -44,6 +44,12 @@ namespace SelnoTix.Tests.ErrorController
                     border.SetValue("ConnectionString", "Data Source=.;Initial Catalog=Border");
                     border.SetValue("ValidFrom", "2020-01-01");
                 }
+                using (RegistryKey intersection = root.CreateSubKey(@"8.0\Common\BorderIntersection\1"))
+                {
+                    intersection.SetValue("Name", "World");
+                    intersection.SetValue("Directory", "GIS");
+                    intersection.SetValue("ConnectionString", "Data Source=.;Initial Catalog=GIS");
+                }
             }
             Registry.CurrentUser.CreateSubKey(Vendor + @"\Users").Dispose();
             try

@@ -90,6 +90,8 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
                     nav.SetValue("Name", "2401");
                 using (var border = root.CreateSubKey(@"8.0\Common\Border\1"))
                     border.SetValue("Name", "World");
+                using (var intersection = root.CreateSubKey(@"8.0\Common\BorderIntersection\1"))
+                    intersection.SetValue("Name", "World");
             }
             string[] files = { "d2026121418.dmi", "dQ121512.dmi", "d2026121506.dmi", "x2027010100.dmi" };
             string metDir = null;

@@ -4,9 +4,13 @@ using System.Linq;
 using RouteImportExportUtility;
 using SelnoTix.Domain.ASRoute.Entity;
 using SelnoTix.Domain.ASNAV;
+using SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper;
+using SelnoTix.Foundation.ASWebServices;
+using SelnoTix.RouteEditor;
 using SelnoTix.RouteEditor.View;
 using SelnoTix.RouteEditor.ViewModel.ATCRouteParser;
 using SelnoTix.RouteEditor.ViewModel;
+using SelnoTix.Tests.ASWebServices;
 using SelnoTix.Tests.DomainASLocation;
 using SelnoTix.Tests.NavigationDataManager;
 using SelnoTix.Utility.ASUnits.Pressure;
@@ -136,20 +140,47 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J4, J2: the grid's routes saved to the account's company route file through 047 and read back by the loader.
+        /// <summary>
+        /// The route editor's own start (App.Application_Startup up to its window), in a domain with the editor's
+        /// App.config, its back-end endpoints pointed at this run's stand-in.
+        /// </summary>
+        public class RouteEditorProgram : MarshalByRefObject
+        {
+            public RouteEditorProgram()
+            {
+                Assert.NotNull(typeof(SelnoTix.Domain.Configurations.EDomainSettings).Assembly);
+                ASConfiguration.EApplication.StartApplication(RouteEditorManagerFactory.Instance);
+                SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
+                FlightRouteHelperLocator.Helper = new FlightRouteHelper();
+                ConfigurationUtilities.ConfigurationHelper.ConfigInitialize();
+                WebServiceFactoryFacade.RegisterTokenService();
+                WebServiceFactoryFacade.RegisterWebConfigurationsService();
+            }
+
+            public string SaveAndLoad(string name)
+            {
+                var user = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.CurrentUser;
+                var route = new RouteListViewItem { Name = name, DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
+                var result = new CSVFileRouteDataSaver(user).SaveRoutes(new[] { route });
+                if (!result.IsSuccess)
+                    return result.Error;
+                var stored = new CSVFileRouteDataLoader(user).LoadRoutes().Single();
+                return string.Join(";", stored.Name, stored.Adep, stored.Dest, stored.Route);
+            }
+        }
+
+        // J4, J2: from the editor's start, the grid's routes saved to the account's company route file through 047 and read
+        // back by the loader.
         [Fact]
         public void SavedRoutesLoadBackFromTheCompanyRouteFile()
         {
             using (var installation = Nav2.Install())
             {
-                Manager(installation);
                 WithCompanyRouteFolder(installation, () =>
                 {
-                    var route = new RouteListViewItem { Name = "FRAMUC", DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM", InitialFlightlevel = new ASFeetFlightLevel(350) };
-                    var result = new CSVFileRouteDataSaver(installation.User).SaveRoutes(new[] { route });
-                    Assert.True(result.IsSuccess, result.Error);
-                    var stored = new CSVFileRouteDataLoader(installation.User).LoadRoutes().Single();
-                    Assert.Equal(new[] { "FRAMUC", "EDDF", "EDDM", "ANEKI UL975 TABUM" }, new[] { stored.Name, stored.Adep, stored.Dest, stored.Route });
+                    var editor = (RouteEditorProgram)StandIn.ProgramDomain("138_SelnoTixRouteEditor", "SelnoTixRouteEditor.exe")
+                        .CreateInstanceAndUnwrap(typeof(RouteEditorProgram).Assembly.FullName, typeof(RouteEditorProgram).FullName);
+                    Assert.Equal("FRAMUC;EDDF;EDDM;ANEKI UL975 TABUM", editor.SaveAndLoad("FRAMUC"));
                 });
             }
         }

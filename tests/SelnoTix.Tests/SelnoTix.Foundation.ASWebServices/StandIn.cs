@@ -4,6 +4,7 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using System.Xml.Linq;
 using Xunit;
 
 namespace SelnoTix.Tests.ASWebServices
@@ -68,6 +69,23 @@ namespace SelnoTix.Tests.ASWebServices
                     new Thread(() => { while (s_Process.StandardOutput.ReadLine() != null) { } }) { IsBackground = true }.Start();
                 }
             }
+        }
+
+        /// <summary>
+        /// A domain for a program of the suite: the test's assemblies, with the program's own .exe.config from its build
+        /// folder, the stand-in endpoints of its appSettings file pointed at this run's stand-in. The domain is left to the
+        /// process's end: unloading it can crash Mono's runtime later.
+        /// </summary>
+        public static AppDomain ProgramDomain(string part, string exe)
+        {
+            string bin = Path.Combine(RepoRoot, part, "src", "bin", "Debug", "net48");
+            var config = XDocument.Load(Path.Combine(bin, exe + ".config"));
+            XElement appSettings = config.Root.Element("appSettings");
+            string path = Path.Combine(Path.GetTempPath(), exe + "-" + Guid.NewGuid().ToString("N") + ".config");
+            File.WriteAllText(path + ".appSettings", File.ReadAllText(Path.Combine(bin, (string)appSettings.Attribute("file"))).Replace("127.0.0.1:8740/", "127.0.0.1:" + Port + "/"));
+            appSettings.SetAttributeValue("file", path + ".appSettings");
+            config.Save(path);
+            return AppDomain.CreateDomain(exe, null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(typeof(StandIn).Assembly.Location), ConfigurationFile = path });
         }
 
         /// <summary>

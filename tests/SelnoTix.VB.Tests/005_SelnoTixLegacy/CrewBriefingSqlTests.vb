@@ -171,6 +171,10 @@ Namespace CrewBriefingSql
                     key.SetValue("Name", "World")
                     key.SetValue("ConnectionString", SqlServer.ConnectionString(border))
                     key.SetValue("ValidFrom", "2020-01-01")
+                    Dim intersection = root.CreateSubKey("8.0\Common\BorderIntersection\1")
+                    intersection.SetValue("Name", "World")
+                    intersection.SetValue("Directory", "GIS")
+                    intersection.SetValue("ConnectionString", "Data Source=.")
                 End Using
                 EApplication.StartApplication(New MManagerFactory())
                 EApplicationAccessor.SetApplicationInstance(EApplication.Instance)

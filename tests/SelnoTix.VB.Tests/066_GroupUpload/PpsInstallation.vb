@@ -20,6 +20,7 @@ Namespace SuitePrograms
             ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\InstallRoot", "SharedDataPath", Share)
             ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\Common\NAV2\1", "Name", "2401", "ConnectionString", "Data Source=.", "ValidFrom", "2024-01-25", "ValidTo", "2024-02-21")
             ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\Common\Border\1", "Name", "World", "ConnectionString", "Data Source=.", "ValidFrom", "2020-01-01")
+            ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\8.0\Common\BorderIntersection\1", "Name", "World", "Directory", "GIS", "ConnectionString", "Data Source=.")
             ProgramRun.WriteRegistryKey(machine, "SOFTWARE\SELNOTIX\Accounts\1", "Name", "London Air", "ICAO_ID", "EKCH")
             Dim user = Path.Combine(Home, ".mono", "registry", "CurrentUser")
             ProgramRun.WriteRegistryKey(user, "SOFTWARE\SELNOTIX\Users", "CurrentUser", "1")
