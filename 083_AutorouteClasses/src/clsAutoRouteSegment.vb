@@ -1,5 +1,4 @@
 Imports SelnoTix.Legacy.Navigation
-Imports SelnoTix.NavigationDatabase.Interfaces
 
 ''' <summary>
 ''' One leg of a Fastrouting route as this library keeps it: from StartId at StartPos to SlutId
@@ -46,70 +45,4 @@ Public Class clsAutoRouteSegment
     Public Overrides Function ToString() As String
         Return StartId & "-" & SlutId
     End Function
-End Class
-
-''' <summary>A point the route may leave the departure airport by.</summary>
-Public Class AutorouteDeparturePoint
-    Public Property Point As IPoint
-
-    Public Sub New(ByVal Point As IPoint)
-        Me.Point = Point
-    End Sub
-End Class
-
-''' <summary>Where an auto-route starts (a nav point, airport or user waypoint).</summary>
-Public Class AutorouteStartItem
-    Public Property Point As IPoint
-    Public Property Type As AutorouteItemType
-
-    Public Sub New(ByVal Point As IPoint)
-        Me.Point = Point
-    End Sub
-
-    Public ReadOnly Property Identifier As String
-        Get
-            Return Point.Identifier
-        End Get
-    End Property
-
-    Public ReadOnly Property FIR As String
-        Get
-            Return Point.FIR
-        End Get
-    End Property
-
-    Public ReadOnly Property Name As String
-        Get
-            Return Point.Name
-        End Get
-    End Property
-
-    Public ReadOnly Property PointId As Integer
-        Get
-            Return Point.PointId
-        End Get
-    End Property
-
-    Public ReadOnly Property Position As clsPosition
-        Get
-            If Point Is Nothing OrElse Point.Position Is Nothing Then Return Nothing
-            Return New clsPosition(Point.Position.Latitude, Point.Position.Longitude)
-        End Get
-    End Property
-End Class
-
-''' <summary>Where an auto-route ends when it does not end at the destination airport.</summary>
-Public Class AutorouteEndItem
-    Inherits AutorouteStartItem
-
-    Public Sub New(ByVal Point As IPoint)
-        MyBase.New(Point)
-    End Sub
-End Class
-
-''' <summary>A SID or STAR (by airport, procedure and enroute point) the route must not use.</summary>
-Public Class AutorouteProcedureIdentifier
-    Public Property AirportIdentifier As String
-    Public Property ProcedureIdentifier As String
-    Public Property EnroutePointIdentifier As String
 End Class

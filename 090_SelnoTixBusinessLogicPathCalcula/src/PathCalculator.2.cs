@@ -743,7 +743,7 @@ namespace SelnoTix.BusinessLogic.PathCalculator
                     if (CreateShortestPath(autorouteStartData, sourceNode, sinkNode, graph))
                     {
                         // m_RouteNodes holds every leg so far, so this count check only catches an
-                        // empty first leg.
+                        // empty first leg; an unreachable sink has failed in the leg itself.
                         if (m_RouteNodes.Count <= 1)
                         {
                             autorouteStartData.RouteOptResult += string.Format("{0}Route from {1} to {2} could not be generated", Environment.NewLine, sourceNode.UniqueName, sinkNode.UniqueName);
@@ -849,7 +849,8 @@ namespace SelnoTix.BusinessLogic.PathCalculator
 
                 var shortestPathList = pathCal.GetShortestPathListTo(sinkNode);
 
-                if (shortestPathList == null || !shortestPathList.Any())
+                // A sink that was never reached comes back alone, not from the source.
+                if (shortestPathList == null || !shortestPathList.Any() || shortestPathList[0] != sourceNode)
                 {
                     // Overwrites RouteOptResult rather than appending to it.
                     autorouteStartData.RouteOptResult = "The sink node is unreachable from the source node";

@@ -97,7 +97,8 @@ Public Class FlightListMethods
             End Using
 
             fplMsg = (New Helpers.AMEXSYServiceReferenceHelper).GetLatestFPLMsgItem(User, Msgs, False, "", False)
-            ' The value runs from REG/ to the first space. "REG/XYZ12 EET/0100" gives "XYZ12".
+            ' The value runs from REG/ to the first space or the ")" that closes the message.
+            ' "REG/XYZ12 EET/0100" and "REG/XYZ12)" give "XYZ12".
             If fplMsg.Text.IndexOf("REG/") >= 0 Then
                 partReg = fplMsg.Text.Substring(fplMsg.Text.IndexOf("REG/"))
                 partReg = partReg.Replace(vbNullChar, "")
@@ -106,6 +107,7 @@ Public Class FlightListMethods
                 partReg = partReg.Replace(vbCrLf, " ")
                 partReg = partReg.Replace(vbLf, " ")
                 partReg = partReg.Replace(vbCr, " ")
+                partReg = partReg.Replace(")", " ")
                 If partReg.IndexOf(" ") >= 0 Then
                     partReg = partReg.Substring(0, partReg.IndexOf(" "))
                 End If

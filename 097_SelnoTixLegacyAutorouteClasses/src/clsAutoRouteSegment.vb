@@ -64,6 +64,12 @@ Public Class AutorouteDeparturePoint
         Me.Point = Point
     End Sub
 
+    ''' <summary>Leaving by the SID (or departure point) that ends at its enroute point.</summary>
+    Public Sub New(ByVal SID As SelnoTix.NavigationDatabase.Route.SidStarWrapper)
+        Me.New(SID.EnroutePoint)
+        Me.SID = SID
+    End Sub
+
     Public ReadOnly Property Position As clsPosition
         Get
             If Point Is Nothing OrElse Point.Position Is Nothing Then Return Nothing

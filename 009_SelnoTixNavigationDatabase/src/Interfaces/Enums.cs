@@ -14,13 +14,14 @@ namespace SelnoTix.NavigationDatabase.Interfaces
 
     /// <summary>
     /// How a SID/STAR part may be flown, from the ByATC column: freely, only when cleared by ATC,
-    /// or both. Several names stand for one value, as the callers write them.
+    /// or both. Several names stand for one value, as the callers write them; 143 reads NoATC as a
+    /// part the auto-route may not plan over, one flown by ATC.
     /// </summary>
     public enum ByATCType
     {
         NoReservation = 0,
-        NoATC = 0,
         Not_ATC_Only = 0,
+        NoATC = 1,
         ByATC = 1,
         BYATC = 1,
         ByATCOnly = 1,

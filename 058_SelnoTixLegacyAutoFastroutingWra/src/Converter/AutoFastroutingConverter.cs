@@ -8,10 +8,8 @@ using SelnoTix.Legacy.AutorouteClasses;
 using SelnoTix.Legacy.NavItems;
 using ASInterfaces.UserInterfaces;
 using AutorouteClasses;
-// The start data and items come from Fastrouting (AutorouteClasses), as FastroutingToAutorouteConverter takes them.
+// The start data comes from Fastrouting (AutorouteClasses), as FastroutingToAutorouteConverter takes it.
 using clsAutorouteStartData = AutorouteClasses.clsAutorouteStartData;
-using AutorouteStartItem = AutorouteClasses.AutorouteStartItem;
-using AutorouteEndItem = AutorouteClasses.AutorouteEndItem;
 
 namespace SelnoTix.Legacy.AutoFastroutingWrapper.Converter
 {

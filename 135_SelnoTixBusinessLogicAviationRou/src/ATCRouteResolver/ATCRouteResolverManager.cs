@@ -232,9 +232,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver
 
         public bool IsSTAR(string starIdentifier, string destinationAirportIdentifier)
         {
-            // This calls IsSID with the destination airport, so STARs are checked through the SID
-            // lookup.
-            return (m_NavLookupService as AtcResolver.INavLookupService).IsSID(starIdentifier, destinationAirportIdentifier);
+            return (m_NavLookupService as AtcResolver.INavLookupService).IsSTAR(starIdentifier, destinationAirportIdentifier);
         }
 
         public IEnumerable<string> GetWaypointsOnAirwayStartingWith(string airwayIdentifier, string waypointIdentifierStart)

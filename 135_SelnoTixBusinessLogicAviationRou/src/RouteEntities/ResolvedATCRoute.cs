@@ -6,14 +6,14 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
 {
     /// <summary>
     /// Optional SID and STAR selection. Null identifiers with None strategy are the defaults when
-    /// callers omit this.
+    /// callers omit this; an empty runway id (as the resolver's own default) means any runway.
     /// </summary>
     public sealed class SidStarInfo
     {
         public string SIDIdentifier { get; set; } = null;
         public string STARIdentifier { get; set; } = null;
-        public string DepartureRunwayIdentifier { get; set; } = null;
-        public string DestinationRunwayIdentifier { get; set; } = null;
+        public string DepartureRunwayIdentifier { get; set; } = "";
+        public string DestinationRunwayIdentifier { get; set; } = "";
         public SidStarStrategyType StarStrategy { get; set; } = SidStarStrategyType.None;
         public SidStarStrategyType SidStrategy { get; set; } = SidStarStrategyType.None;
     }

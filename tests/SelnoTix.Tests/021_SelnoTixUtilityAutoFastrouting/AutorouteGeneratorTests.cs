@@ -16,7 +16,8 @@ using AutorouteEndItem = SelnoTix.Utility.AutoFastrouting.Model.AutorouteEndItem
 namespace SelnoTix.Tests.AutoFastrouting
 {
     // The façade over the auto-route engine (143), run on the shared NAV2 data set: EDDF to EDDM over
-    // FFM, ANEKI, TABUM and MIQ (airway UL975, and the airport-to-airport route 1 "FFM UL975 MIQ").
+    // FFM, ANEKI, TABUM and MIQ (airway UL975, and the airport-to-airport route 1 "FFM UL975 MIQ"); EDDF's
+    // SID ANEK1A ends at ANEKI.
     // In the installation tests' collection: the SID/STAR entities of the shared NAV2 data set cache their paths
     // unguarded, and the installation tests read the same airports' procedures.
     [Collection(SelnoTix.Tests.DomainASLocation.Installation.Collection)]
@@ -86,20 +87,20 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal("EDDM", run.Found.Single().Dest.Id);
         }
 
-        // J3: the shortest route leaves EDDF direct to FFM, follows route 1 to MIQ and ends at EDDM; the result
-        // carries its legs with their points and flight level.
+        // J3: the shortest route leaves EDDF by its SID to ANEKI (not direct to a point nearby), goes on UL975 to
+        // FFM, follows route 1 to MIQ and ends at EDDM; the result carries its legs with their points and flight level.
         [Fact]
         public void ShortestRouteAndResult()
         {
             AutorouteGenerator generator = s_Run.Value.Generator;
             AutorouteRoute route = generator.GetShortestRoute();
-            Assert.Equal("EDDF-FFM FFM-MIQ MIQ-EDDM", Legs(route.FullPath));
-            Assert.Equal(RouteConnectionType.SRS, route.FullPath[1].ConnectionType);
+            Assert.Equal("EDDF-ANEKI ANEKI-FFM FFM-MIQ MIQ-EDDM", Legs(route.FullPath));
+            Assert.Equal(RouteConnectionType.SRS, route.FullPath[2].ConnectionType);
 
-            RouteGenerationResult result = generator.GetRouteGenerationResult("FFM UL975 MIQ", "EDDF", "EDDM", route.FullPath);
-            Assert.Equal(new[] { "EDDF", "FFM", "MIQ" }, result.RouteSegments.Select(s => s.FromPoint.Identifier));
-            Assert.Equal(48.57, result.RouteSegments[1].ToPoint.Position.Latitude, 3);
-            Assert.Equal(350, result.RouteSegments[1].FlightLevel.Value);
+            RouteGenerationResult result = generator.GetRouteGenerationResult("ANEKI UL975 FFM UL975 MIQ", "EDDF", "EDDM", route.FullPath);
+            Assert.Equal(new[] { "EDDF", "ANEKI", "FFM", "MIQ" }, result.RouteSegments.Select(s => s.FromPoint.Identifier));
+            Assert.Equal(48.57, result.RouteSegments[2].ToPoint.Position.Latitude, 3);
+            Assert.Equal(350, result.RouteSegments[2].FlightLevel.Value);
             Assert.Null(generator.GetRouteGenerationResult("", "EDDF", "EDDM", route.FullPath));
         }
 
@@ -108,12 +109,12 @@ namespace SelnoTix.Tests.AutoFastrouting
         public void AtcRouteOfTheShortestRoute()
         {
             AutorouteGenerator generator = s_Run.Value.Generator;
-            Assert.Equal("FFM UL975 MIQ", generator.GetATCRouteFromRoute(generator.GetShortestRoute(), NavigationDataHelper.Instance(Nav2.ConnectionString)));
+            Assert.Equal("ANEKI UL975 FFM UL975 MIQ", generator.GetATCRouteFromRoute(generator.GetShortestRoute(), NavigationDataHelper.Instance(Nav2.ConnectionString)));
             Assert.Null(generator.GetATCRouteFromRoute(null, NavigationDataHelper.Instance(Nav2.ConnectionString)));
         }
 
-        // J2 (rules): a via point is the only way out of EDDF; a search to a waypoint runs to it (and on by
-        // EDDM's arrival route from TABUM).
+        // J2 (rules): a via point is the only way out of EDDF; a via after which EDDM is out of reach gives no
+        // route; a search to a waypoint runs to it (and on by EDDM's arrival route from TABUM).
         [Fact]
         public void ViaPointAndEndWaypoint()
         {
@@ -122,6 +123,13 @@ namespace SelnoTix.Tests.AutoFastrouting
             var generator = new AutorouteGenerator(input);
             generator.AutoRoute(null, 350, AutorouteLimitSetting.Normal, false);
             Assert.Equal("EDDF-ANEKI ANEKI-FFM FFM-MIQ MIQ-EDDM", Legs(generator.GetShortestRoute().FullPath));
+
+            // no leg of the network leads on from TABUM
+            input.ViaList[0] = new AutoFastroutingPoint { PointId = 11 };
+            generator = new AutorouteGenerator(input);
+            generator.AutoRoute(null, 350, AutorouteLimitSetting.Normal, false);
+            Assert.Contains("unreachable", generator.ErrorString);
+            Assert.Empty(generator.GetShortestRoute().FullPath);
 
             generator = new AutorouteGenerator(Input());
             generator.AutoRouteToWaypoint(null, new AutorouteEndItem { PointId = 11 }, 350, AutorouteLimitSetting.Normal, false);

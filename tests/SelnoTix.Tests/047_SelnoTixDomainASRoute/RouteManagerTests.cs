@@ -90,8 +90,9 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J11: a route saved by the route editor is validated against NAV2; a valid one takes the cycle and its
-        // distance, an invalid one its error, and a route that was valid and now fails is marked so.
+        // J11: a route saved by the route editor is validated against NAV2; a valid one (here into the STAR MIQ1A, no
+        // runway given) takes the cycle and its distance, an invalid one its error, and a route that was valid and now
+        // fails is marked so.
         [Fact]
         public void EditorSavesAndValidatesCompanyRoutes()
         {
@@ -102,7 +103,7 @@ namespace SelnoTix.Tests.DomainASRoute
                 {
                     var user = installation.User;
                     var cycle = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetMostRecentValidNAVDataSet(Nav2.ValidTime);
-                    var route = new ClsRouteListItem { Adep = "EDDF", Dest = "EDDM", RouteName = "FRAMUC", Flightlevel = "300", Route = "FFM UL975 MIQ" };
+                    var route = new ClsRouteListItem { Adep = "EDDF", Dest = "EDDM", RouteName = "FRAMUC", Flightlevel = "300", Route = "FFM UL975 TABUM", STARIdent = "MIQ1A" };
                     route.RouteUniqueId = CompanyRoutesEditorManager.CreateRoute(user, CompanyRoutesEditorProgramAccessTypes.CompanyRoutesEditorInWindow, route);
 
                     CompanyRoutesEditorManager.ValidateRoute(user, CompanyRoutesEditorProgramAccessTypes.CompanyRoutesEditorInWindow, route, cycle, false);
@@ -113,7 +114,7 @@ namespace SelnoTix.Tests.DomainASRoute
                     CompanyRoutesEditorManager.ValidateRoute(user, CompanyRoutesEditorProgramAccessTypes.CompanyRoutesEditorInWindow, route, cycle, "FFM UL999 MIQ", null, false);
                     Assert.Equal((true, true), (route.Failed, !string.IsNullOrEmpty(route.ValidateError)));
                     CompanyRoutesEditorManager.UpdateRoute(user, CompanyRoutesEditorProgramAccessTypes.CompanyRoutesEditorInWindow, route);
-                    Assert.Contains("FFM UL975 MIQ", File.ReadAllText(Path.Combine(installation.AccountPath, "CompanyRouteDataset", "PPSRoute.pps")));
+                    Assert.Contains("FFM UL975 TABUM", File.ReadAllText(Path.Combine(installation.AccountPath, "CompanyRouteDataset", "PPSRoute.pps")));
                 });
             }
         }

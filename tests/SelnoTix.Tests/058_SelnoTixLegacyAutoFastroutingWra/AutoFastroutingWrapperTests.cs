@@ -77,10 +77,10 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
         public void StartItemsOfUserPoints()
         {
             var point = PathCalculation.PathCalculatorTests.Pt(9, "USR01", 51.5, 7.5);
-            var picked = FastroutingToAutorouteConverter.ConvertAutorouteStartItem(new Fastrouting.AutorouteStartItem(point) { Type = Fastrouting.AutorouteItemType.UserAirspacePoint });
+            var picked = FastroutingToAutorouteConverter.ConvertAutorouteStartItem(new Engine.AutorouteStartItem(point) { Type = Engine.AutorouteItemType.UserAirspacePoint });
             Assert.Equal("USR01", picked.Identifier);
             Assert.Equal(51.5, picked.Latitude, 3);
-            var navaid = FastroutingToAutorouteConverter.ConvertAutorouteStartItem(new Fastrouting.AutorouteStartItem(point) { Type = Fastrouting.AutorouteItemType.Waypoint });
+            var navaid = FastroutingToAutorouteConverter.ConvertAutorouteStartItem(new Engine.AutorouteStartItem(point) { Type = Engine.AutorouteItemType.Waypoint });
             Assert.Equal(9, navaid.PointId);
             Assert.Null(navaid.Identifier);
         }

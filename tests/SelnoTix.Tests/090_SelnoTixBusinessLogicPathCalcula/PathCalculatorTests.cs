@@ -88,6 +88,20 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.DoesNotContain(route.RouteSegments, s => s.ToPoint.Identifier == "BBB");
         }
 
+        // J3: a via that leads nowhere (AAA-EEE, no leg on) leaves the destination unreachable: no route, with the error.
+        [Fact]
+        public void DestinationUnreachableAfterTheVia()
+        {
+            var data = Network();
+            IPoint e = Pt(5, "EEE", 51.5, 9.5);
+            var seg = new clsAutoRouteSegment(A, e, AutorouteCalcMethod.Distance, 350, 350, ASType.Airway) { Airway = "UL3" };
+            data.AutoRouteSegments.Add(seg.Id, seg);
+            data.ViaList.Add(e);
+            var route = Solve(data);
+            Assert.False(route.Complete);
+            Assert.Contains("unreachable", route.ErrorString);
+        }
+
         // J5: vias are ordered by the least accumulated distance from ADEP to DEST.
         [Fact]
         public void ViasOrderedByDistance()

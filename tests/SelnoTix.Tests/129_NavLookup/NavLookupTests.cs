@@ -61,6 +61,8 @@ namespace SelnoTix.Tests.NavLookupService
         {
             var airway = Service.GetAirway("UL975");
             Assert.Contains(airway.DirectedRoutePortions, p => p.ConnectedPoints.Select(x => x.Identifier).SequenceEqual(new[] { "FFM", "ANEKI", "TABUM", "MIQ" }));
+            // the airway's points are read as plain points: their type is left to a look-up
+            Assert.All(airway.DirectedRoutePortions.SelectMany(p => p.ConnectedPoints), p => Assert.Equal(PointType.Unknown, p.Type));
             Assert.Empty(Service.GetAirway("UL976").DirectedRoutePortions);
         }
 

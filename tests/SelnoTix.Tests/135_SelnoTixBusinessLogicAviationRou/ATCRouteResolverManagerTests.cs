@@ -29,6 +29,18 @@ namespace SelnoTix.Tests.AviationRoute
             Assert.Equal(System.Math.Round(expected, 0), result.RouteDistance);
         }
 
+        // The airway's points are typed by the look-up, and a route into a STAR resolves with no runway given.
+        [Fact]
+        public void J1_J7_ARouteAlongAnAirwayIntoAStar()
+        {
+            IATCRouteResolverResult result = Manager.ResolveAtcRoute("EDDF", "EDDM", "FFM UL975 TABUM MIQ1A", 350);
+            Assert.True(result.ResolveSuccess, result.ResolveError);
+            var points = result.ResolvedRoute.Route;
+            Assert.Equal(new[] { "EDDF", "FFM", "ANEKI", "TABUM", "EDDM" }, points.Select(p => p.Identifier));
+            Assert.Equal(NavPointType.Waypoint, points[2].Type);
+            Assert.Equal("MIQ1A", points[4].ConnectionFromPrevious);
+        }
+
         [Fact]
         public void J1_AnUnknownElementFailsWithItsError()
         {
@@ -47,6 +59,8 @@ namespace SelnoTix.Tests.AviationRoute
             Assert.Equal(new[] { "FFM", "ANEKI", "TABUM", "MIQ" }, manager.GetWaypointsOnAirway("UL975"));
             Assert.Contains("UL975", manager.GetAirwaysWithWaypoint("TABUM"));
             Assert.True(manager.IsWaypoint("ANEKI"));
+            Assert.True(manager.IsSTAR("MIQ1A", "EDDM"));
+            Assert.False(manager.IsSTAR("ANEK1A", "EDDF"));
         }
 
         [Fact]

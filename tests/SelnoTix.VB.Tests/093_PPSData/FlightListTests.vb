@@ -7,7 +7,7 @@ Imports SelnoTix.Utility.ASIoUtility
 
 Namespace FastroutingSharedData
     ' J12: the flight list's helpers; the aircraft of a flight comes from the REG/ of its latest filed plan,
-    ' which the AMEXSY stand-in holds for flight 4711 (stubs/ASWebServicesStandIn/data/amexsy_messages.txt).
+    ' which the AMEXSY stand-in holds for flights 4711 and 9004 (stubs/ASWebServicesStandIn/data/amexsy_messages.txt).
     <Collection(InstalledSuite.Name)>
     Public Class FlightListTests
         Implements IClassFixture(Of CodeVerify.StandIn)
@@ -29,9 +29,14 @@ Namespace FastroutingSharedData
                 Assert.Equal("IBA", FlightListMethods.GetFPLAcft(m_User, flight))
                 File.WriteAllBytes(Path.Combine(assets, "DAIBA.ac6"), New Byte(0) {})
                 Assert.Equal("DAIBA", FlightListMethods.GetFPLAcft(m_User, flight))
+                ' REG/ closes item 18 of flight 9004's plan: the ")" is no part of the registration
+                File.WriteAllBytes(Path.Combine(assets, "LNCGO.ac6"), New Byte(0) {})
+                Dim cargo As New EUser(2, New EUserName("dispatch1"), "secret3", New EAccount(2, "EKCH", "Nordic Cargo", New ASDirectory(Path.GetTempPath()), False))
+                Assert.Equal("LNCGO", FlightListMethods.GetFPLAcft(cargo, New FPLListItem With {.Id = 9004, .ATCId = "CGO21", .ATCDep = "EKCH", .ATCDest = "ENGM"}))
             Finally
                 File.Delete(Path.Combine(assets, "IBA.ac6"))
                 File.Delete(Path.Combine(assets, "DAIBA.ac6"))
+                File.Delete(Path.Combine(assets, "LNCGO.ac6"))
             End Try
         End Sub
 

@@ -6,7 +6,8 @@ Imports WebAutorouteGenerator
 
 Namespace WebAutoroute
     ' The engine on a small NAV2 data set: Frankfurt and Munich, VORs FFM and MIQ, waypoints ANEKI
-    ' and TABUM on airway UL975 FFM-ANEKI-TABUM-MIQ.
+    ' and TABUM on airway UL975 FFM-ANEKI-TABUM-MIQ, and Frankfurt's SID ANEK1B from runway 25C to FFM,
+    ' on to ANEKI by a transition flown by ATC.
     Public Class WebAutoRouteTests
         Private Shared ReadOnly s_Nav2 As New Lazy(Of String)(Function() SqlServer.ConnectionString(CreateNav2()))
 
@@ -18,7 +19,7 @@ Namespace WebAutoroute
                 "@Id", id, "@Lat", lat, "@Lon", lon, "@FIR", fir, "@Ident", ident)
             SqlServer.Execute(db, "INSERT INTO SystemParameters (Id, positionfactor, ValidFrom, ValidTo, ProductionToolVersion) VALUES (1, 100, @From, @To, '7.1')",
                               "@From", New Date(2024, 2, 22), "@To", New Date(2024, 3, 20))
-            Point(1, "EDDF", 50.033, 8.57, "EDGG") : Point(3, "EDDM", 48.354, 11.786, "EDMM")
+            Point(1, "EDDF", 50.033, 8.57, "EDGG") : Point(3, "EDDM", 48.354, 11.786, "EDMM") : Point(2, "RW25C", 50.04, 8.587, "EDGG")
             Point(10, "ANEKI", 49.9, 8.9, "EDGG") : Point(11, "TABUM", 49.5, 10.2, "EDMM")
             Point(12, "FFM", 50.054, 8.637, "EDGG") : Point(13, "MIQ", 48.57, 11.6, "EDMM")
             SqlServer.Execute(db, "INSERT INTO Airport (Id, Point, IFR, AirportOfEntry, LongestRunway, AirportType, AirportElevation, IATA) VALUES (1, 1, 1, 1, '130', 0, 364, 'FRA'), (2, 3, 1, 0, '131', 0, 1487, 'MUC')")
@@ -27,6 +28,15 @@ Namespace WebAutoroute
             SqlServer.Execute(db, "INSERT INTO Airway (Id, Identifier, AreaCode) VALUES (7, 'UL975', 'EUR')")
             SqlServer.Execute(db, "INSERT INTO AirwaySegment (Id, Airway, [From], [To], Direction, Level, MaxFlightLevel, MinFlightLevel, MinFlightLevelReverse, RouteType, CruiseTable, [Order]) VALUES " &
                 "(21, 7, 12, 10, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 1), (22, 7, 10, 11, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 2), (23, 7, 11, 13, 0, 2, 'FL460', 'FL100', 'FL100', 0, 'EE', 3)")
+            SqlServer.Execute(db, "INSERT INTO Runway (Id, Airport, Point, Bearing, Length) VALUES (1, 1, 2, 249.5, 13123)")
+            ' A multi-part departure (type 1): the complete procedure RW25C-FFM (transition type 5) and the enroute
+            ' transition FFM-ANEKI (type 7), flown by ATC (ByATC 1).
+            SqlServer.Execute(db, "INSERT INTO SIDSTAR (Id, Airport, Identifier, Arinc424Identifier, Type) VALUES (1, 1, 'ANEK1B', 'ANEK1B', 1)")
+            SqlServer.Execute(db, "INSERT INTO SIDSTARPart (Id, Identifier, Type, TransitionType, ByATC, JetProp) VALUES (1, 'ANEK1B', 0, 5, 0, 0), (2, 'ANEK1B', 0, 7, 1, 0)")
+            SqlServer.Execute(db, "INSERT INTO SIDSTARComposite (Id, SIDSTAR, SIDSTARPart) VALUES (1, 1, 1), (2, 1, 2)")
+            SqlServer.Execute(db, "INSERT INTO SIDSTARPoint (Id, Point, DescCode) VALUES (1, 2, 'G'), (2, 12, 'V'), (3, 12, 'V'), (4, 10, 'E')")
+            SqlServer.Execute(db, "INSERT INTO SIDSTARPartPathComposite (Id, SIDSTARPart, SIDSTARPoint, [Order]) VALUES (1, 1, 1, 1), (2, 1, 2, 2), (3, 2, 3, 1), (4, 2, 4, 2)")
+            SqlServer.Execute(db, "INSERT INTO SIDSTARPartRunwayComposite (Id, SIDSTARPart, Runway) VALUES (1, 1, 1)")
             ' UL975 ANEKI-TABUM is a conditional route (category 2, no hours of its own) from FL100 to FL460.
             SqlServer.Execute(db, "INSERT INTO CDR (Id, Air_Route_Id, From_Point_Id, To_Point_Id, Min, Max, Monday, Tuesday, Wednesday, Thursday, Friday, Saturday, Sunday, CDR_Cat, Route) VALUES " &
                 "(1, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', 'UL975'), (2, 'UL975', 'ANEKI', 'TABUM', 100, 460, '', '', '', '', '', '', '', '2', '/ANEKI/TABUM/')")
@@ -65,23 +75,26 @@ Namespace WebAutoroute
             Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
             ' The airway legs come from NAV2.
             Assert.Equal("UL975", data.AutoRouteSegments("ANEKI-TABUM").Airway)
-            ' With fewer than three navaids near Frankfurt, the departure points are searched around
-            ' the middle of the leg, so MIQ is one; the shortest route leaves by it.
-            Assert.Equal("MIQ, EDDM", generator.ATCRoute)
+            ' The route leaves by the SID, up to FFM (its transition on to ANEKI is flown by ATC), not by
+            ' any point near Frankfurt.
+            Dim departure = Assert.Single(data.FromItemList)
+            Assert.Equal(("FFM", "ANEK1B"), (departure.Point.Identifier, departure.SID.Identifier))
+            Assert.Equal("FFM, ANEKI, TABUM, EDDM", generator.ATCRoute)
             Dim legs = generator.GetShortestRoute().RouteStart.Concat(generator.GetShortestRoute().RouteSegments).ToList()
             Assert.Equal("EDDF", legs.First().FromPoint.Identifier)
-            Assert.Equal(162.4, legs.Sum(Function(s) s.Dist), 1)
+            Assert.Equal(165.4, legs.Sum(Function(s) s.Dist), 1)
         End Sub
 
-        ' J3: a point on the not-via list is left out of the network, so the route goes around it.
+        ' J3: a point on the not-via list is left out of the network: without ANEKI nothing leads on from
+        ' FFM, where the SID ends, and no route is found.
         <Fact>
         Public Sub NotViaPointIsAvoided()
             Dim data = StartData()
-            data.NotViaList.Add(SelnoTix.VB.Tests.LegacyAutorouteClasses.AutorouteClassesTests.Pt(13, "MIQ", 48.57, 11.6))
+            data.NotViaList.Add(SelnoTix.VB.Tests.LegacyAutorouteClasses.AutorouteClassesTests.Pt(10, "ANEKI", 49.9, 8.9))
             Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
             generator.WebAutoRoute(data)
-            Assert.True(String.IsNullOrEmpty(generator.ErrorString), generator.ErrorString)
-            Assert.Equal("TABUM, EDDM", generator.ATCRoute)
+            Assert.DoesNotContain(data.AutoRouteSegments.Keys, Function(k) k.Contains("ANEKI"))
+            Assert.Contains("could not be generated", generator.ErrorString)
         End Sub
 
         ' J8: with category 2 conditional routes taken as closed, the leg ANEKI-TABUM stays out of the network

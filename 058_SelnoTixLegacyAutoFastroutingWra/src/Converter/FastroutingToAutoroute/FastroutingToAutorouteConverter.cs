@@ -6,12 +6,10 @@ using SelnoTix.Legacy.AutorouteClasses;
 using SelnoTix.Legacy.NavItems;
 using ASInterfaces.UserInterfaces;
 using AutorouteClasses;
-// Types both auto-route libraries declare: the start data and items come from Fastrouting (AutorouteClasses),
-// the found route and its legs from SelnoTix.Legacy.AutorouteClasses.
+// Types both auto-route libraries declare: the start data comes from Fastrouting (AutorouteClasses); its start
+// and end items, the found route and its legs from SelnoTix.Legacy.AutorouteClasses.
 using clsAutorouteStartData = AutorouteClasses.clsAutorouteStartData;
-using AutorouteStartItem = AutorouteClasses.AutorouteStartItem;
-using AutorouteEndItem = AutorouteClasses.AutorouteEndItem;
-using AutorouteItemType = AutorouteClasses.AutorouteItemType;
+using AutorouteItemType = SelnoTix.Legacy.AutorouteClasses.AutorouteItemType;
 using clsAutoRouteSegment = SelnoTix.Legacy.AutorouteClasses.clsAutoRouteSegment;
 using ASType = SelnoTix.Legacy.AutorouteClasses.ASType;
 

@@ -573,8 +573,8 @@ namespace SelnoTix.Domain.NavLookup
 
         /// <summary>
         /// A VHF navaid is VorDme only when it is typed VORDME and flagged as a VOR. A VOR flag
-        /// alone gives Vor, and anything else is Dme. Any point type not listed here falls through
-        /// to Airport.
+        /// alone gives Vor, and anything else is Dme. An airport is Airport; any other point (a plain
+        /// point, as airway ends are read) is Unknown until looked up.
         /// </summary>
         private PointType GetNavPointType(IPoint p)
         {
@@ -602,7 +602,7 @@ namespace SelnoTix.Domain.NavLookup
             {
                 return PointType.Terminal;
             }
-            return PointType.Airport;
+            return p is IAirport ? PointType.Airport : PointType.Unknown;
         }
 
         /// <summary>
