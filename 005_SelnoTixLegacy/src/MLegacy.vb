@@ -267,8 +267,8 @@ Public Class LegacyPPSUser
 
     Public ReadOnly Property EncodedPassword As String Implements IUser.EncodedPassword
         Get
-            ' This is the same Base64 value as Password, not a second encoding of it.
-            Return Password
+            ' "#" and Password (the Base64 of the UTF-8 bytes): the form the registry keeps and its reader decodes.
+            Return "#" & Password
         End Get
     End Property
 

@@ -35,7 +35,15 @@ Public Class PPS8SettingsAdapter
         Else
             ' Reads App, then Section, then Key. Any missing level gives Default rather than an
             ' error.
-            Dim tree = CType(m_CurrentUserRegistrySettings.GetAllSettings(), FSettingsTree)
+            Dim tree As FSettingsTree
+            Try
+                tree = CType(m_CurrentUserRegistrySettings.GetAllSettings(), FSettingsTree)
+            Catch ex As Exceptions.SolroTecException
+                ' Mono keeps one handle per key path: a reader or writer of this key (or of a key above it)
+                ' closes the cached reader's with its own, so the reader is opened anew.
+                m_CurrentUserRegistrySettings = New FCurrentUserRegistrySettings(m_RegistryBasePath, True)
+                tree = CType(m_CurrentUserRegistrySettings.GetAllSettings(), FSettingsTree)
+            End Try
             If tree Is Nothing Then
                 Return [Default]
             Else

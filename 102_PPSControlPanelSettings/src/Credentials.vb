@@ -183,7 +183,7 @@ Public Class Credentials
                         MyUser = New SelnoTix.Legacy.LegacyPPSUser(
                             ComboBoxAccount.SelectedIndex + 1,
                              TbUsername.Text.ToUpper,
-                             Encryption.ASEncode(TbPassword.Text),
+                             TbPassword.Text,
                              Account,
                              True) 'fresh user with Active flag.
                         MSettingsManager.Instance.AddUser(MyUser)
@@ -191,7 +191,7 @@ Public Class Credentials
                         MyUser = New SelnoTix.Legacy.LegacyPPSUser(
                             SelectedUser.Id,
                              TbUsername.Text.ToUpper,
-                             Encryption.ASEncode(TbPassword.Text),
+                             TbPassword.Text,
                         Account,
                         True) 'fresh user with Active flag.
                         MSettingsManager.Instance.UpdateUser(SelectedUser, MyUser)

@@ -371,10 +371,17 @@ Namespace Janus.Windows.GridEX
                 Return m_DataSource
             End Get
             Set(ByVal value As Object)
+                If TypeOf m_DataSource Is IBindingList Then RemoveHandler CType(m_DataSource, IBindingList).ListChanged, AddressOf DataSourceChanged
                 m_DataSource = value
+                ' A binding source's changes (another list bound to it) are read as they come.
+                If TypeOf value Is IBindingList Then AddHandler CType(value, IBindingList).ListChanged, AddressOf DataSourceChanged
                 Refetch()
             End Set
         End Property
+
+        Private Sub DataSourceChanged(ByVal sender As Object, ByVal e As ListChangedEventArgs)
+            Refetch()
+        End Sub
 
         Public Property Row As Integer
             Get

@@ -1,6 +1,6 @@
 ' Stand-in for the Janus ribbon status bar and its commands (Janus.Windows.Ribbon, commercial and not on NuGet):
-' only the members the suite's forms use. The status bar shows its panels' texts; a drop-down command keeps its
-' sub-commands, and a command raises Click when PerformClick is called.
+' only the members the suite's forms use. The status bar shows its panels' texts; a click on a drop-down command
+' drops its sub-commands down as a list, and a command raises Click when it is chosen there (or PerformClick is called).
 Imports System.ComponentModel
 
 Namespace Janus.Windows.Ribbon
@@ -35,12 +35,31 @@ Namespace Janus.Windows.Ribbon
     Public MustInherit Class CommandBase
         Inherits Component
 
+        ' The command's panel on the status bar.
+        Friend ReadOnly View As New Label With {.AutoSize = True, .Margin = New Padding(6, 4, 6, 0)}
+        Private m_Visible As Boolean = True
+
         Public Property Key As String
         Public Property Name As String
-        Public Property Text As String = ""
+        Public Property Text As String
+            Get
+                Return View.Text
+            End Get
+            Set(ByVal value As String)
+                View.Text = value
+            End Set
+        End Property
         Public Property Icon As Icon
         Public Property Image As Image
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
+            Get
+                Return m_Visible
+            End Get
+            Set(ByVal value As Boolean)
+                m_Visible = value
+                View.Visible = value
+            End Set
+        End Property
         Public Property Enabled As Boolean = True
         Public Property SizeStyle As CommandSizeStyle
         Public Property Tag As Object
@@ -66,11 +85,33 @@ Namespace Janus.Windows.Ribbon
 
     Public Class DropDownCommand
         Inherits CommandBase
+
+        Private ReadOnly m_List As New ContextMenuStrip()
+
+        Public Sub New()
+            AddHandler View.Click, AddressOf DropDown
+        End Sub
+
         Public ReadOnly Property Commands As New CommandCollection()
+
+        Private Sub DropDown(ByVal sender As Object, ByVal e As EventArgs)
+            m_List.Items.Clear()
+            For Each item In Commands.Where(Function(c) c.Visible)
+                Dim chosen = item
+                m_List.Items.Add(New ToolStripMenuItem(item.Text, item.Image, Sub() chosen.PerformClick()) With {.Checked = item.Checked})
+            Next
+            m_List.Show(View, 0, View.Height)
+        End Sub
     End Class
 
+    ''' <summary>The panels' commands, left to right, at the bottom of the form.</summary>
     Public Class RibbonStatusBar
-        Inherits Control
+        Inherits FlowLayoutPanel
+
+        Public Sub New()
+            Dock = DockStyle.Bottom
+            WrapContents = False
+        End Sub
 
         Public Property ImageSize As Size
         Public Property Office2007CustomColor As Color
@@ -80,10 +121,11 @@ Namespace Janus.Windows.Ribbon
         Public ReadOnly Property LeftPanelCommands As New CommandCollection()
         Public ReadOnly Property RightPanelCommands As New CommandCollection()
 
-        Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-            MyBase.OnPaint(e)
-            Dim texts = LeftPanelCommands.Concat(RightPanelCommands).Where(Function(c) c.Visible).Select(Function(c) c.Text)
-            e.Graphics.DrawString(String.Join(" | ", texts), Font, Brushes.Black, 0, 0)
+        Protected Overrides Sub OnCreateControl()
+            MyBase.OnCreateControl()
+            For Each panel In LeftPanelCommands.Concat(RightPanelCommands)
+                Controls.Add(panel.View)
+            Next
         End Sub
     End Class
 

@@ -26,8 +26,28 @@ Namespace Janus.Windows.UI.Tab
 
     Public Class UITabPage
         Inherits Panel
+
+        ' The page's header in the header row of its tab; a click on it chooses the page.
+        Friend ReadOnly Header As New RadioButton With {.Appearance = Appearance.Button, .AutoSize = True}
+
+        Public Sub New()
+            AddHandler Header.Click, Sub() CType(Parent, UITab).SelectedTab = Me
+        End Sub
+
         Public Property Key As String
-        Public Property TabVisible As Boolean = True
+
+        ' A page that the program hides has no header.
+        Public Property TabVisible As Boolean
+            Get
+                Return m_TabVisible
+            End Get
+            Set(ByVal value As Boolean)
+                m_TabVisible = value
+                Header.Visible = value
+            End Set
+        End Property
+        Private m_TabVisible As Boolean = True
+
         <Browsable(True)>
         Public Overrides Property Text As String
             Get
@@ -35,6 +55,7 @@ Namespace Janus.Windows.UI.Tab
             End Get
             Set(ByVal value As String)
                 MyBase.Text = value
+                Header.Text = value
             End Set
         End Property
     End Class
@@ -65,6 +86,9 @@ Namespace Janus.Windows.UI.Tab
             item.Dock = DockStyle.Fill
             item.Visible = False
             m_Tab.Controls.Add(item)
+            item.BringToFront() ' docked after the header row, in the space below it
+            m_Tab.Headers.Controls.Add(item.Header)
+            m_Tab.Headers.Controls.SetChildIndex(item.Header, index)
             If m_Tab.SelectedTab Is Nothing Then m_Tab.SelectedTab = item
         End Sub
 
@@ -72,6 +96,7 @@ Namespace Janus.Windows.UI.Tab
             Dim page = Me(index)
             MyBase.RemoveItem(index)
             m_Tab.Controls.Remove(page)
+            m_Tab.Headers.Controls.Remove(page.Header)
             If m_Tab.SelectedTab Is page Then m_Tab.SelectedTab = Me.FirstOrDefault()
         End Sub
     End Class
@@ -88,16 +113,19 @@ Namespace Janus.Windows.UI.Tab
 
     Public Delegate Sub TabEventHandler(ByVal sender As Object, ByVal e As TabEventArgs)
 
-    ''' <summary>Pages of which one shows at a time; choosing another raises SelectedTabChanged (a
-    ''' page chosen while the designer initializes the tab raises it at EndInit, once the pages are named).</summary>
+    ''' <summary>Pages of which one shows at a time, below a row of their headers; choosing another (a click on
+    ''' its header) raises SelectedTabChanged (a page chosen while the designer initializes the tab raises it
+    ''' at EndInit, once the pages are named).</summary>
     Public Class UITab
         Inherits Control
         Implements ISupportInitialize
 
         Private m_Selected As UITabPage
         Private m_Initializing As Boolean
+        Friend ReadOnly Headers As New FlowLayoutPanel With {.Dock = DockStyle.Top, .AutoSize = True}
 
         Public Sub New()
+            Controls.Add(Headers)
             TabPages = New UITabPageCollection(Me)
         End Sub
 
@@ -125,6 +153,7 @@ Namespace Janus.Windows.UI.Tab
                 m_Selected = value
                 If value IsNot Nothing Then
                     value.Visible = True
+                    value.Header.Checked = True
                     If Not m_Initializing Then RaiseEvent SelectedTabChanged(Me, New TabEventArgs(value, previous))
                 End If
             End Set

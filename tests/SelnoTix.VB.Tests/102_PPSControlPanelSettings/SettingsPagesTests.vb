@@ -65,20 +65,60 @@ Namespace ControlPanelSettingsTests
             End Using
         End Sub
 
-        ' J9: the advanced settings save the tabs that were opened: "Force Silent-mode", ticked by an
-        ' admin on the flight-log upload tab (the first, opened with the page), is kept in the
-        ' user's settings by OK.
+        ' J2: the status bar's list of the installed accounts (by their users) drops down on a click; the
+        ' account chosen there has its user validated and its PPS name shown.
         <Fact>
-        Public Sub AdvancedSettingsKeepForceSilent()
+        Public Sub AccountChosenFromTheStatusBar()
             Using run = Program()
                 Dim installation As New PpsInstallation(run, "secret1")
-                ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "SOFTWARE\SELNOTIX\Users\1", "UserName", "admin1", "CurrentAccount", "1",
+                ProgramRun.WriteRegistryKey(Path.Combine(run.Folder, "registry", "LocalMachine"), "SOFTWARE\SELNOTIX\Accounts\2", "Name", "Oslo Air", "ICAO_ID", "ENGM")
+                ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "SOFTWARE\SELNOTIX\Users\2", "UserName", "admin1", "CurrentAccount", "2",
                                             "Password", "#" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("secret2")))
-                WindowsAfterSteps(run, "ADVANCEDSETTINGS", "Force Silent-mode", "OK")
+                Dim windows = WindowsAfterSteps(run, "", "PPS: London Air", "key:Down Return")
 
-                Assert.Contains("ForceSilent=YES", UserSettings(installation))
+                Assert.Contains("""PPS: Oslo Air""", windows)
             End Using
         End Sub
+
+        ' J3: on an installation with legacy settings (the workstation's description and contact), a user
+        ' saved for the account on the credentials page is validated by the control panel service at the
+        ' next start, which shows the account's PPS name.
+        <Fact>
+        Public Sub SavedUserValidatesAtTheNextStart()
+            StandIn.AddUser("LONkim", "pw2", "London Air", "Kim", "Lund", "false", "false", "Ops")
+            Using run = Program()
+                Dim installation As New PpsInstallation(run, "secret1")
+                ' The first three letters of a user's name are its account's ICAO id.
+                ProgramRun.WriteRegistryKey(Path.Combine(run.Folder, "registry", "LocalMachine"), "SOFTWARE\SELNOTIX\Accounts\1", "Name", "London Air", "ICAO_ID", "LON")
+                ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "Software\SELNOTIX\Legacy\PPS\PPSTray", "WorkstationDescription", "Ops desk 1", "ContactName", "Kim")
+                WindowsAfterSteps(run, "CREDENTIALS", "Username", "key:Tab", "type:LONkim", "key:Tab", "type:pw2", "OK")
+                Dim windows = WindowsAfterSteps(run, "")
+
+                Assert.Contains("""CB Username: LONKIM""", windows)
+                Assert.Contains("""PPS: London Air""", windows)
+            End Using
+        End Sub
+
+        ' J9: on an installation with legacy settings (the document upload folder), the advanced settings
+        ' save the tabs that were opened: "Force Silent-mode", ticked by an admin on the flight-log upload
+        ' tab (the first, opened with the page), and "Prompt for file name when printing to PDF", ticked on
+        ' the document upload tab chosen by its header, are kept in the user's settings by OK.
+        <Fact>
+        Public Sub AdvancedSettingsKeepTheOpenedTabs()
+            Using run = Program()
+                Dim installation As New PpsInstallation(run, "secret1")
+                Dim user = Path.Combine(installation.Home, ".mono", "registry", "CurrentUser")
+                ProgramRun.WriteRegistryKey(user, "SOFTWARE\SELNOTIX\Users\1", "UserName", "admin1", "CurrentAccount", "1",
+                                            "Password", "#" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("secret2")))
+                ProgramRun.WriteRegistryKey(user, "Software\SELNOTIX\Legacy\PPS\DOC2CB", "DIR", installation.Assets)
+                WindowsAfterSteps(run, "ADVANCEDSETTINGS", "Force Silent-mode", "Document Upload", "Prompt for file name when printing to PDF", "OK")
+
+                Dim settings = UserSettings(installation)
+                Assert.Contains("ForceSilent=YES", settings)
+                Assert.Contains("PROMPT_FOR_FILENAME=YES", settings)
+            End Using
+        End Sub
+
         ' J6: an installation that uploads its group (group.srv in the account's assets, as the group
         ' mode "Group Server" leaves it, and 066's GroupUpload.exe in the PPS8 program folder) shows
         ' the uploader's buttons behind the confirmation of the implications; "Create Group Upload

@@ -26,15 +26,6 @@ Namespace ControlPanelSettingsTests
             Application.DoEvents()
         End Sub
 
-        ' The accounts to switch to and the PPS name shown, after a switch to the account of the user.
-        Public Function SwitchTo(ByVal userName As String) As String
-            Dim accounts = Member(Of Janus.Windows.Ribbon.DropDownCommand)("dcmdPPSName")
-            Dim names = String.Join(",", accounts.Commands.Select(Function(c) c.Text))
-            accounts.Text = ""
-            accounts.Commands.Single(Function(c) c.Text = userName).PerformClick()
-            Return names & "|" & accounts.Text
-        End Function
-
         ' Clicks the button bar's item and gives the messages shown.
         Public Function ClickItem(ByVal key As String) As String()
             Using messages As New Dialogs()
@@ -81,17 +72,6 @@ Namespace ControlPanelSettingsTests
             End If
             Return s_Shell
         End Function
-
-        ' J2: the ribbon lists the installed accounts by their users; switching to one validates its
-        ' user with the control panel service and shows the account's PPS name.
-        <Fact>
-        Public Sub SwitchingAccountValidatesItsUser()
-            Dim shown As String = Nothing
-            Dim shell = Me.Shell()
-            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors) shown = shell.SwitchTo("LONanna"))
-
-            Assert.Equal("LONanna|PPS: London Air", shown)
-        End Sub
 
         ' J11: PPS Miscellaneous starts the PPS32 program for the user; not installed here, its start
         ' is refused with a message.

@@ -50,19 +50,6 @@ Namespace RouteTesterTests
             Assert.Equal("ACCOUNT", reply.InputValidationErrors.Single().Code)
         End Sub
 
-        ' J3: the test window (built, not shown) lists the service's errors in its response text.
-        <Fact>
-        Public Sub TestWindowShowsTheErrors()
-            ValneMexTests.Display.Ensure()
-            Dim reply = Validate(Fpl.Replace("A320/M", "A320/Q"))
-            Using window As New WebTestRoute()
-                window.HandleNMFailedResponse(reply.IfpsErrors.ToList(), reply.InputValidationErrors.ToList())
-                Assert.Contains("FPL validation failed", WebTestRoute.Response)
-                Assert.Contains("SYN109: Item 9", WebTestRoute.Response)
-                Assert.False(WebTestRoute.FPLValidationSucceeded)
-            End Using
-        End Sub
-
         ' J4: an ATC route read back into legacy route legs: the airway leg between its two points.
         <Fact>
         Public Sub AtcRouteBecomesRouteLegs()
@@ -141,27 +128,26 @@ Namespace RouteTesterTests
             End Sub
         End Class
 
-        ' J1: TestRoute builds the flight's message and opens the test window with it, without waiting
-        ' (so it returns an empty text); the window's Test button has the service validate it. The
-        ' window runs on a thread of its own, which pumps its messages and closes it.
-        <Fact>
-        Public Sub TestRouteOpensTheWindowOnTheMessage()
+        ' TestRoute builds the flight's message (an A320 from EDDF to EDDM at FL350 on the route) and opens
+        ' the test window with it, without waiting (so it returns an empty text); the window's Test button
+        ' has the service validate it. The window runs on a thread of its own, which pumps its messages and
+        ' closes it. Gives the message, the response and the codes of the errors grid's rows.
+        Private Function TestInWindow(ByVal route As String) As String()
             ValneMexTests.Display.Ensure()
             WebServiceFactoryFacade.RegisterFlightPlanValidationService(m_BackEnd.Url("FlightPlanValidationService"))
             SelnoTix.Legacy.Connectivity.Network.IsConnected = True
             Dim folder = Path.Combine(Path.GetTempPath(), "p139", Guid.NewGuid().ToString("N"))
             Dim user = UserWithAircraft(folder, "PPS-DEMO")
+            Dim shown As String() = Nothing
             Dim failure As Exception = Nothing
             Dim thread As New Threading.Thread(
                 Sub()
                     Try
                         Using New InstalledUserAirports(user)
                             Assert.Equal("", RouteTester.RouteTester.Instance(MapNav2.DataSet()).TestRoute(user, "A320", 350, RouteTesterTests.Apt("EDDF"), RouteTesterTests.Apt("EDDM"),
-                                "ANEKI UL975 TABUM", New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), EDTOATCFlightRules.I))
+                                route, New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), EDTOATCFlightRules.I))
                         End Using
                         Using window = Application.OpenForms.OfType(Of WebTestRoute)().Single()
-                            Assert.Contains("(FPL-A320-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S", window.Controls.Find("txtFPLText", True).Single().Text)
-                            Assert.Contains("-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-EDDM0115", window.Controls.Find("txtFPLText", True).Single().Text)
                             Dim messages As New WindowThread()
                             Threading.SynchronizationContext.SetSynchronizationContext(messages)
                             CType(window.Controls.Find("btnTest", True).Single(), Button).PerformClick()
@@ -175,7 +161,8 @@ Namespace RouteTesterTests
                                 Application.DoEvents()
                                 Threading.Thread.Sleep(20)
                             End While
-                            Assert.Equal("FPL validation succeeded", response.Text)
+                            Dim grid = CType(window.Controls.Find("GridEX1", True).Single(), Janus.Windows.GridEX.GridEX)
+                            shown = {window.Controls.Find("txtFPLText", True).Single().Text, response.Text, String.Join(",", grid.GetRows().Select(Function(r) r.Cells("Code").Value))}
                             window.Close()
                         End Using
                     Catch ex As Exception
@@ -190,6 +177,26 @@ Namespace RouteTesterTests
             Finally
                 Directory.Delete(folder, True)
             End Try
+            Return shown
+        End Function
+
+        ' J1: the window tests the flight's message, which the service finds valid.
+        <Fact>
+        Public Sub TestRouteOpensTheWindowOnTheMessage()
+            Dim shown = TestInWindow("ANEKI UL975 TABUM")
+
+            Assert.Contains("(FPL-A320-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S", shown(0))
+            Assert.Contains("-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-EDDM0115", shown(0))
+            Assert.Equal("FPL validation succeeded", shown(1))
+        End Sub
+
+        ' J3: a route that ends on an airway fails; the window's errors grid lists the service's error.
+        <Fact>
+        Public Sub TestWindowListsTheErrors()
+            Dim shown = TestInWindow("ANEKI UL975")
+
+            Assert.StartsWith("FPL validation failed", shown(1))
+            Assert.Equal("ROUTE49", shown(2))
         End Sub
     End Class
 End Namespace
