@@ -109,7 +109,7 @@ Public Class Programs
 
     Public Shared Sub StartControlPanelSettingsProgram(ByVal Arguments As String)
         Try
-            StartProgram(MFileLocationsManager.Instance.PPSControlPanelSettingsExeFilePath, MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, Arguments)
+            StartProgram(MFileLocationsManager.Instance.PPSControlPanelSettingsExeFilePath, Path.GetDirectoryName(MFileLocationsManager.Instance.PPSControlPanelSettingsExeFilePath), Arguments)
         Catch ex As Exception
             Throw New Exception("Unable to start PPSControlPanelSettings program", ex)
         End Try
@@ -119,21 +119,21 @@ Public Class Programs
     ''' </summary>
     Public Shared Sub StartGroupUpload()
         Try
-            StartProgram(MFileLocationsManager.Instance.GroupUploadExeFilePath, MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, "")
+            StartProgram(MFileLocationsManager.Instance.GroupUploadExeFilePath, Path.GetDirectoryName(MFileLocationsManager.Instance.GroupUploadExeFilePath), "")
         Catch ex As Exception
         End Try
     End Sub
 
     Public Shared Sub StartFlightPlanningSystem()
         Try
-            StartProgram(MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, "")
+            StartProgram(MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, Path.GetDirectoryName(MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath), "")
         Catch ex As Exception
         End Try
     End Sub
 
     Public Shared Sub StartPPSWizard(ByVal wizardConfigName As String)
         Try
-            StartProgram(MFileLocationsManager.Instance.GetPPS8WizardExeFilePath, MFileLocationsManager.Instance.GetPPS8ProgramExeFilePath, "")
+            StartProgram(MFileLocationsManager.Instance.GetPPS8WizardExeFilePath, Path.GetDirectoryName(MFileLocationsManager.Instance.GetPPS8WizardExeFilePath), "")
         Catch ex As Exception
 
         End Try

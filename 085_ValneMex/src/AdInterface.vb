@@ -79,10 +79,10 @@ Public Class AdInterface
             Dim elem As XmlElement = Nothing
 
             'Test for various commands
-            If xmlDoc.GetElementsByTagName("DisplayUI").Count > 0 Then
+            If xmlDoc.GetElementsByTagName("AllaNorUIIn").Count > 0 Then
                 dbg.Log("Incoming request: Display UI")
                 frmAction = FormActions.DisplayUI
-                elem = xmlDoc.GetElementsByTagName("DisplayUI").Item(0) 'DocumentElement
+                elem = xmlDoc.GetElementsByTagName("AllaNorUIIn").Item(0) 'DocumentElement
                 If IsNumeric(elem.GetAttribute("msgNumber")) Then
                     ' A msgNumber that is not numeric leaves SEQ at the previous request's value.
                     ' CInt rounds fractions to even, so "2.5" gives 2. A value beyond Integer
@@ -179,12 +179,12 @@ Public Class AdInterface
             ' dispatch.
             LoadRIF(False)
 
-            ' A DisplayUI request without a CustCode element throws here and gets the error
+            ' A UI request (AllaNorUIIn) without an AirlineCode element throws here and gets the error
             ' response. The settings row must be loaded before the buttons below are set.
             If frmAction = FormActions.DisplayUI Then
                 'check settings for allowing functions
                 'NOTE:  customer settings XML has to load first!
-                Dim rowX As DataRow = fMain.GetCustSettings(xmlDoc.GetElementsByTagName("CustCode")(0).InnerText, _dbServers)
+                Dim rowX As DataRow = fMain.GetCustSettings(xmlDoc.GetElementsByTagName("AirlineCode")(0).InnerText, _dbServers)
 
                 Dim takeoff As Boolean = True
                 Dim enroute As Boolean = True
@@ -211,26 +211,26 @@ Public Class AdInterface
                 FormFocusParent.WindowState = FormWindowState.Minimized
                 FormFocusParent.Show()
 
-                Dim AcVersion As String = elem.GetAttribute("AcVersion")
+                Dim AcVersion As String = elem.GetAttribute("SpecVer")
                 Dim elemApResults As String = "APResults"
                 Dim elemApCode As String = "APCode"
                 Dim elemEndResult As String = "APCodeEndResult"
                 Dim elemTakeoffEnabled As String = "TakeoffLandingBlockStatus"
                 Dim elemEnrouteEnabled As String = "EnrouteCalculationBlockStatus"
 
-                ' From version 8 on the request uses the newer element names. A version below 8 or
+                ' From spec version 8 on the request uses the AllaNor element names. A version below 8 or
                 ' a non-numeric one, such as "7" or empty, keeps the APResults names.
                 If IsNumeric(AcVersion) AndAlso CInt(AcVersion) >= 8 Then
-                    elemApResults = "AirportInformation"
-                    elemEndResult = "AirportInformationEndResult"
-                    elemApCode = "AirportCode"
-                    elemTakeoffEnabled = "AllowTakeoffCalculation"
-                    elemEnrouteEnabled = "AllowEnrouteCalculation"
+                    elemApResults = "LandingUI"
+                    elemEndResult = "ApCodesUI"
+                    elemApCode = "ApCodeUI"
+                    elemTakeoffEnabled = "TakeoffUI"
+                    elemEnrouteEnabled = "EnrouteUI"
                 End If
 
                 ' Limit codes are shown in upper case, and a missing element clears the label.
-                If xmlDoc.GetElementsByTagName("LimitApCodeOrigin").Count > 0 Then fMain.lblLimitApCodeOrigin.Text = xmlDoc.GetElementsByTagName("LimitApCodeOrigin")(0).InnerText.ToUpper Else fMain.lblLimitApCodeOrigin.Text = String.Empty
-                If xmlDoc.GetElementsByTagName("LimitApCodeDest").Count > 0 Then fMain.lblLimitApCodeDest.Text = xmlDoc.GetElementsByTagName("LimitApCodeDest")(0).InnerText.ToUpper Else fMain.lblLimitApCodeDest.Text = String.Empty
+                If xmlDoc.GetElementsByTagName("ApCodeOrigin").Count > 0 Then fMain.lblLimitApCodeOrigin.Text = xmlDoc.GetElementsByTagName("ApCodeOrigin")(0).InnerText.ToUpper Else fMain.lblLimitApCodeOrigin.Text = String.Empty
+                If xmlDoc.GetElementsByTagName("ApCodeDest").Count > 0 Then fMain.lblLimitApCodeDest.Text = xmlDoc.GetElementsByTagName("ApCodeDest")(0).InnerText.ToUpper Else fMain.lblLimitApCodeDest.Text = String.Empty
 
                 ' Every limit field and alternate label is reset here. Only codes present in this
                 ' request are filled back in below, and wait images appear only for enabled
@@ -268,40 +268,41 @@ Public Class AdInterface
                     If elemApRes.GetElementsByTagName(elemEndResult).Count > 0 Then
                         Dim elemEnd As XmlElement = CType(elemApRes.GetElementsByTagName(elemEndResult)(0), XmlElement)
                         For Each elem2 As XmlElement In elemEnd.GetElementsByTagName(elemApCode)
-                            ' The id is lowercased, so "ToAlt" matches "toalt". Unknown ids and
-                            ' blank values are ignored, and if an id repeats, the last one wins.
-                            Dim eapType As String = elem2.GetAttribute("id").ToLower
+                            ' The mode is lowercased, so "TakeAlt" matches "takealt". Unknown modes
+                            ' (Dest among them) and blank values are ignored, and if a mode repeats,
+                            ' the last one wins.
+                            Dim eapType As String = elem2.GetAttribute("mode").ToLower
                             Dim eapValue As String = String.Empty
-                            If elem2.GetElementsByTagName("value").Count > 0 Then eapValue = elem2.GetElementsByTagName("value")(0).InnerText
+                            If elem2.GetElementsByTagName("ApCode").Count > 0 Then eapValue = elem2.GetElementsByTagName("ApCode")(0).InnerText
                             'NOTE:  format is "nnnn" or has "(vvvv)" appended
                             If eapValue.Trim <> String.Empty Then
                                 Select Case eapType
-                                    Case "toalt"
+                                    Case "takealt"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeToAlt.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwToAlt.Visible = True
                                         End If
-                                    Case "alt1"
+                                    Case "landalt1"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeAlt1.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwAlt1.Visible = True
                                         End If
-                                    Case "alt2"
+                                    Case "landalt2"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeAlt2.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwAlt2.Visible = True
                                         End If
-                                    Case "refdest"
+                                    Case "refiledest"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeRefileDest.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwRefileDest.Visible = True
                                         End If
-                                    Case "refalt1"
+                                    Case "refilealt1"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeRefileAlt1.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwRefileAlt1.Visible = True
                                         End If
-                                    Case "refalt2"
+                                    Case "refilealt2"
                                         If xmlDoc.GetElementsByTagName(elemApResults).Count > 0 Then
                                             fMain.lblLimitApCodeRefileAlt2.Text = eapValue.Trim
                                             If landing Then fMain.imgWaitMrlwRefileAlt2.Visible = True

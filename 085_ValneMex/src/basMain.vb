@@ -617,25 +617,32 @@ Module basMain
                         viewHandler.Close()
                         viewHandler = Nothing
                     ElseIf Form_Action = FormActions.Init Then
-                        ' Every handler except ARIn can stop processing by returning False. ARIn's
-                        ' result is not checked.
-                        If Not fMain.InitIn() Then Exit Sub
+                        ' Each handler's reply goes back over the request's connection, as
+                        ' AdInterface.Execute returns it to its caller. A processed Init keeps the
+                        ' connection open and lets it send the other requests.
+                        Dim reply As String = fMain.InitIn()
+                        tcp.WasInitialized = reply.Contains("""" & VALUES.PROCESSED & """")
+                        tcp.Write(reply, Not tcp.WasInitialized)
                     ElseIf Form_Action = FormActions.TakeoffCalculation Then
-                        If Not fMain.TCalcIn("", "") Then Exit Sub
+                        Dim reply As String = String.Empty
+                        fMain.TCalcIn("", reply)
+                        tcp.Write(reply)
                     ElseIf Form_Action = FormActions.LandingCalculation Then
-                        If Not fMain.LCalcIn("", "") Then Exit Sub
+                        Dim reply As String = String.Empty
+                        fMain.LCalcIn("", reply)
+                        tcp.Write(reply)
                     ElseIf Form_Action = FormActions.TakeoffLandingCalculation Then
-                        If Not fMain.CalcIn() Then Exit Sub
+                        tcp.Write(fMain.CalcIn())
                     ElseIf Form_Action = FormActions.EnrouteParameters Then
-                        If Not fMain.EParmsIn() Then Exit Sub
+                        tcp.Write(fMain.EParmsIn())
                     ElseIf Form_Action = FormActions.EnrouteCalculation Then
-                        If Not fMain.ECalcIn() Then Exit Sub
+                        tcp.Write(fMain.ECalcIn())
                     ElseIf Form_Action = FormActions.ReleaseData Then
-                        If Not fMain.ReleaseDataIn() Then Exit Sub
+                        tcp.Write(fMain.ReleaseDataIn())
                     ElseIf Form_Action = FormActions.ReleaseSent Then
-                        If Not fMain.ReleaseSentIn() Then Exit Sub
+                        tcp.Write(fMain.ReleaseSentIn())
                     ElseIf Form_Action = FormActions.RetrieveReport Then
-                        If Not fMain.RetrieveReportIn() Then Exit Sub
+                        tcp.Write(fMain.RetrieveReportIn())
                     ElseIf Form_Action = FormActions.GetOewData Then
                         If Not fMain.GetOewDataIn() Then Exit Sub
                     ElseIf Form_Action = FormActions.ActiveRunways Then

@@ -36,14 +36,16 @@ Partial Friend Class frmMain
 			' Gather results into report.
 			Dim report As XmlDocument = New XmlDocument
 
-			' Takes the first element with this tag. If the request has none, the index gives
-			' Nothing, the first GetAttribute call throws, and the outer Catch turns that into an
-			' empty ResultsXML.
-			Dim reports As XmlElement = xmlRequest.GetElementsByTagName(XML_INPUT)(0)
+			' The request that opened the screen (AllaNorUIIn, or DisplayUI over TCP); its spec
+			' version decides whether the sections carry their units.
+			Dim reports As XmlElement = xmlRequest.DocumentElement
+			currentSpecVer = reports.GetAttribute(XML_SPECVER)
 
 			' This element becomes the single document root. It is appended to the document only
-			' at the end, after every section is attached.
+			' at the end, after every section is attached. Its elements are in the AllaNor
+			' namespace, which the root declares.
 			Dim rptDets As XmlElement = report.CreateElement(XML_REPORTDETAILS)
+			rptDets.SetAttribute("xmlns", XML_NAMESPACE)
 			Dim rptAtt As XmlAttribute = report.CreateAttribute(XML_DOCVERSION)
 			rptAtt.InnerText = CURRENT_DOCVERSION
 			rptDets.Attributes.Append(rptAtt)
@@ -308,7 +310,7 @@ Partial Friend Class frmMain
 				' XML_CUSTOM_AIRPORT value.
 				Dim landDestDets As XmlElement = report.CreateElement(XML_LANDDESTDETAILS)
 				Dim landDestAtt As XmlAttribute = report.CreateAttribute(XML_CUSTOM_AIRPORT)
-				landDestAtt.InnerText = "ld"
+				landDestAtt.InnerText = "Dest"
 				landDestDets.Attributes.Append(landDestAtt)
 
 				' Each details element sets its own qnhUnit_ field before GetUnitsOutput, so the
@@ -510,7 +512,7 @@ Partial Friend Class frmMain
 
 					landDestDets = report.CreateElement(XML_LANDDESTDETAILS)
 					landDestAtt = report.CreateAttribute(XML_CUSTOM_AIRPORT)
-					landDestAtt.InnerText = "ToAlt"
+					landDestAtt.InnerText = "TakeAlt"
 					landDestDets.Attributes.Append(landDestAtt)
 
 					' The ToAlt details read the TakeAlt airport type from fpcLd, not from fpcTo.

@@ -53,29 +53,35 @@ Partial Friend Class frmMain
     End Function
 
     ''' <summary>
-    ''' Takeoff limit of the limits screen: the origin shown and the request's MaxTakeoffWt go to
-    ''' the engine, and its MRTW fills the MRTW box.
+    ''' Takeoff limit of the limits screen: the origin shown and the request's aircraft type and
+    ''' MaxTakeoffWt go to the engine, and its MRTW fills the MRTW box; a result marks the takeoff
+    ''' for the report (btnTakeoff.Tag).
     ''' </summary>
     Private Function CalcTakeoff(ByVal mode As EagleInteropServices.FormModes) As Boolean
         If fpcTo Is Nothing Then fpcTo = New EagleInteropServices
         fpcTo.Clear()
         fpcTo.ApCodeOrigin = lblLimitApCodeOrigin.Text
+        If xmlRequest.GetElementsByTagName("AircraftType").Count > 0 Then fpcTo.AircraftType = xmlRequest.GetElementsByTagName("AircraftType")(0).InnerText
         If xmlRequest.GetElementsByTagName("MaxTakeoffWt").Count > 0 Then fpcTo.MTOW = Val(xmlRequest.GetElementsByTagName("MaxTakeoffWt")(0).InnerText)
         bSuccessfulTakeoff = (fpcTo.CalcTakeoffWeight(mode) = EagleInteropServices.ErrCodes.None)
+        If bSuccessfulTakeoff Then btnTakeoff.Tag = 1
         UpdateMrtw(If(bSuccessfulTakeoff, CStr(fpcTo.MRTW), String.Empty))
         Return bSuccessfulTakeoff
     End Function
 
     ''' <summary>
-    ''' Landing limit of the limits screen: the destination shown and the request's StructuralMLDW
-    ''' go to the engine, and its MRLW fills the MRLW box.
+    ''' Landing limit of the limits screen: the destination shown and the request's aircraft type
+    ''' and StructuralMLDW go to the engine, and its MRLW fills the MRLW box; a result marks the
+    ''' landing for the report (btnLanding.Tag).
     ''' </summary>
     Private Function CalcLanding(ByVal mode As EagleInteropServices.FormModes) As Boolean
         If fpcLd Is Nothing Then fpcLd = New EagleInteropServices
         fpcLd.Clear()
         fpcLd.ApCodeDest = lblLimitApCodeDest.Text
+        If xmlRequest.GetElementsByTagName("AircraftType").Count > 0 Then fpcLd.AircraftType = xmlRequest.GetElementsByTagName("AircraftType")(0).InnerText
         If xmlRequest.GetElementsByTagName("StructuralMLDW").Count > 0 Then fpcLd.SMLDW = Val(xmlRequest.GetElementsByTagName("StructuralMLDW")(0).InnerText)
         bSuccessfulLanding = (fpcLd.CalcLandingWeight(mode) = EagleInteropServices.ErrCodes.None)
+        If bSuccessfulLanding Then btnLanding.Tag = 1
         UpdateMrlw(If(bSuccessfulLanding, CStr(fpcLd.Mrlw), String.Empty))
         Return bSuccessfulLanding
     End Function

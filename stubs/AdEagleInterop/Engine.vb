@@ -1,7 +1,8 @@
 ' Stand-in for the outside performance engine (AdEagleInterop: AdTLCalc, clsMultiRunways, clsOptionCodes;
 ' AdEaglERInterop: AdErCalc), a COM engine that is not to be had. A plain stand-in that lets ValneMex (085)
 ' run: it keeps what it is given, and its calculations take the structural limits that the request
-' gives as the limiting weights (limit code "S"), ranked in the order the runways were added.
+' gives, else those of the aircraft type in its data (aircraft.txt), as the limiting weights (limit
+' code "S"), ranked in the order the runways were added; each result gets a solution number of its own.
 Namespace AdEagleInterop
     ''' <summary>Takeoff and landing engine: inputs and results for the origin and each alternate.</summary>
     Public Class AdTLCalc
@@ -379,12 +380,13 @@ Namespace AdEagleInterop
 
         ''' <summary>
         ''' Takeoff weight: 0 when done, 2 when the origin or a weight is missing (the codes of the
-        ''' caller's ErrCodes). MRTW is the structural MTOW, else the planned weight UserWeight; each
-        ''' added runway gets it, ranked in the order added. The wind of the calculation is the wind set.
+        ''' caller's ErrCodes). MRTW is the structural MTOW, else the planned weight UserWeight, else
+        ''' the type's MTOW; each added runway gets it, ranked in the order added. The wind of the
+        ''' calculation is the wind set.
         ''' </summary>
         Public Function CalcTakeoffWeight(mode As Integer) As Integer
             ErrorMessage = String.Empty
-            Dim limit As Single = If(MTOW > 0, MTOW, UserWeight)
+            Dim limit As Single = If(MTOW > 0, MTOW, If(UserWeight > 0, UserWeight, TypeLimit(AircraftType, 1)))
             If ApCodeOrigin.Trim = String.Empty OrElse limit <= 0 Then
                 ErrorMessage = "Origin airport or takeoff weight missing."
                 Return 2
@@ -392,28 +394,49 @@ Namespace AdEagleInterop
             MRTW = limit
             windDir = WindDirSet : windSpeed = WindSpeedSet
             LimitCode = "S" : LimitText = "Structural"
-            SolutionID = ApCodeOrigin & "-" & Runway
+            SolutionID = NextSolution()
             For i As Integer = 1 To MultiRwys.Count
                 Dim r As clsMultiRunway = MultiRwys.item(CShort(i))
                 r.MRTLW = limit : r.LimitCode = "S" : r.LimitText = "Structural" : r.Ranking = i
-                r.SolutionID = ApCodeOrigin & "-" & r.Id
+                r.SolutionID = NextSolution()
             Next
             Return 0
         End Function
 
         ''' <summary>
         ''' Landing weight: 0 when done, 2 when the destination or a weight is missing. MRLW is the
-        ''' structural SMLDW, else the planned landing weight PLDW.
+        ''' structural SMLDW, else the planned landing weight PLDW, else the type's MLW.
         ''' </summary>
         Public Function CalcLandingWeight(mode As Integer) As Integer
             ErrorMessage = String.Empty
-            Dim limit As Single = If(SMLDW > 0, SMLDW, PLDW)
+            Dim limit As Single = If(SMLDW > 0, SMLDW, If(PLDW > 0, PLDW, TypeLimit(AircraftType, 2)))
             If ApCodeDest.Trim = String.Empty OrElse limit <= 0 Then
                 ErrorMessage = "Destination airport or landing weight missing."
                 Return 2
             End If
             Mrlw = limit : MRLWDispatch = limit : MRLWInflight = limit
             MrlwLimitCodeDispatch = "S" : MrlwLimitTextDispatch = "Structural"
+            SolutionID = NextSolution()
+            Return 0
+        End Function
+
+        Private Shared s_Solutions As Integer
+
+        Private Shared Function NextSolution() As String
+            Return CStr(Threading.Interlocked.Increment(s_Solutions))
+        End Function
+
+        ''' <summary>
+        ''' The structural limit of the aircraft type in aircraft.txt (a line "type;MTOW;MLW", lb):
+        ''' column 1 MTOW, 2 MLW; 0 for a type that it does not list.
+        ''' </summary>
+        Private Shared Function TypeLimit(type As String, column As Integer) As Single
+            Using reader As New IO.StreamReader(GetType(AdTLCalc).Assembly.GetManifestResourceStream("aircraft.txt"))
+                Do While reader.Peek() >= 0
+                    Dim fields() As String = reader.ReadLine().Split(";"c)
+                    If fields(0) = type.Trim.ToUpperInvariant Then Return Single.Parse(fields(column), Globalization.CultureInfo.InvariantCulture)
+                Loop
+            End Using
             Return 0
         End Function
 

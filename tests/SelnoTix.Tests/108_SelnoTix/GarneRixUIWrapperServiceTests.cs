@@ -3,6 +3,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
+using System.Windows.Forms;
 using SelnoTix.AlneRen;
 using SelnoTix.GarneRixUIWrapperService;
 using SelnoTix.Tests.ASWebServices;
@@ -56,23 +57,25 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             return condition();
         }
 
-        // J2 and J4: the analysis is opened on the server, the translated request goes to the
-        // GarneRix UI in-process, and request and reply are logged on the server; a reply that is
-        // no AllaNorUIOut comes back as the error.
+        // J2, J4 and J5: the analysis is opened on the server, the translated request (AllaNorUIIn) opens
+        // the GarneRix UI in-process on the flight's airports; its user calculates takeoff and landing
+        // and is done, and the UI's reply (AllaNorUIOut) becomes the airport results stored on the
+        // server (the engine stand-in gives the B748's structural limits); request and reply are logged.
         [Fact]
-        public void OpenUiSendsTheTranslatedRequestToTheUiAndLogsBoth()
+        public void OpenUiShowsTheFlightAndStoresTheResultsOfTheUi()
         {
             var flight = Guid.NewGuid();
 
             var response = Runner().Open(flight, true);
 
-            Assert.Equal("False", response[0]);
-            Assert.StartsWith("<FPResponse errorCode=\"10\"", response[1]);
+            Assert.True(response[0] == "True", response[1]);
             Assert.Contains(StandIn.Records("rwa-analyses"), r => r.EndsWith(flight.ToString()));
+            Assert.Contains(StandIn.Records("rwa-results"), r => r.StartsWith(flight + ";EDDF;") && r.EndsWith(";987000;Pound"));
+            Assert.Contains(StandIn.Records("rwa-results"), r => r.StartsWith(flight + ";KJFK;") && r.EndsWith(";688000;Pound"));
             Assert.True(WaitFor(() => StandIn.Records("rwa-log").Count(r => r.StartsWith(flight + ";DLH;ReqResp")) == 2));
             var sent = StandIn.Records("rwa-log").First(r => r.StartsWith(flight + ";DLH;ReqResp") && r.Contains("AllaNorUIIn"));
             Assert.Contains("<ApCodeOrigin>EDDF</ApCodeOrigin>", sent);
-            Assert.Contains("<ApCodeDest>KJFK</ApCodeDest>", sent);
+            Assert.Contains(StandIn.Records("rwa-log"), r => r.StartsWith(flight + ";DLH;ReqResp") && r.Contains("<AllaNorUIOut"));
         }
 
         // J2 error path: a request without user is refused before the server is asked.
@@ -172,8 +175,29 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
                 },
                 Times = new FlightTimes { ScheduledTimeOfDeparture = new DateTime(2026, 12, 15, 10, 0, 0), EstimatedTimeOfArrival = new DateTime(2026, 12, 15, 18, 30, 0) }
             };
+            if (withUser)
+                Calculate();
             var response = new CallUIService().OpenGarneRixUI(request);
             return new[] { response.IsValid.ToString(), response.Error };
+        }
+
+        /// <summary>
+        /// The user of the GarneRix UI: once its limits screen shows (on this thread, which runs the
+        /// UI), Takeoff, Landing and Done are clicked in turn.
+        /// </summary>
+        private static void Calculate()
+        {
+            EventHandler click = null;
+            click = (sender, e) =>
+            {
+                Form screen = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Visible && f.Controls.Find("btnDone", true).Length > 0);
+                if (screen == null)
+                    return;
+                Application.Idle -= click;
+                foreach (string button in new[] { "btnTakeoff", "btnLanding", "btnDone" })
+                    ((Button)screen.Controls.Find(button, true)[0]).PerformClick();
+            };
+            Application.Idle += click;
         }
 
         public bool Alive()

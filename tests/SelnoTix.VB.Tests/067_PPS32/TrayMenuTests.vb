@@ -113,6 +113,33 @@ Namespace TrayTests
             Assert.Contains("Notify Error PPS FlightPlanningSystem not found Error", Click("PPS"))
         End Sub
 
+        ' J4, J7: with their programs in the PPS8 program folder, the PPS main program and the settings
+        ' entries start them there, in that folder (the test's programs write where they run).
+        <Fact>
+        Public Sub EntriesStartTheirProgramsInTheirFolder()
+            Dim folder = Path.Combine(Path.GetDirectoryName(GetType(TrayRunner).Assembly.Location), "PPS8")
+            Dim programs = {"FlightPlanningSystem.exe", "PPSControlPanelSettings.exe"}
+            Directory.CreateDirectory(folder)
+            Try
+                For Each program In programs
+                    File.WriteAllText(Path.Combine(folder, program), "#!/bin/sh" & vbLf & "pwd > '" & Path.Combine(folder, program) & ".started'" & vbLf)
+                    Process.Start("chmod", "+x """ & Path.Combine(folder, program) & """").WaitForExit()
+                Next
+                Click("PPS")
+                Click("Settings")
+                Dim until = Date.Now.AddSeconds(10)
+                While programs.Any(Function(p) Not File.Exists(Path.Combine(folder, p & ".started"))) AndAlso Date.Now < until
+                    Threading.Thread.Sleep(100)
+                End While
+                For Each program In programs
+                    Assert.True(File.Exists(Path.Combine(folder, program & ".started")), program & " was not started")
+                    Assert.Equal(folder, File.ReadAllText(Path.Combine(folder, program & ".started")).Trim())
+                Next
+            Finally
+                Directory.Delete(folder, True)
+            End Try
+        End Sub
+
         ' J5: the CrewBriefing entry starts the link that the control panel service gives for the current user.
         ' Mono starts no browser for a URL (README), so the test's back-end gives as the link a program of the
         ' test's, named for the user, that marks that it was started.

@@ -79,6 +79,37 @@ Namespace ValneMexTests
             Assert.Equal("Internal error executing stored procedure/function.", sent.InnerText)
         End Sub
 
+        ' J2: the custsettings row of the operator code gives the functions that its limits screens
+        ' allow (COM interface: OptT, OptL, OptR; TCP: UseMrtw, UseMrlw, UseEnroute); another code has none.
+        <Fact>
+        Public Sub CustomerSettingsAreReadForTheOperator()
+            SqlServer.Execute("PULSAR", "INSERT INTO custsettings (Operator, OptT, OptL, OptR, UseMrtw, UseMrlw, UseEnroute) VALUES ('ZZQ', 'N', 'Y', 'Y', 'N', 'Y', 'N')")
+            Dim servers As New List(Of String) From {"127.0.0.1"}
+            Dim row As DataRow = basMain.fMain.GetCustSettings("ZZQ", servers)
+            Assert.Equal({"N", "Y", "Y", "N", "Y", "N"}, {"OptT", "OptL", "OptR", "UseMrtw", "UseMrlw", "UseEnroute"}.Select(Function(c) CStr(row(c))).ToArray())
+            Assert.Null(basMain.fMain.GetCustSettings("ZZR", servers))
+        End Sub
+
+        ' J6: a combined request of the RSFC flight manager leaves its results in PgmState under the
+        ' request's sequence number.
+        <Fact>
+        Public Sub RsfcCombinedResultIsKeptInPgmState()
+            basMain.TcpAfterReceive("<TakeoffLandingData Seq=""52""><FUM SeqNbr=""78"" Source=""rsfc""><LFS><inputs seq=""2""/><arr>EDDM</arr><mlw>64000</mlw></LFS></FUM></TakeoffLandingData>", New clsTcpData)
+            Dim kept = ValneMexTests.Xml(CStr(SqlServer.Scalar("PULSAR", "SELECT content FROM PgmState WHERE SEQ = @Seq", "@Seq", 52)))
+            Assert.Equal("78", kept.DocumentElement.GetAttribute("SeqNbr"))
+            Assert.Equal("64000", kept.GetElementsByTagName("mrlw")(0).InnerText)
+        End Sub
+
+        ' J9: an unattended report request is answered into its oew_queue row, with the machine that
+        ' answered it.
+        <Fact>
+        Public Sub UnattendedReportIsWrittenToItsQueueRow()
+            SqlServer.Execute("PULSAR", "INSERT INTO oew_queue (SEQ) VALUES (@Seq)", "@Seq", 53)
+            basMain.TcpAfterReceive("<RetrieveReport Seq=""53""><report id=""r53"" unattended=""true""><acftType>B748</acftType><dbOwner>42</dbOwner></report></RetrieveReport>", New clsTcpData)
+            Assert.Equal("r53", ValneMexTests.Xml(CStr(SqlServer.Scalar("PULSAR", "SELECT result FROM oew_queue WHERE SEQ = @Seq", "@Seq", 53))).DocumentElement.GetAttribute("id"))
+            Assert.Equal(Environment.MachineName, SqlServer.Scalar("PULSAR", "SELECT ResultComputerHost FROM oew_queue WHERE SEQ = @Seq", "@Seq", 53))
+        End Sub
+
         Private Shared Function Takeoff(ByVal atcCode As String, ByVal spec As String) As XmlDocument
             Dim result As String = String.Empty
             Assert.True(basMain.fMain.TCalcIn("<TakeoffData><inputs org=""FRA"" seq=""21"" modus=""0"" acfttype=""" & spec & """/><atccode>" & atcCode & "</atccode><system>b737</system>" &

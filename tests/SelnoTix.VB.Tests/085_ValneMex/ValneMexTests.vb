@@ -2,6 +2,8 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Xml
+Imports System.Xml.Linq
+Imports SelnoTix.VB.Tests.SuitePrograms
 Imports ValneMex
 
 Namespace ValneMexTests
@@ -20,31 +22,57 @@ Namespace ValneMexTests
             Return doc
         End Function
 
-        ' J12 and J1: in stand-alone mode a calculation request before Init is answered over the
-        ' same connection with a refusal that echoes its RequestId.
+        ' J1, J2, J12, J5 as the program runs on its own (basStart, stand-alone): over its TCP port a
+        ' request before Init is refused with its RequestId; a processed Init is answered on its
+        ' connection, which then takes a landing request and gets its result.
         <Fact>
-        Public Sub RequestBeforeInitIsRefusedOverTheConnection()
+        Public Sub ProgramOnItsOwnRefusesRequestsBeforeInitAndAnswersAfter()
             Dim free As New TcpListener(IPAddress.Loopback, 0)
             free.Start()
             Dim port As Integer = CType(free.LocalEndpoint, IPEndPoint).Port
             free.Stop()
-            Dim server As New clsTcpServer With {.ServerPort = port}
-            basMain.IsStandAlone = True
-            Try
-                server.Start()
-                Assert.True(server.IsListening)
-                Using client As New TcpClient("127.0.0.1", port)
-                    Dim stream = client.GetStream()
-                    Dim request = Encoding.ASCII.GetBytes("<TakeoffData Seq=""4"" RequestId=""r9""/>")
-                    stream.Write(request, 0, request.Length)
-                    Dim reader As New StreamReader(stream, Encoding.ASCII)
-                    Assert.Equal("<TakeoffData Seq=""Req"" RequestId=""r9""><Text>Duplicate Acceptance requests are not allowed.</Text></TakeoffData>", reader.ReadLine())
+            Using run As New ProgramRun("085_ValneMex", "ValneMex.exe")
+                ' Its settings on a free port (configSections first, so without the run's appSettings).
+                Dim config = XDocument.Load(run.Exe & ".config")
+                config.Root.Element("appSettings").Remove()
+                config.Descendants("setting").Single(Function(s) s.@name = "ServerPort").Element("value").Value = CStr(port)
+                config.Save(run.Exe & ".config")
+                Using program = run.Start("mono", """" & run.Exe & """")
+                    Try
+                        Assert.Equal("<TakeoffData Seq=""Req"" RequestId=""r9""><Text>Duplicate Acceptance requests are not allowed.</Text></TakeoffData>",
+                                     Exchange(port, "<TakeoffData Seq=""4"" RequestId=""r9""/>")(0))
+                        Dim replies = Exchange(port, "<Init lane=""L1"" downstream=""9""/>", "<LandingData Seq=""7""><inputs seq=""7""/><arr>EDDF</arr><mlw>64500</mlw></LandingData>")
+                        Assert.Equal("Processed", Xml(replies(0)).DocumentElement.GetAttribute("Status"))
+                        Assert.Equal("64500", Xml(replies(1)).GetElementsByTagName("mrlw")(0).InnerText)
+                    Finally
+                        If Not program.HasExited Then program.Kill()
+                    End Try
                 End Using
-            Finally
-                basMain.IsStandAlone = False
-                server.Stop()
-            End Try
+            End Using
         End Sub
+
+        ' Sends the requests one after the other on one connection to the program's port (once it
+        ' listens, within a minute) and gives the reply line of each.
+        Private Shared Function Exchange(ByVal port As Integer, ByVal ParamArray requests As String()) As String()
+            Dim until = Date.Now.AddSeconds(60)
+            Dim client As TcpClient = Nothing
+            Do
+                Try
+                    client = New TcpClient("127.0.0.1", port)
+                Catch ex As SocketException When Date.Now < until
+                    Threading.Thread.Sleep(500)
+                End Try
+            Loop While client Is Nothing
+            Using client
+                Dim stream = client.GetStream()
+                Dim reader As New StreamReader(stream, Encoding.ASCII)
+                Return requests.Select(Function(request)
+                                           Dim bytes = Encoding.ASCII.GetBytes(request)
+                                           stream.Write(bytes, 0, bytes.Length)
+                                           Return reader.ReadLine()
+                                       End Function).ToArray()
+            End Using
+        End Function
 
         ' J1: outside stand-alone mode the request is dispatched by its element: its Seq becomes
         ' SEQ and the landing calculation runs on it.

@@ -1,4 +1,5 @@
 Imports SelnoTix.VB.Tests.SuitePrograms
+Imports Xceed.Zip
 
 Namespace ControlPanelSettingsTests
     ' PPSControlPanelSettings.exe as the tray starts it with a page, on an installation of its own under
@@ -20,12 +21,14 @@ Namespace ControlPanelSettingsTests
 
         ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
         ' apart, clicks the window named by the step's text, or presses keys ("key:End BackSpace") or
-        ' types text ("type:8080") into the window with the focus; then the window titles on the
+        ' types text ("type:8080") into the window with the focus, or waits ("sleep:15"); then the window titles on the
         ' display are listed (xwininfo) and the program is stopped, all within two and a half minutes.
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
             Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
             For Each [step] In steps
-                If [step].StartsWith("key:") Then
+                If [step].StartsWith("sleep:") Then
+                    script.AppendFormat("sleep {0}; ", [step].Substring(6))
+                ElseIf [step].StartsWith("key:") Then
                     script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
                 ElseIf [step].StartsWith("type:") Then
                     script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
@@ -82,23 +85,23 @@ Namespace ControlPanelSettingsTests
         ' J6: an installation that uploads its group (group.srv in the account's assets, as the group
         ' mode "Group Server" leaves it, and 066's GroupUpload.exe in the PPS8 program folder) shows
         ' the uploader's buttons behind the confirmation of the implications; "Create Group Upload
-        ' Schedule" makes the 30-minute task that starts GroupUpload.
+        ' Schedule" makes the 30-minute task that starts GroupUpload, and "Group Upload" starts it in
+        ' its folder, which uploads the group's zip to the control panel service.
         <Fact>
-        Public Sub GroupServerCreatesTheUploadSchedule()
-            Using run = Program()
+        Public Sub GroupServerUploadsAndCreatesTheUploadSchedule()
+            Using run = Program(), uploader As New ProgramRun("066_GroupUpload", "GroupUpload.exe", "ControlPanelServiceEndpointAddress", StandIn.Url("ControlPanelService"))
                 Dim installation As New PpsInstallation(run, "secret1")
                 File.WriteAllText(Path.Combine(installation.Assets, "group.srv"), "OPSGROUP")
                 Directory.CreateDirectory(Path.Combine(run.Folder, "PPS8"))
-                Dim root As New DirectoryInfo(Path.GetDirectoryName(GetType(SettingsPagesTests).Assembly.Location))
-                While Not File.Exists(Path.Combine(root.FullName, "SelnoTix.sln"))
-                    root = root.Parent
-                End While
-                File.Copy(Path.Combine(root.FullName, "066_GroupUpload", "src", "bin", "Debug", "net48", "GroupUpload.exe"), Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"))
-                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK")
+                For Each file In Directory.GetFiles(uploader.Folder)
+                    IO.File.Copy(file, Path.Combine(run.Folder, "PPS8", Path.GetFileName(file)))
+                Next
+                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK", "Group Upload", "sleep:20")
 
                 Dim task = File.ReadAllText(Path.Combine(installation.Home, ".local", "share", "TaskScheduler", "Tasks", "PPS Group Upload.job"))
                 Assert.Contains(Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"), task)
                 Assert.Contains("GROUP", task)
+                Assert.Contains("Group.nfo", QuickZip.GetZipContents(StandIn.Record("upload_OPSGROUP"), "*").Select(Function(i) i.Name))
             End Using
         End Sub
     End Class
