@@ -380,6 +380,12 @@ Public Class clsMain
                 Dim ac As New PPSData.clsAcftData(StartData.CurrentUser)
                 ac.Load(StartData.ACFT)
                 StartData.ACFTType = ac.GetACType()
+                ' Its cruise speed at the level, which the times along the route take, and its
+                ' ETOPS distances, the radii of the circles around the ETOPS airports.
+                StartData.Speed = ac.GetCruiseSpeed(StartData.FlightLevel)
+                StartData.EtopsCertifications = {New EtopsCertification With {.Distance = ac.GetETOPSDistance0(), .Minutes = ac.GetETOPSMinutes0()},
+                                                 New EtopsCertification With {.Distance = ac.GetETOPSDistance1(), .Minutes = ac.GetETOPSMinutes1()},
+                                                 New EtopsCertification With {.Distance = ac.GetETOPSDistance2(), .Minutes = ac.GetETOPSMinutes2()}}.TakeWhile(Function(c) c.Distance > 0).ToList()
             End If
         End If
         ' As on the command line, ACCOUNT and then PPSNAME replace the USER lookup. ACFTType stays

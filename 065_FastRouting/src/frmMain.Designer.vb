@@ -20,13 +20,20 @@ Partial Class frmMain
     Friend WithEvents MenuStrip1 As MenuStrip
     Friend WithEvents mnuRoute As ToolStripMenuItem
     Friend WithEvents mnuAutoRoute As ToolStripMenuItem
+    Friend WithEvents mnuRoutes As ToolStripMenuItem
+    Friend WithEvents mnuCFMURouteAssistance As ToolStripMenuItem
     Friend WithEvents mnuVia As ToolStripMenuItem
     Friend WithEvents mnuNotVia As ToolStripMenuItem
+    Friend WithEvents mnuViaFromRoute As ToolStripMenuItem
     Friend WithEvents mnuFlightLevel As ToolStripMenuItem
     Friend WithEvents mnuUDWP As ToolStripMenuItem
+    Friend WithEvents mnuDrawUDWP As ToolStripMenuItem
+    Friend WithEvents mnuDrawRadial As ToolStripMenuItem
+    Friend WithEvents mnuDrawArc As ToolStripMenuItem
     Friend WithEvents mnuExit As ToolStripMenuItem
     Friend WithEvents mnuNav As ToolStripMenuItem
     Friend WithEvents mnuAirwayInfo As ToolStripMenuItem
+    Friend WithEvents mnuSelectAirway As ToolStripMenuItem
     Friend WithEvents mnuCommonAwy As ToolStripMenuItem
     Friend WithEvents mnuFindNav As ToolStripMenuItem
     Friend WithEvents mnuWXNotamDep As ToolStripMenuItem
@@ -37,12 +44,29 @@ Partial Class frmMain
     Friend WithEvents mnuActions As ToolStripMenuItem
     Friend WithEvents StatusStrip1 As StatusStrip
     Friend WithEvents lblAction As ToolStripStatusLabel
+    Friend WithEvents RouteGrid As clsRouteGrid
+    Friend WithEvents arwUp As clsArrowIcon
+    Friend WithEvents arwDown As clsArrowIcon
+    Friend WithEvents arwLeft As clsArrowIcon
+    Friend WithEvents arwRight As clsArrowIcon
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.mnuRoute = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuAutoRoute = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuRoutes = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuCFMURouteAssistance = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuViaFromRoute = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuDrawUDWP = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuDrawRadial = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuDrawArc = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuSelectAirway = New System.Windows.Forms.ToolStripMenuItem()
+        Me.RouteGrid = New FastRouting.clsRouteGrid()
+        Me.arwUp = New FastRouting.clsArrowIcon()
+        Me.arwDown = New FastRouting.clsArrowIcon()
+        Me.arwLeft = New FastRouting.clsArrowIcon()
+        Me.arwRight = New FastRouting.clsArrowIcon()
         Me.mnuVia = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuNotVia = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuFlightLevel = New System.Windows.Forms.ToolStripMenuItem()
@@ -62,6 +86,7 @@ Partial Class frmMain
         Me.lblAction = New System.Windows.Forms.ToolStripStatusLabel()
         Me.MenuStrip1.SuspendLayout()
         Me.StatusStrip1.SuspendLayout()
+        CType(Me.RouteGrid, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'MenuStrip1
@@ -74,7 +99,7 @@ Partial Class frmMain
         '
         'mnuRoute
         '
-        Me.mnuRoute.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAutoRoute, Me.mnuVia, Me.mnuNotVia, Me.mnuFlightLevel, Me.mnuUDWP, Me.mnuExit})
+        Me.mnuRoute.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAutoRoute, Me.mnuRoutes, Me.mnuVia, Me.mnuNotVia, Me.mnuViaFromRoute, Me.mnuCFMURouteAssistance, Me.mnuFlightLevel, Me.mnuUDWP, Me.mnuDrawUDWP, Me.mnuDrawRadial, Me.mnuDrawArc, Me.mnuExit})
         Me.mnuRoute.Name = "mnuRoute"
         Me.mnuRoute.Text = "&Route"
         '
@@ -82,6 +107,36 @@ Partial Class frmMain
         '
         Me.mnuAutoRoute.Name = "mnuAutoRoute"
         Me.mnuAutoRoute.Text = "&Auto route..."
+        '
+        'mnuRoutes
+        '
+        Me.mnuRoutes.Name = "mnuRoutes"
+        Me.mnuRoutes.Text = "Routes &found..."
+        '
+        'mnuViaFromRoute
+        '
+        Me.mnuViaFromRoute.Name = "mnuViaFromRoute"
+        Me.mnuViaFromRoute.Text = "Via points from the &route..."
+        '
+        'mnuCFMURouteAssistance
+        '
+        Me.mnuCFMURouteAssistance.Name = "mnuCFMURouteAssistance"
+        Me.mnuCFMURouteAssistance.Text = "&CFMU route assistance..."
+        '
+        'mnuDrawUDWP
+        '
+        Me.mnuDrawUDWP.Name = "mnuDrawUDWP"
+        Me.mnuDrawUDWP.Text = "&Waypoint by radial and distance..."
+        '
+        'mnuDrawRadial
+        '
+        Me.mnuDrawRadial.Name = "mnuDrawRadial"
+        Me.mnuDrawRadial.Text = "Draw ra&dial..."
+        '
+        'mnuDrawArc
+        '
+        Me.mnuDrawArc.Name = "mnuDrawArc"
+        Me.mnuDrawArc.Text = "Draw a&rc..."
         '
         'mnuVia
         '
@@ -110,7 +165,7 @@ Partial Class frmMain
         '
         'mnuNav
         '
-        Me.mnuNav.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAirwayInfo, Me.mnuCommonAwy, Me.mnuFindNav, Me.mnuWXNotamDep, Me.mnuWXNotamDest})
+        Me.mnuNav.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuAirwayInfo, Me.mnuSelectAirway, Me.mnuCommonAwy, Me.mnuFindNav, Me.mnuWXNotamDep, Me.mnuWXNotamDest})
         Me.mnuNav.Name = "mnuNav"
         Me.mnuNav.Text = "&Navigation"
         '
@@ -118,6 +173,11 @@ Partial Class frmMain
         '
         Me.mnuAirwayInfo.Name = "mnuAirwayInfo"
         Me.mnuAirwayInfo.Text = "&Airway information..."
+        '
+        'mnuSelectAirway
+        '
+        Me.mnuSelectAirway.Name = "mnuSelectAirway"
+        Me.mnuSelectAirway.Text = "Air&ways at the last route point..."
         '
         'mnuCommonAwy
         '
@@ -173,11 +233,37 @@ Partial Class frmMain
         Me.lblAction.Name = "lblAction"
         Me.lblAction.Size = New System.Drawing.Size(0, 17)
         '
+        'RouteGrid
+        '
+        Me.RouteGrid.DataMember = ""
+        Me.RouteGrid.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.RouteGrid.HeaderForeColor = System.Drawing.SystemColors.ControlText
+        Me.RouteGrid.Name = "RouteGrid"
+        Me.RouteGrid.ReadOnly = True
+        Me.RouteGrid.Size = New System.Drawing.Size(1008, 130)
+        Me.RouteGrid.TabIndex = 2
+        '
+        'arwUp, arwDown, arwLeft, arwRight: placed on the map by LoadForm
+        '
+        Me.arwUp.Name = "arwUp"
+        Me.arwUp.Size = New System.Drawing.Size(16, 16)
+        Me.arwUp.SizeMode = System.Windows.Forms.PictureBoxSizeMode.CenterImage
+        Me.arwDown.Name = "arwDown"
+        Me.arwDown.Size = New System.Drawing.Size(16, 16)
+        Me.arwDown.SizeMode = System.Windows.Forms.PictureBoxSizeMode.CenterImage
+        Me.arwLeft.Name = "arwLeft"
+        Me.arwLeft.Size = New System.Drawing.Size(16, 16)
+        Me.arwLeft.SizeMode = System.Windows.Forms.PictureBoxSizeMode.CenterImage
+        Me.arwRight.Name = "arwRight"
+        Me.arwRight.Size = New System.Drawing.Size(16, 16)
+        Me.arwRight.SizeMode = System.Windows.Forms.PictureBoxSizeMode.CenterImage
+        '
         'frmMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1008, 730)
+        Me.Controls.Add(Me.RouteGrid)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Controls.Add(Me.MenuStrip1)
         Me.MainMenuStrip = Me.MenuStrip1
@@ -187,6 +273,7 @@ Partial Class frmMain
         Me.MenuStrip1.PerformLayout()
         Me.StatusStrip1.ResumeLayout(False)
         Me.StatusStrip1.PerformLayout()
+        CType(Me.RouteGrid, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -5,10 +5,12 @@ Imports SelnoTix.Legacy.MapItems
 Imports SelnoTix.Legacy.Navigation
 Imports SelnoTix.Legacy.NavItems
 Imports SelnoTix.NavigationDataManager
+Imports SelnoTix.Foundation.ASWebServices
 
 ''' <summary>
 ''' FastRouting's map window: hosts the map, builds the start-up route on it and opens the dialogs
-''' from its menu. Map clicks pick the via / not-via points of the auto-route while that is on.
+''' from its menu. Map clicks pick the via / not-via points of the auto-route while that is on. The
+''' route's points are listed in the grid below the map; the arrows on the map's edges move it.
 ''' </summary>
 Public Class frmMain
     ''' <summary>The input of the last auto-route, kept for the dialogs that read it back.</summary>
@@ -16,6 +18,8 @@ Public Class frmMain
     Public Shared AutorouteViaList As New List(Of clsMapItem)
     Public Shared AutorouteNotViaList As New List(Of clsMapItem)
     Public AutorouteDistance As Double
+    ''' <summary>The routes that the auto-routes of this session found, for the routes dialog.</summary>
+    Private ReadOnly FoundRoutes As New List(Of clsRoute)
 
     Public Event MapAction(ByVal strAction As String)
     Public Event AutorouteViaNotViaItemSelected(ByVal MI As clsMapItem)
@@ -50,9 +54,12 @@ Public Class frmMain
     Public Sub LoadForm()
         StartData.RouteObjects = New PPSData.clsRouteObjects
         StartData.RouteDataSet = RouteData.CreateRouteDataSet()
+        ' The levels that the flight level dialog offers.
+        RouteData.MakeFLLists()
         MainMap = New Map.clsMap(StartData.CurrentUser, Me)
         MainMap.Dock = DockStyle.Fill
         MainMap.PBox.BringToFront()
+        PlaceArrows()
         MainMap.LoadStam()
         MainMap.LoadStartup()
         Dim Airway As clsAirWay = Nothing
@@ -70,6 +77,32 @@ Public Class frmMain
         Else
             MainMap.Initialize()
         End If
+        ' The map's first area, which the via / not-via search and the tracks keep to.
+        StartData.OrigBLPos = MapData.BottomLeftPosition
+        StartData.OrigTRPos = MapData.TopRightPosition
+    End Sub
+
+    ''' <summary>The arrows that move the map, over its edges (the map's own controls are its labels, which it clears).</summary>
+    Private Sub PlaceArrows()
+        arwUp.Image = My.Resources.ARW08UP
+        arwDown.Image = My.Resources.ARW08DN
+        arwLeft.Image = My.Resources.ARW08UP
+        arwLeft.Image.RotateFlip(RotateFlipType.Rotate270FlipNone)
+        arwRight.Image = My.Resources.ARW08UP
+        arwRight.Image.RotateFlip(RotateFlipType.Rotate90FlipNone)
+        Controls.AddRange({arwUp, arwDown, arwLeft, arwRight})
+        Dim Area As Rectangle = MainMap.PBox.Bounds
+        arwUp.Location = New Point(Area.Left + (Area.Width - arwUp.Width) \ 2, Area.Top)
+        arwUp.Anchor = AnchorStyles.Top
+        arwDown.Location = New Point(Area.Left + (Area.Width - arwDown.Width) \ 2, Area.Bottom - arwDown.Height)
+        arwDown.Anchor = AnchorStyles.Bottom
+        arwLeft.Location = New Point(Area.Left, Area.Top + (Area.Height - arwLeft.Height) \ 2)
+        arwLeft.Anchor = AnchorStyles.Left
+        arwRight.Location = New Point(Area.Right - arwRight.Width, Area.Top + (Area.Height - arwRight.Height) \ 2)
+        arwRight.Anchor = AnchorStyles.Right
+        For Each Arrow As clsArrowIcon In {arwUp, arwDown, arwLeft, arwRight}
+            Arrow.BringToFront()
+        Next
     End Sub
 
     ''' <summary>Shows the map in the start-up mode: the route to edit, the airway, or the route's waypoints.</summary>
@@ -86,8 +119,11 @@ Public Class frmMain
             Case Else
                 If StartData.CreateInitDep Then MainMap.CreateStartup()
                 BuildRoute(StartData.ATCRoute)
+                DrawLayers()
                 Me.Text = Me.Text & " - " & StartData.StrAdep & " " & StartData.StrDest
         End Select
+        ' The route's points in the grid, bound once they are laid.
+        RouteGrid.DataSource = StartData.RouteDataSet.Tables(0)
         MainMap.Refresh()
         Me.Visible = True
     End Sub
@@ -124,6 +160,29 @@ Public Class frmMain
         If StartData.DEST IsNot Nothing Then MainMap.NewRouteLine(Objects, LastItem.Position, New clsMapItem(StartData.DEST), True)
         MainMap.UpdateMap(Objects)
     End Sub
+
+    ''' <summary>
+    ''' The layers that the view's flags switch on (each method keeps to its flag): the standard
+    ''' routes with the NAT, PACOTS and AUSOTS tracks, the ETOPS circles and the winds. A layer that
+    ''' fails is logged and leaves the others.
+    ''' </summary>
+    Private Sub DrawLayers()
+        If StartData.ADEP Is Nothing OrElse StartData.DEST Is Nothing Then Exit Sub
+        For Each Layer As Action In {Sub() MainMap.CreateSRS(StartData.RouteObjects), AddressOf MainMap.DrawETOPSFromSQL, AddressOf MainMap.DrawWind, AddressOf MainMap.UpdateWindGraphics}
+            Try
+                Layer()
+            Catch ex As Exception
+                ErrorHandler.CatchError(ex)
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>The map drawn anew over its current area, with the route and the layers.</summary>
+    Private Sub RedrawMap()
+        MainMap.UpdateMap(StartData.RouteObjects)
+        DrawLayers()
+        MainMap.Refresh()
+    End Sub
 #End Region
 
 #Region "Called by the dialogs"
@@ -139,9 +198,13 @@ Public Class frmMain
 
     ''' <summary>Draws an auto-route's result in place of the route on the map: its legs' end points, along their airways.</summary>
     Public Sub DrawRoute(ByVal Route As clsRoute)
+        ReplaceRoute(String.Join(" ", Route.RouteStart.Concat(Route.RouteSegments).Select(Function(s) (s.Airway & " " & s.SlutId).Trim)))
+    End Sub
+
+    Private Sub ReplaceRoute(ByVal ATCRoute As String)
         StartData.RouteObjects = New PPSData.clsRouteObjects
         RouteData.ClearRouteDataSet(StartData.RouteDataSet)
-        BuildRoute(String.Join(" ", Route.RouteStart.Concat(Route.RouteSegments).Select(Function(s) (s.Airway & " " & s.SlutId).Trim)))
+        BuildRoute(ATCRoute)
         MainMap.Refresh()
     End Sub
 
@@ -169,6 +232,28 @@ Public Class frmMain
         Dim Items = StartData.RouteObjects.Items
         If Items IsNot Nothing AndAlso Items.Count > 0 Then Return Items.Last.Position
         Return StartData.ADEP.Position
+    End Function
+
+    ''' <summary>The point that the drawing aids and the airway choice start from: the selected one, else the route's last.</summary>
+    Private Function RefItem() As clsMapItem
+        If Common.CurrentItem IsNot Nothing Then Return Common.CurrentItem
+        Dim Items = StartData.RouteObjects.Items
+        If Items IsNot Nothing AndAlso Items.Count > 0 Then Return Items.Last
+        Return New clsMapItem(StartData.ADEP)
+    End Function
+
+    ''' <summary>The navaid or airport of the id; where several share it, the user picks one (frmSelectNav).</summary>
+    Private Function FindNav(ByVal Id As String) As clsMapItem
+        Dim Points = SelnoTix.Domain.ASNAV.NAVDataHelper.Instance(StartData.NAVDataSet).LoadAllNavaidsByIdentifier(Id, True).ToList()
+        If Points.Count > 1 Then
+            Using frm As New frmSelectNav With {.PtId = Id}
+                frm.SetNAVCycle(StartData.NAVDataSet)
+                frm.ShowDialog(Me)
+                Points = Points.Where(Function(p) p.PointId = frm.Result).ToList()
+            End Using
+        End If
+        If Points.Count = 0 Then Return Nothing
+        Return NavHelper.FindClosestNavMapItem(Id, New clsPosition(Points(0).Position.Latitude, Points(0).Position.Longitude))
     End Function
 
     Private Sub AddUserGraphic(ByVal Type As String, ByVal Position As clsPosition, ByVal Radial As Double, ByVal Distance As Double)
@@ -208,6 +293,26 @@ Public Class frmMain
 #End Region
 
 #Region "Map events"
+    Private Sub RouteGrid_GridMouseDblClick(ByVal sender As Object, ByVal e As MouseEventArgs, ByVal Row As Integer, ByVal Col As Integer) Handles RouteGrid.GridMouseDblClick
+        Try
+            Dim Item As clsMapItem = RouteData.GetRouteListItem(StartData.RouteObjects, Row)
+            If Item IsNot Nothing Then ShowItemOnMap(Item)
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>An arrow moves the map a quarter of its height that way.</summary>
+    Private Sub Arrow_Click(ByVal sender As Object, ByVal e As EventArgs) Handles arwUp.Click, arwDown.Click, arwLeft.Click, arwRight.Click
+        Try
+            Dim Direction As Map.MapDirection = If(sender Is arwUp, Map.MapDirection.Up, If(sender Is arwDown, Map.MapDirection.Down, If(sender Is arwLeft, Map.MapDirection.Left, Map.MapDirection.Right)))
+            MainMap.MoveMap(Direction, MapData.LatGrader / 4)
+            RedrawMap()
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
     Private Sub OnMapAction(ByVal strAction As String)
         Actions.Add(strAction)
         SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(GetType(frmMain)).Info(strAction)
@@ -270,7 +375,8 @@ Public Class frmMain
             My.Settings.MainFormLocation = Me.Location
             My.Settings.Save()
         End If
-        Application.Exit()
+        ' Shown modally inside the planning program (StartInProcess), closing ends only this window.
+        If Not Me.Modal Then Application.Exit()
     End Sub
 #End Region
 
@@ -291,10 +397,97 @@ Public Class frmMain
         frm.Show(Me)
     End Sub
 
+    ''' <summary>Find shows the point on the map; Find and select (Yes) also makes it the selected point.</summary>
     Private Sub mnuFindNav_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFindNav.Click
-        Using frm As New frmFindNAV
+        Try
+            Using frm As New frmFindNAV
+                Dim Answer As DialogResult = frm.ShowDialog(Me)
+                Dim Id As String = frm.txtNAVId.Text.Trim.ToUpper
+                If Answer = DialogResult.Cancel OrElse Id = "" Then Exit Sub
+                Dim Item As clsMapItem = FindNav(Id)
+                If Item Is Nothing Then
+                    OnMapAction("Not found: " & Id)
+                    Exit Sub
+                End If
+                ShowItemOnMap(Item)
+                If Answer = DialogResult.Yes Then Common.CurrentItem = Item
+            End Using
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>Draws the chosen one of the airways through the selected point.</summary>
+    Private Sub mnuSelectAirway_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuSelectAirway.Click
+        Try
+            Using frm As New frmSelectAirway
+                For Each Id As String In GetAwysFromNavItem(RefItem()).Split(New Char() {"/"c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim Airway As clsAirWay = MainMap.FindAirway(Id, StartData.FlightLevel, StartData.LoadTacanRoutes)
+                    If Airway IsNot Nothing Then frm.cmbAwyId.Items.Add(Airway)
+                Next
+                If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.Result IsNot Nothing Then DrawAirway(frm.Result)
+            End Using
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
+    Private Sub mnuRoutes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuRoutes.Click
+        Using frm As New frmRoutes With {.Routes = FoundRoutes}
             frm.ShowDialog(Me)
         End Using
+    End Sub
+
+    ''' <summary>The checked points of the route become the auto-route's via points.</summary>
+    Private Sub mnuViaFromRoute_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuViaFromRoute.Click
+        Using frm As New frmSelectRouteItems
+            frm.RouteObjects = StartData.RouteObjects.Items
+            frm.SelectedItems = AutorouteViaList.Select(Function(i) i.Id).ToList()
+            If frm.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+            Dim Checked = frm.chkRouteItems.CheckedItems.Cast(Of String)().ToList()
+            AutorouteViaList.Clear()
+            AutorouteViaList.AddRange(StartData.RouteObjects.Items.Where(Function(i) Checked.Contains(i.Id)))
+            UpdateAutorouteViaNotViaList("VIA")
+        End Using
+    End Sub
+
+    ''' <summary>The network manager's routes for the flight (the CFMU route service); the chosen one replaces the route.</summary>
+    Private Sub mnuCFMURouteAssistance_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCFMURouteAssistance.Click
+        Try
+            ' The service at the endpoint of the program's settings.
+            WebServiceFactoryFacade.RegisterCFMURouteService()
+            Dim Reply = WebServiceFactoryFacade.GetCFMURouteService().GetCFMURoutes(New CFMURouteServiceReference.CFMURouteRequest With {
+                .CustomerName = StartData.CurrentUser.CurrentAccount.Name, .DepartureIcao = StartData.StrAdep, .DestinationIcao = StartData.StrDest,
+                .AircraftIcaoType = StartData.ACFTType, .FlightLevel = StartData.FlightLevel, .CruiseSpeedInKnots = StartData.Speed, .DepartureTime = StartData.STDDate})
+            Dim Result As New RouteAssistanceResult
+            For Each Route In If(Reply.Routes, {})
+                Result.AddRoute(New frmCFMURouteAssistance.NMRouteViewItem With {.Route = Route.ATCRoute, .Length = Route.Distance})
+            Next
+            Result.AddError(Reply.ErrorMessage)
+            Using frm As New frmCFMURouteAssistance With {.Result = Result}
+                If frm.ShowDialog(Me) = DialogResult.OK AndAlso frm.SelectedRoute IsNot Nothing Then ReplaceRoute(frm.SelectedRoute.Route)
+            End Using
+        Catch ex As Exception
+            ErrorHandler.CatchError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>The drawing aids, from the selected point (else the route's last); each stays open for more.</summary>
+    Private Sub mnuDraw_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuDrawRadial.Click, mnuDrawArc.Click, mnuDrawUDWP.Click
+        Dim Item As clsMapItem = RefItem()
+        If sender Is mnuDrawRadial Then
+            Using frm As New frmDrawRadial With {.RefItem = Item, .ItemId = Item.Id}
+                frm.ShowDialog(Me)
+            End Using
+        ElseIf sender Is mnuDrawArc Then
+            Using frm As New frmDrawArc With {.RefItem = Item, .ItemId = Item.Id}
+                frm.ShowDialog(Me)
+            End Using
+        Else
+            Using frm As New frmDrawUsrDefinedWaypoint With {.RefItem = Item, .ItemId = Item.Id}
+                frm.ShowDialog(Me)
+            End Using
+        End If
     End Sub
 
     Private Sub mnuUDWP_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuUDWP.Click
@@ -313,7 +506,7 @@ Public Class frmMain
 
     Private Sub mnuShowItems_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuShowItems.Click
         Using frm As New frmShowItems
-            If frm.ShowDialog(Me) = DialogResult.OK Then MainMap.Refresh()
+            If frm.ShowDialog(Me) = DialogResult.OK Then RedrawMap()
         End Using
     End Sub
 

@@ -632,11 +632,11 @@ namespace SelnoTix.BusinessLogic.PathCalculator
                     if (autorouteStartData.StartRoute != null)
                     {
                         WriteToLog("Getting UniqueNodeId for " + previousToNodeUniqueName + "(" + previousToNodePosition.ToString() + ")");
-                        // The lookup below throws KeyNotFoundException when the StartRoute end
-                        // point was never added as a node.
                         WriteToLog("UniqueNodeId for " + previousToNodeUniqueName + "(" + previousToNodePosition.ToString() + ") = " + GetUniqueNodeId(previousToNodeUniqueName, previousToNodePosition));
 
-                        var previousToNodeId = m_NodeNames[GetUniqueNodeId(previousToNodeUniqueName, previousToNodePosition)];
+                        // A start route that ends at the destination ends at its node, whose unique
+                        // name carries "-DEST" (AddRouteOptNode).
+                        var previousToNodeId = previousToNodeUniqueName == autorouteStartData.DEST.Id ? m_DestNodeIdInt : m_NodeNames[GetUniqueNodeId(previousToNodeUniqueName, previousToNodePosition)];
                         if (node.Identifier == previousToNodeId)
                         {
                             addSegment = false;

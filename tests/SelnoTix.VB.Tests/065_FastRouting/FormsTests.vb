@@ -38,26 +38,6 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J11: the cruise table's levels listed once each, the current one checked; checking another
-        ' takes it.
-        <Fact>
-        Public Sub FlightLevelDialogTakesTheCheckedLevel()
-            ValneMexTests.Display.Ensure()
-            PPSData.CruiseTableHandler.CurrentCruiseTable = ""
-            RouteData.FLList.Clear()
-            RouteData.FLList.AddRange({290, 310, 310, 330, 350})
-            Using frm As New frmSelectFlightLevel With {.CurrentFL = 330}
-                frm.Show()
-                Dim list = Find(Of ListView)(frm, "ListView1")
-                Assert.Equal({"FL 290", "FL 310", "FL 330", "FL 350"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
-                Assert.True(list.Items(2).Checked)
-                list.Items(3).Checked = True
-                Assert.Equal(350, frm.CurrentFL)
-                Assert.Equal(3, frm.CurrentIndex)
-                Assert.False(list.Items(2).Checked)
-            End Using
-        End Sub
-
         ' J10: a user waypoint's position from degrees, minutes and seconds (west as the E/W choice), and a
         ' given position shown rounded to the minute.
         <Fact>

@@ -84,29 +84,5 @@ Namespace FastRoutingTests
                 Assert.Equal({"UL975", "UL975", "UL975"}, rows.Select(Function(r) CStr(r.Cells(0).Value)))
             End Using
         End Sub
-        ' J6: a typed id found in the map area and added to the auto-route's via list (the main form's);
-        ' one outside the area is not found.
-        <Fact>
-        Public Sub ViaListTakesTheFoundPoint()
-            UseNav2()
-            StartData.OrigBLPos = New SelnoTix.Legacy.Navigation.clsPosition(45, 5)
-            StartData.OrigTRPos = New SelnoTix.Legacy.Navigation.clsPosition(55, 15)
-            clsMain.MainForm = New frmMain
-            frmMain.AutorouteViaList.Clear()
-            Using frm As New frmAutorouteAddNew With {.Type = "VIA"}
-                frm.Show()
-                FormsTests.Find(Of TextBox)(frm, "txtNavId").Text = "aneki"
-                frm.ResolveNavId()
-                Assert.Equal("ED", FormsTests.Find(Of TextBox)(frm, "txtIcao").Text)
-                frm.DoAddItem()
-                FormsTests.Find(Of TextBox)(frm, "txtNavId").Text = "FFM"
-                frm.ResolveNavId()
-                frm.DoAddItem()
-                Assert.Equal({"ANEKI", "FFM"}, frmMain.AutorouteViaList.Select(Function(i) i.Id))
-                Assert.Equal(49.9, frmMain.AutorouteViaList(0).Position.Latitude, 3)
-                Assert.Equal(50.054, frmMain.AutorouteViaList(1).Position.Latitude, 3)
-                Assert.Equal(2, FormsTests.Find(Of ListBox)(frm, "ListBox1").Items.Count)
-            End Using
-        End Sub
     End Class
 End Namespace

@@ -84,18 +84,47 @@ Namespace FastRoutingTests
                 Using New MapTests.InstalledUserAirports(New SelnoTix.Legacy.LegacyPPSUser(1, "pilot1", "pw", account, True))
                     Dim std = Date.Today.AddDays(1).ToString("yyyyMMdd") & "1200"
                     Directory.CreateDirectory(Path.Combine(program.Folder, "out"))
-                    Dim script = String.Format("mono ""{0}"" /ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/{1}/OUTPUTDIR/out/ATCROUTE/FFM_UL975_TABUM_DCT_MIQ/ & sleep 30; " &
-                                               "w=$(xdotool search --name "" - EDDF EDDM$"" | head -1); xdotool mousemove --window $w 20 12 click 1; sleep 2; " &
-                                               "xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1; wait $!", program.Exe, std)
-                    Using p = program.Start("timeout", "90 xvfb-run -a sh -c '" & script & "'")
-                        Assert.True(p.WaitForExit(100000), "FastRouting was not stopped")
-                        Assert.Equal(0, p.ExitCode)
-                    End Using
+                    RunAndExit(program, "/ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/" & std & "/OUTPUTDIR/out/ATCROUTE/FFM_UL975_TABUM_DCT_MIQ/", "")
                 End Using
                 Dim fields = program.Text(Path.Combine("out", "ATCOUT.PPS")).Split(","c)
                 Assert.Equal({"FFM UL975 TABUM MIQ", " 350", " ", " "}, fields.Take(4))
                 Assert.InRange(CInt(fields(4)), 150, 250)
                 Assert.Equal(" TRUE", fields(5))
+            End Using
+        End Sub
+
+        ' Starts FastRouting under Xvfb with the arguments, runs the xdotool steps on its window ($w) after
+        ' 30 seconds, then closes it from its menu (Route, Exit), which ends the program.
+        Private Shared Sub RunAndExit(ByVal program As ProgramRun, ByVal args As String, ByVal steps As String)
+            Dim script = String.Format("mono ""{0}"" {1} & sleep 30; w=$(xdotool search --name "" - EDDF EDDM$"" | head -1); {2}" &
+                                       "xdotool mousemove --window $w 20 12 click 1; sleep 2; " &
+                                       "xdotool mousemove --window $w 60 277; sleep 1; xdotool mousemove --window $w 62 278; sleep 1; xdotool click 1; wait $!", program.Exe, args, steps)
+            Using p = program.Start("timeout", "100 xvfb-run -a sh -c '" & script & "'")
+                Assert.True(p.WaitForExit(110000), "FastRouting was not stopped")
+                Assert.Equal(0, p.ExitCode)
+            End Using
+        End Sub
+
+        ' J15: the network manager's routes for the flight (the stand-in's CFMU route service at the
+        ' endpoint of the program's settings, a route stored for the pair) are listed with their lengths
+        ' (Route, CFMU route assistance); the chosen one replaces the route, which is handed back.
+        <Fact>
+        Public Sub CfmuRouteAssistanceReplacesTheRoute()
+            Using program = ProgramTests.NewRun(StandIn)
+                Dim config = Xml.Linq.XDocument.Load(program.Exe & ".config")
+                config.Root.Element("appSettings").Add(New Xml.Linq.XElement("add", New Xml.Linq.XAttribute("key", "CFMURouteServiceEndpointAddress"), New Xml.Linq.XAttribute("value", StandIn.Url("CFMURouteService"))))
+                config.Save(program.Exe & ".config")
+                File.AppendAllText(Path.Combine(StandIn.DataFolder, "cityroutes.txt"), vbLf & "EDDF;EDDM;ANEKI UL975 TABUM;165.0" & vbLf)
+                Dim account As New SelnoTix.Legacy.LegacyPPSAccount(1, "EKCH", True, "London Air", New SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(program.Folder, "share", "EKCH")))
+                Using New MapTests.InstalledUserAirports(New SelnoTix.Legacy.LegacyPPSUser(1, "pilot1", "pw", account, True))
+                    Dim std = Date.Today.AddDays(1).ToString("yyyyMMdd") & "1200"
+                    Directory.CreateDirectory(Path.Combine(program.Folder, "out"))
+                    ' The dialog's first route, then OK.
+                    RunAndExit(program, "/ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/" & std & "/OUTPUTDIR/out/ATCROUTE/FFM_UL975_TABUM_DCT_MIQ/",
+                               "xdotool mousemove --window $w 20 12 click 1; sleep 2; xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1; sleep 5; " &
+                               "d=$(xdotool search --name ""CFMU Route Assistance"" | head -1); xdotool mousemove --window $d 70 22 click 1; sleep 1; xdotool mousemove --window $d 603 363 click 1; sleep 3; ")
+                End Using
+                Assert.StartsWith("ANEKI UL975 TABUM, 350", program.Text(Path.Combine("out", "ATCOUT.PPS")))
             End Using
         End Sub
     End Class

@@ -43,6 +43,25 @@ Namespace FastroutingSharedData
         End Sub
 
         ''' <summary>
+        ''' An aircraft file (.ac6) in the assets of the user's account: 12 blocks of 1000 bytes with the texts at
+        ''' their offsets (pairs of offset and text), the level table (block 10: 290 to 410) and the cruise speeds
+        ''' (block 12: 440 to 470).
+        ''' </summary>
+        Public Sub WriteAircraftFile(ByVal user As ASInterfaces.UserInterfaces.IUser, ByVal name As String, ByVal ParamArray texts As Object())
+            Dim blocks(12 * 1000 - 1) As Byte
+            For i As Integer = 0 To texts.Length - 1 Step 2
+                Text.Encoding.ASCII.GetBytes(CStr(texts(i + 1))).CopyTo(blocks, CInt(texts(i)))
+            Next
+            For i As Integer = 0 To 3
+                BitConverter.GetBytes(CShort(290 + 40 * i)).CopyTo(blocks, 9 * 1000 + 99 + i * 30)
+                BitConverter.GetBytes(CShort(440 + 10 * i)).CopyTo(blocks, 11 * 1000 + 99 + i * 40)
+            Next
+            Dim dir = SelnoTix.Legacy.PPS2CBSettings.AssetsDir(user.CurrentAccount)
+            Directory.CreateDirectory(dir)
+            File.WriteAllBytes(Path.Combine(dir, name & ".ac6"), blocks)
+        End Sub
+
+        ''' <summary>
         ''' Removes the installation's keys and shared data. The vendor key itself stays: the settings stores
         ''' keep it open, and Mono's registry reads nothing through a key that was deleted and made again.
         ''' </summary>

@@ -13,16 +13,7 @@ Namespace FastroutingSharedData
         ' (block 10) and speeds (block 12) give the cruise speed.
         <Fact>
         Public Sub AircraftProfileFile()
-            Dim blocks(12 * 1000 - 1) As Byte
-            Text.Encoding.ASCII.GetBytes("A320 TEST").CopyTo(blocks, 99)
-            Text.Encoding.ASCII.GetBytes("DAIPA").CopyTo(blocks, 1000)
-            For i As Integer = 0 To 3
-                BitConverter.GetBytes(CShort(290 + 40 * i)).CopyTo(blocks, 9 * 1000 + 99 + i * 30)
-                BitConverter.GetBytes(CShort(440 + 10 * i)).CopyTo(blocks, 11 * 1000 + 99 + i * 40)
-            Next
-            Dim dir = SelnoTix.Legacy.PPS2CBSettings.AssetsDir(User().CurrentAccount)
-            Directory.CreateDirectory(dir)
-            File.WriteAllBytes(Path.Combine(dir, "A320.ac6"), blocks)
+            Installation.WriteAircraftFile(User(), "A320", 99, "A320 TEST", 1000, "DAIPA")
             Dim acft As New clsAcftData()
             acft.Load(User(), "A320")
             Assert.Equal(12, acft.Configurations.Count)

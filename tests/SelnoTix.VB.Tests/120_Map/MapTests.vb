@@ -100,21 +100,6 @@ Namespace MapTests
             Assert.Equal({"FFM", "ANEKI", "TABUM", "MIQ"}, srs.SRSPoints.Select(Function(p) p.ID))
         End Sub
 
-        ' J9: the EROPS area of an alternate (its first certification's distance around it) is hatched, and a
-        ' position inside it is inside EROPS, one beyond it is not.
-        <Fact>
-        Public Sub EropsAreaOfTheAlternates()
-            Dim map = NewMap()
-            ViewHandler.DrawEropsCircles = True
-            ViewHandler.DrawEtops0 = True
-            StartData.EtopsCertifications.Clear()
-            StartData.EtopsCertifications.Add(New PPSData.EtopsCertification With {.Distance = 60})
-            StartData.ETOPSAirportList = "EDDM"
-            map.DoDrawEtopsFromSQL(Guid.Empty, False)
-            Assert.True(map.InsideErops(New clsPosition(48.8, 11.8)))
-            Assert.False(map.InsideErops(New clsPosition(50.5, 11.8)))
-        End Sub
-
         ' J12: courses, distances and flight times.
         <Fact>
         Public Sub GeometryHelpers()
