@@ -97,8 +97,6 @@ namespace SelnoTix.Controller.RouteDataController
                                                     cfmuRoutes,
                                                     departureAirport,
                                                     destinationAirport, true);
-            // Every converted route gets the source returned by GetRouteSource, which is always
-            // null in this class.
             convertedRoutes.OfType<EFlightRoute>().ToList().ForEach(r => r.RouteSource = GetRouteSource());
             return convertedRoutes;
         }
@@ -107,7 +105,7 @@ namespace SelnoTix.Controller.RouteDataController
 
         protected ERouteSource GetRouteSource()
         {
-            return null;
+            return ERouteSource.CFMURouteSource;
         }
     }
 }

@@ -1240,8 +1240,8 @@ namespace SelnoTix.Controller.RouteDataController
         }
 
         /// <summary>
-        /// The factory list is reused. The company and route service fetchers are only added when
-        /// the list is empty, and every factory then gets fresh SID/STAR availability.
+        /// The factory list is reused. The company, route service, CFMU and auto-route fetchers are
+        /// only added when the list is empty, and every factory then gets fresh SID/STAR availability.
         /// </summary>
         private void CreateRouteFactories()
         {
@@ -1267,6 +1267,10 @@ namespace SelnoTix.Controller.RouteDataController
 
                     ContinuousRouteFetcher routeServiceRoutesFactory = new ContinuousRouteFetcher(this, m_settings.MaxNumberOfRouteServiceRoutes);
                     m_RouteFactories.Add(routeServiceRoutesFactory);
+
+                    // Asked for only when the route types include theirs (112's route views add them)
+                    m_RouteFactories.Add(new CFMURouteFetcher(this));
+                    m_RouteFactories.Add(new AutoRouteFetcher(this));
                 }
 
                 var availableSIDSTARs = FlightDataController.GetSIDSTARAvailability(FlightSpecification as EFlightSpecification).ToList();

@@ -79,7 +79,16 @@ namespace SelnoTix.Controller.RouteDataController
             string iniFilePath = GenerateFastRoutingIniFile(FastRoutingHelper.FastroutingStartupMode.ShowRoute, user, Guid.NewGuid(), departure.Identifier, destination.Identifier
                                                                 , flightlevel, departureTime, aircraft, outputDir, false, "", ATCRoute, "", false, null, flightRules);
             // Starts the viewer with the path of the file just written.
-            frmFRT.Main(iniFilePath);
+            frmFRT.Main(FastRoutingIniPath(iniFilePath));
+        }
+
+        /// <summary>
+        /// The ini file's path as FastRouting takes it: written with Windows backslashes, so that a folder named as a
+        /// drive ("C:") keeps the ":\" that FastRouting asks of an ini file's path.
+        /// </summary>
+        public static string FastRoutingIniPath(string iniFilePath)
+        {
+            return iniFilePath.Replace(Path.DirectorySeparatorChar, '\\');
         }
 
         /// <summary>

@@ -507,7 +507,7 @@ namespace SelnoTix.Controller.RouteDataController
 
                 // This call runs synchronously. Its atcout file is read straight afterwards by
                 // GetATCOUTResult.
-                fr.Main(iniFileText); //Starts the actual fastrouting and outputs an atcout-file.
+                fr.Main(FastRoutingHelper.FastRoutingIniPath(iniFileText)); //Starts the actual fastrouting and outputs an atcout-file.
             }
             catch (Exception exc)
             {

@@ -290,15 +290,19 @@ namespace PPSCalculationStandIn
             double actual = flight.Number("FUEL") > 0 ? flight.Number("FUEL") : minRequired;
             double extra = Math.Max(0, actual - minRequired);
 
+            // CR LF line ends, as the Windows program writes its main log
             var log = new StringBuilder();
-            log.AppendLine("<MAINLOG>");
-            log.AppendLine("FLIGHT LOG");
-            void Code(string code, string value) => log.AppendLine("@@" + code + (string.IsNullOrEmpty(value) ? "" : " " + value));
+            void Line(string text) => log.Append(text).Append("\r\n");
+            Line("<MAINLOG>");
+            Line("FLIGHT LOG");
+            void Code(string code, string value) => Line("@@" + code + (string.IsNullOrEmpty(value) ? "" : " " + value));
             string Fuel(double lb) => Math.Round(lb).ToString("0000", Inv);
             string Dist(Leg leg) => (leg == null ? 0 : Math.Round(leg.Distance)).ToString("0000", Inv);
             string Time(double minutes) => TimeSpan.FromMinutes(Math.Max(0, Math.Round(minutes))).ToString("hhmm", Inv);
 
             Code("CBFLGHTLOG", "PPS");
+            Code("PPSNAME", flight.Value("CBUSER"));
+            Code("FLT", flight.Value("FLT"));
             Code("FLTID", flight.Value("FLT"));
             Code("UNIQUE", flight.Value("UNIQUEID"));
             Code("UNIQUEID", flight.Value("UNIQUEID"));
@@ -356,10 +360,10 @@ namespace PPSCalculationStandIn
             Code("CLIMB", "CLIMB: 0 NM IN 0:00 HRS");
             Code("DESCENT", "DESCENT: 0 NM IN 0:00 HRS");
             Code("PPSEXEVERSION", SequenceVersion.Substring(4));
-            log.AppendLine("@@STARTROUTE");
-            log.AppendLine(flight.Value("ATC") ?? "DCT");
-            log.AppendLine("@@ENDROUTE");
-            log.AppendLine("@@STARTWAYPOINTS");
+            Line("@@STARTROUTE");
+            Line(flight.Value("ATC") ?? "DCT");
+            Line("@@ENDROUTE");
+            Line("@@STARTWAYPOINTS");
             // one waypoint a line in the field order 036 reads (MainlogWaypoint): index, ident, FL, wind direction,
             // velocity and correction, leg minutes, 2 fields, leg distance, 1 field, info, lat, lon, variation,
             // accumulated distance and minutes, 1 field, TAS, GS, fuel flow, 2 fields, temperature, remaining fuel
@@ -367,28 +371,28 @@ namespace PPSCalculationStandIn
             {
                 var p = dest.Points[i];
                 double accMinutes = p.AccDistance / tas * 60;
-                log.AppendLine(string.Join(";", i.ToString(Inv), p.Ident, flight.FlightLevel.ToString(Inv), "0", "0", "0", R(p.LegDistance / tas * 60),
+                Line(string.Join(";", i.ToString(Inv), p.Ident, flight.FlightLevel.ToString(Inv), "0", "0", "0", R(p.LegDistance / tas * 60),
                     "", "", R(p.LegDistance), "", p.Fir, F(p.Lat), F(p.Lon), "0", R(p.AccDistance), R(accMinutes), "", R(tas), R(tas),
                     R(FuelFlow), "", "", "", R(actual - taxiFuel - accMinutes / 60 * FuelFlow)));
             }
-            log.AppendLine("@@ENDWAYPOINTS");
+            Line("@@ENDWAYPOINTS");
             // the printed flight log (the PDF text): the flight, its fuel and one line a waypoint
-            log.AppendLine("@@STARTPDF");
-            log.AppendLine("FLIGHT LOG " + (flight.Value("ATCCALLSIGN") ?? flight.Value("FLT")) + " " + flight.Value("DEP") + "-" + flight.Value("DEST"));
-            log.AppendLine("TRIP FUEL " + Fuel(dest.Fuel) + "  TIME " + Time(dest.Minutes) + "  DIST " + Dist(dest));
-            log.AppendLine("MIN REQ " + Fuel(minRequired) + "  ACTUAL " + Fuel(actual) + "  SIGNOFF *SIGNOFFDAYTIME");
+            Line("@@STARTPDF");
+            Line("FLIGHT LOG " + (flight.Value("ATCCALLSIGN") ?? flight.Value("FLT")) + " " + flight.Value("DEP") + "-" + flight.Value("DEST"));
+            Line("TRIP FUEL " + Fuel(dest.Fuel) + "  TIME " + Time(dest.Minutes) + "  DIST " + Dist(dest));
+            Line("MIN REQ " + Fuel(minRequired) + "  ACTUAL " + Fuel(actual) + "  SIGNOFF *SIGNOFFDAYTIME");
             foreach (var p in dest.Points)
             {
-                log.AppendLine(p.Ident.PadRight(8) + R(p.AccDistance).PadLeft(6) + Time(p.AccDistance / tas * 60).PadLeft(6));
+                Line(p.Ident.PadRight(8) + R(p.AccDistance).PadLeft(6) + Time(p.AccDistance / tas * 60).PadLeft(6));
             }
-            log.AppendLine("@@ENDPDF");
-            log.AppendLine("@@STARTFLT");
+            Line("@@ENDPDF");
+            Line("@@STARTFLT");
             foreach (var line in flight.Lines.Where(l => l.Trim().Length > 0))
             {
-                log.AppendLine(line);
+                Line(line);
             }
-            log.AppendLine("@@ENDFLT");
-            log.AppendLine("<\\MAINLOG>");
+            Line("@@ENDFLT");
+            Line("<\\MAINLOG>");
 
             File.WriteAllText(Path.Combine(outputDir, FileName(action, "MainLogFile", "Mainlog.pps")), log.ToString(), OutputEncoding);
             File.WriteAllText(Path.Combine(outputDir, "Route.pps"), RouteFile(dest, flight, actual - taxiFuel), OutputEncoding);

@@ -27,12 +27,15 @@ namespace SelnoTix.Domain.ASRoute.Entity
 		const string AutoRouteSourceStr = "Auto Routes";
 		const string AutoRouteSourceDescriptionStr = "Route from Auto Route";
 
+		const string CFMURouteSourceStr = "CFMU Routes";
+		const string CFMURouteSourceDescriptionStr = "Route from CFMU";
+
 		#endregion
 
 		#region Route sources
 
 		/// <summary>
-		/// The constructor is private, so these six fields are the only instances. Their short
+		/// The constructor is private, so these seven fields are the only instances. Their short
 		/// names are the lookup keys used by GetRouteSource.
 		/// </summary>
 		public static ERouteSource CustomRouteSource = new ERouteSource ( RouteTypeFlags.Custom, CustomRouteSourceStr, CustomRouteSourceDescriptionStr );
@@ -41,6 +44,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
 		public static ERouteSource CompanyRouteSource = new ERouteSource ( RouteTypeFlags.Company, CompanyRouteSourceStr, CompanyRouteSourceDescriptionStr );
 		public static ERouteSource FastroutingRouteSource = new ERouteSource ( RouteTypeFlags.FastRouting, FastroutingRouteSourceStr, FastroutingRouteSourceDescriptionStr );
 		public static ERouteSource RouteServiceRouteSource = new ERouteSource ( RouteTypeFlags.RouteService, RouteServiceRouteSourceStr, RouteServiceRouteSourceDescriptionStr );
+		public static ERouteSource CFMURouteSource = new ERouteSource ( RouteTypeFlags.CFMU, CFMURouteSourceStr, CFMURouteSourceDescriptionStr );
 
 		#endregion
 

@@ -110,6 +110,59 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(1000, state.CalculateTotalWeight().In<Kilogram>(), 0);
         }
 
+        /// <summary>
+        /// A state of an aircraft with two 5000 kg tanks filled in turn and two pax compartments of three seats, loaded
+        /// by the given pax strategy inside an envelope from 0 to 5000 kg.
+        /// </summary>
+        private static IEAircraftState TwoTankState(PaxLoadStrategyType paxStrategy)
+        {
+            var aircraft = new SelnoTix.Domain.Aircraft.Entity.EFBOAircraft();
+            var type = (EAircraftType)aircraft.Type;
+            var profile = type.ConfigurationList.First();
+            profile.PaxLoadStrategy = paxStrategy;
+            profile.StructureSpecification.FuelTankSpecifications = new List<EFuelTankSpecification>
+            {
+                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 1 },
+                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 2 }
+            };
+            profile.StructureSpecification.PaxCompartmentSpecifications = new List<EPaxCompartmentSpecification>
+            {
+                new EPaxCompartmentSpecification { NumberOfSeats = 3, Priority = 1 },
+                new EPaxCompartmentSpecification { NumberOfSeats = 3, Priority = 2 }
+            };
+            var outline = new ASPolyline();
+            foreach (var corner in new[] { new ASPoint(10, 0), new ASPoint(30, 0), new ASPoint(30, 5000), new ASPoint(10, 5000) })
+                outline.AddPoint(corner);
+            type.Envelope = new EAircraftEnvelope(new ASPolygon(outline), new List<ASPoint>(), new List<ASPoint>(), new Kilogram());
+            return aircraft.CreateStateObject();
+        }
+
+        // J5, J6: fuel added goes on top of what the tanks hold, in tank order; more than their room is refused.
+        [Fact]
+        public void AddedFuelGoesOnTopOfTheTanksFuel()
+        {
+            var tanks = TwoTankState(PaxLoadStrategyType.Sequential).Structure.FuelTankList;
+            tanks.SetFuel(ASMass.Create<Kilogram>(2000));
+            Assert.True(tanks.AddFuel(ASMass.Create<Kilogram>(4000)));
+            Assert.Equal(new[] { 5000.0, 1000.0 }, ((EFuelTankList)tanks).Select(t => Math.Round(t.CurrentFuelAmount.In<Kilogram>())));
+            Assert.False(tanks.AddFuel(ASMass.Create<Kilogram>(4500)));
+            Assert.Equal(10000, tanks.TotalFuelWeight().In<Kilogram>(), 0);
+        }
+
+        // J5, J6: the best-CG strategy seats passengers of the default type in the adult loads the compartments
+        // start with, as the sequential one does; more than the free seats is refused.
+        [Fact]
+        public void BestCGStrategySeatsDefaultPassengers()
+        {
+            var pax = TwoTankState(PaxLoadStrategyType.BestCG).Structure.PaxCompartmentList;
+            // (bounded: a strategy that takes none of them never returns)
+            var added = System.Threading.Tasks.Task.Run(() => pax.AddPax(4, PaxTypes.Default));
+            Assert.True(added.Wait(10000) && added.Result);
+            Assert.Equal(4, pax.TotalNumberOfPax());
+            Assert.False(pax.AddPax(3, PaxTypes.Default));
+            Assert.Equal(6, pax.TotalNumberOfPax());
+        }
+
         // J7: the CG envelope in a weight unit; at a weight, its middle is the best CG and its
         // width the room around it; a weight outside gives NaN.
         [Fact]

@@ -46,6 +46,8 @@ namespace SelnoTix.Tests.DomainASFlight
                 var flightLog = CalculatedFlight.Calculate(installed, out string outputDir);
                 Assert.Equal(350, flightLog.ATCFlightLevel.Level);
                 Assert.Equal("EDDF-FFM-ANEKI-TABUM-MIQ-EDDM", flightLog.RouteKey);
+                // the main log's lines end in CR LF, as the calculation writes them, on any system
+                Assert.Equal("EDDF", flightLog.MainLogContent.MainLog.DEP);
                 // about 166 NM along the points at 450 kt
                 Assert.InRange(flightLog.FlightDestinationTime.In<SelnoTix.Utility.ASUnits.Time.Minute>(), 21, 23);
 

@@ -211,24 +211,24 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J5: the AutoRoute service's routes of the leg (the route generation service), stamped with the leg's rules.
+        // J4, J5: the CFMU and the auto routes of the leg, asked of the controller as 112's route views add their types,
+        // come from the route generation service (the CFMU ones through 047's generator) with their sources; the auto
+        // routes carry the leg's rules.
         [Fact]
-        public void AutoRouteFetcherGeneratesRoutes()
+        public void RefreshFetchesTheCfmuAndAutoRoutes()
         {
             using (var flight = new Flight())
             using (var controller = flight.Destination())
             {
                 SelnoTix.Foundation.ASWebServices.WebServiceFactoryFacade.RegisterGenerateRouteService(SelnoTix.Tests.ASWebServices.StandIn.Url("GenerateRouteService"));
-                var announced = new List<EFlightRoute>();
-                var done = new ManualResetEventSlim();
-                controller.RoutesAvailable += routes => { lock (announced) announced.AddRange(routes); };
-                controller.RouteUpdateCompleted += (s, e) => done.Set();
-                var fetcher = new SelnoTix.Controller.RouteDataController.RouteFactories.AutoRouteFetcher(controller, 3);
-                fetcher.GenerateRoutes(RouteTypeFlags.Auto);
-                Assert.True(done.Wait(60000));
+                StoreCityRoute("FFM UL975 TABUM");
+                var cfmu = Refresh(controller, RouteTypeFlags.CFMU);
+                Assert.Contains(cfmu, r => r.ATCRoute.Contains("UL975"));
+                Assert.All(cfmu, r => Assert.Equal(ERouteSource.CFMURouteSource, r.RouteSource));
                 // the routes the service keeps for the pair (other tests may have stored some) and the one it generates
-                Assert.NotEmpty(announced);
-                Assert.All(announced, route => Assert.Equal((ERouteSource.AutoRouteSource, "I"), (route.RouteSource, route.FlightRules.ShortName)));
+                var auto = Refresh(controller, RouteTypeFlags.AutoRoute);
+                Assert.NotEmpty(auto);
+                Assert.All(auto, route => Assert.Equal((ERouteSource.AutoRouteSource, "I"), (route.RouteSource, route.FlightRules.ShortName)));
                 Assert.Contains(SelnoTix.Tests.ASWebServices.StandIn.Records("generateroute-requests"), r => r.Contains(";EDDF;EDDM;"));
             }
         }
@@ -249,24 +249,92 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J6: FastRouting is started in this process on an ini file of the flight in the user's FastRouting folder.
-        // It takes an ini file only on a drive-qualified path, which Mono's paths are not, so no route comes back here.
+        /// <summary>
+        /// The user's airports, navaids and SID/STAR closures (none), as FastRouting's map reads them through the installed
+        /// CSV configuration: the list of CSV files in the common application data (put back on Dispose), the files in
+        /// the account's company data.
+        /// </summary>
+        private sealed class InstalledUserCsvFiles : IDisposable
+        {
+            private readonly string m_List = Path.Combine(SelnoTix.Legacy.MFileLocationsManager.Instance().ProgramDataConfigurationDir(), "PPS8CSV.CSV");
+            private readonly string m_Saved;
+
+            public InstalledUserCsvFiles(ASInterfaces.UserInterfaces.IUser user)
+            {
+                Directory.CreateDirectory(Path.GetDirectoryName(m_List));
+                m_Saved = File.Exists(m_List) ? File.ReadAllText(m_List) : null;
+                File.WriteAllText(m_List, "UserApt.csv\r\nUserNav.csv\r\nSIDSTARAvlb.csv\r\n");
+                string data = Directory.CreateDirectory(SelnoTix.Legacy.PPS2CBSettings.get_CompanyDataDir(user.CurrentAccount)).FullName;
+                File.WriteAllText(Path.Combine(data, "UserApt.csv"), "ICAO;Name;Lat;Lon;Var;Elev;RwyL;IATA;Remarks\r\n");
+                File.WriteAllText(Path.Combine(data, "UserNav.csv"), "ID;Name;Var;Lat;Lon;FL;Type;Awy\r\n");
+                File.WriteAllText(Path.Combine(data, "SIDSTARAvlb.csv"), "PointTypeId;PtId;SIDSTARId;AptId;Active;FromToAPT;Rwy;DOW;ValidFrom;ValidTo;Remarks\r\n");
+            }
+
+            public void Dispose()
+            {
+                if (m_Saved == null)
+                    File.Delete(m_List);
+                else
+                    File.WriteAllText(m_List, m_Saved);
+            }
+        }
+
+        /// <summary>
+        /// Closes FastRouting's window once it shows the flight (its title ends in the airports), as a user does: the
+        /// Route menu, then Exit.
+        /// </summary>
+        private static System.Diagnostics.Process CloseFastRoutingWhenShown(string title)
+        {
+            return System.Diagnostics.Process.Start("sh", "-c 'for i in $(seq 120); do w=$(xdotool search --name \"" + title + "$\" | head -1); " +
+                "[ -n \"$w\" ] && break; sleep 1; done; sleep 5; xdotool mousemove --window $w 20 12 click 1; sleep 2; " +
+                "xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1'");
+        }
+
+        // J6: FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
+        // drive ("C:", the README's way under Mono); closing its window hands the route built on the map back in
+        // ATCOUT.PPS.
         [Fact]
-        public void FastroutingGeneratorStartsFastRoutingOnTheFlight()
+        public void StartFastroutingHandsBackTheRouteOfTheMap()
         {
             using (var flight = new Flight())
             using (var controller = flight.Destination())
+            using (new InstalledUserCsvFiles(flight.User))
             {
-                var generator = new FastroutingGenerator(controller);
-                generator.GenerateRoutes(RouteTypeFlags.P);
-                var lines = File.ReadAllLines(Path.Combine(generator.OutputDir.Path, "Fastrouting.ini"));
-                Assert.Contains("ADEP;EDDF", lines);
-                Assert.Contains("DEST;EDDM", lines);
-                Assert.Contains("ACFT;B737", lines);
-                Assert.Contains("FLIGHTLEVEL;350", lines);
-                Assert.Contains("USER;" + flight.User.UserName.UserName, lines);
-                Assert.Empty(generator.GetRoutes());
-                Assert.False(generator.IsRouteGenerationInProgress);
+                var output = new SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(flight.Installed.AccountPath, "C:", "FastRouting"));
+                output.Create(false);
+                using (var user = CloseFastRoutingWhenShown(" - EDDF EDDM"))
+                {
+                    // (no aircraft: the tests' AC6 file holds none of the cruise tables that FastRouting reads)
+                    new FastroutingGenerator(controller).StartFastrouting(flight.User, Guid.Empty, "EDDF", "EDDM", 350, Nav2.ValidTime, null, output, false, "", false, null,
+                        new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules(), "FFM UL975 TABUM DCT MIQ");
+                    Assert.True(user.WaitForExit(60000));
+                }
+                var fields = File.ReadAllText(Path.Combine(output.Path, "ATCOUT.PPS")).Split(',');
+                Assert.Equal(new[] { "FFM UL975 TABUM MIQ", " 350", " ", " " }, fields.Take(4));
+                Assert.Equal(" TRUE", fields[5]);
+            }
+        }
+
+        // J7: a route to show: FastRouting runs in this process, as the helper starts it, on the show-route ini file
+        // that the helper writes (into a folder named as a drive, as for J6), and takes the route to show.
+        [Fact]
+        public void FastRoutingShowsTheRouteOfTheShowRouteFile()
+        {
+            using (var flight = new Flight())
+            using (new InstalledUserCsvFiles(flight.User))
+            {
+                var folder = new SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(flight.Installed.AccountPath, "C:"));
+                folder.Create(false);
+                string ini = FastRoutingHelper.Instance().GenerateFastRoutingIniFile(FastRoutingHelper.FastroutingStartupMode.ShowRoute, flight.User, Guid.NewGuid(),
+                    "EDDF", "EDDM", 350, Nav2.ValidTime, (SelnoTix.Domain.Aircraft.EAircraft)null, folder, false, "", "FFM UL975 TABUM", "", false, null,
+                    new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules());
+                using (var user = CloseFastRoutingWhenShown("^Fastrouting -  "))
+                {
+                    new FastRouting.frmMain().Main(FastRoutingHelper.FastRoutingIniPath(ini));
+                    Assert.True(user.WaitForExit(60000));
+                }
+                Assert.Equal(PPSData.FastroutingMode.ShowRoute, PPSData.FastroutingData.StartData.StartUpMode);
+                Assert.Equal("FFM UL975 TABUM", PPSData.FastroutingData.StartData.ATCRoute);
             }
         }
 

@@ -92,5 +92,31 @@ Namespace FlightUpload
             Assert.True(New SelnoTix.Domain.ASFlight.MFlightLogParser().DoParse(mainlog, spec, spec.FlightRoute, log))
             Return CType(log, EFlightLog)
         End Function
+
+        ''' <summary>
+        ''' The flight log of the flight as the PPS calculation (stubs/PPSCalculationStandIn, in the test host's "PPS Console")
+        ''' calculates it, on an FLT input of its direct route written out here: spoken to by files, as Mono keeps named
+        ''' semaphores inside one process.
+        ''' </summary>
+        Public Shared Function Calculated(ByVal spec As EFlightSpecification) As EFlightLog
+            Using process As New SelnoTix.Domain.ASFlight.Mediator.FPPSProcess(SelnoTix.Domain.ASFlight.FlightCalculation.EFlightCalculationType.Main)
+                Assert.True(process.Launch(Path.Combine(Path.GetDirectoryName(GetType(ComputedFlight).Assembly.Location), "PPS Console")))
+                Try
+                    Dim id = Guid.NewGuid()
+                    Dim fltFile = Path.Combine(process.GetInputDataDir().Name, "Flight.flt")
+                    File.WriteAllText(fltFile, String.Join(vbCrLf, "DEP;EGLL", "DEST;EDDM", "DOF;20261220", "STD;0730", "FL;350", "FLT;SK123", "ATCCALLSIGN;SKY123",
+                                                           "CBUSER;London Air", "ACFT;FBO450", "ATC;DCT", "FBOTRUEAIRSPEED;450", "UNIQUEID;" & spec.UniqueId.ToString(),
+                                                           "STARTCOMPLETEROUTEPATH;", "0;W;EE;EGLL;51.4775;-0.4614;EGLL;EGTT;DCT;0;350",
+                                                           "1;W;EE;EDDM;48.3538;11.7861;EDDM;EDMM;DCT;0;350", "ENDCOMPLETEROUTEPATH;"), Text.Encoding.Unicode)
+                    Dim outputDir = process.GetOutputDataDirName(id.ToString()).Name
+                    Assert.True(process.SendPPSCommand("Action;CalculateFlight" & vbCrLf & "InputDataFile;" & fltFile & vbCrLf & "OutputDataDir;" & outputDir & vbCrLf))
+                    Assert.True(process.WaitForSignal(60, id))
+                    ' its output files as 036 reads them (the main log's parse asks the NAV data for its airports, which is not installed here)
+                    Return New EFlightLog With {.Parrent = spec, .MainLogContent = New SelnoTix.Domain.ASFlight.Mediator.Adapters.MFlightFileContentLoader().GetFlightFileContent(New SelnoTix.Utility.ASIoUtility.ASDirectory(outputDir))}
+                Finally
+                    process.Kill()
+                End Try
+            End Using
+        End Function
     End Class
 End Namespace

@@ -53,6 +53,18 @@ Namespace FlightUpload
             Assert.Contains("<AcftTail>OY-FBO</AcftTail>", recalc)
         End Sub
 
+        ' J1, J8: the flight log of a flight that the PPS calculation calculated (its main log's lines end in CR LF) is
+        ' uploaded with the PPS name and flight number read from its main log (FMS upload as the flight asks: none).
+        <Fact>
+        Public Sub J1_TheCalculatedFlightLogIsUploaded()
+            Dim spec = ComputedFlight.Flight()
+            Dim result = New PPS8CBFlightlogUploader() With {.IsFMSUploadEnabled = spec.ShouldUploadFMS}.UploadFlightlog(ComputedFlight.Calculated(spec))
+            Assert.True(CBUploadResult.Success = result.Result, result.ErrorDescription)
+            Dim uploaded = Records("flightlogs").Last().Split(";"c)
+            Assert.Equal({result.FlightlogIdInt.ToString(), "London Air"}, {uploaded(0), uploaded(2)})
+            Assert.Contains("@@FLT SK123", uploaded(4))
+        End Sub
+
         ' J1: a flight log without its recalc file is not committed.
         <Fact>
         Public Sub J1_AFlightLogWithoutItsRecalcFileIsNotUploaded()
@@ -80,7 +92,7 @@ Namespace FlightUpload
             Assert.Equal(count, Records("flightlogs").Length)
         End Sub
 
-        ' J2: with the user's legacy setting on, the user is asked before a flight that someone downloaded from the
+        ' J2: with the user's legacy setting on, the user is asked before a calculated flight that someone downloaded from the
         ' crew briefing is uploaded again; a flight nobody downloaded is not asked about.
         <Fact>
         Public Sub J2_AFlightThatWasDownloadedIsAskedAbout()
@@ -94,7 +106,7 @@ Namespace FlightUpload
                 ASConfiguration.EApplication.StartApplication(New SelnoTix.Domain.ManagerFactory.MManagerFactory())
                 SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
                 Dim uploader As New PPS8CBFlightlogUploader()
-                Dim downloaded = uploader.PrepareFlightlogUpload(ComputedFlight.Log(ComputedFlight.Flight()))
+                Dim downloaded = uploader.PrepareFlightlogUpload(ComputedFlight.Calculated(ComputedFlight.Flight()))
                 Dim notDownloaded = uploader.PrepareFlightlogUpload(ComputedFlight.Log(ComputedFlight.Flight()))
                 IO.File.AppendAllText(StandIn.Record("downloads.txt"), downloaded.MainlogData.FlightInfo.GUIDid.ToString() & ";dispatch2;2026-12-20T06:00:00" & vbLf)
                 Assert.True(uploader.ShouldAskUserAboutOverwriteDownloadedFlight(downloaded))

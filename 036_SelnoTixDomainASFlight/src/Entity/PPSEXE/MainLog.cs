@@ -433,8 +433,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.PPSEXE
         private void SortDoubleCodes()
         {
             // Blank lines are removed here, so they never reach a section buffer and never count
-            // as a line of their own.
-            string[] lines = RawData.Split(Environment.NewLine.ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+            // as a line of their own. The calculation writes CR LF whatever this system's new line.
+            string[] lines = RawData.Split(new[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries);
 
             // True while inside an @@START... section. While it is true, every line that is not a
             // marker goes into the buffer instead of being parsed as a double code.

@@ -40,7 +40,7 @@ namespace SelnoTix.Domain.Aircraft.Entity.Autoload.Cargo
                 }
 
                 // add pax if the type of the add is compatible with the paxloadType of the compartment
-                if (((type == PaxTypes.Adult || type == PaxTypes.Male) && compartment.PaxLoad is EAdultPaxLoad) || (type != PaxTypes.Adult && !(compartment.PaxLoad is EAdultPaxLoad)))
+                if (((type == PaxTypes.Default || type == PaxTypes.Adult || type == PaxTypes.Male) && compartment.PaxLoad is EAdultPaxLoad) || (type != PaxTypes.Adult && !(compartment.PaxLoad is EAdultPaxLoad)))
                 {
                     compartment.PaxLoad.tryPaxAdd(1, type, false);
                     remainingPax--;

@@ -46,12 +46,13 @@ namespace SelnoTix.Domain.Aircraft.Entity.Autoload.Fuel
 
                 else if (tankToFill.GetRemainingCapacity() < weighToAdd)
                 {
-                    tankToFill.CurrentFuelAmount = tankToFill.GetRemainingCapacity();
-                    weighToAdd -= tankToFill.CurrentFuelAmount;
+                    ASMass added = tankToFill.GetRemainingCapacity();
+                    tankToFill.CurrentFuelAmount += added;
+                    weighToAdd -= added;
                 }
                 else
                 {
-                    tankToFill.CurrentFuelAmount = weighToAdd;
+                    tankToFill.CurrentFuelAmount += weighToAdd;
                     weighToAdd = ASMass.Create();
                 }
             }
