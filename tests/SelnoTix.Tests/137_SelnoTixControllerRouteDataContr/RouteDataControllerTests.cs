@@ -287,7 +287,7 @@ namespace SelnoTix.Tests.RouteDataController
         {
             return System.Diagnostics.Process.Start("sh", "-c 'for i in $(seq 120); do w=$(xdotool search --name \"" + title + "$\" | head -1); " +
                 "[ -n \"$w\" ] && break; sleep 1; done; sleep 5; xdotool mousemove --window $w 20 12 click 1; sleep 2; " +
-                "xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1'");
+                "xdotool mousemove --window $w 60 277; sleep 1; xdotool mousemove --window $w 62 278; sleep 1; xdotool click 1'");
         }
 
         // J6: FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
