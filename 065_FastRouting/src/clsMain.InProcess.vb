@@ -6,9 +6,9 @@ Imports SelnoTix.Legacy
 Partial Public Class clsMain
     ''' <summary>
     ''' The program's start (Main) for a window of the planning program: the application, settings
-    ''' and log are the host's. The start-up data come from the ini file alone; the window is shown
-    ''' modally, so that the call returns when it is closed, and the map is started in it as the
-    ''' program starts it (its errors are reported, not thrown).
+    ''' and log are the host's. The start-up data come from the ini file alone; the map is started as
+    ''' the program starts it (its errors are reported, not thrown), and the window is shown modally,
+    ''' so that the call returns when it is closed.
     ''' </summary>
     Friend Shared Sub StartInProcess(ByVal iniFile As String, ByVal frm As frmMain)
         EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance)
@@ -26,12 +26,9 @@ Partial Public Class clsMain
         frm.Text = "LOADING " & My.Settings.FastroutingApplicationTitle & " please wait..."
         frm.ReadSizeAndLocation()
         frm.SetLocation()
-        ' The map is started once the dialog shows: under Mono a window shown and hidden again takes
-        ' no input as a modal dialog.
-        AddHandler frm.Shown, Sub()
-                                  StartMainForm()
-                                  If StartData.StartUpMode <> FastroutingMode.Normal Then AWYData.OtherLevels = True
-                              End Sub
+        StartMainForm()
+        If StartData.StartUpMode <> FastroutingMode.Normal Then AWYData.OtherLevels = True
+        frm.Visible = False
         frm.ShowDialog()
     End Sub
 End Class

@@ -281,13 +281,24 @@ namespace SelnoTix.Tests.RouteDataController
 
         /// <summary>
         /// Closes FastRouting's window once it shows the flight (its title ends in the airports), as a user does: the
-        /// Route menu, then Exit.
+        /// Route menu's Exit, clicked on this thread, which runs the window, when it is idle.
         /// </summary>
-        private static System.Diagnostics.Process CloseFastRoutingWhenShown(string title)
+        private static System.Threading.Tasks.Task<bool> CloseFastRoutingWhenShown(string title)
         {
-            return System.Diagnostics.Process.Start("sh", "-c 'for i in $(seq 120); do w=$(xdotool search --name \"" + title + "$\" | head -1); " +
-                "[ -n \"$w\" ] && break; sleep 1; done; sleep 5; xdotool mousemove --window $w 20 12 click 1; sleep 2; " +
-                "xdotool mousemove --window $w 60 277; sleep 1; xdotool mousemove --window $w 62 278; sleep 1; xdotool click 1'");
+            var closed = new System.Threading.Tasks.TaskCompletionSource<bool>();
+            EventHandler exit = null;
+            exit = (sender, e) =>
+            {
+                var main = System.Windows.Forms.Application.OpenForms.OfType<FastRouting.frmMain>().FirstOrDefault(f => f.Visible && System.Text.RegularExpressions.Regex.IsMatch(f.Text, title + "$"));
+                if (main == null)
+                    return;
+                System.Windows.Forms.Application.Idle -= exit;
+                main.MainMenuStrip.Items.OfType<System.Windows.Forms.ToolStripMenuItem>().SelectMany(m => m.DropDownItems.OfType<System.Windows.Forms.ToolStripItem>())
+                    .Single(i => i.Name == "mnuExit").PerformClick();
+                closed.SetResult(true);
+            };
+            System.Windows.Forms.Application.Idle += exit;
+            return closed.Task;
         }
 
         // J6: FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
@@ -302,13 +313,11 @@ namespace SelnoTix.Tests.RouteDataController
             {
                 var output = new SelnoTix.Utility.ASIoUtility.ASDirectory(Path.Combine(flight.Installed.AccountPath, "C:", "FastRouting"));
                 output.Create(false);
-                using (var user = CloseFastRoutingWhenShown(" - EDDF EDDM"))
-                {
-                    // (no aircraft: the tests' AC6 file holds none of the cruise tables that FastRouting reads)
-                    new FastroutingGenerator(controller).StartFastrouting(flight.User, Guid.Empty, "EDDF", "EDDM", 350, Nav2.ValidTime, null, output, false, "", false, null,
-                        new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules(), "FFM UL975 TABUM DCT MIQ");
-                    Assert.True(user.WaitForExit(60000));
-                }
+                var closed = CloseFastRoutingWhenShown(" - EDDF EDDM");
+                // (no aircraft: the tests' AC6 file holds none of the cruise tables that FastRouting reads)
+                new FastroutingGenerator(controller).StartFastrouting(flight.User, Guid.Empty, "EDDF", "EDDM", 350, Nav2.ValidTime, null, output, false, "", false, null,
+                    new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules(), "FFM UL975 TABUM DCT MIQ");
+                Assert.True(closed.IsCompleted);
                 var fields = File.ReadAllText(Path.Combine(output.Path, "ATCOUT.PPS")).Split(',');
                 Assert.Equal(new[] { "FFM UL975 TABUM MIQ", " 350", " ", " " }, fields.Take(4));
                 Assert.Equal(" TRUE", fields[5]);
@@ -328,11 +337,9 @@ namespace SelnoTix.Tests.RouteDataController
                 string ini = FastRoutingHelper.Instance().GenerateFastRoutingIniFile(FastRoutingHelper.FastroutingStartupMode.ShowRoute, flight.User, Guid.NewGuid(),
                     "EDDF", "EDDM", 350, Nav2.ValidTime, (SelnoTix.Domain.Aircraft.EAircraft)null, folder, false, "", "FFM UL975 TABUM", "", false, null,
                     new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules());
-                using (var user = CloseFastRoutingWhenShown("^Fastrouting -  "))
-                {
-                    new FastRouting.frmMain().Main(FastRoutingHelper.FastRoutingIniPath(ini));
-                    Assert.True(user.WaitForExit(60000));
-                }
+                var closed = CloseFastRoutingWhenShown("^Fastrouting -  ");
+                new FastRouting.frmMain().Main(FastRoutingHelper.FastRoutingIniPath(ini));
+                Assert.True(closed.IsCompleted);
                 Assert.Equal(PPSData.FastroutingMode.ShowRoute, PPSData.FastroutingData.StartData.StartUpMode);
                 Assert.Equal("FFM UL975 TABUM", PPSData.FastroutingData.StartData.ATCRoute);
             }

@@ -94,13 +94,13 @@ Namespace FlightUpload
         End Function
 
         ''' <summary>
-        ''' The flight log of the flight as the PPS calculation (stubs/PPSCalculationStandIn, in the test host's "PPS Console")
+        ''' The flight log of the flight as the PPS calculation (stubs/PPSCalculationStandIn, in the test host's "PPS Calculation")
         ''' calculates it, on an FLT input of its direct route written out here: spoken to by files, as Mono keeps named
         ''' semaphores inside one process.
         ''' </summary>
         Public Shared Function Calculated(ByVal spec As EFlightSpecification) As EFlightLog
             Using process As New SelnoTix.Domain.ASFlight.Mediator.FPPSProcess(SelnoTix.Domain.ASFlight.FlightCalculation.EFlightCalculationType.Main)
-                Assert.True(process.Launch(Path.Combine(Path.GetDirectoryName(GetType(ComputedFlight).Assembly.Location), "PPS Console")))
+                Assert.True(process.Launch(Path.Combine(Path.GetDirectoryName(GetType(ComputedFlight).Assembly.Location), "PPS Calculation")))
                 Try
                     Dim id = Guid.NewGuid()
                     Dim fltFile = Path.Combine(process.GetInputDataDir().Name, "Flight.flt")
