@@ -16,6 +16,13 @@ namespace SelnoTix.Tests.DomainASLocation
     /// </summary>
     public sealed class Installation : IDisposable
     {
+        /// <summary>
+        /// The collection runs alone, after the others: FastRouting's window (137) would otherwise be shown while other
+        /// collections show Windows Forms windows on threads of their own, which Mono's Windows Forms does not bear.
+        /// </summary>
+        [CollectionDefinition(Collection, DisableParallelization = true)]
+        public sealed class Alone { }
+
         public const string Collection = "Test collection for SelnoTix.Tests.ConfigurationsFoundation.RegistrySettingsTests";
         private const string Vendor = @"SOFTWARE\SELNOTIX";
         private readonly bool userVendorKeyExisted;

@@ -280,25 +280,40 @@ namespace SelnoTix.Tests.RouteDataController
         }
 
         /// <summary>
-        /// Closes FastRouting's window once it shows the flight (its title ends in the airports), as a user does: the
-        /// Route menu's Exit, clicked on this thread, which runs the window, when it is idle.
+        /// Closes FastRouting's window once it shows the flight as a dialog (its title ends in the airports), as a user does: the
+        /// Route menu's Exit, clicked on the window's own thread. True when it was clicked within two minutes.
         /// </summary>
         private static System.Threading.Tasks.Task<bool> CloseFastRoutingWhenShown(string title)
         {
-            var closed = new System.Threading.Tasks.TaskCompletionSource<bool>();
-            EventHandler exit = null;
-            exit = (sender, e) =>
+            return System.Threading.Tasks.Task.Run(() =>
             {
-                var main = System.Windows.Forms.Application.OpenForms.OfType<FastRouting.frmMain>().FirstOrDefault(f => f.Visible && System.Text.RegularExpressions.Regex.IsMatch(f.Text, title + "$"));
-                if (main == null)
-                    return;
-                System.Windows.Forms.Application.Idle -= exit;
-                main.MainMenuStrip.Items.OfType<System.Windows.Forms.ToolStripMenuItem>().SelectMany(m => m.DropDownItems.OfType<System.Windows.Forms.ToolStripItem>())
-                    .Single(i => i.Name == "mnuExit").PerformClick();
-                closed.SetResult(true);
-            };
-            System.Windows.Forms.Application.Idle += exit;
-            return closed.Task;
+                for (int i = 0; i < 600; i++)
+                {
+                    Thread.Sleep(200);
+                    FastRouting.frmMain main;
+                    try
+                    {
+                        main = System.Windows.Forms.Application.OpenForms.OfType<FastRouting.frmMain>().FirstOrDefault(f => f.Modal && f.Visible && System.Text.RegularExpressions.Regex.IsMatch(f.Text, title + "$"));
+                    }
+                    catch (InvalidOperationException)
+                    {
+                        continue; // the list of forms changed while it was read
+                    }
+                    if (main == null)
+                        continue;
+                    var exit = main.MainMenuStrip.Items.OfType<System.Windows.Forms.ToolStripMenuItem>().SelectMany(m => m.DropDownItems.OfType<System.Windows.Forms.ToolStripItem>())
+                        .Single(item => item.Name == "mnuExit");
+                    main.BeginInvoke(new Action(() =>
+                    {
+                        exit.PerformClick();
+                        // Mono at times leaves a modal window open that is closed from a posted call: its dialog result ends it.
+                        if (!main.IsDisposed && main.Visible)
+                            main.DialogResult = System.Windows.Forms.DialogResult.Cancel;
+                    }));
+                    return true;
+                }
+                return false;
+            });
         }
 
         // J6: FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
@@ -317,7 +332,7 @@ namespace SelnoTix.Tests.RouteDataController
                 // (no aircraft: the tests' AC6 file holds none of the cruise tables that FastRouting reads)
                 new FastroutingGenerator(controller).StartFastrouting(flight.User, Guid.Empty, "EDDF", "EDDM", 350, Nav2.ValidTime, null, output, false, "", false, null,
                     new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules(), "FFM UL975 TABUM DCT MIQ");
-                Assert.True(closed.IsCompleted);
+                Assert.True(closed.Wait(10000) && closed.Result);
                 var fields = File.ReadAllText(Path.Combine(output.Path, "ATCOUT.PPS")).Split(',');
                 Assert.Equal(new[] { "FFM UL975 TABUM MIQ", " 350", " ", " " }, fields.Take(4));
                 Assert.Equal(" TRUE", fields[5]);
@@ -339,7 +354,7 @@ namespace SelnoTix.Tests.RouteDataController
                     new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.EInstrumentalFlightRules());
                 var closed = CloseFastRoutingWhenShown("^Fastrouting -  ");
                 new FastRouting.frmMain().Main(FastRoutingHelper.FastRoutingIniPath(ini));
-                Assert.True(closed.IsCompleted);
+                Assert.True(closed.Wait(10000) && closed.Result);
                 Assert.Equal(PPSData.FastroutingMode.ShowRoute, PPSData.FastroutingData.StartData.StartUpMode);
                 Assert.Equal("FFM UL975 TABUM", PPSData.FastroutingData.StartData.ATCRoute);
             }
