@@ -37,7 +37,8 @@ Namespace FastRoutingTests
             ' The host's part: the configuration from the stand-in back-end and the account's corporate settings.
             Dim account = User().CurrentAccount
             Dim folder = Directory.CreateDirectory(SelnoTix.Legacy.PPS2CBSettings.CompanyConfigurationDir(account)).FullName
-            File.WriteAllText(Path.Combine(folder, "CorporateSettings.xml"), "<CorporateSettings><SettingsDivision Name=""Features""><Setting Key=""AvoidFIR"" Value=""""/></SettingsDivision></CorporateSettings>")
+            ' (through 042's lock helper: the configuration of an earlier test may be reloading the file)
+            Assert.True(New SelnoTix.Utility.ASIoUtility.FileLockHelper.FileLockHelper().WaitForFileLockAndWrite(Path.Combine(folder, "CorporateSettings.xml"), "<CorporateSettings><SettingsDivision Name=""Features""><Setting Key=""AvoidFIR"" Value=""""/></SettingsDivision></CorporateSettings>"))
             WebServiceFactoryFacade.RegisterTokenService(standIn.Url("TokenService"))
             Config.Initialize(New ConfigurationPrerequisites(New DirectoryInfo(Installation.SharedFolder), standIn.Url("WebConfigurations"), New DirectoryInfo(Path.Combine(folder, "cache"))))
             ' The aircraft: its type (block 2) and two ETOPS minutes and distances (block 1): 60 and 90 NM.
