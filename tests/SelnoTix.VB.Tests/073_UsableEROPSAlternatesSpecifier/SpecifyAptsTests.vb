@@ -17,13 +17,13 @@ Namespace EROPSAlternatesTests
         End Sub
 
         ' Runs the program and gives the window titles and the flight's EROPSAlt list file.
-        Private Function Run(ByVal password As String, ByRef list As String) As String
+        Private Function Run(ByVal password As String, ByVal shown As String, ByRef list As String) As String
             Using program = New ProgramRun("073_UsableEROPSAlternatesSpecifier", "UsableEROPSAlternatesSpecifier.exe", StandIn.Endpoints("EROPSAltsSpecifierService", "WXDataService", "CrewBriefingUserService"))
                 Dim installation As New PpsInstallation(program, password)
                 Dim flight = Path.Combine(program.Folder, "C:")
                 Directory.CreateDirectory(flight)
                 File.WriteAllLines(Path.Combine(flight, "flt.ini"), {"OUTPUTDIR;" & flight, "CURRENTAPTLIST;EGLL,KJFK"})
-                Dim windows = program.WindowsAfter("""" & program.Folder & "/C:\flt.ini""")
+                Dim windows = program.WindowsAfter("""" & program.Folder & "/C:\flt.ini""", shown)
                 Dim files = Directory.GetFiles(flight).Where(Function(f) Not f.EndsWith("flt.ini")).ToList()
                 list = If(files.Count = 1, File.ReadAllText(files(0)), String.Join(",", files))
                 Return windows
@@ -36,7 +36,7 @@ Namespace EROPSAlternatesTests
         <Fact>
         Public Sub FlightsIniGivesTheListAndTheWindowOpens()
             Dim list As String = Nothing
-            Dim windows = Run("secret1", list)
+            Dim windows = Run("secret1", """PPS ETOPS Alternates Specifier - Usable Airport(s) for Current Flight""", list)
 
             Assert.Equal("EGLL,KJFK", list)
             Assert.Contains("""PPS ETOPS Alternates Specifier - Usable Airport(s) for Current Flight""", windows)
@@ -47,7 +47,7 @@ Namespace EROPSAlternatesTests
         <Fact>
         Public Sub MissingPasswordIsRejected()
             Dim list As String = Nothing
-            Dim windows = Run("", list)
+            Dim windows = Run("", "Invalid User Credentials - PPS ETOPS Alternates Specifier", list)
 
             Assert.Contains("Invalid User Credentials - PPS ETOPS Alternates Specifier", windows)
         End Sub

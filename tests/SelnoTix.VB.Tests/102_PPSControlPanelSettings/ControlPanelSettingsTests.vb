@@ -14,10 +14,10 @@ Namespace ControlPanelSettingsTests
             StandIn = backEnd
         End Sub
 
-        Private Function Run(ByVal page As String) As String
+        Private Function Run(ByVal page As String, ByVal shown As String) As String
             Using program = New ProgramRun("102_PPSControlPanelSettings", "PPSControlPanelSettings.exe", StandIn.Endpoints("ControlPanelService", "CrewBriefingUserService", "AMEXSYService", "CustomerCodeService"))
                 Dim installation As New PpsInstallation(program, "secret1")
-                Return program.WindowsAfter(page)
+                Return program.WindowsAfter(page, shown)
             End Using
         End Function
 
@@ -25,7 +25,7 @@ Namespace ControlPanelSettingsTests
         ' window for the installation's user, online; no message is shown.
         <Fact>
         Public Sub CredentialsPageOpens()
-            Dim windows = Run("CREDENTIALS")
+            Dim windows = Run("CREDENTIALS", """Username""")
 
             Assert.Contains("""SELNOTIX Control Panel Settings - [CrewBriefing Credentials]""", windows)
             Assert.Contains("""Username""", windows)

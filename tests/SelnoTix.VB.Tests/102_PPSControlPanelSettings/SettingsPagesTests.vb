@@ -20,9 +20,9 @@ Namespace ControlPanelSettingsTests
         End Function
 
         ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
-        ' apart, clicks the window named by the step's text, or presses keys ("key:End BackSpace") or
+        ' apart, clicks the window named by the step's text once it shows (within 30 seconds), or presses keys ("key:End BackSpace") or
         ' types text ("type:8080") into the window with the focus, or waits ("sleep:15"); then the window titles on the
-        ' display are listed (xwininfo) and the program is stopped, all within two and a half minutes.
+        ' display are listed (xwininfo) and the program is stopped, all within three and a half minutes.
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
             Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
             For Each [step] In steps
@@ -33,12 +33,12 @@ Namespace ControlPanelSettingsTests
                 ElseIf [step].StartsWith("type:") Then
                     script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
                 Else
-                    script.AppendFormat("w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
+                    script.AppendFormat("for i in $(seq 30); do w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && break; sleep 1; done; [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
                 End If
             Next
             script.Append("xwininfo -root -tree > windows.txt; kill $!")
-            Using p = run.Start("timeout", "150 xvfb-run -a sh -c '" & script.ToString() & "'")
-                Assert.True(p.WaitForExit(160000), "the program was not stopped")
+            Using p = run.Start("timeout", "210 xvfb-run -a sh -c '" & script.ToString() & "'")
+                Assert.True(p.WaitForExit(220000), "the program was not stopped")
             End Using
             Return run.Text("windows.txt")
         End Function

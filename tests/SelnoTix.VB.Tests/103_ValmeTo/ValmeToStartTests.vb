@@ -23,7 +23,7 @@ Namespace ValmeToTests
                 Dim installation As New PpsInstallation(program, "secret1")
                 Dim ini = Path.Combine(program.Folder, "AMEXSY.ini")
                 File.WriteAllLines(ini, {"USER;pilot1"})
-                Dim windows = program.WindowsAfter("""" & ini & """")
+                Dim windows = program.WindowsAfter("""" & ini & """", """Access blocked""")
                 Assert.Contains("""Access blocked""", windows)
                 Assert.DoesNotContain("""AMEXSY - ", windows)
                 Dim log = File.ReadAllText(Directory.GetFiles(program.Folder, "AMEXSY.log", SearchOption.AllDirectories).Single())
