@@ -21,7 +21,8 @@ Namespace ControlPanelSettingsTests
 
         ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
         ' apart, clicks the window named by the step's text once it shows (within 30 seconds), or presses keys ("key:End BackSpace") or
-        ' types text ("type:8080") into the window with the focus, or waits ("sleep:15"); then the window titles on the
+        ' types text ("type:8080") into the window with the focus, or waits ("sleep:15"), or waits until a window of
+        ' that name is there ("shown:PPS: London Air", within a minute); then the window titles on the
         ' display are listed (xwininfo) and the program is stopped, all within three and a half minutes.
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
             Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
@@ -30,13 +31,16 @@ Namespace ControlPanelSettingsTests
                     script.AppendFormat("sleep {0}; ", [step].Substring(6))
                 ElseIf [step].StartsWith("key:") Then
                     script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
+                ElseIf [step].StartsWith("shown:") Then
+                    script.AppendFormat("for i in $(seq 60); do xdotool search --name ""^{0}$"" > /dev/null && break; sleep 1; done; ", [step].Substring(6))
                 ElseIf [step].StartsWith("type:") Then
                     script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
                 Else
                     script.AppendFormat("for i in $(seq 30); do w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && break; sleep 1; done; [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
                 End If
             Next
-            script.Append("xwininfo -root -tree > windows.txt; kill $!")
+            ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.
+            script.Append("xwininfo -root -tree > windows.txt; sleep 10; kill $!")
             Using p = run.Start("timeout", "210 xvfb-run -a sh -c '" & script.ToString() & "'")
                 Assert.True(p.WaitForExit(220000), "the program was not stopped")
             End Using
@@ -77,7 +81,7 @@ Namespace ControlPanelSettingsTests
                 ProgramRun.WriteRegistryKey(Path.Combine(run.Folder, "registry", "LocalMachine"), "SOFTWARE\SELNOTIX\Accounts\2", "Name", "Oslo Air", "ICAO_ID", "ENGM")
                 ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "SOFTWARE\SELNOTIX\Users\2", "UserName", "admin1", "CurrentAccount", "2",
                                             "Password", "#" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("secret2")))
-                Dim windows = WindowsAfterSteps(run, "", "PPS: London Air", "key:Down Return")
+                Dim windows = WindowsAfterSteps(run, "", "PPS: London Air", "key:Down Return", "shown:PPS: Oslo Air")
 
                 Assert.Contains("""PPS: Oslo Air""", windows)
             End Using
@@ -95,7 +99,7 @@ Namespace ControlPanelSettingsTests
                 ProgramRun.WriteRegistryKey(Path.Combine(run.Folder, "registry", "LocalMachine"), "SOFTWARE\SELNOTIX\Accounts\1", "Name", "London Air", "ICAO_ID", "LON")
                 ProgramRun.WriteRegistryKey(Path.Combine(installation.Home, ".mono", "registry", "CurrentUser"), "Software\SELNOTIX\Legacy\PPS\PPSTray", "WorkstationDescription", "Ops desk 1", "ContactName", "Kim")
                 WindowsAfterSteps(run, "CREDENTIALS", "Username", "key:Tab", "type:LONkim", "key:Tab", "type:pw2", "OK")
-                Dim windows = WindowsAfterSteps(run, "")
+                Dim windows = WindowsAfterSteps(run, "", "shown:CB Username: LONKIM")
 
                 Assert.Contains("""CB Username: LONKIM""", windows)
                 Assert.Contains("""PPS: London Air""", windows)
