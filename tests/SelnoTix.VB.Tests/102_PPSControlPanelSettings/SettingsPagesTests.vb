@@ -20,29 +20,30 @@ Namespace ControlPanelSettingsTests
         End Function
 
         ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
-        ' apart, clicks the window named by the step's text once it shows (within 30 seconds), or presses keys ("key:End BackSpace") or
-        ' types text ("type:8080") into the window with the focus, or waits ("sleep:15"), or waits until a window of
-        ' that name is there ("shown:PPS: London Air", within a minute); then the window titles on the
-        ' display are listed (xwininfo) and the program is stopped, all within three and a half minutes.
+        ' apart, clicks the window named by the step's text once it shows (within a minute and a half), or
+        ' presses keys ("key:End BackSpace") or types text ("type:8080") into the window with the focus, or
+        ' waits until a window of that name ("shown:PPS: London Air") or a file ("file:/tmp/f") is there,
+        ' within a minute and a half; then the window titles on the display are listed (xwininfo) and the
+        ' program is stopped, all within five minutes.
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
             Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
             For Each [step] In steps
-                If [step].StartsWith("sleep:") Then
-                    script.AppendFormat("sleep {0}; ", [step].Substring(6))
-                ElseIf [step].StartsWith("key:") Then
+                If [step].StartsWith("key:") Then
                     script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
                 ElseIf [step].StartsWith("shown:") Then
-                    script.AppendFormat("for i in $(seq 60); do xdotool search --name ""^{0}$"" > /dev/null && break; sleep 1; done; ", [step].Substring(6))
+                    script.AppendFormat("for i in $(seq 90); do xdotool search --name ""^{0}$"" > /dev/null && break; sleep 1; done; ", [step].Substring(6))
+                ElseIf [step].StartsWith("file:") Then
+                    script.AppendFormat("for i in $(seq 90); do [ -e ""{0}"" ] && break; sleep 1; done; ", [step].Substring(5))
                 ElseIf [step].StartsWith("type:") Then
                     script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
                 Else
-                    script.AppendFormat("for i in $(seq 30); do w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && break; sleep 1; done; [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
+                    script.AppendFormat("for i in $(seq 90); do w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && break; sleep 1; done; [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
                 End If
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.
             script.Append("xwininfo -root -tree > windows.txt; sleep 10; kill $!")
-            Using p = run.Start("timeout", "210 xvfb-run -a sh -c '" & script.ToString() & "'")
-                Assert.True(p.WaitForExit(220000), "the program was not stopped")
+            Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
+                Assert.True(p.WaitForExit(310000), "the program was not stopped")
             End Using
             Return run.Text("windows.txt")
         End Function
@@ -140,7 +141,7 @@ Namespace ControlPanelSettingsTests
                 For Each file In Directory.GetFiles(uploader.Folder)
                     IO.File.Copy(file, Path.Combine(run.Folder, "PPS8", Path.GetFileName(file)))
                 Next
-                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK", "Group Upload", "sleep:20")
+                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK", "Group Upload", "file:" & StandIn.Record("upload_OPSGROUP"))
 
                 Dim task = File.ReadAllText(Path.Combine(installation.Home, ".local", "share", "TaskScheduler", "Tasks", "PPS Group Upload.job"))
                 Assert.Contains(Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"), task)

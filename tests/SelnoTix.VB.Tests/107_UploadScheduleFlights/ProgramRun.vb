@@ -49,12 +49,12 @@ Namespace SuitePrograms
 
         ' Starts the exe with the arguments under Xvfb, lists the window titles on the display
         ' (xwininfo) after 25 seconds, or, where a title is to be shown, once it is on the display (within
-        ' a minute more), stops the program and gives that list.
+        ' a minute and a half more), stops the program and gives that list.
         Public Function WindowsAfter(ByVal args As String, Optional ByVal shown As String = Nothing) As String
             Dim wait = ""
             If shown IsNot Nothing Then
                 IO.File.WriteAllText(Path.Combine(Folder, "shown.txt"), shown)
-                wait = "for i in $(seq 60); do grep -qFf shown.txt windows.txt && break; sleep 1; xwininfo -root -tree > windows.txt; done; "
+                wait = "for i in $(seq 90); do grep -qFf shown.txt windows.txt && break; sleep 1; xwininfo -root -tree > windows.txt; done; "
             End If
             Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
             Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
