@@ -141,7 +141,7 @@ Namespace ControlPanelSettingsTests
                 For Each file In Directory.GetFiles(uploader.Folder)
                     IO.File.Copy(file, Path.Combine(run.Folder, "PPS8", Path.GetFileName(file)))
                 Next
-                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "OK", "Group Upload", "file:" & StandIn.Record("upload_OPSGROUP"))
+                WindowsAfterSteps(run, "GROUPSETTINGS", "I understand the implications of setting up Group functionality.", "OK", "Create Group Upload Schedule", "shown:GROUP UPLOAD Schedule created", "OK", "Group Upload", "file:" & StandIn.Record("upload_OPSGROUP"))
 
                 Dim task = File.ReadAllText(Path.Combine(installation.Home, ".local", "share", "TaskScheduler", "Tasks", "PPS Group Upload.job"))
                 Assert.Contains(Path.Combine(run.Folder, "PPS8", "GroupUpload.exe"), task)
