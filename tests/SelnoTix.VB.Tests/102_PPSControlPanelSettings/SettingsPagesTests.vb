@@ -31,13 +31,13 @@ Namespace ControlPanelSettingsTests
                 If [step].StartsWith("key:") Then
                     script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
                 ElseIf [step].StartsWith("shown:") Then
-                    script.AppendFormat("for i in $(seq 90); do xdotool search --name ""^{0}$"" > /dev/null && break; sleep 1; done; ", [step].Substring(6))
+                    script.Append(ProgramRun.WaitLoop("xdotool search --name ""^" & [step].Substring(6) & "$"" > /dev/null"))
                 ElseIf [step].StartsWith("file:") Then
-                    script.AppendFormat("for i in $(seq 90); do [ -e ""{0}"" ] && break; sleep 1; done; ", [step].Substring(5))
+                    script.Append(ProgramRun.WaitLoop("[ -e """ & [step].Substring(5) & """ ]"))
                 ElseIf [step].StartsWith("type:") Then
                     script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
                 Else
-                    script.AppendFormat("for i in $(seq 90); do w=$(xdotool search --onlyvisible --name ""^{0}$"" | tail -1); [ -n ""$w"" ] && break; sleep 1; done; [ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ", [step])
+                    script.Append(ProgramRun.WaitLoop("w=$(xdotool search --onlyvisible --name ""^" & [step] & "$"" | tail -1); [ -n ""$w"" ]")).Append("[ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ")
                 End If
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.

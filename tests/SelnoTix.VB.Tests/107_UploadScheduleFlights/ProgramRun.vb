@@ -54,13 +54,18 @@ Namespace SuitePrograms
             Dim wait = ""
             If shown IsNot Nothing Then
                 IO.File.WriteAllText(Path.Combine(Folder, "shown.txt"), shown)
-                wait = "for i in $(seq 90); do grep -qFf shown.txt windows.txt && break; sleep 1; xwininfo -root -tree > windows.txt; done; "
+                wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt")
             End If
             Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
             Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
                 Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
             End Using
             Return Text("windows.txt")
+        End Function
+
+        ' A shell loop that tries the condition once a second until it holds, for at most the given seconds.
+        Public Shared Function WaitLoop(ByVal condition As String, Optional ByVal seconds As Integer = 90) As String
+            Return String.Format("for i in $(seq {0}); do {1} && break; sleep 1; done; ", seconds, condition)
         End Function
 
         Public Function Text(ByVal name As String) As String
