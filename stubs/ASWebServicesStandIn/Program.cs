@@ -36,6 +36,9 @@ namespace ASWebServicesStandIn
     {
         public static void Main(string[] args)
         {
+            // Each host's channel loop waits on a pool thread; with the pool's default minimum they get one
+            // at a time, and the last service answered about half a minute after the start.
+            ThreadPool.SetMinThreads(64, 64);
             int port = args.Length > 0 ? int.Parse(args[0]) : 8740;
             string dataFolder = args.Length > 1 ? args[1] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data");
             var data = new DataFiles(dataFolder);

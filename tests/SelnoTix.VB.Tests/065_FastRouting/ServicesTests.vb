@@ -7,7 +7,9 @@ Imports SelnoTix.VB.Tests.SuitePrograms
 
 Namespace FastRoutingTests
     ' The airport's weather and NOTAMs from the stand-in back-end's WX data and EROPS alternates services.
-    <Collection("WebServiceFactories")>
+    ' It runs in the collection of 073's online tests, which register the same services to a back-end of
+    ' their own that is stopped after them.
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
     Public Class ServicesTests
         Implements IClassFixture(Of BackEnd)
 
