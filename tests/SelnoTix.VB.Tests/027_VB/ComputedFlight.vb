@@ -26,11 +26,13 @@ Namespace FlightUpload
             ' the company's files of the account: corporate settings with no division, PPS station data all zero (written
             ' each time: another class of the installation may have left a ppsstam.dat of its own that lacks fields)
             Dim configuration = Directory.CreateDirectory(Path.Combine(sharedFolder.FullName, user.CurrentAccount.ICAO_ID, "Configuration")).FullName
-            ' (written only when it differs: a background reader of an earlier test may still hold it open)
+            ' (written only when it differs, and through 042's lock helper: the configuration of an earlier test
+            ' reads both files in the background)
             Dim corporate = Path.Combine(configuration, "CorporateSettings.xml")
-            If Not File.Exists(corporate) OrElse File.ReadAllText(corporate) <> "<CorporateSettings></CorporateSettings>" Then File.WriteAllText(corporate, "<CorporateSettings></CorporateSettings>")
+            Dim locks As New SelnoTix.Utility.ASIoUtility.FileLockHelper.FileLockHelper()
+            If Not File.Exists(corporate) OrElse File.ReadAllText(corporate) <> "<CorporateSettings></CorporateSettings>" Then Assert.True(locks.WaitForFileLockAndWrite(corporate, "<CorporateSettings></CorporateSettings>"))
             Dim fields = Enumerable.Repeat("0", SelnoTix.Business.Configuration.Providers.PPSStamDataProvider.PPSStamDataFields.ReferenceAirport + 1)
-            File.WriteAllText(Path.Combine(configuration, "ppsstam.dat"), String.Join(vbCrLf, fields.Select(Function(f, i) New With {f, i}).GroupBy(Function(x) x.i \ 10).Select(Function(g) String.Join(",", g.Select(Function(x) x.f)))))
+            Assert.True(locks.WaitForFileLockAndWrite(Path.Combine(configuration, "ppsstam.dat"), String.Join(vbCrLf, fields.Select(Function(f, i) New With {f, i}).GroupBy(Function(x) x.i \ 10).Select(Function(g) String.Join(",", g.Select(Function(x) x.f))))))
             SelnoTix.Business.Configuration.Config.Initialize(New SelnoTix.Business.Configuration.ConfigurationPrerequisites(sharedFolder, backEnd.Url("WebConfigurations"), sharedFolder.CreateSubdirectory("cache")))
             ' as a program starts: nothing read before of the user's company configuration
             RemoveUser()

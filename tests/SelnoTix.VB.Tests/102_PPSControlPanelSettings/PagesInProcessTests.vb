@@ -29,7 +29,7 @@ Namespace ControlPanelSettingsTests
                                                  Dim user = SelnoTix.Legacy.PPS2CBSettings.GetCurrentUser()
                                                  Dim file = Path.Combine(SelnoTix.Legacy.MFileLocationsManager.Instance().CompanyConfigurationDir(user.CurrentAccount), "ppsstam.dat")
                                                  Directory.CreateDirectory(Path.GetDirectoryName(file))
-                                                 IO.File.WriteAllText(file, String.Join(",", Enumerable.Range(0, 30).Select(Function(i) If(i = 1, "15", "0"))) & vbCrLf)
+                                                 Assert.True(New SelnoTix.Utility.ASIoUtility.FileLockHelper.FileLockHelper().WaitForFileLockAndWrite(file, String.Join(",", Enumerable.Range(0, 30).Select(Function(i) If(i = 1, "15", "0"))) & vbCrLf))
                                                  Using page As New PPSControlPanelSettings.PPSProgramSettings() With {.CurrentUser = user}
                                                      page.Show()
                                                      Dim settings = OnlineSpecifyAptsTests.Member(Of PropertyGrid)(page, "PropertyGrid1").SelectedObject
