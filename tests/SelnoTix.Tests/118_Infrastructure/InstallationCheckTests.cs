@@ -40,6 +40,38 @@ namespace SelnoTix.Tests.Infrastructure
             }
         }
 
+        // J9: when the server of the set that the check tries first is down, another set valid at the date is tried: the
+        // check passes with warning 107 only if that set connects, and is refused when it is down too.
+        [Theory]
+        [InlineData(true)]
+        [InlineData(false)]
+        public void NavConnectionCheckFallsBackToAnotherValidSetOnlyIfItConnects(bool otherConnects)
+        {
+            const string down = "Data Source=127.0.0.1,1;Initial Catalog=NAV2402;User ID=standin;Password=standin;Connect Timeout=5";
+            using (new Installation(down))
+            using (var sets = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\SELNOTIX\8.0\Common\NAV2"))
+            {
+                Action<string, string, string> set = (id, name, value) => { using (var key = sets.CreateSubKey(id)) key.SetValue(name, value); };
+                Action restart = () =>
+                {
+                    Installation.FreshSettingsReader();
+                    ASConfiguration.EApplication.StartApplication(new SelnoTix.Domain.ManagerFactory.MManagerFactory());
+                    ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance);
+                };
+                set("1", "ValidTo", "2024-03-20");
+                restart();
+                // The check tries the last valid set first, in the order that the registry lists them.
+                string first = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetAllValidNavDataSets(Nav2.ValidTime).Last().Name == "2401" ? "1" : "2";
+                set(first, "ConnectionString", down);
+                set(first == "1" ? "2" : "1", "ConnectionString", otherConnects ? Nav2.ConnectionString : down);
+                restart();
+
+                var result = new NavConnectionCheck(Nav2.ValidTime).CheckEnvironment();
+                Assert.Equal(otherConnects, result.CanExecute);
+                Assert.Equal(otherConnects, result.Result.Any(e => e.ErrorCode == 107));
+            }
+        }
+
         // J7: the installed user passes; without a user the check fails with 20.
         [Fact]
         public void TheUserMustBeSetAndInstalled()

@@ -121,18 +121,29 @@ Namespace ValneMexTests
         ' row of its type, and the buttons its elements allow; Cancel closes it.
         <Fact>
         Public Sub DisplayUiOpensTheLimitsScreenForTheRequestAirports()
+            ' Cancel is clicked once the screen shows, and again each second while it stays open. The wait ends after
+            ' two minutes, so that the test fails, not hangs, when the screen never shows.
+            Dim shown As Boolean = False
             Dim cancel As New Threading.Thread(
                 Sub()
-                    For i = 1 To 100
-                        If basMain.fMain.Visible Then Exit For
-                        Threading.Thread.Sleep(100)
-                    Next
-                    basMain.fMain.Invoke(Sub() basMain.fMain.btnCancel.PerformClick())
+                    Dim giveUp = Now.AddMinutes(2)
+                    Do While Now < giveUp
+                        If basMain.fMain.Visible Then
+                            shown = True
+                            basMain.fMain.Invoke(Sub() basMain.fMain.btnCancel.PerformClick())
+                            Threading.Thread.Sleep(1000)
+                        ElseIf shown Then
+                            Exit Do
+                        Else
+                            Threading.Thread.Sleep(100)
+                        End If
+                    Loop
                 End Sub)
             cancel.Start()
             basMain.TcpAfterReceive("<DisplayUI Ver=""8""><CompanyCode>ZZX</CompanyCode><OriginApCode>eddf</OriginApCode><DestinationApCode>kjfk</DestinationApCode>" &
                 "<LimitData><Airport><Airport AirportType=""TOL""><AirportTypeCode>EDDK</AirportTypeCode></Airport></Airport></LimitData><ReleaseData/></DisplayUI>", New clsTcpData)
             cancel.Join()
+            Assert.True(shown, "The limits screen did not show")
             Assert.False(basMain.IsMainActive)
             Assert.Equal("EDDF", basMain.fMain.lblLimitApCodeOrigin.Text)
             Assert.Equal("KJFK", basMain.fMain.lblLimitApCodeDest.Text)

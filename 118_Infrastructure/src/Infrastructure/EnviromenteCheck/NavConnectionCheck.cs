@@ -107,7 +107,11 @@ namespace Infrastructure.EnviromenteCheck
         {
           s_Log.DebugFormat( "Try connecting with NAV: {0}", navData.Name );
           string navConString = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetNAV2ConnectionString( navData, null, true );
+          int entriesBefore = result.Result.Count();
           CheckConnectionString( result, navConString, "NAV" );
+          // As for the newest set, a failed connection is an entry 101 to 109, not an exception.
+          if ( result.Result.Skip( entriesBefore ).Any( e => e.ErrorCode > 100 && e.ErrorCode < 110 ) )
+            continue;
           // A successful connection wipes the errors from earlier attempts, so only the warning
           // remains.
           result.Clear();
