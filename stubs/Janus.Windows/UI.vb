@@ -188,12 +188,24 @@ Namespace Janus.Windows.UI.Dock
         Inherits Panel
         Implements ISupportInitialize
 
+        Private m_InnerContainer As UIPanelInnerContainer
+
         Public Sub New()
-            InnerContainer = New UIPanelInnerContainer With {.Dock = DockStyle.Fill}
-            Controls.Add(InnerContainer)
+            InnerContainer = New UIPanelInnerContainer()
         End Sub
 
+        ' The panel shows its inner container, filling it.
         Public Property InnerContainer As UIPanelInnerContainer
+            Get
+                Return m_InnerContainer
+            End Get
+            Set(ByVal value As UIPanelInnerContainer)
+                If m_InnerContainer IsNot Nothing Then Controls.Remove(m_InnerContainer)
+                m_InnerContainer = value
+                value.Dock = DockStyle.Fill
+                Controls.Add(value)
+            End Set
+        End Property
         Public Property Id As Guid
         Public Property CloseButtonVisible As Janus.Windows.UI.InheritableBoolean
         Public Property AutoHideButtonVisible As Janus.Windows.UI.InheritableBoolean
