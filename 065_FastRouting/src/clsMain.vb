@@ -259,6 +259,7 @@ Public Class clsMain
             ArgStart = strArgs.IndexOf(USER_ARG) + 6
             ArgLength = args.IndexOf("/", ArgStart) - ArgStart
             StartData.CurrentUser = PPS2CBSettings.GetUserByUserName(args.Substring(ArgStart, ArgLength).Trim)
+            LoadAircraft()
         End If
         ' ACCOUNT and PPSNAME each replace the user found by USER. When several are given, PPSNAME
         ' wins.
@@ -283,6 +284,22 @@ Public Class clsMain
         End If
         Return mode
     End Function
+
+    ''' <summary>The user's aircraft (ACFT) at the flight level, on the command line as in the ini file.</summary>
+    Private Shared Sub LoadAircraft()
+        If StartData.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(StartData.ACFT) Then
+            'get only the ACType so we do not need a aircraft/performance/flightplandata license
+            Dim ac As New PPSData.clsAcftData(StartData.CurrentUser)
+            ac.Load(StartData.ACFT)
+            StartData.ACFTType = ac.GetACType()
+            ' Its cruise speed at the level, which the times along the route take, and its
+            ' ETOPS distances, the radii of the circles around the ETOPS airports.
+            StartData.Speed = ac.GetCruiseSpeed(StartData.FlightLevel)
+            StartData.EtopsCertifications = {New EtopsCertification With {.Distance = ac.GetETOPSDistance0(), .Minutes = ac.GetETOPSMinutes0()},
+                                             New EtopsCertification With {.Distance = ac.GetETOPSDistance1(), .Minutes = ac.GetETOPSMinutes1()},
+                                             New EtopsCertification With {.Distance = ac.GetETOPSDistance2(), .Minutes = ac.GetETOPSMinutes2()}}.TakeWhile(Function(c) c.Distance > 0).ToList()
+        End If
+    End Sub
 
     Private Shared Function LoadStartupDataFromIniFile(iniFile As String) As Boolean
         Return ParseIniFile(iniFile)
@@ -375,18 +392,7 @@ Public Class clsMain
         strValue = IniFile.GetValue(IniFileParser.IniFileKeys.USER.ToString)
         If Not String.IsNullOrEmpty(strValue) Then
             StartData.CurrentUser = PPS2CBSettings.GetUserByUserName(strValue)
-            If StartData.CurrentUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(StartData.ACFT) Then
-                'get only the ACType so we do not need a aircraft/performance/flightplandata license
-                Dim ac As New PPSData.clsAcftData(StartData.CurrentUser)
-                ac.Load(StartData.ACFT)
-                StartData.ACFTType = ac.GetACType()
-                ' Its cruise speed at the level, which the times along the route take, and its
-                ' ETOPS distances, the radii of the circles around the ETOPS airports.
-                StartData.Speed = ac.GetCruiseSpeed(StartData.FlightLevel)
-                StartData.EtopsCertifications = {New EtopsCertification With {.Distance = ac.GetETOPSDistance0(), .Minutes = ac.GetETOPSMinutes0()},
-                                                 New EtopsCertification With {.Distance = ac.GetETOPSDistance1(), .Minutes = ac.GetETOPSMinutes1()},
-                                                 New EtopsCertification With {.Distance = ac.GetETOPSDistance2(), .Minutes = ac.GetETOPSMinutes2()}}.TakeWhile(Function(c) c.Distance > 0).ToList()
-            End If
+            LoadAircraft()
         End If
         ' As on the command line, ACCOUNT and then PPSNAME replace the USER lookup. ACFTType stays
         ' as computed for the USER.

@@ -97,6 +97,8 @@ Public Class frmStartAutoRoute
 
     Private Sub frmStartAutoRoute_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
+            ' The main form outlives this dialog: a later search's MapAction is not for it.
+            RemoveHandler CType(clsMain.MainForm, frmMain).MapAction, AddressOf Action
             FinalizeProgress()
         Catch ex As Exception
             'Do nothing
@@ -305,9 +307,10 @@ Public Class frmStartAutoRoute
                 ' there. That is why they marshal through Me.Invoke before touching controls.
                 AutoGen = New AutoFastroutingGenerator(ConvertUser(CurrentUser), ConvertStartData(autorouteStartData))
                 ' Must run before the AutoRouteToWaypoint call below, because it sets
-                ' StartData.ATCFlightLevel as a side effect.
+                ' StartData.ATCFlightLevel as a side effect. The route is the start of a search from
+                ' the selected point only: a search from the departure makes the whole route itself.
                 Dim startRouteItems As List(Of AutorouteStartRouteItem) = GetAutorouteStartRouteItems(autorouteStartData)
-                AutoGen.AddStartRouteItems(startRouteItems)
+                If autorouteStartData.FromItem IsNot Nothing Then AutoGen.AddStartRouteItems(startRouteItems)
                 AutoGen.AutoFastroutingInput.AllowReturningPseudoWaypoints = True
                 If Not autorouteStartData.FromItem Is Nothing Then AutoGen.DebugSegmentIdentifierMatch = autorouteStartData.FromItem.Point.Identifier
                 ' Without ToItem the route runs to the destination. With ToItem it ends at

@@ -140,6 +140,25 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
+        // J10: edit in FastRouting: the editor writes the route's ini file into the FastRouting folder of the temp
+        // communications folder and hands it to FastRouting in this process, its path written as FastRouting takes it
+        // (with backslashes, as 137 hands it). FastRouting opens an ini file only from a folder named as a drive (the
+        // README's temp folder in "C:"), and the test host's temp folder is none, so here FastRouting refuses the file,
+        // naming the path that it was handed.
+        [Fact]
+        public void EditInFastRoutingHandsFastRoutingTheIniPathAsItTakesIt()
+        {
+            using (var flight = new SelnoTix.Tests.DomainASFlight.InstalledFlight())
+            {
+                var manager = new SelnoTix.RouteEditor.ViewModel.Fastrouting.FastroutingManager(NAVDataHelper.GetLatestValidNAV2DataSet(Nav2.ValidTime, true), flight.Installation.User);
+                var route = new RouteListViewItem { DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "FFM UL975 TABUM DCT MIQ", InitialFlightlevel = new ASFeetFlightLevel(350) };
+                manager.EditRouteInFastRouting(route, flight.Aircraft());
+                string ini = Path.Combine(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.TempCommunicationsFolder.Path, "FastRouting", "Fastrouting.ini");
+                Assert.Contains("ATCROUTE;FFM UL975 TABUM DCT MIQ", File.ReadAllLines(ini));
+                Assert.Equal("Not a FastRouting ini file: " + ini.Replace('/', '\\'), manager.ErrorMessage);
+            }
+        }
+
         /// <summary>
         /// The route editor's own start (App.Application_Startup up to its window), in a domain with the editor's
         /// App.config, its back-end endpoints pointed at this run's stand-in.

@@ -29,6 +29,11 @@ Namespace FastRoutingTests
             Return SelnoTix.Legacy.PPS2CBSettings.GetUserByUserName("LONanna")
         End Function
 
+        ' The user's aircraft A320TEST: its type (block 2) and two ETOPS minutes and distances (block 1): 60 and 90 NM.
+        Friend Shared Sub InstallAircraft()
+            Installation.WriteAircraftFile(User(), "A320TEST", 1009, "A320", 394, "00600060", 402, "01200090")
+        End Sub
+
         ' Starts FastRouting on an ini file of the lines (a drive-qualified path, as PPS gives it) and
         ' gives each modal window to the drive (the main window first).
         Private Shared Sub Run(ByVal standIn As BackEnd, ByVal lines As String(), ByVal drive As Func(Of Form, Boolean))
@@ -41,8 +46,7 @@ Namespace FastRoutingTests
             Assert.True(New SelnoTix.Utility.ASIoUtility.FileLockHelper.FileLockHelper().WaitForFileLockAndWrite(Path.Combine(folder, "CorporateSettings.xml"), "<CorporateSettings><SettingsDivision Name=""Features""><Setting Key=""AvoidFIR"" Value=""""/></SettingsDivision></CorporateSettings>"))
             WebServiceFactoryFacade.RegisterTokenService(standIn.Url("TokenService"))
             Config.Initialize(New ConfigurationPrerequisites(New DirectoryInfo(Installation.SharedFolder), standIn.Url("WebConfigurations"), New DirectoryInfo(Path.Combine(folder, "cache"))))
-            ' The aircraft: its type (block 2) and two ETOPS minutes and distances (block 1): 60 and 90 NM.
-            Installation.WriteAircraftFile(User(), "A320TEST", 1009, "A320", 394, "00600060", 402, "01200090")
+            InstallAircraft()
             Dim dir = Path.Combine(Path.GetTempPath(), "p065", Guid.NewGuid().ToString("N"), "C:")
             Directory.CreateDirectory(dir)
             File.WriteAllLines(Path.Combine(dir, "flt.ini"), lines)
@@ -223,9 +227,10 @@ Namespace FastRoutingTests
             Assert.Equal(370, StartData.FlightLevel)
         End Sub
 
-        ' J5, J7: the auto-route starts from the flight's route, which ends at the destination; the
-        ' route found (the flight's route and the search's legs) is drawn in its place and listed
-        ' among the routes found, from which the chosen one is drawn again.
+        ' J5, J7: with the flight's route drawn and no point selected, the auto-route searches from the
+        ' departure (the flight's route is no start route for it); the route found is drawn in its place
+        ' and listed among the routes found, from which the chosen one is drawn again; a second
+        ' auto-route of the session finds and draws it as the first did.
         <Fact>
         Public Sub AutoRouteFromTheFlightsRoute()
             Dim drawn As New List(Of String)
@@ -233,7 +238,7 @@ Namespace FastRoutingTests
             Dim replaced As New List(Of Boolean)
             Run(StandIn, Flight("FFM UL975 TABUM MIQ"),
                 Sub(main)
-                    For Each item In {"mnuAutoRoute", "mnuRoutes"}
+                    For Each item In {"mnuAutoRoute", "mnuRoutes", "mnuAutoRoute"}
                         Dim before = StartData.RouteObjects
                         ' The search's dialog closes itself; the found routes' dialog takes the first.
                         Open(main, item, Function(frm)
@@ -247,11 +252,11 @@ Namespace FastRoutingTests
                         drawn.Add(String.Join(" ", StartData.RouteObjects.Items.Select(Function(i) i.Id)))
                     Next
                 End Sub)
-            Assert.StartsWith("EDDF, FFM, ANEKI, TABUM, MIQ, EDDM", listed.Single())
-            Assert.Equal({True, True}, replaced)
-            ' (The search leaves EDDF by the SID ANEK1A, whose part is not flown by ATC alone: its legs
-            ' follow the flight's route in the found route, which ends at the destination.)
-            Assert.All(drawn, Sub(r) Assert.Matches("^FFM ANEKI TABUM MIQ .*EDDM$", r))
+            ' (The SID ANEK1A to ANEKI, UL975 back to FFM, the standard route 1 to MIQ, which the map
+            ' draws direct, and EDDM.)
+            Assert.Equal("EDDF, ANEKI, FFM, MIQ, EDDM", listed.Single())
+            Assert.Equal({True, True, True}, replaced)
+            Assert.All(drawn, Sub(r) Assert.Equal("ANEKI FFM MIQ EDDM", r))
         End Sub
 
         ' J15: a double click on a row of the route's grid shows its point on the map (a cross around

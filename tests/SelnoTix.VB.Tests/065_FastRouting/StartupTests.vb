@@ -3,7 +3,9 @@ Imports FastRouting
 Imports PPSData.FastroutingData
 
 Namespace FastRoutingTests
-    ' The start-up data that clsMain.Main takes from PPS: the command-line argument and the ini file.
+    ' The start-up data that clsMain.Main takes from PPS: the command-line argument and the ini file
+    ' (the user's aircraft file on the installation of the collection).
+    <Collection(FastroutingSharedData.InstalledSuite.Name)>
     Public Class StartupTests
         Private Shared Function Invoke(ByVal name As String, ParamArray args As Object()) As Object
             ' The view that Main gives the map before it reads the start-up data.
@@ -16,15 +18,23 @@ Namespace FastRoutingTests
         End Function
 
         ' J1: PPS's argument: each marker's value up to the next "/", the route from its marker to the end
-        ' (underscores as spaces), a 12-digit STD, and /SHOWROUTE/ switching the waypoints on.
+        ' (underscores as spaces), a 12-digit STD, /SHOWROUTE/ switching the waypoints on, and the user's
+        ' aircraft giving the type, the cruise speed at the level and the ETOPS certifications.
         <Fact>
         Public Sub CommandLineArgumentFillsStartData()
-            Invoke("LoadStartupDataFromCommandLineArgs", "/ATCADEP/EGLL/ATCDEST/LFPG/FLIGHTLEVEL/350/SCHTIMEDEP/202612241530/ACFT/G-ABCD/SHOWROUTE/ATCROUTE/DVR_UL9_KONAN/")
+            MainFormTests.InstallAircraft()
+            ' (unset, as in a new program: the starts of other tests leave theirs)
+            StartData.Speed = 0
+            StartData.EtopsCertifications.Clear()
+            Invoke("LoadStartupDataFromCommandLineArgs", "/ATCADEP/EGLL/ATCDEST/LFPG/FLIGHTLEVEL/350/SCHTIMEDEP/202612241530/ACFT/A320TEST/USER/LONanna/SHOWROUTE/ATCROUTE/DVR_UL9_KONAN/")
             Assert.Equal("EGLL", StartData.StrAdep)
             Assert.Equal("LFPG", StartData.StrDest)
             Assert.Equal(350, StartData.FlightLevel)
             Assert.Equal(New Date(2026, 12, 24, 15, 30, 0), StartData.STDDate)
-            Assert.Equal("G-ABCD", StartData.ACFT)
+            Assert.Equal("A320TEST", StartData.ACFT)
+            Assert.Equal("A320", StartData.ACFTType.Trim())
+            Assert.Equal(460, StartData.Speed)
+            Assert.Equal({"60 NM 0060 min", "90 NM 0120 min"}, StartData.EtopsCertifications.Select(Function(c) c.Distance & " NM " & c.Minutes & " min"))
             Assert.Equal("DVR UL9 KONAN", StartData.ATCRoute)
             Assert.True(Map.ViewHandler.ShowRouteWaypoints)
             ' A marker's value without its closing "/" can't be cut out.

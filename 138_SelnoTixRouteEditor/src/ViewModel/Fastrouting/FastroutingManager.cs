@@ -255,7 +255,7 @@ namespace SelnoTix.RouteEditor.ViewModel.Fastrouting
                     eFlightDirective);
 
                 frmMain fastRouting = new frmMain();
-                fastRouting.Main(iniFile);
+                fastRouting.Main(FastRoutingHelper.FastRoutingIniPath(iniFile));
             }
             catch (Exception exception)
             {
