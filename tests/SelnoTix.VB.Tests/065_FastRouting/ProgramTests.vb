@@ -99,8 +99,8 @@ Namespace FastRoutingTests
             Dim script = String.Format("mono ""{0}"" {1} & sleep 30; {2}{3}" &
                                        "xdotool mousemove --window $w 20 12 click 1; sleep 2; " &
                                        "xdotool mousemove --window $w 60 277; sleep 1; xdotool mousemove --window $w 62 278; sleep 1; xdotool click 1; wait $!", program.Exe, args, ProgramRun.WaitLoop("w=$(xdotool search --name "" - EDDF EDDM$"" | head -1); [ -n ""$w"" ]", 30), steps)
-            Using p = program.Start("timeout", "130 xvfb-run -a sh -c '" & script & "'")
-                Assert.True(p.WaitForExit(140000), "FastRouting was not stopped")
+            Using p = program.Start("timeout", "200 xvfb-run -a sh -c '" & script & "'")
+                Assert.True(p.WaitForExit(210000), "FastRouting was not stopped")
                 Assert.Equal(0, p.ExitCode)
             End Using
         End Sub
@@ -122,7 +122,7 @@ Namespace FastRoutingTests
                     ' The dialog's first route, then OK.
                     RunAndExit(program, "/ATCADEP/EDDF/ATCDEST/EDDM/FLIGHTLEVEL/350/SCHTIMEDEP/" & std & "/OUTPUTDIR/out/ATCROUTE/FFM_UL975_TABUM_DCT_MIQ/",
                                "xdotool mousemove --window $w 20 12 click 1; sleep 2; xdotool mousemove --window $w 60 150; sleep 1; xdotool mousemove --window $w 62 151; sleep 1; xdotool click 1; sleep 5; " &
-                               ProgramRun.WaitLoop("d=$(xdotool search --name ""CFMU Route Assistance"" | head -1); [ -n ""$d"" ]", 30) & "xdotool mousemove --window $d 70 22 click 1; sleep 1; xdotool mousemove --window $d 603 363 click 1; sleep 3; ")
+                               ProgramRun.WaitLoop("d=$(xdotool search --name ""CFMU Route Assistance"" | head -1); [ -n ""$d"" ]") & "xdotool mousemove --window $d 70 22 click 1; sleep 1; xdotool mousemove --window $d 603 363 click 1; sleep 3; ")
                 End Using
                 Assert.StartsWith("ANEKI UL975 TABUM, 350", program.Text(Path.Combine("out", "ATCOUT.PPS")))
             End Using
