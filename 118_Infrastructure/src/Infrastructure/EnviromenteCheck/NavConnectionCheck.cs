@@ -96,7 +96,7 @@ namespace Infrastructure.EnviromenteCheck
 
     private void CheckPreviousNavData( EnvoirementCheckResult result, INAVDataSet currentNavData )
     {
-      // The newest data set's errors stay in the result; trying an older one replaces them with warning 107.
+      // The newest data set's errors stay in the result; an older one that connects replaces them with warning 107.
       // Candidates are ordered newest first, excluding the one that already failed. The loop stops
       // at the first that connects.
       var navDataList = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetInstalledNAV2Data().GetAllValidNavDataSets( m_ValidAt ).Where( n => n.Name != currentNavData.Name )
