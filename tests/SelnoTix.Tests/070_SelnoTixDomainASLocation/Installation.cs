@@ -89,7 +89,12 @@ namespace SelnoTix.Tests.DomainASLocation
             // A program references the settings manager's assembly (028), so the manager factory
             // finds it loaded; so does this.
             Assert.NotNull(typeof(SelnoTix.Domain.Configurations.EDomainSettings).Assembly);
-            // The running application keeps the settings it built; started anew, it reads these.
+            StartApplication();
+        }
+
+        /// <summary>The running application keeps the settings it built; started anew, it reads the installation.</summary>
+        public static void StartApplication()
+        {
             EApplication.StartApplication(new MManagerFactory());
             EApplication.StartApplication(MManagerFactory.Instance);
         }

@@ -52,12 +52,7 @@ namespace SelnoTix.Tests.Infrastructure
             using (var sets = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@"SOFTWARE\SELNOTIX\8.0\Common\NAV2"))
             {
                 Action<string, string, string> set = (id, name, value) => { using (var key = sets.CreateSubKey(id)) key.SetValue(name, value); };
-                Action restart = () =>
-                {
-                    Installation.FreshSettingsReader();
-                    ASConfiguration.EApplication.StartApplication(new SelnoTix.Domain.ManagerFactory.MManagerFactory());
-                    ASConfiguration.EApplication.StartApplication(SelnoTix.Domain.ManagerFactory.MManagerFactory.Instance);
-                };
+                Action restart = () => { Installation.FreshSettingsReader(); Installation.StartApplication(); };
                 set("1", "ValidTo", "2024-03-20");
                 restart();
                 // The check tries the last valid set first, in the order that the registry lists them.

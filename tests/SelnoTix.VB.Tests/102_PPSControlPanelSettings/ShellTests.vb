@@ -26,13 +26,12 @@ Namespace ControlPanelSettingsTests
             Application.DoEvents()
         End Sub
 
-        ' Clicks the item's line in the button bar that the page menu panel (UiMenu) shows, and gives
-        ' the messages shown.
+        ' Clicks the item of the button bar that the page menu panel (UiMenu) shows, and gives the
+        ' messages shown.
         Public Function ClickItem(ByVal key As String) As String()
             Using messages As New Dialogs()
                 Dim bar = Member(Of Control)("UiMenu").Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.OfType(Of Janus.Windows.ButtonBar.ButtonBar)()).Single(Function(b) b.Visible)
-                Dim line = bar.Groups.SelectMany(Function(g) g.Items).Where(Function(i) i.Visible).ToList().FindIndex(Function(i) i.Key = key)
-                GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bar, {New MouseEventArgs(MouseButtons.Left, 1, 4, line * (bar.Font.Height + 6) + 3, 0)})
+                bar.PerformClick(bar.Groups.SelectMany(Function(g) g.Items).Single(Function(i) i.Key = key))
                 Application.DoEvents()
                 Return messages.Seen.ToArray()
             End Using
