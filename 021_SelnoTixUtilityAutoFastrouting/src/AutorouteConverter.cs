@@ -435,7 +435,8 @@ namespace SelnoTix.Utility.AutoFastrouting
                 ToPoint = routeSegment.ToPoint,
                 Connection = routeSegment.Airway,
                 ConnectionType = GetConnectionTypeFromAirwayAndType(routeSegment.Airway, routeSegment.Type),
-                IsArrivalRoute = routeSegment.IsArrivalRoute
+                IsArrivalRoute = routeSegment.IsArrivalRoute,
+                Distance = SelnoTix.Utility.ASUnits.Length.ASLength.Create(new SelnoTix.Utility.ASUnits.Length.NauticalMile(), routeSegment.Dist)
             };
         }
 

@@ -196,9 +196,36 @@ Public Class frmMain
         MainMap.Refresh()
     End Sub
 
-    ''' <summary>Draws an auto-route's result in place of the route on the map: its legs' end points, along their airways.</summary>
+    ''' <summary>
+    ''' Draws an auto-route's result in place of the route on the map, leg by leg to its end point: a
+    ''' standard-route leg along its standard route (by its id), an airway leg along its airway, any other
+    ''' direct. As in BuildRoute, the airports' legs are left to the route's start and its line to DEST.
+    ''' </summary>
     Public Sub DrawRoute(ByVal Route As clsRoute)
-        ReplaceRoute(String.Join(" ", Route.RouteStart.Concat(Route.RouteSegments).Select(Function(s) (s.Airway & " " & s.SlutId).Trim)))
+        StartData.RouteObjects = New PPSData.clsRouteObjects
+        RouteData.ClearRouteDataSet(StartData.RouteDataSet)
+        Dim Objects As PPSData.clsRouteObjects = StartData.RouteObjects
+        Dim LastItem As New clsMapItem(StartData.ADEP)
+        Dim SRSId As Integer
+        For Each Leg As clsAutoRouteSegment In Route.RouteStart.Concat(Route.RouteSegments)
+            If Leg.SlutId = StartData.ADEP.Id OrElse (StartData.DEST IsNot Nothing AndAlso Leg.SlutId = StartData.DEST.Id) Then Continue For
+            Dim Item As clsMapItem = NavHelper.FindClosestNavMapItem(Leg.SlutId, Leg.SlutPos)
+            If Item Is Nothing Then
+                OnMapAction("Route item not found: " & Leg.SlutId)
+                Continue For
+            End If
+            If Leg.Type = SelnoTix.Legacy.AutorouteClasses.ASType.SRS AndAlso Integer.TryParse(Leg.Airway, SRSId) Then
+                MainMap.CreateRouteBySRS(Objects, SRSId, LastItem, Item, True)
+            ElseIf NavHelper.IsAirway(Leg.Airway) Then
+                MainMap.CreateRouteByName(Objects, Leg.Airway, LastItem, Item, True)
+            Else
+                MainMap.NewRouteLine(Objects, LastItem.Position, Item, True)
+            End If
+            LastItem = Item
+        Next
+        If StartData.DEST IsNot Nothing Then MainMap.NewRouteLine(Objects, LastItem.Position, New clsMapItem(StartData.DEST), True)
+        MainMap.UpdateMap(Objects)
+        MainMap.Refresh()
     End Sub
 
     Private Sub ReplaceRoute(ByVal ATCRoute As String)

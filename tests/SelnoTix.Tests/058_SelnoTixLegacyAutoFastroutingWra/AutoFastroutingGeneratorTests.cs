@@ -56,8 +56,12 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
             Assert.Equal("EDDF-ANEKI ANEKI-FFM FFM-MIQ MIQ-EDDM", Legs(route.RouteStart.Concat(route.RouteSegments)));
             Assert.Equal(AutorouteSegmentType.SRS, route.RouteSegments.Concat(route.RouteStart).Single(s => s.Identifier == "FFM-MIQ").SegmentType);
 
+            // Each leg carries the engine's distance in NM (the standard route's via ANEKI and TABUM), the route their
+            // sum, on to Fastrouting's route.
+            Assert.Equal("EDDF-ANEKI=15 ANEKI-FFM=14 FFM-MIQ=148 MIQ-EDDM=15", string.Join(" ", route.RouteStart.Concat(route.RouteSegments).Select(s => s.Identifier + "=" + Math.Round(s.Distance))));
             Fastrouting.clsRoute back = AutoFastroutingConverter.ConvertToFastroutingRoute(Eddf, route, Eddm);
             Assert.Contains("MIQ", back.RouteSegments.Select(s => s.StartId));
+            Assert.Equal(route.RouteStart.Concat(route.RouteSegments).Sum(s => s.Distance), back.RouteDistance, 6);
         }
 
         // J3: a search to TABUM ends the search there (the engine then takes EDDM's arrival route from TABUM).

@@ -52,6 +52,7 @@ Namespace FastRoutingTests
             File.WriteAllLines(Path.Combine(dir, "flt.ini"), lines)
             Common.CurrentItem = Nothing
             frmMain.AutorouteViaList.Clear()
+            frmMain.AutorouteNotViaList.Clear()
             Try
                 Using installed As New InstalledUserAirports(User()), answers As New Dialogs(drive)
                     Dim main As New frmMain
@@ -227,36 +228,63 @@ Namespace FastRoutingTests
             Assert.Equal(370, StartData.FlightLevel)
         End Sub
 
-        ' J5, J7: with the flight's route drawn and no point selected, the auto-route searches from the
-        ' departure (the flight's route is no start route for it); the route found is drawn in its place
-        ' and listed among the routes found, from which the chosen one is drawn again; a second
-        ' auto-route of the session finds and draws it as the first did.
+        ' J5: with the flight's route drawn and no point selected, the auto-route searches from the
+        ' departure; the route found is drawn in its place leg by leg: the SID ANEK1A to ANEKI, UL975 back
+        ' to FFM, the standard route 1 with its points ANEKI and TABUM to MIQ, and EDDM. Route > Exit hands
+        ' that route back in the output folder's ATCOUT.PPS.
         <Fact>
-        Public Sub AutoRouteFromTheFlightsRoute()
-            Dim drawn As New List(Of String)
+        Public Sub AutoRouteDrawsItsStandardRouteAndHandsItBack()
+            Dim drawn As String = Nothing
+            Dim statuses As New List(Of String)
+            Dim output = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "p065", Guid.NewGuid().ToString("N"))).FullName
+            Try
+                Run(StandIn, Flight("FFM UL975 TABUM MIQ").Concat({"OUTPUTDIR;" & output}).ToArray(),
+                    Sub(main)
+                        AddHandler main.MapAction, AddressOf statuses.Add
+                        Open(main, "mnuAutoRoute", Function(frm) True)
+                        drawn = String.Join(" ", StartData.RouteObjects.Items.Select(Function(i) i.Id))
+                        Open(main, "mnuExit")
+                    End Sub)
+                Assert.Equal("ANEKI FFM ANEKI TABUM MIQ EDDM", drawn)
+                Assert.DoesNotContain(statuses, Function(a) a.StartsWith("Route item not found"))
+                Assert.StartsWith("ANEKI FFM ANEKI TABUM MIQ, 350", File.ReadAllText(Path.Combine(output, "ATCOUT.PPS")))
+            Finally
+                Directory.Delete(output, True)
+            End Try
+        End Sub
+
+        ' J5, J7: the routes that the auto-routes of a start found are listed shortest first, each with
+        ' its distance, and each once: the same search twice finds one route, a search not via FFM
+        ' another (by UL975 to TABUM and the STAR); the chosen one is drawn again.
+        <Fact>
+        Public Sub FoundRoutesAreListedOnceShortestFirst()
             Dim listed As New List(Of String)
             Dim replaced As New List(Of Boolean)
             Run(StandIn, Flight("FFM UL975 TABUM MIQ"),
                 Sub(main)
-                    For Each item In {"mnuAutoRoute", "mnuRoutes", "mnuAutoRoute"}
+                    For Each item In {"mnuAutoRoute", "mnuAutoRoute", "mnuNotVia", "mnuAutoRoute", "mnuRoutes"}
                         Dim before = StartData.RouteObjects
-                        ' The search's dialog closes itself; the found routes' dialog takes the first.
                         Open(main, item, Function(frm)
                                              If TypeOf frm Is frmStartAutoRoute Then Return True
                                              Dim list = Find(Of ListBox)(frm, "lstRoutes")
-                                             listed.AddRange(list.Items.Cast(Of Object)().Select(Function(r) r.ToString()))
-                                             list.SelectedIndex = 0
+                                             For i = 0 To list.Items.Count - 1
+                                                 list.SelectedIndex = i
+                                                 listed.Add(list.Items(i).ToString() & " " & Find(Of Label)(frm, "lblDistance").Text)
+                                             Next
                                              Return False
                                          End Function)
+                        If item = "mnuNotVia" Then
+                            Using frm = Application.OpenForms.OfType(Of frmAutorouteAddNew)().Single()
+                                Find(Of TextBox)(frm, "txtNavId").Text = "FFM"
+                                frm.ResolveNavId()
+                                frm.DoAddItem()
+                            End Using
+                        End If
                         replaced.Add(StartData.RouteObjects IsNot before)
-                        drawn.Add(String.Join(" ", StartData.RouteObjects.Items.Select(Function(i) i.Id)))
                     Next
                 End Sub)
-            ' (The SID ANEK1A to ANEKI, UL975 back to FFM, the standard route 1 to MIQ, which the map
-            ' draws direct, and EDDM.)
-            Assert.Equal("EDDF, ANEKI, FFM, MIQ, EDDM", listed.Single())
-            Assert.Equal({True, True, True}, replaced)
-            Assert.All(drawn, Sub(r) Assert.Equal("ANEKI FFM MIQ EDDM", r))
+            Assert.Equal({"EDDF, ANEKI, TABUM, EDDM Distance: 163.83", "EDDF, ANEKI, FFM, MIQ, EDDM Distance: 191.66"}, listed)
+            Assert.Equal({True, True, False, True, True}, replaced)
         End Sub
 
         ' J15: a double click on a row of the route's grid shows its point on the map (a cross around
