@@ -36,9 +36,9 @@ namespace ASWebServicesStandIn
     {
         public static void Main(string[] args)
         {
-            // Each host's channel loop waits on a pool thread; with the pool's default minimum they get one
-            // at a time, and the last service answered about half a minute after the start.
-            ThreadPool.SetMinThreads(64, 64);
+            // Each host's channel loops wait on pool threads (about 70 in all); with a minimum below that, the last of them and
+            // the requests wait until the pool adds threads, which on a busy machine can take a minute.
+            ThreadPool.SetMinThreads(128, 128);
             int port = args.Length > 0 ? int.Parse(args[0]) : 8740;
             string dataFolder = args.Length > 1 ? args[1] : Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data");
             var data = new DataFiles(dataFolder);
@@ -85,22 +85,34 @@ namespace ASWebServicesStandIn
             new LiveUpdateStandIn(data, "http://*:" + port + "/LiveUpdate/").Start();
             new UploadedDocumentsViewerStandIn(data, "http://*:" + port + "/UploadedDocumentsViewer/").Start();
 
-            // The hosts open their channels in the background, so the first request waits until they answer: it is
-            // made here, before the "listening" line that callers wait for.
-            try
-            {
-                using (var client = new System.Net.WebClient())
-                    client.DownloadString(baseAddress + "WXDataService");
-            }
-            catch (System.Net.WebException)
-            {
-            }
+            // The hosts open their channels in the background, so the first request to each waits until it answers
+            // (400 while its address is not yet taken): each is asked here, before the "listening" line that callers wait for.
+            foreach (string address in s_Addresses)
+                for (int i = 0; i < 1200 && !Answers(address); i++)
+                    Thread.Sleep(100);
             Console.WriteLine("Stand-in back-end listening on " + baseAddress + " (data: " + data.Folder + ")");
             Thread.Sleep(Timeout.Infinite);
         }
 
+        private static readonly System.Collections.Generic.List<string> s_Addresses = new System.Collections.Generic.List<string>();
+
+        private static bool Answers(string address)
+        {
+            try
+            {
+                using (var client = new System.Net.WebClient())
+                    client.DownloadString(address);
+                return true;
+            }
+            catch (System.Net.WebException ex)
+            {
+                return ex.Response is System.Net.HttpWebResponse response && response.StatusCode != System.Net.HttpStatusCode.BadRequest;
+            }
+        }
+
         private static void Host<TContract>(object singleton, string address)
         {
+            s_Addresses.Add(address);
             var binding = new BasicHttpBinding { MaxReceivedMessageSize = int.MaxValue };
             var host = new ServiceHost(singleton);
             host.AddServiceEndpoint(typeof(TContract), binding, address);

@@ -25,14 +25,23 @@ Namespace FastRoutingTests
             ValneMexTests.Display.Ensure()
             WebServiceFactoryFacade.RegisterWXDataService(StandIn.Url("WXDataService"))
             WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService(StandIn.Url("EROPSAltsSpecifierService"))
-            Using frm As New frmAPTWXNotam With {.APTId = "EDDF", .User = New EUser(1, New EUserName("pilot1"), "secret1", Nothing)}
-                frm.Show()
-                Dim wx = FormsTests.Find(Of TextBoxBase)(frm, "txtWX").Text
-                Assert.StartsWith("EDDF 150050Z 24012KT", wx)
-                Assert.Contains("TAF", wx)
-                Assert.Contains("A1234/26 RWY 07C/25C CLSD", FormsTests.Find(Of TextBoxBase)(frm, "txtNOTAM").Text)
-                Assert.EndsWith(" EDDF", frm.Text)
-            End Using
+            ' A failed fetch is only traced (093's ErrorHandler); the trace is shown if the NOTAMs are missing.
+            Dim traced As New IO.StringWriter()
+            Dim listener As New TextWriterTraceListener(traced)
+            Trace.Listeners.Add(listener)
+            Try
+                Using frm As New frmAPTWXNotam With {.APTId = "EDDF", .User = New EUser(1, New EUserName("pilot1"), "secret1", Nothing)}
+                    frm.Show()
+                    Dim wx = FormsTests.Find(Of TextBoxBase)(frm, "txtWX").Text
+                    Assert.StartsWith("EDDF 150050Z 24012KT", wx)
+                    Assert.Contains("TAF", wx)
+                    Dim notams = FormsTests.Find(Of TextBoxBase)(frm, "txtNOTAM").Text
+                    Assert.True(notams.Contains("A1234/26 RWY 07C/25C CLSD"), "NOTAMs: """ & notams & """, traced: " & traced.ToString())
+                    Assert.EndsWith(" EDDF", frm.Text)
+                End Using
+            Finally
+                Trace.Listeners.Remove(listener)
+            End Try
         End Sub
     End Class
 End Namespace
