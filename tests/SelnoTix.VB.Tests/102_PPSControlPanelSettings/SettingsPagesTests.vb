@@ -20,31 +20,41 @@ Namespace ControlPanelSettingsTests
         End Function
 
         ' Starts the program with its arguments under Xvfb; after 20 seconds each step, three seconds
-        ' apart, clicks the window named by the step's text once it shows (within a minute and a half), or
+        ' apart, clicks the window named by the step's text a second after it shows (within a minute and a
+        ' half; a dialog that has just shown may still be moving to its place), or
         ' presses keys ("key:End BackSpace") or types text ("type:8080") into the window with the focus, or
         ' waits until a window of that name ("shown:PPS: London Air") or a file ("file:/tmp/f") is there,
         ' within a minute and a half; then the window titles on the display are listed (xwininfo) and the
-        ' program is stopped, all within five minutes.
+        ' program is stopped, all within five minutes. A window or file that is not there in time leaves
+        ' the steps after it and fails the test with the window list and the program's output, which then
+        ' ends with its threads' stacks (Mono writes them on SIGQUIT).
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
-            Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} & sleep 20; ", run.Exe, args))
+            Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 20; ", run.Exe, args))
             For Each [step] In steps
+                Dim wait As String = Nothing
+                Dim action = ":"
                 If [step].StartsWith("key:") Then
-                    script.AppendFormat("xdotool key {0}; sleep 1; ", [step].Substring(4))
+                    action = String.Format("xdotool key {0}; sleep 1", [step].Substring(4))
                 ElseIf [step].StartsWith("shown:") Then
-                    script.Append(ProgramRun.WaitLoop("xdotool search --name ""^" & [step].Substring(6) & "$"" > /dev/null"))
+                    wait = "xdotool search --name ""^" & [step].Substring(6) & "$"" > /dev/null"
                 ElseIf [step].StartsWith("file:") Then
-                    script.Append(ProgramRun.WaitLoop("[ -e """ & [step].Substring(5) & """ ]"))
+                    wait = "[ -e """ & [step].Substring(5) & """ ]"
                 ElseIf [step].StartsWith("type:") Then
-                    script.AppendFormat("xdotool type ""{0}""; sleep 1; ", [step].Substring(5))
+                    action = String.Format("xdotool type ""{0}""; sleep 1", [step].Substring(5))
                 Else
-                    script.Append(ProgramRun.WaitLoop("w=$(xdotool search --onlyvisible --name ""^" & [step] & "$"" | tail -1); [ -n ""$w"" ]")).Append("[ -n ""$w"" ] && xdotool mousemove --window $w 4 4 click 1; sleep 3; ")
+                    wait = "w=$(xdotool search --onlyvisible --name ""^" & [step] & "$"" | tail -1); [ -n ""$w"" ]"
+                    action = "[ -n ""$w"" ] && sleep 1 && xdotool mousemove --window $w 4 4 click 1; sleep 3"
                 End If
+                script.Append("[ -e missed.txt ] || { ")
+                If wait IsNot Nothing Then script.Append(ProgramRun.WaitLoop(wait)).AppendFormat("{0} || echo ""{1}"" > missed.txt; ", wait, [step])
+                script.Append(action).Append("; }; ")
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.
-            script.Append("xwininfo -root -tree > windows.txt; sleep 10; kill $!")
+            script.Append("xwininfo -root -tree > windows.txt; [ -e missed.txt ] && kill -QUIT $!; sleep 10; kill $!")
             Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
                 Assert.True(p.WaitForExit(310000), "the program was not stopped")
             End Using
+            Assert.True(run.Text("missed.txt") Is Nothing, "not there: " & run.Text("missed.txt") & run.Report)
             Return run.Text("windows.txt")
         End Function
 

@@ -25,7 +25,8 @@ Namespace SuitePrograms
             free.Stop()
             m_Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(folder, "ASWebServicesStandIn.exe"), Port, DataFolder)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             ' It writes its "listening" line once every service is hosted; the rest of its output is read on.
-            m_Process.StandardOutput.ReadLine()
+            Dim listening = m_Process.StandardOutput.ReadLine()
+            Assert.True(listening IsNot Nothing, "the stand-in back-end ended at its start, with exit code " & If(m_Process.WaitForExit(5000), m_Process.ExitCode.ToString(), "?"))
             Dim output As New Threading.Thread(Sub()
                                                    While m_Process.StandardOutput.ReadLine() IsNot Nothing
                                                    End While

@@ -49,19 +49,33 @@ Namespace SuitePrograms
 
         ' Starts the exe with the arguments under Xvfb, lists the window titles on the display
         ' (xwininfo) after 25 seconds, or, where a title is to be shown, once it is on the display (within
-        ' a minute and a half more), stops the program and gives that list.
+        ' a minute and a half more), stops the program and gives that list; a title that did not show
+        ' fails the test with the list and the program's output, which then ends with its threads' stacks
+        ' (Mono writes them on SIGQUIT).
         Public Function WindowsAfter(ByVal args As String, Optional ByVal shown As String = Nothing) As String
             Dim wait = ""
             If shown IsNot Nothing Then
                 IO.File.WriteAllText(Path.Combine(Folder, "shown.txt"), shown)
-                wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt")
+                wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt") & "grep -qFf shown.txt windows.txt || { kill -QUIT $!; sleep 2; }; "
             End If
-            Dim script = String.Format("mono ""{0}"" {1} & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
+            Dim script = String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
             Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
                 Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
             End Using
-            Return Text("windows.txt")
+            Dim windows = Text("windows.txt")
+            Assert.True(shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown)), shown & " did not show" & Report)
+            Return windows
         End Function
+
+        ' For a failure's message: the end of the program's output (without log4net's complaints about its
+        ' appenders) and the window titles of the run's last list.
+        Public ReadOnly Property Report As String
+            Get
+                Dim output = String.Join(vbLf, If(Text("output.txt"), "").Split(ChrW(10)).Where(Function(l) Not l.Contains("log4net") AndAlso Not l.Contains("OutputDebugString")))
+                Dim titles = System.Text.RegularExpressions.Regex.Matches(If(Text("windows.txt"), ""), """[^""]*""").Cast(Of System.Text.RegularExpressions.Match)().Select(Function(m) m.Value)
+                Return String.Format("; output of {0}: {1}; windows: {2}", Path.GetFileName(Exe), output.Substring(Math.Max(0, output.Length - 6000)), String.Join(" ", titles))
+            End Get
+        End Property
 
         ' A shell loop that tries the condition once a second until it holds, for at most the given seconds.
         Public Shared Function WaitLoop(ByVal condition As String, Optional ByVal seconds As Integer = 90) As String
