@@ -46,7 +46,7 @@ Namespace ControlPanelSettingsTests
                     action = "[ -n ""$w"" ] && sleep 1 && xdotool mousemove --window $w 4 4 click 1; sleep 3"
                 End If
                 script.Append("[ -e missed.txt ] || { ")
-                If wait IsNot Nothing Then script.Append(ProgramRun.WaitLoop(wait)).AppendFormat("{0} || echo ""{1}"" > missed.txt; ", wait, [step])
+                If wait IsNot Nothing Then script.Append(ProgramRun.WaitLoop(wait, otherwise:="echo """ & [step] & """ > missed.txt"))
                 script.Append(action).Append("; }; ")
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.

@@ -56,7 +56,7 @@ Namespace SuitePrograms
             Dim wait = ""
             If shown IsNot Nothing Then
                 IO.File.WriteAllText(Path.Combine(Folder, "shown.txt"), shown)
-                wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt") & "grep -qFf shown.txt windows.txt || { kill -QUIT $!; sleep 2; }; "
+                wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt", otherwise:="kill -QUIT $!; sleep 2")
             End If
             Dim script = String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
             Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
@@ -77,9 +77,11 @@ Namespace SuitePrograms
             End Get
         End Property
 
-        ' A shell loop that tries the condition once a second until it holds, for at most the given seconds.
-        Public Shared Function WaitLoop(ByVal condition As String, Optional ByVal seconds As Integer = 90) As String
-            Return String.Format("for i in $(seq {0}); do {1} && break; sleep 1; done; ", seconds, condition)
+        ' A shell loop that tries the condition once a second until it holds, for at most the given seconds;
+        ' where the condition still fails then, the otherwise command runs.
+        Public Shared Function WaitLoop(ByVal condition As String, Optional ByVal seconds As Integer = 90, Optional ByVal otherwise As String = Nothing) As String
+            Dim tries = String.Format("for i in $(seq {0}); do {1} && break; sleep 1; done; ", seconds, condition)
+            Return If(otherwise Is Nothing, tries, tries & String.Format("{0} || {{ {1}; }}; ", condition, otherwise))
         End Function
 
         Public Function Text(ByVal name As String) As String
