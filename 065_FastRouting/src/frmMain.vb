@@ -217,10 +217,12 @@ Public Class frmMain
             If Leg.Type = SelnoTix.Legacy.AutorouteClasses.ASType.SRS AndAlso Integer.TryParse(Leg.Airway, SRSId) Then
                 MainMap.CreateRouteBySRS(Objects, SRSId, LastItem, Item, True)
             ElseIf NavHelper.IsAirway(Leg.Airway) Then
+                Airway = Leg.Airway
                 MainMap.CreateRouteByName(Objects, Leg.Airway, LastItem, Item, True)
             Else
                 MainMap.NewRouteLine(Objects, LastItem.Position, Item, True)
             End If
+            Airway = ""
             LastItem = Item
         Next
         If StartData.DEST IsNot Nothing Then MainMap.NewRouteLine(Objects, LastItem.Position, New clsMapItem(StartData.DEST), True)

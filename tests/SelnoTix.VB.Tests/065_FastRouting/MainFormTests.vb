@@ -231,7 +231,7 @@ Namespace FastRoutingTests
         ' J5: with the flight's route drawn and no point selected, the auto-route searches from the
         ' departure; the route found is drawn in its place leg by leg: the SID ANEK1A to ANEKI, UL975 back
         ' to FFM, the standard route 1 with its points ANEKI and TABUM to MIQ, and EDDM. Route > Exit hands
-        ' that route back in the output folder's ATCOUT.PPS.
+        ' that route back in the output folder's ATCOUT.PPS, its airway leg by its airway.
         <Fact>
         Public Sub AutoRouteDrawsItsStandardRouteAndHandsItBack()
             Dim drawn As String = Nothing
@@ -247,7 +247,7 @@ Namespace FastRoutingTests
                     End Sub)
                 Assert.Equal("ANEKI FFM ANEKI TABUM MIQ EDDM", drawn)
                 Assert.DoesNotContain(statuses, Function(a) a.StartsWith("Route item not found"))
-                Assert.StartsWith("ANEKI FFM ANEKI TABUM MIQ, 350", File.ReadAllText(Path.Combine(output, "ATCOUT.PPS")))
+                Assert.StartsWith("ANEKI UL975 FFM ANEKI TABUM MIQ, 350", File.ReadAllText(Path.Combine(output, "ATCOUT.PPS")))
             Finally
                 Directory.Delete(output, True)
             End Try
