@@ -27,7 +27,8 @@ Namespace ControlPanelSettingsTests
         ' within a minute and a half; then the window titles on the display are listed (xwininfo) and the
         ' program is stopped, all within five minutes. A window or file that is not there in time leaves
         ' the steps after it and fails the test with the window list and the program's output, which then
-        ' ends with its threads' stacks (Mono writes them on SIGQUIT).
+        ' ends with its threads' stacks (Mono writes them on SIGQUIT), where a second run of the steps
+        ' (ProgramRun.Twice) misses one too.
         Friend Shared Function WindowsAfterSteps(ByVal run As ProgramRun, ByVal args As String, ByVal ParamArray steps As String()) As String
             Dim script As New Text.StringBuilder(String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 20; ", run.Exe, args))
             For Each [step] In steps
@@ -51,9 +52,12 @@ Namespace ControlPanelSettingsTests
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.
             script.Append("xwininfo -root -tree > windows.txt; [ -e missed.txt ] && kill -QUIT $!; sleep 10; kill $!")
-            Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
-                Assert.True(p.WaitForExit(310000), "the program was not stopped")
-            End Using
+            ProgramRun.Twice(Sub()
+                                 IO.File.Delete(Path.Combine(run.Folder, "missed.txt"))
+                                 Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
+                                     Assert.True(p.WaitForExit(310000), "the program was not stopped")
+                                 End Using
+                             End Sub, Function() run.Text("missed.txt") Is Nothing)
             Assert.True(run.Text("missed.txt") Is Nothing, "not there: " & run.Text("missed.txt") & run.Report)
             Return run.Text("windows.txt")
         End Function

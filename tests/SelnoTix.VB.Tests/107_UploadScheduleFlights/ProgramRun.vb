@@ -51,7 +51,7 @@ Namespace SuitePrograms
         ' (xwininfo) after 25 seconds, or, where a title is to be shown, once it is on the display (within
         ' a minute and a half more), stops the program and gives that list; a title that did not show
         ' fails the test with the list and the program's output, which then ends with its threads' stacks
-        ' (Mono writes them on SIGQUIT).
+        ' (Mono writes them on SIGQUIT). A start whose title did not show is run once more (see Twice).
         Public Function WindowsAfter(ByVal args As String, Optional ByVal shown As String = Nothing) As String
             Dim wait = ""
             If shown IsNot Nothing Then
@@ -59,13 +59,26 @@ Namespace SuitePrograms
                 wait = WaitLoop("xwininfo -root -tree > windows.txt; grep -qFf shown.txt windows.txt", otherwise:="kill -QUIT $!; sleep 2")
             End If
             Dim script = String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
-            Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
-                Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
-            End Using
-            Dim windows = Text("windows.txt")
+            Dim windows As String = Nothing
+            Twice(Sub()
+                      Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
+                          Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
+                      End Using
+                      windows = Text("windows.txt")
+                  End Sub, Function() shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown)))
             Assert.True(shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown)), shown & " did not show" & Report)
             Return windows
         End Function
+
+        ' Runs a start of the program, and runs it once more where it did not reach what was awaited. Mono
+        ' 6.8's HttpWebRequest awaits its request stream without ConfigureAwait(false): where the connection
+        ' is not open yet, the rest of a web service call is posted to the calling thread's WinForms context.
+        ' A program that calls a service on its UI thread then waits on itself until the call's timeout (a
+        ' minute) and shows the call's error. On a busy machine this can hit any start that calls a service.
+        Public Shared Sub Twice(ByVal start As Action, ByVal reached As Func(Of Boolean))
+            start()
+            If Not reached() Then start()
+        End Sub
 
         ' For a failure's message: the end of the program's output (without log4net's complaints about its
         ' appenders) and the window titles of the run's last list.
