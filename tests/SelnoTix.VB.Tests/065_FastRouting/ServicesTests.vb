@@ -32,17 +32,17 @@ Namespace FastRoutingTests
             Dim wx As String = Nothing, notams As String = Nothing, title As String = Nothing
             Try
                 ' Opened once more where the NOTAMs are missing (a call on the UI thread under Mono, see ProgramRun.Twice).
-                ProgramRun.Twice(Sub()
-                                     Using frm As New frmAPTWXNotam With {.APTId = "EDDF", .User = New EUser(1, New EUserName("pilot1"), "secret1", Nothing)}
-                                         frm.Show()
-                                         wx = FormsTests.Find(Of TextBoxBase)(frm, "txtWX").Text
-                                         notams = FormsTests.Find(Of TextBoxBase)(frm, "txtNOTAM").Text
-                                         title = frm.Text
-                                     End Using
-                                 End Sub, Function() notams.Contains("A1234/26 RWY 07C/25C CLSD"))
+                Dim listed = ProgramRun.Twice(Sub()
+                                                  Using frm As New frmAPTWXNotam With {.APTId = "EDDF", .User = New EUser(1, New EUserName("pilot1"), "secret1", Nothing)}
+                                                      frm.Show()
+                                                      wx = FormsTests.Find(Of TextBoxBase)(frm, "txtWX").Text
+                                                      notams = FormsTests.Find(Of TextBoxBase)(frm, "txtNOTAM").Text
+                                                      title = frm.Text
+                                                  End Using
+                                              End Sub, Function() notams.Contains("A1234/26 RWY 07C/25C CLSD"))
                 Assert.StartsWith("EDDF 150050Z 24012KT", wx)
                 Assert.Contains("TAF", wx)
-                Assert.True(notams.Contains("A1234/26 RWY 07C/25C CLSD"), "NOTAMs: """ & notams & """, traced: " & traced.ToString())
+                Assert.True(listed, "NOTAMs: """ & notams & """, traced: " & traced.ToString())
                 Assert.EndsWith(" EDDF", title)
             Finally
                 Trace.Listeners.Remove(listener)

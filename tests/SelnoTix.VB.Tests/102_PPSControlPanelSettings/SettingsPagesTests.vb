@@ -52,13 +52,12 @@ Namespace ControlPanelSettingsTests
             Next
             ' Mono's registry writes a changed key a few seconds later, so the program is stopped 10 s after the list.
             script.Append("xwininfo -root -tree > windows.txt; [ -e missed.txt ] && kill -QUIT $!; sleep 10; kill $!")
-            ProgramRun.Twice(Sub()
-                                 IO.File.Delete(Path.Combine(run.Folder, "missed.txt"))
-                                 Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
-                                     Assert.True(p.WaitForExit(310000), "the program was not stopped")
-                                 End Using
-                             End Sub, Function() run.Text("missed.txt") Is Nothing)
-            Assert.True(run.Text("missed.txt") Is Nothing, "not there: " & run.Text("missed.txt") & run.Report)
+            Assert.True(ProgramRun.Twice(Sub()
+                                             IO.File.Delete(Path.Combine(run.Folder, "missed.txt"))
+                                             Using p = run.Start("timeout", "300 xvfb-run -a sh -c '" & script.ToString() & "'")
+                                                 Assert.True(p.WaitForExit(310000), "the program was not stopped")
+                                             End Using
+                                         End Sub, Function() run.Text("missed.txt") Is Nothing), "not there: " & run.Text("missed.txt") & run.Report)
             Return run.Text("windows.txt")
         End Function
 

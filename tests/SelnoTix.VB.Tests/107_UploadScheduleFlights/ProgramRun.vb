@@ -60,25 +60,27 @@ Namespace SuitePrograms
             End If
             Dim script = String.Format("mono ""{0}"" {1} > output.txt 2>&1 & sleep 25; xwininfo -root -tree > windows.txt; {2}kill $!", Exe, args, wait)
             Dim windows As String = Nothing
-            Twice(Sub()
-                      Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
-                          Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
-                      End Using
-                      windows = Text("windows.txt")
-                  End Sub, Function() shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown)))
-            Assert.True(shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown)), shown & " did not show" & Report)
+            Assert.True(Twice(Sub()
+                                  Using p = Start("xvfb-run", "-a sh -c '" & script & "'")
+                                      Assert.True(p.WaitForExit(150000), Path.GetFileName(Exe) & " was not stopped")
+                                  End Using
+                                  windows = Text("windows.txt")
+                              End Sub, Function() shown Is Nothing OrElse (windows IsNot Nothing AndAlso windows.Contains(shown))), shown & " did not show" & Report)
             Return windows
         End Function
 
-        ' Runs a start of the program, and runs it once more where it did not reach what was awaited. Mono
+        ' Runs a start of the program, and runs it once more where it did not reach what was awaited; gives
+        ' whether the last run reached it. Mono
         ' 6.8's HttpWebRequest awaits its request stream without ConfigureAwait(false): where the connection
         ' is not open yet, the rest of a web service call is posted to the calling thread's WinForms context.
         ' A program that calls a service on its UI thread then waits on itself until the call's timeout (a
         ' minute) and shows the call's error. On a busy machine this can hit any start that calls a service.
-        Public Shared Sub Twice(ByVal start As Action, ByVal reached As Func(Of Boolean))
+        Public Shared Function Twice(ByVal start As Action, ByVal reached As Func(Of Boolean)) As Boolean
             start()
-            If Not reached() Then start()
-        End Sub
+            If reached() Then Return True
+            start()
+            Return reached()
+        End Function
 
         ' For a failure's message: the end of the program's output (without log4net's complaints about its
         ' appenders) and the window titles of the run's last list.
