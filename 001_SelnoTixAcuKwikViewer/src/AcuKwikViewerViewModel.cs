@@ -74,11 +74,14 @@ namespace SelnoTix.AcuKwikViewer
 
             WebRequest request = WebRequest.Create(link);
 
-            Stream receiveStream = request.GetResponse().GetResponseStream();
-            if (receiveStream != null)
+            using (WebResponse response = request.GetResponse())
+            using (Stream receiveStream = response.GetResponseStream())
             {
-                // The document is only replaced when a response stream was returned.
-                DocumentSource = GetBytes(receiveStream);
+                if (receiveStream != null)
+                {
+                    // The document is only replaced when a response stream was returned.
+                    DocumentSource = GetBytes(receiveStream);
+                }
             }
         }
 
