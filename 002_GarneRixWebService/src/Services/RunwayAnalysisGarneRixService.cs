@@ -27,9 +27,20 @@ namespace GarneRixWebService.Services
             {
                 m_Client.Abort();
             }
-            else
+            else if (m_Client != null)
             {
-                m_Client?.Close();
+                try
+                {
+                    m_Client.Close();
+                }
+                catch (CommunicationException)
+                {
+                    m_Client.Abort();
+                }
+                catch (TimeoutException)
+                {
+                    m_Client.Abort();
+                }
             }
 
             ((IDisposable)m_Client)?.Dispose();
