@@ -135,7 +135,7 @@ namespace GarneRixWebService.WebServiceFactory
 
                         if (webServiceProxySpecification.UseSystemProxy)
                         {
-                            binding.UseDefaultWebProxy = false;
+                            binding.UseDefaultWebProxy = true;
 
                             WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy();
                             
