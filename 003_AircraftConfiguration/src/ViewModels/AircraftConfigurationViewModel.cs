@@ -130,6 +130,10 @@ namespace AircraftConfiguration.ViewModels
     {
       AircraftConfigurationCopyViewModel.Show = false;
 
+      try
+      {
+      bool overwrite = false;
+
       // File names are the aircraft name plus ".AC6" inside the aircraft's own directory.
       string originalAircraftPath = System.IO.Path.Combine(AircraftConfigurationCopyViewModel.AircraftDirectory, AircraftConfigurationCopyViewModel.OriginalAircraftName + ".AC6");
       string newAircraftPath      = System.IO.Path.Combine(AircraftConfigurationCopyViewModel.AircraftDirectory, AircraftConfigurationCopyViewModel.NewAircraftName + ".AC6");
@@ -144,9 +148,9 @@ namespace AircraftConfiguration.ViewModels
 
           if (dialogResult == MessageBoxResult.Yes)
           {
-            // The existing target is deleted because File.Copy without overwrite throws when the
-            // target exists.
-            File.Delete(newAircraftPath);
+            // The existing target is replaced by the copy itself, so it stays in place if the
+            // copy fails.
+            overwrite = true;
           }
 
           if (dialogResult == MessageBoxResult.No)
@@ -155,13 +159,19 @@ namespace AircraftConfiguration.ViewModels
           }
         }
 
-        File.Copy(originalAircraftPath, newAircraftPath);
+        File.Copy(originalAircraftPath, newAircraftPath, overwrite);
 
         string message = $"Aircraft {AircraftConfigurationCopyViewModel.OriginalAircraftName} data has been copied to {AircraftConfigurationCopyViewModel.NewAircraftName}";
         CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning, message);
 
         // A reload is forced so the new file shows up instead of a cached repository.
         GetAircraftInfoData(true);
+      }
+      }
+      catch (Exception exception)
+      {
+        ASLogManager.Instance.GetLogger(typeof(AircraftConfigurationViewModel)).CriticalError("Error copying an Aircraft", exception);
+        CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Error, "Error copying an Aircraft - see logfile");
       }
     }
 
@@ -242,7 +252,16 @@ namespace AircraftConfiguration.ViewModels
       {
         if (MessageBox.Show("Are you sure you want to delete aircraft " + AircraftConfigurationDeleteViewModel.OriginalAircraftName + "?", "Delete Aircraft", MessageBoxButton.YesNo) == MessageBoxResult.Yes)
         {
-          File.Delete(originalAircraftPath);
+          try
+          {
+            File.Delete(originalAircraftPath);
+          }
+          catch (Exception exception)
+          {
+            ASLogManager.Instance.GetLogger(typeof(AircraftConfigurationViewModel)).CriticalError("Error deleting an Aircraft", exception);
+            CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Error, "Error deleting an Aircraft - see logfile");
+            return;
+          }
 
           string message = $"Aircraft {AircraftConfigurationDeleteViewModel.OriginalAircraftName} has been deleted";
           CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning, message);
@@ -314,6 +333,8 @@ namespace AircraftConfiguration.ViewModels
     {
       AircraftConfigurationRenameViewModel.Show = false;
 
+      try
+      {
       string originalAircraftPath = System.IO.Path.Combine(AircraftConfigurationRenameViewModel.AircraftDirectory, AircraftConfigurationRenameViewModel.OriginalAircraftName + ".AC6");
       string newAircraftPath      = System.IO.Path.Combine(AircraftConfigurationRenameViewModel.AircraftDirectory, AircraftConfigurationRenameViewModel.NewAircraftName + ".AC6");
 
@@ -347,6 +368,12 @@ namespace AircraftConfiguration.ViewModels
 
           GetAircraftInfoData(true);
         }
+      }
+      }
+      catch (Exception exception)
+      {
+        ASLogManager.Instance.GetLogger(typeof(AircraftConfigurationViewModel)).CriticalError("Error renaming an Aircraft", exception);
+        CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Error, "Error renaming an Aircraft - see logfile");
       }
     }
 
