@@ -135,7 +135,7 @@ namespace Telerik.Windows.Controls
             base.BeginningEdit += (s, e) =>
             {
                 RowInEditMode = e.Row as GridViewRow;
-                var args = new GridViewBeginningEditRoutedEventArgs();
+                var args = new GridViewBeginningEditRoutedEventArgs { Row = e.Row as GridViewRowItem };
                 BeginningEdit?.Invoke(this, args);
                 e.Cancel = args.Cancel;
             };
@@ -233,6 +233,7 @@ namespace Telerik.Windows.Controls.GridView
 
     public class GridViewBeginningEditRoutedEventArgs : RoutedEventArgs
     {
+        public GridViewRowItem Row { get; set; }
         public bool Cancel { get; set; }
     }
 

@@ -20,6 +20,19 @@ namespace AircraftConfiguration.Views
             // Detaching before attaching keeps the handler from being registered twice.
             this.AircraftGrid.RowActivated -= AircraftGrid_RowActivated;
             this.AircraftGrid.RowActivated += AircraftGrid_RowActivated;
+            this.AircraftGrid.BeginningEdit -= AircraftGrid_BeginningEdit;
+            this.AircraftGrid.BeginningEdit += AircraftGrid_BeginningEdit;
+        }
+
+        private void AircraftGrid_BeginningEdit(object sender, GridViewBeginningEditRoutedEventArgs e)
+        {
+            var item = e.Row != null ? e.Row.DataContext as IAircraftInfoData : null;
+            if (item != null && !SelnoTix.Domain.Configurations.UserRights.MUserRightsManager.Instance.IsRight(item.User.UserName.UserName,
+                                                                                                                  item.User.Password,
+                                                                                                                  SelnoTix.Domain.Configurations.UserRights.EUserRightType.eChangeAircraftConfiguration))
+            {
+                e.Cancel = true;
+            }
         }
 
         /// <summary>
@@ -35,7 +48,7 @@ namespace AircraftConfiguration.Views
                                                                                                     selectedItem.User.Password,
                                                                                                     SelnoTix.Domain.Configurations.UserRights.EUserRightType.eChangeAircraftConfiguration))
                 {
-                    // Marking the event handled stops the grid from starting the edit.
+                    // The edit itself is cancelled in the grid's BeginningEdit handler.
                     e.Handled = true;
                     CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.eWarning, "You don't have the necessary rights to edit this aircraft");
                 }
