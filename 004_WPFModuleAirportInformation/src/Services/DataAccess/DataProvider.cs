@@ -330,8 +330,8 @@ namespace WPFModule.AirportInformation.Services.DataAccess
 
             foreach (var identifier in names)
             {
-                // Lookups below use the upper-cased identifier, so a CSV key stored in lower case
-                // is listed but matches neither dictionary and is then skipped by the ICAO check.
+                // Lookups below use the upper-cased identifier, which matches the upper-cased NAV,
+                // CSV and XML keys.
                 var airportInformationSource = new DataProviderData();
 
                 // Add nav info
@@ -391,7 +391,7 @@ namespace WPFModule.AirportInformation.Services.DataAccess
                 {
                     foreach (var item in currentAirportInformationData)
                     {
-                        var identifier = item?.Element("ICAO")?.Value;
+                        var identifier = item?.Element("ICAO")?.Value?.ToUpper();
 
                         if (!string.IsNullOrWhiteSpace(identifier))
                         {
@@ -441,7 +441,7 @@ namespace WPFModule.AirportInformation.Services.DataAccess
                         {
                             // The first column is the key; a duplicate or a line with no columns
                             // throws, and the rethrow drops the whole CSV, not just the bad line.
-                            data.Add(line[0], line);
+                            data.Add(line[0].ToUpper(), line);
                         }
                         catch (Exception ex)
                         {
