@@ -116,9 +116,12 @@ namespace WPFModule.AirportInformation.Services.DataAccess
             if (!string.IsNullOrWhiteSpace(_dataFromNav.MagneticVariation.ToString()))
                 Var = _dataFromNav.MagneticVariation.ToString();
 
-            // Both formatted coordinates are always overwritten, even when Position is null.
-            FormatedLatitude = CoordinateFormatHelper.LatitudeToFormatedString(navData.Position);
-            FormatedLongitude = CoordinateFormatHelper.LongitudeToFormatedString(navData.Position);
+            // Both formatted coordinates are overwritten only when Position is present.
+            if (navData.Position != null)
+            {
+                FormatedLatitude = CoordinateFormatHelper.LatitudeToFormatedString(navData.Position);
+                FormatedLongitude = CoordinateFormatHelper.LongitudeToFormatedString(navData.Position);
+            }
 
             if (_dataFromNav.Runways != null)
             {
@@ -181,11 +184,13 @@ namespace WPFModule.AirportInformation.Services.DataAccess
             if (!string.IsNullOrWhiteSpace(_dataFromCsv[4]))
                 Var = _dataFromCsv[4];
 
-            // lat and lon are 0 when parsing fails, so the formatted strings can show 0 while
-            // Latitude and Longitude keep their earlier values.
-            var pos = new ASSphereCoord2D(lat, lon);
-            FormatedLatitude = CoordinateFormatHelper.LatitudeToFormatedString(pos);
-            FormatedLongitude = CoordinateFormatHelper.LongitudeToFormatedString(pos);
+            // The formatted strings follow the merged Latitude and Longitude values.
+            if (Latitude.HasValue && Longitude.HasValue)
+            {
+                var pos = new ASSphereCoord2D(Latitude.Value, Longitude.Value);
+                FormatedLatitude = CoordinateFormatHelper.LatitudeToFormatedString(pos);
+                FormatedLongitude = CoordinateFormatHelper.LongitudeToFormatedString(pos);
+            }
 
             #endregion
             return true;
