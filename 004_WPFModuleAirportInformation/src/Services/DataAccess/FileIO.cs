@@ -135,8 +135,8 @@ namespace WPFModule.AirportInformation.Services.DataAccess
         public string DownloadFile(string webUrl, string fileName)
         {
             fileName = ConvertToUniqueFileName(fileName);
-            // Unlike SavePDFToFile, the save directory is not created here, so the download fails
-            // if it does not exist yet.
+            // As in SavePDFToFile, the save directory is created first if it does not exist yet.
+            Directory.CreateDirectory(_saveDirectory);
             var localFileName = Path.Combine(_saveDirectory, fileName);
             using (WebClient wc = new WebClient())
             {
