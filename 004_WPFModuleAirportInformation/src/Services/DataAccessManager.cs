@@ -76,7 +76,7 @@ namespace WPFModule.AirportInformation.Services
         }
 
         /// <summary>
-        /// On success the cache entry is replaced by the saved data, and that same cached instance
+        /// On success the cache entry is replaced by the saved data, and a copy of that cached instance
         /// is returned; on failure the converted input is returned unchanged.
         /// </summary>
         public AirportInformationData SaveAirportInformation(IAirportInformationData airportInformation, out List<string> feedback)
@@ -88,7 +88,7 @@ namespace WPFModule.AirportInformation.Services
                 if (AllAirports != null) 
                 {
                     AllAirports[providerData.ICAO.ToUpper()] = (AirportInformationData)airportInformation;
-                    return AllAirports[providerData.ICAO.ToUpper()];
+                    return AllAirports[providerData.ICAO.ToUpper()].Clone();
                 }
             }
 
