@@ -55,16 +55,19 @@ namespace SelnoTix.Domain.Airport
         /// </summary>
         public void UpdateAirportWXList()
         {
-            if (m_WXBackgroundWorker == null)
+            lock (AirportWXLock)
             {
-                m_WXBackgroundWorker = new BackgroundWorker();
-                m_WXBackgroundWorker.DoWork += m_WXBackgroundWorker_DoWork;
-                m_WXBackgroundWorker.RunWorkerCompleted += m_WXBackgroundWorker_RunWorkerCompleted;
-            }
+                if (m_WXBackgroundWorker == null)
+                {
+                    m_WXBackgroundWorker = new BackgroundWorker();
+                    m_WXBackgroundWorker.DoWork += m_WXBackgroundWorker_DoWork;
+                    m_WXBackgroundWorker.RunWorkerCompleted += m_WXBackgroundWorker_RunWorkerCompleted;
+                }
 
-            if (!m_WXBackgroundWorker.IsBusy)
-            {
-                m_WXBackgroundWorker.RunWorkerAsync();
+                if (!m_WXBackgroundWorker.IsBusy)
+                {
+                    m_WXBackgroundWorker.RunWorkerAsync();
+                }
             }
         }
         #endregion
@@ -82,14 +85,15 @@ namespace SelnoTix.Domain.Airport
 
             // Null before the first fetch completes or after a fetch returned nothing; callers
             // then get null.
-            if (m_AirportWXList == null)
+            var airportWXList = this.m_AirportWXList;
+            if (airportWXList == null)
             {
                 return wx;
             }
 
-            if (this.m_AirportWXList.ContainsKey(airportICAOIdentifier))
+            if (airportWXList.ContainsKey(airportICAOIdentifier))
             {
-                wx = this.m_AirportWXList[airportICAOIdentifier];
+                wx = airportWXList[airportICAOIdentifier];
             }
 
             return wx;
