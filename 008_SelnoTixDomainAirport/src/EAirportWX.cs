@@ -132,7 +132,7 @@ namespace SelnoTix.Domain.Airport {
                     // Only the part before the slash, the temperature, is used; the dew point is
                     // ignored. "M05/M10" gives -5, "12/08" gives 12. With no match the result is
                     // 0.
-                    var regEx = System.Text.RegularExpressions.Regex.Match(MetarText, @"M?\d{1,2}\/M?\d{1,2}");
+                    var regEx = System.Text.RegularExpressions.Regex.Match(MetarText, @"(?<=^|\s)M?\d{1,2}\/M?\d{1,2}(?=\s|$)");
                     if (regEx.Success) {
                         var tempString = regEx.Value.Trim().ToUpperInvariant();
                         tempString = tempString.Substring(0, tempString.IndexOf("/", StringComparison.Ordinal));
@@ -157,7 +157,7 @@ namespace SelnoTix.Domain.Airport {
                 string windAndSpeeddDefaultValue = "000/00";
                 if (!string.IsNullOrEmpty(MetarText)) {
                     var windAndSpeeddRegEx =
-                        System.Text.RegularExpressions.Regex.Match(MetarText, @"\d{5}(G\d{1,2})?KT|MPS");
+                        System.Text.RegularExpressions.Regex.Match(MetarText, @"\d{5}(G\d{1,2})?(KT|MPS)");
                     if (windAndSpeeddRegEx.Success &&
                         windAndSpeeddRegEx.Length > 4) {
                         windAndSpeeddDefaultValue = windAndSpeeddRegEx.Value.Trim()
