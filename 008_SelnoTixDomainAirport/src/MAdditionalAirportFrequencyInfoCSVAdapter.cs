@@ -127,7 +127,7 @@ namespace SelnoTix.Domain.Airport
                     else if (!string.IsNullOrWhiteSpace(addInfo.AirportICAOCode))
                     {
                         ASLogManager.Instance
-                            .GetLogger(typeof(MAdditionalAirportInfoCSVAdapter))
+                            .GetLogger(typeof(MAdditionalAirportFrequencyInfoCSVAdapter))
                             .DebugFormat("Unable to parse additional airport information with ICAO identifier = {0}", addInfo.AirportICAOCode);
                     }
                 }
