@@ -37,7 +37,7 @@ namespace SelnoTix.FlightPlanning
 				{
 					if(searchCriteria.Length == 1)
 					{
-						weight = 1;
+						weight = airport.Name.StartsWith(searchCriteria) ? 0 : 1;
 					}
 				   else
 				   {
