@@ -29,11 +29,10 @@ namespace SelnoTix.NavigationDatabase.Entity
             ICAOCode = icaoCode;
             RestrictedAirspaceType = restrictedAirspaceType;
 
-            // These assignments replace the smallerShape and bufferedShape values just handed to
-            // the base constructor with empty geographies, so the stored shapes do not survive
-            // construction.
-            SmallerShape = new SqlGeography();
-            BufferedShape = new SqlGeography();
+            // These assignments keep the smallerShape and bufferedShape values just handed to
+            // the base constructor, so the stored shapes survive construction.
+            SmallerShape = smallerShape;
+            BufferedShape = bufferedShape;
         }
 
         public RestrictedAirspaceType RestrictedAirspaceType { get; set; }
