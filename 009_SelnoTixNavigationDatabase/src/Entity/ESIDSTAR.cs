@@ -265,7 +265,7 @@ namespace SelnoTix.NavigationDatabase.Entity
             foreach (var runway in RunwayConnections)
             {
                 if (!this.m_allPaths.ContainsKey(runway))
-                    this.m_allPaths.Add(runway, this.GetCompletePaths(runway));
+                    this.m_allPaths[runway] = this.GetCompletePaths(runway);
 
                 multiPaths.AddRange(this.m_allPaths[runway]);
             }
@@ -332,10 +332,9 @@ namespace SelnoTix.NavigationDatabase.Entity
                 {
                     foreach (var portion in path.Paths)
                     {
-                        // Each index is compared with its successor after any removal, so a run of
-                        // three coincident points keeps one extra copy. After RemoveAt(i + 1) the
-                        // old i + 2 has moved to i + 1, and the loop advances past it without a
-                        // check.
+                        // Each index is compared with its successor after any removal. After
+                        // RemoveAt(i + 1) the old i + 2 has moved to i + 1, so the index is
+                        // stepped back to compare it as well.
                         for (int i = 0; i < portion.Points.Count - 1; i++)
                         {
                             // Differences below Double.Epsilon only pass when the coordinates are
@@ -345,6 +344,7 @@ namespace SelnoTix.NavigationDatabase.Entity
                                 && (Math.Abs(portion.Points[i].Position.Longitude - portion.Points[i + 1].Position.Longitude) < Double.Epsilon))
                             {
                                 portion.RemoveAt(i + 1);
+                                i--;
                             }
                         }
                     }
@@ -609,11 +609,10 @@ namespace SelnoTix.NavigationDatabase.Entity
                 if (!newPaths.Any())
                     return null;
 
-                // Only the first sub-path is truncated at the point. The sub-paths after it, up to
-                // the one that contains the point, are kept whole.
-                newPath.Paths = new List<ESIDSTARPath>{GetPathEndingAt(newPaths.First(), sidPointIdentifier)};
-                if(newPaths.Count > 1)
-                    newPath.Paths.AddRange(newPaths.GetRange(1, newPaths.Count - 1));
+                // Only the last sub-path, the one that contains the point, is truncated at it.
+                // The sub-paths before it are kept whole.
+                newPath.Paths = newPaths.GetRange(0, newPaths.Count - 1);
+                newPath.Paths.Add(GetPathEndingAt(newPaths.Last(), sidPointIdentifier));
             }
             else
             {
