@@ -60,7 +60,7 @@ public class ESIDSTARMultiPartPath {
         foreach (ESIDSTARPath path in Paths) {
             int c = path.Count();
             if (c < count) { count = c; }
-            if (startIndex < count) { pathAndCountsToRemove.Add(i, count); }
+            if (startIndex < count) { pathAndCountsToRemove.Add(i, Math.Min(count, c - startIndex)); }
             i++;
         }
         List<int> indexList = pathAndCountsToRemove.Select(ppi => ppi.Key).ToList();
