@@ -38,10 +38,10 @@ namespace SelnoTix.NavigationDatabase.Entity
             Altitude2 = alt2;
 
             this.Id = id;
-            // Sets the shared counter rather than raising it, so later auto-numbered points
-            // continue from id + 1. Loading id 50 makes the next auto id 51, even if the counter
-            // was past that.
-            idCounter = id + 1;
+            // Raises the shared counter when needed, so later auto-numbered points
+            // continue past id. Loading id 50 makes the next auto id at least 51, and a counter
+            // already past that is kept.
+            idCounter = System.Math.Max(idCounter, id + 1);
         }
 
         #endregion Construction
