@@ -634,13 +634,13 @@ namespace SelnoTix.NavigationDatabase.Foundation
                                 var sidStarPart = dataReader.GetInt32(sidStarPartColumnOrd);
 
                                 // A part's collected points become its path only when the part id
-                                // changes. This relies on the ORDER BY sorting rows by SIDSTAR,
+                                // or the SIDSTAR changes. This relies on the ORDER BY sorting rows by SIDSTAR,
                                 // then by part, then by path Order. Without that sort, one part's
                                 // points would be split across several paths, and each later path
                                 // would overwrite the earlier one.
                                 if (sidStar != null &&
                                     sidstarPart != null &&
-                                    sidstarPart.Id != sidStarPart)
+                                    (sidstarPart.Id != sidStarPart || sidStar.Id != sidStarId))
                                 {
                                     // A new list is started for the next part, so the finished
                                     // path keeps its own list.
@@ -653,9 +653,10 @@ namespace SelnoTix.NavigationDatabase.Foundation
                                     sidStar.Id != sidStarId)
                                 {
                                     sidStar = sidStarCollection[sidStarId];
+                                    sidstarPart = null;
                                 }
 
-                                // Looked up again only when the part id changes.
+                                // Looked up again only when the part id or the SIDSTAR changes.
                                 // GetSidStarPartById may return null, and then every row of that
                                 // part is skipped until the id changes.
                                 if (sidstarPart == null ||
