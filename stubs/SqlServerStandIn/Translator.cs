@@ -1,6 +1,6 @@
 // Part of the SQL Server stand-in: turns the T-SQL forms that the suite's SQL uses into SQLite's:
 // [dbo].[X] and dbo.X, N'...', WITH (NOLOCK), SELECT [DISTINCT] TOP n, GETDATE()/GETUTCDATE(), ISNULL, LEN,
-// CONVERT(type, x), DATALENGTH, + beside a string literal (to ||), column.ToString() of a geography (Geography.cs), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, nvarchar(max)/varbinary(max) (to SQLite's
+// CONVERT(type, x) and TRY_CONVERT, DATALENGTH, + beside a string literal (to ||), column.ToString() of a geography (Geography.cs), SCOPE_IDENTITY()/@@IDENTITY, sys.tables/sys.columns, nvarchar(max)/varbinary(max) (to SQLite's
 // type name "nvarchar max", still read back as max), and (in Engine)
 // IF <condition> BEGIN ... END ELSE BEGIN ... END, USE and SET options. Everything else goes to SQLite as written.
 using System.Collections.Generic;
@@ -31,7 +31,7 @@ namespace SqlServerStandIn
         };
 
         private static readonly Regex s_Top = new Regex(@"^(\s*SELECT\s+(DISTINCT\s+)?)TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase);
-        private static readonly Regex s_Convert = new Regex(@"\bCONVERT\s*\(\s*(\w+)(\s*\([^)]*\))?\s*,", RegexOptions.IgnoreCase);
+        private static readonly Regex s_Convert = new Regex(@"\b(?:TRY_)?CONVERT\s*\(\s*(\w+)(\s*\([^)]*\))?\s*,", RegexOptions.IgnoreCase);
 
         public static string Translate(string statement)
         {

@@ -35,7 +35,7 @@ namespace SelnoTix.NavigationDatabase.Foundation
                 // numerically, for example 1, 2, 10, 100 instead of 1, 10, 100, 2. Grouping by
                 // Airway first keeps each airway's segments together and in path order, which the
                 // end-to-end merge relies on.
-                const string orderByDescriptionCode = " ORDER BY [AirwaySegment].[Airway], Convert(int, [AirwaySegment].[DescriptionCode]) asc",
+                const string orderByDescriptionCode = " ORDER BY [AirwaySegment].[Airway], TRY_CONVERT(int, [AirwaySegment].[DescriptionCode]) asc",
                              orderByOrder = " ORDER BY [AirwaySegment].[Airway], [AirwaySegment].[Order] asc";
 
                 using (SqlConnection conn = new SqlConnection(ConnectionString))
@@ -130,8 +130,8 @@ namespace SelnoTix.NavigationDatabase.Foundation
                             {
                                 // TryParse leaves order at 0 when the code is not a plain number,
                                 // such as a letter code, so those segments all get order 0.
-                                // GetString throws here if DescriptionCode is DBNull.
-                                short.TryParse(string.Intern(reader.GetString(aswDescriptionCodeI)), out order);
+                                // A DBNull DescriptionCode also leaves order at 0.
+                                if (!reader.IsDBNull(aswDescriptionCodeI)) { short.TryParse(string.Intern(reader.GetString(aswDescriptionCodeI)), out order); }
                             }
                             else
                             {
@@ -587,10 +587,11 @@ namespace SelnoTix.NavigationDatabase.Foundation
 
                 conn.Open();
 
-                // ExecuteScalar yields null when the airway has no segments yet, so the cast
-                // throws instead of returning 1; a DBNull Order throws as well. With orders 1, 2
-                // and 10 stored, the descending sort picks 10 and this returns 11.
-                return (int)cmd.ExecuteScalar() + 1;
+                // ExecuteScalar yields null when the airway has no segments yet, so this returns
+                // 1; a DBNull Order also gives 1. With orders 1, 2 and 10 stored, the descending
+                // sort picks 10 and this returns 11.
+                object result = cmd.ExecuteScalar();
+                return (result == null || result == DBNull.Value) ? 1 : (int)result + 1;
             }
         }
         #endregion
