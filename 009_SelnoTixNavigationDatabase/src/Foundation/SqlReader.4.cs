@@ -19,8 +19,8 @@ namespace SelnoTix.NavigationDatabase.Foundation
 		/// </summary>
 		public int GetNextAirwayId()
 		{
-			// Computes max(Id)+1 from the table. ExecuteScalar returns null on an empty table, so
-			// the int cast throws, and two callers in parallel can receive the same id.
+			// Computes max(Id)+1 from the table. ExecuteScalar returns null on an empty table, which
+			// counts as 0, and two callers in parallel can receive the same id.
 			using (SqlConnection connection = new SqlConnection(ConnectionString))
 			{
 				using (SqlCommand command = new SqlCommand())
@@ -30,7 +30,7 @@ namespace SelnoTix.NavigationDatabase.Foundation
 					connection.Open();
 					// With an existing top id of 41 this returns 42; an id of int.MaxValue wraps
 					// to a negative value in an unchecked context.
-					int maxAirwayId = (int)command.ExecuteScalar();
+					int maxAirwayId = Convert.ToInt32(command.ExecuteScalar());
 					return maxAirwayId + 1;
 				}
 			}
@@ -51,9 +51,9 @@ namespace SelnoTix.NavigationDatabase.Foundation
 					command.Connection = connection;
 					command.CommandText = "SELECT Top 1 [Id] FROM AirwaySegment ORDER BY [Id] Desc";
 					connection.Open();
-					// The same rules apply as for airways: an empty AirwaySegment table makes the
-					// cast throw, and the id is not reserved until it is inserted.
-					int maxASegId = (int)command.ExecuteScalar();
+					// The same rules apply as for airways: an empty AirwaySegment table yields 1,
+					// and the id is not reserved until it is inserted.
+					int maxASegId = Convert.ToInt32(command.ExecuteScalar());
 					return maxASegId + 1;
 				}
 			}
