@@ -615,9 +615,11 @@ namespace SelnoTix.NavigationDatabase.Foundation
                                 identifierList.Add(string.Intern(reader.GetString(identifierColumnId)));
                             }
                             // The last group is flushed after the loop. When the query returns no
-                            // rows, this adds a single entry keyed by the empty starting value,
-                            // holding a null list.
-                            procedureList.Add(currentAirport, identifierList);
+                            // rows, nothing is added.
+                            if (identifierList != null)
+                            {
+                                procedureList.Add(currentAirport, identifierList);
+                            }
                         }
                     }
                     m_Log.Debug("Finished loading SIDSTAR identifiers for all airports");
@@ -691,9 +693,12 @@ namespace SelnoTix.NavigationDatabase.Foundation
                                 }
                                 identifierList.Add(string.Intern(reader.GetString(identifierColumnId)));
                             }
-                            // The last group is flushed after the loop. With no rows, the entry
-                            // holds a null list under the empty starting value.
-                            procedureList.Add(currentAirport, identifierList);
+                            // The last group is flushed after the loop. With no rows, nothing is
+                            // added.
+                            if (identifierList != null)
+                            {
+                                procedureList.Add(currentAirport, identifierList);
+                            }
                         }
                     }
                     m_Log.Debug("Finished loading SIDSTAR identifiers for all airports");
@@ -817,12 +822,12 @@ namespace SelnoTix.NavigationDatabase.Foundation
                                 // Each airport gets its own identifier-to-point-list dictionary.
                                 arrivalPointList.Add(airportId, new Dictionary<string, List<int>>());
                                 currentAirportId = airportId;
+                                currentStarIdentifier = string.Empty;
                             }
 
                             string starIdentifier = string.Intern(reader.GetString(starIdentifierColumnId));
-                            // The current identifier is tracked across airports and is not reset
-                            // when the airport changes. The ContainsKey checks below keep a
-                            // missing entry from throwing.
+                            // The current identifier is reset when the airport changes. The
+                            // ContainsKey checks below keep a missing entry from throwing.
                             if (string.IsNullOrEmpty(currentStarIdentifier) || starIdentifier != currentStarIdentifier)
                             {
                                 if (arrivalPointList.ContainsKey(airportId))
