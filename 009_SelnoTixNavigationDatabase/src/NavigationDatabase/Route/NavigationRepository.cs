@@ -17,6 +17,7 @@ namespace SelnoTix.NavigationDatabase.Route
         private readonly object m_AirportIdToArrPoints_LockObject = new object();
         private readonly object m_AirportIdToApproach_LockObject = new object();
         private readonly object m_LoadSRSRouteItems_LockObject = new object();
+        private readonly object m_PointAirwayCollection_LockObject = new object();
 
         private Dictionary<int, string> pointAirwayCollection;
         private SqlReader m_SqlReader;
@@ -283,17 +284,20 @@ namespace SelnoTix.NavigationDatabase.Route
         /// </summary>
         public string GetAirwaysFromPointId(int pointId)
         {
-            if (pointAirwayCollection == null)
+            lock (m_PointAirwayCollection_LockObject)
             {
-                GeneratePointAirwayCollection();
-            }
+                if (pointAirwayCollection == null)
+                {
+                    GeneratePointAirwayCollection();
+                }
 
-            if (!pointAirwayCollection.ContainsKey(pointId))
-            {
-                return string.Empty;
-            }
+                if (!pointAirwayCollection.ContainsKey(pointId))
+                {
+                    return string.Empty;
+                }
 
-            return pointAirwayCollection[pointId];
+                return pointAirwayCollection[pointId];
+            }
         }
 
         /// <summary>
