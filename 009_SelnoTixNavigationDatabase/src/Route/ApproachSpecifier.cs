@@ -168,7 +168,9 @@ namespace SelnoTix.NavigationDatabase.Route
                                                     && a.RunwayIdentifier == approach.RunwayIdentifier
                                                     && a.EnroutePoint == point))
                             {
-                                finalApproaches.Add(approach);
+                                var approachWrapper = approach as SidStarWrapper;
+                                var sidStarPath = new SidStarWrapper(approachWrapper.SidStar, approachWrapper.Runway, point);
+                                finalApproaches.Add(sidStarPath);
                             }
                         }
                     }
@@ -249,7 +251,7 @@ namespace SelnoTix.NavigationDatabase.Route
                             }
                         
                         }
-                        else if (approach.Path.Any() && approach.Path.FirstPoint().Identifier == starPoint)
+                        else if (approach.Path != null && approach.Path.Any() && approach.Path.FirstPoint().Identifier == starPoint)
                         {
                             finalApproaches.Add(approach);
                         }
