@@ -31,7 +31,10 @@ namespace SelnoTix.OverflightCost.Packaging.Core {
         /// <param name="value">The value to create hash from</param>
         /// <param name="cryptoTransformFactory">The function used to create the <see cref="ICryptoTransform"/> from computed key and iv</param>
         protected static ICryptoTransform CreateCryptoTransform(string value, Func<byte[], byte[], ICryptoTransform> cryptoTransformFactory) {
-            var bytes = hasher.ComputeHash(Encoding.ASCII.GetBytes(value));
+            byte[] bytes;
+            lock (hasher) {
+                bytes = hasher.ComputeHash(Encoding.ASCII.GetBytes(value));
+            }
             var key = new byte[KEY_SIZE];
             var iv = new byte[KEY_SIZE];
             Buffer.BlockCopy(bytes, 0, key, 0, KEY_SIZE);
