@@ -111,7 +111,7 @@ namespace SelnoTix.OverflightCost.XmlSource
         }
 
         /// <summary>
-        /// Category is not written, so reading this output back gives every authority the Country
+        /// Category is written as its enum name, so reading this output back keeps each authority's
         /// category.
         /// </summary>
         private AuthoritySchema.Authority CreateXmlAuthority(Authority authority)
@@ -120,6 +120,7 @@ namespace SelnoTix.OverflightCost.XmlSource
             {
                 Name = authority.Name,
                 Code = authority.Code,
+                Category = authority.Category.ToString(),
                 Countries = authority.CountryCodes,
                 Rules = authority.RootRules.Select(x => CreateXmlRule(x)).ToArray()
             };
