@@ -72,9 +72,9 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 }
 
                 // Both sides are lower-cased with the invariant culture, so "ABC" and "abc" match;
-                // a null field or null search value throws here.
+                // a null field does not match, and a null search value throws here.
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant() == value.ToLowerInvariant());
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant() == value.ToLowerInvariant());
 #endregion
             };
         }
@@ -98,10 +98,10 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                         .Any(p => (string)p.GetValue(obj) != value);
                 }
 
-                // The same lower-casing as in StringEquals is used, so a null field or null search
-                // value throws.
+                // The same lower-casing as in StringEquals is used, so a null field differs and a
+                // null search value throws.
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant() != value.ToLowerInvariant());
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant() != value.ToLowerInvariant());
                 #endregion
             };
         }
@@ -113,7 +113,8 @@ namespace SelnoTix.Utilities.GenericSearchEngine
         /// <param name="value">The value.</param>
         private static Func<T, bool> StringContains(string propertyName, string value, bool isSearchCaseInsensitive)
         {
-            // A null field value throws when Contains is called on it, in both case modes.
+            // A null field value throws when Contains is called on it in the case-sensitive mode;
+            // in the case-insensitive mode it does not match.
             return obj =>
             {
             #region ExtendedProperties
@@ -131,7 +132,7 @@ namespace SelnoTix.Utilities.GenericSearchEngine
 
                 // Both sides are lowered before the substring test, so "Hello" contains "ELL".
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant().Contains(value.ToLowerInvariant()));
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant().Contains(value.ToLowerInvariant()) == true);
             #endregion
             };
         }
@@ -161,7 +162,7 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 }
 
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant().Contains(value.ToLowerInvariant()) == false);
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant().Contains(value.ToLowerInvariant()) != true);
             #endregion
             };
         }
@@ -191,7 +192,7 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 }
 
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant().StartsWith(value.ToLowerInvariant()));
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant().StartsWith(value.ToLowerInvariant()) == true);
             #endregion
             };
         }
@@ -217,7 +218,7 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 }
 
                 return properties
-                    .Any(p => ((string)p.GetValue(obj)).ToLowerInvariant().EndsWith(value.ToLowerInvariant()));
+                    .Any(p => ((string)p.GetValue(obj))?.ToLowerInvariant().EndsWith(value.ToLowerInvariant()) == true);
             #endregion
             };
         }
@@ -472,6 +473,8 @@ namespace SelnoTix.Utilities.GenericSearchEngine
         /// </summary>
         public int CurrentId { get; private set; }
 
+        private bool hasCurrent;
+
         /// <summary>
         /// Gets the search list.
         /// </summary>
@@ -505,9 +508,9 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 return default(T);
             }
 
-            // After a match the search starts just past it: with CurrentId 5 it starts at 6; at 0
-            // it starts at 0 so a record with Id 0 can still be found.
-            var startId = CurrentId > 0 ? CurrentId + 1 : CurrentId;
+            // After a match the search starts just past it: with CurrentId 5 it starts at 6; with
+            // no previous match it starts at 0 so a record with Id 0 can still be found.
+            var startId = hasCurrent ? CurrentId + 1 : CurrentId;
 
             // Records are ordered by Id each call, so stepping follows Id order whatever the list
             // order is.
@@ -516,8 +519,9 @@ namespace SelnoTix.Utilities.GenericSearchEngine
                 .Where(i => i.Id >= startId).FirstOrDefault(searchPredicate);
 
             // No match resets to 0, so the next call wraps to the start; a match on a record with
-            // Id 0 also looks like a reset.
+            // Id 0 also leaves CurrentId at 0.
             CurrentId = u?.Id ?? 0;
+            hasCurrent = u != null;
             return u;
         }
 
@@ -542,6 +546,7 @@ namespace SelnoTix.Utilities.GenericSearchEngine
         public void Reset()
         {
             CurrentId = 0;
+            hasCurrent = false;
         }
 
     }
