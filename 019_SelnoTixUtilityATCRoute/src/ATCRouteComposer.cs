@@ -82,7 +82,7 @@ namespace SelnoTix.Utility.ATCRoute
 						atclist.Add("DCT");
 					}
 				}
-				else if (!areWithAirway)
+				else if (!areWithAirway || routePoint.Connection != points[i - 1].Connection)
 				{
 					areWithAirway = true;
 					string tempPointName = routePoint.Identifier;
