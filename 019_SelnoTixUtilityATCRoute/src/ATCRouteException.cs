@@ -106,7 +106,7 @@ namespace SelnoTix.Utility.ATCRoute
         /// </summary>
         public static ATCRouteException SIDExceptionEmptySID(string sid, string next)
         {
-            throw new ATCRouteException(SIDEmptySID, string.Format("Error resolving SID {0} connecting to {1}", sid, next));
+            return new ATCRouteException(SIDEmptySID, string.Format("Error resolving SID {0} connecting to {1}", sid, next));
         }
 
         public static ATCRouteException NAVPointExceptionPointNotFound(string ident)
