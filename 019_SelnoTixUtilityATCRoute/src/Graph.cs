@@ -126,8 +126,8 @@ namespace SelnoTix.Utility.ATCRoute
         }
 
         /// <summary>
-        /// Drops the current leaves and unlinks them from parents, scanning back from the end; the
-        /// scan for one leaf stops at the first non-leaf node that did not point to it.
+        /// Drops the current leaves and unlinks them from every node that points to them, so the
+        /// tails of all alternative chains become leaves again.
         /// </summary>
         public void RemoveLastStep()
         {
@@ -143,7 +143,7 @@ namespace SelnoTix.Utility.ATCRoute
 
                         if (!hasChild)
                         {
-                            break;
+                            continue;
                         }
                     }
                 }
@@ -199,6 +199,11 @@ namespace SelnoTix.Utility.ATCRoute
                     } 
                 }
 
+
+                if (lowestCostNode == null)
+                {
+                    break;
+                }
 
                 foreach (var item in lowestCostNode.Neighbours)
                 {
