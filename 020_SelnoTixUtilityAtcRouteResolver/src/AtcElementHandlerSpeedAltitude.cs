@@ -28,10 +28,10 @@ namespace SelnoTix.Utility.AtcRouteResolver
         private static readonly Regex rexSpeedAltitudeChange = new Regex(@"/(?:[NK][0-9]{4}|M[0-9]{3})?(?:[FA][0-9]{3}|[SM][0-9]{4}|VFR)$", RegexOptions.Compiled | RegexOptions.IgnoreCase);
 
         /// <summary>
-        /// Unanchored, so it also finds a speed after a slash in an element such as
-        /// POINT/N0450F350.
+        /// Starts at the token start or after a slash and must be followed by the trailing level,
+        /// so it also finds a speed after a slash in an element such as POINT/N0450F350.
         /// </summary>
-        private static readonly Regex rexSpeed = new Regex(@"(?:[NK][0-9]{4}|M[0-9]{3})", RegexOptions.Compiled | RegexOptions.IgnoreCase);
+        private static readonly Regex rexSpeed = new Regex(@"(?<=^|/)(?:[NK][0-9]{4}|M[0-9]{3})(?=(?:[FA][0-9]{3}|[SM][0-9]{4}|VFR)$)", RegexOptions.Compiled | RegexOptions.IgnoreCase);
         /// <summary>
         /// Anchored to the end, so only the trailing level counts. "M" with four digits is a metric
         /// altitude here, while "M" with three digits is a Mach speed.
