@@ -45,7 +45,7 @@ namespace SelnoTix.Utility.AtcRouteResolver
                 return res;
 
             // current flight level could be acceptable providing certain allowance
-            if (IsWithinLimits(currFL - altitudeChangeTolerance, currLowerLimit, currUpperLimit) || IsWithinLimits(currFL + altitudeChangeTolerance, currLowerLimit, currUpperLimit))
+            if (IsWithinLimits(currFL, currLowerLimit - altitudeChangeTolerance, currUpperLimit + altitudeChangeTolerance))
                 return res;
 
             // the aircraft will be able to achieve a certain flight level change by departing the previous waypoint or airport
