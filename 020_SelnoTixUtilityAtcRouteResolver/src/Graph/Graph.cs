@@ -153,7 +153,7 @@ namespace SelnoTix.Utility.AtcRouteResolver.Graph
                     {
                         if (!nodes[i - 1].RemoveNeighbour(datanode))
                         {
-                            break;
+                            continue;
                         }
                     }
                 }
@@ -199,6 +199,11 @@ namespace SelnoTix.Utility.AtcRouteResolver.Graph
                         lowestCost = node.LowestCost;
                         current = node;
                     }
+                }
+
+                if (current == null)
+                {
+                    break;
                 }
 
                 foreach (Neighbour<T> neighbour in current.Neighbours)
