@@ -925,18 +925,17 @@ namespace SelnoTix.Utility.AutoFastrouting
                 return retval;
             }
 
-            // Drops the leading four characters, e.g. "EDDF DCT X" becomes "X" after trimming
+            // Drops the leading departure identifier, e.g. "EDDF DCT X" becomes "X" after trimming
             // "EDDF" and the leading "DCT".
             if (retval.StartsWith(route.DepartureAirport.Identifier))
             {
-                retval = retval.Substring(4).Trim();
+                retval = retval.Substring(route.DepartureAirport.Identifier.Length).Trim();
             }
 
-            // Drops the trailing four characters when the string ends with the destination
-            // identifier.
+            // Drops the trailing destination identifier when the string ends with it.
             if (!string.IsNullOrEmpty(retval) && retval.EndsWith(route.DestinationAirport.Identifier))
             {
-                retval = retval.Substring(0, retval.Length - 4).Trim();
+                retval = retval.Substring(0, retval.Length - route.DestinationAirport.Identifier.Length).Trim();
             }
 
             return retval;
@@ -1091,6 +1090,7 @@ namespace SelnoTix.Utility.AutoFastrouting
             var connection = RouteConnectionType.DCT.ToString();
             var distance = SelnoTix.Utility.ASUnits.Length.ASLength.Create(new SelnoTix.Utility.ASUnits.Length.NauticalMile(), 0);
 
+            IPoint previousPoint = null;
             foreach (ESRSRouteItem item in srsData.SRSRouteItems)
             {
                 IPoint point = item.Point;
@@ -1099,7 +1099,8 @@ namespace SelnoTix.Utility.AutoFastrouting
                     // The distance accumulates across every point passed since the last emitted
                     // leg. On an airway stretch it therefore holds the whole stretch, e.g. 12 + 18
                     // NM gives 30 NM for one leg.
-                    distance = SelnoTix.Utility.ASUnits.Length.ASLength.Create(new SelnoTix.Utility.ASUnits.Length.NauticalMile(), distance.In(new SelnoTix.Utility.ASUnits.Length.NauticalMile()) + CalculateDistance(segment.FromPoint, point).In(new NauticalMile()));
+                    distance = SelnoTix.Utility.ASUnits.Length.ASLength.Create(new SelnoTix.Utility.ASUnits.Length.NauticalMile(), distance.In(new SelnoTix.Utility.ASUnits.Length.NauticalMile()) + CalculateDistance(previousPoint ?? segment.FromPoint, point).In(new NauticalMile()));
+                    previousPoint = point;
 
                     // The connection leaving a point is taken from the word that follows the
                     // point's identifier in the SRS route text.
