@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 using SelnoTix.Legacy.AutorouteClasses;
@@ -556,9 +557,9 @@ namespace SelnoTix.Utility.AutoFastrouting
             }
 
             double frequencyValue = double.MinValue;
-            // This overload parses with the current culture, so a value like "118,5" parses only
-            // under a culture that uses a comma as the decimal separator.
-            bool parsedOk = double.TryParse(frequency, out frequencyValue);
+            // Parsing uses the invariant culture, so a dot is the decimal separator whatever the
+            // server culture is.
+            bool parsedOk = double.TryParse(frequency, NumberStyles.Float, CultureInfo.InvariantCulture, out frequencyValue);
             if (!parsedOk)
             {
                 return float.MinValue;
