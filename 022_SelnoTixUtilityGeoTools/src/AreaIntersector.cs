@@ -57,7 +57,7 @@ namespace SelnoTix.Utility.GeoTools
                 geoLine = geoLine.MakeValid();
             }
 
-            SqlGeography unionGeo = new SqlGeography();
+            SqlGeography unionGeo = SqlGeography.STGeomFromText(new SqlChars("GEOMETRYCOLLECTION EMPTY"), Srid);
             SqlString linestring = new SqlString("LINESTRING");
             SqlString mlinestring = new SqlString("MULTILINESTRING");
 
@@ -1012,7 +1012,7 @@ namespace SelnoTix.Utility.GeoTools
             // its exit.
             if (pointsInArea.Count > 2)
             {
-                GeoToolsException.GeoToolsException_IntersectionError_LineError(pointsInArea.Count());
+                throw GeoToolsException.GeoToolsException_IntersectionError_LineError(pointsInArea.Count());
             }
             else if (pointsInArea.Count == 0)
             {

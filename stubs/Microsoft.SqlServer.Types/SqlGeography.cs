@@ -49,7 +49,7 @@ namespace Microsoft.SqlServer.Types
             return s.IsNull ? Null : STGeomFromText(new SqlChars(s), 4326);
         }
 
-        internal static SqlGeography STGeomFromText(SqlChars geographyTaggedText, int srid)
+        public static SqlGeography STGeomFromText(SqlChars geographyTaggedText, int srid)
         {
             if (geographyTaggedText == null || geographyTaggedText.IsNull)
                 return Null;
