@@ -24,10 +24,10 @@ namespace SelnoTix.Utility.OceanicTrackParser.ExtensionMethods
             int latDegrees = (int)position.Latitude;
             // Casts truncate toward zero, so minutes drop seconds and keep the sign of the
             // coordinate; 52.75 gives 52 and 45, -52.75 gives -52 and -45.
-            int latMinutes = (int)(60 * (position.Latitude - latDegrees));
+            int latMinutes = (int)(60 * ((decimal)position.Latitude - latDegrees));
 
             int longDegrees = (int)position.Longitude;
-            int longMinutes = (int)(60 * (position.Longitude - longDegrees));
+            int longMinutes = (int)(60 * ((decimal)position.Longitude - longDegrees));
 
             string longDirection;
             string latDirection;
