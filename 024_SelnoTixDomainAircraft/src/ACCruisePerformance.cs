@@ -53,9 +53,10 @@ namespace SelnoTix.Domain.Aircraft
 		
 		public override int GetHashCode()
 		{
-			// Throws when FuelBurnPrHour hashes to zero, and a null Speed or FuelBurnPrHour also
-			// throws.
-			return Speed.GetHashCode() % FuelBurnPrHour.GetHashCode();
+			// Combines the hashes of Speed and FuelBurnPrHour; a null property counts as zero.
+			int speedHash = object.ReferenceEquals(Speed, null) ? 0 : Speed.GetHashCode();
+			int fuelHash = object.ReferenceEquals(FuelBurnPrHour, null) ? 0 : FuelBurnPrHour.GetHashCode();
+			return unchecked(speedHash * 31 + fuelHash);
 		}
 	}
 }
