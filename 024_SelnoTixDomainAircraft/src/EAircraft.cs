@@ -219,7 +219,7 @@ namespace SelnoTix.Domain.Aircraft
 
         public override int GetHashCode()
         {
-            return this.TailNumber.GetHashCode();
+            return this.Name == null ? 0 : StringComparer.CurrentCultureIgnoreCase.GetHashCode(this.Name);
         }
 
         /// <summary>
