@@ -188,9 +188,9 @@ namespace SelnoTix.Domain.Aircraft
             var value1Weight1 = GetNearestLowerValue(weight1, point); ;
             var value1Weight2 = GetNearestHigherValue(weight2, point);
 
-            // If either weight has no stored level on the needed side of the point, default(T) is
-            // returned.
-            if(value1Weight1.Key == null || value1Weight2.Key == null)
+            // If either weight has no stored level on the needed side of the point, and the lower
+            // weight does not hold the point itself, default(T) is returned.
+            if((value1Weight1.Key == null && !performanceData[weight1].ContainsKey(point)) || value1Weight2.Key == null)
             {
                 return default(T);
             }
