@@ -417,8 +417,8 @@ namespace SelnoTix.Domain.Aircraft
             // Load the pax compartments
             EPaxCompartmentList oldPaxCompartmentList = (EPaxCompartmentList)oldStructure.PaxCompartmentList;
             EPaxCompartmentList newPaxCompartmentList = ((EPaxCompartmentList)newStructure.PaxCompartmentList);
-            // Standard luggage is off while passengers are copied. Afterwards it is always set to
-            // true, whatever the old state had.
+            // Standard luggage is off while passengers are copied. Afterwards it is set to the
+            // old state's value.
             newStructure.PaxCompartmentList.StandardLuggageEnabled = false;
 
             foreach (EPaxCompartment oldPaxCompartment in oldPaxCompartmentList)
@@ -449,7 +449,7 @@ namespace SelnoTix.Domain.Aircraft
 
                 }
             }
-            newStructure.PaxCompartmentList.StandardLuggageEnabled = true;
+            newStructure.PaxCompartmentList.StandardLuggageEnabled = oldStructure.PaxCompartmentList.StandardLuggageEnabled;
 
 
             // Load the crew compartments
@@ -755,8 +755,10 @@ namespace SelnoTix.Domain.Aircraft
         {
             if (this.Structure != null)
             {
-                (this.Structure as EStructure).TransactionController = this.TransactionController;
+                (this.Structure as EStructure).TransactionController = subject;
             }
+            if (m_currentConfiguration != null)
+                m_currentConfiguration.TransactionController = subject;
 
             return true;
         }
