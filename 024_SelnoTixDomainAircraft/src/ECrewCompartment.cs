@@ -141,8 +141,8 @@ namespace SelnoTix.Domain.Aircraft
 		}
 
 		/// <summary>
-		/// Free only while no crew is assigned; a single crew member fills the compartment.
+		/// Free while fewer crew are assigned than the specification has crew roles.
 		/// </summary>
-		public override bool HasFreeSpace => TotalCrew() == 0;
+		public override bool HasFreeSpace => TotalCrew() < CrewRoles.Count;
 	}
 }
