@@ -85,9 +85,8 @@ namespace SelnoTix.Domain.Aircraft
         {
             foreach (ECrewCompartment compartment in this)
             {
-                // Removes while enumerating GetCrew, which is only sound if GetCrew returns a
-                // separate collection.
-                foreach (IECrew crew in compartment.GetCrew())
+                // Removes while enumerating a copy of GetCrew, so the live collection may change.
+                foreach (IECrew crew in compartment.GetCrew().ToList())
                 {
                     compartment.RemoveCrew(crew);
                 }
