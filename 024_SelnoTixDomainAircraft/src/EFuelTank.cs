@@ -125,7 +125,7 @@ namespace SelnoTix.Domain.Aircraft
                     }
                     else
                     {
-                        string error = String.Format(StringRessource.ERR_EXCEEDED_ALLOWED_FUEL_BALLAST_AMOUNT, CurrentFuelAmount, value,"Ballast");
+                        string error = String.Format(StringRessource.ERR_EXCEEDED_ALLOWED_FUEL_BALLAST_AMOUNT, CurrentBallastAmount, value,"Ballast");
 
                         throw new ASAircraftConstraintException(SeverityLevel.Critical, error, new ArgumentOutOfRangeException(), this);
                     }
@@ -243,9 +243,9 @@ namespace SelnoTix.Domain.Aircraft
 
             // The fuel amount is replaced, not added to. For an empty tank of 5000 with 6000 to
             // place, fuel becomes 5000 and 1000 is returned.
-            if (fuelLeft > this.GetRemainingCapacity())
+            if (fuelLeft > this.GetRemainingCapacity() + this.CurrentFuelAmount)
             {
-                this.CurrentFuelAmount = this.GetRemainingCapacity();
+                this.CurrentFuelAmount = this.GetRemainingCapacity() + this.CurrentFuelAmount;
                 // The amount actually stored is deducted, after the setter has accepted it.
                 fuelLeft -= this.CurrentFuelAmount;
             }
