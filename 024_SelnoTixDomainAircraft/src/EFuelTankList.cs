@@ -172,7 +172,8 @@ namespace SelnoTix.Domain.Aircraft
         {
             using (ASAutoOperationTransaction transaction = new ASAutoOperationTransaction(this, "Setting Fuel"))
             {
-                // Added on top of existing ballast without emptying first, unlike SetFuel.
+                // Existing ballast is cleared first, like SetFuel does for fuel.
+                emptyTanks(TankEmptyType.OnlyBallast);
                 this.fuelStrategy.TryAddBallastFuel(ballastFuel);
                 transaction.Commit();
             }
