@@ -289,8 +289,8 @@ namespace SelnoTix.Domain.Aircraft
         {
             get
             {
-                // Negative free seats, after overfilling, still count as free space here.
-                return this.NumberOfFreeSeats != 0;
+                // Negative free seats, after overfilling, count as no free space here.
+                return this.NumberOfFreeSeats > 0;
             }
         }
 
