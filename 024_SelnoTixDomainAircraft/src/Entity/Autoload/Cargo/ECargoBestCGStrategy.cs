@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.Aircraft.Entity.Autoload.Cargo
             ASMass remainingWeight = weighToAdd;
             while (remainingWeight != ASMass.Create())
             {
-                ECargoCompartment compartment = ChooseCompartment(weighToAdd);
+                ECargoCompartment compartment = ChooseCompartment(remainingWeight);
 
                 if(compartment == null)
                 {
