@@ -21,7 +21,9 @@ namespace SelnoTix.Domain.Aircraft
 		/// <summary>
 		/// Deviation 0 is never stored; every level implicitly has it.
 		/// </summary>
+		[YAXSerializableField]
 		private ISet<ASFlightLevel> levelList;
+		[YAXSerializableField]
 		private ISet<int> m_ISADeriviations;
 		
 		/// <summary>

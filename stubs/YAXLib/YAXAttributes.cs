@@ -28,6 +28,14 @@ namespace YAXLib
     }
 
     /// <summary>
+    /// The field or property is written when its class writes only attributed fields.
+    /// </summary>
+    [AttributeUsage(AttributeTargets.Property | AttributeTargets.Field)]
+    public class YAXSerializableFieldAttribute : Attribute
+    {
+    }
+
+    /// <summary>
     /// The member is not written.
     /// </summary>
     [AttributeUsage(AttributeTargets.Property | AttributeTargets.Field)]
