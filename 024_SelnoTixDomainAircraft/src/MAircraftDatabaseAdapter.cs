@@ -52,8 +52,11 @@ namespace SelnoTix.Domain.Aircraft
                 
                 using (SqlDataReader reader = command.ExecuteReader())
                 {
-                    reader.Read();
                     IEAircraft ret = null;
+                    if (!reader.Read())
+                    {
+                        return ret;
+                    }
                     if((bool)reader["containsLegacyData"]) {
                         YAXSerializer serializer = new YAXSerializer(typeof(EAC6Aircraft));
                         string data = (string)reader["EntityData"];
