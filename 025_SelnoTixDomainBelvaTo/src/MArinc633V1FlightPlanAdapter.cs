@@ -44,7 +44,11 @@ namespace SelnoTix.Domain.BelvaTo
 				// The embedded main log is written to the file as Base64 together with its code
 				// page. Here it is restored to plain text in place, so callers receive a readable
 				// Any element.
-				flightPlan.Any.InnerText = ConvertDataFromBase64(flightPlan.Any);
+				var convertedText = ConvertDataFromBase64(flightPlan.Any);
+				if (convertedText != flightPlan.Any.InnerText)
+				{
+					flightPlan.Any.InnerText = convertedText;
+				}
 			}
 			return flightPlan;
 		}
@@ -192,7 +196,7 @@ namespace SelnoTix.Domain.BelvaTo
 						{
 							// "@@START name ..." opens a group. Only the first word becomes the
 							// element name, and any text after it is dropped from the element. The
-							// full remainder is kept in lastValidStart, which later prefixes the
+							// same first word is kept in lastValidStart, which later prefixes the
 							// child element names.
 							if (columns.ToUpper().StartsWith("@@START"))
 							{
@@ -206,7 +210,8 @@ namespace SelnoTix.Domain.BelvaTo
 									splitPosition = lastValidStart.Length;
 								}
 
-								lastXmlNode = doc.CreateElement(lastValidStart.Substring(0, splitPosition), Arinc633NameSpace);
+								lastValidStart = lastValidStart.Substring(0, splitPosition);
+								lastXmlNode = doc.CreateElement(lastValidStart, Arinc633NameSpace);
 								lastXmlNode.InnerText = "";
 								mainlogNodes.Add(lastXmlNode);
 							}
@@ -636,35 +641,35 @@ namespace SelnoTix.Domain.BelvaTo
 					var mainLogWindComponent = GetValueFromMainlog(mainLogParser, null, "WC");
 					if (!string.IsNullOrEmpty(mainLogWindComponent))
 					{
-						fRInfoAverageWindComponent.Value = (float)Convert.ToDouble(mainLogWindComponent);
+						fRInfoAverageWindComponent.Value = (float)Convert.ToDouble(mainLogWindComponent.Replace(',', '.'), CultureInfo.InvariantCulture);
 						fRInfoAverageWindComponent.Unit = speedUnitType.kt;
 					}
 
 					var mainLogIsa = GetValueFromMainlog(mainLogParser, null, "ISA");
 					if (!string.IsNullOrEmpty(mainLogIsa))
 					{
-						fRInfoAverageISADeviation.Value = (float)Convert.ToDouble(mainLogIsa);
+						fRInfoAverageISADeviation.Value = (float)Convert.ToDouble(mainLogIsa.Replace(',', '.'), CultureInfo.InvariantCulture);
 						fRInfoAverageISADeviation.Unit = temperatureUnitType.C;
 					}
 
 					var mainLogDistDest = GetValueFromMainlog(mainLogParser, null, "DISTDEST");
 					if (!string.IsNullOrEmpty(mainLogDistDest))
 					{
-						fRInfoGroundDistance.Value = (float)Convert.ToDouble(mainLogDistDest);
+						fRInfoGroundDistance.Value = (float)Convert.ToDouble(mainLogDistDest.Replace(',', '.'), CultureInfo.InvariantCulture);
 						fRInfoGroundDistance.Unit = distanceUnitType.NM;
 					}
 
 					var mainLogAsd = GetValueFromMainlog(mainLogParser, null, "CALVELIA");
 					if (!string.IsNullOrEmpty(mainLogAsd))
 					{
-						fRInfoAirDistance.Value = (float)Convert.ToDouble(mainLogAsd);
+						fRInfoAirDistance.Value = (float)Convert.ToDouble(mainLogAsd.Replace(',', '.'), CultureInfo.InvariantCulture);
 						fRInfoAirDistance.Unit = distanceUnitType.NM;
 					}
 
 					var mainLogGcd = GetValueFromMainlog(mainLogParser, null, "GCD");
 					if (!string.IsNullOrEmpty(mainLogGcd))
 					{
-						fRInfoGreatCircleDistance.Value = (float)Convert.ToDouble(mainLogGcd);
+						fRInfoGreatCircleDistance.Value = (float)Convert.ToDouble(mainLogGcd.Replace(',', '.'), CultureInfo.InvariantCulture);
 						fRInfoGreatCircleDistance.Unit = distanceUnitType.NM;
 					}
 				}
@@ -775,9 +780,8 @@ namespace SelnoTix.Domain.BelvaTo
 				{
 					AlternateRouteData altRAlt1Data = CreateAlternateRoute(flightLog.Alternate1Sequence as EFlightSequence, flightLog.Parrent.ALT1);
 					// CreateAlternateRoute leaves WaypointDataList null when the sequence has no
-					// usable events. In that case this Count access throws instead of skipping the
-					// route information.
-					if (altRAlt1Data.WaypointsData.WaypointDataList.Count > 0)
+					// usable events. In that case the route information is skipped.
+					if (altRAlt1Data.WaypointsData.WaypointDataList?.Count > 0)
 					{
 						// The route description comes from the ATCA1 or ATCA2 main log value. A
 						// null parser gives a null description, while the distance is still set.
@@ -790,7 +794,7 @@ namespace SelnoTix.Domain.BelvaTo
 				if (flightLog.Parrent.ALT2 != null && flightLog.Alternate2Sequence != null)
 				{
 					AlternateRouteData altR2Alt2Data = CreateAlternateRoute(flightLog.Alternate2Sequence as EFlightSequence, flightLog.Parrent.ALT2);
-					if (altR2Alt2Data.WaypointsData.WaypointDataList.Count > 0)
+					if (altR2Alt2Data.WaypointsData.WaypointDataList?.Count > 0)
 					{
 						altR2Alt2Data.RouteInformationData = CreateAlternateRouteInformationData(((float)eFlightLog.ALT2Distance.BaseValue), GetValueFromMainlog(mainLogParser, null, "ATCA2"));
 					}
