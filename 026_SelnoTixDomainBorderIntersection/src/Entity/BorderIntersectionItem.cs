@@ -154,6 +154,7 @@ namespace SelnoTix.Domain.BorderIntersection.Entity
                 if (_permit == value) return;
                 _permit = value;
                 RaisePropertyChanged(nameof(Permit));
+                OnPermitChanged();
             }
         }
 
