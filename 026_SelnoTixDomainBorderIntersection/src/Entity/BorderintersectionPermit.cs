@@ -53,9 +53,10 @@ namespace SelnoTix.Domain.BorderIntersection.Entity
         /// </summary>
         public bool Equals(BorderIntersectionPermit other)
         {
-            // Throws if other, FltNumbers, AirCraftTypes, STS or CountryCode is null.
-            return FltNumbers.Equals(other.FltNumbers) && DepartureFromDateTime.Equals(other.DepartureFromDateTime) && DepartureToDateTime.Equals(other.DepartureToDateTime) &&
-                this.AirCraftTypes.Equals(other.AirCraftTypes) && this.STS.Equals(other.STS) && CountryCode.Equals(other.CountryCode) && Permit == other.Permit;
+            // A null other never matches; null properties match only null properties.
+            if (other == null) return false;
+            return object.Equals(FltNumbers, other.FltNumbers) && DepartureFromDateTime.Equals(other.DepartureFromDateTime) && DepartureToDateTime.Equals(other.DepartureToDateTime) &&
+                object.Equals(this.AirCraftTypes, other.AirCraftTypes) && object.Equals(this.STS, other.STS) && object.Equals(CountryCode, other.CountryCode) && Permit == other.Permit;
         }
 
         public string GetIdentifier()
