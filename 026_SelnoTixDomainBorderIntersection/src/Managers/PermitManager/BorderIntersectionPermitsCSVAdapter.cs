@@ -60,7 +60,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.PermitManager
         /// </summary>
         private void ReloadStrategy_DataChanged(object sender, EventArgs e)
         {
-            this.permits.Clear();
+            this.permits = new List<BorderIntersectionPermit>();
             this.OnDataChanged(new EventArgs());
         }
 
