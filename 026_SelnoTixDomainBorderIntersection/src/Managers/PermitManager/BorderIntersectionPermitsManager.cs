@@ -18,7 +18,7 @@ using System.Xml;
 namespace SelnoTix.Domain.BorderIntersection.Managers.PermitManager
 {
     /// <summary>
-    /// Per-user manager that shares one process-wide CSV adapter across all instances.
+    /// Per-user manager that owns its own CSV adapter.
     /// </summary>
     public sealed class BorderIntersectionPermitsManager : MBaseUserManager<string, BorderIntersectionPermit>
     {
@@ -26,10 +26,10 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.PermitManager
         private static readonly object ctorLock = new object();
 
         /// <summary>
-        /// Static and volatile so the double-checked creation in CSVAdapter publishes a fully built
+        /// Volatile so the double-checked creation in CSVAdapter publishes a fully built
         /// adapter to other threads.
         /// </summary>
-        private static volatile BorderIntersectionPermitsCSVAdapter adapter;
+        private volatile BorderIntersectionPermitsCSVAdapter adapter;
         private readonly IAddress address;
 
         public event EventHandler DataChanged;
@@ -72,8 +72,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.PermitManager
         }
 
         /// <summary>
-        /// The adapter is built from the address of whichever user's manager first asks for it.
-        /// Later managers reuse it even if their resolved address differs.
+        /// The adapter is built from this manager's resolved address and user on first use.
         /// </summary>
         private BorderIntersectionPermitsCSVAdapter CSVAdapter
         {
@@ -86,8 +85,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.PermitManager
                         if (adapter == null)
                         {
                             adapter = new BorderIntersectionPermitsCSVAdapter(((MDirectoryAddress)address).Path, User);
-                            // Only the first instance's handler is subscribed, so only that
-                            // manager raises DataChanged on reload.
+                            // This manager's handler is subscribed, so it raises DataChanged on reload.
                             adapter.DataChanged += csvAdapter_DataChanged;
                         }
                     }
