@@ -102,7 +102,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.Translation
         {
             var items = Items.ToList();
             var first = items.FirstOrDefault();
-            var last = items.LastOrDefault();
+            var last = items.LastOrDefault(i => i.EET > TimeSpan.Zero);
             if (first == null || last == null)
                 return;
 
@@ -116,7 +116,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.Translation
                 if (item.EET != TimeSpan.Zero)
                     continue;
 
-                var ds = (item.DistanceFromStart - first.DistanceFromStart) / Distance * Time.TotalSeconds;
+                var ds = (item.DistanceFromStart - first.DistanceFromStart) / (last.DistanceFromStart - first.DistanceFromStart) * (last.EET - first.EET).TotalSeconds;
               
                 item.EET = TimeSpan.FromSeconds(ds + first.EET.TotalSeconds);
                 item.ETA = first.ETA.Add(TimeSpan.FromSeconds(ds));
