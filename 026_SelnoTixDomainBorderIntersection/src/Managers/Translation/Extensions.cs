@@ -114,6 +114,10 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.Translation
                 // log's navigation events. The total EET and distance here are those of the last
                 // event.
                 TryCreatePath(flightLog, out path, out std, out totalEET, out totalDistance);
+                if (path == null)
+                {
+                    return result;
+                }
 
                 var borderInterSectionItems = new List<Entity.BorderIntersectionItem>();
                 var pathPointArgs = new List<Entity.BorderIntersectionPointArg>();
@@ -847,7 +851,7 @@ namespace SelnoTix.Domain.BorderIntersection.Managers.Translation
             var prepoint = startEndPoint.InAirspace as Entity.NationalAirspace;
             if (prepoint != null)
             {
-                item.CountryName = prepoint.Name;
+                item.CountryName = prepoint.CountryName;
                 item.CountryISO = prepoint.CountryCode;
             }
 
