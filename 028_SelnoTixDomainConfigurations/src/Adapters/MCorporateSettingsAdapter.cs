@@ -92,9 +92,16 @@ namespace SelnoTix.Domain.Configurations.Adapters
                     if (!m_corporateSettingsFileName.Exists)
                     {
                         m_log.Info(string.Format("The file: {0} was not found", m_corporateSettingsFileName.Name));
+                        m_corporateSettings = null;
                     }
                     else
                     {
+                        if (ReloadStrategy != null)
+                        {
+                            ReloadStrategy.DataChanged -= ReloadStrategy_DataChanged;
+                            ReloadStrategy.Clean();
+                        }
+
                         ReloadStrategy = new MFileChangedDataReloadStrategy(m_corporateSettingsFileName);
                         ReloadStrategy.DataChanged += ReloadStrategy_DataChanged;
 
