@@ -83,16 +83,18 @@ namespace SelnoTix.Domain.Configurations.Adapters
 		}
 		internal ASMoney GetMoneyValue(string name, ASMoney defaultValue = null)
 		{
-			// Unlike the other getters, a missing entry in an existing section reads as zero, not
-			// defaultValue.
+			// Like the other getters, a missing entry reads as defaultValue, or zero when none is
+			// given.
 			if (m_Settings == null) return defaultValue ?? ASMoney.Create(new Dollar(), 0.0d);
 
 			double value;
 			// Both ',' and '.' become the current decimal separator, so "12,50" and "12.50" both
 			// parse as 12.5; a value with a thousands separator such as "1,234.5" becomes two
 			// separators and fails.
+			var storedValue = m_Settings.GetValue(name, (string) null);
+			if (storedValue == null) return defaultValue ?? ASMoney.Create(new Dollar(), 0.0d);
 			var moneyValue = 
-				(m_Settings.GetValue(name,  (string) null) ?? "0")
+				storedValue
 					.Replace(",", NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
 						.Replace(".", NumberFormatInfo.CurrentInfo.NumberDecimalSeparator);
 			if (double.TryParse(moneyValue, out value)) 				
