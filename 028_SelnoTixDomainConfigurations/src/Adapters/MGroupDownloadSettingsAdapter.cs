@@ -100,11 +100,11 @@ namespace SelnoTix.Domain.Configurations.Adapters {
             FileInfo file = GetGroupDownloadSettingsFile();
 
             XmlSerializer serializer = new XmlSerializer(typeof(EGroupDownloadSettings));
-            // If Serialize throws, Close is never reached and the file handle stays open until the
-            // writer is finalized.
-            TextWriter writer = new StreamWriter(file.FullName);
-            serializer.Serialize(writer, groupDownloadSettings);
-            writer.Close();
+            // The writer is closed and its file handle released even if Serialize throws.
+            using (TextWriter writer = new StreamWriter(file.FullName)) {
+                serializer.Serialize(writer, groupDownloadSettings);
+                writer.Close();
+            }
 
             // Always returns true; failures show up only as exceptions.
             return true;
