@@ -79,15 +79,16 @@ namespace SelnoTix.Domain.Configurations.Adapters
                 // passed in.
                 if (m_PPSPrinterSettingsFileName == null)
                 {
-                    m_PPSPrinterSettingsFileName = new ASFileName(Path.Combine(((ASPath)domainSettings.GetSharedDataDir(PPSDataType.PPS, user.CurrentAccount)).Path, "ppsprt.pps"));
-                    // A missing file throws on the first call only; after that the cached name
-                    // skips this check.
-                    if(!((ASPath)m_PPSPrinterSettingsFileName).Exists)
+                    var settingsFileName = new ASFileName(Path.Combine(((ASPath)domainSettings.GetSharedDataDir(PPSDataType.PPS, user.CurrentAccount)).Path, "ppsprt.pps"));
+                    // A missing file throws and leaves the name unset, so the next call checks
+                    // again.
+                    if(!((ASPath)settingsFileName).Exists)
                     {
                         throw new ASConfigurationsException(
-                            $"The file: {((ASPath)m_PPSPrinterSettingsFileName).Name} was not found",
-                            new FileNotFoundException($"The file: {((ASPath)m_PPSPrinterSettingsFileName).Name} was not found", ((ASPath)m_PPSPrinterSettingsFileName).Name));
+                            $"The file: {((ASPath)settingsFileName).Name} was not found",
+                            new FileNotFoundException($"The file: {((ASPath)settingsFileName).Name} was not found", ((ASPath)settingsFileName).Name));
                     }
+                    m_PPSPrinterSettingsFileName = settingsFileName;
                     ReloadStrategy = new MFileChangedDataReloadStrategy(m_PPSPrinterSettingsFileName);
                     // Subscribed once because this block runs only while the file name is null, so
                     // handlers are not attached more than once.
