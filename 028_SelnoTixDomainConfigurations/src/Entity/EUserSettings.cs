@@ -162,7 +162,7 @@ namespace SelnoTix.Domain.Configurations.Entity
                     // new Guid() is the all-zero Guid. The value is fixed and adds nothing unique.
                     backupDirPath = string.Format("{0}_{1}_{2}_{3}", existingDir.FullName, 11, DateTime.Now.Ticks.ToString(), new Guid());
                     var dir = new DirectoryInfo(backupDirPath);
-                    if (existingDir.Exists)
+                    if (dir.Exists)
                     {
                         throw new Exception("Unable to create unique directory name");     // that would be weird, but let's be prepared to cover all the options
                     }
