@@ -99,7 +99,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
             }
 
             // Most common case: all data sets are valid or in the future. Just use the one with the closest valid from
-            if (m_ValidFromIndex.First().Key >= time)
+            if (m_ValidFromIndex.First().Key > time)
             {
                 if (failIfNoneExists)
                 {
@@ -108,7 +108,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
                 return findNewestBorderDataSet(m_ValidFromIndex.First().Value);
             }
             // All data sets are valid or passed. Just find the one that most recently expired
-            else if (m_ValidToIndex.Last().Key <= time)
+            else if (m_ValidToIndex.Last().Key < time)
             {
                 if (failIfNoneExists)
                 {
@@ -132,7 +132,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
                 {
                     activeIndexList.Add(p.Key);
                     // Use a valid data set
-                    if (activeIndex < 0 || m_DataSet[activeIndex].CreateDate < m_DataSet[p.Key].CreateDate)
+                    if (activeIndexList.Count == 1 || m_DataSet[activeIndex].CreateDate < m_DataSet[p.Key].CreateDate)
                     {
                         activeIndex = p.Key;
                         activeDifference = new TimeSpan(0);
