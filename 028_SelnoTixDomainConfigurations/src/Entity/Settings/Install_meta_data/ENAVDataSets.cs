@@ -176,8 +176,12 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
             var activeIndex = -1;
             var activeDifference = new TimeSpan();
             var activeIndexList = new List<int>();
-            // This map holds only sets active at time, under their original keys. When any of
-            // those can connect, it holds only the reachable ones.
+            if (connectedDataSets.Count == 0)
+            {
+                connectedDataSets = new Dictionary<int, INAVDataSet>(m_DataSets);
+            }
+            // This map holds the sets active at time, under their original keys. When any of
+            // those can connect, it holds only the reachable ones. With none active it holds all sets.
             foreach (var p in connectedDataSets)
             {
                 if (p.Value.ValidFrom <= time && p.Value.ValidTo >= time)
@@ -222,8 +226,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
                 }
             }
 
-            // If the filtered map is empty, activeIndex stays -1 and this throws even when
-            // failIfNoneExists is false.
+            // With no active set this throws only when failIfNoneExists is true.
             if ((failIfNoneExists && activeIndexList.Count == 0) || activeIndex == -1)
             {
                 throw new ArgumentOutOfRangeException();
@@ -239,7 +242,7 @@ namespace SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data
         /// </summary>
         protected virtual INAVDataSet findNewestNAVDataSet(List<int> indexList)
         {
-            var newestItemIdx = 0;
+            var newestItemIdx = indexList[0];
             var currIdx = 0;
 
             ASLogManager.Instance.GetLogger(typeof(ENAVDataSets)).Debug($"Finding the newest NAV dataset. CurrentIndex: {currIdx}, NewestIndex: {newestItemIdx}");
