@@ -303,6 +303,11 @@ namespace SelnoTix.Domain.Configurations
             errorMessage = CheckOrRepairCvsIntegrity(repair, CSVAdapterType.mel, user, errorMessage);
             errorMessage = CheckOrRepairCvsIntegrity(repair, CSVAdapterType.permit, user, errorMessage);
             errorMessage = CheckOrRepairCvsIntegrity(repair, CSVAdapterType.fuelstat, user, errorMessage);
+
+            if (!string.IsNullOrEmpty(errorMessage))
+            {
+                throw new InvalidOperationException(errorMessage);
+            }
         }
 
         /// <summary>
@@ -994,7 +999,9 @@ namespace SelnoTix.Domain.Configurations
             }
             else
             {
-                ASCSVHelper.CheckForValidCSVData(csvFilename.Name, cscFilename, numberOfColumns);
+                // This overload throws the validation exception, so a failed check is reported.
+                SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum checkResult;
+                ASCSVHelper.CheckForValidCSVData(csvFilename.Name, cscFilename, numberOfColumns, out checkResult);
             }
         }
 
