@@ -38,14 +38,17 @@ namespace SelnoTix.Domain.Configurations.Mediator.Settings
         /// </summary>
         public  IDomainSettings GetDomainSettings()
         {
+            IDomainSettings settings;
             lock (m_InstanceLock)
             {
-                if (m_DomainSettings == null)
+                settings = m_DomainSettings;
+                if (settings == null)
                 {
-                    m_DomainSettings = createDomainSettings();
+                    settings = createDomainSettings();
+                    m_DomainSettings = settings;
                 }
             }
-            return m_DomainSettings;
+            return settings;
         }
         /// <summary>
         /// Each call goes through GetDomainSettings, so it picks up rebuilt settings after an
