@@ -45,6 +45,7 @@ namespace SelnoTix.Domain.Configurations.UserRights
             var isRight = false;
             var key = GetCacheKey(userName, passWord);
 
+            lock (userRights) {
             if (!userRights.ContainsKey(key)) {
                 EUserRightsResult result = m_Adapter.GetUserRights(userName, passWord);                
                 userRights.Add(key, result.UserRights);
@@ -65,6 +66,7 @@ namespace SelnoTix.Domain.Configurations.UserRights
                         isRight = userRights[key].CompanySettingsAdminRights;
                         break;
                 }
+            }
             }
             return isRight;
         }
