@@ -61,12 +61,14 @@ namespace SelnoTix.Foundation.ConfigurationsFoundation
 		public override string ToString()
 		{
 			StringBuilder workBuilder = new StringBuilder() ;
+			bool first = true ;
 			
 			foreach(string item in m_Countries)
 			{
-				if(workBuilder.Length == 0 )
+				if(first)
 				{
 					workBuilder.Append(item) ;
+					first = false ;
 				}
 				else
 					workBuilder.AppendFormat("{0}{1}",FieldSeparator,item) ;
