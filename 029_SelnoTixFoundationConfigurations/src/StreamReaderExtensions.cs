@@ -48,7 +48,7 @@ namespace SelnoTix.Foundation.ConfigurationsFoundation
             reader.Read();
          else
          // skip comma if it's only comma , not on any string, skip all whitespace as well
-         if (reader.Peek() == ',')
+         if (until != ',' && reader.Peek() == ',')
          {
             // Only checked when no newline was eaten, so "a,b" splits into "a" and "b".
             reader.Read();
