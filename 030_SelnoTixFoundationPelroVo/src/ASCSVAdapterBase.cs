@@ -50,9 +50,9 @@ namespace SelnoTix.Foundation.PelroVo{
                 csvFieldsCount = csvReader.FieldCount;
             }
 
-            // A mapped index greater than the file's field count would write columns the existing
+            // A mapped index at or past the file's field count would write columns the existing
             // header does not have, so the append is refused before the file is touched.
-            if (_mapper.getMaxDefinedIndex() > csvFieldsCount)
+            if (_mapper.getMaxDefinedIndex() >= csvFieldsCount)
             {
                 throw new PelroVoMappingException(string.Format(ErrorStrings.ERR_TOO_MANY_MAPPED_FIELS_FOR_APPEND, _mapper.getMaxDefinedIndex(), csvFieldsCount));
             }
@@ -216,9 +216,15 @@ namespace SelnoTix.Foundation.PelroVo{
                 // Each record starts with a line break rather than ending with one, so the header
                 // or the last existing line stays unterminated until the next record is written.
                 writer.WriteLine();
-                int[] mappedIndexes = _mapper.GetMappedIndexes();
+                int[] mappedIndexes = _mapper.GetMappedIndexes().OrderBy(x => x).ToArray();
+                int column = 0;
                 for (int i = 0; i < mappedIndexes.Count(); i++)
                 {
+                    for (; column < mappedIndexes[i]; column++)
+                    {
+                        writer.Write(_delimiter);
+                    }
+                    column++;
                     try
                     {
                         MethodInfo method = _mapper.GetGetterMethod(mappedIndexes[i]);
@@ -240,6 +246,10 @@ namespace SelnoTix.Foundation.PelroVo{
                         else
                         {
                             valueString = value.ToString();
+                        }
+                        if (valueString.IndexOfAny(new[] { _delimiter, '\r', '\n' }) >= 0)
+                        {
+                            valueString = "\"" + valueString.Replace("\"", "\"\"") + "\"";
                         }
                         writer.Write($"{valueString}{_delimiter}");
                     }
