@@ -63,16 +63,15 @@ namespace SelnoTix.Foundation.PelroVo
                     return null;
 
                 double result;
-                // Input is parsed with the invariant culture, but output uses the current culture,
-                // so the written text may not parse back the same way under a culture with a comma
-                // decimal separator.
+                // Input is parsed and output is written with the invariant culture, so the written
+                // text parses back the same way under any culture.
                 if (double.TryParse(str, NumberStyles.Float, CultureInfo.InvariantCulture, out result))
                     return result;
                 else
                     return null;
             }, delegate(double? nullableDouble)
             {
-                return nullableDouble.HasValue ? nullableDouble.Value.ToString() : String.Empty;
+                return nullableDouble.HasValue ? nullableDouble.Value.ToString(CultureInfo.InvariantCulture) : String.Empty;
             });
         }
 
@@ -592,15 +591,15 @@ namespace SelnoTix.Foundation.PelroVo
         public static void appendToCsvFile<T>(string path, CsvMapper<T> mapper, List<T> objList, char delimiter = ';') where T : class, new()
         {
             int columnCountInCSV = 0;
-            // The column count is read with ';' regardless of the delimiter argument.
-            using (CachedCsvReader reader = new CachedCsvReader(new StreamReader(new FileStream(path, FileMode.Open)), true, ';'))
+            // The column count is read with the given delimiter.
+            using (CachedCsvReader reader = new CachedCsvReader(new StreamReader(new FileStream(path, FileMode.Open)), true, delimiter))
             {
                 columnCountInCSV = reader.FieldCount;
             }
 
-            // The mapper is accepted when its highest index is at most the existing field count.
+            // The mapper is accepted when its highest index is below the existing field count.
             // Data is then appended without checking the header names.
-            if (mapper.getMaxDefinedIndex() > columnCountInCSV)
+            if (mapper.getMaxDefinedIndex() >= columnCountInCSV)
             {
                 throw new PelroVoMappingException(string.Format(ErrorStrings.ERR_TOO_MANY_MAPPED_FIELS_FOR_APPEND, mapper.getMaxDefinedIndex(), columnCountInCSV));
             }
@@ -621,14 +620,17 @@ namespace SelnoTix.Foundation.PelroVo
                 // the last record. Appended records continue directly after existing content.
                 writer.WriteLine();
 
-                int[] mappedIndexes = mapper.GetMappedIndexes();
-                // Values are written in the order GetMappedIndexes returns. Unmapped positions are
-                // not padded, so columns line up with the header only when the mapped indexes run
-                // contiguously from 0.
+                int[] mappedIndexes = mapper.GetMappedIndexes().OrderBy(x => x).ToArray();
+                // Values are written in ascending index order, and unmapped positions are padded
+                // with empty fields, so columns line up with the header.
+                int nextColumn = 0;
                 for (int i = 0; i < mappedIndexes.Count(); i++)
                 {
                     try
                     {
+                        for (; nextColumn < mappedIndexes[i]; nextColumn++)
+                            writer.Write(delimiter);
+                        nextColumn = mappedIndexes[i] + 1;
                         MethodInfo getter = mapper.GetGetterMethod(mappedIndexes[i]);
                         object result = getter.Invoke(t, null);
 
@@ -638,7 +640,9 @@ namespace SelnoTix.Foundation.PelroVo
 
                             // Every value is followed by the delimiter and written through the
                             // column's converter where it has one. Values containing the
-                            // delimiter are not quoted.
+                            // delimiter or a line break are quoted.
+                            if (resultString != null && resultString.IndexOfAny(new[] { delimiter, '\r', '\n' }) >= 0)
+                                resultString = "\"" + resultString.Replace("\"", "\"\"") + "\"";
                             writer.Write(resultString + delimiter);
                         }
                         else
@@ -688,10 +692,10 @@ namespace SelnoTix.Foundation.PelroVo
             {
                 // checkResult is assigned before each throw, so the severity here is the one found
                 // at the point of failure. Exceptions from other sources, such as a missing .csc
-                // file, keep NoErrors.
+                // file, are reported as ErrorsManualRepairable.
                 CSVIntegrityResult returnValue = new CSVIntegrityResult()
                 {
-                    Severity = result,
+                    Severity = result == CSVIntegrityEnum.NoErrors ? CSVIntegrityEnum.ErrorsManualRepairable : result,
                     Message = exc.Message
                 };
 
@@ -926,10 +930,10 @@ namespace SelnoTix.Foundation.PelroVo
                         dataHasToBeFixed = true;
                     }
 
-                    // Only rows longer than the number of definition columns are kept; empty rows
-                    // were skipped above, and a non-empty row at or below that length (e.g. ";;;"
-                    // with 4 columns) is dropped from the rewritten file.
-                    if (!string.IsNullOrEmpty(csvLine) && csvLine.Length > cscHeaderColumns.Length)
+                    // Only rows with content besides separators are kept; empty rows were skipped
+                    // above, and a row of separators only (e.g. ";;;" with 4 columns) is dropped
+                    // from the rewritten file.
+                    if (!string.IsNullOrEmpty(csvLine) && csvLine.Trim(';').Length > 0)
                     {
                         csvLines.Add(csvLine);
                     }
