@@ -102,7 +102,7 @@ namespace SelnoTix.Foundation.PelroVo
                         // Any Justification other than "left" pads on the left. Values longer than
                         // Length are not cut, so later columns shift. Null cells become blanks,
                         // and Field<string> throws for non-string columns.
-                        sb.Insert(p.Start, p.Justification == "left" ? (((DataRow)r).Field<string>(p.Name) ?? "").PadRight(p.Length, ' ') : (((DataRow)r).Field<string>(p.Name) ?? "").PadLeft(p.Length, ' '));
+                        sb.Append(p.Justification == "left" ? (((DataRow)r).Field<string>(p.Name) ?? "").PadRight(p.Length, ' ') : (((DataRow)r).Field<string>(p.Name) ?? "").PadLeft(p.Length, ' '));
                     }
                     writer.WriteLine(sb.ToString());
 
