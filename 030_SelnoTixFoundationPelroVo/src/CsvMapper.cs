@@ -172,14 +172,14 @@ namespace SelnoTix.Foundation.PelroVo
                         var result = 0.0d;
                         // Invariant culture means "1.5" always parses and "1,5" never does as one
                         // and a half, whatever the machine locale; the write-back ToString uses
-                        // the current culture.
+                        // the invariant culture too.
                         if (double.TryParse(str, NumberStyles.Float, CultureInfo.InvariantCulture, out result))
                             return result;
                         throw new ASCSVParsingException(str);
 
 
                     },
-                    i => i.ToString()
+                    i => i.ToString(CultureInfo.InvariantCulture)
                     );
                     delegates[column].Converter = converter;
                 }
