@@ -157,6 +157,7 @@ namespace SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern
                             }
                             catch (Exception ex)
                             {
+                                retVal = false;
                                 var msg = string.Format(
                                     StringRessources.ERR_DURING_NOTIFICATION,
                                     raisedEvent.Name, observer.GetType());
@@ -386,7 +387,7 @@ namespace SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern
         }
 
         /// <summary>
-        /// Observer lists are read without m_ExceptionLock, and an observer that throws stops
+        /// Observer lists are copied under m_ExceptionLock, and an observer that throws stops
         /// delivery to the rest.
         /// </summary>
         protected void SendExceptionNotification <ExceptionType>(
@@ -397,10 +398,17 @@ namespace SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern
             {
                 throw new ASObserverException(new ArgumentNullException());
             }
-            if (IsExceptionTypeRegistered(typeof (ExceptionType)))
+            List<IObserver> observers = null;
+            lock (m_ExceptionLock)
             {
-                foreach (var currObserver in
-                    m_ExceptionObservers[typeof (ExceptionType)])
+                if (IsExceptionTypeRegistered(typeof (ExceptionType)))
+                {
+                    observers = new List<IObserver>(m_ExceptionObservers[typeof (ExceptionType)]);
+                }
+            }
+            if (observers != null)
+            {
+                foreach (var currObserver in observers)
                 {
                     currObserver.OnExceptionoccurred(ex);
                 }
