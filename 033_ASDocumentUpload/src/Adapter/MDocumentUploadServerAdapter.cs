@@ -64,7 +64,7 @@ namespace ASDocumentUpload.Adapter
                     {
                         EDocumentCustomerState result = new EDocumentCustomerState()
                         {
-                            MaxMB = (int)reader["MaxMB"],
+                            MaxMB = reader["MaxMB"] == DBNull.Value ? 0 : (int)reader["MaxMB"],
                             UploadedCount = (int)reader["UploadedCount"],
                             UploadedMB = (int)reader["UploadedMB"]
                         };
