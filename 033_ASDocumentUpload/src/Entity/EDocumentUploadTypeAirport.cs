@@ -61,7 +61,7 @@ namespace ASDocumentUpload.Entity {
       foreach (string tTag in tTags) {
         // Length decides the scheme: exactly three characters is checked as IATA, any other length
         // as ICAO.
-        if (tTag.Length == 3) { //IATA
+        if (tTag.Trim().Length == 3) { //IATA
           if(!tTag.Contains("*") && !AirportIATACode.VerifyIATACode(tTag.ToUpper().Trim())) return string.Format("{0} is not a valid IATA code", tTag);
         } else { //ICAO
           if(!tTag.Contains("*") && !ICAOAirport.VerifyICAOAirportCode(tTag.ToUpper().Trim())) return string.Format("{0} is not a valid ICAO code", tTag);
