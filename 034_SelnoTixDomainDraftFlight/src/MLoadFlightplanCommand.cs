@@ -30,7 +30,7 @@ namespace SelnoTix.Domain.DraftFlight {
             DTOFlightDraft dtoFd;
             dfMetaData = null;
 
-            using (FileStream fileStream = new FileStream(fullFilePath, FileMode.Open))
+            using (FileStream fileStream = new FileStream(fullFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             {
                 // The stream is closed before conversion, so the file is not held open while the
                 // flight specification is built.
