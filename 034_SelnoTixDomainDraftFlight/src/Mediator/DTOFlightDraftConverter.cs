@@ -89,7 +89,7 @@ namespace SelnoTix.Domain.DraftFlight.Mediator
                 flightSpec.FlightRoute = CreateFlightRoute(flightSpec.User, flightDraft.FlightRoute, flightRules, flightSpec.DepartureAirport, flightSpec.DestinationAirport, flightSpec.DepartureTime, sidStarCalculationSpecification);
             }
 
-            if(flightDraft.ALT1 != null)
+            if(flightDraft.ALT1 != null && flightDraft.ALT1Route != null)
             {
                 string ALT1RunwayIdentifier = flightSpec.ALT1Runway == null ? string.Empty : flightSpec.ALT1Runway.Identifier;
                 IESIDSTARCalculationSpecification sidStarCalculationSpecification = (flightSpec as IEFlightSpecification).GetSidStarCalculationSpecification(destRunwayIdentifier, ALT1RunwayIdentifier);
@@ -99,7 +99,7 @@ namespace SelnoTix.Domain.DraftFlight.Mediator
                 flightSpec.ALT1Route = CreateFlightRoute(flightSpec.User, flightDraft.ALT1Route, flightRules, flightSpec.DestinationAirport, flightSpec.ALT1, flightSpec.DepartureTime, sidStarCalculationSpecification);
             }
 
-            if (flightDraft.ALT2 != null)
+            if (flightDraft.ALT2 != null && flightDraft.ALT2Route != null)
             {
                 string rwOutbound = destRunwayIdentifier;
                 string rwInbound = flightSpec.ALT2Runway == null ? string.Empty : flightSpec.ALT2Runway.Identifier;
@@ -124,7 +124,7 @@ namespace SelnoTix.Domain.DraftFlight.Mediator
                 // The DALT route is always created under IFR, whatever the draft's ATC flight
                 // rules are.
                 EDTOATCFlightRules flightRules = EDTOATCFlightRules.IFR;
-                flightSpec.DALTRoute = CreateFlightRoute(flightSpec.User, flightDraft.DALTRoute, flightRules, flightSpec.DestinationAirport, flightSpec.DALT, flightSpec.DepartureTime, sidStarCalculationSpecification);
+                flightSpec.DALTRoute = CreateFlightRoute(flightSpec.User, flightDraft.DALTRoute, flightRules, flightSpec.DepartureAirport, flightSpec.DALT, flightSpec.DepartureTime, sidStarCalculationSpecification);
             }
 
             // Flight levels are applied after the routes exist, each tagged as user-set.
@@ -1168,6 +1168,7 @@ namespace SelnoTix.Domain.DraftFlight.Mediator
                         var rcfDto = flightDraft.Fuel.EraRcfContingency as EDTOContingencyRCF;
                         var contigencySpec = CreateInitialContingency<EDPPContigencyFuelSpecification>(flightDraft);
                         contigencySpec.ContigencyPercentageToDPPAlternate = rcfDto.ContigencyPercentageToDPPAlternate;
+                        flightSpec.ContigencySpecification = contigencySpec;
 
                         flightSpec.RcfSettings = InitializeRCFSettings(flightDraft);
                         flightSpec.RCFAirport = GetAirport(rcfDto.EraRcfAirport, airportManager);
