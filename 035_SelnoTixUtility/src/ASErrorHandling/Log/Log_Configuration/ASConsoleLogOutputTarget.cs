@@ -29,8 +29,7 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
         }
         public override bool CreateAppenderConfiguration(XmlDocument doc)
         {
-            // None produces no appender, but ExtractAppenderNames still returns the name, so a
-            // logger could refer to an appender that does not exist.
+            // None produces no appender, and ExtractAppenderNames returns no name for it.
             if (m_Stream == ConsoleStream.None)
                 return true;
 
@@ -57,6 +56,8 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
         }
         public override IEnumerable<string> ExtractAppenderNames()
         {
+            if (m_Stream == ConsoleStream.None)
+                return new List<string>();
             return new List<string> { GetUniqueName() };
         }
         public override string GetDefaultConversionPattern()
