@@ -14,10 +14,11 @@ namespace SelnoTix.Domain.ASFlight
         {
         }
         /// <summary>
-        /// This keeps the exception only in the private field and calls the parameterless base, so
-        /// no inner exception or message reaches the base class.
+        /// This keeps the exception in the private field and passes it with its message to the base
+        /// class as the inner exception.
         /// </summary>
         public ASFlightParserException(Exception sEx) 
+            : base(sEx != null ? sEx.Message : null, sEx, SeverityLevel.Critical)
         {
             m_Exception = sEx;
         }
