@@ -6,7 +6,7 @@ namespace SelnoTix.Domain.ASFlight
     /// <summary>
     /// Parser error for a procedure event change. The message holds either the expected and found
     /// procedures by name, or an invalid previous procedure by its numeric value. The sender
-    /// argument of both constructors is not passed on to the base.
+    /// argument of both constructors is passed on to the base.
     /// </summary>
     public class ASFlightParserProcedureException : ASFlightParserException
     {
@@ -18,7 +18,7 @@ namespace SelnoTix.Domain.ASFlight
 		/// <param name="severityLevel">The severity level.</param>
 		/// <param name="innerException">The inner exception.</param>
 		/// <param name="sender">The sender.</param>
-		public ASFlightParserProcedureException(FlightEventProcedure expectedFlightEventProcedure, FlightEventProcedure foundFlightEventProcedure, SeverityLevel severityLevel = SeverityLevel.Error, System.Exception innerException = null, object sender = null) : base(severityLevel, "Error when parsing procedure event change : Expected '" + expectedFlightEventProcedure.ToString() + "' but found '" + foundFlightEventProcedure.ToString() + "'", innerException) { }
+		public ASFlightParserProcedureException(FlightEventProcedure expectedFlightEventProcedure, FlightEventProcedure foundFlightEventProcedure, SeverityLevel severityLevel = SeverityLevel.Error, System.Exception innerException = null, object sender = null) : base(severityLevel, "Error when parsing procedure event change : Expected '" + expectedFlightEventProcedure.ToString() + "' but found '" + foundFlightEventProcedure.ToString() + "'", innerException, sender) { }
 
 		/// <summary>
 		/// Initializes a new instance of the <see cref="ASFlightParserProcedureException"/> class.
@@ -27,6 +27,6 @@ namespace SelnoTix.Domain.ASFlight
 		/// <param name="severityLevel">The severity level.</param>
 		/// <param name="innerException">The inner exception.</param>
 		/// <param name="sender">The sender.</param>
-		public ASFlightParserProcedureException(FlightEventProcedure previousFlightEventProcedure, SeverityLevel severityLevel = SeverityLevel.Error, System.Exception innerException = null, object sender = null) : base(severityLevel, "Error when parsing procedure event change : Previous procedure was invalid '" + ((int)previousFlightEventProcedure).ToString() + "'", innerException) { }
+		public ASFlightParserProcedureException(FlightEventProcedure previousFlightEventProcedure, SeverityLevel severityLevel = SeverityLevel.Error, System.Exception innerException = null, object sender = null) : base(severityLevel, "Error when parsing procedure event change : Previous procedure was invalid '" + ((int)previousFlightEventProcedure).ToString() + "'", innerException, sender) { }
     }
 }
