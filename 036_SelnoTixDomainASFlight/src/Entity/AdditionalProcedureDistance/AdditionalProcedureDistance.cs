@@ -20,6 +20,18 @@ namespace SelnoTix.Domain.ASFlight.Entity.AdditionalProcedureDistance
                    Equals(PointIdentifier, other.PointIdentifier);
         }
 
+        public override int GetHashCode()
+        {
+            unchecked
+            {
+                int hash = Airport != null ? Airport.GetHashCode() : 0;
+                hash = (hash * 397) ^ (ProcedureIdentifier != null ? ProcedureIdentifier.GetHashCode() : 0);
+                hash = (hash * 397) ^ (Runway != null ? Runway.GetHashCode() : 0);
+                hash = (hash * 397) ^ (PointIdentifier != null ? PointIdentifier.GetHashCode() : 0);
+                return hash;
+            }
+        }
+
         public string GetIdentifier()
         {
             // A null airport or runway adds nothing to the key. The parts are joined without a
