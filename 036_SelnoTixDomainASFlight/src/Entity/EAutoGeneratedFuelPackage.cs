@@ -25,9 +25,10 @@ namespace SelnoTix.Domain.ASFlight.Entity
                 if (fuel != null && fuel.In<Pound>() > 0)
                 {
                     nextFuel = fuel;
-                    // The ramp mass seeds the trip fuel, and the result of that call becomes the
-                    // result of this stage.
-                    return SetTripFuel(nextFuel, true);
+                    // The ramp mass seeds the total fuel, which the takeoff stage uses to derive
+                    // taxi fuel; the part not yet split into stages is held as extra fuel.
+                    ExtraFuel = ExtraFuel + nextFuel - TotalFuel;
+                    return true;
                 }
             }
             return false;
