@@ -2,6 +2,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
 {
     using System;
     using System.Collections.Generic;
+    using System.Linq;
 
     using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
     using SelnoTix.NavigationDatabase.Interfaces;
@@ -50,29 +51,46 @@ namespace SelnoTix.Domain.ASFlight.Entity.Email
 
         public bool Equals(EEmail other)
         {
-            // Throws on a null argument or any null string or sequence field. TailNumber and
-            // Weekdays are compared by reference, so two separate but equal collections count as
-            // different.
-            return CrewMemberID.Equals(other.CrewMemberID) && TailNumber.Equals(other.TailNumber)
-                                                           && FlightNumber.Equals(other.FlightNumber)
-                                                           && DepartureAirportIdentifier.Equals(
+            // Null fields are handled. TailNumber and Weekdays are compared by their contents.
+            if (other == null)
+            {
+                return false;
+            }
+
+            return string.Equals(CrewMemberID, other.CrewMemberID) && SameSequence(TailNumber, other.TailNumber)
+                                                           && string.Equals(FlightNumber, other.FlightNumber)
+                                                           && string.Equals(DepartureAirportIdentifier,
                                                                other.DepartureAirportIdentifier)
-                                                           && DestinationAirportIdentifier.Equals(
+                                                           && string.Equals(DestinationAirportIdentifier,
                                                                other.DestinationAirportIdentifier)
-                                                           && Weekdays == other.Weekdays
+                                                           && SameSequence(Weekdays, other.Weekdays)
                                                            && FromTime.Equals(other.FromTime)
-                                                           && ToTime.Equals(other.ToTime) && EmailAddress.Equals(other.EmailAddress)
-                                                           && EmailSubject.Equals(other.EmailSubject)
-                                                           && EmailBody.Equals(other.EmailBody);
+                                                           && ToTime.Equals(other.ToTime) && string.Equals(EmailAddress, other.EmailAddress)
+                                                           && string.Equals(EmailSubject, other.EmailSubject)
+                                                           && string.Equals(EmailBody, other.EmailBody);
+        }
+
+        private static bool SameSequence<T>(IEnumerable<T> a, IEnumerable<T> b)
+        {
+            if (a == null || b == null)
+            {
+                return a == null && b == null;
+            }
+
+            return a.SequenceEqual(b);
+        }
+
+        private static string JoinItems<T>(IEnumerable<T> items)
+        {
+            return items == null ? string.Empty : string.Join(",", items);
         }
 
         public string GetIdentifier()
         {
-            // Weekdays is added without a separator and by its ToString, which shows the list type
-            // rather than the days, so rules differing only in weekdays get the same identifier; a
-            // null Weekdays throws.
-            return CrewMemberID + ":" + TailNumber + ":" + FlightNumber + ":" + DepartureAirportIdentifier + ":"
-                   + DestinationAirportIdentifier + Weekdays.ToString() + ":" + FromTime + ":" + ToTime + ":";
+            // TailNumber and Weekdays are added by their items, so rules differing in them get
+            // different identifiers; null collections are added as empty.
+            return CrewMemberID + ":" + JoinItems(TailNumber) + ":" + FlightNumber + ":" + DepartureAirportIdentifier + ":"
+                   + DestinationAirportIdentifier + ":" + JoinItems(Weekdays) + ":" + FromTime + ":" + ToTime + ":";
         }
     }
 }
