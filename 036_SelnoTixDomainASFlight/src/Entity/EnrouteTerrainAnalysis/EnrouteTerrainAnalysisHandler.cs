@@ -63,7 +63,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis
                 var enrouteTerrainAnalysisManager = new EnrouteTerrainAnalysisManager();
                 // The task is never awaited or cancelled, so on timeout it keeps running and may
                 // still assign result later.
-                Task.Factory.StartNew(() =>
+                var analysisTask = Task.Factory.StartNew(() =>
                 {
                     result = enrouteTerrainAnalysisManager.CalculateEnrouteTerrainAnalysis(
                         flightSpec.User,
@@ -80,6 +80,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis
                 // checks at most.
                 while (result == null)
                 {
+                    if (analysisTask.IsFaulted)
+                    {
+                        System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(analysisTask.Exception.GetBaseException()).Throw();
+                    }
+
                     // Breaking out with an error result lets the state check below return early
                     // without going on to read the mass.
                     if (stopWatch.Elapsed.TotalSeconds > enrouteTerrainAnalysisTimeoutInSeconds)
@@ -212,7 +217,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.EnrouteTerrainAnalysis
             {
                 // This value is not used below; the runway length requirement is left to the
                 // airport manager.
-                var minRunwayLength = flightSpec.Aircraft.Type.MinRunwayLength.In(new Feet());
+                var minRunwayLength = flightSpec.Aircraft.Type?.MinRunwayLength.In(new Feet());
 
                 try
                 {
