@@ -53,9 +53,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
         public bool Equals(EATCCallsign other)
         {
             // Weekdays and InternalComment are not compared, so two configurations that differ
-            // only in those count as equal. A null CommercialFlightNumber or DepartureAirport on
-            // this side throws, and so does a null other.
-            if (CommercialFlightNumber.Equals(other.CommercialFlightNumber) && ATCCallsign == other.ATCCallsign)
+            // only in those count as equal. A null other throws.
+            if (CommercialFlightNumber == other.CommercialFlightNumber && ATCCallsign == other.ATCCallsign)
             {
                 // Nullable equality makes two unset times equal, while an unset time never equals
                 // a set one.
@@ -63,7 +62,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCCallsign
                 {
                     if (ToTime.Equals(other.ToTime))
                     {
-                        return DepartureAirport.Equals(other.DepartureAirport);
+                        return Equals(DepartureAirport, other.DepartureAirport);
                     }
                 }
             }
