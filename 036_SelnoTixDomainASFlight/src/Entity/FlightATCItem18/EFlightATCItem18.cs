@@ -141,12 +141,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 		public IEFlightATCItem18 Clone()
 		{
 			// The new instance's constructor builds its own order list and then has it replaced.
-			// The copy holds the same entry objects and does not carry over remarks, prefix or
-			// flags.
+			// The copy holds the same entry objects and carries over imported remarks and prefix,
+			// but not flags.
 			return new EFlightATCItem18()
 			{
 				_AtcItem18Entries = (_AtcItem18Entries.Select(x=>x).ToList()),
-				_item18FieldOrder = (Item18FieldOrder.Select(x=>x).ToList())
+				_item18FieldOrder = (Item18FieldOrder.Select(x=>x).ToList()),
+				Item18Prefix = Item18Prefix,
+				m_CsvRemarks = new List<string>(m_CsvRemarks)
 			};
 		}
 
@@ -261,7 +263,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 
 					// The rest is appended with overwrite on. It is parsed again, so any "X/"
 					// pattern inside it can split off into new fields.
-					Append(Item18Fields.RMK.ToString() + "/" + rmkValue.Trim(' '), true); // New RMK appended
+					Append(Item18Fields.RMK.ToString() + "/" + rmkValue.Trim(' '), true, true); // New RMK appended
 				}
 
 			}
@@ -592,6 +594,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightATCItem18
 			}
 
 			MatchCollection fieldsCollection = GetFieldCollection(item18Text);
+			item18Text = item18Text.Trim();
+			if (item18Text.StartsWith("-"))
+			{
+				item18Text = item18Text.Substring(1);
+			}
 
 			if (fieldsCollection.Count > 0)
 			{
