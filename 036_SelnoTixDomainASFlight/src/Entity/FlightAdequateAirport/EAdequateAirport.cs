@@ -92,17 +92,20 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
         /// <returns>String with all the parameters</returns>
         public string GetIdentifier()
         {
-            // TypeOfAircrafts has no null check, so a null value makes this throw. The other lists
-            // are optional.
-            string idt = TypeOfAircrafts.Aggregate("", (current, typeOfAircraft) => current + (typeOfAircraft + ";"));
+            // All filter lists are optional; a null list adds no values.
+            string idt = TypeOfAircrafts != null
+                ? TypeOfAircrafts.Aggregate("", (current, typeOfAircraft) => current + (typeOfAircraft + ";"))
+                : "";
+            idt += "|";
 
             if (DepartureAirportIdentifiers != null)
             {
-                // Each list adds its values with ";" after each one but no marker for which list
-                // they came from. So "A;" as departures with no destinations gives the same text
-                // as no departures with "A;" as destinations.
+                // Each list adds its values with ";" after each one, and "|" closes each list so
+                // values from different lists give different text.
                 idt += DepartureAirportIdentifiers.Aggregate("", (current, airportIdentifier) => current + (airportIdentifier + ";"));
             }
+
+            idt += "|";
 
             if (DestinationAirportIdentifiers != null)
             {
