@@ -42,9 +42,9 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
             // consideration
             Expression< Func< EFlightSpecification, object > > fromDateExpression = flightSpec => ( DateTime? )flightSpec.DepartureTime;
 
-            // FromDate and ToDate are compared with the full departure DateTime, including its
-            // time of day. One expression is shared by every date and time comparison so they all
-            // use the same nullable, boxed value.
+            // FromDate is compared with the full departure DateTime, including its time of day,
+            // and ToDate with the departure date. The time comparisons share this expression so
+            // they use the same nullable, boxed value.
             aOuter.AddRule(
                 new PropertyCompareRule< EFlightSpecification, EAdequateAirport >(
                     fromDateExpression,
@@ -57,7 +57,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport
 
             aOuter.AddRule(
                 new PropertyCompareRule< EFlightSpecification, EAdequateAirport >(
-                    fromDateExpression,
+                    flightSpec => ( DateTime? )flightSpec.DepartureTime.Date,
                     aAdequateAirport => aAdequateAirport.ToDate,
                     CompareRequirement.SmallerThanOrEqual,
                     EmptyAction.TrueOnEitherEmpty,
