@@ -4,6 +4,7 @@ using SelnoTix.Domain.ASFlight.FlightSpecification;
 using SelnoTix.Utilities.ASRuleEngine;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
+using System.Linq;
 using System.Linq.Expressions;
 
 namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
@@ -23,7 +24,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
 
         /// <summary>
         /// Throws on a null argument or a null string field on this instance. WeekDays is compared
-        /// by list reference, so two rules with equal but separate day lists are not equal.
+        /// by its days in order, so two rules with equal but separate day lists are equal.
         /// </summary>
         public bool Equals(EFlightAutoUpload other)
         {
@@ -31,7 +32,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
                 TailNumber.Equals(other.TailNumber) &&
                 DepartureAirportIdentifier.Equals(other.DepartureAirportIdentifier) &&
                 DestinationAirportIdentifier.Equals(other.DestinationAirportIdentifier) &&
-                WeekDays.Equals(other.WeekDays) &&
+                (WeekDays == other.WeekDays || (WeekDays != null && other.WeekDays != null && WeekDays.SequenceEqual(other.WeekDays))) &&
                 FromDate.Equals(other.FromDate)
                 && ToDate.Equals(other.ToDate))
             {
@@ -44,10 +45,9 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
 
         public string GetIdentifier()
         {
-            // No separator sits between the destination and WeekDays, and WeekDays contributes its
-            // type name rather than its days, so rules differing only in weekdays share an
-            // identifier.
-            return FlightNumber + ":" + TailNumber + ":" + DepartureAirportIdentifier + ":" + DestinationAirportIdentifier + WeekDays + ":" + FromDate + ":" + ToDate + ":";
+            // WeekDays contributes its days, so rules differing only in weekdays get different
+            // identifiers.
+            return FlightNumber + ":" + TailNumber + ":" + DepartureAirportIdentifier + ":" + DestinationAirportIdentifier + ":" + (WeekDays == null ? "" : string.Join(",", WeekDays)) + ":" + FromDate + ":" + ToDate + ":";
         }
     }
 
@@ -102,11 +102,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload
                 CompareRequirement.BiggerThan,
                 EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'From time' in the FlightAutoUpload configuration is empty or if it's before or equal to the departure time on the Flight Specification"));
-            // Less with ToDate means the departure must be at or before ToDate; a date-only ToDate
-            // therefore excludes departures later that same day.
+            // Less with the day after ToDate means the departure must be on or before the ToDate
+            // day, so departures later on that day are included.
             matchRule.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightAutoUpload>(
                 (flightSpec) => flightSpec.DepartureTime,
-                (flightNoUpload) => flightNoUpload.ToDate,
+                (flightNoUpload) => flightNoUpload.ToDate.HasValue ? flightNoUpload.ToDate.Value.AddDays(1) : flightNoUpload.ToDate,
                 CompareRequirement.SmallerTham,
                 EmptyAction.TrueOnEitherEmpty,
                 "Returns true if the 'To Time' in the FlightAutoUpload configuration is empty or if it's after or equal to the departure time on the Flight Specification"));
