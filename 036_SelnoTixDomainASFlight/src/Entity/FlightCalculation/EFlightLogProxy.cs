@@ -66,13 +66,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
 						// not handled again.
 						m_FlightCalculator.Unsubscribe(this);
 
-						// On failure or abort no listener is notified, yet Update still returns
-						// true.
+						// On failure or abort listeners are notified as well and read a null
+						// CurrentFlightLog.
 						bool hasNotify = true;
 						if ( raisedEvent.Name == m_FlightCalculator.CalculationFailedEventName || raisedEvent.Name == m_FlightCalculator.CalculationAbortedEventName )
 						{
 							// we don't have a calculation
 							m_FlightLog = null;
+							hasNotify = m_FlightLogSubject.NotifyObservers(s_FlightLogChangedEvent, new FlightLogChangedEventArgs(this));
 						}
 						else
 						{
