@@ -48,7 +48,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
         private List<Thread> m_activeRotueThreads = new List<Thread>();
         /// <summary>
         /// Static counter shared by all instances; it is read and incremented under the named mutex
-        /// in the threaded path, and without it in the inline path.
+        /// in both the threaded and the inline path.
         /// </summary>
         private static int m_CalcIndex = 0;
 
@@ -265,9 +265,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
 
         public EFlightLog GetFlightLog(int nCalcIdx)
         {
-            if (m_CalcResults != null && m_CalcResults.ContainsKey(nCalcIdx))
+            if (m_CalcResults != null)
             {
-                return m_CalcResults[nCalcIdx];
+                lock (m_CalcResults)
+                {
+                    if (m_CalcResults.ContainsKey(nCalcIdx))
+                    {
+                        return m_CalcResults[nCalcIdx];
+                    }
+                }
             }
             return null;
         }
@@ -312,21 +318,37 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                 ASLogManager.Instance.GetLogger(typeof(EThreadedFlightCalculator)).Warning("Exception occurred during calculation invocation", e);
             }
 
+            int calcIdx;
+            m_ThreadAccessor.WaitOne();
+            try
+            {
+                calcIdx = m_CalcIndex;
+                m_CalcIndex++;
+            }
+            finally
+            {
+                m_ThreadAccessor.ReleaseMutex();
+            }
+
             // The calculation type is always Main here, whatever flightCalculationType was passed.
             Tuple<calculatorDelegate, EFlightSpecification, EFlightCalculationType, int> params_ =
-                new Tuple<calculatorDelegate, EFlightSpecification, EFlightCalculationType, int>(calcDel, flightSpec, EFlightCalculationType.Main, m_CalcIndex);
+                new Tuple<calculatorDelegate, EFlightSpecification, EFlightCalculationType, int>(calcDel, flightSpec, EFlightCalculationType.Main, calcIdx);
 
             // Add throws if this number is already present, so each number can be used only once.
-            m_CalcResults.Add(m_CalcIndex, null);
+            lock (m_CalcResults)
+            {
+                m_CalcResults.Add(calcIdx, null);
+            }
 
             startCalculation(params_);
 
             EFlightLog log = null;
             // startCalculation stores the log only if the run stayed Running, so this can be null
             // after an abort or failure.
-            m_CalcResults.TryGetValue(m_CalcIndex, out log);
-
-            m_CalcIndex++;
+            lock (m_CalcResults)
+            {
+                m_CalcResults.TryGetValue(calcIdx, out log);
+            }
             
             return log;
         }
@@ -385,7 +407,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                         new Tuple<calculatorDelegate, EFlightSpecification, EFlightCalculationType, int>(calcDel, flightSpec, EFlightCalculationType.Main, m_CalcIndex);
 
                 EFlightLogProxy flightLogProxy = createFlightLogProxy(previousFlightLog);
-                m_CalcResults.Add(m_CalcIndex, flightLogProxy);
+                lock (m_CalcResults)
+                {
+                    m_CalcResults.Add(m_CalcIndex, flightLogProxy);
+                }
 
                 m_BackgroundThread.Start(params_);
 
@@ -423,7 +448,9 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                 // another writer getting in between.
                 if (!m_ThreadStates.ContainsKey(curAcc))
                 {
+                    m_CalculationLock.EnterWriteLock();
                     m_ThreadStates.Add(curAcc, new Dictionary<int, ThreadState>());
+                    m_CalculationLock.ExitWriteLock();
                 }
 
                 // Managed thread ids can be reused, so an entry left over from an earlier thread
@@ -452,9 +479,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
 
                 try
                 {
-                    if (!m_CalcResults.ContainsKey(parameters.Item4))
+                    lock (m_CalcResults)
                     {
-                        m_CalcResults.Add(parameters.Item4, null);
+                        if (!m_CalcResults.ContainsKey(parameters.Item4))
+                        {
+                            m_CalcResults.Add(parameters.Item4, null);
+                        }
                     }
 
                     ECalculationEventArgs args = null;
@@ -485,7 +515,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                         if (m_ThreadStates[curAcc][Thread.CurrentThread.ManagedThreadId] == ThreadState.Running)
                         {
                             m_CalculationLock.ExitReadLock();
-                            m_CalcResults[parameters.Item4] = log;
+                            lock (m_CalcResults)
+                            {
+                                m_CalcResults[parameters.Item4] = log;
+                            }
                             args = new ECalculationEventArgs(parameters.Item2, log, parameters.Item4);
                             base.NotifyObservers(s_CalculationEnded, args);
                         }
@@ -535,9 +568,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                 }
                 finally
                 {
-                    // Written without the write lock; state is set to Stopped whether the run
+                    // Written under the write lock; state is set to Stopped whether the run
                     // succeeded, failed or was skipped.
+                    if (m_CalculationLock.IsReadLockHeld)
+                    {
+                        m_CalculationLock.ExitReadLock();
+                    }
+                    m_CalculationLock.EnterWriteLock();
                     m_ThreadStates[curAcc][Thread.CurrentThread.ManagedThreadId] = ThreadState.Stopped;
+                    m_CalculationLock.ExitWriteLock();
                 }
             }
             catch (ApplicationException)
@@ -585,7 +624,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightCalculation
                 // five seconds; after a timeout they stay set and the observer is unsubscribed.
                 if (m_BackgroundThread.Join(TimeSpan.FromSeconds(5)))
                 {
-                    // With these cleared, m_Observer is null, so the Unsubscribe below is skipped.
+                    // The observer is unsubscribed here before m_Observer is cleared, so the
+                    // Unsubscribe below is skipped.
+                    if (m_Observer != null)
+                    {
+                        Unsubscribe(m_Observer);
+                    }
                     s_CalculationAborted = null; //setting them to null prevents further push notification
                     s_CalculationEnded = null;
                     s_CalculationFailed = null;
