@@ -235,7 +235,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightEvent
 			}
 			set
 			{
-				m_flightEventProcedure = FlightEventProcedure.SID;
+				if ( value )
+					m_flightEventProcedure = FlightEventProcedure.SID;
+				else if ( m_flightEventProcedure == FlightEventProcedure.SID )
+					m_flightEventProcedure = FlightEventProcedure.Normal;
 			}
 		}
 
@@ -248,7 +251,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightEvent
 			}
 			set
 			{
-				m_flightEventProcedure = FlightEventProcedure.STAR;
+				if ( value )
+					m_flightEventProcedure = FlightEventProcedure.STAR;
+				else if ( m_flightEventProcedure == FlightEventProcedure.STAR )
+					m_flightEventProcedure = FlightEventProcedure.Normal;
 			}
 		}
     }
