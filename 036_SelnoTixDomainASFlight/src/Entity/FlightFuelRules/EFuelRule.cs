@@ -1,6 +1,7 @@
 using System;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using System.Collections.Generic;
+using System.Linq;
 using SelnoTix.NavigationDatabase.Interfaces;
 
 namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
@@ -101,9 +102,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
         #region IEquatable<EFuelRule> Members
 
         /// <summary>
-        /// The collection properties use Equals, which is reference equality for ordinary
-        /// sequences. The string fields are called on this instance, so a null in one of them
-        /// throws. The two Not fields are left out of the comparison.
+        /// The collection properties are compared by their contents. The string fields are
+        /// compared by value and may be null. The two Not fields are left out of the comparison.
         /// </summary>
         public bool Equals(EFuelRule other)
         {
@@ -112,18 +112,18 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 return false;
             }
 
-            return TypeOfAircraft.Equals(other.TypeOfAircraft) &&
-                FlightNumber.Equals(other.FlightNumber) &&
-                TailNumber.Equals(other.TailNumber) &&
-                DepartureAirportIdentifier.Equals(other.DepartureAirportIdentifier) &&
-                DestinationAirportIdentifier.Equals(other.DestinationAirportIdentifier) &&
-                FinalReserveMinutes.Equals(other.FinalReserveMinutes) &&
+            return SequencesEqual(TypeOfAircraft, other.TypeOfAircraft) &&
+                string.Equals(FlightNumber, other.FlightNumber) &&
+                SequencesEqual(TailNumber, other.TailNumber) &&
+                string.Equals(DepartureAirportIdentifier, other.DepartureAirportIdentifier) &&
+                string.Equals(DestinationAirportIdentifier, other.DestinationAirportIdentifier) &&
+                string.Equals(FinalReserveMinutes, other.FinalReserveMinutes) &&
                 FinalReserveFuel == other.FinalReserveFuel &&
                 AdditionalTimeIfNoAlternates == other.AdditionalTimeIfNoAlternates &&
                 AdditionalFuelIfNoAlternates == other.AdditionalFuelIfNoAlternates &&
-                HoldingFuelMinutes.Equals(other.HoldingFuelMinutes) &&
+                string.Equals(HoldingFuelMinutes, other.HoldingFuelMinutes) &&
                 HoldingFuel == other.HoldingFuel &&
-                ContigencyFuelMinutes.Equals(other.ContigencyFuelMinutes) &&
+                string.Equals(ContigencyFuelMinutes, other.ContigencyFuelMinutes) &&
                 ContigencyFuel == other.ContigencyFuel &&
                 RuleName == other.RuleName && 
                 FinalReserveAltitude == other.FinalReserveAltitude &&
@@ -132,21 +132,26 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightFuelRules
                 Remark == other.Remark;
         }
 
+        private static bool SequencesEqual<T>(IEnumerable<T> a, IEnumerable<T> b)
+        {
+            return ReferenceEquals(a, b) || (a != null && b != null && a.SequenceEqual(b));
+        }
+
         #endregion
         #endregion
 
         #region NavigationDatabase.Interfaces.Identifiable<string> Members
 
         /// <summary>
-        /// Sequences contribute their ToString(), usually the type name, not their contents. There
+        /// Sequences contribute their items: aircraft by their identifiers. There
         /// is no separator between the destination and FinalReserveMinutes, and the string ends
         /// with a ':'.
         /// </summary>
         public string GetIdentifier()
         {
-            return TypeOfAircraft?.ToString() + ":" +
+            return string.Join(",", (TypeOfAircraft ?? Enumerable.Empty<IEAircraft>()).Select(a => a.GetIdentifier())) + ":" +
                 FlightNumber + ":" +
-                TailNumber?.ToString() + ":" +
+                string.Join(",", TailNumber ?? Enumerable.Empty<string>()) + ":" +
                 DepartureAirportIdentifier + ":" +
                 DestinationAirportIdentifier +
                 FinalReserveMinutes + ":" +
