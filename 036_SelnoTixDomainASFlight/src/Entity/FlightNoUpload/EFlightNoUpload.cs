@@ -2,6 +2,7 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
 {
@@ -27,14 +28,21 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
         {
             if (other == null)
                 return false;
-            return TypeOfAircraft.Equals(other.TypeOfAircraft) &&
-                    FlightNumber.Equals(other.FlightNumber) &&
-                    TailNumber.Equals(other.TailNumber) &&
-                    DepartureAirportIdentifier.Equals(other.DepartureAirportIdentifier) &&
-                    DestinationAirportIdentifier.Equals(other.DestinationAirportIdentifier) &&
-                    WeekDays.Equals(other.WeekDays) &&
+            return SameItems(TypeOfAircraft, other.TypeOfAircraft) &&
+                    string.Equals(FlightNumber, other.FlightNumber) &&
+                    string.Equals(TailNumber, other.TailNumber) &&
+                    string.Equals(DepartureAirportIdentifier, other.DepartureAirportIdentifier) &&
+                    string.Equals(DestinationAirportIdentifier, other.DestinationAirportIdentifier) &&
+                    SameItems(WeekDays, other.WeekDays) &&
                     FromDate.Equals(other.FromDate) &&
                     ToDate.Equals(other.ToDate);
+        }
+
+        private static bool SameItems<T>(IEnumerable<T> a, IEnumerable<T> b)
+        {
+            if (a == null || b == null)
+                return a == null && b == null;
+            return a.SequenceEqual(b);
         }
 
         /// <summary>
@@ -43,7 +51,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
         /// </summary>
         public string GetIdentifier()
         {
-            return TypeOfAircraft.ToString() + ":" + FlightNumber + ":" + TailNumber + ":" + DepartureAirportIdentifier + ":" + DestinationAirportIdentifier + WeekDays?.ToString() + ":" + FromDate.ToString() + ":" + ToDate.ToString() + ":";
+            return string.Join(",", (TypeOfAircraft ?? Enumerable.Empty<IEAircraft>()).Select(a => a.GetIdentifier())) + ":" + FlightNumber + ":" + TailNumber + ":" + DepartureAirportIdentifier + ":" + DestinationAirportIdentifier + string.Join(",", WeekDays ?? new List<DayOfWeek>()) + ":" + FromDate.ToString() + ":" + ToDate.ToString() + ":";
         }
     }
 }
