@@ -33,11 +33,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSequence.FlightPhase
             {
                 return base.Equals(obj);
             }
-            // Any non-EFlightPhase argument throws instead of returning false. Collections that
-            // compare mixed types will see this exception.
+            // Any non-EFlightPhase argument returns false. Collections that
+            // compare mixed types see such values as unequal.
             if (!(obj is EFlightPhase))
             {
-                throw new InvalidCastException("The 'obj' argument is not a Person object.");
+                return false;
             }
             else
             {
