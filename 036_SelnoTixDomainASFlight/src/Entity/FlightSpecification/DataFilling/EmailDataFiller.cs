@@ -85,9 +85,9 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
 
                         if (emailsNeeded.Any())
                         {
-                            // Subject and body come from the last entry returned by the manager,
-                            // even when that entry was not itself selected.
-                            eMail = emails.Last();
+                            // Subject and body come from the last selected entry returned by the
+                            // manager.
+                            eMail = emails.Last(e => emailsNeeded.ContainsValue(e));
                         }
                     }
 
