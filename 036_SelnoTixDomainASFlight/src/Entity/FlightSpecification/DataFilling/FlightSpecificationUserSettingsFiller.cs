@@ -54,6 +54,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
             {
                 flightSpecification.IncludeEETInATCRemarks = true;
             }
+            else
+            {
+                flightSpecification.IncludeEETInATCRemarks = false;
+            }
 
             // The EASA fuel scheme flag comes from the feature configuration, not from the user
             // settings used above.
