@@ -159,9 +159,14 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
                             }
                         }
 
+                        int nLineStart = 0;
+                        int nInserted = 0;
+
                         foreach (string line in lines)
                         {
                             int lineLength = line.Length;
+                            int lineStart = nLineStart;
+                            nLineStart += lineLength + 2;
 
                             // Box body lines shorter than the target are padded before their last
                             // character, so the right border lines up. For example, a 78-wide
@@ -175,11 +180,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.DataFilling
                                     spaces = spaces + " ";
                                 }
 
-                                var lineCharacterOffSet = (pdfUpdatedString.IndexOf(line) + lineLength) + 10 - 1;
+                                var lineCharacterOffSet = (lineStart + lineLength) + 10 - 1 + nInserted;
 
-                                // IndexOf finds the first occurrence. Identical box lines all
-                                // resolve to the first one's position.
+                                // The line start is counted from the split lines, and earlier
+                                // inserts in this block shift later lines by their total length.
                                 modified = modified.Insert((pdfStartIndex + lineCharacterOffSet), spaces);
+                                nInserted += spaces.Length;
                             }
                         }
                     }
