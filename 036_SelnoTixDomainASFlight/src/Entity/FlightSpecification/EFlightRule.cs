@@ -88,7 +88,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
             {
                 if (specificRouteType == SpecificRouteType.DepartureToDestination || specificRouteType == SpecificRouteType.DepartureToDestinationReversed)
                 {
-                    return new VFRThenIFRFlightRule { Speed = flightRules.Speed };
+                    return new EVisualFlightRules { Speed = flightRules.Speed };
                 }
 
                 if (specificRouteType == SpecificRouteType.DestinationToAlternate)
