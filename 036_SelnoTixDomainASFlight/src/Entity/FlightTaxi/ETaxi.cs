@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using SelnoTix.Domain.ASFlight.Mediator;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
@@ -41,9 +42,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
         {
             if (other == null)
                 return false;
-            return TypeOfAircraft.Equals(other.TypeOfAircraft) &&
+            return (ReferenceEquals(TypeOfAircraft, other.TypeOfAircraft) ||
+                    (TypeOfAircraft != null && other.TypeOfAircraft != null &&
+                     TypeOfAircraft.SequenceEqual(other.TypeOfAircraft))) &&
                 AirportIdentifier == other.AirportIdentifier &&
-                RunwayId.Equals(other.RunwayId) &&
+                string.Equals(RunwayId, other.RunwayId) &&
                 FuelOut == other.FuelOut &&
                 FuelIn == other.FuelIn &&
                 TimeIn == other.TimeIn &&
@@ -57,7 +60,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
         public string GetIdentifier()
         {
             return string.Format("{0}:{1}:{2}:{3}:{4}:{5}",
-                TypeOfAircraft,
+                string.Join(",", (TypeOfAircraft ?? Enumerable.Empty<IEAircraft>()).Select(a => a.GetIdentifier())),
                 AirportIdentifier,
                 FuelOut,
                 TimeOut,
