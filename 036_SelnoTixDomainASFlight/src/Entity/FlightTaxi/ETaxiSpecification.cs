@@ -125,7 +125,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightTaxi
         {
             get
             {
-                if (m_FuelOut == null)
+                // The default applies only while neither the fuel nor a time has been assigned.
+                if (m_FuelOut == null && m_TimeOut == 0)
                 {
                     return m_DefaultTimeOut;
                 }
