@@ -21,15 +21,23 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightViaNotVia
         {
             if (other != null)
             {                
-                // Airport lists are compared by content in list order, while the point arrays are
-                // compared with array Equals, so two separate arrays holding the same points do
-                // not count as equal.
+                // Airport lists are compared by content in list order, and the point arrays are
+                // compared element by element in order, with both null counting as equal.
                 return CompareAll(DepartureAirportIdentifiers, other.DepartureAirportIdentifiers) &&
                     CompareAll(DestinationAirportIdentifiers, other.DestinationAirportIdentifiers) &&
-                    NotViaPointIdentifiers.Equals(other.NotViaPointIdentifiers) &&
-                    ViaPointIdentifiers.Equals(other.ViaPointIdentifiers);
+                    ComparePoints(NotViaPointIdentifiers, other.NotViaPointIdentifiers) &&
+                    ComparePoints(ViaPointIdentifiers, other.ViaPointIdentifiers);
             }
             return false;            
+        }
+
+        private static bool ComparePoints(string[] points, string[] otherPoints)
+        {
+            if (points == null || otherPoints == null)
+            {
+                return points == null && otherPoints == null;
+            }
+            return points.SequenceEqual(otherPoints);
         }
 
         /// <summary>
