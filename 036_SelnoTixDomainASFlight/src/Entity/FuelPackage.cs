@@ -168,9 +168,10 @@ namespace SelnoTix.Domain.ASFlight.Entity
             m_MinimumRequiredFuel = m;
             m_ActualFuel = m;
 
-            // BallastFuel is not set here and stays null, yet TotalFuel adds it; HoldingFuel is
-            // also left at its own field value.
+            // BallastFuel starts at zero like the other components; HoldingFuel is also left at
+            // its own field value.
             AdditionalFuel = m;
+            BallastFuel = m;
 
             ETOPSMissingFuelAtSomeETP = m;
         }
@@ -583,13 +584,14 @@ namespace SelnoTix.Domain.ASFlight.Entity
 
             if (adjustToSameTotal)
             {
-                // This is the total without trip and company fuel. Only when it can hold the new
-                // trip fuel are the other parts rescaled, so that the total stays the same.
-                var totalWithoutBock = TotalFuel - TripFuel - CompanyFuel;
-                if (totalWithoutBock >= newTripFuel)
+                // This is the total without trip, company, alternate, additional, holding and
+                // ballast fuel. Only when the total can hold the new trip fuel are the other parts
+                // rescaled, so that the total stays the same.
+                var totalWithoutBock = TotalFuel - TripFuel - CompanyFuel - CalcAlternateFuel - AdditionalFuel - HoldingFuel - BallastFuel;
+                if (totalWithoutBock.In<Pound>() > 0.0 && totalWithoutBock + TripFuel >= newTripFuel)
                 {
-                    // If totalWithoutBock is zero while the new trip fuel is also zero or less, we
-                    // never get here, because the guard above already returned.
+                    // If totalWithoutBock is zero we never get here, so the shares below never
+                    // divide by zero.
                     var taxiPart = TaxiFuel.In<Pound>() / totalWithoutBock.In<Pound>();
                     var contPart = ContingencyFuel.In<Pound>() / totalWithoutBock.In<Pound>();
                     var holdPart = FinalReserve.In<Pound>() / totalWithoutBock.In<Pound>();
@@ -598,7 +600,7 @@ namespace SelnoTix.Domain.ASFlight.Entity
                     // contingency 300, reserve 500, extra 1000 (sum 2000), with trip fuel rising
                     // by 500, leave a remainder of 1500. That gives taxi 150, contingency 225,
                     // reserve 375 and extra 750.
-                    var remaining = TotalFuel - newTripFuel - CompanyFuel;
+                    var remaining = TotalFuel - newTripFuel - CompanyFuel - CalcAlternateFuel - AdditionalFuel - HoldingFuel - BallastFuel;
                     TaxiFuel = remaining * taxiPart;
                     ContingencyFuel = remaining * contPart;
                     FinalReserve = remaining * holdPart;
