@@ -3,6 +3,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Linq;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using Currency = SelnoTix.Utility.ASUnits.Currency.Dollar;
 
@@ -30,13 +31,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelPrice
 
         public bool Equals(EFuelPrice other)
         {
-            // Destination lists are compared by reference, so separate lists with the same
-            // airports are unequal. Any null field on this instance throws.
+            // Destination lists are compared element by element, in order.
+            // Any null field on this instance throws.
             return Airport.Equals(other.Airport) && 
                    Price.Equals(other.Price) && 
                    FixUpliftCost.Equals(other.FixUpliftCost) && 
                    FltNumber.Equals(other.FltNumber) && 
-                   DestinationAirportIdentifiers == other.DestinationAirportIdentifiers;
+                   (DestinationAirportIdentifiers == other.DestinationAirportIdentifiers ||
+                    (DestinationAirportIdentifiers != null && other.DestinationAirportIdentifiers != null &&
+                     DestinationAirportIdentifiers.SequenceEqual(other.DestinationAirportIdentifiers)));
         }
 
         public string GetIdentifier()
