@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 
@@ -34,8 +35,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelStatistics
 
         public string GetIdentifier()
         {
-            // The aircraft sequence is concatenated via its ToString, not its items.
-            return TypeOfAircraft + ":" + DepartureAirportIcaoCode + ":" + DestinationAirportIcaoCode;
+            // The aircraft sequence is concatenated via the identifiers of its items.
+            return string.Join(",", TypeOfAircraft.Select(a => a.GetIdentifier())) + ":" + DepartureAirportIcaoCode + ":" + DestinationAirportIcaoCode;
         }
 
         public bool Equals(EFuelStatistic other)
@@ -44,7 +45,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FuelStatistics
             // this instance throws.
             return 
                 other != null && 
-                TypeOfAircraft.Equals(other.TypeOfAircraft) && 
+                other.TypeOfAircraft != null && TypeOfAircraft.SequenceEqual(other.TypeOfAircraft) && 
                 DepartureAirportIcaoCode.Equals(other.DepartureAirportIcaoCode) && 
                 DestinationAirportIcaoCode.Equals(other.DestinationAirportIcaoCode);
         }
