@@ -20,10 +20,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.Index
 
         public bool Equals(EIndex other)
         {
-            // TypeOfAircrafts is compared with Equals on the sequence, so two separate collections
-            // with the same items are not equal.
+            // TypeOfAircrafts is compared item by item, so two separate collections
+            // with the same items are equal.
             if (
-                TypeOfAircrafts.Equals(other.TypeOfAircrafts) &&
+                TypeOfAircrafts.SequenceEqual(other.TypeOfAircrafts) &&
                 TailNumber.Equals(other.TailNumber) &&
                 WeightUnit.Equals(other.WeightUnit) &&
                 ReferencePoint.Equals(other.ReferencePoint) &&
@@ -42,8 +42,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.Index
                 "",
                 (current, ac) => current + ac + ";"
                 );
-            // The weight unit is not part of the identifier; the tail number appears twice.
-            return aircraftTypes + ":" + TailNumber + ":" + TailNumber + ":" + ReferencePoint.ToString() + ":" + DividedBy.ToString() + ":"
+            // The weight unit is part of the identifier; the tail number appears once.
+            return aircraftTypes + ":" + TailNumber + ":" + WeightUnit + ":" + ReferencePoint.ToString() + ":" + DividedBy.ToString() + ":"
                 + Add.ToString() + ":";
         }
     }
