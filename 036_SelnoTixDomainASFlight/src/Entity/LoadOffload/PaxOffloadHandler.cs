@@ -185,9 +185,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
                 var overweight = (massValue - massValueLimit).In(flightSpec.Aircraft.Type.WeightUnit);
                 var averageWeight = ((totalPaxWeight + totalluggageWeight) / passengers).In(flightSpec.Aircraft.Type.WeightUnit);
 
-                // Convert.ToInt32 rounds to nearest, so 250 over with an 100 average removes 2
-                // (2.5 rounds to even), not 3.
-                var offLoading = Convert.ToInt32(overweight / averageWeight);
+                // Rounded up, so 250 over with an 100 average removes 3, not 2.
+                var offLoading = Convert.ToInt32(Math.Ceiling(overweight / averageWeight));
                 // A small excess that rounds to zero, such as 30 over with a 100 average, still
                 // removes one passenger.
                 if (offLoading == 0 && overweight%averageWeight > 0)
