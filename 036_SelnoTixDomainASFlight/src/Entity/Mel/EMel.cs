@@ -2,6 +2,7 @@ using SelnoTix.Domain.ASInterfaces.EntityInterfaces;
 using SelnoTix.NavigationDatabase.Interfaces;
 using System;
 using System.Collections.Generic;
+using System.Linq;
 
 namespace SelnoTix.Domain.ASFlight.Entity.Mel
 {  public class EMel : IEMel, IEquatable<EMel>, Identifiable<string>
@@ -34,16 +35,15 @@ namespace SelnoTix.Domain.ASFlight.Entity.Mel
         public string NotInUse22 { get; set; }      
         public string NotInUse23 { get; set; }     
         /// <summary>
-        /// Compares sequences by reference through IEnumerable.Equals, so two entries with equal
-        /// but separate aircraft type or tail lists do not match. A null FlightNumber, Airport, ATC
+        /// Compares the aircraft type and tail sequences item by item. A null FlightNumber, Airport, ATC
         /// field or Remarks, or a null other, throws. MELItemNumber, IsActive, Description and the
         /// NotInUse fields are not compared.
         /// </summary>
         public bool Equals(EMel other)
         {
-            return (TypeOfAircraftIcao.Equals(other.TypeOfAircraftIcao)
+            return (TypeOfAircraftIcao.SequenceEqual(other.TypeOfAircraftIcao)
                 && FlightNumber.Equals(other.FlightNumber)
-                && TailNumber.Equals(other.TailNumber)
+                && TailNumber.SequenceEqual(other.TailNumber)
                 && MaxFlightLevel == other.MaxFlightLevel
                 && MaxTakeOffMass == other.MaxTakeOffMass
                 && MaxLandingMass == other.MaxLandingMass
@@ -63,10 +63,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.Mel
        
         public string GetIdentifier()
         {
-            // ToString on a sequence gives its type name, not its items. MaxTakeOffMass and
+            // Sequences are joined item by item with ",". MaxTakeOffMass and
             // MaxLandingMass run together with no separator, so 70000 and 60000 give "7000060000".
             // Only fields up to MNPS are included, with a trailing ":".
-            return TypeOfAircraftIcao.ToString() + ":" + FlightNumber + ":" + TailNumber + ":" + MaxFlightLevel + ":" + MaxTakeOffMass + MaxLandingMass + ":" + PaxLimit + ":" + Airport + ":" + MNPS + ":";
+            return string.Join(",", TypeOfAircraftIcao) + ":" + FlightNumber + ":" + string.Join(",", TailNumber ?? new string[0]) + ":" + MaxFlightLevel + ":" + MaxTakeOffMass + MaxLandingMass + ":" + PaxLimit + ":" + Airport + ":" + MNPS + ":";
         }
     }
 }
