@@ -106,13 +106,18 @@ namespace SelnoTix.Domain.ASFlight.Entity.PPSEXE
                         if (itemarray != null && itemarray.Length > 0)
                         {
                             key = itemarray[0].Replace(";", string.Empty);
-                            // Everything after the first ';' is joined with no separator. For
-                            // example, "ROUTE;A;B" stores "AB" under "ROUTE".
+                            // Everything after the first ';' is kept with its ';' separators. For
+                            // example, "ROUTE;A;B" stores "A;B" under "ROUTE".
                             if (itemarray.Length > 1)
                             {
                                 StringBuilder sb = new StringBuilder();
                                 for (int i = 1; i < itemarray.Length; i++)
                                 {
+                                    if (i > 1)
+                                    {
+                                        sb.Append(';');
+                                    }
+
                                     sb.Append(itemarray[i]);
                                 }
 
