@@ -38,13 +38,12 @@ namespace SelnoTix.Domain.ASFlight.Entity.PPSEXE
             // below and every property getter.
             SortDoubleCodes();
 
-            // STARTFLT goes through GetNullableValueFromDoubleCodes and can be null. The indexer
-            // on the next line instead throws KeyNotFoundException when the report has no
-            // @@STARTFLT ... @@END section, so a report without that section fails construction.
-            FLTLog startFLTLog = new FLTLog(STARTFLT);
+            // STARTFLT goes through GetNullableValueFromDoubleCodes and can be null when the
+            // report has no @@STARTFLT ... @@END section; the FLT log is then built from no text.
+            FLTLog startFLTLog = new FLTLog(STARTFLT ?? string.Empty);
             // The stored value is every line between the markers, each followed by
             // Environment.NewLine. Blank lines are not included, because the split dropped them.
-            startFLTLog.RawData = doubleCodes["@@STARTFLT"];
+            startFLTLog.RawData = STARTFLT;
 
             FLT = startFLTLog;
 
@@ -535,11 +534,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.PPSEXE
                         string v = value.Trim().Replace(Environment.NewLine, "");
                         if (v.Length > 0)
                         {
-                            // Replace removes every occurrence of the value text in the line. For
-                            // example, "@@DEP EDDF" gives key "@@DEP" and value "EDDF". If the
-                            // value text also appears inside the code, the key is cut there as
-                            // well.
-                            key = line.Replace(v, "").Trim();
+                            // The key is the text before the last occurrence of the value text in
+                            // the line. For example, "@@DEP EDDF" gives key "@@DEP" and value
+                            // "EDDF".
+                            key = line.Substring(0, line.LastIndexOf(v)).Trim();
                             // Only trailing spaces are trimmed, so spaces inside the value are
                             // kept.
                             value = value.TrimEnd(' ').Replace(Environment.NewLine, "");
