@@ -22,11 +22,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.SingleEngineOps
       if (SingleEngineOpsSequenceList == null) return resultString;
       foreach (var sequenceItem in SingleEngineOpsSequenceList)
       {
-        // A climb entry replaces everything built so far instead of appending, so any text before
-        // the last climb is dropped.
+        // A climb entry is appended, on a new line when text comes before it.
         if (sequenceItem.SequenceType == SingleEngineOpsSequenceType.Climb)
-          resultString =
-            $"Climb: {sequenceItem.ExitTime.Subtract(sequenceItem.EntryTime).TotalSeconds} seconds - ETA: {sequenceItem.EntryTime.ToShortTimeString()}";
+          resultString +=
+            $"{(resultString.Length > 0 ? System.Environment.NewLine : string.Empty)}Climb: {sequenceItem.ExitTime.Subtract(sequenceItem.EntryTime).TotalSeconds} seconds - ETA: {sequenceItem.EntryTime.ToShortTimeString()}";
         // The cruise and descent lines start with a newline, so if no climb comes first the report
         // starts with a blank line.
         if (sequenceItem.SequenceType == SingleEngineOpsSequenceType.InsideGlideRange)
