@@ -41,8 +41,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             IEAircraft aircraft = flightSpecification.Aircraft;
             string atcCallsign = flightSpecification.ATCCallsign;
             // The cast can yield null when the specification is another implementation; flight
-            // rules then stay empty here, but the FormatOtherInfo call further down still reads
-            // fs.FlightRules.
+            // rules and other information then stay empty.
             EFlightSpecification fs = flightSpecification as EFlightSpecification;
             string flightRules = string.Empty;
             if (fs != null)
@@ -99,7 +98,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
 
             string alt1 = flightSpecification.ALT1 != null ? flightSpecification.ALT1.Identifier : string.Empty;
             string alt2 = flightSpecification.ALT2 != null ? flightSpecification.ALT2.Identifier : string.Empty;
-            string otherInfo = fs.FlightRules.FormatOtherInfo(efl);
+            string otherInfo = fs != null ? fs.FlightRules.FormatOtherInfo(efl) : string.Empty;
 
             StringBuilder atcFlightPlanText = new StringBuilder();
 
@@ -383,7 +382,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
         public static Dictionary<FlightPhaseCode, List<IEFlightNavEvent>> GenerateFlightSequenceEvents(this EFlightLog flightLog)
         {
             Dictionary<FlightPhaseCode, List<IEFlightNavEvent>> results = new Dictionary<FlightPhaseCode, List<IEFlightNavEvent>>();
-            if (flightLog == null || flightLog.Parrent == null)
+            if (flightLog == null || flightLog.Parrent == null || flightLog.TripPackage == null)
             {
                 return results;
             }
@@ -408,8 +407,8 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
 
             List<IEFlightNavEvent> descentEvents = new List<IEFlightNavEvent>(fs.NavEvents.Where(e => e.Phase.PhaseCode == FlightPhaseCode.InitialDescent || e.Phase.PhaseCode == FlightPhaseCode.DescendPhase || e.Phase.PhaseCode == FlightPhaseCode.APPROACH));
-            // Descent is taken to start at departure plus trip time minus descent time. This reads
-            // TripPackage without a null check.
+            // Descent is taken to start at departure plus trip time minus descent time. A missing
+            // TripPackage ends the method early above.
             DateTime firstDescentEventEntryTime = flightSpecification.DepartureTime.Add(flightLog.TripPackage.TimePackage.DestinationTime.TimeSpan).Subtract(flightLog.DescentTime);
             if (descentEvents.Any())
             {
