@@ -1510,9 +1510,9 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
 
             // Also Update the resolved route 
-            IATCRouteResolverResult lResult = null;
-            // The result object starts as null here, so a failure inside SetResolvedRoute surfaces
-            // through its own catch block.
+            IATCRouteResolverResult lResult = new ATCRouteResolverResult();
+            // The result object starts fresh here, so a failure inside SetResolvedRoute is recorded
+            // on it and logged by its own catch block.
             SetResolvedRoute(flightSpec.DepartureTime, flightSpec.User, flightRoute, ref lResult);
         }
 
@@ -1572,9 +1572,8 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
             }
             catch (Exception ex)
             {
-                // If result is still null when the exception occurs, for example because the
-                // resolver constructor or ATCRouteWithoutSIDSTAR threw, this line itself throws a
-                // NullReferenceException. Callers pass either null or a fresh result.
+                // Callers pass a fresh result, so the error is recorded on it even when the
+                // resolver constructor or ATCRouteWithoutSIDSTAR threw.
                 result.ResolveSuccess = false;
                 result.ATCRouteError = "ATC route " + lAtcRoute + " could not be resolved. - " + ex.Message;
                 ASLogManager.Instance.GetLogger(typeof(FlightRouteExtensionMethods)).Warning(result.ATCRouteError, ex);
