@@ -36,13 +36,18 @@ namespace SelnoTix.Domain.ASFlight
         #region -- TryParse --
 
         /// <summary>
-        /// Returns false only for a bad index, state or accumulated time; most other fields fall
+        /// Returns false only for a short row or a bad index, state or accumulated time; most other fields fall
         /// back to 0 or keep their previous value on bad input.
         /// </summary>
         public static Boolean TryParse(string elements, out FFlightLogElementData element)
         {
             //007470;5800246;75.96337;429.531;75.96337390;2972;3691;5615;-395;1332;TULSA VOR;GBR;;;;;;;;;;;;;;;235;286;-23129;-23020;71;-393;  ;363;404;354;   0;  0;  0;
             string[] parts = elements.Split(new char[] { ';' });
+            if (parts.Length < 41)
+            {
+                element = null;
+                return false;
+            }
 
             // 按索引 0 和 1 解析整数值
             int index = 0;
@@ -84,8 +89,8 @@ namespace SelnoTix.Domain.ASFlight
 
             // 索引 10 为 WaypointName，索引 11 为 FIR
             element.WaypointName = parts[10].Trim();
-            // Indexing assumes at least 41 fields; a shorter line throws IndexOutOfRangeException
-            // instead of returning false.
+            // Indexing assumes at least 41 fields; a shorter line is rejected above with a false
+            // return.
             string fir = parts[11].Trim();
 
             // 对数值字段使用默认解析，并在解析失败时回退为 0
