@@ -132,9 +132,8 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         {
             // Slant distance for a 0.157 rad climb angle, with the level converted to feet.
             double FlxD = cruiseLevel.In<Feet>() / Math.Cos(0.15700000000000003);
-            // The subtracted term uses BaseValue, not feet, so the two squares may be in different
-            // units; a negative result makes the climb fail.
-            double FlxR = (FlxD * FlxD) - (cruiseLevel.BaseValue * cruiseLevel.BaseValue);
+            // Both squares are in feet; a negative result makes the climb fail.
+            double FlxR = (FlxD * FlxD) - (cruiseLevel.In<Feet>() * cruiseLevel.In<Feet>());
            if( FlxR < 0)
            {
                return false;
@@ -153,7 +152,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         {   
             // Same geometry as the climb but at 0.0785 rad, half the climb angle.
             double FlxD = cruiseLevel.In<Feet>() / Math.Cos(0.07850000000000001);
-            double FLxR = (FlxD * FlxD) - (cruiseLevel.BaseValue * cruiseLevel.BaseValue);
+            double FLxR = (FlxD * FlxD) - (cruiseLevel.In<Feet>() * cruiseLevel.In<Feet>());
             if (FLxR < 0)
             {
                 return false;
