@@ -79,13 +79,16 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
                         name = "Single";
                         // The first call caches its calculator under "Single", so later calls get
                         // that same object even when they pass a different flight specification.
-                        if (m_Calculators.ContainsKey(name) == false)
+                        lock (s_VarLock)
                         {
-                            ret = CreateFlightCalculator(flightSpec);
-                            m_Calculators.Add(name, ret);
+                            if (m_Calculators.ContainsKey(name) == false)
+                            {
+                                ret = CreateFlightCalculator(flightSpec);
+                                m_Calculators.Add(name, ret);
+                            }
+                            else
+                                ret = m_Calculators[name];
                         }
-                        else
-                            ret = m_Calculators[name];
                         break;
                 }
 
