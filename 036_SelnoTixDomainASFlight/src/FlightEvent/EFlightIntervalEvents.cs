@@ -66,10 +66,10 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
         {
             get
             {
-                // End minus start, so the result is zero or negative for any interval that passed
-                // the constructor check, for example 4000 kg at the end and 5000 kg at the start
-                // gives -1000 kg.
-                return m_EndFuelState.GetInitialFuelMass() - EntryFuelState.GetInitialFuelMass();
+                // Start minus end, so the result is zero or positive for any interval that passed
+                // the constructor check, for example 5000 kg at the start and 4000 kg at the end
+                // gives 1000 kg.
+                return EntryFuelState.GetInitialFuelMass() - m_EndFuelState.GetInitialFuelMass();
             }
         }
         #endregion
