@@ -117,6 +117,36 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
                 return phases.AsEnumerable(); 
             }
         }
+
+        public override IEnumerable<IEFlightNavEvent> NavEvents
+        {
+            get {
+                List<NavEvent> nav = new List<NavEvent>();
+                if (m_CruiseLevels != null)
+                {
+                    foreach (ECruiseStageEventSequence cruise in m_CruiseLevels)
+                    {
+                        nav.AddRange(cruise.NavEvents.OfType<NavEvent>());
+                    }
+                }
+                return nav.AsEnumerable();
+            }
+        }
+
+        public override List<Tuple<IEFlightPhase, IEFlightEvent>> Sequence
+        {
+            get {
+                List<Tuple<IEFlightPhase, IEFlightEvent>> sequence = new List<Tuple<IEFlightPhase, IEFlightEvent>>();
+                if (m_CruiseLevels != null)
+                {
+                    foreach (ECruiseStageEventSequence cruise in m_CruiseLevels)
+                    {
+                        sequence.AddRange(cruise.Sequence);
+                    }
+                }
+                return sequence;
+            }
+        }
         #endregion
 
         #region Fields
