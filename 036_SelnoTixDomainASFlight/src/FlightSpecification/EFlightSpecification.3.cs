@@ -632,6 +632,10 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
             set
             {
                 // This setter has no null check. Subscribing on a null value would throw.
+                if (this.m_RcfSettings != null)
+                {
+                    this.m_RcfSettings.RCFSettingsChanged -= this.RcfSettingsChanged;
+                }
                 this.m_RcfSettings = value;
                 // The handler is removed before it is added, so assigning the same settings again
                 // does not register it twice.
