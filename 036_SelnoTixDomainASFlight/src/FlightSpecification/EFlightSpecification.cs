@@ -284,11 +284,10 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                 return DALTFlightRouteController;
             }
 
-            // An RCF alternate match returns RCFFlightRouteController, not
-            // RCFAlternateFlightRouteController; the latter is never returned by this lookup.
+            // An RCF alternate match returns RCFAlternateFlightRouteController.
             if (RCFAlternate != null && RCFAlternate.Identifier == destinationAirport.Identifier)
             {
-                return RCFFlightRouteController;
+                return RCFAlternateFlightRouteController;
             }
 
             if (PDPEnrouteAlternateAirport != null &&
