@@ -287,14 +287,14 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification {
 
             // Departure and destination each match by exact code, by one- or two-letter prefix, by
             // FIR, or by the wildcard "ALL". Of all matching entries, the first by FL is taken.
-            // The ordering is on the FL text as stored.
+            // The ordering is on the numeric FL value, with unparseable text counted as 0.
             var limit = SelnoTix.Domain.ASRoute.NavigationDataManagerAccessor
                 .Instance(departureTime, true).Repository.RADFLLimitElements
                 .Where(
                     flLimit => IsAnyMatch(flLimit.Dep, adep) || IsMatch(flLimit.Dep, departureFIR) || IsMatch(flLimit.Dep, "ALL"))
                 .Where(flLimit => IsAnyMatch(flLimit.Dest, dest) || IsMatch(flLimit.Dest, destinationFIR) || IsMatch(flLimit.Dest, "ALL"))
-                .OrderBy(fllimit => fllimit.FL)
-                .AsParallel()
+                .AsEnumerable()
+                .OrderBy(fllimit => ParseFLValue(fllimit.FL))
                 .FirstOrDefault();
 
             if (limit != null) {
@@ -305,6 +305,11 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification {
         }
 
         #region private helper functions
+        private static int ParseFLValue(string fl) {
+            int value;
+            return int.TryParse(fl, out value) ? value : 0;
+        }
+
         private static IRADFLLimit ConvertFLLimit(SelnoTix.NavigationDatabase.Entity.ERADFLLimit radFLLimit) {
             IRADFLLimit flightLvLimit = null;
             if (radFLLimit == null) {
@@ -353,7 +358,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification {
                 return 0;
             }
 
-            int legalMaxFlightLevel = m_flightLevelData[cruiseTable].Where(flightLevel => flightLevel >= maxFlightLevel).OrderBy(flightLevel => flightLevel).First();
+            int legalMaxFlightLevel = m_flightLevelData[cruiseTable].Where(flightLevel => flightLevel >= maxFlightLevel).OrderBy(flightLevel => flightLevel).DefaultIfEmpty(m_flightLevelData[cruiseTable].Last()).First();
             int indexOfLegalMaxFlightlevelt = m_flightLevelData[cruiseTable].IndexOf(legalMaxFlightLevel);
 
             if (useEvenFlightLevel && indexOfLegalMaxFlightlevelt%2 == 0) {
@@ -365,6 +370,10 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification {
 
             if (indexOfLegalMaxFlightlevelt < 0) {
                 indexOfLegalMaxFlightlevelt = 0;
+            }
+
+            if (indexOfLegalMaxFlightlevelt >= m_flightLevelData[cruiseTable].Count) {
+                indexOfLegalMaxFlightlevelt = m_flightLevelData[cruiseTable].Count - 1;
             }
             
             return m_flightLevelData[cruiseTable][indexOfLegalMaxFlightlevelt];
