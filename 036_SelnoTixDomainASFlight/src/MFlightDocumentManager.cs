@@ -620,8 +620,10 @@ namespace SelnoTix.Domain.ASFlight
 							outPath = outputPaths[0];
 						}
 					}
-					catch (Exception)
+					catch (Exception ex)
 					{
+						//Log that we were not able to generate the NOTAM document for this flight.
+						ASLogManager.Instance.GetLogger(typeof(MFlightDocumentManager)).CriticalError("Could not generate NOTAMS PDF for this flight", ex);
 					}
 				}
 
@@ -687,8 +689,10 @@ namespace SelnoTix.Domain.ASFlight
 							outPath = outputPaths[0];
 						}
 					}
-					catch (Exception)
+					catch (Exception ex)
 					{
+						//Log that we were not able to generate the weather document for this flight.
+						ASLogManager.Instance.GetLogger(typeof(MFlightDocumentManager)).CriticalError("Could not generate WX PDF for this flight", ex);
 					}
 				}
 
