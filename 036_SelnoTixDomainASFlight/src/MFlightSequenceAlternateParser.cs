@@ -120,7 +120,7 @@ namespace SelnoTix.Domain.ASFlight
             // match at index 0 is left as it is.
             int firstOccurranceOfACruiseStatus = flightSequenceElement.IndexOf(";3;", System.StringComparison.Ordinal);
 
-            if (firstOccurranceOfACruiseStatus > 0)
+            if (firstOccurranceOfACruiseStatus > 0 && flightSequenceValues[1] == "3")
             {
 
               string firstPart = flightSequenceElement.Substring(0, firstOccurranceOfACruiseStatus);
