@@ -289,7 +289,10 @@ namespace SelnoTix.Domain.ASFlight
                         FFlightLogElementData data = null;
                         FFlightLogElementData.TryParse(firstEvent, out data);
 
-                        assignProperties(takeOffEvent, data);
+                        if (data != null)
+                        {
+                            assignProperties(takeOffEvent, data);
+                        }
                     }
 
                     if (takeOffEvent != null)
@@ -833,11 +836,11 @@ namespace SelnoTix.Domain.ASFlight
                     }
                 }
 
-                // The procedure-change check runs even when no event was built for this line. The
+                // The procedure-change check runs only when an event was built for this line. The
                 // line is always removed, whether or not an event was created.
                 if (firstEvaluation == false)
                 {
-                    if (prevProcValue != navEvent.ProcValue)
+                    if (navEvent != null && prevProcValue != navEvent.ProcValue)
                     {
                         cruiseSequence.Add(createProcedureChangeEvent(navEvent, prevProcValue));
                     }
