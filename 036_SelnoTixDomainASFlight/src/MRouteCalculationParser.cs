@@ -26,10 +26,12 @@ namespace SelnoTix.Domain.ASFlight
             get
             {
                 lock (s_AccessControl)
+                {
                     if (s_Instance == null)
                         s_Instance = new MRouteCalculationParser();
 
-                return s_Instance;
+                    return s_Instance;
+                }
             }
             // The setter can replace the shared instance, and setting it to null makes the next
             // get create a new one.
