@@ -48,8 +48,7 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             while ((searchIndex = finalData.IndexOf(starCode, searchIndex, StringComparison.InvariantCultureIgnoreCase)) >= 0)
             {
                 // A match only counts if a space, a newline or '*' follows it, so a code that is a
-                // prefix of a longer code is skipped. IsMatchTheEndOfWord reads 4 characters, so a
-                // match closer than 4 characters to the end of the text throws.
+                // prefix of a longer code is skipped.
                 if (IsMatchTheEndOfWord(finalData, searchIndex + starCode.Length))
                 {
                     occurrences++;
@@ -62,7 +61,7 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
                     // stays the same. In add mode only 7 are removed and the line grows by 2.
                     if(finalizedValue.Length > replaceLength && !add)
                     {
-                        replaceLength = finalizedValue.Length;
+                        replaceLength = Math.Min(finalizedValue.Length, finalData.Length - searchIndex);
                     }
 
                     finalData = finalData.Remove(searchIndex, replaceLength);
@@ -101,16 +100,14 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             int searchIndex = 0;
             while ((searchIndex = finalData.IndexOf(atAtCode, searchIndex, StringComparison.InvariantCultureIgnoreCase)) >= 0)
             {
-                // The word-end check runs on the original logData, but the indices come from
-                // finalData. Once an earlier replacement changes the length, these positions no
-                // longer line up.
-                if (IsMatchTheEndOfWord(logData, searchIndex + atAtCode.Length))
+                // The word-end check runs on finalData, the same text the indices come from.
+                if (IsMatchTheEndOfWord(finalData, searchIndex + atAtCode.Length))
                 {
                     occurrences++;
 
-                    // If there is no '\n' after the match, IndexOf returns -1 and the length
-                    // becomes negative, so Remove throws.
-                    var replaceLength = finalData.IndexOf("\n", searchIndex, StringComparison.CurrentCultureIgnoreCase) + 1 - searchIndex;
+                    // If there is no '\n' after the match, the rest of the text is replaced.
+                    var lineEndIndex = finalData.IndexOf("\n", searchIndex, StringComparison.CurrentCultureIgnoreCase);
+                    var replaceLength = (lineEndIndex >= 0 ? lineEndIndex + 1 : finalData.Length) - searchIndex;
                     var replacedValue = finalData.Substring(searchIndex, replaceLength);
 
                     finalData = finalData.Remove(searchIndex, replaceLength);
@@ -174,8 +171,8 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
 
             if(beginCodeOccurrences == 1 && endCodeOccurrences == 1)
             {
-                var beginCodeIndex = text.IndexOf(beginCode, StringComparison.InvariantCultureIgnoreCase) + beginCode.Length;
-                var endCodeIndex = text.LastIndexOf(endCode, StringComparison.InvariantCultureIgnoreCase);
+                var beginCodeIndex = GetIndexForInsertingCodes(text, beginCode) + beginCode.Length;
+                var endCodeIndex = GetIndexForInsertingCodes(text, endCode);
 
                 // The content is trimmed, so surrounding blank lines are not kept. Outside the 1/1
                 // case, result[1] stays null.
@@ -214,9 +211,9 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             }
             else if (beginCodeOccurrences == 0 && endCodeOccurrences > 0)
             {
-                // An end code with no begin code is stripped from the text. This plain Replace is
-                // case-sensitive, unlike the counting.
-                text = text.Replace(endCode, string.Empty);
+                // An end code with no begin code is stripped from the text. Matching follows the
+                // same rule as the counting.
+                text = RemoveCodeOccurrences(text, endCode);
 
                 workLogs.Add(new MainLogDataHelperWorkLog()
                 {
@@ -234,7 +231,7 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             }
             else if (beginCodeOccurrences > 0 && endCodeOccurrences == 0)
             {
-                text = text.Replace(beginCode, string.Empty);
+                text = RemoveCodeOccurrences(text, beginCode);
 
                 workLogs.Add(new MainLogDataHelperWorkLog()
                 {
@@ -299,9 +296,9 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
 
             if (beginCodeOccurrences == 1 && endCodeOccurrences == 1)
             {
-                var beginCodeIndex = text.IndexOf(beginCode, StringComparison.InvariantCultureIgnoreCase) + beginCode.Length;
+                var beginCodeIndex = GetIndexForInsertingCodes(text, beginCode) + beginCode.Length;
                 var beginCodeFullIndex = beginCodeIndex - beginCode.Length;
-                var endCodeIndex = text.LastIndexOf(endCode, StringComparison.InvariantCultureIgnoreCase);
+                var endCodeIndex = GetIndexForInsertingCodes(text, endCode);
                 var endCodeFullIndex = endCodeIndex + endCode.Length;
 
                 result[1] = text.Substring(beginCodeIndex, endCodeIndex - beginCodeIndex);
@@ -312,11 +309,11 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             }
             else if (beginCodeOccurrences == 0 && endCodeOccurrences > 0)
             {
-                text = text.Replace(endCode, string.Empty);
+                text = RemoveCodeOccurrences(text, endCode);
             }
             else if (beginCodeOccurrences > 0 && endCodeOccurrences == 0)
             {
-                text = text.Replace(beginCode, string.Empty);
+                text = RemoveCodeOccurrences(text, beginCode);
             }
 
             return result;
@@ -475,11 +472,29 @@ namespace SelnoTix.Domain.ASFlight.MainLogDataHelper
             return occurrences;
         }
 
+        private string RemoveCodeOccurrences(string source, string code)
+        {
+            var result = source;
+            int searchIndex = 0;
+            while ((searchIndex = result.IndexOf(code, searchIndex, StringComparison.InvariantCultureIgnoreCase)) >= 0)
+            {
+                if (IsMatchTheEndOfWord(result, searchIndex + code.Length))
+                {
+                    result = result.Remove(searchIndex, code.Length);
+                }
+                else
+                {
+                    searchIndex++;
+                }
+            }
+
+            return result;
+        }
+
         private bool IsMatchTheEndOfWord(string source, int startingIndex)
         {
-            // Substring throws when fewer than 4 characters remain after startingIndex, including
-            // a match at the very end of the text.
-            var str = source.Substring(startingIndex, 4);
+            // Up to 4 characters after startingIndex are read; fewer near the end of the text.
+            var str = source.Substring(startingIndex, Math.Min(4, source.Length - startingIndex));
 
             if (str.StartsWith(" ", StringComparison.InvariantCultureIgnoreCase))
             {
