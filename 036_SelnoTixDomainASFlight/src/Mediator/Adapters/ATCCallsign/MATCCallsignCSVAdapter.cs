@@ -57,7 +57,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.ATCCallsign
 
         private void ReloadStrategy_DataChanged(object sender, EventArgs e)
         {
-            m_ATCCallsign.Clear();
+            m_ATCCallsign = new List<EATCCallsign>();
             // The flag stays true until GetATCCallsigns reads the file again, so callers can see
             // that their copy is stale.
             m_ATCCallsignDataChanged = true;
