@@ -269,6 +269,16 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters
             s2 = new Semaphore(0, 1, s2Name);
         }
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                s1.Close();
+                s2.Close();
+            }
+            base.Dispose(disposing);
+        }
+
         protected override void AfterClose()
         {
             base.AfterClose();
