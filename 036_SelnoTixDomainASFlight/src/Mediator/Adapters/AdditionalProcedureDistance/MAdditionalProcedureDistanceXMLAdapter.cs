@@ -144,17 +144,19 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
 
             lock (m_AdditionalProcedureDistanceLockObject)
             {
-                m_AdditionalProcedureDistanceList =
+                var remainingList =
                     AdditionalProcedureDistanceList().Where(apd => !apd.Airport.Equals(item.Airport) ||
                                                                        apd.ProcedureIdentifier != item.ProcedureIdentifier ||
                                                                        !apd.Runway.Equals(item.Runway) ||
                                                                        apd.PointIdentifier != item.PointIdentifier).ToList();
+                m_AdditionalProcedureDistanceList = remainingList;
+
+                // Saved inside the lock from the list just built, so the file receives exactly
+                // that list.
+                SaveXmlFile(xmlPath, remainingList);
             }
 
 
-            // Saved outside the lock, so the file receives whichever list is current at that
-            // moment.
-            SaveXmlFile(xmlPath, m_AdditionalProcedureDistanceList);
         }
 
         /// <summary>
@@ -163,6 +165,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
         /// </summary>
         public void UpdateAdditionalDistance(IAirport airport, string procedureIdentifier, IRunway runway, string pointIdentifier, double distance)
         {
+            List<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance> updatedList;
             if (AdditionalProcedureDistanceList() == null)
             {
                 var apDistance = new Entity.AdditionalProcedureDistance.AdditionalProcedureDistance()
@@ -173,14 +176,16 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
                     PointIdentifier = pointIdentifier,
                     Distance = distance
                 };
-                m_AdditionalProcedureDistanceList = new List<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance>() { apDistance };
+                updatedList = new List<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance>() { apDistance };
+                m_AdditionalProcedureDistanceList = updatedList;
             }
             else
             {
                 lock(m_AdditionalProcedureDistanceLockObject)
                 {
+                    updatedList = AdditionalProcedureDistanceList() as List<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance>;
                     // At most one entry per key is expected; only the first match is updated.
-                    var apDistance = m_AdditionalProcedureDistanceList.FirstOrDefault(apd => apd.Airport.Equals(airport) && apd.ProcedureIdentifier == procedureIdentifier && apd.Runway.Equals(runway) && apd.PointIdentifier == pointIdentifier);
+                    var apDistance = updatedList.FirstOrDefault(apd => apd.Airport.Equals(airport) && apd.ProcedureIdentifier == procedureIdentifier && apd.Runway.Equals(runway) && apd.PointIdentifier == pointIdentifier);
                     if (apDistance == null)
                     {
                         apDistance = new Entity.AdditionalProcedureDistance.AdditionalProcedureDistance()
@@ -190,14 +195,17 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.AdditionalProcedureDistance
                             Runway = runway,
                             PointIdentifier = pointIdentifier
                         };
-                        (m_AdditionalProcedureDistanceList as List<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance>).Add(apDistance);
+                        updatedList.Add(apDistance);
                     }
                     apDistance.Distance = distance;
                 }
                 
             }
             
-            SaveXmlFile(xmlPath, m_AdditionalProcedureDistanceList);
+            lock (m_AdditionalProcedureDistanceLockObject)
+            {
+                SaveXmlFile(xmlPath, updatedList);
+            }
         }
 
         private IEnumerable<Entity.AdditionalProcedureDistance.AdditionalProcedureDistance> m_AdditionalProcedureDistanceList;
