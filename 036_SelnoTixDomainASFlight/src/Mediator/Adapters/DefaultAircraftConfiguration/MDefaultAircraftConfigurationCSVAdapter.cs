@@ -56,9 +56,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.DefaultAircraftConfiguratio
 
         private void ReloadStrategy_DataChanged(object sender, EventArgs e)
         {
-            // Clearing rather than reloading makes the next LoadDefaultAircraftConfigurations call
+            // Emptying rather than reloading makes the next LoadDefaultAircraftConfigurations call
             // read the file again.
-            m_DefaultAircraftConfigurationList.Clear();
+            m_DefaultAircraftConfigurationList = new List<EDefaultAircraftConfiguration>();
 
             OnDataChanged(new EventArgs());
         }
@@ -99,14 +99,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.DefaultAircraftConfiguratio
                 foreach (var item in m_DefaultAircraftConfigurationList)
                 {
                     item.CruiseProfileWithInterpolated = false;
-                    // The prefix is checked on the trimmed upper-case text, but Substring runs on
-                    // the raw string, so leading spaces make the parse fail and leave
-                    // CruiseProfileId unset. Example: "CI12" gives id 12 with interpolation.
+                    // The prefix is checked on the trimmed upper-case text, and Substring runs on
+                    // the trimmed string too. Example: "CI12" gives id 12 with interpolation.
                     if (!string.IsNullOrEmpty(item.CruiseProfileIdString) && item.CruiseProfileIdString.Trim().ToUpper().StartsWith("CI"))
                     {
                         // A failed parse leaves CruiseProfileWithInterpolated false and
                         // CruiseProfileId at its previous value.
-                        if (int.TryParse(item.CruiseProfileIdString.Substring(2), out x))
+                        if (int.TryParse(item.CruiseProfileIdString.Trim().Substring(2), out x))
                         {
                             item.CruiseProfileWithInterpolated = true;
                             item.CruiseProfileId = x;
@@ -114,7 +113,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.DefaultAircraftConfiguratio
                     }
                     else if (!string.IsNullOrEmpty(item.CruiseProfileIdString) && item.CruiseProfileIdString.Trim().ToUpper().StartsWith("M"))
                     {
-                        if (int.TryParse(item.CruiseProfileIdString.Substring(1), out x))
+                        if (int.TryParse(item.CruiseProfileIdString.Trim().Substring(1), out x))
                         {
                             item.CruiseProfileWithInterpolated = true;
                             item.CruiseProfileId = x;
