@@ -20,10 +20,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FlightNoUploads
     {
         private readonly IAirportManager airportManagerInstance;
         /// <summary>
-        /// Static, so the latest constructor call sets the repository used by every instance's
-        /// column 0 converter.
+        /// Per instance, so each adapter's column 0 converter uses the repository of its own user.
         /// </summary>
-        private static IMAircraftRepository m_AircraftRepo;
+        private readonly IMAircraftRepository m_AircraftRepo;
         private readonly ASFileName m_CsvPath;
         private List<EFlightNoUpload> m_FlightNoUploadList;
         private const string m_Filename = "NoUpload.csv";
