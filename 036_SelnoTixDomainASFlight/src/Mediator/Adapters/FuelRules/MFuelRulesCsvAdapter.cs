@@ -18,10 +18,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelRules
     public class MFuelRulesCsvAdapter : IMFuelRulesAdapter, IMUserDataAdapter
     {
         /// <summary>
-        /// Static, so every instance shares one repository; the latest constructor call replaces it
-        /// for all instances, and Clean on any instance sets it to null for all of them.
+        /// Aircraft repository of the user this instance was created for; Clean sets it to null.
         /// </summary>
-        private static ASInterfaces.ManagerInterfaces.Manager_interfaces.IMAircraftRepository aircraftRepository;
+        private ASInterfaces.ManagerInterfaces.Manager_interfaces.IMAircraftRepository aircraftRepository;
 
         private ASFileName csvPath;
         private List<EFuelRule> fuelRuleList;
@@ -129,7 +128,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelRules
             }
         }
 
-        private static CsvMapper<EFuelRule> CreateCsvMapping()
+        private CsvMapper<EFuelRule> CreateCsvMapping()
         {
             CsvMapper<EFuelRule> csvMapper = new CsvMapper<EFuelRule>();            
             csvMapper.SetMapping<IEnumerable<ASInterfaces.EntityInterfaces.IEAircraft>>(0, fuelRule => fuelRule.TypeOfAircraft);
@@ -153,7 +152,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelRules
             csvMapper.SetMapping<string>(18, fuelRule => fuelRule.RuleName);
             csvMapper.SetMapping<string>(19, fuelRule => fuelRule.Remark);
             // Column 0 uses the nullable aircraft-type converter, which resolves types through the
-            // shared static repository. That repository must be set before this runs.
+            // instance repository. That repository must be set before this runs.
             csvMapper.setConverter(0, GenericCSVConverters.GetNullableTypeofAircraftConverter(aircraftRepository));
             csvMapper.setConverter(2, GenericCSVConverters.GetStringListConverter());
 
@@ -165,10 +164,12 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelRules
 
         /// <summary>
         /// After this call, GetFuelRules throws because csvPath and fuelRuleList are null. The
-        /// static repository is also nulled for every instance.
+        /// repository is also nulled.
         /// </summary>
         public void Clean()
         {
+            ReloadStrategy.DataChanged -= reloadStrategyDataChanged;
+            ReloadStrategy.Clean();
             aircraftRepository = null;
             csvPath = null;
             fuelRuleList = null;
