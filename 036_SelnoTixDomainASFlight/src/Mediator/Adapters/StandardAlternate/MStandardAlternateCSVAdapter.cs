@@ -58,9 +58,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.StandardAlternate
                 {
                     throw new Exception(string.Format("'{0}' -  Missing columns - Mapped '{1}' - Expected '{2}'", m_Filename, headerCount, 11));
                 }
-                // The file is parsed only on the first call. ReloadStrategy_DataChanged raises the
-                // event but does not reset m_alternates, so later calls return the rows parsed
-                // first.
+                // The file is parsed on the first call and again after ReloadStrategy_DataChanged
+                // resets m_alternates.
                 if (m_alternates == null)
                 {
                     m_alternates = ASCSVHelper.readCsvFile<EStandardAlternate>(this.csvPath.Name, mapping, delimiter: ';', hasHeader: false);
@@ -166,6 +165,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.StandardAlternate
 
         void ReloadStrategy_DataChanged(object sender, EventArgs e)
         {
+            m_alternates = null;
             this.OnDataChanged(new EventArgs());
         }
 
