@@ -27,12 +27,12 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
         #region Private field
 
         /// <summary>
-        /// These two are static, so constructing another adapter for a different user replaces them
-        /// for every instance, including the converter built in CreateCsvMapping.
+        /// These two belong to this adapter's user; the aircraft converter is set from aircraftRepo
+        /// after CreateCsvMapping.
         /// </summary>
-        private static IAirportManager airportManagerInstance;
+        private IAirportManager airportManagerInstance;
 
-        private static IMAircraftRepository aircraftRepo;
+        private IMAircraftRepository aircraftRepo;
         private readonly ASFileName csvPath;
         private const string Filename = "taxi.csv";
         public event EventHandler DataChanged;
@@ -89,6 +89,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
             if (taxiList.Count == 0)
             {
                 CsvMapper<ETaxi> mapper = CreateCsvMapping();
+                mapper.setConverter(1, GenericCSVConverters.GetTypeofAircraftConverter(aircraftRepo));
                 int mapped = mapper.GetHeaders().Length;
                 // Must equal the number of columns set in CreateCsvMapping (indices 0 to 12);
                 // adding a column means updating both places.
@@ -115,6 +116,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
             string template = System.IO.Path.Combine(templateDir, file.FileName);
             string cscFilePath = System.IO.Path.Combine(configurationDir, System.IO.Path.ChangeExtension(file.FileName, "csc"));
             CsvMapper<ETaxi> mapper = CreateCsvMapping();
+            mapper.setConverter(1, GenericCSVConverters.GetTypeofAircraftConverter(EApplication.UserInstance(user).AircraftManager.GetAircraftRepository()));
             ASCSVHelper.IntegrityCheck<ETaxi>(file.Name, cscFilePath, template, mapper);
         }
         #endregion
@@ -130,9 +132,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
             mapper.SetMapping<string>(0, taxi => taxi.AirportIdentifier);
 
             mapper.SetMapping<IEnumerable<ASInterfaces.EntityInterfaces.IEAircraft>>(1, taxi => taxi.TypeOfAircraft);
-            // Reads the static aircraftRepo, so the mapping reflects whichever user's repository
-            // was set last.
-            mapper.setConverter(1, GenericCSVConverters.GetTypeofAircraftConverter(aircraftRepo));
+            // The converter for column 1 is set by the caller from the relevant user's
+            // aircraft repository.
 
             mapper.SetMapping<int>(2, taxi => taxi.FuelOut);
 
@@ -180,8 +181,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.Taxi
             }
             if(aircraftRepo != null)
             {
-                // The repository is static and shared, so this affects other taxi adapter
-                // instances as well.
+                // The repository is the one obtained for this adapter's user.
                 aircraftRepo.Clean();
             }
             if(taxiList != null)
