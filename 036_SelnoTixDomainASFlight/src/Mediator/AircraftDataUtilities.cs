@@ -101,7 +101,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     return performanceDataBelow;
                 }
-                var interpolationFactor = (double) flightlevel / (isaPointBelow.FlightLevel.Level + isaPointAbove.FlightLevel.Level);
+                var interpolationFactor = isaPointAbove.FlightLevel.Level == isaPointBelow.FlightLevel.Level ? 0 : (double) (flightlevel - isaPointBelow.FlightLevel.Level) / (isaPointAbove.FlightLevel.Level - isaPointBelow.FlightLevel.Level);
 
                 return GetInterpolatedDescentPerformance(interpolationFactor, performanceDataBelow, performanceDataAbove);
             }
@@ -321,7 +321,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     return performanceDataBelow;
                 }
-                var interpolationFactor = (double) flightlevel / (isaPointBelow.FlightLevel.Level + isaPointAbove.FlightLevel.Level);
+                var interpolationFactor = isaPointAbove.FlightLevel.Level == isaPointBelow.FlightLevel.Level ? 0 : (double) (flightlevel - isaPointBelow.FlightLevel.Level) / (isaPointAbove.FlightLevel.Level - isaPointBelow.FlightLevel.Level);
 
                 return GetInterpolatedClimbPerformance(interpolationFactor, performanceDataBelow, performanceDataAbove);
             }
