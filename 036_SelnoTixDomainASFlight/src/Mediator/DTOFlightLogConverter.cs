@@ -377,10 +377,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             {
                 if (result.FlightRoute != null)
                 {
-                    // This route is formatted from the log's calculated route even when the
-                    // specified route was chosen above, so it replaces the route set by the
-                    // overload.
-                    result.FlightRoute.ATCRoute = flightSpec.FlightRules.FormatATCRoute(flightLog.CalculatedATCRoute);
+                    // This route is formatted by the flight rules from the route chosen above, and
+                    // it replaces the route set by the overload.
+                    result.FlightRoute.ATCRoute = flightSpec.FlightRules.FormatATCRoute(calculatedAtcRoute);
                 }
                 if (flightLog.ATCFlightLevel != null)
                 {
@@ -405,7 +404,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 result.Aircraft.AircraftATCInfo.AircraftSurvivalEquipment = new EDTOAircraftSurvivalEquipment();
                 result.Aircraft.AircraftTypeSpecification = new EDTOAircraftTypeSpecification();
                 result.Aircraft.AircraftTypeSpecification.AircraftType = new EDTOAircraftType();
-                result.PaxCompartmentList = new EDTOPaxCompartmentList();
+                result.PaxCompartmentList = result.PaxCompartmentList ?? new EDTOPaxCompartmentList();
                 result.ATCData = new EDTOFlightATCData();
                 result.ATCData.ATCOtherItemFieldList = new EDTOATCOtherItemFieldList();
                 result.ATCData.ATCSupplementaryInfo = new EDTOATCFlightSupplementaryInfo();
