@@ -82,7 +82,20 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     Monitor.Wait(mutexSyncObject);
                     ppsSharedMutex.ReleaseMutex();
                 }
+                ppsSharedMutex.Close();
             }) { IsBackground = true }.Start();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                lock (mutexSyncObject)
+                {
+                    Monitor.Pulse(mutexSyncObject);
+                }
+            }
+            base.Dispose(disposing);
         }
 
         public INAVDataSet NavDataSet
@@ -242,7 +255,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 // Refresh is needed so HasExited shows the current process state rather than
                 // cached data.
                 Refresh();
-                return !HasExited;
+                try
+                {
+                    return !HasExited;
+                }
+                catch (InvalidOperationException)
+                {
+                    return false;
+                }
             }
         }
 
@@ -371,27 +391,30 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     if (File.Exists(signalFile))
                     {
                         Thread.Sleep(10);
-                        try
+                        while (true)
                         {
-                            File.Delete(signalFile);
-                        }
-                        catch (IOException ex)
-                        {
-                            // Up to 10 delete failures are tolerated, with waits of 200, 400 up to
-                            // 2000 ms; after that the IOException is rethrown and wrapped below.
-                            if (retries < 10)
+                            try
                             {
-                                retries++;
-                                Thread.Sleep(retries * 200);
-                                m_log.Warning("Exception occurred while trying to delete signal file", ex);
+                                File.Delete(signalFile);
+                                break;
                             }
-                            else
+                            catch (IOException ex)
                             {
-                                throw;
+                                // Up to 10 delete failures are tolerated, with waits of 200, 400 up to
+                                // 2000 ms; after that the IOException is rethrown and wrapped below.
+                                if (retries < 10)
+                                {
+                                    retries++;
+                                    Thread.Sleep(retries * 200);
+                                    m_log.Warning("Exception occurred while trying to delete signal file", ex);
+                                }
+                                else
+                                {
+                                    throw;
+                                }
                             }
                         }
-                        // True is returned even after a failed, retried delete, because the file's
-                        // presence is already the signal; the leftover file stays in place.
+                        // True is returned once the signal file has been deleted.
                         return true;
                     }
                 } while (DateTime.Now < timeOut);
