@@ -65,8 +65,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
             
             // These strings are snapshots of the inputs, compared later in
             // ShouldPerformGridMoraCalculation to skip a repeat run on unchanged data.
-            this.FlightSpecCompareHashCode = this.FlightSpec.GenerateGridMoraCompareString();
-            this.FlightLogCompareHashCode = this.FlightLog.GenerateGridMoraCompareString();
+            var flightSpecCompareHashCode = this.FlightSpec.GenerateGridMoraCompareString();
+            var flightLogCompareHashCode = this.FlightLog.GenerateGridMoraCompareString();
             
             var taskList = new List<Task>();
             // Each result is written by one task only and read only after WaitAll, so no locking
@@ -107,6 +107,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
             // Any exception thrown in a task surfaces here as an AggregateException, and then no
             // result is written back at all.
             Task.WaitAll(taskList.ToArray());
+            
+            this.FlightSpecCompareHashCode = flightSpecCompareHashCode;
+            this.FlightLogCompareHashCode = flightLogCompareHashCode;
             
             // Results are written back on this thread after all tasks end, so the route objects
             // are never changed concurrently.
