@@ -70,8 +70,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
             
             var gridMoraCollection = new ConcurrentBag<List<IEGridMora>>();
             
-            // A failing region is only logged at debug level and skipped, so its cells are left
-            // out of the result.
+            // A failing region is logged and its error is passed on, so its cells are never
+            // silently left out of the result.
             Parallel.ForEach(_earthRegions, earthRegion =>
             {
                 try
@@ -85,6 +85,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora
                 {
                     ASLogManager.Instance.GetLogger(this.GetType()).Debug(
                         "GridMoraDataProvider - error in parallel selection of GridMora elements: " + e);
+                    throw;
                 }
             });
 
