@@ -334,7 +334,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
 
             // The scale factor is the point's offset from top of descent, divided by the descent
             // length, applied to the point's own FL.
-            if (routePoint.Distance_accumulated < descentStartDistance.InNauticalMiles()) {
+            if (routePoint.Distance_accumulated > descentStartDistance.InNauticalMiles()) {
                 // Calculate flightlevel relative to the descent start
                 var distancePreviousNm = (routePointDistance - descentStartDistance.InNauticalMiles()) / descentDistance.InNauticalMiles();
                 return (int)Math.Round(routePointFlightlevel - routePointFlightlevel * (distancePreviousNm), 0);
@@ -718,15 +718,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                                                                                                 routeSegment.ToPoint); // The current cruise flightlevel...
                 // Check whether the Grid Mora elements intersect the cruise segment...
                 gridMoraViolation = GetGridMoraViolationFromCruiseSegment(clibSegmentToFirstPoint, gridMoraList);
-                if (gridMoraViolation != null) {
+                if (gridMoraViolation != null && gridMoraViolation.ViolatingGridMora != null) {
                     return gridMoraViolation;
                 }
 
-                var firstPointPosition = GetPositionCourseDistance(routeSegment.FromPosition, routeSegment.ToPosition, departureProcedureDistance);
+                var firstPointPosition = GetPositionCourseDistance(routeSegment.FromPosition, routeSegment.ToPosition, departureProcedureDistance - routeSegment.FromPoint.AccumulatedDistance);
                 var cruiseFlightlevel = routeSegment.ToPoint.Flightlevel;
                 // The level at the SID end is interpolated from 0 up to the cruise level over the
                 // climb distance.
-                var climbDistanceToPosition = GetInterpolatedFlightlevel(0, cruiseFlightlevel, climbDistance, climbDistance-departureProcedureDistance);
+                var climbDistanceToPosition = GetInterpolatedFlightlevel(0, cruiseFlightlevel, climbDistance, departureProcedureDistance);
                 // The distance is measured again geodesically from the start to the computed
                 // position, and that value is used for the new point's distances.
                 distanceFromDepartureAirportToFirstPoint = CalculateDistance(routeSegment.FromPosition, firstPointPosition);
@@ -823,7 +823,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.GridMora {
                 
                 // Check whether the Grid Mora elements intersect the cruise segment...
                 gridMoraViolation = GetGridMoraViolationFromCruiseSegment(cruiseSegmentToTopOfDescent, gridMoraList);
-                if (gridMoraViolation != null) {
+                if (gridMoraViolation != null && gridMoraViolation.ViolatingGridMora != null) {
                     return gridMoraViolation;
                 }
 
