@@ -371,10 +371,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             UpdateFlightSpecATCItem18AircraftTakeoffMass(flightSpec, flightLog);
 
-            // ATCItem18AircraftTakeoffMass was just recomputed; an empty string is contained in
-            // any text, so when TOW is disabled or the takeoff state is undefined this returns
-            // before the placeholder branch below can run.
-            if (flightSpec.ATCOtherInfoItem18.ToString().Contains(flightSpec.ATCItem18AircraftTakeoffMass))
+            // ATCItem18AircraftTakeoffMass was just recomputed; when TOW is disabled, or the
+            // calculated mass is already present, nothing is changed.
+            if (!ConfigurationHelper.GetConfiguration(flightSpec.User).Features.ShouldIncludeTOWInAtcFplBool)
+                return;
+
+            if (!string.IsNullOrEmpty(flightSpec.ATCItem18AircraftTakeoffMass) &&
+                flightSpec.ATCOtherInfoItem18.ToString().Contains(flightSpec.ATCItem18AircraftTakeoffMass))
                 return;
 
             // The lock flag is saved and cleared so the TOW removal and append below can modify
