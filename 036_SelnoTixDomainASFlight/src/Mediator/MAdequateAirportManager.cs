@@ -65,8 +65,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 return filteredAdequateAirports;
             }
 
-            // Stored in a static field shared by all managers, so concurrent calls for different
-            // users can overwrite each other's buffer distance.
+            // Stored in a per-thread static field, so concurrent calls for different users keep
+            // their own buffer distance.
             AircraftAdequateRangeInNM = flightSpec.AdequateDistance.In(new NauticalMile());
 
             var userDefinedAdequateAirportsList = userdefinedAdequateAirportsAdapter.GetAdequateAirports().ToList();
@@ -127,7 +127,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             return new MAdequateAirportCSVFileAdapter(EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(user.CurrentAccount).Name, user, false);
         }
 
-        private static Double AircraftAdequateRangeInNM { get; set; }
+        [ThreadStatic]
+        private static Double aircraftAdequateRangeInNM;
+
+        private static Double AircraftAdequateRangeInNM
+        {
+            get { return aircraftAdequateRangeInNM; }
+            set { aircraftAdequateRangeInNM = value; }
+        }
 
         /// <summary>
         /// Converts the adequate range to meters, e.g. 120 NM * 1852 = 222240 m, used as the
