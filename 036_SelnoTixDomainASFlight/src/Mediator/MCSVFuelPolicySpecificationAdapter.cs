@@ -171,7 +171,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             var trafficLoadField = reader[6];
 
-            if (string.IsNullOrWhiteSpace(trafficLoadField))
+            if (!string.IsNullOrWhiteSpace(trafficLoadField))
             {
                 double trafficLoad = 0;
                 if (double.TryParse(trafficLoadField, out trafficLoad))
