@@ -428,7 +428,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     // calculation it starts at ALT1 instead, and the null check on the start point
                     // covers the case where ALT1 is absent.
                     IAirport routeToAlt2StartPoint = flightSpecification.DestinationAirport;
-                    if (flightSpecification.UseNONJARCalculation)
+                    if (FLT.NONJAR)
                     {
                         routeToAlt2StartPoint = flightSpecification.ALT1;
                     }
@@ -617,7 +617,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 // Both prices are parsed before either is stored. If only one parses, the other
                 // keeps the value its parse left behind, and a warning is logged.
-                if (!parsePPSDouble(FLT.FuelCostPerLiter, out fuelPrice) ||
+                if (!parsePPSDouble(FLT.FuelCostPerLiter, out fuelPrice) |
                     !parsePPSDouble(FLT.AircraftPrice, out aircraftCost))
                 {
                     ASLogManager.Instance.GetLogger(GetType()).Warning("Unable to parse fuel cost per liter or aircraft cost");
@@ -750,6 +750,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 // Stay information is applied only to the first stay item. A STAYFuel value that
                 // does not parse leaves 0 lb.
                 if (!string.IsNullOrWhiteSpace(FLT.STAYInfo) &&
+                    eFlightRoute != null &&
                     eFlightRoute.ATCStayItems != null &&
                     eFlightRoute.ATCStayItems.Count > 0)
                 {
@@ -862,7 +863,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 IAirport routeToAlt2StartPoint = flightSpecification.DestinationAirport;
                 string routeToAlt2RunwayIdentifier = FLT.DestinationRunway;
 
-                if (flightSpecification.UseNONJARCalculation)
+                if (FLT.NONJAR)
                 {  
                     routeToAlt2StartPoint = flightSpecification.ALT1;
                     routeToAlt2RunwayIdentifier = FLT.ALT1Runway;
