@@ -30,7 +30,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         private void InitializeAircraftCruiseProfile(FLTFile FLT, EFlightSpecification flightSpec, IERecalcFlightSpecification recalcFlight, ref FlightSpecificationErrorResult errorResult)
         {
             //If recalc we want to use the flight profile id instead of the FLTFile because that value has not been updated on the FLTFile
-            if (!string.IsNullOrEmpty(FLT.CruiseProfile) || (!string.IsNullOrEmpty(FLT.CruiseProfile) && recalcFlight != null))
+            if (!string.IsNullOrEmpty(FLT.CruiseProfile) || (recalcFlight != null && recalcFlight.CruiseProfileId != -1))
             {
                 bool initSuccess = true;
                 int crProfileId = 0;
