@@ -238,9 +238,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         private ISingleEngineOpsSequence ConvertSingleEngineOpsSequence(PPSFLTSEOpsSequence opsSequence)
         {
             var entryCoord = new ASSphereCoord2D(opsSequence.EntryLatitude, opsSequence.EntryLongitude);
-            // The exit position is built from the entry latitude and longitude, so ExitPosition
-            // always equals the entry position.
-            var exitCoord = new ASSphereCoord2D(opsSequence.EntryLatitude, opsSequence.EntryLongitude);
+            // The exit position is built from the exit latitude and longitude.
+            var exitCoord = new ASSphereCoord2D(opsSequence.ExitLatitude, opsSequence.ExitLongitude);
 
             var seqObject = new SingleEngineOpsSequence(GetSequenceType(opsSequence.SequenceType), entryCoord, opsSequence.EntryTime, opsSequence.ExitTime)
             {
