@@ -44,8 +44,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             SetErrorResultErrorCodeAndErrorString(ref errorResult, FlightSpecificationErrorCode.ErrorReadingFLTDOF, FlightSpecificationErrorTexts.ErrorReadingFLTDOF);
             int dummy;
             // Both values must be all-numeric before the substrings are taken, so the later
-            // int.Parse calls only fail when the field is shorter than expected. A value like "12"
-            // passes this check, but Substring(2, 2) on STD then throws.
+            // int.Parse calls only fail when the field is shorter than expected. An STD shorter
+            // than four digits is rejected with the STD error.
             if (!int.TryParse(FLT.DOF, out dummy))
             {
                 errorResult.ErrorOccurred = true;
@@ -53,7 +53,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             SetErrorResultErrorCodeAndErrorString(ref errorResult, FlightSpecificationErrorCode.ErrorReadingFLTSTD, FlightSpecificationErrorTexts.ErrorReadingFLTSTD);
             int dummyInt;
-            if (!int.TryParse(FLT.STD, out dummyInt))
+            if (!int.TryParse(FLT.STD, out dummyInt) || FLT.STD.Length < 4)
             {
                 errorResult.ErrorOccurred = true;
                 return;
@@ -537,8 +537,10 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             }
             else
             {
-                // int.Parse throws when TotalPAX is empty or not numeric.
-                flightSpec.TotalPax = int.Parse(FLT.TotalPAX);
+                // An empty or non-numeric TotalPAX gives zero passengers.
+                int totalPaxValue = 0;
+                int.TryParse(FLT.TotalPAX, out totalPaxValue);
+                flightSpec.TotalPax = totalPaxValue;
                 flightSpec.AllowCargoOffLoad = FLT.AllowCargoOffLoad;
                 flightSpec.ShouldCarryMaxCargo = FLT.ShouldCarryMaxLoad;
                 if (flightSpec.AircraftState != null && flightSpec.AircraftState.Structure != null && flightSpec.AircraftState.Structure.CargoCompartmentList != null)
@@ -577,14 +579,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         value = ASMass.Create<Pound>(parseResult);
                     }
                     flightSpec.SelectedZeroFuelMass = value;
-                    var sMax = flightSpec.AircraftState.Aircraft.Type.MaxZeroFuelMass;
+                    var sMax = flightSpec.AircraftState != null ? flightSpec.AircraftState.Aircraft.Type.MaxZeroFuelMass : null;
                     ASMass currentOEW = ASMass.Create<Pound>(0);
                     if (flightSpec.AircraftState != null)
                         currentOEW = flightSpec.DryOperatingMass;
                     // ZFW is capped at the type maximum before the payload is derived. With ZFW
                     // 140000, a maximum of 138000 and DOM 90000, the payload is 48000. Payload is
                     // left unchanged if DOM exceeds the ZFW.
-                    if (value > sMax)
+                    if (sMax != null && value > sMax)
                         value = sMax;
 
                     if (currentOEW <= value)
