@@ -68,10 +68,10 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightNoUpload
                     EmptyAction.TrueOnEitherEmpty,
                     "Returns true if the 'From time' in the FlightNoUploads configuration is empty or if it's " +
                     "before or equal to the departure time on the Flight Specification"));
-            // The departure time must be on or before the to date; with both dates missing, any
+            // The departure date must be on or before the to date; with both dates missing, any
             // departure time passes.
             ruleChain.AddRule(new PropertyCompareRule<EFlightSpecification, EFlightNoUpload>(
-                    flightSpec => flightSpec.DepartureTime,
+                    flightSpec => flightSpec.DepartureTime.Date,
                     flightNoUpload => flightNoUpload.ToDate,
                     CompareRequirement.SmallerThanOrEqual,
                     EmptyAction.TrueOnEitherEmpty,
