@@ -122,6 +122,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
             if (Process != null)
             {
                 Process.Close();
+                Process.Dispose();
                 Process = null;
             }
         }
