@@ -177,7 +177,7 @@ namespace SelnoTix.Controller.FlightDataController
                             }
                             else
                             {
-                                SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.IATCRouteResolverResult routeResolverResult = null;
+                                SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.IATCRouteResolverResult routeResolverResult = new SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.ATCRouteResolverResult();
                                 // The route must be resolved before it is stored and announced, so
                                 // listeners receive a resolved route.
                                 FlightRouteExtensionMethods.SetResolvedRoute(FlightSpec.DepartureTime, FlightSpec.User, alternate1Route, ref routeResolverResult);
@@ -268,7 +268,7 @@ namespace SelnoTix.Controller.FlightDataController
                             }
                             else
                             {
-                                SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.IATCRouteResolverResult routeResolverResult = null;
+                                SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.IATCRouteResolverResult routeResolverResult = new SelnoTix.Business.Logic.Aviation.Route.ATCRouteResolver.ATCRouteResolverResult();
                                 FlightRouteExtensionMethods.SetResolvedRoute(FlightSpec.DepartureTime, FlightSpec.User, alternate2Route, ref routeResolverResult);
                                 SelectedRouteToAlternate2 = alternate2Route;
                                 RaiseRouteChangedEvent(alternate2Route, SpecificRouteType.Alternate2);
