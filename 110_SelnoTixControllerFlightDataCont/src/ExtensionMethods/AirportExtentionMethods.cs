@@ -20,7 +20,7 @@ namespace SelnoTix.Controller.FlightDataController.ExtensionMethods
                 if(airport.Identifier.StartsWith(SearchCriteria))
                 {
                     //Very likely the user search an airport based on the identifier start.
-                    return SearchCriteria.Length == 1 ? 1 : 0;
+                    return SearchCriteria.Length == 1 && !airport.Name.StartsWith(SearchCriteria) ? 1 : 0;
                 }
                 if(airport.Name.StartsWith(SearchCriteria))
                 {
