@@ -4,7 +4,8 @@ using System.ServiceModel;
 namespace SelnoTix.Foundation.ASWebServices.Services
 {
     /// <summary>
-    /// Owns one WCF client for a service wrapper: disposing aborts a faulted client, else closes it.
+    /// Owns one WCF client for a service wrapper: disposing aborts a faulted client, else closes it, and aborts it
+    /// when the close fails.
     /// </summary>
     public abstract class WebServiceClientOwner<TClient> : IDisposable where TClient : ICommunicationObject
     {
@@ -23,7 +24,20 @@ namespace SelnoTix.Foundation.ASWebServices.Services
             if (Client.State == CommunicationState.Faulted)
                 Client.Abort();
             else
-                Client.Close();
+            {
+                try
+                {
+                    Client.Close();
+                }
+                catch (CommunicationException)
+                {
+                    Client.Abort();
+                }
+                catch (TimeoutException)
+                {
+                    Client.Abort();
+                }
+            }
         }
     }
 }
