@@ -142,7 +142,8 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
             }
             finally
             {
-                // A faulted WCF channel must be aborted, because calling Close on it throws.
+                // A faulted WCF channel must be aborted, because calling Close on it throws; so is
+                // one whose Close fails.
                 if (client != null)
                 {
                     if (client.State == CommunicationState.Faulted)
@@ -151,7 +152,18 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
                     }
                     else
                     {
-                        client.Close();
+                        try
+                        {
+                            client.Close();
+                        }
+                        catch (CommunicationException)
+                        {
+                            client.Abort();
+                        }
+                        catch (TimeoutException)
+                        {
+                            client.Abort();
+                        }
                     }
                 }
 
