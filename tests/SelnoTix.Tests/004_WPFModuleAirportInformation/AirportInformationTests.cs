@@ -63,6 +63,30 @@ namespace SelnoTix.Tests.AirportInformation
             }
         }
 
+        // J3, J6: a user airport written in lower case is listed, and what is saved for it comes back; a user airport row
+        // without coordinates keeps the NAV2 position; the airport the save hands back is a copy, not the list's entry.
+        [Fact]
+        public void UserAirportsInLowerCaseOrWithoutPositionAreMergedAndSaved()
+        {
+            using (var installation = Nav2.Install("zzzb;Hill Strip;49.5;9.5;2;800;15;;;EDGG\r\nEDDF;;;;;;4000;;;EDGG\r\n"))
+            {
+                var manager = Manager(installation);
+                manager.GetAirportList(Nav2.ValidTime, out List<string> feedback);
+                Assert.Equal("N50:01.59", manager.GetAirportInformation("EDDF").FormatedLatitude);
+
+                AirportInformationData hill = manager.GetAirportInformation("ZZZB");
+                Assert.Equal("Hill Strip", hill.Name);
+                hill.Remarks = "Grass";
+                hill = manager.SaveAirportInformation(hill, out feedback);
+                hill.Remarks = "Closed";
+                Assert.Equal("Grass", manager.GetAirportInformation("ZZZB").Remarks);
+
+                var again = Manager(installation);
+                again.GetAirportList(Nav2.ValidTime, out feedback);
+                Assert.Equal("Grass", again.GetAirportInformation("ZZZB").Remarks);
+            }
+        }
+
         // J8: the AC-U-KWIK document of the airport, from the link the control-panel service gives the user, is saved in the PDF folder.
         [Fact]
         public void TheAcuKwikDocumentOfTheAirportIsDownloaded()

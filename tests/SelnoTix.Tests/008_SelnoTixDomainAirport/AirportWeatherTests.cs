@@ -37,6 +37,16 @@ namespace SelnoTix.Tests.DomainAirport
             }
         }
 
+        // J8: the temperature and wind that the runway analysis (112) takes from a METAR with a runway visual range and
+        // wind in metres per second.
+        [Fact]
+        public void J8_TemperatureAndWindOfAMetarWithRunwayVisualRange()
+        {
+            var wx = new EAirportWX("LOWW", "LOWW 150050Z 29006MPS 0800 R29/0900N FG 12/11 Q1013", "", "");
+            Assert.Equal(12, wx.TemperatureC);
+            Assert.Equal("290/06", wx.WindString);
+        }
+
         // J9: an airport's NOTAMs, as the airport pickers (112, 116) ask the weather manager for them, come from the
         // back-end's airport NOTAM call with the user's credentials, under a line with the airport's code.
         [Fact]

@@ -46,7 +46,8 @@ namespace SelnoTix.Tests.NavigationDatabase
             Sql("INSERT INTO SIDSTAR (Id, Airport, Identifier, Arinc424Identifier, Type) VALUES (1, 1, 'ANEK1A', 'ANEK1A', @Sid), (2, 2, 'MIQ1A', 'MIQ1A', @Star), (3, 1, 'TOBAK2B', 'TOBAK2B', @Sid)",
                 "@Sid", (int)ESIDSTAR.SIDSTARType.SimpleDeparture, "@Star", (int)ESIDSTAR.SIDSTARType.SimpleArrival);
             Sql("INSERT INTO SIDSTARPart (Id, Identifier, Type, TransitionType, ByATC, JetProp) VALUES (1, 'ANEK1A', 0, 5, 0, 0), (2, 'MIQ1A', 1, 4, 0, 0), (3, 'TOBAK2B', 0, 5, 0, 0)");
-            Sql("INSERT INTO SIDSTARComposite (Id, SIDSTAR, SIDSTARPart) VALUES (1, 1, 1), (2, 2, 2), (3, 3, 3)");
+            // TOBAK2B also flies part 1, which the load reads right after ANEK1A's part 1
+            Sql("INSERT INTO SIDSTARComposite (Id, SIDSTAR, SIDSTARPart) VALUES (1, 1, 1), (2, 2, 2), (3, 3, 3), (4, 3, 1)");
             Sql("INSERT INTO SIDSTARPoint (Id, Point, DescCode) VALUES (1, 2, 'G'), (2, 12, 'V'), (3, 10, 'E'), (4, 11, 'E'), (5, 13, 'V'), (6, 2, 'G'), (7, 12, 'V')");
             Sql("INSERT INTO SIDSTARPartPathComposite (Id, SIDSTARPart, SIDSTARPoint, [Order]) VALUES (1, 1, 1, 1), (2, 1, 2, 2), (3, 1, 3, 3), (4, 2, 4, 1), (5, 2, 5, 2), (6, 3, 6, 1), (7, 3, 7, 2)");
             Sql("INSERT INTO SIDSTARPartRunwayComposite (Id, SIDSTARPart, Runway) VALUES (1, 1, 1), (2, 2, 2), (3, 3, 1)");
@@ -146,14 +147,23 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
+        public void J4_ProceduresThatShareAPartEachGetItsPoints()
+        {
+            var sids = s_Manager.Value.Repository.GetSIDListForAirport("EDDF").ToList();
+
+            Assert.Equal(2, sids.Count);
+            Assert.All(sids, s => Assert.Equal(new[] { "RW25C", "FFM", "ANEKI" }, s.GetSidStarPartById(1).Path.Points.Select(p => p.Identifier)));
+        }
+
+        [Fact]
         public void J9_NextIdsFollowTheHighestStoredOnes()
         {
             var reader = new SqlReader(SqlServer.ConnectionString(s_Nav2.Value));
             Assert.Equal(8, reader.GetNextAirwayId());
             Assert.Equal(24, reader.GetNextAirwaySegmentId());
             Assert.Equal(6, reader.GetNextAirwaySegmentOrder(new EAirway(7, "UL975", "EUR")));
-            // An airway with no segments has no order to follow: the cast of the empty result throws.
-            Assert.ThrowsAny<Exception>(() => reader.GetNextAirwaySegmentOrder(new EAirway(99, "UN1", "EUR")));
+            // An airway with no segments yet starts at order 1.
+            Assert.Equal(1, reader.GetNextAirwaySegmentOrder(new EAirway(99, "UN1", "EUR")));
         }
     }
 }

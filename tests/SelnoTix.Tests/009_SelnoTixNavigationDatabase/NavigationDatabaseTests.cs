@@ -101,6 +101,23 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
+        public void J7_SidPathEndsAtItsEnroutePointInTheLaterPart()
+        {
+            var (apt, rwy) = Frankfurt();
+            var sid = new ESIDSTAR(40, apt, "BBB1A", "BBB1A", (int)ESIDSTAR.SIDSTARType.MultiDeparture);
+            var runwayPart = new ESIDSTARPart(400, "BBB1A", 0, (int)ESIDSTARPart.TransitionType.RunwayTransition, (int)ByATCType.NoReservation, 0);
+            runwayPart.Runway.Add(rwy);
+            runwayPart.Path = new ESIDSTARPath(runwayPart, new List<ESIDSTARPoint> { SP(rwy), SP(C) });
+            var commonPart = new ESIDSTARPart(401, "BBB1A", 0, (int)ESIDSTARPart.TransitionType.DepartureCommonPart, (int)ByATCType.NoReservation, 0);
+            commonPart.Path = new ESIDSTARPath(commonPart, new List<ESIDSTARPoint> { SP(B), SP(A) });
+            sid.AddPart(runwayPart);
+            sid.AddPart(commonPart);
+
+            // BBB lies in the common part: the path stops there and leaves out AAA.
+            Assert.Equal(new[] { "RW25C", "CCC", "BBB" }, new SidStarWrapper(sid, rwy, B).Path.Points.Select(p => p.Identifier));
+        }
+
+        [Fact]
         public void J8_EntitiesReadTheirStoredCodes()
         {
             var (apt, rwy) = Frankfurt();

@@ -48,6 +48,15 @@ namespace SelnoTix.Tests.OverflightCost
             Assert.Null(repository.GetCountryByFIR("KZNY"));
         }
 
+        // J6: authorities written back to the XML schema keep their category.
+        [Fact]
+        public void J6_AuthoritiesWrittenBackKeepTheirCategory()
+        {
+            var converter = new DefaultXmlAuthorityConverter();
+            var back = converter.FromAuthoritySet(converter.ToAuthoritySet(converter.FromAuthoritySet(OfcTestData.Authorities())));
+            Assert.Equal(AuthorityCategory.Airport, back.Single(x => x.Code == "DEAPT").Category);
+        }
+
         [Fact]
         public void J3_FirsAreFoundByCodeAndByAuthority()
         {

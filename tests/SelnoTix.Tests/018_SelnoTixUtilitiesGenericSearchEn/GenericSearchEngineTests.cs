@@ -80,6 +80,18 @@ namespace SelnoTix.Tests.GenericSearchEngine
             Assert.Empty(new SearchEngine<RoutePoint>(null).FindAll(predicate));
         }
 
+        // A record with Id 0 or an empty field: case-insensitive search passes over the empty field, and FindNext steps
+        // on from the record with Id 0.
+        [Fact]
+        public void FindNextStepsOnFromIdZeroPastEmptyFields()
+        {
+            var engine = new SearchEngine<RoutePoint>(new[] { new RoutePoint { Id = 0, Name = "TOBAK" }, new RoutePoint { Id = 1 }, new RoutePoint { Id = 2, Name = "tobix" } });
+            var predicate = SearchPredicateBuilder<RoutePoint>.GetSearchPredicate("Name", "tob", SearchComparer.Contains, true);
+            Assert.Equal(0, engine.FindNext(predicate).Id);
+            Assert.Equal(2, engine.FindNext(predicate).Id);
+            Assert.Empty(engine.FindAll(SearchPredicateBuilder<RoutePoint>.GetSearchPredicate("Name", "x", SearchComparer.Equals, true)));
+        }
+
         [Fact]
         public void ReplaceChangesOnlyEditableProperties()
         {

@@ -38,6 +38,20 @@ namespace SelnoTix.Tests.ATCRoute
         }
 
         [Fact]
+        public void Graph_ShortestPath_RunsFromTheFirstNodeOverEveryChainLeftByARemovedStep()
+        {
+            var positions = new Dictionary<string, double> { { "A1", 0 }, { "A2", 50 }, { "B1", 1 }, { "C1", 2 }, { "B2", 9 }, { "C2", 10 }, { "D", 3 }, { "E", 3 } };
+            var graph = new Graph<string>((s, d) => System.Math.Abs(positions[d] - positions[s]), n => 0);
+            // Two candidates for the first point: A2 can't be reached from A1.
+            graph.AddNextStep(new[] { "A1", "A2" });
+            graph.AddNextStep(new List<List<string>> { new List<string> { "B1", "C1" }, new List<string> { "B2", "C2" } });
+            graph.AddNextStep("D");
+            graph.RemoveLastStep();
+            graph.AddNextStep("E");
+            Assert.Equal(new[] { "A1", "B1", "C1", "E" }, graph.ShortestPath());
+        }
+
+        [Fact]
         public void Extendpoint_MovesThePointAlongTheBearingInNauticalMiles()
         {
             var point = new ATCRoutePoint { Lat = 0, Lon = 0 };

@@ -43,6 +43,19 @@ namespace SelnoTix.Tests.AtcRouteResolver
         }
 
         [Fact]
+        public void Graph_RunsFromTheFirstNodeOverEveryChainLeftByARemovedStep()
+        {
+            var graph = NewGraph();
+            // Two candidates for the first point: the one at 10N can't be reached from the one at 50N.
+            graph.AddNextStep(new[] { At("A", 50, 0), At("A", 10, 0) });
+            graph.AddNextStep(new List<List<RoutePoint>> { new List<RoutePoint> { At("B", 50, 1), At("C", 50, 2) }, new List<RoutePoint> { At("B", 40, 1), At("C", 40, 2) } });
+            graph.AddNextStep(At("D", 50, 3));
+            graph.RemoveLastStep();
+            graph.AddNextStep(At("E", 50, 3));
+            Assert.Equal(new[] { 50.0, 50, 50, 50 }, graph.ShortestPath().Select(p => p.Latitude));
+        }
+
+        [Fact]
         public void PointHandler_ResolvesCoordinatesWithoutTheLookupAndRejectsBadLengths()
         {
             var graph = NewGraph();
@@ -100,6 +113,8 @@ namespace SelnoTix.Tests.AtcRouteResolver
         [InlineData("N0120VFR", "N0120", "VFR", "")]
         [InlineData("VFR", "", "VFR", "VFR")]
         [InlineData("ABC/N045F350", "", "", "ABC/N045F350")]
+        [InlineData("4600N01500E/N0450F350", "N0450", "F350", "4600N01500E")]
+        [InlineData("M0350", "", "M0350", "")]
         public void SpeedAltitudeHandler_SplitsSpeedLevelGroups(string token, string speed, string altitude, string stripped)
         {
             var handler = new AtcElementHandlerSpeedAltitude();

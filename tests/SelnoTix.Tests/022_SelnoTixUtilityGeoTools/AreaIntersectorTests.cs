@@ -88,5 +88,17 @@ namespace SelnoTix.Tests.GeoTools
             Near(Nm(5, 0, 5, 4) + Nm(5, 6, 5, 10), sections[0].Distance);
             Near(Nm(5, -5, 5, 0) + Nm(5, 4, 5, 6) + Nm(5, 10, 5, 15), sections[1].Distance);
         }
+
+        [Fact]
+        public void SimpleIntersector_GivesAWholeRouteOutsideEveryAreaToTheOutsideEntry()
+        {
+            var route = new List<IPoint> { RoutePoint("C", 30, 40), RoutePoint("D", 30, 45) };
+
+            var sections = new AreaIntersector(WestAndEast.Value).SimpleIntersector(route).Distances;
+
+            Assert.Equal(new[] { "" }, sections.Select(s => s.Info.Code));
+            Near(Nm(30, 40, 30, 45), sections[0].Distance);
+            Near(Nm(30, 40, 30, 45), sections[0].GCD);
+        }
     }
 }

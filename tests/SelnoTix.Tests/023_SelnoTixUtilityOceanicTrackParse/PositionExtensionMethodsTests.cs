@@ -22,6 +22,8 @@ namespace SelnoTix.Tests.OceanicTrackParse
         [InlineData(-5.5, 170.25, "0530S17015E")]
         // Minutes are cut, not rounded: 52.999 is 52 degrees 59 minutes.
         [InlineData(52.999, 20.0, "5259N02000E")]
+        // 50.3 - 50 is a little below 0.3 in binary floating point; it is still 18 minutes.
+        [InlineData(50.3, -20.0, "5018N02000W")]
         public void ToIcaoString_WritesMinutesOnlyWhenACoordinateHasThem(double lat, double lon, string expected)
         {
             Assert.Equal(expected, At(lat, lon).ToIcaoString());

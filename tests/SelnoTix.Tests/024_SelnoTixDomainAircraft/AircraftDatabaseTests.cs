@@ -40,6 +40,13 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal("EAircraft A320 OY-KAB 12.5", Run.Aircraft(2));
         }
 
+        // J9: an ID without a row gives no aircraft.
+        [Fact]
+        public void MissingRowGivesNoAircraft()
+        {
+            Assert.Null(Run.Aircraft(99));
+        }
+
         /// <summary>Runs the adapter in a domain of its own, whose configuration file holds the given settings.</summary>
         public class Program : MarshalByRefObject
         {
@@ -52,10 +59,12 @@ namespace SelnoTix.Tests.DomainAircraft
                 return (Program)domain.CreateInstanceAndUnwrap(typeof(Program).Assembly.FullName, typeof(Program).FullName);
             }
 
-            /// <summary>The aircraft of the row as text: type, name, tail, then the kind's own fields.</summary>
+            /// <summary>The aircraft of the row as text: type, name, tail, then the kind's own fields; null without one.</summary>
             public string Aircraft(int id)
             {
                 var aircraft = new MAircraftDatabaseAdapter().GetAircraftByID(id);
+                if (aircraft == null)
+                    return null;
                 if (aircraft is EAC6Aircraft ac6)
                     return string.Join(" ", "EAC6Aircraft", ac6.Name, ac6.TailNumber, string.Join(",", ac6.AC6Data.Select(b => b.ToString())), ac6.FileName, ac6.Directory);
                 var entity = (EAircraft)aircraft;

@@ -111,10 +111,10 @@ namespace SelnoTix.Tests.DomainAircraft
         }
 
         /// <summary>
-        /// A state of an aircraft with two 5000 kg tanks filled in turn and two pax compartments of three seats, loaded
-        /// by the given pax strategy inside an envelope from 0 to 5000 kg.
+        /// A state of an aircraft with two 5000 kg tanks filled in turn (ballast tanks if asked) and two pax compartments
+        /// of three seats, loaded by the given pax strategy inside an envelope from 0 to 5000 kg.
         /// </summary>
-        private static IEAircraftState TwoTankState(PaxLoadStrategyType paxStrategy)
+        private static IEAircraftState TwoTankState(PaxLoadStrategyType paxStrategy, bool ballast = false)
         {
             var aircraft = new SelnoTix.Domain.Aircraft.Entity.EFBOAircraft();
             var type = (EAircraftType)aircraft.Type;
@@ -122,8 +122,8 @@ namespace SelnoTix.Tests.DomainAircraft
             profile.PaxLoadStrategy = paxStrategy;
             profile.StructureSpecification.FuelTankSpecifications = new List<EFuelTankSpecification>
             {
-                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 1 },
-                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 2 }
+                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 1, BallastTank = ballast },
+                new EFuelTankSpecification { MaxCapacity = ASMass.Create<Kilogram>(5000), Priority = 2, BallastTank = ballast }
             };
             profile.StructureSpecification.PaxCompartmentSpecifications = new List<EPaxCompartmentSpecification>
             {
@@ -147,6 +147,41 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(new[] { 5000.0, 1000.0 }, ((EFuelTankList)tanks).Select(t => Math.Round(t.CurrentFuelAmount.In<Kilogram>())));
             Assert.False(tanks.AddFuel(ASMass.Create<Kilogram>(4500)));
             Assert.Equal(10000, tanks.TotalFuelWeight().In<Kilogram>(), 0);
+        }
+
+        // J5: ballast set again replaces the tanks' ballast; a tank that holds fuel is filled up to its capacity, and
+        // only what does not fit is left over.
+        [Fact]
+        public void BallastSetAgainAndTankFillingReplaceWhatTheTanksHold()
+        {
+            var ballastTanks = TwoTankState(PaxLoadStrategyType.Sequential, ballast: true).Structure.FuelTankList;
+            ballastTanks.SetBallastFuel(ASMass.Create<Kilogram>(7000));
+            ballastTanks.SetBallastFuel(ASMass.Create<Kilogram>(7000));
+            Assert.Equal(7000, ballastTanks.TotalBallastWeight().In<Kilogram>(), 0);
+
+            var tanks = (EFuelTankList)TwoTankState(PaxLoadStrategyType.Sequential).Structure.FuelTankList;
+            tanks.SetFuel(ASMass.Create<Kilogram>(3000));
+            var first = tanks.First();
+            Assert.Equal(5000, first.Fill(ASMass.Create<Kilogram>(10000), first).In<Kilogram>(), 0);
+            Assert.Equal(5000, first.CurrentFuelAmount.In<Kilogram>(), 0);
+        }
+
+        // J5: a crew compartment takes a member for each of its roles, and all crew can be removed again.
+        [Fact]
+        public void CrewCompartmentTakesAMemberForEachRoleAndIsEmptiedAgain()
+        {
+            var aircraft = new EFBOAircraft();
+            var deck = new ECrewCompartmentSpecification();
+            deck.CrewRoles.Add(new SelnoTix.Domain.Crew.ECrewRole { Name = "Commander", Type = CrewType.Pilot, Weight = ASMass.Create<Kilogram>(85) });
+            deck.CrewRoles.Add(new SelnoTix.Domain.Crew.ECrewRole { Name = "First officer", Type = CrewType.FirstOfficer, Weight = ASMass.Create<Kilogram>(80) });
+            ((EAircraftType)aircraft.Type).ConfigurationList.First().StructureSpecification.CrewCompartmentSpecifications = new List<ECrewCompartmentSpecification> { deck };
+            var crew = aircraft.CreateStateObject().Structure.CrewCompartmentList;
+
+            crew.AddCrewByType(new SelnoTix.Domain.Crew.ECrewMember { CrewMemberID = "AB1" }, CrewType.Pilot);
+            crew.AddCrewByType(new SelnoTix.Domain.Crew.ECrewMember { CrewMemberID = "JL2" }, CrewType.FirstOfficer);
+            Assert.Equal(165, crew.TotalWeight.In<Kilogram>(), 0);
+            crew.RemoveAllCrew();
+            Assert.Equal(0, crew.NumberOfCrew());
         }
 
         // J5, J6: the best-CG strategy seats passengers of the default type in the adult loads the compartments
@@ -204,6 +239,19 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(60, at200.DistanceCovered.In<NauticalMile>(), 3);
             Assert.Throws<ASAircraftConstraintException>(() => descent.GetPerformanceData(ASMass.Create<Kilogram>(1), new ASISAPoint(new ASFeetFlightLevel(200), 0)));
             Assert.Throws<ASAircraftConstraintException>(() => descent.GetPerformanceData(weight, new ASISAPoint(new ASFeetFlightLevel(400), 0)));
+        }
+
+        // J8: a point set written by the aircraft serializer and read back keeps its levels and deviations.
+        [Fact]
+        public void ISAPointSetKeepsItsPointsWhenSerialized()
+        {
+            var points = new ISAPointSet();
+            points.AddFlightLevel(new ASFeetFlightLevel(350));
+            points.AddISADeriviation(10);
+            var serializer = new YAXLib.YAXSerializer(typeof(ISAPointSet));
+            var read = (ISAPointSet)serializer.Deserialize(serializer.Serialize(points));
+            Assert.True(read.containsValue(new ASISAPoint(new ASFeetFlightLevel(350), 10)));
+            Assert.Equal(2, read.Count());
         }
 
         private static EDescendPerformance Descent(double fuel, double minutes, double miles)

@@ -54,5 +54,16 @@ namespace SelnoTix.Tests.Arinc633
             Assert.Equal("SKY123", plan.FlightInfo.aTCCallsign);
             Assert.Equal(mainLog, plan.Any.InnerText);
         }
+
+        // J3: a plan read back whose extra element is a container keeps the elements inside it.
+        [Fact]
+        public void J3_APlansExtraContainerKeepsItsElements()
+        {
+            string xml = "<FlightPlan xmlns=\"" + MArinc633Adapter.Arinc633NameSpace + "\" flightPlanId=\"FP8\"><ASData><PPSVersion>8.0</PPSVersion></ASData></FlightPlan>";
+
+            var plan = (FlightPlan)new MArinc633V1FlightPlanAdapter().DataFomXml(xml);
+
+            Assert.Equal("8.0", plan.Any["PPSVersion", MArinc633Adapter.Arinc633NameSpace].InnerText);
+        }
     }
 }

@@ -92,6 +92,21 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
+        // J2 for a flight without a log: the service's answer gives no items.
+        [Fact]
+        public void J2_AFlightWithoutLogGetsNoItems()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                flight.FlightRoute = flight.DestinationFlightRouteController.CreateFlightRoute(flight.FlightRules, "DCT FFM UL975 MIQ DCT",
+                    SelnoTix.Domain.ASRoute.ExtentionMethods.SIDSTARExtentionMethods.GetDefaultSIDSTARCalculationSpecification());
+
+                Assert.Empty(BorderIntersectionManager.CalculateBorderIntersections(Dispatcher, flight, null, Firs(), e => throw e).Items);
+            }
+        }
+
         // J2's error path: a flight the service can't place is refused with its fault, which the callback gets.
         [Fact]
         public void J2_ServiceFaultGoesToTheCallback()

@@ -92,6 +92,20 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
+        // J4: each manager reads the permits of its own user's account.
+        [Fact]
+        public void J4_EachManagerReadsItsOwnAccountsPermits()
+        {
+            foreach (string permit in new[] { "FIRST", "SECOND" })
+            {
+                using (var installation = new Installation())
+                {
+                    File.WriteAllLines(Path.Combine(installation.AccountPath, "permit.csv"), new[] { Header, ";;;;;;;AT;;;;;" + permit });
+                    Assert.Equal(permit, new BorderIntersectionPermitsManager(installation.User).GetAllPermits().Single().Permit);
+                }
+            }
+        }
+
         // J6: the values of an item 18 key, split at spaces; no item gives none.
         [Fact]
         public void J6_Item18ValuesOfAKeyAreSplitAtSpaces()

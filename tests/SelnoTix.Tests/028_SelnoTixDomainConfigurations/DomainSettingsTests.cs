@@ -10,6 +10,7 @@ using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
 using SelnoTix.Domain.Configurations;
 using SelnoTix.Domain.Configurations.Adapters;
 using SelnoTix.Domain.Configurations.Entity.Settings;
+using SelnoTix.Domain.Configurations.Entity.Settings.Install_meta_data;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.Domain.Configurations.Exceptions;
 using SelnoTix.Domain.Configurations.Mediator.Settings;
@@ -168,6 +169,16 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal(2, adapter.ReadCurrentUserId());
         }
 
+        // In a gap between two NAV data sets the nearest one is taken when none has to be valid.
+        [Fact]
+        public void NavDataSetNearestToAGapIsTaken()
+        {
+            var nav = new ENAVDataSets();
+            nav.Add(new ENAVDataSet("N1", new DateTime(2024, 1, 1), new DateTime(2024, 2, 1), new DateTime(2023, 12, 1), "", ""));
+            nav.Add(new ENAVDataSet("N2", new DateTime(2024, 3, 1), new DateTime(2024, 4, 1), new DateTime(2024, 2, 1), "", ""));
+            Assert.Equal("N2", nav.GetMostRecentValidNAVDataSet(new DateTime(2024, 2, 20), false).Name);
+        }
+
         // The install info stands below the key that CurrentVersion names; the runway analysis
         // switch is written and read back as a number.
         [Fact]
@@ -263,6 +274,8 @@ namespace SelnoTix.Tests.DomainConfigurations
                 Assert.Equal(SelnoTix.Foundation.PelroVo.Enums.CSVIntegrityEnum.ErrorsAutoRepairable, results[0].Severity);
                 Assert.Contains("stdfuel.csv", results[0].Message);
                 Assert.Equal(25, settings.ExecuteCSVIntegrityCheck(settings.CurrentUser).Count);
+                // A failed check is reported, not passed.
+                Assert.StartsWith("STDFUEL: ", settings.ExecuteIntegrityCheck(settings.CurrentUser));
             }
             finally
             {

@@ -21,6 +21,7 @@ namespace SelnoTix.Tests.ConfigurationsFoundation
             Assert.Equal("DE;FR" + new string(';', 22), countries.ToString());
             Assert.StartsWith("\"DE\"\r\n\"FR\"\r\n\"\"", countries.ToPPSStamDataSetting());
             Assert.Throws<IndexOutOfRangeException>(() => new FPPSStamDataCountriesCollection(new string(';', 24)));
+            Assert.Equal(";FR" + new string(';', 22), new FPPSStamDataCountriesCollection(";FR").ToString());
         }
 
         [Fact]
@@ -34,6 +35,8 @@ namespace SelnoTix.Tests.ConfigurationsFoundation
                 Assert.Equal("LOWW", reader.GetString());
                 Assert.True(reader.EndOfStream);
             }
+            using (var reader = new StreamReader(new MemoryStream(Encoding.ASCII.GetBytes("EDDF,,110"))))
+                Assert.Equal(new[] { "EDDF", "", "110" }, new[] { reader.GetString(), reader.GetString(), reader.GetString() });
         }
     }
 }

@@ -160,6 +160,22 @@ namespace SelnoTix.Tests.PelroVo
         }
 
         [Fact]
+        public void ValuesStayUnderTheirHeadersAndShortRowsSurviveTheRepair()
+        {
+            var mapper = new CsvMapper<CrewRecord>();
+            mapper.SetMapping(0, x => x.Name, "Name");
+            mapper.SetMapping(2, x => x.Duty, "Duty");
+            var adapter = new ASCSVAdapterBase<CrewRecord>(mapper, File("gap.csv"));
+            adapter.PutData(new[] { new CrewRecord { Name = "Moreau; Anne", Duty = 4 } });
+            var row = adapter.GetData().Single();
+            Assert.Equal(("Moreau; Anne", 4), (row.Name, row.Duty));
+
+            var csv = File("crew.csv", "A;B;C\nx;y;z\nq\n");
+            ASCSVHelper.IntegrityRepairing(csv, File("crew.csc", "A;B;C"), File("template.csv", "A;B;C"), 3);
+            Assert.Equal(new[] { "A;B;C", "x;y;z", "q;;" }, System.IO.File.ReadAllLines(csv));
+        }
+
+        [Fact]
         public void FixedWidthWriterPlacesColumnsByTheXmlLayout()
         {
             var layout = "<Export><WriteFixedWidth StartAt=\"1\"><Position Name=\"Code\" Start=\"1\" Length=\"4\"/>" +

@@ -103,6 +103,8 @@ namespace SelnoTix.Tests.DocumentUpload
             Manager.UploadStandardDocument("doc2", "pw2", new EDocumentUploadTypeAirport(), new EUploadedDocument { AirportIcao = "EK%", Description = "SWC Scandinavia" });
             var document = Manager.GetUploadedDocuments("doc2", "pw2").Single(d => d.Description == "SWC Scandinavia");
             Assert.Equal((UploadType.Airport, "EK*", 3), (document.Type, document.TypeKey, document.Size));
+            // The account has no space limit row.
+            Assert.Equal(0, Manager.GetCustomerState("doc2", "pw2").MaxMB);
         }
 
         // J4: a generated PDF is attached to a flight log and removed again by its special type.

@@ -202,5 +202,30 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.Equal(new[] { "TABUM" }, viaNotVia.NotViaPointIdentifiers);
             }
         }
+
+        [Fact]
+        public void J33_RowsEndingOnTheDepartureDayMatchALaterDepartureThatDay()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = installed.Flight();
+                var lastDay = flight.DepartureTime.Date;
+                Assert.Single(new SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport.EAdequateAirportMatcher(
+                    new[] { new SelnoTix.Domain.ASFlight.Entity.FlightAdequateAirport.EAdequateAirport { Active = true, ToDate = lastDay } }).GetMatches(flight));
+                Assert.Single(new SelnoTix.Domain.ASFlight.Entity.FlightNoUpload.EFlightNoUploadMatcher(
+                    new[] { new SelnoTix.Domain.ASFlight.Entity.FlightNoUpload.EFlightNoUpload { ToDate = lastDay } }).GetNoUploads(flight));
+                Assert.Single(new SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload.EFlightAutoUploadMatcher(
+                    new[] { new SelnoTix.Domain.ASFlight.Entity.FlightAutoUpload.EFlightAutoUpload { ToDate = lastDay } }).GetAutoUploads(flight));
+            }
+        }
+
+        [Fact]
+        public void J21_ALevelAboveTheCruiseTableGivesItsTopLevel()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                Assert.Equal(280, MFlightLevelCalculator.GetLegalFlightLevel(600, installed.Aircraft(), installed.Airport("EDDF"), installed.Airport("EDDM"), false));
+            }
+        }
     }
 }

@@ -77,5 +77,56 @@ namespace SelnoTix.Tests.DomainASFlight
             Assert.Equal("14:00", localTime.GetLocalTimeString(new DateTime(2026, 6, 1, 12, 0, 0, DateTimeKind.Utc)));
             Assert.Equal("N/A", new LocalTime().GetLocalTimeString(DateTime.UtcNow));
         }
+
+        [Fact]
+        public void J13_AnItem18WithTheDashPrefixKeepsItsValuesAndPrefixInItsClone()
+        {
+            var item18 = new SelnoTix.Domain.ASFlight.Entity.FlightATCItem18.EFlightATCItem18();
+            item18.Append("-DOF/240301 RMK/TCAS");
+            Assert.Equal("-DOF/240301 RMK/TCAS", item18.ToString());
+            Assert.Equal(item18.ToString(), item18.Clone().ToString());
+        }
+
+        [Fact]
+        public void J8_AMainLogWithoutFltSectionKeepsNumberedCodes_AndFltListsKeepTheirSeparators()
+        {
+            var log = new SelnoTix.Domain.ASFlight.Entity.PPSEXE.MainLog("<MAINLOG>\r\nFLIGHT LOG\r\n@@DISTALT1 1\r\n<\\MAINLOG>\r\n");
+            Assert.Null(log.STARTFLT);
+            Assert.Equal("1", log.DISTALT1);
+            Assert.Equal("JD;MS", new SelnoTix.Domain.ASFlight.Entity.PPSEXE.FLTLog("CREW;JD;MS").FLTCodes["CREW"]);
+        }
+
+        [Fact]
+        public void J2_TheFuelPackageTotalsItsParts_AndANewTripFuelKeepsTheTotal()
+        {
+            var fuel = new SelnoTix.Domain.ASFlight.Entity.ECalculatedFuelPackage(false, false)
+            {
+                TaxiFuel = ASMass.Create<Pound>(200), TripFuel = ASMass.Create<Pound>(5000), ContingencyFuel = ASMass.Create<Pound>(300),
+                FinalReserve = ASMass.Create<Pound>(500), ExtraFuel = ASMass.Create<Pound>(1000), Alt1Fuel = ASMass.Create<Pound>(800),
+            };
+            Assert.Equal(7800, fuel.TotalFuel.In<Pound>(), 3);
+            Assert.True(fuel.SetTripFuel(ASMass.Create<Pound>(5500), true));
+            Assert.Equal(7800, fuel.TotalFuel.In<Pound>(), 3);
+        }
+
+        [Fact]
+        public void J25_ACodeOnTheLastLineIsReplaced_AndAnOrphanLeavesLongerCodesWhole()
+        {
+            var helper = new SelnoTix.Domain.ASFlight.MainLogDataHelper.MainLogDataHelper();
+            Assert.Equal("FLIGHT LOG\n@@SIGNEDBY JD" + Environment.NewLine,
+                helper.AddOrReplaceSingleAtAtCodeValue("FLIGHT LOG\n@@SIGNEDBY XX", "@@SIGNEDBY", "JD", out _));
+
+            string text = "@@STARTWORKLOG \n@@STARTWORKLOGS 1\n";
+            helper.GetAtAtCodeSectionContent(ref text, "@@STARTWORKLOG", "@@ENDWORKLOG", out _);
+            Assert.Equal(" \n@@STARTWORKLOGS 1\n", text);
+        }
+
+        [Fact]
+        public void J8_ALogRowShorterThanItsFieldsIsRefused()
+        {
+            // the 40 fields of the row shown in FFlightLogElementData, one short of the 41 that it reads
+            Assert.False(FFlightLogElementData.TryParse("007470;5800246;75.96337;429.531;75.96337390;2972;3691;5615;-395;1332;TULSA VOR;GBR;;;;;;;;;;;;;;;235;286;-23129;-23020;71;-393;  ;363;404;354;   0;  0;  0;", out var element));
+            Assert.Null(element);
+        }
     }
 }

@@ -45,5 +45,20 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.Equal("Airport 'EDDF' is within an unlicensed area for this user.", refused.Message);
             }
         }
+
+        [Fact]
+        public void J3_AnFltFileWithATooShortDepartureTimeIsRefusedWithTheTimeError()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.Aircraft();
+                installed.WriteAccountFile("callsign.csv", "FLTNO;CALLSIGN;DAYS;FROM;TO;ADEP;COMMENT");
+                var flt = new FLTFileReader().GetFLTFileFromString(string.Join("\n",
+                    "DEP;EDDF", "DEST;EDDM", "DOF;20240301", "STD;12", "ACFT;B737", "ACFTCONFIG;1", "CRUISEPROFILE;2", "FLT;SK123"));
+                var result = new MFlightFLTLoader(installed.Installation.User).ValidateFLTFile(flt, "Crew Briefing", out EFlightSpecification flight);
+                Assert.True(result.ErrorOccurred);
+                Assert.Equal(FlightSpecificationErrorCode.ErrorReadingFLTSTD, result.ErrorCode);
+            }
+        }
     }
 }

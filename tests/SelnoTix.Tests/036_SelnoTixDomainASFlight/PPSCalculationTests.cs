@@ -111,5 +111,16 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.Equal(22, draft.FlightDestinationTime.In<SelnoTix.Utility.ASUnits.Time.Minute>(), 0);
             }
         }
+
+        // J2: the landing mass is the mass at landing, not at on-block after the taxi-in
+        [Fact]
+        public void J2_TheLandingMassOfACalculatedFlightIsNotItsOnBlockMass()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flightLog = CalculatedFlight.Calculate(installed);
+                Assert.NotEqual(flightLog.AircraftOnBlockMass.In<SelnoTix.Utility.ASUnits.ASMass.Pound>(), flightLog.AircraftLandingMass.In<SelnoTix.Utility.ASUnits.ASMass.Pound>());
+            }
+        }
     }
 }
