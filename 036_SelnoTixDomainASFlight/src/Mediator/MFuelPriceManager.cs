@@ -82,9 +82,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 }
 
                 // Destination prices are matched only by airport identifier, not through the
-                // matcher; a null destination airport throws here.
+                // matcher; a null destination airport matches no entry.
                 IEnumerable<IEFuelPrice> destinationFuelPrices =
-                    GetAllFuelPrices().Where(f => f.Airport?.Identifier == flightSpec.DestinationAirport.Identifier);
+                    GetAllFuelPrices().Where(f => flightSpec.DestinationAirport != null && f.Airport?.Identifier == flightSpec.DestinationAirport.Identifier);
 
                 if (destinationFuelPrices != null && destinationFuelPrices.Any())
                 {
