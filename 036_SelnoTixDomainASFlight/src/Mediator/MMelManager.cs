@@ -30,7 +30,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
         /// <summary>
         /// Static and shared by every user and manager instance, keyed by tail number only.
-        /// Dictionary is not thread safe; concurrent recalculations may race on add and update.
+        /// Dictionary is not thread safe; every read and write locks on the dictionary itself.
         /// </summary>
         private static readonly Dictionary<string, KeyValuePair<DateTime, IEnumerable<MelServiceDto>>> MelServiceCache =
             new Dictionary<string, KeyValuePair<DateTime, IEnumerable<MelServiceDto>>>();
@@ -304,10 +304,13 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             {
                 // Cached answers are reused for up to 15 minutes per tail, including a cached null
                 // when the feature was off at the time of the call.
-                if (MelSpecificationIsInSyncWithService(tailNo))
+                lock (MelServiceCache)
                 {
-                    var cachedResponse = MelServiceCache[tailNo];
-                    return cachedResponse.Value;
+                    if (MelSpecificationIsInSyncWithService(tailNo))
+                    {
+                        var cachedResponse = MelServiceCache[tailNo];
+                        return cachedResponse.Value;
+                    }
                 }
                 
                 IEnumerable<MelServiceDto> result = null;
@@ -334,13 +337,16 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
         private static void SetLastServiceUpdate(string tailNo, IEnumerable<MelServiceDto> activeMels)
         {
-            if (!MelServiceCache.ContainsKey(tailNo))
+            lock (MelServiceCache)
             {
-                MelServiceCache.Add(tailNo, new KeyValuePair<DateTime, IEnumerable<MelServiceDto>>(DateTime.Now, activeMels));
-                return;
-            }
+                if (!MelServiceCache.ContainsKey(tailNo))
+                {
+                    MelServiceCache.Add(tailNo, new KeyValuePair<DateTime, IEnumerable<MelServiceDto>>(DateTime.Now, activeMels));
+                    return;
+                }
 
-            MelServiceCache[tailNo] = new KeyValuePair<DateTime, IEnumerable<MelServiceDto>>(DateTime.Now, activeMels);
+                MelServiceCache[tailNo] = new KeyValuePair<DateTime, IEnumerable<MelServiceDto>>(DateTime.Now, activeMels);
+            }
         }
 
         private static bool MelSpecificationIsInSyncWithService(string tailNo)
@@ -674,9 +680,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 foreach (var mel in mels)
                 {
-                    // Unlike flight level, the highest mass across items is kept. Example: 60000
-                    // and 58000 give 60000, expressed in the aircraft type's weight unit.
-                    if (mel.MaxTakeOffMass > maxTakeOffMass)
+                    // Like flight level, the lowest positive mass across items is kept. Example: 60000
+                    // and 58000 give 58000, expressed in the aircraft type's weight unit.
+                    if (mel.MaxTakeOffMass > 0 && (maxTakeOffMass == 0 || mel.MaxTakeOffMass < maxTakeOffMass))
                     {
                         maxTakeOffMass = mel.MaxTakeOffMass;
                     }
@@ -702,7 +708,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 foreach (var mel in mels)
                 {
-                    if (mel.MaxLandingMass > maxLandingMass)
+                    if (mel.MaxLandingMass > 0 && (maxLandingMass == 0 || mel.MaxLandingMass < maxLandingMass))
                     {
                         maxLandingMass = mel.MaxLandingMass;
                     }
@@ -731,8 +737,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 foreach (var mel in mels)
                 {
-                    // Pax limit also keeps the highest value; zero everywhere means no limit.
-                    if (mel.PaxLimit > paxLimit)
+                    // Pax limit also keeps the lowest positive value; zero everywhere means no limit.
+                    if (mel.PaxLimit > 0 && (paxLimit == 0 || mel.PaxLimit < paxLimit))
                     {
                         paxLimit = mel.PaxLimit;
                         remarks = mel.Remarks;
@@ -984,8 +990,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                         // Example: +3 and +2 give 5, with remarks and item numbers joined by " +
                         // ". A sum of zero, such as +2 and -2, is treated as no deviation.
                         addFuelDev += mel.AddFuelDev.Value;
-                        remarks = string.IsNullOrEmpty(remarks) ? mel.Remarks : string.Format($"{remarks} + {mel.Remarks}");
-                        melItem = string.IsNullOrEmpty(melItem) ? mel.MELItemNumber : string.Format($"{melItem} + {mel.MELItemNumber}");
+                        remarks = string.IsNullOrEmpty(remarks) ? mel.Remarks : $"{remarks} + {mel.Remarks}";
+                        melItem = string.IsNullOrEmpty(melItem) ? mel.MELItemNumber : $"{melItem} + {mel.MELItemNumber}";
                     }
                 }
 
