@@ -189,6 +189,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     if (!s_NoUseStars[user.CurrentAccount.Name][airportIcaoCode].ContainsKey(star))
                     {
                         s_NoUseStars[user.CurrentAccount.Name][airportIcaoCode].Add(star, noUseStars[star]);
+                        addedStars.Add(star, noUseStars[star]);
                     }
                 }
                 if (addedStars.Any())
@@ -210,7 +211,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             foreach(var rwy in stringList.Keys)
             {
                 returnList.Append(rwy + ":");
-                foreach (var star in stringList)
+                foreach (var star in stringList[rwy])
                 {
                     if (returnList.Length == 0)
                         returnList.Append(star);
@@ -223,7 +224,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
         }
 
         /// <summary>
-        /// Returns the stored dictionary for the account and airport, or a new empty one that is
+        /// Returns a copy of the stored dictionary for the account and airport, or a new empty one that is
         /// not stored.
         /// </summary>
         public static Dictionary<string, List<string>> GetNoUseStars(IUser user, string airportIcaoCode)
@@ -235,15 +236,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     return new Dictionary<string, List<string>>();
                 }
 
-                // This is the live shared dictionary. Callers use it after the lock has been
+                // A copy is returned, so callers can use it after the lock has been
                 // released.
-                return s_NoUseStars[user.CurrentAccount.Name][airportIcaoCode];
+                return new Dictionary<string, List<string>>(s_NoUseStars[user.CurrentAccount.Name][airportIcaoCode]);
             }
         }
 
         /// <summary>
-        /// Returns every airport's entries for the user's account. The dictionary is live and
-        /// shared, and an empty one that is not stored is returned when nothing is recorded.
+        /// Returns a copy of every airport's entries for the user's account, and an empty one
+        /// that is not stored is returned when nothing is recorded.
         /// </summary>
         public static Dictionary<string, Dictionary<string, List<string>>> GetAllNoUseStarsForUser(IUser user)
         {
@@ -254,7 +255,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     return new Dictionary<string, Dictionary<string, List<string>>>();
                 }
 
-                return s_NoUseStars[user.CurrentAccount.Name];
+                return s_NoUseStars[user.CurrentAccount.Name].ToDictionary(kv => kv.Key, kv => new Dictionary<string, List<string>>(kv.Value));
             }
         }
 
@@ -290,6 +291,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     if (!s_NoUseSids[user.CurrentAccount.Name][airportIcaoCode].ContainsKey(sid))
                     {
                         s_NoUseSids[user.CurrentAccount.Name][airportIcaoCode].Add(sid, noUseSids[sid]);
+                        addedSids.Add(sid, noUseSids[sid]);
                     }
                 }
                 if (addedSids.Any())
@@ -309,15 +311,15 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     return new Dictionary<string, List<string>>();
                 }
 
-                // This is the live shared dictionary. Callers use it after the lock has been
+                // A copy is returned, so callers can use it after the lock has been
                 // released.
-                return s_NoUseSids[user.CurrentAccount.Name][airportIcaoCode];
+                return new Dictionary<string, List<string>>(s_NoUseSids[user.CurrentAccount.Name][airportIcaoCode]);
             }
         }
 
         /// <summary>
-        /// Returns every airport's entries for the user's account. The dictionary is live and
-        /// shared, and an empty one that is not stored is returned when nothing is recorded.
+        /// Returns a copy of every airport's entries for the user's account, and an empty one
+        /// that is not stored is returned when nothing is recorded.
         /// </summary>
         public static Dictionary<string, Dictionary<string, List<string>>> GetAllNoUseSidsForUser(IUser user)
         {
@@ -328,7 +330,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                     return new Dictionary<string, Dictionary<string, List<string>>>();
                 }
 
-                return s_NoUseSids[user.CurrentAccount.Name];
+                return s_NoUseSids[user.CurrentAccount.Name].ToDictionary(kv => kv.Key, kv => new Dictionary<string, List<string>>(kv.Value));
             }
         }
     }
