@@ -869,7 +869,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             var type = intersections.STGeometryType();
 
             if (type == GeoUtils.SqlGeometryTypes.MultiPoint.ToString() ||
-                type == GeoUtils.SqlGeometryTypes.MultiLineString.ToString())
+                type == GeoUtils.SqlGeometryTypes.MultiLineString.ToString() ||
+                type == GeoUtils.SqlGeometryTypes.LineString.ToString())
             {
                 // STNumPoints counts every vertex, so in a MultiLineString the points are the line
                 // end points in order. Pairing them works only for two-point lines, which the
@@ -935,13 +936,12 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             if (climbEvents == null || !climbEvents.Any())
                 return ClimbSequences;
 
-            // nextNavEvent.EntryTime is read before the null check below, so a null next event
-            // throws here.
+            // Without a next event the climb is timed up to the last climb event's exit.
             var climbSequence = new SingleEngineOpsSequence(
                 SingleEngineOpsSequenceType.Climb, 
                 DepartureAirport.Airport.Position, 
                 FlightSpec.DepartureTime, 
-                nextNavEvent.EntryTime);
+                nextNavEvent != null ? nextNavEvent.EntryTime : climbEvents.Last().ExitTime);
 
             if (nextNavEvent != null)
                 climbSequence.ExitPosition = nextNavEvent.Position;
