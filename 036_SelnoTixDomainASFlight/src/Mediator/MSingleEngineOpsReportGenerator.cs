@@ -261,7 +261,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             // Identifiers are listed from nearest to farthest from the departure airport. Entries
             // that are null or have no airport are skipped, so no doubled spaces appear.
-            foreach (ISingleEngineOpsAirport SingleEngineOpsAirport in flightSpecification.DestinationSingleEngineOpsData.SingleEngineOpsAirportList.OrderBy(a => a.Airport.Position.CalcDistanceTo(flightSpecification.DepartureAirport.Position, false)).ToList())
+            foreach (ISingleEngineOpsAirport SingleEngineOpsAirport in flightSpecification.DestinationSingleEngineOpsData.SingleEngineOpsAirportList.Where(a => a != null && a.Airport != null).OrderBy(a => a.Airport.Position.CalcDistanceTo(flightSpecification.DepartureAirport.Position, false)).ToList())
             {
                 if (SingleEngineOpsAirport != null && SingleEngineOpsAirport.Airport != null)
                 {
