@@ -230,9 +230,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 							{
 								newAlt2Airport = stdAlt2Airport.AlternateAirport;
 
-								// Only the very same instance as ALT1 is skipped; the check does
-								// not compare Identifiers.
-								if( object.ReferenceEquals(	newAlt2Airport, flightSpec.ALT1 ) )
+								// An airport that is the same instance as ALT1, or has the same
+								// Identifier, is skipped.
+								if( object.ReferenceEquals(	newAlt2Airport, flightSpec.ALT1 ) || ( newAlt2Airport != null && newAlt2Airport.Identifier == flightSpec.ALT1.Identifier ) )
 								{
 									continue;
 								}
