@@ -307,8 +307,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Validation
             }
 
             int cruiseSpeed = flightSpecification.Aircraft.GetCruiseSpeed(flightSpecification.Flightlevel);
-            // Unlike the overload above, RouteTime is not null-checked here.
-            double routeMinutes = flightSpecification.FlightRoute.RouteTime.In(new Minute());
+            // As in the overload above, a null RouteTime is sent as 0 minutes.
+            double routeMinutes = flightSpecification.FlightRoute.RouteTime?.In(new Minute()) ?? 0;
 
             var dtoFlightLog = SelnoTix.Domain.ASFlight.NMValidationHandling.NMValidationManagerLocator.ValidationManager.CreateEDTOFlightLog(flightSpecification.User, flightSpecification.Aircraft,
                 flightSpecification.FlightRules, flightSpecification.ATCTypeOfFlight, cruiseSpeed, flightSpecification.DepartureAirport, flightSpecification.DestinationAirport,
