@@ -297,8 +297,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     }
                 }
             }
-            // When no load type is selected, the file says load type "1". Note that the passenger
-            // counts further down still read SelectedLoadType directly.
+            // When no load type is selected, the file says load type "1".
             retval.LoadType = flightSpec.SelectedLoadType == null ? "1" : flightSpec.SelectedLoadType.TypeId.ToString();
             if (flightSpec.FuelPolicy != null)
             {
@@ -519,7 +518,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                 var structure = ast.Structure as EStructure;
                 // The passenger breakdown by male, female, child and infant is sent only for load
                 // type 1.
-                if (flightSpec.SelectedLoadType.TypeId == 1)
+                if (retval.LoadType == "1")
                 {
                     retval.NumberOfMales = structure.PaxCompartmentList.TotalNumberOf(PaxTypes.Male).ToString();
                     retval.NumberOfFemales = structure.PaxCompartmentList.TotalNumberOf(PaxTypes.Female).ToString();
@@ -1131,7 +1130,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     // Optimisation bounds come from the route. The maximum level is recalculated
                     // only when both bounds are set (>-1); otherwise the raw route values are
                     // sent, which may be -1.
-                    if (flightSpec.FlightLevelOptimizationSpecification.EnableFlightlevelOptimization)
+                    if (flightSpec.FlightLevelOptimizationSpecification?.EnableFlightlevelOptimization == true)
                     {
                         int maxFl = route.MaximumFlightLevel;
                         int minFl = route.MinimumFlightLevel;
@@ -1149,7 +1148,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     // Main runs also enable optimisation when "F999" appears in the ATC route but
                     // not in its first token. The bounds are 0 when the route does not set both of
                     // them.
-                    if (route != null && (flightSpec.FlightLevelOptimizationSpecification.EnableFlightlevelOptimization || (route.ATCRoute.Split(' ').FirstOrDefault()?.Contains("F999") == false && route.ATCRoute.Contains("F999"))))
+                    if (route != null && (flightSpec.FlightLevelOptimizationSpecification?.EnableFlightlevelOptimization == true || (route.ATCRoute.Split(' ').FirstOrDefault()?.Contains("F999") == false && route.ATCRoute.Contains("F999"))))
                     {
                         int maxFl = 0;
                         int minFl = 0;
