@@ -187,13 +187,13 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     // null.
                     retval.Captain = crewMember == null ? "" : crewMember.CrewMemberID;
                     retval.Captain = retval.Captain == null ? "" : retval.Captain;
-                    crewNames = crewNames + cpt.CrewMember.FullName + ";";
+                    crewNames = crewNames + cpt.CrewMember?.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, cpt) + ";";
                     crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.Captain, 
                         cpt.CrewRole.Name) + ";";
-                    crewGSMNumbers = crewGSMNumbers + cpt.CrewMember.GSMNumber + ";";
-                    crewIDNumbers = crewIDNumbers + cpt.CrewMember.IDNumber + ";";
-                    crewRoles = crewRoles + cpt.CrewMember.Role + ";";
+                    crewGSMNumbers = crewGSMNumbers + cpt.CrewMember?.GSMNumber + ";";
+                    crewIDNumbers = crewIDNumbers + cpt.CrewMember?.IDNumber + ";";
+                    crewRoles = crewRoles + cpt.CrewMember?.Role + ";";
                 }
                 else
                 {
@@ -213,13 +213,13 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     var crewMember = cop.CrewMember;
                     retval.CoPilot = crewMember == null ? "" : crewMember.CrewMemberID;
                     retval.CoPilot = retval.CoPilot == null ? "" : retval.CoPilot;
-                    crewNames = crewNames + cop.CrewMember.FullName + ";";
+                    crewNames = crewNames + cop.CrewMember?.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, cop) + ";";
                     crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.FirstOfficer, 
                         cop.CrewRole.Name) + ";";
-                    crewGSMNumbers = crewGSMNumbers + cop.CrewMember.GSMNumber + ";";
-                    crewIDNumbers = crewIDNumbers + cop.CrewMember.IDNumber + ";";
-                    crewRoles = crewRoles + cop.CrewMember.Role + ";";
+                    crewGSMNumbers = crewGSMNumbers + cop.CrewMember?.GSMNumber + ";";
+                    crewIDNumbers = crewIDNumbers + cop.CrewMember?.IDNumber + ";";
+                    crewRoles = crewRoles + cop.CrewMember?.Role + ";";
                 }
                 else
                 {
@@ -272,13 +272,13 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                             break;
                     }
 
-                    crewNames = crewNames + ca.CrewMember.FullName + ";";
+                    crewNames = crewNames + ca.CrewMember?.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, ca) + ";";
                     crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.CabinAttendant, 
                         ca.CrewRole.Name) + ";";
-                    crewGSMNumbers = crewGSMNumbers + ca.CrewMember.GSMNumber + ";";
-                    crewIDNumbers = crewIDNumbers + ca.CrewMember.IDNumber + ";";
-                    crewRoles = crewRoles + ca.CrewMember.Role + ";";
+                    crewGSMNumbers = crewGSMNumbers + ca.CrewMember?.GSMNumber + ";";
+                    crewIDNumbers = crewIDNumbers + ca.CrewMember?.IDNumber + ";";
+                    crewRoles = crewRoles + ca.CrewMember?.Role + ";";
 
                     i += 1;
                 }
@@ -325,13 +325,13 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                             break;
                     }
 
-                    crewNames = crewNames + other.CrewMember.FullName + ";";
+                    crewNames = crewNames + other.CrewMember?.FullName + ";";
                     crewWeights = crewWeights + GetCrewWeight(flightSpec, other) + ";";
                     crewArms = crewArms + GetArmByCrewType(aircraftStructure, CrewType.Other, 
                         other.CrewRole.Name) + ";";
-                    crewGSMNumbers = crewGSMNumbers + other.CrewMember.GSMNumber + ";";
-                    crewIDNumbers = crewIDNumbers + other.CrewMember.IDNumber + ";";
-                    crewRoles = crewRoles + other.CrewMember.Role + ";";
+                    crewGSMNumbers = crewGSMNumbers + other.CrewMember?.GSMNumber + ";";
+                    crewIDNumbers = crewIDNumbers + other.CrewMember?.IDNumber + ";";
+                    crewRoles = crewRoles + other.CrewMember?.Role + ";";
                     k += 1;
                 }
 
