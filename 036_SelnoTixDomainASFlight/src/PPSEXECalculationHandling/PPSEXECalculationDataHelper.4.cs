@@ -113,7 +113,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 					// the SID ends by manual termination, else fall back to the last SID point. A
 					// StartsWith match is a prefix test, so a shorter point name can match a
 					// longer first waypoint.
-					if (route.SID.Path.Points.Any() && trimmedAtcRoute.StartsWith(route.SID.Path.LastPoint().Identifier))
+					if (route.SID.Path != null && route.SID.Path.Points.Any() && trimmedAtcRoute.StartsWith(route.SID.Path.LastPoint().Identifier))
 					{
 						routeData.DeparturePointIdentifier = route.SID.Path.LastPoint().Identifier;
 					}
@@ -123,7 +123,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 					}
 					else
 					{
-						routeData.DeparturePointIdentifier = route.SID.Path.LastPoint().Identifier;
+						routeData.DeparturePointIdentifier = route.SID.Path?.LastPoint().Identifier;
 					}
 
 					routeData.DepartureInfo = string.Format("{2}.{1}.{0}", routeData.DeparturePointIdentifier, identifier, route.SID.RunwayIdentifier);
@@ -215,7 +215,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 					// The arrival point is the first STAR point when the ATC route ends with it;
 					// otherwise it is the last ATC route waypoint if the STAR path contains it,
 					// else again the first STAR point.
-					if (trimmedAtcRoute.EndsWith(route.STAR.Path.FirstPoint().Identifier))
+					if (route.STAR.Path != null && trimmedAtcRoute.EndsWith(route.STAR.Path.FirstPoint().Identifier))
 					{
 						routeData.ArrivalPointIdentifier = route.STAR.Path.FirstPoint().Identifier;
 					}
@@ -230,7 +230,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 						}
 						else
 						{
-							routeData.ArrivalPointIdentifier = route.STAR.Path.FirstPoint().Identifier;
+							routeData.ArrivalPointIdentifier = route.STAR.Path?.FirstPoint().Identifier;
 						}
 					}
 
@@ -248,6 +248,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
 							// stops, so every later point is included.
 							if (p.Identifier == routeData.ArrivalPointIdentifier)
 							{
+								previousPoint = gatherPoints ? previousPoint : null;
 								gatherPoints = true;
 								starDistance = route.STAR.GetIntermediateDistance(p);
 							}
