@@ -467,12 +467,12 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
 
     private string GetCrewWeight(EFlightSpecification flightSpec, IECrew crew) {
       // Load type 3 reports zero crew weight. Otherwise the role weight is given in pounds,
-      // formatted with the current culture.
-      if (flightSpec.SelectedLoadType.TypeId == 3) {
+      // formatted with the invariant culture.
+      if (flightSpec.SelectedLoadType?.TypeId == 3) {
         return "0";
       }
 
-      return crew.CrewRole.Weight.In(new Pound()).ToString();
+      return crew.CrewRole.Weight.In(new Pound()).ToString(CultureInfo.InvariantCulture);
     }
 
     private string GetArmByCrewType(EStructure aircraftStructure, CrewType crewType, string crewRoleName) {
@@ -501,7 +501,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling {
     private string GetCateringWeight(EFlightSpecification flightSpec, IECrewRole role) {
       // As with crew weight, load type 3 gives "0". Otherwise the weight is in pounds, formatted
       // with the invariant culture.
-      if (flightSpec.SelectedLoadType.TypeId == 3) {
+      if (flightSpec.SelectedLoadType?.TypeId == 3) {
         return "0";
       }
 
