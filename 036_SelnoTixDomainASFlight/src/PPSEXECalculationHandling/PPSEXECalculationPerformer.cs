@@ -106,17 +106,18 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             // exception, so a failed earlier run is always recomputed instead of being replayed.
             if (previousCalc?.Output.FlightLog != null && previousCalc.Exception == null)
             {
-              // The reuse timer is started under the reuse identifier. perfIdentifyer now holds
-              // the reuse text, so the Main stop call in the finally block uses that identifier,
-              // not the one its start call used.
-              perfIdentifyer = "Perform main calculation of flight - Reusing previous result";
+              // The reuse timer is started and stopped under its own identifier, so perfIdentifyer
+              // keeps the text that the Main start call used.
+              var reuseIdentifyer = "Perform main calculation of flight - Reusing previous result";
               PerformanceReportLogger.Start(calculation.Input.FlightSpecification.Gufi,
-                PerformanceActionType.ReusePreviousResult, perfIdentifyer);
+                PerformanceActionType.ReusePreviousResult, reuseIdentifyer);
 
               ASLogManager.Instance.GetLogger(GetType()).Debug($"PPS-4310 MAIN: Reusing previous result:{calculation.Input.FlightSpecification.Gufi} {calculation.Input.CalculationType}");
               calculation.Output.FlightLog = previousCalc.Output.FlightLog;
               calculation.Output.CalculationGuid = previousCalc.Output.FlightLog.CalcGuid;
               calculation.CalculationDecision = EPPSEXECalculationDecision.ReusedResult;
+              PerformanceReportLogger.Stop(calculation.Input.FlightSpecification.Gufi,
+                PerformanceActionType.ReusePreviousResult, reuseIdentifyer);
             }
             else
             {
