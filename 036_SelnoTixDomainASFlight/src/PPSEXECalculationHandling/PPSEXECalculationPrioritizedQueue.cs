@@ -39,10 +39,14 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
         /// </summary>
         public IPPSEXECalculation PopCalculation()
         {
-            // The emptiness check and the wait happen outside the lock, so a push between them
-            // leaves the queue non-empty and the wait returns at once because the event is already
-            // set.
-            if (!_queue.Any())
+            // The emptiness check takes the lock but the wait happens outside it; the wait helper
+            // checks again after clearing the event, so a push between them is not missed.
+            bool isEmpty;
+            lock (_lockObject)
+            {
+                isEmpty = !_queue.Any();
+            }
+            if (isEmpty)
             {
                 ASLogManager.Instance.GetLogger(GetType()).Debug($"PPS-4310 Queue empty, Waiting!");
                 WaitForSignal();
@@ -119,9 +123,18 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
         
         private void WaitForSignal()
         {
-            // Clears any earlier Set so the wait blocks until the next push signals it.
+            // Clears any earlier Set so the wait blocks until the next push signals it, unless an
+            // item arrived before the clear.
             _signal.Reset();
-            _signal.WaitOne();
+            bool isEmpty;
+            lock (_lockObject)
+            {
+                isEmpty = !_queue.Any();
+            }
+            if (isEmpty)
+            {
+                _signal.WaitOne();
+            }
         }
 
         private void SignalNext()
