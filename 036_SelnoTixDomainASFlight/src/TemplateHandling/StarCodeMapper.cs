@@ -1139,7 +1139,7 @@ namespace SelnoTix.Domain.ASFlight.TemplateHandling
                     var flightSpec = flightSpecification;
                     // This gives the name of the current account of the user attached to the
                     // flight.
-                    return flightSpec?.User.CurrentAccount.Name;
+                    return flightSpec?.User?.CurrentAccount.Name ?? string.Empty;
                 }
                 case StarCode.StarCodeTag.NAV:
                 {
