@@ -198,7 +198,7 @@ namespace SelnoTix.Domain.ASFlight
 
             // A '%' shows that the FIR EET placeholder in the result was never filled in. Such a
             // result is rejected rather than stored.
-            if (eetFir.Contains("%"))
+            if (eetFir != null && eetFir.Contains("%"))
             {
                 throw new ASFlightParserException("Mainlog data contains %EET_FIR_PLACEHOLDER%");
             }
@@ -339,7 +339,8 @@ namespace SelnoTix.Domain.ASFlight
             // Both values must parse. Because the second TryParse writes into gl as well, the
             // stored gain/loss is the DESTGL value. If either parse fails, NaN marks the gain/loss
             // as unknown.
-            if (double.TryParse(groundenorgyincrease.Substring(4, 4), out gl)
+            if (groundenorgyincrease != null && groundenorgyincrease.Length >= 8
+                && double.TryParse(groundenorgyincrease.Substring(4, 4), out gl)
                 && double.TryParse(parser.GetValueFromMainlog("DESTGL", ResponseType.Any), out gl))
             {
                 retVal.GainLoss = gl;
@@ -756,6 +757,10 @@ namespace SelnoTix.Domain.ASFlight
             if (fuelParams.ContainsKey(MainLogCodes.MINPOSSIBLEACTFUEL))
             {
                 retVal.MinimumPossibleActualFuel = fuelParams[MainLogCodes.MINPOSSIBLEACTFUEL];
+            }
+
+            if (fuelParams.ContainsKey(MainLogCodes.MINPOSSIBLETRIPFUEL))
+            {
                 retVal.MinimumPossibleTripFuel = fuelParams[MainLogCodes.MINPOSSIBLETRIPFUEL];
             }
 
