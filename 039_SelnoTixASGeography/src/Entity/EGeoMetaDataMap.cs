@@ -63,7 +63,7 @@ namespace SelnoTix.ASGeography.Entity
                 var attrs = mapElement.Attributes();
                 foreach (var attr in attrs)
                 {
-                    retVal.AddMetaData(attr.Name.LocalName, attr.Value);
+                    retVal.AddMetaData(attr.Name.LocalName, attr.Value.Replace("''", "'"));
                 }
 
             }
