@@ -260,9 +260,12 @@ namespace SelnoTix.ASGeography.Mediator
             catch (AggregateException ex)
             {
                 s_Log.Warning("An action has thrown an exception. THIS WAS UNEXPECTED.", ex);
+                m_DTOTerritoryMap = null;
+                m_DTOCountriesMap = null;
+                m_DTOEconomicalZoneMap = null;
+                throw;
             }
-            // If a read inside the try failed, one of these maps can be null or left over from an
-            // earlier read, and this line then throws on a null map.
+            // Only reached when all three reads above succeeded.
             s_Log.DebugFormat("Found {0} territeroies, {1} countries, {2} econmic zones", m_DTOTerritoryMap.Count, m_DTOCountriesMap.Count, m_DTOEconomicalZoneMap.Count);
         }
 
