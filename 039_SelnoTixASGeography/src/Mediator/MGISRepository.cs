@@ -30,14 +30,15 @@ namespace SelnoTix.ASGeography.Mediator
 
         /// <summary>
         /// Links each pair whose bounding boxes intersect in both directions. The Contains check
-        /// stops a pair from being added twice when the loop reaches the other area.
+        /// stops a pair from being added twice when the loop reaches the other area. A read-only
+        /// neighbour list (a territory hands out a copy) is not linked.
         /// </summary>
         protected virtual void initialiseAdjacentAreas()
         {
             foreach (IEGeoArea country in m_Areas)
             {
                 ASBoundingBox bBox = country.GeoSurface.ComputeBoundingBox;
-                foreach (IEGeoArea adjCountry in from ac in m_Areas where ((ac != country) && (ac.AdjacentAreas != null) && (ac.AdjacentAreas.Count > 0) && (!ac.AdjacentAreas.Contains(country)) && (ac.GeoSurface.ComputeBoundingBox.Intersects(bBox))) select ac)
+                foreach (IEGeoArea adjCountry in from ac in m_Areas where ((ac != country) && (ac.AdjacentAreas != null) && (!ac.AdjacentAreas.IsReadOnly) && (!ac.AdjacentAreas.Contains(country)) && (ac.GeoSurface.ComputeBoundingBox.Intersects(bBox))) select ac)
                 {
                     country.AdjacentAreas.Add(adjCountry);
                     adjCountry.AdjacentAreas.Add(country);
@@ -94,7 +95,7 @@ namespace SelnoTix.ASGeography.Mediator
                 double dEnvelopeAngle = sGeography.EnvelopeAngle().Value;
                 // An envelope angle of 180 or more covers the whole sphere, so such areas always
                 // go on to the exact test.
-                if (dEnvelopeAngle < 180 && (sGeography.EnvelopeCenter().STDistance(SqlGeography.Parse($"POINT ({point.ToWKTString()})")) > dEnvelopeAngle))
+                if (dEnvelopeAngle < 180 && (angleBetween(sGeography.EnvelopeCenter(), SqlGeography.Parse($"POINT ({point.ToWKTString()})")) > dEnvelopeAngle))
                     continue;
 
                 if (curArea.GeoSurface.IsInside(point))
@@ -106,6 +107,14 @@ namespace SelnoTix.ASGeography.Mediator
 
             area = null;
             return false;
+        }
+
+        private static double angleBetween(SqlGeography a, SqlGeography b)
+        {
+            double lat1 = a.Lat.Value * Math.PI / 180, lon1 = a.Long.Value * Math.PI / 180;
+            double lat2 = b.Lat.Value * Math.PI / 180, lon2 = b.Long.Value * Math.PI / 180;
+            double c = Math.Sin(lat1) * Math.Sin(lat2) + Math.Cos(lat1) * Math.Cos(lat2) * Math.Cos(lon2 - lon1);
+            return Math.Acos(Math.Max(-1.0, Math.Min(1.0, c))) * 180 / Math.PI;
         }
 
         public bool TryLocateBorderIntersections(ASSegment segment, out List<Tuple<double, ASPosition, IEnumerable<IEGeoArea>>> retVal, double fTolerance )
