@@ -425,7 +425,7 @@ namespace SelnoTix.Utility.ASGeometry
                 else
                 {
                     TargetPointPos = new ASPosition2D(this.TargetPoint);
-                    OtherTargetPointPos = new ASPosition3D(other.TargetPoint);
+                    OtherTargetPointPos = new ASPosition2D(other.TargetPoint);
                 }
 
                 if (this.Intersects(OtherSourcePointPos, tolerance) ||
@@ -606,7 +606,8 @@ namespace SelnoTix.Utility.ASGeometry
                             u = new ASVector3(otherSegment.TargetPoint.Pos3D.X - otherSegment.SourcePoint.Pos3D.X,
                                               otherSegment.TargetPoint.Pos3D.Y - otherSegment.SourcePoint.Pos3D.Y,
                                               otherSegment.TargetPoint.Pos3D.Z - otherSegment.SourcePoint.Pos3D.Z);
-                        return v.Distance(u);
+                        return segmentDistance(new ASVector3(SourcePoint.Pos3D.X, SourcePoint.Pos3D.Y, SourcePoint.Pos3D.Z), v,
+                                               new ASVector3(otherSegment.SourcePoint.Pos3D.X, otherSegment.SourcePoint.Pos3D.Y, otherSegment.SourcePoint.Pos3D.Z), u);
                     }
                     else
                     {
@@ -615,7 +616,11 @@ namespace SelnoTix.Utility.ASGeometry
                                                TargetPoint.Pos3D.Y - SourcePoint.Pos3D.Y),
                             u = new ASVector2(otherSegment.TargetPoint.Pos3D.X - otherSegment.SourcePoint.Pos3D.X,
                                               otherSegment.TargetPoint.Pos3D.Y - otherSegment.SourcePoint.Pos3D.Y);
-                        return (v.Distance(u));
+                        return segmentDistance(new ASVector3(SourcePoint.Pos3D.X, SourcePoint.Pos3D.Y, 0.0),
+                                               new ASVector3(TargetPoint.Pos3D.X - SourcePoint.Pos3D.X, TargetPoint.Pos3D.Y - SourcePoint.Pos3D.Y, 0.0),
+                                               new ASVector3(otherSegment.SourcePoint.Pos3D.X, otherSegment.SourcePoint.Pos3D.Y, 0.0),
+                                               new ASVector3(otherSegment.TargetPoint.Pos3D.X - otherSegment.SourcePoint.Pos3D.X,
+                                                             otherSegment.TargetPoint.Pos3D.Y - otherSegment.SourcePoint.Pos3D.Y, 0.0));
                     }
                 }
                 else if (typeof(ASPosition).IsInstanceOfType(other))
@@ -880,6 +885,57 @@ namespace SelnoTix.Utility.ASGeometry
             }
 
             #region Private methods
+
+            /// <summary>
+            /// Shortest distance between segment p1 + s·d1 and segment p2 + t·d2, with s and t in [0, 1].
+            /// </summary>
+            private static double segmentDistance(ASVector3 p1, ASVector3 d1, ASVector3 p2, ASVector3 d2)
+            {
+                double rx = p1.X - p2.X, ry = p1.Y - p2.Y, rz = p1.Z - p2.Z;
+                double a = d1.X * d1.X + d1.Y * d1.Y + d1.Z * d1.Z;
+                double e = d2.X * d2.X + d2.Y * d2.Y + d2.Z * d2.Z;
+                double f = d2.X * rx + d2.Y * ry + d2.Z * rz;
+                double s = 0.0, t = 0.0;
+
+                if (a <= double.Epsilon && e <= double.Epsilon)
+                {
+                    // Both segments are points.
+                }
+                else if (a <= double.Epsilon)
+                {
+                    t = Math.Max(0.0, Math.Min(1.0, f / e));
+                }
+                else
+                {
+                    double c = d1.X * rx + d1.Y * ry + d1.Z * rz;
+                    if (e <= double.Epsilon)
+                    {
+                        s = Math.Max(0.0, Math.Min(1.0, -c / a));
+                    }
+                    else
+                    {
+                        double b = d1.X * d2.X + d1.Y * d2.Y + d1.Z * d2.Z;
+                        double denom = a * e - b * b;
+                        s = denom > 0.0 ? Math.Max(0.0, Math.Min(1.0, (b * f - c * e) / denom)) : 0.0;
+                        t = (b * s + f) / e;
+                        if (t < 0.0)
+                        {
+                            t = 0.0;
+                            s = Math.Max(0.0, Math.Min(1.0, -c / a));
+                        }
+                        else if (t > 1.0)
+                        {
+                            t = 1.0;
+                            s = Math.Max(0.0, Math.Min(1.0, (b - c) / a));
+                        }
+                    }
+                }
+
+                double dx = rx + d1.X * s - d2.X * t;
+                double dy = ry + d1.Y * s - d2.Y * t;
+                double dz = rz + d1.Z * s - d2.Z * t;
+                return Math.Sqrt(dx * dx + dy * dy + dz * dz);
+            }
 
             /// <summary>
             /// Determine if segment is rotated counter clock wise from another instance, using the vector product of the two segments.
