@@ -210,13 +210,13 @@ namespace SelnoTix.Utility.ASGeometry.Algorithms
             //recommend prev.area with the most priority - push it to the beginning
             map[item.Item1].Insert(0, item);
           }
-          else if (item.Item3.First() == currArea || map[item.Item1].Count < 2)
+          else if (item.Item3.First() == currArea || (map[item.Item1].Count < 2 && map[item.Item1].Last().Item3.First() != currArea))
           {
             map[item.Item1].Add(item);
           }
           else
           {
-            map[item.Item1].Insert(1, item);
+            map[item.Item1].Insert(Math.Min(1, map[item.Item1].Count - 1), item);
           }
         }
       }
