@@ -65,7 +65,7 @@ namespace SelnoTix.Utility.ASGeometry.Algorithms
             HullPoint[] pointArr = getHullPointSet();
             //count the number of hull points
             int i, n = pointArr.Count();
-            // n is the array length, which includes null slots left by skipped duplicates.
+            // n is the array length, the number of points left after skipping adjacent duplicates.
             if (n < 3)
             {
                 return false;
@@ -189,7 +189,7 @@ namespace SelnoTix.Utility.ASGeometry.Algorithms
                     pts[i++] = new HullPoint(point.Pos2D.X, point.Pos2D.Y);
                 last = point;
             }
-            return pts;
+            return pts.Take(i).ToArray();
         }
         #endregion
         #endregion
