@@ -438,7 +438,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 
                 double cosRad = v1.CalculateDotProduct(v2) /
                                        (v1Magnitude * v2Magnitude);
-                double angleRad = Math.Acos(cosRad);
+                double angleRad = Math.Acos(Math.Max(-1.0, Math.Min(1.0, cosRad)));
 
                 // The result is unsigned and lies in [0, π]. For example, legs (1 ; 0 ; 0) and (0
                 // ; 0 ; 1) give π/2.
