@@ -251,10 +251,10 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         public ICoordinate CalculateOffsetCoordinate(ASVector3 v)
         {
             // The sum is wrapped through the % operator. For example, a longitude of 190 becomes
-            // (370 % 360) - 180 = -170. C# % keeps the dividend's sign, so only sums above the
-            // upper bound wrap this way.
-            double lat = ((this.Latitude + v.X) + 90) % 180 - 90;
-            double lon = ((this.Longitude + v.Y) + 180) % 360 - 180;
+            // (370 % 360) - 180 = -170. C# % keeps the dividend's sign, so the modulus is added
+            // and taken again to wrap sums below the lower bound as well.
+            double lat = ((((this.Latitude + v.X) + 90) % 180) + 180) % 180 - 90;
+            double lon = ((((this.Longitude + v.Y) + 180) % 360) + 360) % 360 - 180;
 
             return new ASSphereCoord2D<double>(lat, lon);
         }
@@ -341,7 +341,11 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
             // The spherical law of cosines gives the cosine of the central angle iExtM. The
             // weights iExtA and iExtB then interpolate the two unit vectors along the arc.
             double iSinF1SinF2CosF1CosF2CosGab = Math.Sin(f1) * Math.Sin(f2) + Math.Cos(f1) * Math.Cos(f2) * Math.Cos(l1 - l2);
-            double iExtM = Math.Acos(iSinF1SinF2CosF1CosF2CosGab);
+            double iExtM = Math.Acos(Math.Min(1d, iSinF1SinF2CosF1CosF2CosGab));
+            if (iExtM == 0d)
+            {
+                return new ASSphereCoord2D<double>(Vector2D.X, Vector2D.Y);
+            }
             double iExtA = Math.Sin((1 - fraction) * iExtM) / Math.Sin(iExtM);
             double iExtB = Math.Sin(fraction * iExtM) / Math.Sin(iExtM);
 
@@ -417,6 +421,11 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
             {
                 return base.Equals(obj);
             }
+        }
+
+        public override int GetHashCode()
+        {
+            return Convert.ToDouble(Lat).GetHashCode() ^ Convert.ToDouble(Lon).GetHashCode();
         }
 
         /// <summary>
@@ -496,7 +505,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
             }
             if ((object)rightOperand == null)
             {
-                return true;
+                return false;
             }
 
             return leftOperand.Compare(rightOperand) < 0;
@@ -504,14 +513,14 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 
         public static bool operator >(ASSphereCoord2D<Type> leftOperand, ASSphereCoord2D<Type> rightOperand)
         {
-            // Note that two nulls make > return true.
+            // Note that two nulls make > return false.
             if ((object)leftOperand == null)
             {
-                return (object)rightOperand == null;
+                return false;
             }
             if ((object)rightOperand == null)
             {
-                return false;
+                return true;
             }
             return leftOperand.Compare(rightOperand) > 0;
         }
@@ -665,7 +674,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         /// Latitude is read from Vector2D.X and longitude from Vector2D.Y, which matches how
         /// Vector2D is built in this class.
         /// </summary>
-        public ASSphereCoord2D(ICoordinate coordinate)
+        public ASSphereCoord2D(ICoordinate coordinate) : base(coordinate.Vector2D.X, coordinate.Vector2D.Y)
         {
             if (!coordinate.IsSpherical)
             {
