@@ -22,8 +22,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 		protected ElevationType m_Elevation = default(ElevationType);
 
         /// <summary>
-        /// These cached radian values are read by CalcEquirectangularDistance and the radian
-        /// properties, but no shown code ever assigns them, so they stay 0.
+        /// These cached radian fields are not read; the radian properties convert the current
+        /// degree values.
         /// </summary>
         private double m_CachedLonRadian;
         private double m_CachedLatRadian;
@@ -464,11 +464,11 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 		/// <returns>Coordinate.</returns>
 		public ICoordinate CalculateOffsetCoordinate(ASVector2 v)
 		{
-			// The modulo wraps the offset result back into range, but C# % keeps the sign of its
-			// dividend, so a sum below -90 or -180 is not wrapped into the range.
+			// The modulo wraps the offset result back into range; C# % keeps the sign of its
+			// dividend, so the modulus is added and taken again to wrap negative sums as well.
 			return new ASSphereCoord3D<double, double>(
-					((Latitude + v.X + 90) % 180) - 90,
-					((Longitude + v.Y + 180) % 360) - 180,
+					((((Latitude + v.X + 90) % 180) + 180) % 180) - 90,
+					((((Longitude + v.Y + 180) % 360) + 360) % 360) - 180,
 					Elevation
 			);
 		}
@@ -481,8 +481,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 		public ICoordinate CalculateOffsetCoordinate(ASVector3 v)
 		{
 			return new ASSphereCoord3D<double, double>(
-					((Latitude + v.X + 90) % 180) - 90,
-					((Longitude + v.Y + 180) % 360) - 180,
+					((((Latitude + v.X + 90) % 180) + 180) % 180) - 90,
+					((((Longitude + v.Y + 180) % 360) + 360) % 360) - 180,
 					Elevation + v.Z
 			);
 		}
@@ -547,10 +547,14 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         public override bool Equals(object obj)
         {
             // Equality goes through Compare, so coordinates with equal lat, lon and elevation are
-            // equal. GetHashCode is not overridden, so hash-based collections still use reference
-            // identity.
+            // equal. GetHashCode hashes the same values, so hash-based collections agree.
             if (obj != null && obj is ASSphereCoord3D<LatLongType, ElevationType>) return Compare(obj as ASSphereCoord3D<LatLongType, ElevationType>) == 0;
             return base.Equals(obj);
+        }
+
+        public override int GetHashCode()
+        {
+            return Convert.ToDouble(m_Latitude).GetHashCode() ^ Convert.ToDouble(m_Longitude).GetHashCode() ^ Convert.ToDouble(m_Elevation).GetHashCode();
         }
 
 		/// <summary>
@@ -616,7 +620,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 			// for a null other.
 			if ((object)leftOperand != null)
 			{
-				return (object)rightOperand == null || leftOperand.Compare(rightOperand) < 0;
+				return (object)rightOperand != null && leftOperand.Compare(rightOperand) < 0;
 			}
 			
 			return (object)rightOperand != null;
@@ -625,10 +629,10 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 		{
 			if ((object)leftOperand != null)
 			{
-				return (object)rightOperand != null && leftOperand.Compare(rightOperand) > 0;
+				return (object)rightOperand == null || leftOperand.Compare(rightOperand) > 0;
 			}
 			
-			return (object)rightOperand == null;
+			return false;
 		}
         #endregion
         #region Formatted string methods
@@ -650,7 +654,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         /// <returns></returns>
         public string ToDMSString(bool omitSeconds = false)
         {
-            string toReturn = CoordinateFormatHelper.GetCoordinateAsDMSString(this,false);
+            string toReturn = CoordinateFormatHelper.GetCoordinateAsDMSString(this,omitSeconds);
 
             return toReturn;
         }
@@ -699,8 +703,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
             // Equirectangular approximation: the longitude difference is scaled by cos of the mean
             // latitude, and the result is R times the planar distance in radians. It grows less
             // accurate over long distances.
-            double y1 = (coord.LongitudeInRadians - m_CachedLonRadian) * Math.Cos((coord.LatitudeInRadians + m_CachedLatRadian) / 2.0);
-            double x1 = coord.LatitudeInRadians - m_CachedLatRadian;
+            double y1 = (coord.LongitudeInRadians - LongitudeInRadians) * Math.Cos((coord.LatitudeInRadians + LatitudeInRadians) / 2.0);
+            double x1 = coord.LatitudeInRadians - LatitudeInRadians;
             // Using this radius gives the result in nautical miles.
             double R = 3440.06479;//earth radius in nautical miles
             double d = Math.Sqrt(y1 * y1 + x1 * x1) * R;
@@ -709,11 +713,11 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 
         public double LatitudeInRadians
         {
-            get { return m_CachedLatRadian; }
+            get { return Latitude * s_pihalfdegree; }
         }
         public double LongitudeInRadians
         {
-            get { return m_CachedLonRadian; }
+            get { return Longitude * s_pihalfdegree; }
         }
 
         #endregion
