@@ -55,22 +55,26 @@ namespace SelnoTix.Utility.ASGeometry.Course
                     double p1 = 0.017453292519943295 * toVector.X;
                     double p2 = 0.017453292519943295 * toVector.Y;
                     // t is the central angle between the two points. It is 0 for equal points,
-                    // which makes the division below NaN rather than an exception.
-                    t = Math.Acos((Math.Sin(k1) * Math.Sin(p1)) +
+                    // where the course is 0, as in the Angle copy of this class.
+                    t = Math.Acos(ClampUnit((Math.Sin(k1) * Math.Sin(p1)) +
                                   (Math.Cos(k1) * Math.Cos(p1) *
-                                   Math.Cos(k2 - p2))); // direction
+                                   Math.Cos(k2 - p2)))); // direction
+                    if (Math.Sin(t) == 0)
+                    {
+                        return 0.0;
+                    }
                     if (Math.Sin(p2 - k2) < 0)
                     {
                         // The sign of sin(p2 - k2) picks which side of the acos result is used,
                         // because acos alone only covers 0 to PI.
-                        cc1 = Math.Acos((Math.Sin(p1) - (Math.Sin(k1) * Math.Cos(t))) /
-                                        (Math.Sin(t) * Math.Cos(k1)));
+                        cc1 = Math.Acos(ClampUnit((Math.Sin(p1) - (Math.Sin(k1) * Math.Cos(t))) /
+                                        (Math.Sin(t) * Math.Cos(k1))));
                     }
                     else
                     {
                         double acos =
-                            Math.Acos((Math.Sin(p1) - (Math.Sin(k1) * Math.Cos(t))) /
-                                      (Math.Sin(t) * Math.Cos(k1)));
+                            Math.Acos(ClampUnit((Math.Sin(p1) - (Math.Sin(k1) * Math.Cos(t))) /
+                                      (Math.Sin(t) * Math.Cos(k1))));
                         cc1 = (2 * Math.PI) - acos;
                     }
 
@@ -86,6 +90,11 @@ namespace SelnoTix.Utility.ASGeometry.Course
                 // without one being thrown.
                 throw new Exception("Error in clsPosition.Curs", ex);
             }
+        }
+
+        private static double ClampUnit(double value)
+        {
+            return Math.Max(-1.0, Math.Min(1.0, value));
         }
     }
 }
