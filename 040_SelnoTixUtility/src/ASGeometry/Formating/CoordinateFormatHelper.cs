@@ -92,9 +92,14 @@ namespace SelnoTix.Utility.ASGeometry.Formating
             var llatDegrees = Math.Abs(coordinate.LatitudeDegrees);
             // Minutes are taken from the signed decimal degrees and then made positive, so south
             // latitudes give positive minutes too.
-            double lMinutes = Math.Abs(ExtractMinutesAsDouble(coordinate.Latitude));
-            // The minutes are not carried, so 59.96 minutes prints as "60.0" with the degree left
-            // unchanged.
+            double lMinutes = Math.Round(Math.Abs(ExtractMinutesAsDouble(coordinate.Latitude)), 1, MidpointRounding.AwayFromZero);
+            // The minutes are rounded to one decimal and carried, so 59.96 minutes rolls into the
+            // next degree.
+            if (lMinutes >= 60)
+            {
+              llatDegrees++;
+              lMinutes -= 60;
+            }
             String downflightlatListDM = String.Format("{0}{1:00}:{2}", llatLetter, llatDegrees, lMinutes.ToString("00.0", CultureInfo.InvariantCulture));
             return downflightlatListDM;
           default:
@@ -135,7 +140,12 @@ namespace SelnoTix.Utility.ASGeometry.Formating
           case ECoordinateFormat.USERNAV_Degree_MinuteDecimal:
             var llonLetter = coordinate.Longitude > 0 ? "E" : "W";
             var llatDegrees = Math.Abs(coordinate.LongitudeDegrees);
-            double lMinutes = Math.Abs(ExtractMinutesAsDouble(coordinate.Longitude));
+            double lMinutes = Math.Round(Math.Abs(ExtractMinutesAsDouble(coordinate.Longitude)), 1, MidpointRounding.AwayFromZero);
+            if (lMinutes >= 60)
+            {
+              llatDegrees++;
+              lMinutes -= 60;
+            }
             String downflighlonListDM = String.Format("{0}{1:000}:{2}", llonLetter, llatDegrees,
                 lMinutes.ToString("00.0", CultureInfo.InvariantCulture));
             return downflighlonListDM;
