@@ -49,8 +49,12 @@ namespace SelnoTix.Utility.ASGeometry.GeoUtils
             var locationOrderLongitude = locations.OrderBy(x => x.Longitude);
             var minLocation = locationOrderLongitude.First();
             var maxLocation = locationOrderLongitude.Last();
-            // With a single location, the min and max are the same point, so a zero-length line is
+            // With a single location, or when the min and max are the same point, no line can be
             // tested.
+            if (minLocation.Longitude == maxLocation.Longitude && minLocation.Latitude == maxLocation.Latitude)
+            {
+                return false;
+            }
             return CrossingCalculator.IsGreatCircleLineCrossing180(minLocation,
                 maxLocation);
         }
@@ -72,6 +76,10 @@ namespace SelnoTix.Utility.ASGeometry.GeoUtils
             var locationOrderLongitude = polyLine.OrderBy(x => x.SpherePos2D.Longitude);
             var minLocation = MapLocation(locationOrderLongitude.First());
             var maxLocation = MapLocation(locationOrderLongitude.Last());
+            if (minLocation.Longitude == maxLocation.Longitude && minLocation.Latitude == maxLocation.Latitude)
+            {
+                return false;
+            }
             return CrossingCalculator.IsGreatCircleLineCrossing180(minLocation,
                 maxLocation);
         }
