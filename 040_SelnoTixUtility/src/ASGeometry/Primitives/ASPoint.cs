@@ -634,7 +634,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives
 
         public override int GetHashCode()
         {
-            return m_Coordinate.Vector3D.GetHashCode();
+            return m_Coordinate.Vector2D.GetHashCode();
         }
         #endregion
 
