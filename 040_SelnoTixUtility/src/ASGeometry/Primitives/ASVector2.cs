@@ -244,7 +244,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives
         /// </summary>
         /// <param name="v1">The first vector.</param>
         /// <param name="v2">The second vector.</param>
-        public static Double CalculateAngle(ASVector2 v1, ASVector2 v2) => Math.Acos(ASVector2.Normalize(v1).CalculateDotProduct(ASVector2.Normalize(v2)));
+        public static Double CalculateAngle(ASVector2 v1, ASVector2 v2) => Math.Acos(Math.Max(-1.0, Math.Min(1.0, ASVector2.Normalize(v1).CalculateDotProduct(ASVector2.Normalize(v2)))));
         /// <summary>
         /// Result is in radians, from 0 to π. A zero-length vector on either side throws from
         /// Normalize.
@@ -366,7 +366,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives
         /// <summary>
         /// Returns true if vector is a unit vector.
         /// </summary>
-        public static Boolean IsUnitVector(ASVector2 v1) => Math.Abs(v1.Length - 1) <= double.Epsilon;
+        public static Boolean IsUnitVector(ASVector2 v1) => Math.Abs(v1.Length - 1) <= 1.0 / (1L << 52);
         public Boolean IsUnitVector() => IsUnitVector(this);
 
         /// <summary>
