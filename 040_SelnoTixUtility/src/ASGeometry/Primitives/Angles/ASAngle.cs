@@ -153,17 +153,28 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         public long Revolutions
         {
-            // The value is always divided by 2*PI, whatever unit it is stored in; for a radian
-            // angle of 7, 7/6.283 - 0.5 = 0.61, which rounds to 1.
-            get => (long)Math.Round(m_Angle / s_AngTwoPi_Radian - 0.5);
+            // The value is divided by one full turn in its stored unit; for a radian angle of 7,
+            // 7/6.283 = 1.11, which gives 1.
+            get => (long)Math.Floor(m_Angle / FullTurn);
             set
             {
-                if (m_AngleType == AngleSystemType.Degree)
-                {
-                    long Rev = Revolutions;
-                    m_Angle = (m_Angle - (Rev * s_AngTwoPi_Radian)) * value;
-                }
+                long Rev = Revolutions;
+                m_Angle = (m_Angle - (Rev * FullTurn)) + (value * FullTurn);
             }
+        }
+
+        /// <summary>
+        /// One full turn in the stored unit
+        /// </summary>
+        private double FullTurn => m_AngleType == AngleSystemType.Degree ? s_360_Degree : s_AngTwoPi_Radian;
+
+        /// <summary>
+        /// Wraps a value into [0, turn)
+        /// </summary>
+        private static double WrapAngle(double value, double turn)
+        {
+            double r = value - (Math.Floor(value / turn) * turn);
+            return r >= turn ? r - turn : r;
         }
 
         /// <summary>
@@ -243,9 +254,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// <returns></returns>
         public int GetQuadrant()
         {
-            // Two angles that differ by a whole turn can fall into different quadrants, because an
-            // angle stored in radians is not wrapped before the check.
-            var angle = GetAngleValue(AngleSystemType.Radian);
+            // The angle is wrapped into [0, 2*PI) before the check.
+            var angle = WrapAngle(GetAngleValue(AngleSystemType.Radian), s_AngTwoPi_Radian);
 
             if (angle < s_AngPiHalf_Radian)
             {
@@ -393,9 +403,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// <returns></returns>
         public bool Equals(IAngle other)
         {
-            // The unwrapped values are compared, so 0 and 2*PI are not equal, and other must not
-            // be null.
-            return Math.Abs(RadianRev - other.RadianRev) <= double.Epsilon;
+            // The Radian values are compared, as == does, and other must not be null.
+            return Math.Abs(Radian - other.Radian) <= double.Epsilon;
         }
 
         /// <summary>
@@ -419,8 +428,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// <returns></returns>
         public override int GetHashCode()
         {
-            // The hash matches Equals because both use RadianRev.
-            return RadianRev.GetHashCode();
+            // The hash matches Equals because both use Radian.
+            return Radian.GetHashCode();
         }
 
         /// <summary>
@@ -432,9 +441,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         {
             if (bModulus)
             {
-                // The cast truncates toward zero, so -450 degrees gives -1 revolution and leaves
-                // -90 degrees, which becomes -PI/2.
-                long Revolutions = (long)(angle / s_360_Degree);
+                // Math.Floor gives the revolution below the value, so -450 degrees gives -2
+                // revolutions and leaves 270 degrees, which becomes 3*PI/2.
+                long Revolutions = (long)Math.Floor(angle / s_360_Degree);
                 double AdjustedDegree = angle - (Revolutions * 360);
                 return s_AngTwoPi_Radian * (AdjustedDegree / 360.0);
             }
