@@ -21,7 +21,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         public ASDegreeAngle(long angleVal)
         {
             m_Angle = 0;
-            SetAngleValue(angleVal);
+            SetAngleValue(angleVal, AngleSystemType.Degree);
         }
 
         /// <summary>
@@ -63,8 +63,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         public double RadianRev
         {
-            // The getter returns the whole-degree value, not radians.
-            get => m_Angle;
+            // The getter returns the radian value without the modulus.
+            get => ConvertDegree2Radian(m_Angle, bModulus: false);
             set => SetAngleValue((long)value);
         }
 
@@ -94,10 +94,10 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         public long Revolutions
         {
-            get => (m_Angle % 360);
+            get => (m_Angle / 360);
 
-            // The getter is evaluated before m_Angle is assigned, so the old remainder is used.
-            set => m_Angle = Revolutions + (value * 360);
+            // The remainder is taken before m_Angle is assigned, so the old remainder is used.
+            set => m_Angle = (m_Angle % 360) + (value * 360);
         }
 
         /// <summary>
@@ -107,6 +107,11 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// <returns></returns>
         public double GetAngleValue(AngleSystemType type)
         {
+            if (type == AngleSystemType.Radian)
+            {
+                return ConvertDegree2Radian(m_Angle, bModulus: true);
+            }
+
             return GetAngleValue(type, bModulus: true);
         }
 
@@ -150,9 +155,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
             }
             else
             {
-                // Only whole turns survive, because the quotient is truncated before it is scaled;
-                // for example, 7 rad / 6.283 = 1.11, which gives 360.
-                m_Angle = s_360_Degree * (long)(angleVal / s_AngTwoPi_Radian);
+                // The fraction of a degree is dropped when the scaled value is cast to long;
+                // for example, 7 rad / 6.283 = 1.11, which gives 401.
+                m_Angle = (long)(s_360_Degree * (angleVal / s_AngTwoPi_Radian));
             }
 
             return true;
@@ -174,9 +179,13 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// <returns></returns>
         public int GetQuadrant()
         {
-            // The value comes from m_Angle % 360, so a negative angle is below 90 and falls in
-            // quadrant 0.
+            // The value comes from m_Angle % 360, so a negative angle is moved up by a full
+            // turn before the quadrant is chosen.
             var angle = GetAngleValue(AngleSystemType.Degree);
+            if (angle < s_ZeroDegree)
+            {
+                angle += s_360_Degree;
+            }
 
             if (angle < s_090_Degree)
             {
@@ -207,9 +216,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         {
             if (bModulus)
             {
-                // This gives the remainder in degrees, not the number of turns; for 450,
-                // Revolutions = 90, which leaves 450 - 32400 = -31950.
-                long Revolutions = ((long)angle) % s_360_Degree;
+                // This gives the number of whole turns; for 450,
+                // Revolutions = 1, which leaves 450 - 360 = 90.
+                long Revolutions = ((long)angle) / s_360_Degree;
                 double AdjustedDegree = angle - (Revolutions * 360);
                 return s_AngTwoPi_Radian * (AdjustedDegree / 360.0);
             }
@@ -231,12 +240,11 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
                 // inputs.
                 double Revolutions = Math.Round((angle / s_AngTwoPi_Radian) - 0.5);
                 double AdjRadian = angle - (Revolutions * s_AngTwoPi_Radian);
-                // Truncating the fraction of a turn means the result is 0 unless AdjRadian reaches
-                // a full turn.
-                return s_360_Degree * (long)(AdjRadian / s_AngTwoPi_Radian);
+                // Only the fraction of a degree is dropped when the result is cast to long.
+                return (long)(s_360_Degree * (AdjRadian / s_AngTwoPi_Radian));
             }
 
-            return s_360_Degree * (long)(angle / s_AngTwoPi_Radian);
+            return (long)(s_360_Degree * (angle / s_AngTwoPi_Radian));
         }
 
         #endregion
