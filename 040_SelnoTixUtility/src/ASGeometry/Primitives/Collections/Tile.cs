@@ -88,16 +88,16 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
             // added is looked for under a different key.
             Int64 tileIdx = getTileIdx(Convert.ToInt64(existingItem.ComputeCenterPoint.Pos3D.Vector2D.Y));
             if (ContainsKey(tileIdx)) {
+                int countBefore = base[tileIdx].Count;
                 base[tileIdx].Remove(existingItem);
-                // This returns true whenever the key's tile exists, even if the item was not in
-                // that tile.
-                return true;
+                // This returns true only when the item was found and removed from the key's tile.
+                return base[tileIdx].Count < countBefore;
             }
             return false;
         }
 
         /// <summary>
-        /// Calculates the tileIdx based on the input value, m_TileGranularity, and a mod calculation.
+        /// Calculates the tileIdx based on the input value, m_TileGranularity, and a division.
         /// <see cref="getTile(long)"/>
         /// </summary>
         /// <param name="value">
@@ -108,10 +108,10 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// Returns a value type <see cref="long"/> representing the TileIdx
         /// </returns>
         protected Int64 getTileIdx(Int64 value) {
-            // The % operator keeps the sign of the dividend, so a negative Y gives a negative key.
-            // With granularity 100, Y = -130 gives -30, while 130 gives 30. A granularity of zero
+            // The division rounds down, so a negative Y gives a negative key.
+            // With granularity 100, Y = -130 gives -2, while 130 gives 1. A granularity of zero
             // throws DivideByZeroException.
-            return value % m_TileGranularity;
+            return (value < 0 ? value - m_TileGranularity + 1 : value) / m_TileGranularity;
         }
 
         /// <summary>
@@ -126,9 +126,6 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// </returns>
         protected CoordinateTile<T> getTile(Int64 tileIdx) {
             CoordinateTile<T> newCoordinateTile;
-            // This repeats the reduction done in getTileIdx, which leaves already reduced keys
-            // unchanged.
-            tileIdx = tileIdx % m_TileGranularity;
             if (ContainsKey(tileIdx))
                 return base[tileIdx];
             else {
