@@ -26,7 +26,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         where T : ASPosition
     {
         /// <summary>
-        /// This value is both the modulus used for tile keys and the size handed to every new
+        /// This value is both the divisor used for tile keys and the size handed to every new
         /// Tile&lt;T&gt;.
         /// </summary>
         private long
@@ -39,7 +39,7 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// <param name="nDefaultTileGranularity"></param>
         public TileCollection(long nDefaultTileGranularity = 100)
         {
-            // A granularity of zero makes the % in getTileIdx throw DivideByZeroException on the
+            // A granularity of zero makes the division in getTileIdx throw DivideByZeroException on the
             // first Add or Remove.
             m_TileGranularity = nDefaultTileGranularity;
         }
@@ -71,8 +71,8 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// <returns>bool: true on item added</returns>
         public bool Add(T newItem)
         {
-            // The key comes only from the center X, truncated to a whole number and taken modulo
-            // the granularity; for example, X = 250.6 rounds to 251, and 251 % 100 = 51.
+            // The key comes only from the center X, truncated to a whole number and divided by
+            // the granularity, rounding down; for example, X = 250.6 rounds to 251, and 251 / 100 = 2.
             return this
                 .getTile(getTileIdx(
                     Convert.ToInt64(newItem.ComputeCenterPoint.Pos3D.Vector2D.X)))
@@ -133,9 +133,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// <returns>long: Index of the value</returns>
         protected long getTileIdx(long value)
         {
-            // C# % keeps the sign of the dividend, so a negative X gives a negative key; for
-            // example, -130 % 100 = -30.
-            return value % m_TileGranularity;
+            // The division rounds down, so a negative X gives a negative key; for
+            // example, -130 gives -2.
+            return (value < 0 ? value - m_TileGranularity + 1 : value) / m_TileGranularity;
         }
 
 
@@ -146,9 +146,6 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Collections
         /// <returns> Tile<T></returns>
         protected Tile<T> getTile(long tileIdx)
         {
-            // Taking the modulus again does not change a key from getTileIdx, because its absolute
-            // value is already below the granularity.
-            tileIdx %= m_TileGranularity;
             if (ContainsKey(tileIdx))
             {
                 return base[tileIdx];
