@@ -11,7 +11,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
 {
     /// <summary>
     /// An ordered list of points treated as connected segments between consecutive points. The
-    /// centre and radius are cached and are reset only by AddPoint.
+    /// centre and radius are cached and are reset by AddPoint and by the point setters.
     /// </summary>
     [Serializable]
     public class ASPolyline : ASCurveShape, System.Collections.Generic.IEnumerable<ASPoint>  
@@ -114,6 +114,8 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             {
                 verifyVertices();
                 m_PointSet[0] = value;
+                m_CachedCenterPoint = null;
+                m_CachedRadius = -1;
             }
         }
         public virtual ASPoint LastPoint
@@ -128,6 +130,8 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             {
                 verifyVertices();
                 m_PointSet[m_PointSet.Count - 1] = value;
+                m_CachedCenterPoint = null;
+                m_CachedRadius = -1;
             }
         }
 
@@ -136,13 +140,15 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             get
             {
                 verifyVertices();
-                // This returns the internal list, not a copy. Edits made through it or through the
-                // setter do not reset the cached centre and radius.
+                // This returns the internal list, not a copy. Edits made through it do not reset
+                // the cached centre and radius.
                 return m_PointSet;
             }
             set
             {
                 m_PointSet = value;
+                m_CachedCenterPoint = null;
+                m_CachedRadius = -1;
             }
         }
 
@@ -295,6 +301,10 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
                 {
                     radius = Math.Max(centerPoint.Calculate2DDistance(vertex), radius);
                 }
+            }
+            else
+            {
+                radius = m_CachedRadius;
             }
 
             return centerPoint;
