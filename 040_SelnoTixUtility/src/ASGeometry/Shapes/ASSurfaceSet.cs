@@ -72,6 +72,9 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             if (string.IsNullOrWhiteSpace(surfaceWKT))
                 throw new ArgumentNullException("Illegal WKT string provided");
 
+            if (Regex.IsMatch(surfaceWKT, @"^\s*MULTIPOLYGON\s+EMPTY\s*\z"))
+                return new ASSurfaceSet();
+
             // MULTIPOLYGON is tried first. Only when it fails is the text taken as a
             // GEOMETRYCOLLECTION; anything else throws.
             Match geomTypeMatch = s_WKTMultiPolygonRepresentation.Match(surfaceWKT);
@@ -102,11 +105,13 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             }
 
             ASSurfaceSet multiPolygon = new ASSurfaceSet();
-            // Each match is one polygon. Only its PolyPos ring is rebuilt as "POLYGON (...)"; the
-            // PolyNeg rings are not passed to ASPolygon.FromWKT.
+            // Each match is one polygon. Its PolyPos ring and any PolyNeg rings are rebuilt as
+            // "POLYGON (...)" and passed to ASPolygon.FromWKT.
             do
             {
                 string polyPosSpec = polygonMatch.Groups["PolyPos"].Value;
+                foreach (Capture polyNeg in polygonMatch.Groups["PolyNeg"].Captures)
+                    polyPosSpec += ", " + polyNeg.Value;
                 ASSurface surface = ASPolygon.FromWKT(string.Format("POLYGON ({0})", polyPosSpec));
 
                 if (surface != null)
@@ -137,9 +142,9 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
         {
             ASSurfaceSet surfaceSet = new ASSurfaceSet();
 
-            // This pattern allows exactly one whitespace character after "POLYGON" and after each
-            // ring comma, so other spacing goes unmatched.
-            Regex polygonTypeRegex = new Regex(@"(?<PolygonDef>POLYGON\s\(\([^\(\)]+\)(,\s\([^\(\)]+\))*\))");
+            // This pattern allows any whitespace, or none, after "POLYGON" and after each ring
+            // comma.
+            Regex polygonTypeRegex = new Regex(@"(?<PolygonDef>POLYGON\s*\(\([^\(\)]+\)(,\s*\([^\(\)]+\))*\))");
             Match polygonTypeMatch = polygonTypeRegex.Match(geomCollection);
 
             if (polygonTypeMatch.Success)
@@ -161,7 +166,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             // This runs over the whole string again. The POLYGON pattern above can also match
             // inside "MULTIPOLYGON", so one polygon may be added twice: once on its own and once
             // inside a nested set.
-            Regex multiPolygonRegex = new Regex(@"(?<MultiPolygon>MULTIPOLYGON\s+(\((?:\(.*\)|[^\(])*\)))");
+            Regex multiPolygonRegex = new Regex(@"(?<MultiPolygon>MULTIPOLYGON\s+(\((?:\((?:\([^\(\)]*\)|[^\(\)])*\)|[^\(\)])*\)))");
             polygonTypeMatch = multiPolygonRegex.Match(geomCollection);
 
             if (polygonTypeMatch.Success)
@@ -419,8 +424,11 @@ namespace SelnoTix.Utility.ASGeometry.Shapes
             }
 
             StringBuilder strBuilder = new StringBuilder(multiPolygonStrBuilder.Length + 32);
-            // An empty set produces "MULTIPOLYGON ()", which FromWKT will not read back.
-            strBuilder.AppendFormat("MULTIPOLYGON ({0})", multiPolygonStrBuilder.ToString());
+            // An empty set produces "MULTIPOLYGON EMPTY", which FromWKT reads back as an empty set.
+            if (multiPolygonStrBuilder.Length == 0)
+                strBuilder.Append("MULTIPOLYGON EMPTY");
+            else
+                strBuilder.AppendFormat("MULTIPOLYGON ({0})", multiPolygonStrBuilder.ToString());
 
             string polyStr = strBuilder.ToString();
 
