@@ -102,13 +102,13 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
         /// <returns>true if the point is within the circle range, false if not.</returns>
         public override bool IsInside(ASPoint point, double tolerance = double.Epsilon)
         {
-            // This is a plain planar length, with no spherical conversion and no tolerance; the
-            // tolerance argument is not used.
+            // This is a plain planar length with no tolerance; the radius is converted as for the
+            // bounding box. The tolerance argument is not used.
             ASVector2 distVec = new ASVector2(point, Center);
 
             // Strict comparison, so points on the circle are not inside. IsEnclosed uses <= and
             // includes them.
-            return distVec.Length < Radius;
+            return distVec.Length < adjustDistance(Radius);
         }
 
         /// <summary>
@@ -121,7 +121,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
         {
             ASVector2 distVec = new ASVector2(point, Center);
 
-            return distVec.Length <= Radius;
+            return distVec.Length <= adjustDistance(Radius);
         }
 
         /// <summary>
@@ -320,14 +320,13 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
         /// <returns>true if the point is within the ellipse range, false if not.</returns>
         public override bool IsInside(ASPoint point, double tolerance = double.Epsilon)
         {
-            // The two foci lie on the x axis at ±sqrt(A²−B²). When B > A, the square root gets a
-            // negative argument and returns NaN.
+            // The two foci lie on the axis of the larger radius at ±sqrt(|A²−B²|).
             ASVector2 leftFociVec = new ASVector2(point, getFociLeft());
             ASVector2 rightFociVec = new ASVector2(point, getFociRight());
 
-            // The summed focal distances are divided by sr_MaxRadius, not by 2A, and tolerance is
+            // The summed focal distances are divided by twice the larger radius, and tolerance is
             // added to the limit of 1.0.
-            return leftFociVec.Length / sr_MaxRadius + rightFociVec.Length / sr_MaxRadius < 1.0 + tolerance;
+            return (leftFociVec.Length + rightFociVec.Length) / (2 * adjustDistance(Math.Max(m_RadiusA, m_RadiusB))) < 1.0 + tolerance;
         }
 
         /// <summary>
@@ -341,7 +340,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
             ASVector2 leftFociVec = new ASVector2(point, getFociLeft());
             ASVector2 rightFociVec = new ASVector2(point, getFociRight());
 
-            return leftFociVec.Length / sr_MaxRadius + rightFociVec.Length / sr_MaxRadius <= 1.0 + tolerance;
+            return (leftFociVec.Length + rightFociVec.Length) / (2 * adjustDistance(Math.Max(m_RadiusA, m_RadiusB))) <= 1.0 + tolerance;
         }
 
         /// <summary>
@@ -425,8 +424,8 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
                 else
                 {
                     // Wraps longitude into the range from −π to π. C# % keeps the sign of the
-                    // dividend, so a sum below zero can still leave the range.
-                    longAngle = ((longitude1.Radian - longMod + ASAngle.AnglePi.Radian) % (ASAngle.AngleTwoPi.Radian)) - ASAngle.AnglePi.Radian;
+                    // dividend, so 3π is added to keep the sum positive.
+                    longAngle = ((longitude1.Radian - longMod + 3 * ASAngle.AnglePi.Radian) % (ASAngle.AngleTwoPi.Radian)) - ASAngle.AnglePi.Radian;
                 }
 
                 ASAngle finalLat = new ASAngle(tmpLat1atan, AngleSystemType.Radian);
@@ -487,18 +486,18 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Surface_shapes
 
         protected ASPoint getFociLeft()
         {
-            // Half the focal distance, c = sqrt(A²−B²); for example, A=5 and B=3 give c=4, and a
+            // Half the focal distance, c = sqrt(|A²−B²|); for example, A=5 and B=3 give c=4, and a
             // circle gives c=0.
-            double minusC = Math.Sqrt((m_RadiusA * m_RadiusA) - (m_RadiusB * m_RadiusB));
-            ASVector2 fociLeft = new ASVector2(-minusC, 0.00);
+            double minusC = adjustDistance(Math.Sqrt(Math.Abs((m_RadiusA * m_RadiusA) - (m_RadiusB * m_RadiusB))));
+            ASVector2 fociLeft = m_RadiusA >= m_RadiusB ? new ASVector2(-minusC, 0.00) : new ASVector2(0.00, -minusC);
 
             return m_Center + fociLeft;
         }
 
         protected ASPoint getFociRight()
         {
-            double C = Math.Sqrt((m_RadiusA * m_RadiusA) - (m_RadiusB * m_RadiusB));
-            ASVector2 fociRight = new ASVector2(+C, 0.00);
+            double C = adjustDistance(Math.Sqrt(Math.Abs((m_RadiusA * m_RadiusA) - (m_RadiusB * m_RadiusB))));
+            ASVector2 fociRight = m_RadiusA >= m_RadiusB ? new ASVector2(+C, 0.00) : new ASVector2(0.00, +C);
 
             return m_Center + fociRight;
         }
