@@ -131,11 +131,13 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
                 }
                 if (Math.Abs(this.b) > 0)
                 {
-                    rounder = Math.Min(Math.Abs(Math.Round(Math.Log10(Math.Abs(this.b)))), rounder);
+                    var bRounder = Math.Abs(Math.Round(Math.Log10(Math.Abs(this.b))));
+                    rounder = rounder == 0 ? bRounder : Math.Min(bRounder, rounder);
                 }
                 if (Math.Abs(this.c) > 0)
                 {
-                    rounder = Math.Min(Math.Abs(Math.Round(Math.Log10(Math.Abs(this.c)))), rounder);
+                    var cRounder = Math.Abs(Math.Round(Math.Log10(Math.Abs(this.c))));
+                    rounder = rounder == 0 ? cRounder : Math.Min(cRounder, rounder);
                 }
                 if (rounder != 0)
                 {
