@@ -111,10 +111,10 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
                 double coslat1 = Math.Cos(extra_tmp);
                 double coslat2 = Math.Cos(extra_tmp2);
                 // Arc length is the acos of the dot product of the unit vectors; for nearly equal
-                // points rounding can push the argument just past 1 and give NaN.
-                arc_length_rad = Math.Acos((coslat1 * Math.Cos(lon1) * coslat2 * Math.Cos(lon2)) +
+                // points rounding can push the argument just past 1, so it is kept within [-1, 1].
+                arc_length_rad = Math.Acos(Math.Max(-1.0, Math.Min(1.0, (coslat1 * Math.Cos(lon1) * coslat2 * Math.Cos(lon2)) +
                                               (coslat1 * Math.Sin(lon1) * coslat2 * Math.Sin(lon2)) +
-                                              (Math.Sin(extra_tmp) * Math.Sin(extra_tmp2)));
+                                              (Math.Sin(extra_tmp) * Math.Sin(extra_tmp2)))));
             }
             arc_length_deg = ASAngle.ConvertRadian2Degree(arc_length_rad, false);
         }
@@ -219,15 +219,15 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes
 
             if (this.is_meridian && other.is_meridian)
             {
-                // Two arcs that both pass over a pole meet there when their first endpoints lie in
-                // the same hemisphere.
+                // Two arcs that both pass over a pole meet there when the sums of their endpoint
+                // latitudes have the same sign, i.e. they pass over the same pole.
                 if (( this.arc_point[0].Lon == this.arc_point[1].Lon + 180 ||
                       this.arc_point[0].Lon + 180 == this.arc_point[1].Lon ) &&
                     ( other.arc_point[0].Lon == other.arc_point[1].Lon + 180 ||
                       other.arc_point[0].Lon + 180 == other.arc_point[1].Lon))
                 {
-                    if ((this.arc_point[0].Lat >= 0 && other.arc_point[0].Lat >= 0) ||
-                        this.arc_point[0].Lat <= 0 && other.arc_point[0].Lat <= 0)
+                    if ((this.arc_point[0].Lat + this.arc_point[1].Lat >= 0 && other.arc_point[0].Lat + other.arc_point[1].Lat >= 0) ||
+                        this.arc_point[0].Lat + this.arc_point[1].Lat <= 0 && other.arc_point[0].Lat + other.arc_point[1].Lat <= 0)
                     {
                         return true;
                     }
