@@ -116,7 +116,7 @@ namespace SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.Sphere_Helper_Classes 
 
             public override bool Equals(Object obj)
             {
-                return obj is Point ? base.Equals(obj as Point) : false;
+                return obj is Point ? Equals(obj as Point) : false;
             }
 
 
