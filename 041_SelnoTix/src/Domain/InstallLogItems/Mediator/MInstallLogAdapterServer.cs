@@ -26,14 +26,14 @@ namespace SelnoTix.Domain.InstallLogItems.Mediator
                     // the main row with only some of its codes.
                     var command = new SqlCommand("insert into installlog (PPSVersion,WorkstationName,InstallType,WindowsLoginName,ActivityType,OS,OSVersion,OSServicePack) values " +
                                                  "(@PPSVersion,@WorkstationName,@InstallType,@WindowsLoginName,@ActivityType,@OS,@OSVersion,@OSServicePack);SELECT SCOPE_IDENTITY()", conn);
-                    command.Parameters.AddWithValue("PPSVersion", logItem.PPSVersion);
-                    command.Parameters.AddWithValue("WorkstationName", logItem.WorkstationName);
-                    command.Parameters.AddWithValue("InstallType", logItem.InstallType);
-                    command.Parameters.AddWithValue("WindowsLoginName", logItem.WindowsLoginName);
-                    command.Parameters.AddWithValue("ActivityType", logItem.ActivityType);
-                    command.Parameters.AddWithValue("OS", logItem.OS);
-                    command.Parameters.AddWithValue("OSVersion", logItem.OSVersion);
-                    command.Parameters.AddWithValue("OSServicePack", logItem.OSServicePack);
+                    command.Parameters.AddWithValue("PPSVersion", (object)logItem.PPSVersion ?? DBNull.Value);
+                    command.Parameters.AddWithValue("WorkstationName", (object)logItem.WorkstationName ?? DBNull.Value);
+                    command.Parameters.AddWithValue("InstallType", (object)logItem.InstallType ?? DBNull.Value);
+                    command.Parameters.AddWithValue("WindowsLoginName", (object)logItem.WindowsLoginName ?? DBNull.Value);
+                    command.Parameters.AddWithValue("ActivityType", (object)logItem.ActivityType ?? DBNull.Value);
+                    command.Parameters.AddWithValue("OS", (object)logItem.OS ?? DBNull.Value);
+                    command.Parameters.AddWithValue("OSVersion", (object)logItem.OSVersion ?? DBNull.Value);
+                    command.Parameters.AddWithValue("OSServicePack", (object)logItem.OSServicePack ?? DBNull.Value);
                     var installLogId = command.ExecuteScalar();
 
                     // Each code row uses the identity returned by the first insert, so this must
