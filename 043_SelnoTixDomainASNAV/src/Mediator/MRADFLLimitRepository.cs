@@ -57,7 +57,7 @@ namespace SelnoTix.Domain.ASNAV.Mediator
                             (IsAnyMatch(flLimit.DestList, dest) ||
                              IsMatch(flLimit.DestList, destinationFIR.AirspaceIdentifier) || IsMatch(flLimit.DestList, "ALL"))
                       orderby flLimit.Flightlevel.Level
-                      select flLimit).AsParallel().FirstOrDefault();
+                      select flLimit).AsParallel().AsOrdered().FirstOrDefault();
             return result;
         }
 
