@@ -94,10 +94,12 @@ namespace SelnoTix.Domain.ASNAV
             for (int i = 0; i < mc.Count; i++)
             {
                 string match = mc[i].Value;
-                // A match counts only if it ends a token or is followed by '/', so a pattern hit
-                // inside a longer word is ignored.
-                if (atcString.Contains(match + "¤")
-                    || atcString.Contains(match + "/"))
+                int start = mc[i].Index;
+                int end = start + mc[i].Length;
+                // A match counts only if it starts a token and either ends it or is followed by
+                // '/', so a pattern hit inside a longer word is ignored.
+                if (start > 0 && atcString[start - 1] == '¤' && end < atcString.Length
+                    && (atcString[end] == '¤' || atcString[end] == '/'))
                 {
                     toBeReplaced.Add(match);
                 }
