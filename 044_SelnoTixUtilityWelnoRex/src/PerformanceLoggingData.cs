@@ -92,7 +92,7 @@ namespace SelnoTix.Utility.WelnoRex
         public Dictionary<Guid, List<PerformanceAction>> ActionCollection { get; set; }
 
         /// <summary>
-        /// Reads the collection without taking the action lock.
+        /// Copies the collection under the action lock before building the report.
         /// </summary>
         public string GetPerformanceLog()
         {
@@ -120,11 +120,14 @@ namespace SelnoTix.Utility.WelnoRex
 
             List<PerformanceAction> pal = new List<PerformanceAction>();
 
-            foreach (List<PerformanceAction> pa in ActionCollection.Values)
+            lock (_actionCollectionLockObject)
             {
-                foreach (PerformanceAction p in pa)
+                foreach (List<PerformanceAction> pa in ActionCollection.Values)
                 {
-                    pal.Add(p);
+                    foreach (PerformanceAction p in pa)
+                    {
+                        pal.Add(p);
+                    }
                 }
             }
 
