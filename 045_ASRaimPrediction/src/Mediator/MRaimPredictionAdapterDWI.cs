@@ -152,7 +152,7 @@ namespace ASRaimPrediction.Mediator
                 AddToAirportList(
                     airports,
                     alternate1,
-                    flightLog.TripPackage.TimePackage.Alternate1Time.TimeSpan.Minutes + baseMinutes,
+                    flightLog.TripPackage.TimePackage.Alternate1Time.TimeSpan.TotalMinutes + baseMinutes,
                     Settings.RNPAlt,
                     flightLog.DepartureTime);
             }
@@ -162,7 +162,7 @@ namespace ASRaimPrediction.Mediator
                 AddToAirportList(
                     airports,
                     alternate2,
-                    flightLog.TripPackage.TimePackage.Alternate2Time.TimeSpan.Minutes + baseMinutes,
+                    flightLog.TripPackage.TimePackage.Alternate2Time.TimeSpan.TotalMinutes + baseMinutes,
                     Settings.RNPAlt,
                     flightLog.DepartureTime);
             }
