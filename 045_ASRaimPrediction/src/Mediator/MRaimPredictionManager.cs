@@ -63,11 +63,6 @@ namespace ASRaimPrediction.Mediator
                 }
             }
 
-            if (m_Instances.ContainsKey(user))
-            {
-                return m_Instances[user];
-            }
-
             lock (m_LookupInstance_LockObject)
             {
                 if (m_Instances.ContainsKey(user))
