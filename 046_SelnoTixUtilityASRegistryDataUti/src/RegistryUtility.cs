@@ -32,7 +32,7 @@ namespace SelnoTix.Utility.ASRegistryDataUtility
 
             try
             {
-                Process.Start(processInfo).WaitForExit();
+                using (Process process = Process.Start(processInfo)) process.WaitForExit();
                 // The same arguments given to the helper are parsed here, so both sides must agree
                 // on the four-per-value layout.
                 registryDataResult.Status = ValidateSetRegistryData(arguments.ToCommandLineArray());
