@@ -38,8 +38,8 @@ namespace SelnoTix.Domain.ASRoute
         public bool Equals(CompanyRoutesEditorLock other)
         {
             // All four fields must match, lock state included. UserName is compared
-            // case-sensitively, and a null other or a null UserName throws NullReferenceException.
-            if (this.UserName.Equals(other.UserName) &&
+            // case-sensitively, and a null other returns false.
+            if (other != null && string.Equals(this.UserName, other.UserName) &&
                 this.CompanyRoutesEditorManagerId == other.CompanyRoutesEditorManagerId &&
                 this.ProgramAccessType == other.ProgramAccessType &&
                 this.LockState == other.LockState)
