@@ -506,10 +506,8 @@ namespace SelnoTix.Domain.ASRoute
             {
                 CompanyRoutesEditorManagerResult result = null;
 
-                // Disallow other users from making changes.
-                Instance.SetRoutesDatabaseChecksum(currentUser);
-                // The checksum was refreshed just before this call, so the validity check inside
-                // SetLock compares against the current file.
+                // Disallow other users from making changes. SetLock takes the baseline only when
+                // none exists, so its validity check detects changes made by others since then.
                 result = Instance.SetLock(currentUser, accessType);
 
                 // A non-None result is DataLocked or NotValidData. Answering Yes overrides the
@@ -607,7 +605,6 @@ namespace SelnoTix.Domain.ASRoute
                 CompanyRoutesEditorManagerResult result = null;
 
                 // Disallow other users from making changes.
-                Instance.SetRoutesDatabaseChecksum(currentUser);
                 result = Instance.SetLock(currentUser, accessType);
 
                 if (!result.ResultType.Equals(
