@@ -39,9 +39,9 @@ namespace SelnoTix.Domain.ASRoute
         /// </summary>
         protected override bool assert()
         {
-            // Replaces the base check entirely. It passes whenever an arrival path is set, without
-            // asserting that path, the intermediate airport or the leave path.
-            return (m_ArrivePath != null);
+            // Extends the base check, which covers the intermediate airport and the leave path,
+            // with the arrival path.
+            return base.assert() && (m_ArrivePath != null);
         }
     }
 }
