@@ -58,9 +58,13 @@ namespace SelnoTix.Domain.ASRoute
         /// </summary>
         protected bool assert()
         {
-            // The list must be non-null here, because foreach over null throws
-            // NullReferenceException. An empty list passes, and the first null or failing node
-            // ends the check with false.
+            // A list that has not been initialized fails the check. An empty list passes, and the
+            // first null or failing node ends the check with false.
+            if (m_NodeSequence == null)
+            {
+                return false;
+            }
+
             foreach (EInflightNode nodePtr in m_NodeSequence)
             {
                 if ((nodePtr == null) || (false == nodePtr.Assert()))
