@@ -55,7 +55,7 @@ namespace SelnoTix.Domain.ASRoute
         /// </summary>
         protected virtual bool assert()
         {
-            return (m_FlightRoute == null);
+            return (m_FlightRoute != null);
         }
 
         //////////////////////////////////////////////////////////////////////////////////////////
