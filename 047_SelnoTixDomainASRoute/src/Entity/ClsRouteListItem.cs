@@ -198,7 +198,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                 // Columns 10 to 24 hold a name, type and variant. The name takes the first 10
                 // characters, the type is at index 10, and the variant at index 11. A trimmed
                 // value shorter than 10 characters is taken as the name alone.
-                var routeTypeAndVariant = ppsStoredRoute.Substring(10, 15).Trim();
+                var routeTypeAndVariant = ppsStoredRoute.Substring(10, 15).TrimEnd();
                 
                 if (string.IsNullOrEmpty(routeTypeAndVariant))
                 {
@@ -218,7 +218,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                 }
                 else
                 {
-                    RouteName = routeTypeAndVariant;
+                    RouteName = routeTypeAndVariant.Trim();
                 }
                 
                 Flightlevel = ppsStoredRoute.Substring(25, 5).Trim();
@@ -341,7 +341,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
 
                 var stringBuilder = new StringBuilder();
                 stringBuilder.AppendFormat("{0}{1}{2}{3}", MakeField(Adep, 5), MakeField(Dest, 5),
-                    MakeField(routeTypeAndVariant, 15), MakeField(Flightlevel, 5));
+                    MakeField(routeTypeAndVariant, 15), MakeField(Flightlevel ?? "", 5));
                 stringBuilder.AppendFormat("{0}{1}{2}{3}", MakeField(Alt1, 5), MakeField(Alt1FL, 5),
                     MakeField(Alt2, 5), MakeField(Alt2FL, 5));
                 stringBuilder.AppendFormat("{0}{1}{2}{3}", MakeField(Remarks, 30), MakeField(MinFL, 5),
@@ -355,7 +355,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
 
                 stringBuilder.AppendFormat("{0}{1}{2}{3}", MakeField(dolfStringValue, 10),
                     MakeField(validFromStringValue, 10), MakeField(validToStringValue, 10),
-                    MakeField(ValidForNAVCycle, 10));
+                    MakeField(ValidForNAVCycle ?? "", 10));
 
                 var oprValidFromStringValue = GetDateTimeString(OprValidFrom, DateTime.MinValue);
                 var oprValidToStringValue = GetDateTimeString(OprValidTo, DateTime.MaxValue);
@@ -450,7 +450,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                 {
                     RouteType = value.ToString();
                 }
-                else if (string.Equals(upperFieldName, "RouteVariant".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "RouteVariant".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     RouteVariant = value.ToString();
                 }
@@ -500,7 +500,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                         DOLF = newDate;
                     }
                 }
-                else if (string.Equals(upperFieldName, "Dist".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "Dist".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     // Dist changes only when the value's text is numeric. The value is stored
                     // unrounded here and rounded only when written.
@@ -509,11 +509,11 @@ namespace SelnoTix.Domain.ASRoute.Entity
                         Dist = Convert.ToDouble(value);
                     }
                 }
-                else if (string.Equals(upperFieldName, "Flightlevel".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "Flightlevel".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     Flightlevel = value.ToString();
                 }
-                else if (string.Equals(upperFieldName, "MinFL".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "MinFL".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     MinFL = value.ToString();
                 }
@@ -521,7 +521,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                 {
                     MaxFL = value.ToString();
                 }
-                else if (string.Equals(upperFieldName, "ValidFrom".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "ValidFrom".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     if (value is DateTime)
                     {
@@ -529,7 +529,7 @@ namespace SelnoTix.Domain.ASRoute.Entity
                         ValidFrom = newDate;
                     }
                 }
-                else if (string.Equals(upperFieldName, "ValidTo".ToUpper(), StringComparison.Ordinal))
+                else if (string.Equals(upperFieldName, "ValidTo".ToUpperInvariant(), StringComparison.Ordinal))
                 {
                     if (value is DateTime)
                     {
