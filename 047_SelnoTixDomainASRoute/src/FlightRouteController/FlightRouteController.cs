@@ -535,9 +535,9 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController
                             // enroute points. This serves as the far end for the distance ranking
                             // below.
                             var enroutePoint = sidsCoveringDepartureRunway.FirstOrDefault(s => s.EnroutePoints.Any(e => e.Identifier == FlightRouteHelperLocator.Helper.GetFirstPointId(flightRoute, flightRouteContainsSID, flightRouteContainsSTAR))).EnroutePoints.FirstOrDefault(e => e.Identifier == FlightRouteHelperLocator.Helper.GetFirstPointId(flightRoute, flightRouteContainsSID, flightRouteContainsSTAR)).Point;
-                            // Sorting by descending distance picks the SID with the longest path
-                            // from the new runway to that point, not the shortest.
-                            newSidForSelectedDepartureRunway = sidsCoveringDepartureRunway.OrderByDescending(s => s.Distance(departureRunway, enroutePoint, false)).FirstOrDefault();
+                            // Sorting by ascending distance picks the SID with the shortest path
+                            // from the new runway to that point.
+                            newSidForSelectedDepartureRunway = sidsCoveringDepartureRunway.OrderBy(s => s.Distance(departureRunway, enroutePoint, false)).FirstOrDefault();
                         }
                     }
                 }
