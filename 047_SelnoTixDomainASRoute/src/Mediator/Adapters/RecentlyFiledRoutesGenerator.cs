@@ -46,9 +46,8 @@ namespace SelnoTix.Domain.ASRoute.Mediator.Adapters
 
         /// <summary>
         /// Keeps at most one route per rounded distance and per ATC string, then sorts the result
-        /// by distance. The ContainsKey checks and the later GetOrAdd calls do not happen together
-        /// atomically, so parallel iterations can still add two routes with the same distance.
-        /// Which duplicate survives depends on thread timing.
+        /// by distance. The distance is claimed atomically with TryAdd, so parallel iterations
+        /// cannot add two routes with the same distance. Which duplicate survives depends on thread timing.
         /// </summary>
         private static List<clsStoredRoute> GenerateUniqueRoutes(
                                                         global::ASInterfaces.UserInterfaces.IUser user,
@@ -65,9 +64,9 @@ namespace SelnoTix.Domain.ASRoute.Mediator.Adapters
             var uniqueRouteDistList = new ConcurrentDictionary<int, int>();
             Parallel.ForEach(routes, (route) =>
             {
-                // The check runs against route.Route before GetUniqueRouteItem rewrites it, while
-                // the dictionary stores the rewritten string.
-                if (IsRouteFlightlevelWithinLimits(Parsing.FlightlevelStringToInt(route.CruiseFL), fl, flightlevelLimits) && !uniqueRouteList.ContainsKey(route.Route))
+                // The check runs against the unique form of route.Route, which is the form the
+                // dictionary stores.
+                if (IsRouteFlightlevelWithinLimits(Parsing.FlightlevelStringToInt(route.CruiseFL), fl, flightlevelLimits) && !uniqueRouteList.ContainsKey(Parsing.GetUniqueRoute(route.Route, route.FL)))
                 {
                     UniqueRouteItem uniRoute = GetUniqueRouteItem(user, 
                                                     validator, 
@@ -76,9 +75,8 @@ namespace SelnoTix.Domain.ASRoute.Mediator.Adapters
                                                     aircraft,
                                                     std,
                                                     fl);
-                    if (uniRoute != null && !uniqueRouteDistList.ContainsKey(uniRoute.RouteDistance))
+                    if (uniRoute != null && uniqueRouteDistList.TryAdd(uniRoute.RouteDistance, uniRoute.RouteDistance))
                     {
-                        uniqueRouteDistList.GetOrAdd(uniRoute.RouteDistance, uniRoute.RouteDistance);
                         uniqueRouteList.GetOrAdd(uniRoute.ATCRoute, uniRoute.ATCRoute);
                         result.Add(uniRoute.Route);
                     }
