@@ -175,8 +175,17 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification
       }
     }
 
-    public string DepartureRunwayIdentifier { get; set; }
-    public string DestinationRunwayIdentifier { get; set; }
+    public string DepartureRunwayIdentifier
+    {
+      get { return m_DepartureRunwayIdentifier; }
+      set { m_DepartureRunwayIdentifier = value; }
+    }
+
+    public string DestinationRunwayIdentifier
+    {
+      get { return m_DestinationRunwayIdentifier; }
+      set { m_DestinationRunwayIdentifier = value; }
+    }
     public bool ForceUseNamedSid { get; set; }
     public bool ForceUseNamedStar { get; set; }
     public bool ShouldUseMissedApproachForAlternateRoutes { get; set; }
