@@ -445,12 +445,12 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteFactory
                                                         string atcRoute,
                                                         string rcfPointIdentifier)
         {
-            // Flight rules are not cloned onto this route. The flightRules argument is never used
-            // here.
+            // Flight rules are cloned onto this route, as with the other routes.
             var rcfRoute = new Route_entities.ERCFRoute(departureAirport, destinationAirport, controller, atcRoute)
             {
                 RouteSource = ERouteSource.CustomRouteSource,
                 RCFPoint = rcfPointIdentifier,
+                FlightRules = flightRules.Clone(),
             };
 
             bool shouldPersistSIDSTAR = false;
