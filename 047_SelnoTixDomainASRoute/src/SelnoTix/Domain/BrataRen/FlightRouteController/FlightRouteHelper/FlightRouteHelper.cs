@@ -290,8 +290,11 @@ namespace SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper
                     if(atcItem.Contains("STAY"))
                     {
                         var staySplit = atcItem.Split('/');
-                        result = atcRoute.Replace(String.Format("{0}/{1}", staySplit[0], staySplit[1])
-                                                  , String.Format("{0}/{2}", staySplit[0], staySplit[1], time));
+                        var oldStay = staySplit.Length > 1
+                                          ? String.Format("{0}/{1}", staySplit[0], staySplit[1])
+                                          : staySplit[0];
+                        result = atcRoute.Replace(oldStay
+                                                  , String.Format("{0}/{1}", staySplit[0], time));
                         break;
                     }
                 }
