@@ -63,9 +63,12 @@ namespace ASRPLFoundation
                                 }
                                 if (!String.IsNullOrEmpty(line))
                                 {
-                                    // A second '3' line for the same entry replaces the route
-                                    // instead of appending to it.
-                                    currentEntry.Route = line.Substring(2, line.Length - 2).Trim();
+                                    // A further '3' line for the same entry continues the route
+                                    // and is appended to it.
+                                    string segment = line.Substring(2, line.Length - 2).Trim();
+                                    currentEntry.Route = String.IsNullOrEmpty(currentEntry.Route)
+                                        ? segment
+                                        : currentEntry.Route + " " + segment;
                                 }
                                 break;
                             case '4':
