@@ -194,7 +194,15 @@ namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
                     var client = new CallUIServiceClient(binding, endpointAddress);
 
                     System.Threading.Thread.Sleep(250);
-                    client.Open();
+                    try
+                    {
+                        client.Open();
+                    }
+                    catch
+                    {
+                        client.Abort();
+                        throw;
+                    }
 
                     log.InfoFormat("GarneRixUIWrapper is now responsive on try number {0}", retry + 1);
 
