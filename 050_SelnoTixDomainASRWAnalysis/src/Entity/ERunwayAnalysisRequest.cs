@@ -127,14 +127,14 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
         #region Business Logic
         /// <summary>
         /// Compares the base data and the runway keys in both directions. The final comparison is
-        /// on the two value collections themselves.
+        /// that each runway holds the same set of flap configurations in both requests.
         /// </summary>
         public bool Equals(ERunwayAnalysisRequest other)
         {
-            return base.Equals((object)other)
+            return other != null && Equals(Airport, other.Airport) && Equals(Aircraft, other.Aircraft) && FlightPhases == other.FlightPhases
                 && m_AnalysisSpecifications.Keys.All(k => other.m_AnalysisSpecifications.ContainsKey(k))
                 && other.m_AnalysisSpecifications.Keys.All(k => m_AnalysisSpecifications.ContainsKey(k))
-                && m_AnalysisSpecifications.Values.Equals(other.m_AnalysisSpecifications.Values);
+                && m_AnalysisSpecifications.All(kvp => kvp.Value.SetEquals(other.m_AnalysisSpecifications[kvp.Key]));
         }
 
         /// <summary>
