@@ -25,7 +25,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity
         private PerfTail m_Tail;
         private Airfield m_AirField;
         private string m_FlightPhase;
-        private bool m_IsCalculating;
+        private volatile bool m_IsCalculating;
         private PerfSVC m_APGServiceProxy;
         private Thread m_WorkerThread;
 
