@@ -174,6 +174,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.Mediator.Adapter
                     // minutes the code logs in again on every read until Reset is called.
                     if (m_CustomerProfile == null || DateTime.UtcNow - m_InitTime > sr_LoginValidityTimeSpan)
                     {
+                        m_CustomerProfile = null;
                         Exception innerEx = null;
                         for (int idxTryLogin = 0; idxTryLogin < maxNumTries; idxTryLogin++)
                         {
@@ -190,6 +191,8 @@ namespace SelnoTix.Domain.ASRWAnalysis.Entity.Mediator.Adapter
                                 {
                                     throw new ASRWAnalysisAuthentificationFailedException(m_UserAccount, m_IntegratorLogin, soapEx, this);
                                 }
+                                innerEx = soapEx;
+                                System.Threading.Thread.Sleep(200 * idxTryLogin);
                             }
                             catch (Exception ex)
                             {
