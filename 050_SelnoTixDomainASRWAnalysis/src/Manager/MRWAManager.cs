@@ -123,14 +123,15 @@ namespace SelnoTix.Domain.ASRWAnalysis.Manager
                     return fqdn;
                 }
                 var domainName = IPGlobalProperties.GetIPGlobalProperties().DomainName;
-                fqdn = Dns.GetHostName();
+                var hostName = Dns.GetHostName();
                 // The domain is appended only when the host name lacks it, e.g. host "ws01" and
                 // domain "corp.local" give "ws01.corp.local". An empty domain name is contained in
                 // any string, so the host name is then kept as is.
-                if (!fqdn.Contains(domainName))
+                if (!hostName.Contains(domainName))
                 {
-                    fqdn = fqdn + "." + domainName;
+                    hostName = hostName + "." + domainName;
                 }
+                fqdn = hostName;
                 return fqdn;
             }
 
