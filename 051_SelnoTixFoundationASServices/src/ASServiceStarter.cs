@@ -43,8 +43,8 @@ namespace SelnoTix.Foundation.ASServices
                     x.Service(
                         (ServiceConfigurator<T> s) =>
                         {
-                            // A start failure is only logged at debug level and not rethrown, so
-                            // the host still reports the service as started.
+                            // A start failure is logged and rethrown, so the host does not
+                            // report the service as started.
                             s.WhenStarted((T b) =>
                             {
                                 try
@@ -53,7 +53,8 @@ namespace SelnoTix.Foundation.ASServices
                                 }
                                 catch (Exception ex)
                                 {
-                                    log.Debug("Exception during start", ex);
+                                    log.CriticalError("Exception during start", ex);
+                                    throw;
                                 }
                             });
                             s.WhenStopped((T b) =>
