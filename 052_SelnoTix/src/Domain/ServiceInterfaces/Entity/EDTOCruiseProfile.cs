@@ -4,9 +4,9 @@ using System.Runtime.Serialization;
 namespace SelnoTix.Domain.ServiceInterfaces.Entity
 {
 	/// <summary>
-	/// The contract name duplicates the cargo list's name, so both share one wire name.
+	/// The contract name is the type's own name, distinct from the cargo list's wire name.
 	/// </summary>
-	[DataContract(Name = "CargoCompartmentList")]
+	[DataContract(Name = "EDTOCruiseProfile")]
 	public class EDTOCruiseProfile
 	{
 		[DataMember]
