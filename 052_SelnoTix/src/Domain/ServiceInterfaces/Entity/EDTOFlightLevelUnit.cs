@@ -12,9 +12,11 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         [EnumMember]
         PlainAltitude,
         /// <summary>
-        /// These two lack EnumMember, so serializing either value fails under this data contract.
+        /// These two express levels in metric units.
         /// </summary>
+        [EnumMember]
         StandardMetricLevel,
+        [EnumMember]
         PlaintAltitude_M,
         // 116's ICAO unit letters, off the wire.
         F = FlightLevel,
