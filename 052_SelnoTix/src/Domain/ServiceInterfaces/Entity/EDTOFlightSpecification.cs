@@ -151,8 +151,9 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
                 }
                 else if (this.Aircraft.TrueAirSpeed.Unit == SpeedUnit.Mach)
                 {
-                    // A Mach value is formatted as written, so 82 becomes M082, but 0.82 becomes
-                    // M.82.
+                    // A Mach value is formatted in hundredths, so both 82 and 0.82 become M082.
+                    if (_doubleVal % 1 != 0)
+                        _doubleVal = Math.Round(_doubleVal * 100);
                     result = $"000{_doubleVal.ToString(CultureInfo.InvariantCulture)}";
                     result = $"M{result.Substring(result.Length - 3)}";
                 }
