@@ -187,7 +187,7 @@ namespace SelnoTix.UIUtilities
 
         public static readonly DependencyProperty ShowShouldIncludeVFRAirportsProperty =
             DependencyProperty.Register("ShowShouldIncludeVFRAirports", typeof(bool), typeof(ASAirportSelector2),
-            new PropertyMetadata(false, ShouldIncludeVFRAirportsChanged));
+            new PropertyMetadata(false));
 
         public static readonly DependencyProperty ShouldIncludeBelowMinReqRwyLengthAirportsProperty =
             DependencyProperty.Register("ShouldIncludeBelowMinReqRwyLengthAirports", typeof(bool), typeof(ASAirportSelector2),
@@ -195,7 +195,7 @@ namespace SelnoTix.UIUtilities
 
         public static readonly DependencyProperty ShowShouldIncludeBelowMinReqRwyLengthAirportsProperty =
             DependencyProperty.Register("ShowShouldIncludeBelowMinReqRwyLengthAirports", typeof(bool), typeof(ASAirportSelector2),
-            new FrameworkPropertyMetadata(null));
+            new FrameworkPropertyMetadata(false));
 
 #endregion //Dependency Properties
         private ScrollViewer listBoxScrollViewer;
@@ -222,18 +222,21 @@ namespace SelnoTix.UIUtilities
             // click, or similar.
             extendedAirportInfoBox.Visibility = Visibility.Hidden;
             Loaded += new RoutedEventHandler(ASAirportSelector2_Loaded);
+            registerEventHandlers();
 
         }
 
         private void extendedAirportInfoButton_Click(object sender, RoutedEventArgs e)
         {
             // The panel button commits whatever is highlighted in the list.
-            this.SelectAirport((NewAirportDisplayItem)listBox.SelectedItem);
+            if (listBox.SelectedItem is NewAirportDisplayItem airportItem)
+            {
+                this.SelectAirport(airportItem);
+            }
         }
 
         void ASAirportSelector2_Loaded(object sender, RoutedEventArgs e)
         {
-            registerEventHandlers();
             //not very elegant, but necessary to make sure the listbox section of the popup 
             //has the correct size before the popup is opened
             initialiseExtendedAirportInfoBox();
@@ -283,7 +286,7 @@ namespace SelnoTix.UIUtilities
             {
                 openExtendedAirportBox();
                 txtInput.Focus();
-                if (this.AirportSelectedInListCommand != null)
+                if (this.AirportSelectedInListCommand != null && listBox.SelectedItem is NewAirportDisplayItem)
                 {
                     this.AirportSelectedInListCommand.Execute(listBox.SelectedItem);
                 }
@@ -633,7 +636,7 @@ namespace SelnoTix.UIUtilities
         {
             // When Airports was replaced while the popup was closed, the list is rebuilt now. This
             // also defers forcing the Lazy value until the list is first shown.
-            if (m_shouldUpdateAirportsOnOpen)
+            if (m_shouldUpdateAirportsOnOpen && Airports != null)
             {
                 setListBoxItems();
                 m_shouldUpdateAirportsOnOpen = false;
