@@ -29,7 +29,7 @@ namespace SelnoTix.UIUtilities
         }
 
         /// <summary>
-        /// Eight characters are split by culture. A short date pattern starting with "mm" reads
+        /// Eight characters are split by culture. A short date pattern starting with "m" reads
         /// MMDDYYYY; any other pattern reads DDMMYYYY. For example, "24121990" becomes 24 Dec 1990
         /// in a day-first culture. Other lengths are left untouched.
         /// </summary>
@@ -40,7 +40,7 @@ namespace SelnoTix.UIUtilities
             {
 
                 string dayString, monthString, yearString;
-                if (DateTimeFormatInfo.CurrentInfo.ShortDatePattern.ToLower().StartsWith("mm"))
+                if (DateTimeFormatInfo.CurrentInfo.ShortDatePattern.ToLowerInvariant().StartsWith("m", StringComparison.Ordinal))
                 {
                     monthString = enteredText.Substring(0, 2);
                     dayString = enteredText.Substring(2, 2);
