@@ -175,6 +175,8 @@ namespace SelnoTix.UIUtilities.ASDaysOfOperation
             if (cb == null)
                 return;
 
+            SetIsChecked(this.Days, cb, dayIndex);
+
             var dayIndexAsChar = char.Parse((dayIndex + 1).ToString(CultureInfo.InvariantCulture));
             cb.Checked += (sender, args) =>
             {
