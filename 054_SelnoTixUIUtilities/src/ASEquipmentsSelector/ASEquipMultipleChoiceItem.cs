@@ -22,12 +22,14 @@ namespace SelnoTix.UIUtilities.ASEquipmentsSelector
                 {
                     this.isSelected = value;
                     // Deselecting the parent clears every choice. Selecting it when zero or
-                    // several choices are set forces the first choice on, but any other choices
-                    // that were set stay set.
+                    // several choices are set forces the first choice on and clears the others.
                     if(!value && this.RadioButtonChoices != null)
                         this.RadioButtonChoices.ToList().ForEach(e =>  e.IsSelected = false);
                     else if(this.RadioButtonChoices != null && this.RadioButtonChoices.Any() && this.RadioButtonChoices.Where(e => e.IsSelected).Count() != 1)
-                        this.RadioButtonChoices.First().IsSelected = true;
+                    {
+                        var first = this.RadioButtonChoices.First();
+                        this.RadioButtonChoices.ToList().ForEach(e => e.IsSelected = e == first);
+                    }
                     
                     this.RaisePropertyChanged(() => IsSelected);
 
