@@ -155,6 +155,8 @@ namespace SelnoTix.UIUtilities.ASEquipmentsSelector
                                 {
                                     checkBoxMatrix[nbourColKey].Last().Value.Focus();
                                 }
+
+                                candidateCbItem = item;
                             }
                         }
                     }
