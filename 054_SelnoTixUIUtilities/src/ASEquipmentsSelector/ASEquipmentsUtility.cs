@@ -168,6 +168,7 @@ namespace SelnoTix.UIUtilities.ASEquipmentsSelector
             else
             {
                 equipments.ToList().ForEach(e => e.IsSelected = false);
+                isNoEquipChecked = false;
             }
 
             return true;
