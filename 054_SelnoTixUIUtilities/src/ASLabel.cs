@@ -58,7 +58,7 @@ namespace SelnoTix.UIUtilities
         /// </summary>
         protected override Size MeasureOverride(Size constraint)
         {
-            if (this.canFitLongText(constraint))
+            if (this.isShowingShortText && this.canFitLongText(constraint))
             {
                 this.setLongText();
             }
@@ -139,7 +139,7 @@ namespace SelnoTix.UIUtilities
                     this.setShortText();
                 }
             }
-            else
+            else if (this.isShowingShortText)
             {
                 this.setLongText();
             }
