@@ -30,12 +30,14 @@ namespace SelnoTix.UIUtilities.ASMultiProgressBar {
         /// module.
         /// </summary>
         public static bool StartManualIndeterminateLoad(string id, string labelText, Guid moduleGuid) {
-            if (Instance.HasLoadName(id, moduleGuid)) {
-                return false;
+            lock (Instance.m_itemsLock) {
+                if (Instance.HasLoadName(id, moduleGuid)) {
+                    return false;
+                }
+                var hm = new ASIndeterminateProgressItem(id, labelText, moduleGuid);
+                Instance.InsertProgressItem(hm);
+                return true;
             }
-            var hm = new ASIndeterminateProgressItem(id, labelText, moduleGuid);
-            Instance.InsertProgressItem(hm);
-            return true;
         }
 
         /// <summary>
