@@ -40,6 +40,15 @@ namespace SelnoTix.UIUtilities.ASMultiProgressBar {
             }
             m_progressItemsQueue = new System.Collections.Generic.Queue<ASProgressItem>();
             initTimer();
+            Unloaded += (s, e) => {
+                if (ItemsSource is INotifyCollectionChanged observableItemsSource) {
+                    observableItemsSource.CollectionChanged -= handleCollectionChanged;
+                }
+                lock (m_timerLock) {
+                    m_changeTimer.Stop();
+                }
+            };
+            Loaded += (s, e) => UpdateItems();
         }
 
         private void initTimer() {
@@ -216,6 +225,9 @@ namespace SelnoTix.UIUtilities.ASMultiProgressBar {
         private static void ItemsSourceChanged(DependencyObject d, DependencyPropertyChangedEventArgs e) {
             var control = d as ASMultiProgressBar;
             if (control != null) {
+                if (e.OldValue is INotifyCollectionChanged oldItemsSource) {
+                    oldItemsSource.CollectionChanged -= control.handleCollectionChanged;
+                }
                 control.UpdateItems();
             }
         }
