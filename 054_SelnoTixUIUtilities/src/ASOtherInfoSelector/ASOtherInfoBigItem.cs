@@ -6,10 +6,9 @@ namespace SelnoTix.UIUtilities.ASOtherInfoSelector
     public class ASOtherInfoBigItem : ASOtherInfoItem
     {
         /// <summary>
-        /// Hides rather than overrides Clone, so calls through an ASOtherInfoItem reference build a
-        /// plain ASOtherInfoItem, not this type.
+        /// Overrides Clone, so calls through an ASOtherInfoItem reference also build this type.
         /// </summary>
-        public new ASOtherInfoBigItem Clone()
+        public override ASOtherInfoItem Clone()
         {
             return new ASOtherInfoBigItem
             {
