@@ -315,10 +315,10 @@ namespace SelnoTix.UIUtilities.ASOtherInfoSelector
                         {
                             if (rmk != null)
                             {
-                                concatenatedItems += rmk.ToString();
+                                concatenatedItems += (item != rmk ? " " : "") + rmk.ToString();
                             }
                         }
-                        else
+                        else if (item != rmk)
                         {
                             concatenatedItems += " ";
                         }
@@ -605,6 +605,7 @@ namespace SelnoTix.UIUtilities.ASOtherInfoSelector
                                     {
                                         checkBoxMatrix[nextColumn].ToArray()[checkboxSetCount - 1].Value.Focus();
                                     }
+                                    nearest = item;
                                 }
                             }
                         }
