@@ -694,13 +694,14 @@ namespace SelnoTix.UIUtilities.ASRibbon
             // added after any contextual tabs already present.
             foreach (var page in instance.m_DefaultPages)
             {
+                ClearBindings(page);
                 instance.Items.Remove(page);
             }
 
             instance.m_DefaultPages.Clear();
 
-            // DefaultPages is passed to ToPages without a null check.
-            var pages = instance.ToPages(instance.DefaultPages);
+            // DefaultPages is passed to ToPages only when it is set.
+            var pages = instance.DefaultPages != null ? instance.ToPages(instance.DefaultPages) : new List<RibbonTab>();
 
             foreach (RibbonTab page in pages)
             {
