@@ -104,7 +104,7 @@ namespace SelnoTix.UIUtilities
         }
 
         /// <summary>
-        /// The mouse is captured only when opening. Closing does nothing here.
+        /// The mouse is captured when opening and released when closing.
         /// </summary>
         public static void OpenStateChanged(DependencyObject d, DependencyPropertyChangedEventArgs args)
         {
@@ -112,6 +112,10 @@ namespace SelnoTix.UIUtilities
             if ((bool)args.NewValue)
             {
                 thisInstance.popUp.CaptureMouse();
+            }
+            else
+            {
+                thisInstance.popUp.ReleaseMouseCapture();
             }
         }
 
@@ -310,13 +314,14 @@ namespace SelnoTix.UIUtilities
             {
                 this.valueBox.Text = "0000";
                 this.valueLabel.Text = "0000";
+                this.requireUpdate = false;
             }
             if (DefaultUnit == null)
             {
                 // Assigning DefaultUnit re-enters DefaultUnitChanged, which calls RefreshBox again
                 // when Value is non-null. That pass finds DefaultUnit set and does not recurse
                 // further.
-                DefaultUnit = "????";
+                this.SetCurrentValue(DefaultUnitProperty, "????");
             }
             this.unitAbbreviationTextBlock.Text = DefaultUnit;
 
