@@ -136,7 +136,8 @@ namespace SelnoTix.UIUtilities {
         }
 
         /// <summary>
-        /// A null time leaves Text as it is. Otherwise the time is written as zero-padded hours and
+        /// A null time shows EmptyText while the box is unfocused and otherwise leaves Text as it is.
+        /// A time is written as zero-padded hours and
         /// minutes, e.g. 9 h 5 min gives "09:05". Days and seconds are dropped.
         /// </summary>
         protected void syncTextToTime( TimeSpan? timeToSet ) {
@@ -154,6 +155,8 @@ namespace SelnoTix.UIUtilities {
                     minutes = timeSpan.Minutes.ToString();
                 }
                 Text = hours + ":" + minutes;
+            } else if (timeToSet == null && !IsFocused) {
+                showEmptyText();
             }
         }
 
