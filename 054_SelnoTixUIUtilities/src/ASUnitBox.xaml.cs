@@ -53,6 +53,8 @@ namespace SelnoTix.UIUtilities {
             ASUnitBox box = (ASUnitBox)d;
             if((bool)args.NewValue) {
                 box.popUp.CaptureMouse();
+            } else {
+                box.popUp.ReleaseMouseCapture();
             }
         }
 
@@ -118,6 +120,10 @@ namespace SelnoTix.UIUtilities {
             double value;
             // A plain number is taken in the current unit, e.g. "12.5" with a Kilogram default
             // gives 12.5 kg. The number is parsed with the current culture.
+            if (getCurrentlyUsedUnit() == null) {
+                requireUpdate = false;
+                return;
+            }
             if (double.TryParse(text, out value)) {
                 var unitToUse = getCurrentlyUsedUnit();
                 Value = unitToUse.CreateMeasurement(value);
