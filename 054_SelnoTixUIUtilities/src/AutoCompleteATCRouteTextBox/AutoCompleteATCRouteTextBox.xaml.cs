@@ -18,11 +18,19 @@ namespace SelnoTix.UIUtilities.AutoCompleteATCRouteTextBox
     public partial class AutoCompleteATCRouteTextBox : TextBox
     {
         #region Dependency properties
-        public static readonly DependencyProperty RouteParserProperty = DependencyProperty.Register("RouteParser", typeof(IATCRouteResolver), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null));
-        public static readonly DependencyProperty DepartureAirportProperty = DependencyProperty.Register("DepartureAirport", typeof(IAirport), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null));
-        public static readonly DependencyProperty DestinationAirportProperty = DependencyProperty.Register("DestinationAirport", typeof(IAirport), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null));
-        public static readonly DependencyProperty FlightlevelProperty = DependencyProperty.Register("Flightlevel", typeof(int), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(0));
-        public static readonly DependencyProperty FlightRulesProperty = DependencyProperty.Register("FlightRules", typeof(IEFlightRules), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null));
+        public static readonly DependencyProperty RouteParserProperty = DependencyProperty.Register("RouteParser", typeof(IATCRouteResolver), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null, OnRouteContextChanged));
+        public static readonly DependencyProperty DepartureAirportProperty = DependencyProperty.Register("DepartureAirport", typeof(IAirport), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null, OnRouteContextChanged));
+        public static readonly DependencyProperty DestinationAirportProperty = DependencyProperty.Register("DestinationAirport", typeof(IAirport), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null, OnRouteContextChanged));
+        public static readonly DependencyProperty FlightlevelProperty = DependencyProperty.Register("Flightlevel", typeof(int), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(0, OnRouteContextChanged));
+        public static readonly DependencyProperty FlightRulesProperty = DependencyProperty.Register("FlightRules", typeof(IEFlightRules), typeof(AutoCompleteATCRouteTextBox), new PropertyMetadata(null, OnRouteContextChanged));
+
+        private static void OnRouteContextChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            if (d is AutoCompleteATCRouteTextBox box)
+            {
+                box.m_AtcRouteStringHelper = null;
+            }
+        }
         #endregion
 
         #region Struct/private variables
@@ -267,6 +275,7 @@ namespace SelnoTix.UIUtilities.AutoCompleteATCRouteTextBox
         /// </summary>
         protected override void OnTextChanged(System.Windows.Controls.TextChangedEventArgs e)
         {
+            base.OnTextChanged(e);
             if (!_loaded) return;
             try
             {
@@ -354,8 +363,8 @@ namespace SelnoTix.UIUtilities.AutoCompleteATCRouteTextBox
         {
             get
             {
-                // The helper is rebuilt only when missing or invalid; changes to the route parser,
-                // airports, level or rules do not replace a valid one.
+                // The helper is rebuilt when missing or invalid; changes to the route parser,
+                // airports, level or rules discard the current one.
                 if (m_AtcRouteStringHelper == null || m_AtcRouteStringHelper.IsValid == false)
                 {
                     m_AtcRouteStringHelper = new ATCRouteStringHelper(
