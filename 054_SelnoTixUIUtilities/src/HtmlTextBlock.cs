@@ -28,8 +28,8 @@ namespace SelnoTix.UIUtilities {
             control.Inlines.Clear();
             QuickZip.MiniHtml2.HtmlTagTree rootTag = new QuickZip.MiniHtml2.HtmlTagTree();
             HtmlParser parser = new HtmlParser( rootTag );
-            // A null value makes StringReader throw ArgumentNullException.
-            parser.Parse( new StringReader( e.NewValue as string ) );
+            // A null value is parsed as empty markup.
+            parser.Parse( new StringReader( e.NewValue as string ?? string.Empty ) );
             HtmlUpdater updater = new HtmlUpdater( control );
             updater.Update( rootTag );
         }
