@@ -116,6 +116,7 @@ namespace SelnoTix.UIUtilities.NavCycleSelector
 
 		private void ASNavCycleSelector_Loaded(object sender, RoutedEventArgs e)
 		{
+			Loaded -= ASNavCycleSelector_Loaded;
 			registerEventHandlers();
 		}
 
@@ -242,7 +243,7 @@ namespace SelnoTix.UIUtilities.NavCycleSelector
 		/// </summary>
 		private void OpenList()
 		{
-			if (m_shouldUpdateNavCyclesOnOpen)
+			if (m_shouldUpdateNavCyclesOnOpen && NavCycles != null)
 			{
 				SetListBoxItems();
 				m_shouldUpdateNavCyclesOnOpen = false;
