@@ -61,6 +61,14 @@ namespace SelnoTix.UIUtilities.Preview_Control
 		public static void PreviewItemsChanged(DependencyObject sender, DependencyPropertyChangedEventArgs args)
 		{
 			ASPreviewControl aSPreviewControl = sender as ASPreviewControl;
+			if (args.OldValue is IEnumerable<IPreviewItem> oldItems)
+			{
+				foreach (IPreviewItem oldItem in oldItems)
+				{
+					oldItem.PropertyChanged -= item_PropertyChanged;
+					oldItem.NewDataAvailable -= item_NewDataAvailable;
+				}
+			}
 			if (sender != null && aSPreviewControl.PreviewItems != null)
 			{
 				foreach (IPreviewItem previewItem2 in aSPreviewControl.PreviewItems)
@@ -145,7 +153,10 @@ namespace SelnoTix.UIUtilities.Preview_Control
 			{
 				DispatcherHelper.UIDispatcher.BeginInvoke((Action)delegate
 				{
-					preview.UIElement = preview.GenerateUIElement();
+					if (preview.UIElement == null)
+					{
+						preview.UIElement = preview.GenerateUIElement();
+					}
 				});
 			}
 			// Every property change on a visible item refreshes it, including the change caused by
