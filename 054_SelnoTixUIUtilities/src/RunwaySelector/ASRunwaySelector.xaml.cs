@@ -99,6 +99,8 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         /// </summary>
         private bool m_shouldUpdateRunwaysOnOpen;
 
+        private bool m_AreEventHandlersRegistered;
+
 
         public ASRunwaySelector()
         {
@@ -112,7 +114,11 @@ namespace SelnoTix.UIUtilities.RunwaySelector
 
         private void ASRunwaySelector_Loaded(object sender, RoutedEventArgs e)
         {
-            registerEventHandlers();
+            if (!m_AreEventHandlersRegistered)
+            {
+                registerEventHandlers();
+                m_AreEventHandlersRegistered = true;
+            }
             InitializeListBoxScrollFunctionality();
             InitialiseExtendedRunwayInfoBox();
         }
@@ -340,7 +346,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         private void SelectPreviousItem()
         {
             // Stops at the first item, which stays selected.
-            if (listBox.SelectedIndex == 0)
+            if (listBox.SelectedIndex <= 0)
             {
                 return;
             }
@@ -359,6 +365,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         {
             extendedRunwayInfoBox.Visibility = Visibility.Visible;
             m_IsExtendedRunwayInfoBoxOpen = true;
+            ProcedureListBoxSourceItems = null;
 
             // Procedures are only requested when the runway and its airport are set.
             var item = listBox.SelectedItem as RunwayDisplayItem;
@@ -384,9 +391,12 @@ namespace SelnoTix.UIUtilities.RunwaySelector
                 // ProcedureList changes.
                 if (e.PropertyName.Equals("ProcedureList", StringComparison.CurrentCultureIgnoreCase))
                 {
-                    SetProcedureListBoxItems(item);
                     item.PropertyChanged -= SelectedRunwayPropertyChanged;
-                    IsUpdatingProcedureList = false;
+                    if (ReferenceEquals(item, listBox.SelectedItem))
+                    {
+                        SetProcedureListBoxItems(item);
+                        IsUpdatingProcedureList = false;
+                    }
                 }
             }));
         }
@@ -505,7 +515,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         }
 
         /// <summary>
-        /// A null Runways is ignored. An open list is rebuilt at once, and a closed one is marked
+        /// A null Runways cancels any pending rebuild and is otherwise ignored. An open list is rebuilt at once, and a closed one is marked
         /// for rebuild on the next OpenList.
         /// </summary>
         private static void RunwaysChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
@@ -513,6 +523,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
             var selector = (ASRunwaySelector)d;
             if (selector.Runways == null)
             {
+                selector.m_shouldUpdateRunwaysOnOpen = false;
                 return;
             }
 
