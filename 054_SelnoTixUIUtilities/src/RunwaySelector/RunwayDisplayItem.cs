@@ -29,6 +29,7 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         private Func<IEnumerable<SidStarWrapper>> ProcedureListDelegate;
         private Func<Dictionary<string, List<string>>> NoUseProcedureListDelegate;
         private readonly object m_ProcedureDataLock = new object();
+        private readonly object m_ProcedureUpdateLock = new object();
 
         public void SetProcedureListDelegate(Func<IEnumerable<SidStarWrapper>> procedureListDelegate)
         {
@@ -108,8 +109,8 @@ namespace SelnoTix.UIUtilities.RunwaySelector
         #endregion
 
         /// <summary>
-        /// Returns as soon as the task has started; the lock covers only the start, so the updates
-        /// of two calls can run at the same time.
+        /// Returns as soon as the task has started; the updates of two calls run one after the
+        /// other.
         /// </summary>
         public void UpdateProcedureDataAsync()
         {
@@ -128,8 +129,11 @@ namespace SelnoTix.UIUtilities.RunwaySelector
                 // If either delegate is unset or throws, the exception is only logged at debug
                 // level and no change is raised, and ProcedureList may already hold the new value
                 // while NoUseProcedureList keeps the old one.
-                ProcedureList = ProcedureListDelegate();
-                NoUseProcedureList = NoUseProcedureListDelegate();
+                lock (m_ProcedureUpdateLock)
+                {
+                    ProcedureList = ProcedureListDelegate();
+                    NoUseProcedureList = NoUseProcedureListDelegate();
+                }
                 // Only ProcedureList is announced, and on the background thread; listeners should
                 // read NoUseProcedureList when it fires, since that property raises nothing of its
                 // own.
