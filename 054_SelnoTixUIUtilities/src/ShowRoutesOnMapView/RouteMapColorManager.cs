@@ -22,6 +22,11 @@ namespace SelnoTix.UIUtilities.ShowRoutesOnMapView
         private static Dictionary<int, string> m_ColorCollection;
 
         private static Dictionary<int, string> m_ForegroundColorCollection;
+
+        /// <summary>
+        /// One shared generator, used only under m_ColorCollection_LockObject.
+        /// </summary>
+        private static readonly Random m_Random = new Random();
         #endregion
 
         #region Methods
@@ -196,10 +201,8 @@ namespace SelnoTix.UIUtilities.ShowRoutesOnMapView
                     m_ForegroundColorCollection = CreateForegroundColors();
                 }
 
-                // Any index not already present produces a new random colour every time it is
-                // requested, because the new colour is stored under max key + 1 and not under the
-                // requested index. For example, asking for 150 with keys 0..99 stores the colour
-                // at 100, and asking for 150 again generates another colour.
+                // Any index not already present gets a new random colour, stored under the
+                // requested index so later requests return the same colour.
                 if (m_ColorCollection.ContainsKey(index))
                 {
                     return (Color)ColorConverter.ConvertFromString(m_ColorCollection[index]);
@@ -214,10 +217,7 @@ namespace SelnoTix.UIUtilities.ShowRoutesOnMapView
                     color = ColorGenerator();
                 }
 
-                int maxIndex = m_ColorCollection.Keys.Max();
-                int newIndex = maxIndex + 1;
-
-                m_ColorCollection.Add(newIndex, color.ToString());
+                m_ColorCollection.Add(index, color.ToString());
 
                 return color;
             }
@@ -251,19 +251,18 @@ namespace SelnoTix.UIUtilities.ShowRoutesOnMapView
 
         private static int GetNextRed()
         {
-            // A new Random per call, so the three calls for one colour can share the same
-            // time-based seed.
-            return new Random().Next(255);
+            // One shared Random, so the three calls for one colour draw independent values.
+            return m_Random.Next(255);
         }
 
         private static int GetNextGreen()
         {
-            return new Random().Next(255);
+            return m_Random.Next(255);
         }
 
         private static int GetNextBlue()
         {
-            return new Random().Next(255);
+            return m_Random.Next(255);
         }
 
         #endregion//RandomColor
