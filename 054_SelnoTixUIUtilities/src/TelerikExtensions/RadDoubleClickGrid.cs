@@ -126,6 +126,10 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
             {
                 args.Cancel = true;
             }
+            else
+            {
+                base.OnSelectionChanging(args);
+            }
         }
 
         #endregion Methods
