@@ -41,7 +41,7 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
             // not collapse the row.
             var details = src.ParentOfType<DetailsPresenter>();
             var row = src.ParentOfType<GridViewRow>();
-            if (row != null && details == null)
+            if (EnableExpansionOnClick && row != null && details == null)
             {
                 if (EnableMultipleExpansions)
                 {
@@ -82,7 +82,7 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
         #endregion
         #region Dependency Properties
         /// <summary>
-        /// Registered with a default of true but not read by the click handler.
+        /// Registered with a default of true and read by the click handler.
         /// </summary>
         public static readonly DependencyProperty EnableExpansionOnClickProperty = DependencyProperty.Register(
     "EnableExpansionOnClick", typeof(bool), typeof(RadExternalSelectGridView), new UIPropertyMetadata(true));
