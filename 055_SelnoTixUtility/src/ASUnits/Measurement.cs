@@ -84,6 +84,13 @@ namespace SelnoTix.Utility.ASUnits
         return false;
 
       measure = measurementUnit.CreateMeasurement(dMeasureValue);
+      // A unit interface (ILengthUnit) names the kind asked for; a concrete unit class, as the unit
+      // box passes, takes any unit as before.
+      if ((UnitType != null) && UnitType.IsInterface && !UnitType.IsInstanceOfType(measurementUnit))
+      {
+        measure = null;
+        return false;
+      }
       return true;
     }
 
@@ -152,9 +159,9 @@ namespace SelnoTix.Utility.ASUnits
 
       string doubleValue = groups["NumberPart"].Value;
       // With a culture, thousands separators, exponents and surrounding white space are accepted.
-      // Without one, double.TryParse uses the current culture, not the invariant ","/"." defaults
+      // Without one, double.TryParse uses the invariant culture, matching the ","/"." defaults
       // that the regex was built with.
-      if (String.IsNullOrEmpty(doubleValue) || (culture != null) && !double.TryParse(doubleValue, System.Globalization.NumberStyles.AllowDecimalPoint | System.Globalization.NumberStyles.AllowExponent | System.Globalization.NumberStyles.AllowLeadingSign | System.Globalization.NumberStyles.AllowLeadingWhite | System.Globalization.NumberStyles.AllowThousands | System.Globalization.NumberStyles.AllowTrailingWhite, culture.NumberFormat, out measurementValue) || (culture == null) && !double.TryParse(doubleValue, out measurementValue))
+      if (String.IsNullOrEmpty(doubleValue) || (culture != null) && !double.TryParse(doubleValue, System.Globalization.NumberStyles.AllowDecimalPoint | System.Globalization.NumberStyles.AllowExponent | System.Globalization.NumberStyles.AllowLeadingSign | System.Globalization.NumberStyles.AllowLeadingWhite | System.Globalization.NumberStyles.AllowThousands | System.Globalization.NumberStyles.AllowTrailingWhite, culture.NumberFormat, out measurementValue) || (culture == null) && !double.TryParse(doubleValue, System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out measurementValue))
         return false;
       return true;
     }
