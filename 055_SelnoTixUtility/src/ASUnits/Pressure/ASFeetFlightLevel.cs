@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using SelnoTix.Utility.ASUnits;
 
@@ -98,14 +99,20 @@ namespace SelnoTix.Utility.ASUnits.Pressure
                     feet = MaxValue;
                     break;
                 // The digits are a metric level; "M1010" maps to FL331. A number that is not a key
-                // of the standard table throws KeyNotFoundException instead of returning false.
+                // of the standard table leaves feet unset, so parsing fails.
                 case "M": // Metric Flight Level
                     if (hasVal)
-                        feet = ASMetricFlightLevel.ConvertMetricLevelToFeetLevel(val);
+                    {
+                        try { feet = ASMetricFlightLevel.ConvertMetricLevelToFeetLevel(val); }
+                        catch (KeyNotFoundException) { }
+                    }
                     break;
                 case "S": // Metric (alias)
                     if (hasVal)
-                        feet = ASMetricFlightLevel.ConvertMetricLevelToFeetLevel(val);
+                    {
+                        try { feet = ASMetricFlightLevel.ConvertMetricLevelToFeetLevel(val); }
+                        catch (KeyNotFoundException) { }
+                    }
                     break;
                 case "F": // Flight Level
                     if (hasVal)
