@@ -48,7 +48,7 @@ namespace SelnoTix.Utility.ASUnits.Pressure
             {
                 if (value < 0)
                 {
-                    String msg = String.Format(TextResources.ERR_ILLEGAL_FLIGHTLEVEL + " ({0})", this.BaseValue);
+                    String msg = String.Format(TextResources.ERR_ILLEGAL_FLIGHTLEVEL + " ({0})", value);
                     throw new ArgumentException(msg);
                 }
                 base.BaseValue = value * 100.0;
