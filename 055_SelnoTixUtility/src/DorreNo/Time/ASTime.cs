@@ -86,9 +86,9 @@ namespace SelnoTix.Utility.ASUnits.Time
 
         public System.TimeSpan AsTimeSpan()
         {
-            // The cast to int truncates fractions of a second: 1.9 s becomes 1 s. Values beyond
-            // the int range overflow.
-            return new TimeSpan(0, 0, (int)In<Second>());
+            // Fractions of a second are kept: 1.9 s stays 1.9 s. Values beyond the TimeSpan
+            // range throw.
+            return TimeSpan.FromTicks(checked((long)(In<Second>() * TimeSpan.TicksPerSecond)));
         }
 
         public TimeSpan TimeSpan { get { return AsTimeSpan(); } }
