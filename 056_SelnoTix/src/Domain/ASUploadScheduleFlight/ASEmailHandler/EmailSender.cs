@@ -117,8 +117,8 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.ASEmailHandler
 			}
 			
 			_user = user;
-			// Without a user there is no settings path, so no mail is sent, and SendEmail still
-			// reads _user while building and logging the message.
+			// Without a user there is no settings path, so no mail is sent; SendEmail still logs
+			// the attempt.
 			if (_user != null)
 			{
 				_settingPath = Path.Combine(_user.CurrentAccount.Path.ToString(), @"Configuration");
@@ -188,7 +188,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.ASEmailHandler
 			StringBuilder sb = new StringBuilder();
 			sb.AppendLine(firstLineText);
 			sb.AppendLine("-------------------------------------------------------");
-			sb.AppendLine(string.Format("User:          {0}", string.IsNullOrEmpty(_user.UserName.UserName) ? "<Empty>" : _user.UserName.UserName));
+			sb.AppendLine(string.Format("User:          {0}", string.IsNullOrEmpty(_user?.UserName.UserName) ? "<Empty>" : _user.UserName.UserName));
 			sb.AppendLine(string.Format("ToAddress:     {0}", string.IsNullOrEmpty(toAddr) ? "<Empty>" : toAddr));
 			sb.AppendLine(string.Format("ReturnAddress: {0}", string.IsNullOrEmpty(returnAddr) ? "<Empty>" : returnAddr));
 			sb.AppendLine("-------------------------------------------------------");
@@ -217,7 +217,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.ASEmailHandler
 			// The time is UTC in day-month-year order.
 			sb.AppendLine(string.Format("** Time: {0}", DateTime.UtcNow.ToString("dd-MM-yyyy HH:mm:ss")));
 			sb.AppendLine(string.Format("** Machine Name: {0}", Dns.GetHostName()));
-			sb.AppendLine(string.Format("** PPSName: {0}", _user.CurrentAccount.Name));
+			sb.AppendLine(string.Format("** PPSName: {0}", _user?.CurrentAccount.Name));
 			sb.AppendLine(@"");
 			sb.AppendLine(string.IsNullOrEmpty(reasonToMessage) ? "N/A" : reasonToMessage);
 
