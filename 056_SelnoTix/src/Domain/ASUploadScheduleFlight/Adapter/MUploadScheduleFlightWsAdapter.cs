@@ -309,7 +309,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
 
         /// <summary>
         /// Builds the next-leg line. The fields are STD date (yyyyMMdd), STD time and STA time
-        /// (HHmm), flight number, five airports, crew codes, fifteen empty fields, passenger
+        /// (HHmm), flight number, five airports, ten crew codes, fourteen empty fields, passenger
         /// counts, and then the crew-plan figures. The receiver reads fields by position, so
         /// adding, removing or reordering any of them shifts every field after it.
         /// </summary>
@@ -328,9 +328,9 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
             strFlightInfo.AppendFormat("{0};", schFlight.CommercialFlightNumber); //string  FLT
             strFlightInfo.AppendFormat("{0};", GetAirports(schFlight)); //ADEP;ADEST;ALTN1 ;ALTN2 ;DALTN
             strFlightInfo.AppendFormat("{0};", GetCrew(schFlight)); //PIC; COP
-            // Fifteen semicolons, which emit empty positional fields in place of the catalogue and
+            // Fourteen semicolons, which emit empty positional fields in place of the catalogue and
             // seat columns.
-            strFlightInfo.AppendFormat("{0}", ";;;;;;;;;;;;;;;"); 
+            strFlightInfo.AppendFormat("{0}", ";;;;;;;;;;;;;;"); 
 
             //CATALOG_CODE;SEATS;DEADHEAD_SEATS;MALE;FEMALE;CHILD;INFANTS
             strFlightInfo.AppendFormat("{0};", GetPax(schFlight)); //PAX;MALE;FEMALE;CHILD;INFANT;ADULT
@@ -440,11 +440,11 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
                 }
             }
 
-            // The values are appended in this order: flight level, duration, duration fuel, max
-            // fuel, min fuel, actual fuel, gain/loss, route name. Each one is followed by a
+            // The values are appended in this order: flight level, duration, duration fuel, min
+            // fuel, max fuel, actual fuel, gain/loss, route name. Each one is followed by a
             // semicolon.
             strFlightInfo.AppendFormat("{0};{1};{2};{3};{4};{5};{6};{7};",
-                flightLevel, duration, durationFuel, maxFuel, minFuel, actualFuel, gainLoss, routeName); // FL,DESTMIN,DESTBFUEL,DESTMINFUEL,DESTMAXFUEL,DESTACTFUEL,DESTGL,ROUTKEY; //, REGISTRATION_TYPE;REPORTING_POINT;REPORTING_POINT_CREW;REPORTING_POINT_PAX;REPORTING_POINT_OTMS
+                flightLevel, duration, durationFuel, minFuel, maxFuel, actualFuel, gainLoss, routeName); // FL,DESTMIN,DESTBFUEL,DESTMINFUEL,DESTMAXFUEL,DESTACTFUEL,DESTGL,ROUTKEY; //, REGISTRATION_TYPE;REPORTING_POINT;REPORTING_POINT_CREW;REPORTING_POINT_PAX;REPORTING_POINT_OTMS
             return strFlightInfo.ToString();
         }
 
@@ -639,7 +639,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
                 }
             }
 
-            return String.Format("{0};{1};{2};{3};{4};{5};{6};{8};{9}", pic, pilot, acm1, acm2, ca1, ca2, ca3, ca4, ca5, ca6);
+            return String.Format("{0};{1};{2};{3};{4};{5};{6};{7};{8};{9}", pic, pilot, acm1, acm2, ca1, ca2, ca3, ca4, ca5, ca6);
         }
 
         /// <summary>
@@ -667,7 +667,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Adapter
                             }
                     }
 
-                    break;
+                    continue;
                 }
             }
 
