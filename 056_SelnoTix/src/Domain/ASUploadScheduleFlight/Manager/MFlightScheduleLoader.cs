@@ -756,7 +756,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                         break;
                     case ELoadTypes.Payload:
                         loadType = new EPayloadType();
-                        flightSpec.PayLoad = ASMass.Create<Pound>(0);
+                        flightSpec.PayLoad = flight.AircraftLoad.Value;
                         break;
                     case ELoadTypes.ZeroFuelMass:
 
