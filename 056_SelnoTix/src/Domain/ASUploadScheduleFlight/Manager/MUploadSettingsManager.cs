@@ -48,6 +48,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
             object uploadFtpRoot   = rk.GetValue("UPLOADSCHEDFTPROOT");
             object uploadWorkRoot  = rk.GetValue("UPLOADSCHEDWORKROOT");
             object uploadSettings  = rk.GetValue("UPLOADSCHEDSETTINGSROOT");
+            rk.Close();
 
             if ((uploadFtpRoot != null && uploadWorkRoot != null) && uploadSettings != null)
             {
