@@ -528,9 +528,8 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
         #endregion
         #region Convert StartItem
         /// <summary>
-        /// Only the point id is copied for every start type; the other fields, including Type, are
-        /// filled only for user-defined waypoints, so all other types keep AutorouteStartItemType's
-        /// default.
+        /// The point id and Type are copied for every start type; the other fields are filled only
+        /// for user-defined waypoints.
         /// </summary>
         private IAutorouteStartItem ConvertStartItem(IAutorouteWrapperStartItem startItem)
         {
@@ -539,7 +538,7 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
                 return null;
             }
 
-            var autorouteStartItem = new AutorouteStartItem { PointId = startItem.PointId };
+            var autorouteStartItem = new AutorouteStartItem { PointId = startItem.PointId, Type = ConvertType(startItem.Type) };
 
             if (startItem.Type == AutorouteWrapperStartItemType.UserDefinedWaypoint)
             {
@@ -548,7 +547,6 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
                 autorouteStartItem.Latitude = startItem.Latitude;
                 autorouteStartItem.Longitude = startItem.Longitude;
                 autorouteStartItem.Name = startItem.Name;
-                autorouteStartItem.Type = ConvertType(startItem.Type);
             }
 
             return autorouteStartItem;
