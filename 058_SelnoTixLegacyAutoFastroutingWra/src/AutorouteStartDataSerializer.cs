@@ -9,6 +9,7 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
+using System.Security;
 using System.Text;
 
 namespace SelnoTix.Legacy.AutoFastroutingWrapper
@@ -84,7 +85,7 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
             sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.PACOTSEndTimeWestBound), autorouteStartData.PACOTSEndTimeWestBound.ToString("u")));
             // Some numbers use the current culture and others the invariant culture, so decimal
             // separators can differ between elements when the culture changes.
-            sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.MaxDistMinBuffer), autorouteStartData.MaxDistMinBuffer.ToString()));
+            sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.MaxDistMinBuffer), autorouteStartData.MaxDistMinBuffer.ToString(CultureInfo.InvariantCulture)));
             sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.StopDistBuffer), autorouteStartData.StopDistBuffer.ToString(CultureInfo.InvariantCulture)));
             sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.StarArrDist), autorouteStartData.StarArrDist.ToString(CultureInfo.InvariantCulture)));
             sb.Append(GetSerializedProperty(nameof(clsAutorouteStartData.ArrDist), autorouteStartData.ArrDist.ToString(CultureInfo.InvariantCulture)));
@@ -215,13 +216,13 @@ namespace SelnoTix.Legacy.AutoFastroutingWrapper
         }
 
         /// <summary>
-        /// Text values are inserted without escaping, so a value holding '&lt;' or '&amp;' makes
-        /// the output malformed XML. A null value gives an empty element.
+        /// Text values are escaped, so a value holding '&lt;' or '&amp;' still gives well-formed
+        /// XML. A null value gives an empty element.
         /// </summary>
         private string GetSerializedProperty(string propertyName, string value)
         {
             var xmlPropertyWrapper = new XmlPropertyWrapper(propertyName);
-            xmlPropertyWrapper.AppendValue(value ?? String.Empty);
+            xmlPropertyWrapper.AppendValue(SecurityElement.Escape(value ?? String.Empty));
             return xmlPropertyWrapper.ToString();
         }
 
