@@ -43,8 +43,8 @@ namespace SelnoTix.Business.Configuration
         /// </summary>
         public static void ResetUserConfiguration(User user)
         {
-            UserConfigurationHasChanged(user);
             UserConfigurationRoots.TryRemove(user.UserName, out var root);
+            UserConfigurationHasChanged(user);
             if (root == null)
                 return;
             
@@ -60,7 +60,15 @@ namespace SelnoTix.Business.Configuration
             _log.Info($"Resolving configuration for {user.UserName}.");
             // The root is reused across evictions of the settings object. Only the
             // Get<PPS8Configuration>() binding is redone, and providers are not rebuilt.
-            return UserConfigurationRoots.GetOrAdd(user.UserName, _ => BuildConfigurationRootForUser(user)).Get<PPS8Configuration>();
+            if (!UserConfigurationRoots.TryGetValue(user.UserName, out var root))
+            {
+                var built = BuildConfigurationRootForUser(user);
+                root = UserConfigurationRoots.GetOrAdd(user.UserName, built);
+                if (!ReferenceEquals(root, built))
+                    foreach (var disposableProvider in built.Providers.OfType<IDisposable>())
+                        disposableProvider.Dispose();
+            }
+            return root.Get<PPS8Configuration>();
         }
 
         /// <summary>
