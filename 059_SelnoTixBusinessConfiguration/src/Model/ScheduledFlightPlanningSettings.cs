@@ -210,9 +210,9 @@ namespace SelnoTix.Business.Configuration.Model
             List<TimeSpan> hoursList = new List<TimeSpan>();
             if (alwaysUpload)
             {
-                // Only the hours component of latestUpload is used, so leftover minutes are
-                // dropped, and 25 hours would give 1.
-                for (int i = latestUpload.Hours; i < earliestUpload.TotalHours; i++)
+                // Only the whole hours of latestUpload are used, so leftover minutes are
+                // dropped.
+                for (int i = (int)latestUpload.TotalHours; i < earliestUpload.TotalHours; i++)
                 {
                     hoursList.Add(TimeSpan.FromHours(i));
                 }
