@@ -455,12 +455,12 @@ namespace SelnoTix.Business.Configuration.Model
 
         /// <summary>
         /// A code only counts when a space follows or precedes it, so a string holding a single
-        /// code with no spaces never matches. The matching is substring based: "NHL " also matches
-        /// inside "NHL2 ". FPLVer must not be null, or this throws.
+        /// code with no spaces never matches. The matching is by whole space-separated codes: "NHL"
+        /// does not match "NHL2". FPLVer must not be null, or this throws.
         /// </summary>
         private bool DoesFPLVerContainCode(StamDataFplVerCodes code)
         {
-            return FPLVer.Contains($"{GetFPLVerCodeName(code)} ") || FPLVer.Contains($" {GetFPLVerCodeName(code)}");
+            return FPLVer.Contains(" ") && FPLVer.Split(' ').Contains(GetFPLVerCodeName(code));
         }
 
         private bool DoesFPLVerContainFMSProviderType(FMSProviderType type)
