@@ -33,7 +33,7 @@ namespace SelnoTix.Business.Configuration.Providers.CorporateDataProvider
 
                                       return (keyValueName , value);
                                   })
-                                  .ToDictionary(a => a.Item1, a => a.Item2);
+                                  .ToDictionary(a => a.Item1, a => a.Item2, StringComparer.OrdinalIgnoreCase);
 
     }
 }
