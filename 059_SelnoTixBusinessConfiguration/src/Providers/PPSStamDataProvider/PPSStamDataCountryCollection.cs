@@ -50,10 +50,12 @@ namespace SelnoTix.Business.Configuration.Providers.PPSStamDataProvider
         public override string ToString()
         {
             var sb = new StringBuilder();
+            var first = true;
             foreach (var value in m_Countries)
             {
-                if (sb.Length == 0)
+                if (first)
                 {
+                    first = false;
                     sb.Append(value);
                 }
                 else
