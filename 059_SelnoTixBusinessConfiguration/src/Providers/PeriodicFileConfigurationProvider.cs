@@ -43,6 +43,7 @@ namespace SelnoTix.Business.Configuration.Providers
         {
             // Immediately trigger a load but after that wait for the defined reload interval to pass
             // Else we immediately trigger 2 reloads.
+            gate.Reset();
             reloadTimer.Change(TimeSpan.Zero, reloadInterval);
             // Hard wait for loading the data: GET has to be available directly
             gate.WaitOne();
@@ -91,8 +92,15 @@ namespace SelnoTix.Business.Configuration.Providers
 
         public void Dispose()
         {
+            if (reloadTimer != null)
+            {
+                using (var timerDisposed = new ManualResetEvent(false))
+                {
+                    if (reloadTimer.Dispose(timerDisposed))
+                        timerDisposed.WaitOne();
+                }
+            }
             gate?.Dispose();
-            reloadTimer?.Dispose();
         }
     }
 }
