@@ -45,13 +45,14 @@ namespace SelnoTix.Business.Configuration.Providers.WebAPISettingsProvider
         {
             // The first check runs at once and then repeats every ReloadInterval. Load blocks
             // until that first attempt signals, whether it succeeded or not.
+            _autoEvent.Reset();
             _stateTimer.Change(TimeSpan.Zero, _options.ReloadInterval);
             // Hard wait for loading the data: GET has to be available directly
             _autoEvent.WaitOne();
         }
 
         /// <summary>
-        /// async void, so an exception after the await is not observed by any caller. The finally
+        /// async void, so an exception after the await is caught and logged here. The finally
         /// still releases Load.
         /// </summary>
         private async void TriggeredReload(object state)
@@ -66,9 +67,19 @@ namespace SelnoTix.Business.Configuration.Providers.WebAPISettingsProvider
                     return;
                 }
             }
+            catch (Exception ex)
+            {
+                _log.Warning($"Settings reload failed: {ex}");
+            }
             finally
             {
-                _autoEvent.Set();
+                try
+                {
+                    _autoEvent.Set();
+                }
+                catch (ObjectDisposedException)
+                {
+                }
             }
         }
 
