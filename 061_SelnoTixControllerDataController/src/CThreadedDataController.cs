@@ -63,9 +63,10 @@ namespace SelnoTix.Controller.DataController
       if (nMilliSecondsTimeout == -1)
         nMilliSecondsTimeout = 10000;
 
-      // Synchronous loading at construction has already finished, so no waiting is needed.
+      // Synchronous loading at construction needs no waiting; initialiseData itself reads data
+      // through here before it has finished.
       if (!m_UseAsyncInit && m_initAtConstruct)
-        return true;
+        return IsInitialised || !hasFinishedInit;
 
       lock (m_VarLock)
       {
@@ -74,7 +75,7 @@ namespace SelnoTix.Controller.DataController
           return false;
 
         if (hasFinishedInit)
-          return true;
+          return IsInitialised;
       }
 
       // if we havent finished init, wait on semaphore until we have.
@@ -83,7 +84,7 @@ namespace SelnoTix.Controller.DataController
       {
         // Put the single count back so that every later waiter also passes.
         m_InitialisationSemaphore.Release();
-        return true;
+        return IsInitialised;
       }
 
       s_Log.Warning("Semaphore access failed");
@@ -103,6 +104,7 @@ namespace SelnoTix.Controller.DataController
         s_Log.Info("Performing sync. init");
         // The return value stays true even if loading fails; IsInitialised carries the outcome.
         IsInitialised = initialiseData();
+        hasFinishedInit = true;
         AfterInitialization();
         return true;
       }
@@ -143,6 +145,12 @@ namespace SelnoTix.Controller.DataController
       try
       {
         IsInitialised = initialiseData();
+      }
+      catch (Exception e)
+      {
+        s_Log.Warning("Background initialisation failed: " + e.Message);
+        IsInitialised = false;
+        return;
       }
       finally
       {
