@@ -75,7 +75,7 @@ namespace SelnoTix.DataEditor.DataReader.Converters
                 }
                 else if (columnDescription.Contains("Extra Fuel Time Spec"))
                 {
-                    return columnDescription.Replace("Extra Fuel Time Spec", extraFuelAlias + " Fuel Time Spec");
+                    return columnDescription.Replace("Extra Fuel Time Spec", extraFuelAlias + " Time Spec");
                 }
             }
             if (tableName.Equals("fuelrules.csv", StringComparison.InvariantCultureIgnoreCase))
