@@ -182,6 +182,10 @@ namespace SelnoTix.DataEditor.DataReader
                 {
                     fuelNameConverter,
                 });
+            if (cscFileContent == null)
+            {
+                return dataSet;
+            }
             // Columns must exist before the descriptions and rules are set, because those setters
             // prepend an entry when the first column is the line number.
             dataSet.CreateDataSetColumns(cscFileContent);
@@ -226,11 +230,11 @@ namespace SelnoTix.DataEditor.DataReader
 
         /// <summary>
         /// The schema is taken from the configuration directory under the data file's name with
-        /// ".csv" replaced by ".csc". Returns null when that file does not exist.
+        /// its extension changed to ".csc". Returns null when that file does not exist.
         /// </summary>
         private CSCFileContent ReadCSCFileContent(ASFileName csvFileName)
         {
-            var fileInfo = new FileInfo(Path.Combine(MFileLocationsManager.Instance().ProgramDataConfigurationDir(), csvFileName.FileName.Replace(".csv", ".csc")));
+            var fileInfo = new FileInfo(Path.Combine(MFileLocationsManager.Instance().ProgramDataConfigurationDir(), Path.ChangeExtension(csvFileName.FileName, ".csc")));
             if (!fileInfo.Exists)
             {
                 return null;
