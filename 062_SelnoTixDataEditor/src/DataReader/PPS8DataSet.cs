@@ -620,6 +620,12 @@ namespace SelnoTix.DataEditor.DataReader
                 var name = numberOfPreviousSameColumns > 0
                     ? columnName + numberOfPreviousSameColumns
                     : columnName;
+                while (DataTable.Columns.Contains(GetColumnName(name)))
+                {
+                    numberOfPreviousSameColumns++;
+                    name = columnName + numberOfPreviousSameColumns;
+                }
+                columnNameDict[columnName] = numberOfPreviousSameColumns;
 
                 // The suffixed name goes through the header converters, but the hidden check below
                 // tests the raw schema name.
