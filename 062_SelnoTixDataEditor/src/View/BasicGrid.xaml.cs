@@ -36,6 +36,7 @@ namespace SelnoTix.DataEditor.View
         /// </summary>
         private List<string> _cellHeadersForForcedUpperCaseValueCells;
         private RelayCommand _addNewRecordCommand;
+        private bool _isDirtyBeforeRowEdit;
 
 
         public BasicGrid()
@@ -162,12 +163,12 @@ namespace SelnoTix.DataEditor.View
                 return;
             }
 
-            // Edit was canceled, reset IsDirty on view model
+            // Edit was canceled, restore IsDirty on view model to its state before the row edit
             if (e.EditAction == GridViewEditAction.Cancel)
             {
                 viewModel.IsDataValid = true;
                 viewModel.ErrorMessage = string.Empty;
-                viewModel.IsDirty = false;
+                viewModel.IsDirty = _isDirtyBeforeRowEdit;
                 return;
             }
 
@@ -231,6 +232,7 @@ namespace SelnoTix.DataEditor.View
                 return;
             }
 
+            _isDirtyBeforeRowEdit = viewModel.IsDirty;
             viewModel.IsDirty = true;
             OnPropertyChanged(nameof(NumberOfRecords));
         }
@@ -267,6 +269,11 @@ namespace SelnoTix.DataEditor.View
             if (viewModel == null)
             {
                 return;
+            }
+
+            if (csvGridView.RowInEditMode == null)
+            {
+                _isDirtyBeforeRowEdit = viewModel.IsDirty;
             }
 
             CheckLineNumber(viewModel, cellInfo);
