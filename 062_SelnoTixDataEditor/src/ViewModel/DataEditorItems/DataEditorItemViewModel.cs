@@ -463,8 +463,11 @@ namespace SelnoTix.DataEditor.ViewModel.DataEditorItems
             finally
             {
                 SetBusyStatus(false, string.Empty);
-                // Reset in finally, so IsDirty is cleared even when saving failed.
-                IsDirty = false;
+                // Reset in finally, but only when no error was reported, so a failed save can be retried.
+                if (string.IsNullOrEmpty(ErrorMessage))
+                {
+                    IsDirty = false;
+                }
             }
         }
 
@@ -610,6 +613,7 @@ namespace SelnoTix.DataEditor.ViewModel.DataEditorItems
             {
                 // Empty cells and tables without rules always count as valid.
                 if (DataSet == null ||
+                    ValidationRulesFactory == null ||
                     DataSet.ValidationRules == null ||
                     !DataSet.ValidationRules.Any() ||
                     string.IsNullOrEmpty(cellValue))
