@@ -157,7 +157,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
         /// </summary>
         private bool IsValidAirportICAOIdentifierWithSingleCharWildCard(string value)
         {
-            var regexPattern = value.Replace(SingleCharWildCard, ".");
+            var regexPattern = Regex.Escape(value).Replace(Regex.Escape(SingleCharWildCard), ".");
             return AirportManager.GetAllAirports().Any(a => Regex.IsMatch(a.Identifier, regexPattern));
         }
 
@@ -168,7 +168,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
 
         private bool IsValidAirportIATAIdentifierWithSingleCharWildCard(string value)
         {
-            var regexPattern = value.Replace(SingleCharWildCard, ".");
+            var regexPattern = Regex.Escape(value).Replace(Regex.Escape(SingleCharWildCard), ".");
             return AirportManager.GetAllAirports().Any(a => Regex.IsMatch(a.IATA, regexPattern));
         }
 
