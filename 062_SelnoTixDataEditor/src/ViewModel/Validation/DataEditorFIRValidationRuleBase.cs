@@ -117,7 +117,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
         /// </summary>
         private bool IsValidFIRIdentifierWithSingleCharWildCard(string value)
         {
-            var regexPattern = value.Replace(SingleCharWildCard, ".");
+            var regexPattern = Regex.Escape(value).Replace(Regex.Escape(SingleCharWildCard), ".");
             return NavigationManager.Repository.Airspaces.AsEnumerable().Any(a => Regex.IsMatch(a.AirspaceIdentifier, regexPattern));
         }
 
