@@ -30,7 +30,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
             }
             catch (Exception ex)
             {
-                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidAirportListValidationRule))
+                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidAFTNAddressListValidationRule))
                     .Debug($@"Error occurred validating AFTNAddress value: {value}{Environment.NewLine}{ex}");
                 return CreateErrorValidationResult(ex.Message);
             }
