@@ -28,7 +28,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
             }
             catch (Exception ex)
             {
-                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidFIRValidationRule))
+                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidAFTNAddressValidationRule))
                     .Debug($@"Error occurred validating AFTNAddress value: {value}{Environment.NewLine}{ex}");
                 return CreateErrorValidationResult(ex.Message);
             }
