@@ -25,7 +25,7 @@ namespace SelnoTix.DataEditor.ViewModel.Validation
             }
             catch (Exception ex)
             {
-                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidAirportListValidationRule))
+                ASLogManager.Instance.GetLogger(typeof(DataEditorIsValidFIRListValidationRule))
                     .Debug($@"Error occurred validating FIR value: {value}{Environment.NewLine}{ex}");
                 return CreateErrorValidationResult(ex.Message);
             }
