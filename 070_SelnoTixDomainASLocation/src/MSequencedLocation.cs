@@ -176,7 +176,7 @@ namespace SelnoTix.Domain.ASLocation
         }
 
         /// <summary>
-        /// Through ILocation, valid means every entry is complex, unlike the public IsValid. An
+        /// Through ILocation, valid means every entry is valid. An
         /// empty sequence yields true.
         /// </summary>
         bool ILocation.IsValid
@@ -186,7 +186,7 @@ namespace SelnoTix.Domain.ASLocation
 
                 foreach (ILocation location in m_Sequence)
                 {
-                    if (!(location.IsComplexLocation))
+                    if (!(location.IsValid))
                         return false;
                 }
 
