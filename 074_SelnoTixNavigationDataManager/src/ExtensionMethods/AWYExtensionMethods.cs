@@ -17,7 +17,7 @@ namespace SelnoTix.NavigationDataManager.ExtensionMethods
 			if (flightlevel <= 0)
 				return true;
 
-			var MaxFlightLevel = segment.MaxFlightLevel.ToUpperInvariant();
+			var MaxFlightLevel = segment.MaxFlightLevel?.ToUpperInvariant();
 			// An unlimited ceiling is treated as FL999.
 			if (MaxFlightLevel == "UNLTD")
 				MaxFlightLevel = "999";
@@ -37,7 +37,7 @@ namespace SelnoTix.NavigationDataManager.ExtensionMethods
 			if(maxFL == 0)
 				return true;
 
-			var MinFlightLevel = segment.MinFlightLevel.ToUpperInvariant();
+			var MinFlightLevel = segment.MinFlightLevel?.ToUpperInvariant();
 			if (!string.IsNullOrEmpty(MinFlightLevel))
 			{
 				if (MinFlightLevel.StartsWith("FL"))
