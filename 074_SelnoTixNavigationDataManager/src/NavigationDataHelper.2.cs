@@ -311,22 +311,21 @@ namespace SelnoTix.NavigationDataManager
                     var onlyFrom = string.IsNullOrEmpty(radE.OnlyFrom_AptFIR) ? "/ALL/" : radE.OnlyFrom_AptFIR;
                     var allowedFrom = CheckOnlyNot(onlyFrom, adep);
                     
-                    // A non-empty exception list replaces the Only result instead of combining
-                    // with it: allowedFrom becomes true exactly when adep is not in the exception
-                    // list.
+                    // A non-empty exception list combines with the Only result: allowedFrom stays
+                    // true only when adep is also not in the exception list.
                     if (!string.IsNullOrEmpty(radE.ExceptAptFIR_OnlyFrom))
-                        allowedFrom = !CheckOnlyNot(radE.ExceptAptFIR_OnlyFrom, adep);
+                        allowedFrom = allowedFrom && !CheckOnlyNot(radE.ExceptAptFIR_OnlyFrom, adep);
 
-                    // Starts false, so an element with only an OnlyFrom list and no OnlyTo list
-                    // always closes the segment at the check below.
-                    var allowedTo = false;
+                    // Starts true, so an element with only an OnlyFrom list and no OnlyTo list
+                    // reads the missing OnlyTo list as "/ALL/".
+                    var allowedTo = true;
 
                     if (!string.IsNullOrEmpty(radE.OnlyTo_AptFIR))
                     {
                         var onlyTo = string.IsNullOrEmpty(radE.OnlyTo_AptFIR) ? "/ALL/" : radE.OnlyTo_AptFIR;
                         allowedTo = CheckOnlyNot(onlyTo, dest);
                         if (!string.IsNullOrEmpty(radE.ExceptAptFIR_OnlyTo))
-                            allowedTo = !CheckOnlyNot(radE.ExceptAptFIR_OnlyTo, dest);
+                            allowedTo = allowedTo && !CheckOnlyNot(radE.ExceptAptFIR_OnlyTo, dest);
                     }
 
                     if (!allowedFrom || !allowedTo)
@@ -339,7 +338,7 @@ namespace SelnoTix.NavigationDataManager
                     var notFrom = string.IsNullOrEmpty(radE.NotFrom_AptFIR) ? "/ALL/" : radE.NotFrom_AptFIR;
                     allow = CheckOnlyNot(notFrom, adep);
                     if (!string.IsNullOrEmpty(radE.ExceptAptFIR_NotFrom))
-                        allow = !CheckOnlyNot(radE.ExceptAptFIR_NotFrom, adep);
+                        allow = allow && !CheckOnlyNot(radE.ExceptAptFIR_NotFrom, adep);
 
                     // A Not From match with no Not To list closes the segment on departure alone.
                     if (allow && string.IsNullOrEmpty(radE.NotTo_AptFIR))
@@ -350,8 +349,7 @@ namespace SelnoTix.NavigationDataManager
                         var notTo = string.IsNullOrEmpty(radE.NotTo_AptFIR) ? "/ALL/" : radE.NotTo_AptFIR;
                         noallow = CheckOnlyNot(notTo, dest);
                         // Here a destination found in the exception list clears the Not To match,
-                        // unlike the Not From exception above, which overwrites the result either
-                        // way.
+                        // as the Not From exception above does for the departure.
                         if (!string.IsNullOrEmpty(radE.ExceptAptFIR_NotTo) && CheckOnlyNot(radE.ExceptAptFIR_NotTo, dest))
                             noallow = false;
                     }
