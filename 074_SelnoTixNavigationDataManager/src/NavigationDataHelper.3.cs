@@ -123,7 +123,7 @@ namespace SelnoTix.NavigationDataManager {
             }
             // Upper-casing first makes the prefix check case-insensitive. Example: "ta12" is
             // treated like "TA12".
-            var preString = airwayId.ToUpperInvariant().Substring(0, 2);
+            var preString = airwayId.Length < 2 ? airwayId.ToUpperInvariant() : airwayId.ToUpperInvariant().Substring(0, 2);
 
             //Alle TACAN Routen sind mit TA, TB, TG, TH, TL oder TR benannt.
             switch (preString) {
