@@ -146,10 +146,10 @@ namespace SelnoTix.NavigationDataManager
 
             if (ausots.AUSOTSPoints != null && ausots.AUSOTSPoints.Any())
             {
-                // First and Last with a predicate throw when no point has a position, so a list
-                // with points but no positions throws instead of returning false.
-                var first = ausots.AUSOTSPoints.First(p => p.Position != null);
-                var last = ausots.AUSOTSPoints.Last(p => p.Position != null);
+                // FirstOrDefault and LastOrDefault give null when no point has a position, so a
+                // list with points but no positions returns false.
+                var first = ausots.AUSOTSPoints.FirstOrDefault(p => p.Position != null);
+                var last = ausots.AUSOTSPoints.LastOrDefault(p => p.Position != null);
 
                 if (first != null && last != null && (first.Position.CourseBetweenMinMax(last.Position, minCourse, maxCourse)))
                 {
@@ -521,9 +521,9 @@ namespace SelnoTix.NavigationDataManager
         public clsMapItem FindFirstNavMapItemFromNAV2(string id)
         {
             clsMapItem retVal = null;
-            // SingleOrDefault throws when more than one point shares the identifier. It returns
+            // FirstOrDefault returns the first point when several share the identifier. It returns
             // null when none does.
-            var navItem = GetAllWaypoints().SingleOrDefault(n => n.Identifier == id);
+            var navItem = GetAllWaypoints().FirstOrDefault(n => n.Identifier == id);
 
             if (navItem == null)
             {
