@@ -472,14 +472,14 @@ namespace SelnoTix.NavigationDataManager
 				if (CheckOnlyNot(radData.OnlyTo_AptFIR, destinationAirport) && CheckOnlyNot(radData.ExceptAptFIR_OnlyTo, destinationAirport)) return false;
 				if (!string.IsNullOrEmpty(radData.OnlyTo_AptFIR) && !CheckOnlyNot(radData.OnlyTo_AptFIR, destinationAirport)) return false;
 
-				if (!string.IsNullOrEmpty(radData.NotFrom_AptFIR) && !CheckOnlyNot(radData.NotFrom_AptFIR, departureAirport) && !string.IsNullOrEmpty(radData.ExceptAptFIR_NotFrom) && !CheckOnlyNot(radData.ExceptAptFIR_NotFrom, departureAirport)) return false;
-				// A departure listed in the not-from list rejects the entry even when the
-				// exception list would have let it through, because this check runs after the
-				// exception check.
-				if (CheckOnlyNot(radData.NotFrom_AptFIR, departureAirport)) return false;
+				if (!string.IsNullOrEmpty(radData.NotFrom_AptFIR) && CheckOnlyNot(radData.NotFrom_AptFIR, departureAirport) && !string.IsNullOrEmpty(radData.ExceptAptFIR_NotFrom) && !CheckOnlyNot(radData.ExceptAptFIR_NotFrom, departureAirport)) return false;
+				// A departure listed in the not-from list rejects the entry when there is no
+				// exception list; with an exception list, the check above rejects it unless the
+				// exception list names it.
+				if (CheckOnlyNot(radData.NotFrom_AptFIR, departureAirport) && string.IsNullOrEmpty(radData.ExceptAptFIR_NotFrom)) return false;
 
-				if (!string.IsNullOrEmpty(radData.NotTo_AptFIR) && !CheckOnlyNot(radData.NotTo_AptFIR, destinationAirport) && !string.IsNullOrEmpty(radData.ExceptAptFIR_NotTo) && !CheckOnlyNot(radData.ExceptAptFIR_NotTo, destinationAirport)) return false;
-				if (CheckOnlyNot(radData.NotTo_AptFIR, destinationAirport)) return false;
+				if (!string.IsNullOrEmpty(radData.NotTo_AptFIR) && CheckOnlyNot(radData.NotTo_AptFIR, destinationAirport) && !string.IsNullOrEmpty(radData.ExceptAptFIR_NotTo) && !CheckOnlyNot(radData.ExceptAptFIR_NotTo, destinationAirport)) return false;
+				if (CheckOnlyNot(radData.NotTo_AptFIR, destinationAirport) && string.IsNullOrEmpty(radData.ExceptAptFIR_NotTo)) return false;
 
                 return true;
 			});
