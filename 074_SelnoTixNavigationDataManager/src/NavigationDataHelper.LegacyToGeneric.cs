@@ -361,7 +361,7 @@ namespace SelnoTix.NavigationDataManager
             var minFlightlevel = 0;
 
             // Example: a FromFL of 100 and a level of 90 returns false at once. An empty ToFL
-            // parses as 0, so any positive level fails the upper check.
+            // leaves the upper bound open, so no upper check is made.
             if (int.TryParse(string.IsNullOrEmpty(radData.FromFL) ? "0" : radData.FromFL, out minFlightlevel))
             {
                 retval = flightlevel >= minFlightlevel;
@@ -372,7 +372,7 @@ namespace SelnoTix.NavigationDataManager
 
             var maxFlightlevel = 0;
 
-            if (int.TryParse(string.IsNullOrEmpty(radData.ToFL) ? "0" : radData.ToFL, out maxFlightlevel))
+            if (!string.IsNullOrEmpty(radData.ToFL) && int.TryParse(radData.ToFL, out maxFlightlevel))
             {
                 retval = flightlevel <= maxFlightlevel;
             }
