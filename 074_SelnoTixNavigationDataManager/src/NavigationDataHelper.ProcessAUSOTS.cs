@@ -162,9 +162,8 @@ namespace SelnoTix.NavigationDataManager
             int Flightlevel, bool UseTacanRoutes, clsPosition OrigBLPos, clsPosition OrigTRPos)
         {
             DateTime functionStart = DateTime.Now;
-            // This variable is shared by all point tasks. Whether a point is found by the lookup
-            // by reference or by the closest-to-previous search depends on which tasks have
-            // already written to it, not on the order of the points.
+            // This variable is shared by all point tasks. The tasks run one after another in point
+            // order, so each point sees the position written for the points before it.
             clsPosition prevPosition = null;
 
             if (AUSOTSTrack == null)
@@ -223,6 +222,7 @@ namespace SelnoTix.NavigationDataManager
                     }
                 });
                 processTasks.Add(t);
+                t.Wait();
             }
 
             Task.WaitAll(processTasks.ToArray());
