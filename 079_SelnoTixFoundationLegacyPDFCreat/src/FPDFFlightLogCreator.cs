@@ -147,7 +147,7 @@ namespace SelnoTix.Foundation.LegacyPDFCreator
 
 		/// <summary>
 		/// Only the first line of the message is compared. Most checks need an exact match; the
-		/// last two accept a prefix. Anything unmatched maps to the general generation error, and
+		/// last two match only part of the line. Anything unmatched maps to the general generation error, and
 		/// the original exception is always kept as the inner exception.
 		/// </summary>
 		private static Exception parseGenerationException(Exception ex)
@@ -180,7 +180,7 @@ namespace SelnoTix.Foundation.LegacyPDFCreator
 				return new ASLegacyPDFCreatorException(ErrorStrings.ERR_FILE_TYPE_INVALID, ex);
 			}
 
-			if (msg.StartsWith("The process cannot access the file '*' because it is being used by another process."))
+			if (msg.StartsWith("The process cannot access the file '") && msg.Contains("' because it is being used by another process."))
 			{
 				return new ASLegacyPDFCreatorException(ErrorStrings.ERR_FILE_ACCESS_ERROR, ex);
 			}
