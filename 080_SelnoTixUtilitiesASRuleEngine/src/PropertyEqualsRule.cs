@@ -21,7 +21,7 @@ namespace SelnoTix.Utilities.ASRuleEngine
 
         protected override CheckMatchResult OnCheckMatch(object specRes, object searchRes)
         {
-            if (!specRes.Equals(searchRes))
+            if (!object.Equals(specRes, searchRes))
             {
                 return new CheckMatchResult { Result = false };
             }
