@@ -184,7 +184,12 @@ namespace SelnoTix.Utilities.ASRuleEngine
             specialEmptyChecks.Add(typeof(string), (obj) =>  string.IsNullOrWhiteSpace((string)obj));
             // Only looks at the first element to decide whether a collection is empty. Sequences
             // that are not repeatable get consumed again when they are enumerated later.
-            specialEmptyChecks.Add(typeof(IEnumerable), (obj) => !((IEnumerable)obj).GetEnumerator().MoveNext());
+            specialEmptyChecks.Add(typeof(IEnumerable), (obj) =>
+            {
+                IEnumerator enumerator = ((IEnumerable)obj).GetEnumerator();
+                try { return !enumerator.MoveNext(); }
+                finally { IDisposable disposable = enumerator as IDisposable; if (disposable != null) disposable.Dispose(); }
+            });
         }
     }
 }
