@@ -22,6 +22,10 @@ namespace SelnoTix.Utilities.ASRuleEngine
             
             IEnumerable specCol = (IEnumerable)specValue;
             IEnumerable searchCol = (IEnumerable)searchValue;
+            if (specCol == null || searchCol == null)
+            {
+                return new CheckMatchResult { Result = false };
+            }
             ISet<object> specSet = new HashSet<object>();
             foreach (var item in specCol)
             {
