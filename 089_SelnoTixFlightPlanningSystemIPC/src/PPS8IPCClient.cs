@@ -3,7 +3,7 @@ using System.ServiceModel;
 using System.ServiceModel.Channels;
 
 namespace SelnoTix.FlightPlanningSystem.IPC {
-    public class PPS8IPCClient :IFlightPlanningIPCInterface  {
+    public class PPS8IPCClient :IFlightPlanningIPCInterface, System.IDisposable  {
         private IFlightPlanningIPCInterface m_channel;
 
         /// <summary>
@@ -25,6 +25,19 @@ namespace SelnoTix.FlightPlanningSystem.IPC {
 
         public void OpenDraftFlightFromFile(string filePath) {
             m_channel.OpenDraftFlightFromFile(filePath);
+        }
+
+        public void Dispose() {
+            ICommunicationObject comm = m_channel as ICommunicationObject;
+            if (comm == null) return;
+            try {
+                if (comm.State == CommunicationState.Faulted) comm.Abort();
+                else comm.Close();
+            } catch (CommunicationException) {
+                comm.Abort();
+            } catch (System.TimeoutException) {
+                comm.Abort();
+            }
         }
     }
 }
