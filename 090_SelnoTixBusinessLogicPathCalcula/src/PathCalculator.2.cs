@@ -15,7 +15,7 @@ namespace SelnoTix.BusinessLogic.PathCalculator
 {
     /// <summary>
     /// Builds a waypoint graph from autoroute segments and runs Dijkstra from ADEP through each via
-    /// point to DEST. Instance state (nodes, edges, route nodes, end-segment map) accumulates
+    /// point to DEST. Instance state (nodes, edges, end-segment map) accumulates
     /// across calls, so one instance serves one route calculation.
     /// </summary>
     public class PathCalculator
@@ -312,7 +312,7 @@ namespace SelnoTix.BusinessLogic.PathCalculator
                 int tryPAIndex = 0;
                 do
                 {
-                    if (ForceRouteOnAUSOTSTrack && startData.AUSOTSList.Any())
+                    if (ForceRouteOnAUSOTSTrack && tryAUSIndex == 0 && startData.AUSOTSList.Any())
                     {
                         WriteToLog("ForceRouteOnAUSOTSTrack is true - Adding ViaItem");
                         // The first attempt uses the track at index 0; later tracks are tried from
@@ -326,7 +326,7 @@ namespace SelnoTix.BusinessLogic.PathCalculator
                         }
                     }
 
-                    if (ForceRouteOnPACOTSTrack)
+                    if (ForceRouteOnPACOTSTrack && tryPAIndex == 0)
                     {
                         if (startData.PACOTSSRSList.Any(p => p != null && p.IsMNPSTrack))
                         {
@@ -337,8 +337,9 @@ namespace SelnoTix.BusinessLogic.PathCalculator
 
                     WriteToLog("Creating shortest path (Graph)");
 
-                    // m_RouteNodes is never cleared between attempts, so each attempt appends its
-                    // nodes to the previous ones.
+                    // m_RouteNodes is cleared before each attempt, so each attempt starts with no
+                    // nodes.
+                    m_RouteNodes.Clear();
                     if (CreateShortestPath(startData, m_Graph) && m_RouteNodes != null && m_RouteNodes.Count > 1)
                     {
                         WriteToLog("Getting route from result (Graph)");
@@ -385,9 +386,8 @@ namespace SelnoTix.BusinessLogic.PathCalculator
 
                     tryPAIndex++;
 
-                    // The index is not compared with the count of MNPS tracks here.
-                    // TryAddPacotsViaPoint returns false past the end, but the loop does not read
-                    // that result.
+                    // TryAddPacotsViaPoint returns false past the end of the MNPS tracks, which
+                    // ends the loop.
                     if (startData.PACOTSSRSList.Any(p => p != null && p.IsMNPSTrack) == false)
                         break;
 
@@ -396,7 +396,8 @@ namespace SelnoTix.BusinessLogic.PathCalculator
                     if (startData.ViaList.Count > startViaCount)
                         startData.ViaList.RemoveAt(startData.ViaList.Count - 1);
 
-                    TryAddPacotsViaPoint(startData, tryPAIndex);
+                    if (TryAddPacotsViaPoint(startData, tryPAIndex) == false)
+                        break;
                 } while (true);
 
                 // With one result, route already holds it. With several, all are measured and the
