@@ -16,6 +16,8 @@ namespace SelnoTix.Utility.ASServiceScheduler
         private string _exeFileName;
         private string _stopFileName;
         private string _stoppedFileName;
+        private readonly object _stateLock = new object();
+        private bool _stopped;
         private Process _process;
         private string _serviceName = "ASServiceScheduler";
         private ASEventLog m_log;
@@ -40,11 +42,13 @@ namespace SelnoTix.Utility.ASServiceScheduler
                 _process.StartInfo.FileName = _exeFileName;
                 if (!string.IsNullOrEmpty(_stopFileName))
                 {
-                    // Every "." in the path becomes "_stopped.", including dots in folder names.
+                    // Every "." in the file name becomes "_stopped."; folder names are kept.
                     // For example, "C:\run\job.stop" gives "C:\run\job_stopped.stop". The helper
                     // is expected to create this file once it has stopped.
-                    _stoppedFileName = _stopFileName.Replace(".", 
-                        "_stopped.");
+                    _stoppedFileName = Path.Combine(
+                        Path.GetDirectoryName(_stopFileName) ?? string.Empty,
+                        Path.GetFileName(_stopFileName).Replace(".", 
+                        "_stopped."));
                     _process.StartInfo.Arguments = string.Format(
                         "StopFileName=\"{0}\"", _stopFileName);
                 }
@@ -71,6 +75,10 @@ namespace SelnoTix.Utility.ASServiceScheduler
 
         protected override void OnStart(string[] args)
         {
+            lock (_stateLock)
+            {
+                _stopped = false;
+            }
             if (!string.IsNullOrEmpty(_stopFileName))
             {
                 
@@ -142,7 +150,13 @@ namespace SelnoTix.Utility.ASServiceScheduler
 
                     }
                 }
-                _timer.Enabled = false;
+                // Set only now: until the helper has confirmed the stop, it must still be
+                // started again to see the stop file.
+                lock (_stateLock)
+                {
+                    _stopped = true;
+                    _timer.Enabled = false;
+                }
             }
         }
 
@@ -196,17 +210,30 @@ namespace SelnoTix.Utility.ASServiceScheduler
 
         private void Timer_Tick(object sender, ElapsedEventArgs e)
         {
-            // After the process exit, this also will by disable...
-            _timer.Dispose();
+            lock (_stateLock)
+            {
+                if (_stopped)
+                {
+                    return;
+                }
+                // After the process exit, this also will by disable...
+                _timer.Dispose();
 
-            // Reschedule the service after every process run
-            ScheduleService();
+                // Reschedule the service after every process run
+                ScheduleService();
+            }
         }
 
         private void Process_Exited(object sender, EventArgs e)
         {
             //... so it is enabled automatically
-            _timer.Enabled = true;
+            lock (_stateLock)
+            {
+                if (!_stopped)
+                {
+                    _timer.Enabled = true;
+                }
+            }
         }
 
         /// <summary>
