@@ -129,17 +129,19 @@ namespace SelnoTix.Domain.ManagerRepository
             {
                 // The lock makes sure only one settings manager is resolved, even when several
                 // threads ask at once.
+                ISettingsManager settingsManager;
                 lock (m_InstanceLock)
                 {
                     if (m_SettingsManager == null)
                     {
                         m_SettingsManager = base.resolveManager(typeof(ISettingsManager)) as ISettingsManager;
                     }
+                    settingsManager = m_SettingsManager;
                 }
 
                 // Runs outside the lock and throws NullReferenceException if no settings manager
                 // could be resolved or created.
-                return m_SettingsManager.GetDomainSettings();
+                return settingsManager.GetDomainSettings();
             }
         }
 
@@ -214,13 +216,16 @@ namespace SelnoTix.Domain.ManagerRepository
         #endregion
 
         /// <summary>
-        /// Not guarded by either lock, so a lookup running at the same moment may race with the
-        /// clear. Cleared users get fresh repositories on their next request.
+        /// The user dictionary is cleared under syncLock, so it does not race with a lookup.
+        /// Cleared users get fresh repositories on their next request.
         /// </summary>
         public void Clean()
         {
-            if (m_Users != null)
-                m_Users.Clear();
+            lock (this.syncLock)
+            {
+                if (m_Users != null)
+                    m_Users.Clear();
+            }
             // Forces ApplicationSettings to resolve again on next access; the license manager
             // cache is kept.
             m_SettingsManager = null;
