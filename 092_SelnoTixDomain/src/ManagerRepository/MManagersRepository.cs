@@ -120,7 +120,7 @@ namespace SelnoTix.Domain.ManagerRepository
         /// <summary>
         /// Method that resolves an known IManager implementing from this Managerregister.
         /// The given manager type should implement the IManagerInterface, but will look for subclasses as well 
-        /// (the manager of which the given managerType is a subclass).
+        /// (a manager whose type is a subclass of the given managerType).
         /// This registration will cache the given ManagerType and the ManagerInstance,
         /// meaning that only the first given managerType subclass instance will be registered.
         /// </summary>
@@ -142,13 +142,13 @@ namespace SelnoTix.Domain.ManagerRepository
                     // Looks for a registered manager that is compatible with the requested type.
                     // Interfaces are matched by simple name only, so two interfaces with the same
                     // name in different namespaces count as a match. For a class, the test is
-                    // whether the requested type derives from a registered type.
+                    // whether a registered type derives from the requested type.
                     var result = managerType.IsInterface
                                      ? (from managerKeyValues in m_Managers
                                         where managerKeyValues.Key.GetInterface(managerType.Name) != null
                                         select managerKeyValues.Value)
                                      : (from managerKeyValues in m_Managers
-                                        where managerType.IsSubclassOf(managerKeyValues.Key)
+                                        where managerKeyValues.Key.IsSubclassOf(managerType)
                                         select managerKeyValues.Value);
 
                     // Check if any compatible managers could be found (subtypes)
