@@ -233,8 +233,8 @@ namespace SelnoTix.Domain.BriefingDocument
             {
                 var recalcRoute = new RecalcRoute();
 
-                // Load failures are only logged at debug level, so a partly loaded route is still
-                // serialised and sent.
+                // Load failures are logged at debug level and end document generation, so a partly
+                // loaded route is never serialised and sent.
                 try
                 {
                     recalcRoute.LoadRecalcData(flightlogContent.RecalcFileContent);
@@ -243,6 +243,7 @@ namespace SelnoTix.Domain.BriefingDocument
                 {
                     var log = ASLogManager.Instance.GetLogger(this.GetType());
                     log.Debug(string.Format("Error loading RecalcData {0} \r\n {1}", ex.ToString(), flightlogContent.RecalcFileContent));
+                    throw new ASBriefingDocumentException(SeverityLevel.Error, "Document generation error - recalc data could not be loaded");
                 }
 
                 try
@@ -253,6 +254,7 @@ namespace SelnoTix.Domain.BriefingDocument
                 {
                     var log = ASLogManager.Instance.GetLogger(this.GetType());
                     log.Debug(string.Format("Error loading RouteData {0} \r\n {1}", ex.ToString(), flightlogContent.RouteFileContent));
+                    throw new ASBriefingDocumentException(SeverityLevel.Error, "Document generation error - route data could not be loaded");
                 }
 
                 recalcRouteXML = Serialization.SerializeObjectToXML(recalcRoute, typeof(RecalcRoute));

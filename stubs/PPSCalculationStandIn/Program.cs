@@ -397,10 +397,11 @@ namespace PPSCalculationStandIn
             File.WriteAllText(Path.Combine(outputDir, FileName(action, "MainLogFile", "Mainlog.pps")), log.ToString(), OutputEncoding);
             File.WriteAllText(Path.Combine(outputDir, "Route.pps"), RouteFile(dest, flight, actual - taxiFuel), OutputEncoding);
             // recalculation file, layout VER002 of 005's RecalcRoute: ATC ident, PPS name, aircraft, route, FL, fuel, pax,
-            // STD, route distance
+            // STD, route distance, the other 24 header values 0; then the four airport lines and the ten ATC value pairs
             File.WriteAllText(Path.Combine(outputDir, "Recalc.pps"), string.Join(",", "VER002", flight.Value("ATCCALLSIGN") ?? flight.Value("FLT"),
                 flight.Value("CBUSER"), flight.Value("ACFT"), flight.Value("DEP") + " " + flight.Value("DEST"), flight.FlightLevel.ToString(Inv),
-                R(actual), "0", flight.Value("STD"), R(dest.Distance)) + "\r\n", OutputEncoding);
+                R(actual), "0", flight.Value("STD"), R(dest.Distance)) + string.Concat(Enumerable.Repeat(",0", 24))
+                + string.Concat(Enumerable.Repeat("\r\n0,0,X,0,0,0,0,0", 4)) + string.Concat(Enumerable.Repeat("\r\n\"\"", 20)) + "\r\n", OutputEncoding);
             File.WriteAllText(Path.Combine(outputDir, FileName(action, "DestinationFlightLogFile", "Destination.pps")),
                               SequenceFile("DESTINATION", dest, flight, true), OutputEncoding);
             if (alt1 != null)

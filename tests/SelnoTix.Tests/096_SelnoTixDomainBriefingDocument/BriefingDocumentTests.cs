@@ -59,7 +59,9 @@ namespace SelnoTix.Tests.BriefingDocument
         private static IFlightLog FlightLog(string routeText)
         {
             var content = new Mock<IEFlightLogFileContent>();
-            content.Setup(c => c.RecalcFileContent).Returns("VER002,DLH123,PPS-DEMO,A320,EDDF EGLL,350");
+            // the version 2 header (34 fields), the four airport lines and the ten ATC value pairs
+            content.Setup(c => c.RecalcFileContent).Returns("VER002,DLH123,PPS-DEMO,A320,EDDF EGLL,350" + string.Concat(Enumerable.Repeat(",0", 28))
+                + string.Concat(Enumerable.Repeat("\n0,0,X,0,0,0,0,0", 4)) + string.Concat(Enumerable.Repeat("\n\"\"", 20)));
             content.Setup(c => c.RouteFileContent).Returns(routeText);
             content.Setup(c => c.MainLog).Returns(Mock.Of<IMainLog>(m => m.ADEQUATE == " ESSA " && m.NFIR == "EDGGEGTT"));
             var log = new Mock<IFlightLog>();
