@@ -73,10 +73,10 @@ namespace SelnoTix.Domain.BriefingDocument
                     // flight log text rather than the flight specification.
                     alternAptICAOs = GetIcaoCodesAsStringForAlternateAirports(flightSpec);
                 }
-                // Requires flightLog, its main content, the main log and both fields to be
-                // non-null; otherwise a NullReferenceException is thrown.
-                adeqAptICAOs = flightLog.MainLogContent.MainLog.ADEQUATE.Trim();
-                fIRICAOs = flightLog.MainLogContent.MainLog.NFIR.Trim();
+                // When flightLog, its main content, the main log or a field is null, an empty
+                // list is sent for that field.
+                adeqAptICAOs = flightLog?.MainLogContent?.MainLog?.ADEQUATE?.Trim() ?? string.Empty;
+                fIRICAOs = flightLog?.MainLogContent?.MainLog?.NFIR?.Trim() ?? string.Empty;
                 
                 using (var webService = WebServiceFactoryFacade.GetFlightInfoPDFService())
                 {
