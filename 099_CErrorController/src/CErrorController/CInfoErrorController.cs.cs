@@ -47,7 +47,9 @@ namespace CErrorController
         /// </summary>
         private readonly List<Guid> messagesToRemove;
         private bool isSending;
+        private int sendDepth;
         private static CInfoErrorController instance;
+        private static readonly object instanceLock = new object();
 
         private readonly object removeCollectionLock = new object();
 
@@ -80,15 +82,17 @@ namespace CErrorController
 
         public static CInfoErrorController Instance
         {
-            // The null check is not locked, so two threads hitting it first at once could each
-            // build an instance and start a sweep thread each.
+            // The null check is locked, so only one instance and one sweep thread are created.
             get
             {
-                if (instance == null)
+                lock (instanceLock)
                 {
-                    instance = new CInfoErrorController();
+                    if (instance == null)
+                    {
+                        instance = new CInfoErrorController();
+                    }
+                    return instance;
                 }
-                return instance;
             }
         }
 
@@ -339,18 +343,16 @@ namespace CErrorController
         /// </summary>
         public void RemoveNotification(Guid guid)
         {
-            if (isSending)
+            lock (removeCollectionLock)
             {
-                lock (removeCollectionLock)
+                if (isSending)
                 {
-                    messagesToRemove.Add(guid);    
+                    messagesToRemove.Add(guid);
+                    return;
                 }
-                
             }
-            else
-            {
-                RemoveMessage(guid);
-            }
+
+            RemoveMessage(guid);
         }
 
         /// <summary>
@@ -358,18 +360,16 @@ namespace CErrorController
         /// </summary>
         public void UserHandledNotification(Guid guid)
         {
-            if (isSending)
+            lock (removeCollectionLock)
             {
-                lock (removeCollectionLock)
+                if (isSending)
                 {
                     messagesToRemove.Add(guid);
+                    return;
                 }
+            }
 
-            }
-            else
-            {
-                RemoveMessage(guid);
-            }
+            RemoveMessage(guid);
         }
 
         /// <summary>
@@ -444,19 +444,32 @@ namespace CErrorController
         /// </summary>
         private void Send(ASErrorMessage errMessage, ASEvent ev)
         {
-            isSending = true;
+            lock (removeCollectionLock)
+            {
+                sendDepth++;
+                isSending = true;
+            }
 
-            NotifyObservers(ev, new InfoErrorEventArgs(errMessage));
-
-            isSending = false;
+            try
+            {
+                NotifyObservers(ev, new InfoErrorEventArgs(errMessage));
+            }
+            finally
+            {
+                lock (removeCollectionLock)
+                {
+                    sendDepth--;
+                    isSending = sendDepth > 0;
+                }
+            }
             
             // The pending Guids are copied out and the list is cleared under the lock, then
             // removed outside it, because RemoveMessage notifies observers.
             List<Guid> deletedMessagesToRemove = new List<Guid>();
 
-            if (messagesToRemove.Count > 0)
+            lock (removeCollectionLock)
             {
-                lock (removeCollectionLock)
+                if (!isSending && messagesToRemove.Count > 0)
                 {
                     foreach (var guid in messagesToRemove)
                     {
