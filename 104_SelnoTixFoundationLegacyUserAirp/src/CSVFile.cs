@@ -120,6 +120,7 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
         public System.Boolean loadCSV(System.String FileName)
         {
             pCSVFileName = FileName;
+            pCSCLines.Clear();
 
             // The "LineNumber;" prefix and the leading ";" on the other two lines keep these
             // arrays aligned with the table columns, where index 0 is the generated LineNumber
@@ -170,9 +171,10 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
         /// </summary>
         private void LoadCSVData()
         {
+            StreamReader srCSV = null;
             try
             {
-                StreamReader srCSV = MyProject.Computer.FileSystem.OpenTextFileReader(this.CSVFilename);
+                srCSV = MyProject.Computer.FileSystem.OpenTextFileReader(this.CSVFilename);
                 // For an empty file, ReadLine returns null, so ColumnNames becomes null and Split
                 // yields no data columns.
                 string line = srCSV.ReadLine();
@@ -215,9 +217,8 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
                         // line number. Extra or missing fields abort the whole load.
                         if (ColNames.Length > CSVDataset.Tables["CSVFile"].Columns.Count)
                         {
-                            // ColNames.Length - 2 points at the second-to-last field, not the last
-                            // one.
-                            throw new Exception("Invalid CSV File format. More data in rows than columns in table. This data in " + CSVFilename + " will be lost:\r\n\r\n" + ColNames[ColNames.Length - 2]);
+                            // The message lists every field beyond the last table column.
+                            throw new Exception("Invalid CSV File format. More data in rows than columns in table. This data in " + CSVFilename + " will be lost:\r\n\r\n" + string.Join(";", ColNames, CSVDataset.Tables["CSVFile"].Columns.Count, ColNames.Length - CSVDataset.Tables["CSVFile"].Columns.Count));
                         }
                         else if (CSVDataset.Tables["CSVFile"].Columns.Count > ColNames.Length)
                         {
@@ -243,6 +244,8 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
             }
             catch (Exception e1)
             {
+                if (srCSV != null)
+                    srCSV.Close();
                 throw new Exception(e1.ToString());
             }
         }
@@ -260,9 +263,8 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
                 if (CSCLines.Count == 0 && CSVFilename != "" && System.IO.File.Exists(CSVFilename))
                 {
                     string line;
-                    // The companion name comes from replacing every ".csv" in the whole path. A
-                    // path without ".csv" maps to itself.
-                    string CSCFilename = CSVFilename.Replace(".csv", ".csc");
+                    // The companion name comes from replacing the file's extension with ".csc".
+                    string CSCFilename = System.IO.Path.ChangeExtension(CSVFilename, ".csc");
 
                     if (System.IO.File.Exists(CSCFilename))
                     {
