@@ -245,9 +245,8 @@ namespace SelnoTix.Foundation.Legacy.UserAirports
                 sb.Append(this.Var.ToString());
                 sb.Append(this.Elev);
                 sb.Append(this.RwyL);
-                // Left-pads the name with spaces and keeps the first 68 characters. Any name
-                // shorter than 68 characters therefore yields only spaces.
-                sb.Append((new string(' ', 68) + this.Name).Substring(0, 68));
+                // Right-pads the remarks with spaces and keeps the first 68 characters.
+                sb.Append((this.Remarks + new string(' ', 68)).Substring(0, 68));
 
                 functionReturnValue = sb.ToString();
             }
