@@ -141,7 +141,7 @@ namespace SelnoTix.Domain.Crew
         /// </summary>
         public override int GetHashCode()
         {
-            return CrewMemberID.GetHashCode();
+            return CrewMemberID?.GetHashCode() ?? 0;
         }
 
         public bool Equals(ECrewMember other)
