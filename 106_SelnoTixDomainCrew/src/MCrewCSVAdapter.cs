@@ -117,7 +117,7 @@ namespace SelnoTix.Domain.Crew
                 }
                 // Only malformed-file errors are wrapped below; every other exception passes
                 // through unchanged.
-                return ASCSVHelper.readCsvFile(this.csvFilePath, mapper, ';', false);
+                return ASCSVHelper.readCsvFile(this.csvFilePath, mapper, ';', this.ignoreErrors);
             }
             catch (ASCSVMalformedFileException ex)
             {
