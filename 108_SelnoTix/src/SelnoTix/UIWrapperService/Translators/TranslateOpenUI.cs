@@ -554,7 +554,7 @@ namespace SelnoTix.UIWrapperService.Translators
                 {
                     if (msg != string.Empty)
                     {
-                        errorMsg = msg;
+                        errorMsg += msg;
                     }
                 }
             }
