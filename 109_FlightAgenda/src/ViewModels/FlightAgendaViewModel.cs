@@ -121,13 +121,15 @@ namespace FlightAgenda.ViewModels
                         FileName = exePath
                     };
 
-                var process = new Process
+                using (var process = new Process
                     {
                         StartInfo = startInfo
-                    };
-                // The worker is started and not waited for, so its exit and output are not
-                // observed here.
-                process.Start();
+                    })
+                {
+                    // The worker is started and not waited for, so its exit and output are not
+                    // observed here.
+                    process.Start();
+                }
 
             }
             catch(Exception e)
