@@ -693,10 +693,10 @@ namespace SelnoTix.Controller.FlightDataController
             if (
                 flightSpec.NextLegSpecification != null
                 && flightSpec.NextLegSpecification.NextLegData.Count > 0
+                && flightSpec.FuelPolicy != null
                 && flightSpec.FuelPolicy.NextLegFuelPolicy != NextLegFuelPolicySettings.TakeoffMissionPlusNextLeg
                 && flightSpec.NextLegSpecification.NextLegDestMinReqFuel == ASMass.Create<Pound>(0)
-                && flightSpec.NextLegSpecification.NextLegDestActFuel == ASMass.Create<Pound>(0)
-                && flightSpec.FuelPolicy != null)
+                && flightSpec.NextLegSpecification.NextLegDestActFuel == ASMass.Create<Pound>(0))
             {
                 // Applies only when next-leg data exists and both next-leg fuel values are zero,
                 // meaning the next leg's needs are unknown. A NextLeg policy then becomes either a
@@ -1849,7 +1849,7 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 uploadReason = String.Format("{0}A1", uploadReason);
             }
-            if (flight.Acm != flight.CbAcm2)
+            if (flight.Acm2 != flight.CbAcm2)
             {
                 uploadReason = String.Format("{0}A2", uploadReason);
             }
@@ -2177,7 +2177,7 @@ namespace SelnoTix.Controller.FlightDataController
                             errorResult.ErrorString = FlightSpecificationErrorTexts.ErrorUpdatingRunwaysForCheapestRouteToTakeOffAlternate;
                             flightSpec.DALTRoute.SpecificRuteType = SpecificRouteType.TakeoffAlternateRoute;
                             FlightRouteExtensionMethods.UpdateRunwaysFromFlightRoute(flightSpec, flightSpec.DALTRoute);
-                            ShowRoute(SpecificRouteType.CheapestAlternateRoute2, flightSpec, flightSpec.DALTRoute, ref errorResult);
+                            ShowRoute(SpecificRouteType.TakeoffAlternateRoute, flightSpec, flightSpec.DALTRoute, ref errorResult);
                             if (errorResult.ErrorOccurred)
                                 return null;
                         }
@@ -2316,9 +2316,11 @@ namespace SelnoTix.Controller.FlightDataController
             }
             catch (Exception ex)
             {
-                // Any other failure is only logged at debug level. The caller gets whatever result
-                // was assigned before the failure.
+                // Any other failure is logged at debug level. The caller gets the result if one
+                // was assigned before the failure; otherwise the exception is passed on.
                 m_log.Debug("GetCheapestRoute: ", ex);
+                if (null == cheapestRouteResult)
+                    throw;
             }
 
             // A failed dynamic route generation is logged as critical but does not fail the
