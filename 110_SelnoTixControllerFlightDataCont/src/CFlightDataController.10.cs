@@ -95,6 +95,7 @@ namespace SelnoTix.Controller.FlightDataController
             else
             {
                 m_Selected_DestinationATCRouteResult = null;
+                m_Selected_DestinationATCRoute = null;
             }
 
             #endregion Destination route Nav Validation
@@ -122,6 +123,7 @@ namespace SelnoTix.Controller.FlightDataController
             else
             {
                 m_Selected_Alt1ATCRouteResult = null;
+                m_Selected_Alt1ATCRoute = null;
             }
 
             #endregion Alternate1 route Nav Validation
@@ -149,6 +151,7 @@ namespace SelnoTix.Controller.FlightDataController
             else
             {
                 m_Selected_Alt2ATCRouteResult = null;
+                m_Selected_Alt2ATCRoute = null;
             }
 
             #endregion Alternate2 route Nav Validation
@@ -176,6 +179,7 @@ namespace SelnoTix.Controller.FlightDataController
             else
             {
                 m_Selected_DaltATCRouteResult = null;
+                m_Selected_DaltATCRoute = null;
             }
 
             #endregion Daltandrafts route Nav Validation
