@@ -65,9 +65,9 @@ namespace SelnoTix.Controller.FlightDataController
                             // Alternates more than 100 units from the new destination, as measured
                             // by CalcDistanceTo, are cleared. Clearing ALT1 through its property
                             // also clears ALT2 and the alternate routes.
-                            if (ALT1 != null && value.Position.CalcDistanceTo(ALT1.Position) > 100)
+                            if (ALT1 != null && value.Position != null && value.Position.CalcDistanceTo(ALT1.Position) > 100)
                                 ALT1 = null;
-                            if (ALT2 != null && value.Position.CalcDistanceTo(ALT2.Position) > 100)
+                            if (ALT2 != null && value.Position != null && value.Position.CalcDistanceTo(ALT2.Position) > 100)
                                 ALT2 = null;
 
                             UpdateAlternates();
@@ -195,6 +195,7 @@ namespace SelnoTix.Controller.FlightDataController
 
                                 UpdateAptData();
                             }
+                            transaction2.Commit();
                         }
                     }
                     transaction.Commit();
@@ -286,9 +287,10 @@ namespace SelnoTix.Controller.FlightDataController
 
                                 UpdateAptData();
                             }
-                            return;
+                            transaction2.Commit();
                         }
                     }
+                    transaction.Commit();
                 }
             }
         }
@@ -330,7 +332,7 @@ namespace SelnoTix.Controller.FlightDataController
 
                                     // The DALT level is calculated from the departure airport to
                                     // DALT, but it is gated on the destination being set.
-                                    if (DestinationAirport != null && AutoSelectFlightLevel && DepartureAirport.Position != null)
+                                    if (DestinationAirport != null && AutoSelectFlightLevel && DepartureAirport != null && DepartureAirport.Position != null)
                                     {
                                         //Default flightlevel get calculated.
                                         var flightLevel = MFlightLevelCalculator.GetInitialFlightlevel(FlightSpec, DepartureAirport, value, false);
@@ -343,10 +345,11 @@ namespace SelnoTix.Controller.FlightDataController
 
                                 UpdateAptData();
                             }
-                            return;
+                            transaction2.Commit();
 
                         }
                     }
+                    transaction.Commit();
                 }
             }
         }
