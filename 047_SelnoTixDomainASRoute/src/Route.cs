@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASRoute
 				Route route = new Route();
 				route.Adep = routeString.Substring(0, 5).Trim();
 				route.Dest = routeString.Substring(5, 5).Trim();
-				string thirdString = routeString.Substring(10, 15).Trim();
+				string thirdString = routeString.Substring(10, 15).TrimEnd();
 				route.RouteType = "";
 				route.RouteVariant = "";
 				// Columns 10-24 hold a 10-char name, then a one-char type and a one-char variant;
@@ -43,7 +43,7 @@ namespace SelnoTix.Domain.ASRoute
 				}
 				else
 				{
-					route.Name = thirdString;
+					route.Name = thirdString.Trim();
 				}
 
 				route.FL = routeString.Substring(25, 5).Trim();
