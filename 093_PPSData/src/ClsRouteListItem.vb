@@ -162,10 +162,10 @@ Public Class ClsRouteListItem
 			Me.Adep = PPSStoredRoute.Substring(0, 5).Trim
 			Me.Dest = PPSStoredRoute.Substring(5, 5).Trim
 			' The 15-column name field holds a 10-character name, a one-character type at
-			' position 11 and a one-character variant at position 12. It is trimmed before
-			' splitting, so leading spaces shift the type and variant. A trimmed value under
-			' 10 characters is taken wholly as the name.
-			Dim RouteNameString As String = PPSStoredRoute.Substring(10, 15).Trim
+			' position 11 and a one-character variant at position 12. Only trailing spaces are
+			' trimmed before splitting, so a blank name keeps the type and variant in place. A
+			' trimmed value under 10 characters is taken wholly as the name.
+			Dim RouteNameString As String = PPSStoredRoute.Substring(10, 15).TrimEnd
 			If RouteNameString Is Nothing Then
 				Me.RouteName = ""
 			ElseIf RouteNameString.Length >= 10 Then
@@ -177,7 +177,7 @@ Public Class ClsRouteListItem
 					Me.RouteVariant = RouteNameString.Substring(11, 1).Trim
 				End If
 			Else
-				Me.RouteName = RouteNameString
+				Me.RouteName = RouteNameString.Trim
 			End If
 			Me.Flightlevel = PPSStoredRoute.Substring(25, 5).Trim
 			Me.Alt1 = PPSStoredRoute.Substring(30, 5).Trim
