@@ -126,17 +126,18 @@ Public Class clsStoredRoute
             Adep = PPSStoredRoute.Substring(0, 5).Trim
             Dest = PPSStoredRoute.Substring(5, 5).Trim
 
-            Dim pvname As String = PPSStoredRoute.Substring(10, 15).Trim
+            Dim pvname As String = PPSStoredRoute.Substring(10, 15).TrimEnd
             If pvname Is Nothing Then
                 Name = ""
             Else
 
-                ' The name field is trimmed before splitting, so leading blanks shift characters.
+                ' Only trailing blanks are trimmed before splitting, so a blank name keeps the
+                ' type and variant in place.
                 ' "ABCDEFGHIJKL" gives Name "ABCDEFGHIJ", RouteType "K" and RouteVariant "L".
                 ' Characters 13 to 15 are never read.
                 If pvname.Length >= 10 Then
                     'Name should only consists of 10 characters
-                    Name = pvname.Substring(0, 10)
+                    Name = pvname.Substring(0, 10).Trim
 
                     'Set only Route Type if of length 11:
                     If pvname.Length >= 11 Then
@@ -149,7 +150,7 @@ Public Class clsStoredRoute
                     End If
 
                 Else
-                    Name = pvname
+                    Name = pvname.Trim
                 End If
             End If
 
