@@ -20,8 +20,8 @@ namespace SelnoTix.Utilities.ASRuleEngine
         protected override CheckMatchResult OnCheckMatch(object specValue, object searchValue)
         {
 
-            IEnumerable specCol = (IEnumerable)specValue;
-            IEnumerable searchCol = (IEnumerable)searchValue;
+            IEnumerable specCol = (IEnumerable)specValue ?? new object[0];
+            IEnumerable searchCol = (IEnumerable)searchValue ?? new object[0];
             // The specification elements go into a set once, so each search element is looked up
             // without scanning the list again.
             ISet<object> specSet = new HashSet<object>();
