@@ -43,7 +43,7 @@ namespace SelnoTix.Utilities.ASRuleEngine
         protected override CheckMatchResult OnCheckMatch(object specValue, object searchValue)
         {
 
-                IEnumerable specCol = (IEnumerable)specValue;
+                IEnumerable specCol = (IEnumerable)specValue ?? new object[0];
 
                 foreach (var item in specCol)
                 {
