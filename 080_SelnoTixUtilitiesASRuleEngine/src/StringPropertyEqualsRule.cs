@@ -23,8 +23,8 @@ namespace SelnoTix.Utilities.ASRuleEngine
 
         protected override CheckMatchResult OnCheckMatch(object specValue, object searchValue)
         {
-           string val1 = (string)searchValue;
-           string val2 = (string)specValue;
+           string val1 = (string)searchValue ?? string.Empty;
+           string val2 = (string)specValue ?? string.Empty;
             // With removeWhiteSpace, "AB 123" and "AB123" compare equal.
             if (this.m_RemoveWhiteSpace)
             {
