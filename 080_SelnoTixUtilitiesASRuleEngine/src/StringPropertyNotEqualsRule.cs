@@ -21,8 +21,8 @@ namespace SelnoTix.Utilities.ASRuleEngine
 
         protected override CheckMatchResult OnCheckMatch(object specValue, object searchValue)
         {
-            string val1 = (string)searchValue;
-            string val2 = (string)specValue;
+            string val1 = (string)searchValue ?? string.Empty;
+            string val2 = (string)specValue ?? string.Empty;
             if (this.mIgnoreCase)
             {
                 val1 = val1.ToLowerInvariant();
