@@ -407,8 +407,8 @@ namespace FlightPlanningSystem
                 {
                     try
                     {
-                        PPS8IPCClient ipcClient = new PPS8IPCClient();
-                        ipcClient.OpenDraftFlightFromFile(flightPath);
+                        using (PPS8IPCClient ipcClient = new PPS8IPCClient())
+                            ipcClient.OpenDraftFlightFromFile(flightPath);
                     }
                     catch (Exception ex)
                     {
