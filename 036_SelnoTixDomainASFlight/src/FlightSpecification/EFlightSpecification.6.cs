@@ -58,9 +58,10 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                 // given-payload branch returns 52500 lb.
                 ASMass fuelBallast = this.AircraftState != null ? this.AircraftState.Structure.FuelTankList.TotalBallastWeight() : ASMass.Create<Pound>(0);
 
-                // TypeId is cast to ELoadTypes. Any value other than GivenPayLoad or GivenZFM
-                // falls to the default branch, which derives the load from the aircraft structure.
-                switch ((ELoadTypes)SelectedLoadType.TypeId)
+                // TypeId is cast to ELoadTypes, no load type counting as 1. Any value other than
+                // GivenPayLoad or GivenZFM falls to the default branch, which derives the load from
+                // the aircraft structure.
+                switch ((ELoadTypes)(SelectedLoadType?.TypeId ?? 1))
                 {
                     case ELoadTypes.Payload:
 
