@@ -37,7 +37,7 @@ namespace SelnoTix.Business.Configuration.Providers.PPSStamDataProvider
         /// </summary>
         public IDictionary<string, string> GetConfigDictionary()
         {
-            Dictionary<string, string> configDictionary = new Dictionary<string, string>();
+            Dictionary<string, string> configDictionary = new Dictionary<string, string>(System.StringComparer.OrdinalIgnoreCase);
 
             foreach (PPSStamDataFields field in _values.Keys)
             {
