@@ -196,9 +196,10 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
                 }
                 else if (Aircraft.TrueAirSpeed.Unit == SpeedUnit.Mach)
                 {
-                    // The same method for Mach keeps the last three characters. A value of 78
-                    // becomes "M078". A value written with a decimal point keeps the point within
-                    // those three characters.
+                    // The same method for Mach keeps the last three characters, in hundredths. A
+                    // value of 78 or 0.78 becomes "M078".
+                    if (value % 1 != 0)
+                        value = Math.Round(value * 100);
                     result = string.Format("000{0}", value.ToString(CultureInfo.InvariantCulture));
                     result = string.Format("M{0}", result.Substring(result.Length - 3));
                 }
