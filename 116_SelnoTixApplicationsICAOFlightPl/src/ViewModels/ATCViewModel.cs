@@ -399,6 +399,8 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 }
                 else if (Aircraft.TrueAirSpeed.Unit == SpeedUnit.MACH)
                 {
+                    if (value % 1 != 0)
+                        value = Math.Round(value * 100);
                     sValue = string.Format("000{0}", value.ToString(CultureInfo.InvariantCulture));
                     sValue = string.Format("M{0}", sValue.Substring(sValue.Length - 3));
                 }
