@@ -72,6 +72,7 @@ Public Class CSVFile
     Public Function loadCSV(ByVal FileName As IO.FileInfo) As Boolean
 
         pCSVFileName = FileName
+        CSCLines.Clear()
         ' "LineNumber" goes first so that metadata names line up with table columns, where
         ' index 0 is the line number. The rule and description lists start with an empty entry
         ' for the same reason. For example, a header "A;B" gives LineNumber, A, B, and rules
@@ -210,11 +211,9 @@ Public Class CSVFile
                 Dim Line As String
                 Dim FilenameToUse As System.IO.FileInfo
                 If (SelnoTix.Legacy.MSettingsManager.Instance.GetSettingsLegacyType = SettingsLegacyTypes.PPS2) Then
-                    ' Replace is case-sensitive and changes every ".csv" in the full path, not
-                    ' only the extension.
-                    FilenameToUse = New System.IO.FileInfo(CSVFilename.FullName.Replace(".csv", ".csc"))
+                    FilenameToUse = New System.IO.FileInfo(IO.Path.ChangeExtension(CSVFilename.FullName, ".csc"))
                 Else
-                    FilenameToUse = New System.IO.FileInfo(IO.Path.Combine(MFileLocationsManager.Instance.ProgramDataConfigurationDir, CSVFilename.Name.Replace(".csv", ".csc")))
+                    FilenameToUse = New System.IO.FileInfo(IO.Path.Combine(MFileLocationsManager.Instance.ProgramDataConfigurationDir, IO.Path.ChangeExtension(CSVFilename.Name, ".csc")))
                 End If
                 If FilenameToUse.Exists Then
 
