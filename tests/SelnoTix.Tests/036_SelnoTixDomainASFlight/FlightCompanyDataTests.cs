@@ -191,6 +191,24 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // J17: of two active items of the tail, the stricter (lower) take-off and landing mass limits apply.
+        [Fact]
+        public void J17_TwoActiveMelItemsGiveTheLowerMassLimits()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var row = new string[27];
+                row[0] = "21-1"; row[1] = "Y"; row[4] = "OY-FBO"; row[6] = "60000"; row[7] = "50000";
+                var other = (string[])row.Clone();
+                other[0] = "30-2"; other[6] = "58000"; other[7] = "52000";
+                installed.WriteAccountFile("mel.csv", string.Join(";", Enumerable.Range(0, 27).Select(i => "C" + i)), string.Join(";", row), string.Join(";", other));
+                var flight = CalculatedFlight.Flight(installed);
+                EApplication.DefaultUserInstance.MelManager.Recalculate(flight, false);
+                Assert.Equal(58000, flight.TakeOffMassLimitMel.In(flight.Aircraft.Type.WeightUnit), 3);
+                Assert.Equal(50000, flight.LandingMassLimitMel.In(flight.Aircraft.Type.WeightUnit), 3);
+            }
+        }
+
         [Fact]
         public void J18_StandardViaAndNotViaPointsOfTheCityPair()
         {

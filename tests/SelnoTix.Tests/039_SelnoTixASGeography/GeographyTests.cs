@@ -110,7 +110,8 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J6, J7: a point is located in its country; a leg from Denmark into Sweden crosses their border at 13E.
+        // J6, J7: a point is located in its country; a leg from Denmark into Sweden crosses their border at 13E, where
+        // each country's crossing names its neighbour too.
         [Fact]
         public void PointsAndBorderCrossings()
         {
@@ -122,8 +123,8 @@ namespace SelnoTix.Tests.ASGeography
                 Assert.False(countries.TryLocateCountry(new ASSphereCoord2D(50, -20), out found));
 
                 Assert.True(countries.TryLocateBorderIntersections(new ASSegment(Geo(56, 10), Geo(56.2, 16)), out var crossings, 0.001));
-                var crossing = Assert.Single(crossings.Where(c => c.Item3.Any(s => s.AreaName == "Denmark")));
-                Assert.Equal(13, crossing.Item2.SpherePos2D.Longitude, 2);
+                Assert.All(crossings, c => Assert.Equal(new[] { "Denmark", "Sweden" }, c.Item3.Select(s => s.AreaName).OrderBy(n => n)));
+                Assert.All(crossings, c => Assert.Equal(13, c.Item2.SpherePos2D.Longitude, 2));
             }
         }
 

@@ -87,6 +87,14 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(a.IsLeftOf(new ASPoint(0, 1)) != a.IsLeftOf(new ASPoint(1, 0)));
         }
 
+        [Fact] // J4 distance
+        public void ParallelSegmentsLieTheirSeparationApart()
+        {
+            var a = new ASSegment(new ASPoint(0, 0), new ASPoint(4, 0));
+            Assert.Equal(3.0, a.ComputeDistance(new ASSegment(new ASPoint(0, 3), new ASPoint(4, 3))), 9);
+            Assert.Equal(3.0, a.ComputeDistance(new ASSegment(new ASPoint(0, 3), new ASPoint(4, 3)), false), 9);
+        }
+
         [Fact] // J5
         public void PolylineSplitsIntoLinesAndFindsItsCentre()
         {
@@ -173,6 +181,16 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(4, hull.Boundary.Count);
             Assert.Equal(16.0, hull.ComputeArea, 9);
             Assert.DoesNotContain(hull.Boundary.PointSet, p => p.Pos2D.X == 2 && p.Pos2D.Y == 2);
+        }
+
+        [Fact] // J12 repeated point
+        public void HullSkipsARepeatedPoint()
+        {
+            var set = new ASPositionSet();
+            var corner = new ASPosition2D(new ASPoint(4, 0));
+            foreach (var p in new[] { new ASPosition2D(new ASPoint(0, 0)), corner, corner, new ASPosition2D(new ASPoint(4, 4)), new ASPosition2D(new ASPoint(0, 4)) })
+                set.Add(p);
+            Assert.Equal(16.0, set.ComputeConvexHull.ComputeArea, 9);
         }
 
         [Fact] // J13

@@ -126,6 +126,7 @@ namespace SelnoTix.Tests.DomainASNAV
         {
             var helper = new PseudoWaypointHelper(new IPoint[] { Point(1, "5020N", 50.5, -20), Point(2, "5030N", 50.5, -30), Point(3, "5030N", 51, -30) });
             Assert.Equal(new[] { "5020N", "5030N" }, PseudoWaypointHelper.GetAllPseudoWaypoints("N0450F350 DCT 5020N 5030N\r\nDCT N0450F350").ToArray());
+            Assert.Empty(PseudoWaypointHelper.GetAllPseudoWaypoints("DCT 4520N05020W DCT"));
             string icao = Point(1, "", 50.5, -20).Position.ToIcaoString();
             Assert.Equal("N0450F350 DCT " + icao + " 5030N DCT", helper.ReplacePseudoWaypoints("N0450F350 DCT 5020N 5030N DCT"));
             Assert.Equal(string.Empty, helper.ReplacePseudoWaypoints(null));

@@ -8,6 +8,7 @@ using ConfigurationUtilities;
 using SelnoTix.Domain.ASFlight.Entity.FlightRaimSettings;
 using SelnoTix.Tests.DomainASFlight;
 using SelnoTix.Tests.DomainASLocation;
+using SelnoTix.Utility.ASUnits.Time;
 using Xunit;
 
 namespace SelnoTix.Tests.RaimPrediction
@@ -56,6 +57,7 @@ namespace SelnoTix.Tests.RaimPrediction
             {
                 var user = installed.Installation.User;
                 var log = CalculatedFlight.Calculate(installed);
+                log.TripPackage.TimePackage.Alternate1Time = ASTime.Create<Second>(70 * 60);
                 var adapter = new MRaimPredictionAdapterDWI(user, RaimPredictionConverter.ConvertRaimSettings(ConfigurationHelper.GetConfiguration(user).RaimPrediction));
                 var request = XElement.Parse(adapter.GetRequestXml(user, Receiver("FDE"), "SKY123", "OYKAA", log, installed.Airport("EGLL"), null));
 
@@ -69,6 +71,7 @@ namespace SelnoTix.Tests.RaimPrediction
                 Assert.Equal(new[] { "EDDF", "EDDM", "EGLL" }, airports.Select(a => a.Item1));
                 Assert.Equal(0, airports[0].Item2);
                 Assert.InRange(airports[1].Item2, 21, 23);
+                Assert.Equal(airports[1].Item2 + 70, airports[2].Item2, 6);
                 Assert.Equal(new[] { "1", "0.3", "0.5" }, airports.Select(a => a.Item3));
             }
         }

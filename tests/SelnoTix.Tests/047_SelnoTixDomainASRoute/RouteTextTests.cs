@@ -30,6 +30,7 @@ namespace SelnoTix.Tests.DomainASRoute
             Assert.False(helper.DoesAtcRouteEndWithDirectLeg("ANEKI UL975 MIQ"));
             Assert.Equal("ANEKI UL975 MIQ", helper.RemoveDCTFromStartOfAtcRoute("DCT ANEKI UL975 MIQ"));
             Assert.Equal("ANEKI STAY1/0130 MIQ", FlightRouteHelper.SetStayDurationInATCRoute("ANEKI STAY1/0045 MIQ", "0130"));
+            Assert.Equal("ANEKI STAY1/0130 MIQ", FlightRouteHelper.SetStayDurationInATCRoute("ANEKI STAY1 MIQ", "0130"));
         }
 
         [Fact]

@@ -38,6 +38,7 @@ namespace SelnoTix.Tests.RplFoundation
             Assert.Equal("EET/EGTT0045", e.Remarks);
             Assert.Equal("DLH124X", entries[1].AircraftIdentification);
             Assert.Null(entries[1].Route);
+            Assert.Equal("DCT TOBAK UL607 SPI", ReaderOf(Flight, "3 DCT TOBAK", "3 UL607 SPI")()[0].Route);
         }
 
         [Fact]

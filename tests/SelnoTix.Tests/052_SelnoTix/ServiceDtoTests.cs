@@ -82,6 +82,8 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal(new[] { "RMK/TCAS", "DOF/240101" }, loaded.ATCData.ATCOtherItemFieldList.ATCOtherItemFields.Select(f => f.ToString()));
             Assert.Equal("M082", loaded.GetATCSpeed());
             Assert.Equal("A1100", loaded.GetATCFlightLevel());
+            Assert.Equal("S1100", RoundTrip(new EDTOFlightSpecification { Flightlevel = 1100, FilingFlightLevelUnit = EDTOFlightLevelUnit.StandardMetricLevel }, out _).GetATCFlightLevel());
+            Assert.Equal("M082", new EDTOFlightSpecification { Aircraft = new EDTOAircraft { TrueAirSpeed = new EDTOSpeed { Value = 0.82, Unit = SpeedUnit.Mach } } }.GetATCSpeed());
             spec.Aircraft.TrueAirSpeed.Unit = SpeedUnit.KilometersHour;
             Assert.Equal("K0082", spec.GetATCSpeed());
         }

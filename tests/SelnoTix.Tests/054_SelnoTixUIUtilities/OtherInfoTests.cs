@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.UIUtilities
         public void SelectedItemsGiveTheirTextAndCopiesStayApart()
         {
             var item = new ASOtherInfoBigItem { ItemIndicator = "RMK", ItemValue = "TCAS", IsSelected = true };
-            ASOtherInfoBigItem copy = item.Clone();
+            ASOtherInfoBigItem copy = (ASOtherInfoBigItem)item.Clone();
 
             Assert.Equal("RMK/TCAS", item.ToString());
             item.ClearSelection();

@@ -29,6 +29,7 @@ namespace SelnoTix.Tests.Units
             Assert.False(Measurement.TryParse("12 parsecs", typeof(ILengthUnit), out parsed));
             Assert.Null(parsed);
             Assert.Throws<FormatException>(() => ASLength.Parse("12 parsecs"));
+            Assert.False(Measurement<ILengthUnit>.TryParse("12 s", out _));
         }
 
         [Fact]

@@ -70,7 +70,7 @@ namespace SelnoTix.Tests.Units
             Assert.Equal(3, level.Level);
             Assert.False(ASFeetFlightLevel.TryParse("FL35A", out level));
             Assert.Throws<Exception>(() => ASFeetFlightLevel.Parse(""));
-            Assert.Throws<System.Collections.Generic.KeyNotFoundException>(() => ASFeetFlightLevel.Parse("M1000"));
+            Assert.Throws<Exception>(() => ASFeetFlightLevel.Parse("M1000"));
         }
 
         [Fact]
@@ -104,7 +104,7 @@ namespace SelnoTix.Tests.Units
             var time = ASTime.Create<Hour>(1.5) + ASTime.Create<Minute>(30);
             Assert.Equal(120, time.InMinutes(), 9);
             Assert.Equal(7200, (time + null).In<Second>(), 9);
-            Assert.Equal(TimeSpan.FromSeconds(1), ASTime.Create<Millisecond>(1900).TimeSpan);
+            Assert.Equal(TimeSpan.FromMilliseconds(1900), ASTime.Create<Millisecond>(1900).TimeSpan);
             Assert.Equal(2.5, ASTime.Create<Millisecond>(2500).In(new Second()), 9);
         }
     }

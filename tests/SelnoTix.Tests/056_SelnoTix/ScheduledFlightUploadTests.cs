@@ -85,6 +85,8 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             Assert.Equal(new[] { "OY-DEM", "OY-CBX", "ESSA", "90" }, new[] { flight.Acft, flight.CbAcft, flight.CbDest, flight.TotalCbPax.ToString() });
             string[] line = MUploadScheduleFlightWsAdapter.GetFLTNextLegDataX(flight).Split(';');
             Assert.Equal(new[] { std.ToString("yyyyMMdd"), std.ToString("HHmm"), flight.Flt, "EKCH", "ESSA", "ESGG", "" }, new[] { line[0], line[1], line[3], line[4], line[5], line[6], line[8] });
+            // The line built from the service's record has the same layout, the schedule's pax after the crew.
+            Assert.Equal(line.Take(33).Append("120"), flight.NextLegFLTData.Split(';').Take(34));
         }
 
         // J3: of the flights, those inside the upload window go for calculation: a new one, or one

@@ -60,6 +60,20 @@ namespace SelnoTix.Tests.BusinessConfiguration
         }
 
         [Fact]
+        public void FplVerCodesMatchWholeAndUploadHoursCountWholeDays()
+        {
+            var config = Bind(new Dictionary<string, string>
+            {
+                ["StamData:FPLVer"] = "OPTFL NHL2",
+                ["ScheduledFlightPlanning:UploadHours"] = "ALL",
+                ["ScheduledFlightPlanning:LatestUpdateMinutes"] = "1500",
+            });
+            Assert.True(config.StamData.DoNotShowTwoHorisontalLines);
+            Assert.False(config.StamData.DoNotShowHorisontalLines);
+            Assert.Empty(config.ScheduledFlightPlanning.UploadHoursTimeSpanList);
+        }
+
+        [Fact]
         public void OfflineCacheKeepsWebApiSettingsAcrossInstancesUntilTheyExpire()
         {
             var folder = Path.Combine(Path.GetTempPath(), "p059", Guid.NewGuid().ToString("N"));

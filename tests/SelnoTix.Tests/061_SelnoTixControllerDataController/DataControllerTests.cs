@@ -81,6 +81,17 @@ namespace SelnoTix.Tests.ControllerDataController
             }
         }
 
+        // J3: a background load that fails is not reported as loaded data.
+        [Fact]
+        public void FailedBackgroundLoadIsNotReportedAsInitialised()
+        {
+            using (var controller = new GatedController(null, false, false) { Result = false })
+            {
+                Assert.False(controller.dataAccess());
+                Assert.False(controller.dataAccess());
+            }
+        }
+
         // J2: a synchronous load that fails at construction aborts it.
         [Fact]
         public void FailedSynchronousLoadAtConstructionThrows()

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
 using System.IO;
@@ -7,6 +8,7 @@ using Microsoft.SqlServer.Types;
 using SelnoTix.Business.Configuration;
 using SelnoTix.Business.Configuration.Model;
 using SelnoTix.DataEditor.DataReader;
+using SelnoTix.DataEditor.DataReader.Converters;
 using SelnoTix.DataEditor.DataSaver;
 using SelnoTix.DataEditor.ViewModel.Validation;
 using SelnoTix.Foundation.ASWebServices;
@@ -65,12 +67,25 @@ namespace SelnoTix.Tests.DataEditor
                     added[2] = "700";
                     new CsvFileSaver().SaveData(dataSet, fileName);
                     Assert.Equal(new[] { "Adep;Fuel", "EDDF;1200", "EDDH;700", "EDDM;900" }, File.ReadAllLines(table));
+
+                    string plain = Path.Combine(installation.AccountPath, "Ops", "plain.csv");
+                    File.WriteAllText(plain, "A\r\n1\r\n");
+                    Assert.Empty(reader.ReadCsvData(new SelnoTix.Utility.ASIoUtility.ASFileName(plain)).ColumnNames);
                 }
                 finally
                 {
                     Config.ResetUserConfiguration(new User(installation.User.UserNameString, installation.User.Password, new Account("EDDF")));
                 }
             }
+        }
+
+        // J3: a schema naming a column, then that name with a number, then the name again, still loads.
+        [Fact]
+        public void RepeatedColumnNamesGetFreeSuffixes()
+        {
+            var dataSet = new PPS8DataSet("x.csv", new IColumnNameConverter[0], new IColumnDescriptionConverter[0]);
+            dataSet.CreateDataSetColumns(new CSCFileContent { ColumnNames = new List<string> { "A", "A1", "A" } });
+            Assert.Equal(new[] { "A", "A1", "A2" }, dataSet.ColumnNames.Skip(1));
         }
 
         // J5: the schema's rule keys give the rules; values are checked, FIRs against the NAV2 data set.

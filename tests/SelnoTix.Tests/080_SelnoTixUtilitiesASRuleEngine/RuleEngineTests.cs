@@ -126,6 +126,7 @@ namespace SelnoTix.Tests.ASRuleEngine
             Assert.False(new SequenceMatchRule<Spec, Candidate>(s => s.Codes, c => c.Codes).CheckMatch(spec, search).Result);
             Assert.True(new SequenceMatchRule<Spec, Candidate>(s => s.Codes, c => c.Codes)
                 .CheckMatch(spec, new Candidate { Codes = new List<string> { "C", "A" } }).Result);
+            Assert.False(new SequenceContainsCommonObjectRule<Spec, Candidate>(s => s.Codes, c => c.Codes, EmptyAction.TrueOnBothEmpty).CheckMatch(new Spec(), search).Result);
         }
 
         [Fact]
@@ -141,6 +142,7 @@ namespace SelnoTix.Tests.ASRuleEngine
             Assert.False(Run(EmptyAction.FalseOnBothEmpty, " ", none).Result);
             Assert.True(Run(EmptyAction.TrueOnBothEmpty, null, none).Result);
             Assert.True(Run(EmptyAction.TrueOnBothEmpty, null, none).IsEmptyCheckResult);
+            Assert.False(Run(EmptyAction.TrueOnBothEmpty, null, some).Result); // one side empty: compared, not thrown
             Assert.False(Run(EmptyAction.FalseOnSpecificationEmpty, "", some).Result);
             Assert.True(Run(EmptyAction.TrueOnSpecificationEmpty, "", some).Result);
             Assert.False(Run(EmptyAction.TrueOnSearchEmpty, "", some).Result);

@@ -102,6 +102,20 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Contains("unreachable", route.ErrorString);
         }
 
+        // J3: forced onto each AUSOTS track in turn (DDD first, then BBB), the shortest of the routes is kept.
+        [Fact]
+        public void ForcedTracksKeepTheShortestRoute()
+        {
+            var data = Network();
+            foreach (IPoint start in new[] { D, B })
+                data.AUSOTSList.Add(new clsAUSOTSData { StartPoint = start, AUSOTSPoints = { new clsAUSOTSData.clsAUSOTSPoint(start.Identifier) } });
+            var calculator = new PathCalculator();
+            calculator.Initialize(true, false);
+            calculator.CreateRouteOptNetwork(data);
+            var route = calculator.CreateRouteOptSolution(data);
+            Assert.Equal("AAA BBB CCC EDDB", string.Join(" ", route.RouteSegments.Select(s => s.ToPoint.Identifier)));
+        }
+
         // J5: vias are ordered by the least accumulated distance from ADEP to DEST.
         [Fact]
         public void ViasOrderedByDistance()

@@ -61,6 +61,22 @@ namespace SelnoTix.Tests.UserAirports104
             Assert.StartsWith("EDDX   FieldN52:30.0W013:15.0", text);
         }
 
+        // J3: the column descriptions come from the .csc beside each loaded file, whatever the case of its extension.
+        [Fact]
+        public void EachLoadReadsTheMetadataOfItsOwnFile()
+        {
+            string path = WriteCsv("EDDX;T;N52:30;E013:15;0;0;0;;;EDWW");
+            File.WriteAllText(Path.ChangeExtension(path, ".csc"), "ID;Name\r\n;\r\nIdent;Airport name\r\n");
+            string upper = Path.Combine(m_Dir, "other.CSV");
+            File.WriteAllText(upper, "ID;Name\r\nEDDY;U\r\nEDDZ;V\r\n");
+            var csv = new CSVFile();
+            csv.loadCSV(path);
+            Assert.Equal("Airport name", csv.CSCDescription[2]);
+
+            csv.loadCSV(upper);
+            Assert.All(csv.CSCDescription, d => Assert.Equal("", d));
+        }
+
         // J3: saving keeps the previous file as <file>.old.
         [Fact]
         public void SaveKeepsBackupOfPreviousFile()

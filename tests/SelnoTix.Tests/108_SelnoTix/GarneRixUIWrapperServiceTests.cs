@@ -107,7 +107,8 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
                 Takeoff = new TakeoffResponseType
                 {
                     ApCode = "EDDF", Runway = "25C", Flap = "5", LimitCode = "S", MRTW = 396000, SolutionID = "17", QNH = "1013",
-                    Units = new[] { new UnitsTypeUnit { Type = UnitsTypeUnitType.Weight, Value = "KG" } }
+                    Units = new[] { new UnitsTypeUnit { Type = UnitsTypeUnitType.Weight, Value = "KG" } },
+                    SwitchMsgs = new[] { "Flaps 5 used. ", "Wet runway." }
                 }
             };
 
@@ -120,6 +121,9 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             Assert.Equal(396000, departure.MaxWeight.Value);
             Assert.Equal(17, departure.SolutionID);
             Assert.Equal(PressureUnit.Hectopascal, departure.Weather.QNH.Unit);
+            // Every switch message of the airport reaches the response.
+            Assert.Contains("Flaps 5 used.", response.Message);
+            Assert.Contains("Wet runway.", response.Message);
         }
 
         // J5 rule: a UI reply with return code 1 is a cancel.
