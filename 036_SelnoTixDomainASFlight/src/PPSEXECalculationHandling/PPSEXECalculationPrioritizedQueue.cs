@@ -41,12 +41,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
         {
             // The emptiness check takes the lock but the wait happens outside it; the wait helper
             // checks again after clearing the event, so a push between them is not missed.
-            bool isEmpty;
-            lock (_lockObject)
-            {
-                isEmpty = !_queue.Any();
-            }
-            if (isEmpty)
+            if (IsQueueEmpty())
             {
                 ASLogManager.Instance.GetLogger(GetType()).Debug($"PPS-4310 Queue empty, Waiting!");
                 WaitForSignal();
@@ -126,14 +121,17 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             // Clears any earlier Set so the wait blocks until the next push signals it, unless an
             // item arrived before the clear.
             _signal.Reset();
-            bool isEmpty;
-            lock (_lockObject)
-            {
-                isEmpty = !_queue.Any();
-            }
-            if (isEmpty)
+            if (IsQueueEmpty())
             {
                 _signal.WaitOne();
+            }
+        }
+
+        private bool IsQueueEmpty()
+        {
+            lock (_lockObject)
+            {
+                return !_queue.Any();
             }
         }
 
