@@ -252,16 +252,15 @@ namespace SelnoTix.Controller.FlightDataController
                                 string logMessage = "";
                                 if (FlightSpec.RouteToALT2.Equals("Y"))
                                 {
-                                    errorMessage = string.Format("{0} to alternate2 - See errorlog", errorMessage);
-                                    // errorMessage has already been reformatted at this point, so
-                                    // logMessage contains the base text twice. Only logMessage is
-                                    // logged.
+                                    // logMessage is built from the base text before errorMessage
+                                    // is reformatted. Only logMessage is logged.
                                     logMessage = string.Format("{0} to alternate2 - No route or route with distance = 0 in Company Route database!", errorMessage);
+                                    errorMessage = string.Format("{0} to alternate2 - See errorlog", errorMessage);
                                 }
                                 else
                                 {
                                     errorMessage = string.Format("{0} <{1}> to alternate2 - Unknown", errorMessage, FlightSpec.RouteToALT2);
-                                    logMessage = string.Format("{0} <{1}> to alternate2 - Unknown", errorMessage, FlightSpec.RouteToALT2);
+                                    logMessage = errorMessage;
                                 }
 
                                 m_log.Warning(logMessage);
@@ -421,15 +420,23 @@ namespace SelnoTix.Controller.FlightDataController
 
         /// <summary>
         /// Tries sources in a fixed order: the Crew Briefing service, then disp.csv, then the
-        /// Windows account. The first non-empty result wins. Any exception stops the chain and
-        /// returns "", so a service failure never reaches the Windows fallback.
+        /// Windows account. The first non-empty result wins. A failing service call is logged and
+        /// the next source is tried; any other exception stops the chain and returns "".
         /// </summary>
         public string LoadDispathcerName()
         {
             try
             {
                 // check Crew Briefing service for dispatcher name
-                var dispatcherName = GetDispatcherNameFromCBUser(base.User);
+                string dispatcherName = null;
+                try
+                {
+                    dispatcherName = GetDispatcherNameFromCBUser(base.User);
+                }
+                catch (Exception ex)
+                {
+                    m_log.Warning("Exception during load of dispatcher", ex);
+                }
                 if (!string.IsNullOrEmpty(dispatcherName))
                 {
                     return dispatcherName;
@@ -474,10 +481,9 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 string myText = reader.ReadToEnd();
                 // Skips the first character of the file, then strips every double quote. A file
-                // containing "Jane Doe" plus a trailing quote gives Jane Doe; an empty file makes
-                // Substring throw, which LoadDispathcerName catches and logs as an IO or general
-                // exception, returning "".
-                string myName = myText.Substring(1, myText.Length - 1);
+                // containing "Jane Doe" plus a trailing quote gives Jane Doe; an empty file gives
+                // no name, so the caller falls back to the next source.
+                string myName = myText.Length > 0 ? myText.Substring(1, myText.Length - 1) : string.Empty;
                 if (!string.IsNullOrWhiteSpace(myName))
                 {
                     return myName.Replace("\"", "");
@@ -547,9 +553,8 @@ namespace SelnoTix.Controller.FlightDataController
             }
             set
             {
-                // Unlike the getter, this does not check for a null aircraftStructure, so setting
-                // PIC with no aircraft structure throws NullReferenceException.
-                if (aircraftStructure.CrewCompartmentList == null)
+                // Like the getter, setting PIC with no aircraft structure does nothing.
+                if (aircraftStructure == null || aircraftStructure.CrewCompartmentList == null)
                 {
                     return;
                 }
@@ -590,7 +595,7 @@ namespace SelnoTix.Controller.FlightDataController
             }
             set
             {
-                if (aircraftStructure.CrewCompartmentList == null)
+                if (aircraftStructure == null || aircraftStructure.CrewCompartmentList == null)
                 {
                     return;
                 }
