@@ -282,14 +282,17 @@ namespace SelnoTix.Controller.FlightDataController
 
         public void RemoveRouteFromMapVisualisationRoutes(EFlightRoute route)
         {
-            // This method does not take MapVisualisationRoutes_LockObject, unlike Add and Clear.
+            // This method takes MapVisualisationRoutes_LockObject, like Add and Clear.
             // Route equality here is reference equality unless EFlightRoute overrides ==, and only
             // the first matching entry is removed.
-            if (MapVisualisationRoutes.Any(r => r.Value == route))
+            lock (MapVisualisationRoutes_LockObject)
             {
-                var key = MapVisualisationRoutes.FirstOrDefault(r => r.Value == route).Key;
-                MapVisualisationRoutes.Remove(key);
-                RaiseShowRouteOnMapChangedEvent();
+                if (MapVisualisationRoutes.Any(r => r.Value == route))
+                {
+                    var key = MapVisualisationRoutes.FirstOrDefault(r => r.Value == route).Key;
+                    MapVisualisationRoutes.Remove(key);
+                    RaiseShowRouteOnMapChangedEvent();
+                }
             }
         }
 
