@@ -103,7 +103,7 @@ namespace SelnoTix.Controller.FlightDataController
             }
             catch (Exception e)
             {
-                var msg = e.Message;
+                m_log.Warning("Error while calculating flight log", e);
             }
         }
         protected virtual bool canPerformFlightlogCalculation()
@@ -290,7 +290,7 @@ namespace SelnoTix.Controller.FlightDataController
             CurrentFuelRule = CurrentFuelRule; //Tiggers the system to reset everything
             // This replaces the cache that the FuelRules getter returns, so the getter does not
             // query the manager again.
-            fuelRules = FuelRulesManager.GetFuelRules(FlightSpec).Values;
+            fuelRules = FuelRulesManager.GetFuelRules(FlightSpec).Values.OrderBy(x => x.RuleName);
         }
         /// <summary>
         /// PPS-4337
