@@ -351,11 +351,11 @@ namespace SelnoTix.Controller.FlightDataController
                 }
                 
                 // With no adequate distance for the aircraft, all diversion airport lists are
-                // cleared. FlightSpec.Aircraft is used here without a null check.
+                // cleared. FlightSpec.Aircraft may be null here.
                 if(FlightSpec.AdequateDistance == null)
                 {
                     CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning,
-                        String.Format(ErrorStrings.NoAdequateAirportDistanceOrTimeSetForAircraft, FlightSpec.Aircraft.Name), FlightSpec?.UniqueId);
+                        String.Format(ErrorStrings.NoAdequateAirportDistanceOrTimeSetForAircraft, FlightSpec.Aircraft?.Name), FlightSpec?.UniqueId);
                     // AdequateAirportList is cleared only on this branch; the missing-route branch
                     // leaves it as it is.
                     FlightSpec.AdequateAirportList = null;
@@ -547,9 +547,10 @@ namespace SelnoTix.Controller.FlightDataController
 
             Boolean flightLogHasChanged = false;
 
-            // The handler is never removed, so each call adds one more subscriber. A
+            // The handler is removed once waiting ends. A
             // CalculationEnded raised before this line is missed.
-            this.CalculationEnded += (o, e) => { flightLogHasChanged = true; };
+            void OnCalculationEnded(object o, EventArgs e) { flightLogHasChanged = true; }
+            this.CalculationEnded += OnCalculationEnded;
 
             DateTime startTime = DateTime.Now;
 
@@ -559,6 +560,8 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 Thread.Sleep(100);
             }
+
+            this.CalculationEnded -= OnCalculationEnded;
 
             return flightLogHasChanged;
         }
