@@ -806,7 +806,7 @@ namespace SelnoTix.Controller.FlightDataController
                 var currentTOA = aircraft.ATCInfo.TypeOfAircraft;
                 var oldTOA = m_PreviousAircraftState.Aircraft.ATCInfo.TypeOfAircraft;
 
-                if (currentTOA.ToUpper().Equals(oldTOA.ToUpper()))
+                if (currentTOA != null && oldTOA != null && currentTOA.ToUpper().Equals(oldTOA.ToUpper()))
                 {
                     flag = false;
                 }
