@@ -308,13 +308,13 @@ namespace SelnoTix.Controller.FlightDataController
 
                     m_FlightCalculator.SetInstance(flightCalculator);
                     // Both calculators refer to the same instance, so the handler below is
-                    // attached twice to one event and RouteCompareEnded is raised twice per
-                    // comparison.
+                    // attached only once when they are the same object.
                     m_RouteCompareCalculator = m_FlightCalculator.Instance;
                     m_AlternateRouteCalculator = m_FlightCalculator.Instance;
 
                     m_RouteCompareCalculator.RouteCompareEnded += m_RouteCompareCalculator_RouteCompareEnded;
-                    m_AlternateRouteCalculator.RouteCompareEnded += m_RouteCompareCalculator_RouteCompareEnded;
+                    if (!ReferenceEquals(m_AlternateRouteCalculator, m_RouteCompareCalculator))
+                        m_AlternateRouteCalculator.RouteCompareEnded += m_RouteCompareCalculator_RouteCompareEnded;
                 }
                 catch (Exception exception)
                 {
