@@ -320,6 +320,7 @@ namespace SelnoTix.Controller.FlightDataController
         {
             if (raisedEvent as ASEvent == EFlightLogProxy.s_FlightLogChangedEvent)
             {
+                Boolean bOwnsUpdating = false;
                 try
                 {
                     //prevermt reentry in update
@@ -333,6 +334,7 @@ namespace SelnoTix.Controller.FlightDataController
                     else
                     {
                         m_IsUpdating = true;
+                        bOwnsUpdating = true;
 
                         if (args != null && args is FlightLogChangedEventArgs)
                         {
@@ -357,7 +359,10 @@ namespace SelnoTix.Controller.FlightDataController
                 }
                 finally
                 {
-                    m_IsUpdating = false;
+                    if (bOwnsUpdating)
+                    {
+                        m_IsUpdating = false;
+                    }
 
                 }
             }
