@@ -123,6 +123,10 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             {
 
                 airports = GetRCFAirports(searchString);
+                if (FlightSpec == null)
+                {
+                    return airports;
+                }
                 if (String.IsNullOrEmpty(searchString))
                 {
                     searchString = "";
@@ -158,6 +162,10 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             {
 
                 airports = GetRCFAirports_NoRunwayLengthFilter(searchString);
+                if (FlightSpec == null)
+                {
+                    return airports;
+                }
                 if (String.IsNullOrEmpty(searchString))
                 {
                     searchString = "";
@@ -183,9 +191,6 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             IEnumerable<IAirport> airports = new List<IAirport>();
             List<IAirport> excludedAirports = new List<IAirport>();
 
-            // Resolved before the null checks. With no RCF airport, this is the decision position.
-            ICoordinate referencePosition = GetRCFAlternatesReferencePosition(RCFAirport);
-
             if (RCFAirport != null)
             {
                 excludedAirports.Add(RCFAirport);
@@ -195,6 +200,9 @@ namespace SelnoTix.Controller.FlightDataController.ReducedContingencyFuel
             {
                 return airports;
             }
+
+            // Resolved after the null checks. With no RCF airport, this is the decision position.
+            ICoordinate referencePosition = GetRCFAlternatesReferencePosition(RCFAirport);
 
             IEnumerable<IAirport> searchAirports = AirportManagerInstance.GetAirports(searchString, false).Values.AsEnumerable();
             // The destination is not excluded, so it can appear as an alternate. Except uses
