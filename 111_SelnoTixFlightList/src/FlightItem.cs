@@ -367,6 +367,8 @@ namespace SelnoTix.FlightList
             RaisePropertyChanged("RouteOptimizationResult");
             RaisePropertyChanged("IsRouteOptimizationAvailable");
             RaisePropertyChanged("IsMinorRouteOptimization");
+            RaisePropertyChanged("HasRouteOptimizationImprovedResult");
+            RaisePropertyChanged("RouteOptimizationAvailableLabelText");
             RaisePropertyChanged("RouteOptimizationATCRoute");
         }
         #endregion
@@ -508,9 +510,10 @@ namespace SelnoTix.FlightList
                 
 
                 //additional KPI values
+                int additionalStartLength = sb.Length;
                 foreach (var additionalKPIValue in RouteOptimizationKPIValues.OrderBy(k => GetKPIOrder(k.KPIType.Id)).Where(k => k.KPIType.Id != primaryKPIValueId))
                 {
-                    if (sb.Length > 0)
+                    if (sb.Length > additionalStartLength)
                     {
                         sb.Append(", ");
                     }
