@@ -216,11 +216,10 @@ namespace SelnoTix.FlightList
             }
             else
             {
-                if (!string.IsNullOrEmpty(fltString))
+                if (!string.IsNullOrEmpty(fltString) && fltString.Contains("CRUISEPROFILETYPE;"))
                 {
-                    // Adds 18, the length of "CRUISEPROFILETYPE;", to jump past the tag. If the
-                    // tag is missing, IndexOf gives -1 and the start becomes 17, so text from near
-                    // the start of the string is read instead.
+                    // Adds 18, the length of "CRUISEPROFILETYPE;", to jump past the tag. The tag
+                    // is only read when the FLT text contains it.
                     int startindex = fltString.IndexOf("CRUISEPROFILETYPE;") + 18;
                     // The trailer value is taken to end at a carriage return. If no "\r" follows,
                     // endindex is -1 and Substring throws.
@@ -331,8 +330,8 @@ namespace SelnoTix.FlightList
             // legacy item is not forced.
             SetFuel(fi, flight);
             SetLoadAndMass(fi, flight);
-            // This reads PassengerInformation through AdditionalFlightPlanInformation with no null
-            // check, even though that object may be null, as the FLT step above allows.
+            // This reads PassengerInformation through AdditionalFlightPlanInformation only when
+            // that object is present, since it may be null, as the FLT step above allows.
             SetPax(fi, flight);
             SetCrew(fi, flight);            
             if (flight.FlightPlan.CrewBriefingInformation != null)
@@ -748,7 +747,8 @@ namespace SelnoTix.FlightList
 
         private static void SetPax(FlightItem flightItem, RegisteredFlight flight)
         {
-            flightItem.TotalPax = flight.FlightPlan.AdditionalFlightPlanInformation.PassengerInformation.PassengerTotal;
+            if (flight.FlightPlan.AdditionalFlightPlanInformation != null)
+                flightItem.TotalPax = flight.FlightPlan.AdditionalFlightPlanInformation.PassengerInformation.PassengerTotal;
         }
 
         /// <summary>
@@ -1089,7 +1089,7 @@ namespace SelnoTix.FlightList
                 }
                 // A NONINDEXED profile is looked up by its exact id. Single() throws if two
                 // profiles share the id, and the catch block then returns the aircraft ID.
-                if (acftCruiseProfileType.Length > 0 && acftCruiseProfileType.Equals("NONINDEXED") && type.CruiseProfileList.Where(c => c.Id == acftCruiseProfileId).Any())
+                if (!string.IsNullOrEmpty(acftCruiseProfileType) && acftCruiseProfileType.Equals("NONINDEXED") && type.CruiseProfileList.Where(c => c.Id == acftCruiseProfileId).Any())
                 {
                     return type.CruiseProfileList.Where(c => c.Id == acftCruiseProfileId).Single().Name;
                 }
@@ -1147,11 +1147,10 @@ namespace SelnoTix.FlightList
                 {
                     return confId.ToString();
                 }
-                // The id is checked on the elements, but then used as an index into the list. So
-                // it only finds the right name when the list position equals the id, and otherwise
-                // it may throw, which the catch turns into the raw id.
+                // The id is checked on the elements, and the name is taken from the element that
+                // has that id.
                 if (type.ConfigurationList.Any(c => c.Id == confId))
-                    return type.ConfigurationList[confId].Name;
+                    return type.ConfigurationList.First(c => c.Id == confId).Name;
                 return confId.ToString();
             }
             catch (Exception)
