@@ -14,18 +14,35 @@ namespace SelnoTix.FlightList
         /// <summary>
         /// Image that represents the notification
         /// </summary>
-        public ImageSource Image { get; set; }
+        public ImageSource Image
+        {
+            get { return _image; }
+            set { _image = value; OnPropertyChanged("Image"); }
+        }
+        private ImageSource _image;
 
         /// <summary>
         /// text that will be displayed on selection
         /// </summary>
-        public string ToolTipText { get; set; }
+        public string ToolTipText
+        {
+            get { return _toolTipText; }
+            set { _toolTipText = value; OnPropertyChanged("ToolTipText"); }
+        }
+        private string _toolTipText;
 
         #endregion
 
         #region INotifyPropertyChanged Members
 
         public event PropertyChangedEventHandler PropertyChanged;
+
+        private void OnPropertyChanged(string propertyName)
+        {
+            PropertyChangedEventHandler handler = PropertyChanged;
+            if (handler != null)
+                handler(this, new PropertyChangedEventArgs(propertyName));
+        }
 
         #endregion
     }
