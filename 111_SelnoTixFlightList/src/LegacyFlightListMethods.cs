@@ -70,7 +70,7 @@ namespace SelnoTix.FlightList
                     if (!string.IsNullOrEmpty(FPL.Alt1)) sb.AppendFormat("ALT;{0}{1}", FPL.Alt1, Environment.NewLine);
                     if (!string.IsNullOrEmpty(FPL.Alt2)) sb.AppendFormat("ALT2;{0}{1}", FPL.Alt2, Environment.NewLine);
                     if (!string.IsNullOrEmpty(FPL.DAlt)) sb.AppendFormat("TOALT;{0}{1}", FPL.DAlt, Environment.NewLine);
-                    if (!string.IsNullOrEmpty(FPL.FLA1)) sb.AppendFormat("FL;{0}{1}", FPL.FL, Environment.NewLine);
+                    if (!string.IsNullOrEmpty(FPL.FLA1)) sb.AppendFormat("FLA1;{0}{1}", FPL.FLA1, Environment.NewLine);
                     if (FPL.TotalPax > 0) sb.AppendFormat("PAX;{0}{1}", FPL.TotalPax, Environment.NewLine);
                     sb.AppendFormat("PAXM;{0}{1}", FPL.PaxMale, Environment.NewLine);
                     sb.AppendFormat("PAXF;{0}{1}", FPL.PaxFemale, Environment.NewLine);
