@@ -45,21 +45,25 @@ namespace SelnoTix.FlightPlanning.BorderIntersection
 
             // A waypoint with no name falls back to its ICAO position string.
             string str = (item.BorderIntersectionItemType == BorderIntersectionItemType.WayPoint) && (string.IsNullOrEmpty(item.WayPoint)) ? item.Position.ToIcaoString() : item.WayPoint;
-            sb.Append(str + ",");
+            sb.Append(StringToCSVCell(str) + ",");
 
             sb.Append(item.ConnectionToNextItem + ",");
 
-            // With no position the column is left out, so the later columns shift left by one.
+            // With no position the column is left empty, so the later columns keep their place.
             if (item.Position != null)
             {
                 sb.Append(StringToCSVCell(item.Position.ToGradString(GradientFormat.DegreesMinutes)) + ",");
             }
+            else
+            {
+                sb.Append(",");
+            }
 
             sb.Append(item.CountryISO + ",");
-            sb.Append(item.CountryName + ",");
+            sb.Append(StringToCSVCell(item.CountryName) + ",");
 
             sb.Append(item.FIRICAOCode + ",");
-            sb.Append(item.FIRName + ",");
+            sb.Append(StringToCSVCell(item.FIRName) + ",");
 
             // The distance is always quoted, because its text form may hold a comma.
             sb.Append("\"" + item.DistanceFromStart.ToString() + "\",");
@@ -74,6 +78,8 @@ namespace SelnoTix.FlightPlanning.BorderIntersection
         /// </summary>
         private static string StringToCSVCell(string str)
         {
+            if (str == null)
+                return string.Empty;
             bool mustQuote = (str.Contains(",") || str.Contains("\"") || str.Contains("\r") || str.Contains("\n"));
             if (mustQuote)
             {
