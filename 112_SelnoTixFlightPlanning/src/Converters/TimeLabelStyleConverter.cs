@@ -29,9 +29,9 @@ namespace SelnoTix.FlightPlanning.Converters
             // A missing or non-TimeSpan value becomes zero, so a missing time never exceeds a
             // maximum of zero or more.
             var value = values[2] as TimeSpan? ?? default(TimeSpan);
-            // A missing maximum also becomes zero, so any positive time, for example 00:05, picks
+            // A missing maximum stays null, so no time, for example 00:05, picks
             // the over-maximum style.
-            var maximum = values[3] as TimeSpan? ?? default(TimeSpan);
+            var maximum = values[3] as TimeSpan?;
 
             //If we don't have any styles
             if (style == null && selectedStyle == null)
