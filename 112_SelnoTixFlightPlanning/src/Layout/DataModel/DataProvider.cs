@@ -43,7 +43,10 @@ namespace SelnoTix.FlightPlanning.Layout.DataModel
                     try
                     {
                         var layout = LoadLayoutFile(filePath);
-                        layouts.Add(layout);
+                        if (layout != null)
+                        {
+                            layouts.Add(layout);
+                        }
                     }
                     catch (Exception e)
                     {
@@ -69,12 +72,20 @@ namespace SelnoTix.FlightPlanning.Layout.DataModel
                         // Files are refreshed only when the shipped resource carries a newer
                         // version, and the user's last activation time is kept.
                         var shouldUpdateFile = ShouldUpdateLayoutFile(resource, out errorMessage);
+                        if (!string.IsNullOrWhiteSpace(errorMessage))
+                        {
+                            feedback.Add(errorMessage);
+                        }
                         if (shouldUpdateFile)
                         {
                             UpdateLayoutFile(resource, out errorMessage);
+                            if (!string.IsNullOrWhiteSpace(errorMessage))
+                            {
+                                feedback.Add(errorMessage);
+                            }
                         }
 
-                        var layout = UpdateLayoutActivationTime(resource.Name, existingLayout.LatestActivation, out errorMessage);
+                        var layout = UpdateLayoutActivationTime(resource.Name, existingLayout.LatestActivation, out errorMessage) ?? existingLayout;
                         // Built-ins are flagged read-only in memory only, because IsReadOnly is
                         // not written to the XML file.
                         layout.IsReadOnly = true;
@@ -99,7 +110,10 @@ namespace SelnoTix.FlightPlanning.Layout.DataModel
                             feedback.Add(feedbackMessageIfAny);
                         }
 
-                        layouts.Add(layout);
+                        if (layout != null)
+                        {
+                            layouts.Add(layout);
+                        }
                     }
                 }
 
