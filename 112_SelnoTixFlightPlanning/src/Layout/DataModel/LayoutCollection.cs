@@ -35,7 +35,7 @@ namespace SelnoTix.FlightPlanning.Layout.DataModel
             // Either dimension under its limit gives the small layout, so a 1200 x 700 screen gets
             // "SMALL SCREEN". The name is upper-cased to match the upper-cased keys in the
             // fallback lookup.
-            FallbackLayoutName = renderedWidth < 1000d || renderedHeight < 720d ? "Small Screen".ToUpper() : "Big Screen".ToUpper();
+            FallbackLayoutName = renderedWidth < 1000d || renderedHeight < 720d ? "Small Screen".ToUpperInvariant() : "Big Screen".ToUpperInvariant();
         }
         public ILayout GetActiveLayoutOrDefault()
         {
