@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Windows;
 using SelnoTix.FlightPlanning.Layout.DataModel;
 using SelnoTix.FlightPlanning.Layout.Delegates;
@@ -36,6 +37,10 @@ namespace SelnoTix.FlightPlanning.Layout
             // with no activation history gets a size-based default.
             _layoutCollection.SetFallbackLayoutByScreenSize(actualWidth, actualHeight);
             var nowLayout = _layoutCollection.GetActiveLayoutOrDefault();
+            if (nowLayout == null)
+            {
+                return;
+            }
 
             SetActiveLayout(nowLayout.Name);
         }
@@ -66,7 +71,7 @@ namespace SelnoTix.FlightPlanning.Layout
 
         public bool CanLoadLayout()
         {
-            return true;
+            return _layoutCollection.GetAllLayouts().Any();
         }
 
         public void RaiseEventLayoutReadyToApply(string layoutXml)
@@ -170,7 +175,10 @@ namespace SelnoTix.FlightPlanning.Layout
             var viewModel = new PopupLoadLayoutViewModel();
             var activeLayouts = _layoutCollection.GetAllLayouts();
             viewModel.Layouts = activeLayouts;
-            viewModel.BuildUpViewModel();
+            if (activeLayouts.Any())
+            {
+                viewModel.BuildUpViewModel();
+            }
             return viewModel;
         }
 
