@@ -96,7 +96,7 @@ namespace SelnoTix.FlightPlanning
     {
         protected bool Equals(SingleEngineOpsPDFRequestData other)
         {
-            return base.Equals(other) && string.Equals(SingleEngineOpsAptICAOs, other.SingleEngineOpsAptICAOs) && MinFL.Equals(other.MinFL) && MaxFL.Equals(other.MaxFL) && AreRoutesEqual(this, other);
+            return base.Equals(other) && string.Equals(SingleEngineOpsAptICAOs, other.SingleEngineOpsAptICAOs) && string.Equals(MinFL, other.MinFL) && string.Equals(MaxFL, other.MaxFL) && AreRoutesEqual(this, other);
         }
 
         /// <summary>
