@@ -48,9 +48,9 @@ namespace SelnoTix.FlightPlanning.View
                 }
                 if (crewGrid.CurrentCell == null)
                     return;
-                if (!(crewGrid.CurrentCell.ParentRow is GridViewRow))
+                if (crewGrid.CurrentCell.ParentRow is GridViewRow)
                 {
-                    crewGrid.SelectedItem = crewGrid.CurrentCell.ParentRow;
+                    crewGrid.SelectedItem = crewGrid.CurrentCell.ParentRow.Item;
                 }
             }
             catch
@@ -70,6 +70,11 @@ namespace SelnoTix.FlightPlanning.View
                     // The first RadComboBox inside the opened details becomes the F4 and Escape
                     // target.
                     currentDetailsComboBox = e.DetailsElement.FindChildByType<RadComboBox>();
+                }
+                else if (e.DetailsElement != null
+                    && e.DetailsElement.FindChildByType<RadComboBox>() == currentDetailsComboBox)
+                {
+                    currentDetailsComboBox = null;
                 }
             }
         }
