@@ -24,6 +24,14 @@ namespace SelnoTix.FlightPlanning.View
             // The handler is attached here instead of in XAML so that every paste into the route
             // box goes through the clean-up below.
             DataObject.AddPastingHandler(CustomAtcRouteStringBox, OnAtcRoutePaste);
+
+            Unloaded += (s, args) =>
+            {
+                if (DataContext is IRequestFocus viewModel)
+                {
+                    viewModel.FocusRequested -= OnFocusRequested;
+                }
+            };
         }
 
         #endregion
@@ -66,12 +74,12 @@ namespace SelnoTix.FlightPlanning.View
             var selected = parent.SelectedText;
             if (!String.IsNullOrEmpty(selected))
             {
-                // Removes the selection from the text after the caret. Replace removes every
-                // occurrence of it there, not only the selected span.
-                textSecondPart = textSecondPart.Replace(selected, "");
+                // Removes only the selected span, wherever the caret sits in it.
+                textFirstPart = parent.Text.Substring(0, parent.SelectionStart);
+                textSecondPart = parent.Text.Substring(parent.SelectionStart + parent.SelectionLength);
             }
 
-            text = text.Replace(Environment.NewLine, " ");
+            text = text.Replace(Environment.NewLine, " ").Replace('\n', ' ').Replace('\r', ' ');
             // One pass only, so three spaces become two, not one.
             text = text.Replace("  ", " ");
             text = text.TrimEnd();
@@ -110,6 +118,7 @@ namespace SelnoTix.FlightPlanning.View
                 return;
             }
 
+            viewModel.FocusRequested -= OnFocusRequested;
             viewModel.FocusRequested += OnFocusRequested;
         }
 
@@ -117,7 +126,7 @@ namespace SelnoTix.FlightPlanning.View
         {
             System.Text.RegularExpressions.Regex regex = new System.Text.RegularExpressions.Regex("[^0-9]+");
 
-            e.Handled = regex.IsMatch(e.Text) && int.TryParse(e.Text, out _) && Convert.ToInt32(e.Text) <= 999 && Convert.ToInt32(e.Text) > 0;
+            e.Handled = regex.IsMatch(e.Text) || !(int.TryParse(e.Text, out _) && Convert.ToInt32(e.Text) <= 999 && Convert.ToInt32(e.Text) >= 0);
         }
         #endregion
     }
