@@ -19,12 +19,15 @@ namespace SelnoTix.FlightPlanning.View
         }
 
         /// <summary>
-        /// Any focus inside the control, including on other children, sends focus back to the climb
+        /// Focus given to the control itself is sent on to the climb
         /// profile combo box.
         /// </summary>
         private void UserControl_GotFocus(object sender, RoutedEventArgs e)
         {
-            ClimbProfileComboBox.Focus();
+            if (e.OriginalSource == this)
+            {
+                ClimbProfileComboBox.Focus();
+            }
         }
         #endregion
     }
