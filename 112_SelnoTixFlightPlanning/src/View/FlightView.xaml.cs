@@ -132,9 +132,12 @@ namespace SelnoTix.FlightPlanning.View
             }
             catch (Exception exception)
             {
-                // A failure here is only logged at debug level and no reply is sent, unlike the
-                // risk assessment path below.
-                s_Log.Debug("Error on Open OpenRunwayAnalysisWeb.", exception); 
+                // On failure the sender still gets a No reply, as in the risk assessment path below.
+                s_Log.CriticalError("Error on Open OpenRunwayAnalysisWeb.", exception); 
+                messageAction.Execute(new OpenRunwayAnalysisWebMessage
+                {
+                    Result = MessageResult.No
+                });
             }
         }
 
@@ -217,10 +220,16 @@ namespace SelnoTix.FlightPlanning.View
 
         /// <summary>
         /// Class handlers apply to every TextBox in the application, not just this view, and are
-        /// added again each time a FlightView is built.
+        /// added only once, by the first FlightView built.
         /// </summary>
+        private static bool s_ClassHandlerRegistered;
+
         private static void initClassHandler()
         {
+            if (s_ClassHandlerRegistered)
+                return;
+            s_ClassHandlerRegistered = true;
+
             EventManager.RegisterClassHandler(typeof(TextBox), UIElement.GotKeyboardFocusEvent, new RoutedEventHandler(HandleGotFocusEvent), true);
             // Handling mouse capture as well means a click into a text box also selects its whole
             // text; the true argument makes this run even for events already handled.
