@@ -69,10 +69,11 @@ namespace SelnoTix.FlightPlanning.View
             else
             {
                 // Whitespace on both sides of the caret is trimmed, so "A  |  B" becomes "A", a
-                // new line, then "B"; the caret itself is not moved afterwards.
+                // new line, then "B"; the caret is then placed at the start of the new line.
                 string firstHalf = textBox.Text.Substring(0, textBox.CaretIndex).TrimEnd();
                 string secondHalf = textBox.Text.Substring(textBox.CaretIndex).TrimStart();
                 textBox.Text = firstHalf + Environment.NewLine + secondHalf;
+                textBox.CaretIndex = firstHalf.Length + Environment.NewLine.Length;
             }
         }
 
