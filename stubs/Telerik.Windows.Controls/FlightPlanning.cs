@@ -274,6 +274,9 @@ namespace Telerik.Windows.Controls.GridView
 
         public IGroupDescriptor GroupDescriptor { get; }
 
+        /// <summary>The place in the grid's groups that the descriptor takes.</summary>
+        public int Index { get; set; }
+
         public bool Cancel { get; set; }
     }
 

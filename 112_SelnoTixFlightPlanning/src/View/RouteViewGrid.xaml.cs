@@ -42,6 +42,13 @@ namespace SelnoTix.FlightPlanning.View
 
         private void RouteViewGrid_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
+            var oldContext = e.OldValue as SpecificRouteTypeModel;
+            if (oldContext != null)
+            {
+                oldContext.SaveRouteRequestReceived -= context_SaveRouteRequestReceived;
+                oldContext.SelectedRouteTypesChanged -= context_SelectedRouteTypesChanged;
+                oldContext.PropertyChanged -= context_PropertyChanged;
+            }
             // Any other DataContext type is ignored, so no model events are wired for it.
             var context = DataContext as SpecificRouteTypeModel;
             if (context != null)
@@ -412,6 +419,14 @@ namespace SelnoTix.FlightPlanning.View
                     e.Cancel = true;
                     // Saved after the add, so the new grouping is in the snapshot.
                     SaveGridDescriptors();
+                }
+            }
+            else if (groupDescriptors != null && (e.Action == GroupingEventAction.Remove || e.Action == GroupingEventAction.Move))
+            {
+                groupDescriptors.Remove(e.GroupDescriptor);
+                if (e.Action == GroupingEventAction.Move)
+                {
+                    groupDescriptors.Insert(Math.Min(e.Index, groupDescriptors.Count), e.GroupDescriptor);
                 }
             }
         }
