@@ -51,7 +51,11 @@ namespace SelnoTix.FlightPlanning.View
 
             if (!string.IsNullOrEmpty(selected))
             {
-                afterCaret = afterCaret.Replace(selected, "");
+                var selectedIndex = afterCaret.IndexOf(selected, StringComparison.Ordinal);
+                if (selectedIndex >= 0)
+                {
+                    afterCaret = afterCaret.Remove(selectedIndex, selected.Length);
+                }
             }
 
             pastedContent = pastedContent.Replace(Environment.NewLine, " ");
@@ -71,7 +75,7 @@ namespace SelnoTix.FlightPlanning.View
         private void NumberValidationTextBox(object sender, TextCompositionEventArgs e)
         {
             var regex = new Regex("[^0-9]+"); //regex that matches disallowed text
-            bool handled = regex.IsMatch(e.Text) && int.TryParse(e.Text, out _) && Convert.ToInt32(e.Text) <= 999 && Convert.ToInt32(e.Text) > 0;
+            bool handled = regex.IsMatch(e.Text) || !int.TryParse(e.Text, out _) || Convert.ToInt32(e.Text) > 999 || Convert.ToInt32(e.Text) < 0;
             e.Handled = handled;
         }
     }
