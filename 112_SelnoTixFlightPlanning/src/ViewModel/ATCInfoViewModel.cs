@@ -492,7 +492,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // When a filing unit is forced, the level is converted in place on the flight log
                 // to meters for FLM and to feet otherwise before being formatted with that unit,
                 // so the log value itself changes.
-                if(m_FlightDataController.FlightSpec.ForceFilingFlightLevelUnit )
+                if(m_FlightDataController.FlightSpec.ForceFilingFlightLevelUnit && m_FlightDataController.FlightLog.ATCFlightLevel != null )
                 {
                     if(m_FlightDataController.FlightSpec.FilingFlightLevelUnit == FilingFlightLevelUnit.FLM)
                     {
