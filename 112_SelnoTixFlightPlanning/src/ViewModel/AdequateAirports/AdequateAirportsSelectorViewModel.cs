@@ -340,6 +340,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.AdequateAirports
                 UpdateWXAndNOTAMsForAirports();
 
                 RaisePropertyChanged(() => AreAllAirportsSelected);
+                ApplyAdequateAirportsToFlightCommand.RaiseCanExecuteChanged();
             }
         }
         #endregion
