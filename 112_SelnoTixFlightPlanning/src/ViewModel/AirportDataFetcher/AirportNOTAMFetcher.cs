@@ -263,14 +263,16 @@ namespace SelnoTix.FlightPlanning.ViewModel.AirportDataFetcher
 
         #region IDisposable Support
         /// <summary>
-        /// Only the worker is disposed; the static items and their event subscriptions are still
-        /// held.
+        /// The worker is disposed and this instance's item subscriptions are removed; the static
+        /// items are still held.
         /// </summary>
         protected virtual void Dispose(bool disposing)
         {
             if(disposing)
             {
                 m_BackgroundWorker?.Dispose();
+                foreach (var item in m_Airports.Values)
+                    item.NOTAMUpdated -= AirportNOTAMFetcherItem_NOTAMUpdated;
             }
         }
 
