@@ -208,6 +208,12 @@ namespace SelnoTix.FlightPlanning.ViewModel
 				try
 				{
 					MarkedBorderIntersectionItems.Clear();
+					AtcRoutePoints = GenerateAtcRoutePointsString();
+					Application.Current.Dispatcher.BeginInvoke((Action) (() =>
+					{
+						CopyMarkedRouteTextCommand.RaiseCanExecuteChanged();
+						CopyMarkedRouteATCRouteCommand.RaiseCanExecuteChanged();
+					}));
 					// Permit reactions stay off while items are swapped. The finally block turns
 					// them back on and raises PropertyChanged on every path, including the early
 					// returns.
@@ -233,6 +239,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
 					if (_calculatedCollection == null)
 					{
+						ExportIsEnabled = false;
 						return;
 					}
 
@@ -258,7 +265,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			{
 				BorderIntersectionItem item = (BorderIntersectionItem) sender;
 
-				ApplyItem18Changes(new List<string> {STSSelectionChanged});
+				ApplyItem18Changes(string.IsNullOrWhiteSpace(STSSelectionChanged) ? new List<string>() : new List<string> {STSSelectionChanged});
 			}
 		}
 
@@ -298,6 +305,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			MarkedBorderIntersectionItems.Remove(item);
 			AtcRoutePoints = GenerateAtcRoutePointsString();
 			RaisePropertyChanged(() => ShouldShowMarkedRoute);
+			CopyMarkedRouteTextCommand.RaiseCanExecuteChanged();
+			CopyMarkedRouteATCRouteCommand.RaiseCanExecuteChanged();
 		}
 
 		/// <summary>
@@ -889,9 +898,16 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			_calculatedBorderIntersectionItems = null;
 			var route = _controller.FlightLog.CalculatedATCRoute;
 
-			if (_calculatedRoutes.ContainsKey(route))
+			ObservableCollection<BorderIntersectionItem> cachedItems;
+			bool isCached;
+			lock (_calculatedRoutes)
 			{
-				_calculatedBorderIntersectionItems = _calculatedRoutes[route];
+				isCached = _calculatedRoutes.TryGetValue(route, out cachedItems);
+			}
+
+			if (isCached)
+			{
+				_calculatedBorderIntersectionItems = cachedItems;
 				Filter(_calculatedBorderIntersectionItems);
 				IsCalculating = false;
 				s_Log.Debug("Calculation already found for current route, using cache");
@@ -914,7 +930,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
 					// DCT routes are never cached, so each DCT calculation runs again.
 					if (route != EFlightRoute.DCTString)
 					{
-						_calculatedRoutes.Add(route, new ObservableCollection<BorderIntersectionItem>(_calculatedBorderIntersectionItems));
+						lock (_calculatedRoutes)
+						{
+							_calculatedRoutes[route] = new ObservableCollection<BorderIntersectionItem>(_calculatedBorderIntersectionItems);
+						}
 					}
 				}
 				// CalculatedCollection is set later by Filter's own worker, so this value may
@@ -1000,7 +1019,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			var permitList = new List<string>();
 			// A permit text that appears on several items is written only once. The list records
 			// each occurrence, but Contains makes the later repeats do nothing.
-			foreach (var borderIntersectionItem in CalculatedCollection.Where(x => !string.IsNullOrWhiteSpace(x.Permit)))
+			foreach (var borderIntersectionItem in (CalculatedCollection ?? new ObservableCollection<BorderIntersectionItem>()).Where(x => !string.IsNullOrWhiteSpace(x.Permit)))
 			{
 				if (!permitList.Contains(borderIntersectionItem.Permit))
 				{
@@ -1154,7 +1173,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			sbw.RunWorkerCompleted += (sender, args) =>
 			{
 				var enumerable = args.Result as IEnumerable<string>;
-				stsList = enumerable != null ? new ObservableCollection<string>(enumerable) : new ObservableCollection<string>();
+				stsList.Clear();
+				foreach (string sts in enumerable ?? Enumerable.Empty<string>())
+				{
+					stsList.Add(sts);
+				}
 			};
 			sbw.RunWorkerAsync();
 		}
