@@ -40,11 +40,14 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 
             ApplyCommand = new RelayCommand(ApplyContingencyFuel, ApplyContingencyFuel_CanExecute);
 
-            // Only the selected type is refreshed when a calculation starts; the availability
-            // properties are refreshed when it ends, once results exist.
+            // The selected type and the availability properties are refreshed when a calculation
+            // starts; everything is refreshed again when it ends, once results exist.
             FlightDataController.CalculationStarted += (o, e) =>
             {
                 RaisePropertyChanged(() => FuelContingencyType);
+                RaisePropertyChanged(() => IsRCFAvailable);
+                RaisePropertyChanged(() => IsERAAvailable);
+                RaisePropertyChanged(() => IsContingencyFuelTypeChangeAvailable);
             };
 
             FlightDataController.CalculationEnded += (o, e) =>
@@ -433,7 +436,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
         
         /// <summary>
         /// Requires a finished calculation whose flight log has at least 5 nav events. An empty RCF
-        /// airport list is only logged and still returns true.
+        /// airport list is logged and returns false.
         /// </summary>
         public Boolean IsRCFAvailable
         {
@@ -470,6 +473,8 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
                     var logger = ASLogManager.Instance.GetLogger(typeof(ContingencyFuelViewModel));
 
                     logger.DebugFormat("PPS-4449 - RCF is not available due to no suitable RCFAirports found");
+
+                    return false;
                 }
 
                 return true;
