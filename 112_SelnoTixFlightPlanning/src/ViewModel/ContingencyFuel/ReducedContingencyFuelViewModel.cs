@@ -107,10 +107,10 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
             {
                 // A stored airport that is not an EAirport becomes null through the as cast.
                 Airport = FlightSpec?.RCFAirport as EAirport;
+                DecisionPoint = FlightSpec?.RCFWaypoint;
                 ATCRoute = FlightSpec?.RCFRoute?.ATCRoute;
                 AlternateAirport = FlightSpec?.RCFAlternate as EAirport;
                 ALTATCRoute = FlightSpec?.RCFALTRoute?.ATCRoute;
-                DecisionPoint = FlightSpec?.RCFWaypoint;
                 RaiseAllPropertyChanged();
             }
         }
@@ -495,7 +495,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 
             RaisePropertyChanged(() => AlternateAirport);
             RaisePropertyChanged(() => SelectedAlternateAirport);
-            RaisePropertyChanged(() => AlternateAirportCollection);
+            RaisePropertyChanged(() => AlternateAirports);
             RaisePropertyChanged(() => ALTATCRoute);
 
             RaisePropertyChanged(() => IsERASelected);
@@ -817,7 +817,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
             }
 
             IPPS8NavLookupService service = NavLookup.NavLookupService.Instance(flightSpec.DepartureTime);
-            string atcRoute = ALTATCRoute;
+            string atcRoute = rcfAltRoute.ATCRoute;
 
             if (string.IsNullOrEmpty(atcRoute) || service == null)
             {
@@ -894,6 +894,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 
         IAirport m_LastAirport;
         IAirport m_LastAlternateAirport;
+        IAirport m_LastAlternateOriginAirport;
         string m_LastDecisionPoint;
 
         string m_LastATCRoute;
@@ -921,9 +922,10 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 
                 // This is a reference comparison, so a different object for the same airport still
                 // counts as a change.
-                if (m_LastAlternateAirport != AlternateAirport)
+                if (m_LastAlternateAirport != AlternateAirport || m_LastAlternateOriginAirport != Airport)
                 {
                     m_LastAlternateAirport = AlternateAirport;
+                    m_LastAlternateOriginAirport = Airport;
                     return true;
                 }
 
