@@ -276,7 +276,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
 
             SubscribeToEvents();
-            RefreshPdf();
+            RefreshPreview();
             // If PDF generation throws, the busy flags are cleared so that later refreshes are not
             // rejected by RefreshPdf.
             m_FlightDataController.RegisterForExceptionNotification<ASFlightDataControllerPDFFlightLogException>(
@@ -855,9 +855,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
             {
                 EFlightLog logToUse = m_FlightDataController.FlightLog;
 
-                // This condition is always true because its second half holds whenever the first
-                // does not, so AutoRefreshPDF is the only gate.
-                if ((logToUse as EFlightLogProxy == null) || (logToUse != null))
+                // The PDF is refreshed only for an existing flight log that is not a planning
+                // proxy, and only when AutoRefreshPDF is on.
+                if ((logToUse as EFlightLogProxy == null) && (logToUse != null))
                 {
                     //PPS-3107 - Only update pdf if not a planning flight.
                     if (AutoRefreshPDF)
@@ -927,9 +927,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 lock (m_PDFLock)
                 {
                     m_IsGeneratingPdf = false;
-                    // On failure, generation restarts only when auto refresh is on; otherwise the
-                    // busy flag is cleared and the preview stays as it is.
-                    if (AutoRefreshPDF)
+                    // On failure, generation restarts only when auto refresh is on and a refresh
+                    // was requested meanwhile; otherwise the busy flag is cleared and the preview
+                    // stays as it is.
+                    if (AutoRefreshPDF && m_ShouldRestartPdfGeneration)
                     {
                         m_ShouldRestartPdfGeneration = false;
                         RefreshPdf();
