@@ -255,7 +255,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             {
                 if (_selectedType == null)
                 {
-                    return ComboboxDepressMandatory[0];
+                    return ComboboxType[0];
                 }
 
                 return _selectedType;
@@ -379,11 +379,26 @@ namespace SelnoTix.FlightPlanning.ViewModel
             try
             {
                 //View anzeigen
-                IsCalculating = true;
+                lock (m_DriftdownAirportsLockObject)
+                {
+                    if (m_IsCalculating)
+                    {
+                        return;
+                    }
+                    m_IsCalculating = true;
+                }
+                RaisePropertyChanged(() => IsCalculating);
                 // The success flag is cleared before the call, so a result from an earlier run
                 // cannot show as success for this one.
                 IsCalculatedWithSuccees = false;
                 EnrouteTerrainAnalysisResult result = null;
+
+                // hide old message first
+                if (m_LastWarningMessageEnrouteTerrainAnalysis != Guid.Empty)
+                {
+                    CErrorController.CInfoErrorController.Instance.RemoveNotification(m_LastWarningMessageEnrouteTerrainAnalysis);
+                    m_LastWarningMessageEnrouteTerrainAnalysis = Guid.Empty;
+                }
 
                 try
                 {
