@@ -211,7 +211,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
     /// </summary>
     private void EtopsAreaBackgroundWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs runWorkerCompletedEventArgs)
     {
-      var areaList = runWorkerCompletedEventArgs.Result as IEnumerable<ETPETOPSAreaDefinition>;
+      var areaList = runWorkerCompletedEventArgs.Error == null ? runWorkerCompletedEventArgs.Result as IEnumerable<ETPETOPSAreaDefinition> : null;
 
       if (areaList != null)
       {
@@ -265,7 +265,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         return false;
 
       var dashIndex = areaDefinition.AreaName.IndexOf("-", StringComparison.Ordinal);
-      if (dashIndex < 0)
+      if (dashIndex <= 0)
         return false;
 
       // A trailing dash leaves an empty destination part. That part would match any destination as
@@ -283,9 +283,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
       var flightSpec = m_FlightDataController.FlightSpec;
       // Compares only the first N characters of the flight's identifiers, where N is the length of
       // each part of the area name. So an area "EDD-KJF" matches departure EDDF and destination
-      // KJFK. The part lengths are capped at 4 above, but an identifier shorter than a part makes
-      // Substring throw.
-      if (depAirport.ToUpperInvariant() == flightSpec.DepartureAirport.Identifier.Substring(0, depAirport.Length) && desAirport.ToUpperInvariant() == flightSpec.DestinationAirport.Identifier.Substring(0, desAirport.Length))
+      // KJFK. The part lengths are capped at 4 above, and an identifier shorter than a part does
+      // not match.
+      if (flightSpec.DepartureAirport.Identifier.StartsWith(depAirport.ToUpperInvariant(), StringComparison.Ordinal) && flightSpec.DestinationAirport.Identifier.StartsWith(desAirport.ToUpperInvariant(), StringComparison.Ordinal))
         return true;
 
       return false;
@@ -1411,6 +1411,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
     private void ResetFlightIcingPercentage()
     {
       m_IcingPercentage = GetFlightIcingPercentage();
+      RaisePropertyChanged(() => IcingPercentage);
     }
 
     public int MinIcingPercentage
@@ -1588,9 +1589,37 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
     private void CancelETPETOPSAirportSelector()
     {
-      // Only the icing value has a local copy to restore. The area and airport selections stay as
-      // edited until the window reopens.
+      // The icing value and the temporary circle settings are restored from the spec. The area and
+      // airport selections stay as edited until the window reopens.
       ResetFlightIcingPercentage();
+      if (m_FlightDataController.FlightSpec.ETOPSCirclesStructual != null)
+      {
+        if (IsDefinedETOPSCircle0)
+        {
+          m_TemporaryShowOnCBETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnCB;
+          m_TemporaryShowOnMapETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnMap;
+        }
+        if (IsDefinedETOPSCircle1)
+        {
+          m_TemporaryShowOnCBETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnCB;
+          m_TemporaryShowOnMapETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnMap;
+        }
+        if (IsDefinedETOPSCircle2)
+        {
+          m_TemporaryShowOnCBETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnCB;
+          m_TemporaryShowOnMapETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnMap;
+        }
+      }
+      if (IsDefinedETOPSCircleCustom)
+      {
+        m_TemporaryShowOnCBETOPSCircleCustom = m_FlightDataController.FlightSpec.ETOPSCircleCustom.ShowOnCB;
+        m_TemporaryShowOnMapETOPSCircleCustom = m_FlightDataController.FlightSpec.ETOPSCircleCustom.ShowOnMap;
+        m_TemporaryNauticalMilesEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightDistance.In(new NauticalMile());
+        m_TemporaryTimeEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightTime.TotalMinutes;
+      }
+      m_ShowETOPSCustom = IsDefinedETOPSCircleCustom;
+      RaisePropertyChangedETOPSCircles();
+      RaisePropertyChanged(() => TemporaryTimeEtopsCircleCustom);
       // The same event as Apply. It makes the map and briefing drop the temporary preview and show
       // the flight's stored circles again.
       m_FlightDataController.RaiseCustomETOPSChangedEvent("EnableETOPSCircles");
