@@ -363,17 +363,20 @@ namespace SelnoTix.FlightPlanning.ViewModel
             else
             {
                 RouteToEdit = GetRouteFromATCRoute(originalRoute.ATCRoute);
-                // The procedures and their sources are copied from the original so manual choices
-                // survive rebuilding the route from its ATC string.
-                RouteToEdit.SetSIDWithSource(originalRoute.SID, originalRoute.SidSource);
-                RouteToEdit.SetSTARWithSource(originalRoute.STAR, originalRoute.StarSource);
-                RouteToEdit.Approach = originalRoute.Approach;
+                if (RouteToEdit != null)
+                {
+                    // The procedures and their sources are copied from the original so manual choices
+                    // survive rebuilding the route from its ATC string.
+                    RouteToEdit.SetSIDWithSource(originalRoute.SID, originalRoute.SidSource);
+                    RouteToEdit.SetSTARWithSource(originalRoute.STAR, originalRoute.StarSource);
+                    RouteToEdit.Approach = originalRoute.Approach;
+                }
                 // The text box holds the route without SID and STAR; the procedures are kept on
                 // the route object.
                 UnconfirmedATCRouteString = originalRoute.ATCRouteWithoutSIDSTAR;
             }
 
-            if (!RouteToEdit.IsDirectRoute)
+            if (RouteToEdit != null && !RouteToEdit.IsDirectRoute)
             {
                 ValidateRoute(RouteToEdit);
             }
@@ -772,7 +775,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     // With the PDP controller the result is rebuilt as a PDP route around the
                     // flight's PDP point.
                     var dataController = RouteDataController as CPDPRouteDataController;
-                    if (dataController != null)
+                    if (dataController != null && dataController.FlightDataController.FlightSpec.PDPPoint != null)
                     {
                         EFlightSpecification efs = dataController.FlightDataController.FlightSpec;
                         fastRoutedRoute = Parent.CreatePDPRoute(fastRoutedRoute, efs.PDPPoint.Identifier);
