@@ -126,7 +126,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 {
                     Polygon.Add(new ChartPoint("Envelope", tempPoints[i].Pos2D.X, tempPoints[i].Pos2D.Y));
                 }
-                Polygon.Add(new ChartPoint("Envelope", tempPoints[0].Pos2D_i.Xi, tempPoints[0].Pos2D_i.Yi));
+                Polygon.Add(new ChartPoint("Envelope", tempPoints[0].Pos2D.X, tempPoints[0].Pos2D.Y));
             }
             else
             {
