@@ -212,7 +212,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // subscription when the same wrapper is assigned twice.
             set
             {
-                if (MvvmFoundationChildWindow?.ExitHandler != null)
+                if (MvvmFoundationChildWindow?.ExitHandler != null && !object.Equals(MvvmFoundationChildWindow, value))
                 {
                     MvvmFoundationChildWindow.ExitHandler.Exit -= CloseMvvmFoundationChildWindow;
                 }
