@@ -377,15 +377,14 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 if (cbOptFlightLevel == null)
                 {
                     var logger = ASLogManager.Instance.GetLogger(GetType());
-                    // With the null-conditional chain, flightLevels can be null here, and
-                    // string.Join then throws on a null array. The warning text uses
-                    // SelectedRoute.FlightLevel while the lookup above used
-                    // FlightDataController.Flightlevel.
+                    // With the null-conditional chain, flightLevels falls back to an empty array
+                    // when no calculated levels exist. The warning text reports the same
+                    // FlightDataController.Flightlevel that the lookup above used.
                     int[] flightLevels =
                         FlightDataController?.FlightLog?.FlightLevelOptimizationData?.MainData?.AllItems
-                                             .Select(x => x.Value.FlightLevel).ToArray();
+                                             ?.Select(x => x.Value.FlightLevel).ToArray() ?? new int[0];
                     logger.Warning($"Opening flight Gufi: {FlightDataController.FlightSpec.Gufi} " +
-                                    $"from CrewBriefing filed Flight Level: {SelectedRoute.FlightLevel} was not does not " +
+                                    $"from CrewBriefing filed Flight Level: {FlightDataController.Flightlevel} was not does not " +
                                     $"exist in PPS.EXE calculation result");
                     logger.Warning($"Opening flight Gufi: {FlightDataController.FlightSpec.Gufi} from CrewBriefing PPS.EXE calculation " +
                                    $"result yielded the following valid flight levels: {string.Join(", ", flightLevels)}");
@@ -493,9 +492,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                                     $"does not exist in PPS.EXE calculation result");
                     userChangedFlightLevel =
                         new OptFlightlevel(FlightDataController.Flightlevel);
-                    // A fallback level chosen by the user is recorded with the SelectedRoute
-                    // source, not UserChanged.
-                    SetSelectedOptFL(userChangedFlightLevel, EFlightLevelSource.SelectedRoute);
+                    // A fallback level chosen by the user is recorded with the UserChanged
+                    // source.
+                    SetSelectedOptFL(userChangedFlightLevel, EFlightLevelSource.UserChanged);
                     flightLevelInitializationIsComplete = true;
                 }
             }
