@@ -142,7 +142,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 		/// <returns>The error message of the flight specification.</returns>
 		string System.ComponentModel.IDataErrorInfo.Error
 		{
-			get { return ((IDataErrorInfo)this.FlightDataController.FlightSpec).Error; }
+			get { return this.FlightDataController == null ? null : ((IDataErrorInfo)this.FlightDataController.FlightSpec).Error; }
 		}
 
 		/// <summary>
