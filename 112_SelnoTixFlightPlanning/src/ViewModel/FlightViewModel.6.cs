@@ -345,7 +345,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 if (maxDistance is object && maxDistance.In<NauticalMile>() > 0)
                 {
                     var largerSorting = sortedAirports.Where(airport => airport.Position.CalcDistanceTo(referencePoint, true) >= maxDistance.In<NauticalMile>());
-                    sortedAirports.Except(largerSorting);
+                    return sortedAirports.Except(largerSorting);
                 }
 
                 return sortedAirports;
