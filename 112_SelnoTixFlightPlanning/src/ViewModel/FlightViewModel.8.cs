@@ -187,14 +187,14 @@ namespace SelnoTix.FlightPlanning.ViewModel
             if (EFlightSpecification.IsFlightlevelOutOfRange(SelectedRoute.FlightLevel))
             {
                 CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning,
-                $"{Strings.FlightgViewModel_RouteSetFlightLevelNotPossible} {FlightDataController.Flightlevel}", FlightDataController?.FlightSpec?.UniqueId);
+                $"{Strings.FlightgViewModel_RouteSetFlightLevelNotPossible} {SelectedRoute.FlightLevel}", FlightDataController?.FlightSpec?.UniqueId);
                 return false;
             }
 
             if (EFlightSpecification.IsFlightlevelOutOfACRange(SelectedRoute.FlightLevel, FlightDataController.FlightSpec.AircraftState))
             {
                 CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.Warning, 
-                $"{Strings.FlightgViewModel_RouteSetFlightLevelNotPossible} {FlightDataController.Flightlevel}", FlightDataController?.FlightSpec?.UniqueId);
+                $"{Strings.FlightgViewModel_RouteSetFlightLevelNotPossible} {SelectedRoute.FlightLevel}", FlightDataController?.FlightSpec?.UniqueId);
                 return false;
             }
 
