@@ -110,7 +110,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 SelectedFuelPolicy = FlightDataController.FlightSpec.FuelPolicy.PolicyType;
 
                 // A freshly opened screen starts with no taxi override. The taxi setters below set
-                // the flag back to true, because they route through the properties.
+                // the flag back to true, because they route through the properties; it is cleared
+                // again after them.
                 FlightDataController.HasUserOverridenDefaultTaxiFuel = false;
             }
 
@@ -124,6 +125,14 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 TaxiOutTime = flightController.FlightSpec.TaxiSpecification.TimeOut.ToString("D4");
 
                 TaxiInFuel = flightController.FlightSpec.TaxiSpecification.FuelIn;
+
+                // The values loaded here are defaults, so the override flag is cleared again. Clearing
+                // it also empties the taxi-out values, so they are put back afterwards.
+                ASMass taxiOutFuel = flightController.FlightSpec.TaxiSpecification.FuelOut;
+                int taxiOutTime = flightController.FlightSpec.TaxiSpecification.TimeOut;
+                FlightDataController.HasUserOverridenDefaultTaxiFuel = false;
+                flightController.FlightSpec.TaxiSpecification.FuelOut = taxiOutFuel;
+                flightController.FlightSpec.TaxiSpecification.TimeOut = taxiOutTime;
             }
 
             // Profile initialisation must run before the holding/cruise comparison below, which
@@ -389,7 +398,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                 if (item is EInterpolatedCruiseProfile || item is EAircraftCostIndexedCruiseProfile|| item is EAircraftMachIndexedCruiseProfile)
                 {
-                    if ((cruiseProfile is EInterpolatedCruiseProfile || item is EAircraftCostIndexedCruiseProfile || item is EAircraftMachIndexedCruiseProfile) && item.Index == cruiseProfile.Index)
+                    if ((cruiseProfile is EInterpolatedCruiseProfile || cruiseProfile is EAircraftCostIndexedCruiseProfile || cruiseProfile is EAircraftMachIndexedCruiseProfile) && item.Index == cruiseProfile.Index)
                     {
                         return index;
                     }
@@ -618,6 +627,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // A null event is passed to Unsubscribe, which is expected to drop both events
             // subscribed in the constructor.
             FlightDataController.Unsubscribe(this, null);
+
+            if (FlightDataController.SelectedRoute != null)
+            {
+                FlightDataController.SelectedRoute.StayItemsChanged -= SelectedRoute_StayItemsChanged;
+            }
         }
 
 		#endregion
@@ -2562,7 +2576,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     // With no standard policy, the screen falls back to the minimum-fuel selection
                     // with a zero deviation.
                     m_selectedFuelPolicy = FuelLoadPolicyType.MinimumFuelPolicy;
-                    MaximumFuelDeviation = ASMass.Create();
+                    minimumFuelDeviation = ASMass.Create();
+                    RaisePropertyChanged(() => this.MinimumRequiredDeviation);
                     RaisePropertyChanged(() => SelectedFuelPolicy);
                     RaisePropertyChanged(() => StandardFuelPolicy);
 
@@ -2793,6 +2808,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
 			{
 				// Disposing this view model also disposes the flight data controller passed to the
 				// constructor.
+				if (m_FlightDataController != null && m_FlightDataController.SelectedRoute != null)
+				{
+					m_FlightDataController.SelectedRoute.StayItemsChanged -= SelectedRoute_StayItemsChanged;
+				}
 				m_FlightDataController?.Dispose();
 			}
 		}
