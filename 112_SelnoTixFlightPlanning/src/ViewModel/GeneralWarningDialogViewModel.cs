@@ -59,6 +59,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             initializeImages();
             Buttons = GeneralWarningDialogButtons.Ok;
             Image = m_InfoImage;
+            m_CallBack = result => { };
 
             // Dispose removes this handler. Until then the controller keeps this instance
             // reachable.
@@ -100,6 +101,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             AdditionalInfoVerScrollBarVisibility = dialogArgs.AdditionalInfoVerScrollBarVisibility;
             Image = GetImageFromSeverity(dialogArgs.Severity);
             Buttons = dialogArgs.Buttons;
+            DialogResult = UserInteractionResults.NotSet;
             // Opened last, so the title, message, icon and buttons are already in place when the
             // view shows.
             ShowDialog = true;
@@ -348,7 +350,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         /// <summary>
         /// Order matters. DialogResult must leave NotSet before ShowDialog is cleared. Otherwise
         /// the setter would pick a default and invoke the callback again. m_CallBack must be
-        /// non-null, so SetDialog has to have supplied one.
+        /// non-null; the constructor sets a no-op until SetDialog supplies one.
         /// </summary>
         private void doExecuteOk()
         {
