@@ -296,7 +296,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                         }
 
                         //If it's a Local Flight, don't go to M&B view
-                        if (controller.FlightSpec.SelectedLoadType.TypeId == 1 || newItem != GuideItemTypes.MassAndBalance)
+                        if ((controller.FlightSpec.SelectedLoadType != null && controller.FlightSpec.SelectedLoadType.TypeId == 1) || newItem != GuideItemTypes.MassAndBalance)
                         {                            
                             m_SelectedGuideItem = newItem;
 
