@@ -125,9 +125,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
         private void RefreshMelItems()
         {
-            // Assigns the field directly, so no PropertyChanged is raised when the data is missing
+            // Assigns through the property, so PropertyChanged is raised when the data is missing
             // and the list is reset to empty.
-            limitations = new List<IEMelLimitation>();
+            Limitations = new List<IEMelLimitation>();
             if (!IsDataAvailable)
                 return;
 
