@@ -189,7 +189,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
             }
             catch (Exception ex)
             {
-                s_log.DebugFormat("An unknown error occurred during PDP calculation.", ex);
+                s_log.DebugFormat("An unknown error occurred during PDP calculation. {0}", ex);
                 pdpCalculationResult = new PdpCalculationResult { Status = PdpCalculationStatus.Failed, ErrorString = "An unknown error occurred during PDP calculation." };
             }
 
@@ -273,7 +273,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
             }
             catch (Exception ex)
             {
-                s_log.DebugFormat("An unknown error occurred during PDP calculation.", ex);
+                s_log.DebugFormat("An unknown error occurred during PDP calculation. {0}", ex);
                 pdpCalculationResult = new PdpCalculationResult { Status = PdpCalculationStatus.Failed, ErrorString = "An unknown error occurred during PDP calculation." };
             }
 
@@ -826,11 +826,12 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
                 {
                     var minDistance = m_MinimumPDPPointOver.RouteDistanceToPosition;
 
-                    // If the stored bound lies behind the current candidate, the search stays
-                    // where it is instead of bisecting backwards.
+                    // If the stored bound lies behind the current candidate, the bound is dropped
+                    // and the step forward goes halfway to the destination.
                     if (minDistance < totalRouteDistance)
                     {
-                        distance = totalRouteDistance;
+                        m_MinimumPDPPointOver = null;
+                        distance = totalRouteDistance + (totalDistanceToDestination - totalRouteDistance) / 2;
                     }
                     else
                     {
@@ -910,16 +911,18 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
             // Blocks the calling thread until the calculation manager invokes the callback; if the
             // callback never runs, this waits forever.
             var waitHandle = new System.Threading.ManualResetEvent(false);
+            bool baselineFailed = false;
 
             PPSEXECalculationManagerLocator.PPSEXECalculationManager.RequestPDPBaselineCalculation(flightSpec, route, GetPDPComparisonData,
                 calculation =>
                         {
                             if (calculation.Exception != null)
                             {
+                                baselineFailed = true;
                                 waitHandle.Set();
                                 // The event is set before the rethrow so the waiting thread is
-                                // released, but the exception is raised inside the callback and
-                                // does not reach this method, which still returns true.
+                                // released. The exception is raised inside the callback and
+                                // does not reach this method; the recorded failure makes it return false.
                                 throw calculation.Exception;
                             }
 
@@ -927,17 +930,18 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
                             ASLogManager.Instance.GetLogger(this.GetType()).Debug("PPS-4393 this was the CallbackAction for:" + route.ATCRoute);
                         });
             waitHandle.WaitOne();
+            waitHandle.Dispose();
 
             ASLogManager.Instance.GetLogger(this.GetType()).Debug("PPS-4393 CalculatePDPBaseline DONE");
 
-            // Always returns true, so callers that test the result never take their failure branch
-            // from here.
-            return true;
+            // Returns false when the calculation reported an exception.
+            return !baselineFailed;
         }
 
         private bool CalculatePDPPointCandidates(EFlightSpecification flightSpec, List<EFlightRoute> routes)
         {
             var calculationTasks = new List<Task>();
+            bool candidateFailed = false;
 
             foreach (var route in routes)
             {
@@ -960,6 +964,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
                         {
                             if (calculation.Exception != null)
                             {
+                                candidateFailed = true;
                                 waitHandle.Set();
                                 ASLogManager.Instance.GetLogger(this.GetType()).Debug(String.Format("PPS-4393 The PDPPointCandidateCalculation failed with an exception: {0}", calculation.Exception));
 
@@ -971,6 +976,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
                         });
 
                     waitHandle.WaitOne();
+                    waitHandle.Dispose();
                 });
 
                 calculationTasks.Add(calculationTask);
@@ -981,7 +987,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
 
             ASLogManager.Instance.GetLogger(this.GetType()).Debug("PPS-4393 CalculatePDPPointCandidates DONE");
 
-            return true;
+            return !candidateFailed;
         }
 
         /// <summary>
