@@ -233,7 +233,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning {
                         GetLogger().DebugFormat("Waypoint index in ATC Route out of bounds. The search for waypoint: {0} resulted in an out of bounds value", waypointId);
                         // One unlocated waypoint stops the whole pass; waypoints that were already
                         // matched keep their sections, and later ones fall back below.
-                        return;
+                        break;
                     }
 
                     atcRouteSearchStartIndex = index;
