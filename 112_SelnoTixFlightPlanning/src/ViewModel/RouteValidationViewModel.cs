@@ -66,7 +66,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         }
 
         /// <summary>
-        /// async void: exceptions rethrown here are not observed by the command caller. IsBusy is
+        /// async void: exceptions are caught here and reported as a missing result. IsBusy is
         /// cleared only through the completion callback.
         /// </summary>
         private async void ValidateRouteAsync()
@@ -76,9 +76,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 IsBusy = true;
                 await ValidateRoute(AtcFlightplan, ((validationResult) => RouteValidationCompleted(validationResult)));
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                throw ex;
+                RouteValidationCompleted(GetNullValidationResult());
             }
         }
 
@@ -113,6 +113,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 if (validationResult == null)
                 {
                     callback(GetNullValidationResult());
+                    return;
                 }
 
                 callback(ConvertResult(validationResult));
