@@ -572,8 +572,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
             set 
             { 
                 m_DestinationActive = value;
-                // This raises DestinationModel rather than DestinationViewActive, unlike the
+                // This raises DestinationModel as well as DestinationViewActive, unlike the
                 // sibling setters; keyboard focus moves to the newly active model.
+                RaisePropertyChanged(() => DestinationViewActive);
                 RaisePropertyChanged(() => DestinationModel);
                 RaisePropertyChanged(() => ActiveViewModel);
                 Infrastructure.Utility.KeyboardEventListener.Instance.SetFocusedUiObject(m_module, ActiveViewModel);
