@@ -159,6 +159,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
                             allPoints.Add(trackIdentifierLabel);
                         }
 
+                        if(currentLine.MapPoints == null)
+                        {
+                            continue;
+                        }
+
                         foreach(var nat in currentLine.MapPoints)
                         {
                             var natWaypoint = new ASImageMapPoint()
@@ -521,7 +526,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // Source order for adequate airports: calculated airports from the main log first
                 // (only when enabled), then the user-defined list when it is non-empty, then the
                 // available list. Only one source is used.
-                if(m_ShowCalculatedAirports && m_FlightDataController.FlightLog != null && m_FlightDataController.FlightLog.MainLogContent.MainLog.AdequateAirports != null)
+                if(m_ShowCalculatedAirports && m_FlightDataController.FlightLog != null && m_FlightDataController.FlightLog.MainLogContent.MainLog != null && m_FlightDataController.FlightLog.MainLogContent.MainLog.AdequateAirports != null)
                 {
                     var etopsAirportsOnRoute = m_FlightDataController.FlightLog.MainLogContent.MainLog.AdequateAirports;
                     if (etopsAirportsOnRoute != null && etopsAirportsOnRoute.Any())
