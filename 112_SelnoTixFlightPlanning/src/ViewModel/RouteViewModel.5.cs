@@ -452,6 +452,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
             EFlightNavEvent lastNavEvent = null;
             foreach (var navEvent in navEvents)
             {
+                if (navEvent == null)
+                {
+                    continue;
+                }
                 // Events after the first are checked for a fake position and may get interpolated
                 // points.
                 if(lastNavEvent != null)
