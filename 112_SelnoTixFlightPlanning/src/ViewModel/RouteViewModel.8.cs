@@ -132,9 +132,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // The search result is enumerated twice, once by Where and once by Except, so it
             // should be a stable collection rather than a one-shot query.
             var airports = AirportManagerInstance.GetAirports(searchString, false).Values.AsEnumerable();
-            // DestinationAirport is dereferenced without a null check. A spec with an aircraft but
-            // no destination throws here.
-            var IfrAirports = airports.Where(a => a.Identifier == FlightDataController.FlightSpec.DestinationAirport.Identifier ||
+            // DestinationAirport may still be unset; then only the non-IFR airports are removed.
+            var IfrAirports = airports.Where(a => a.Identifier == FlightDataController.FlightSpec.DestinationAirport?.Identifier ||
                                                  !a.IFR);
 
             return new ObservableCollection<NavigationDatabase.Interfaces.IAirport>(airports.Except(IfrAirports));
@@ -382,9 +381,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 catch (Exception AnyException)
                 {
                     ASLogManager.Instance.GetLogger(GetType()).CriticalError("CalculatePDPPoint thread error", AnyException);
-                    // Rethrowing on a plain Thread is unhandled and ends the process after the
-                    // critical log entry is written.
-                    throw;
+                    // The error is logged and the in-progress flag is cleared so the command can
+                    // run again.
+                    PDPCalculationInProgress = false;
                 }
                 finally
                 {
