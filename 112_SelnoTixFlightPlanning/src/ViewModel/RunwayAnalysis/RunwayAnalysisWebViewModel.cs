@@ -59,7 +59,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis
         public RelayCommand OkCommand { get; private set; }
 
         /// <summary>
-        /// All values are strings and go into the query as given. A null value gives an empty
+        /// All values are strings and go into the query URL-encoded. A null value gives an empty
         /// field, e.g. "ALTN2=".
         /// </summary>
         public class OpenRunWayAnalysisParameters
@@ -147,7 +147,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.RunwayAnalysis
                     $"MLW={parameters.MaximumLandingWeight}",
                     $"WU={parameters.WeightUnit}"
                 };
-                return new Uri($"{baseUrl}?{string.Join("&", paramList)}");
+                return new Uri($"{baseUrl}?{string.Join("&", paramList.Select(p => p.Substring(0, p.IndexOf('=') + 1) + Uri.EscapeDataString(p.Substring(p.IndexOf('=') + 1))))}");
             }
             catch (Exception e)
             {
