@@ -316,9 +316,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
       get { return (TakeoffWeight == null) ? 0 : (int)TakeoffWeight.In(AircraftMassUnit, 0); }
       set
       {
-        // This dereferences TakeoffWeight without a null check. Unlike LandingWeightValue, this
-        // setter has no branch that first creates a mass when none is set.
-        int currentWeight = (int)Math.Round(TakeoffWeight.In(AircraftMassUnit), 0);
+        // When no takeoff weight is set, the value is always treated as a change and clamped.
+        int? currentWeight = (TakeoffWeight == null) ? (int?)null : (int)Math.Round(TakeoffWeight.In(AircraftMassUnit), 0);
         if (value != currentWeight)
         {
           int minWeight = MinimumTakeoffWeight;
@@ -529,9 +528,12 @@ namespace SelnoTix.FlightPlanning.ViewModel
       {
         DoubleCollection col = new DoubleCollection();
         col.Add(MinimumLandingWeight);
-        // Unlike TakeoffTicks, the planned landing mass is always added and is not range-checked.
-        // It requires AircraftLandingMass to be non-null.
-        col.Add((int)Parent.FlightDataController.AircraftLandingMass.In(AircraftMassUnit));
+        // Unlike TakeoffTicks, the planned landing mass is not range-checked. It is added only when
+        // AircraftLandingMass is set.
+        if (Parent.FlightDataController.AircraftLandingMass != null)
+        {
+          col.Add((int)Parent.FlightDataController.AircraftLandingMass.In(AircraftMassUnit));
+        }
         col.Add((MaximumLandingWeight + MinimumLandingWeight) / 2);
         col.Add(MaximumLandingWeight);
         return col;
@@ -678,12 +680,15 @@ namespace SelnoTix.FlightPlanning.ViewModel
     {
       IsCalculating = false;
 
-      // A worker exception is only logged. Text stays at "(calculating)" and no limits are
-      // changed, but the notifications and the completed event below are skipped by the return.
+      // A worker exception is logged and shown as an error. No limits are changed, and the
+      // notifications and the completed event below still run.
       if (e.Error != null)
       {
         r_Log.CriticalError(e.Error.ToString());
-        return;
+        Text = sr_Error;
+        CalculationCompletedSuccessfully = false;
+        Error = e.Error;
+        RaisePropertyChanged(() => ErrorText);
       }
       else
       {
@@ -840,7 +845,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
     /// </summary>
     private IERWAResult doCalculateMassLimits()
     {
-      ErrorsAndWarnings.Clear();
+      GalaSoft.MvvmLight.Threading.DispatcherHelper.UIDispatcher.Invoke(new Action(() => ErrorsAndWarnings.Clear()));
       RaisePropertyChanged(() => DoesErrorsWarningsExist);
 
       MetConditions metConditions = new MetConditions
@@ -862,7 +867,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
       if (!string.IsNullOrEmpty(result.Message))
       {
         r_Log.Info("Calculation message from GarneRix: " + result.Message);
-        ErrorsAndWarnings.Add(new RunwayAnalysisWarning() { Header = "Info Message From GarneRix Server", Message = result.Message });
+        GalaSoft.MvvmLight.Threading.DispatcherHelper.UIDispatcher.Invoke(new Action(() =>
+          ErrorsAndWarnings.Add(new RunwayAnalysisWarning() { Header = "Info Message From GarneRix Server", Message = result.Message })));
         RaisePropertyChanged(() => ErrorText);
         RaisePropertyChanged(() => DoesErrorsWarningsExist);
         RaisePropertyChanged(() => DoesWarningsExist);
@@ -871,7 +877,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
       if (!string.IsNullOrEmpty(result.ErrorText))
       {
         r_Log.Warning("Error message: " + result.ErrorText);
-        ErrorsAndWarnings.Add(new RunwayAnalysisError() { Header = "Runway Analysis Error", Message = result.ErrorText });
+        GalaSoft.MvvmLight.Threading.DispatcherHelper.UIDispatcher.Invoke(new Action(() =>
+          ErrorsAndWarnings.Add(new RunwayAnalysisError() { Header = "Runway Analysis Error", Message = result.ErrorText })));
         RaisePropertyChanged(() => ErrorText);
         RaisePropertyChanged(() => DoesErrorsWarningsExist);
         RaisePropertyChanged(() => DoesErrorsExist);
@@ -1779,9 +1786,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
 
     /// <summary>
-    /// IsCalculating is reset in the outer finally, right after BeginInvoke returns. It is
-    /// therefore cleared before the asynchronous PDF fetch completes, and the callback clears it
-    /// again.
+    /// IsCalculating is reset by the callback once the asynchronous PDF fetch completes. The outer
+    /// finally resets it only when the fetch could not be queued.
     /// </summary>
     public void RequestRunwayAnalyses(IEAircraft aircraft)
     {
@@ -1797,6 +1803,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             ? controller.RunwayAnalysisResult.Select(temp => temp.RWAnalysisPDFReport).FirstOrDefault()
             : null;
       };
+      bool queued = false;
       try
       {
         // Delegate BeginInvoke runs the fetch on a thread-pool thread. The callback also runs
@@ -1822,6 +1829,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             IsCalculating = false;
           }
         }, null);
+        queued = true;
       }
       catch (System.Exception e)
       {
@@ -1835,7 +1843,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
       }
       finally
       {
-        IsCalculating = false;
+        if (!queued)
+        {
+          IsCalculating = false;
+        }
       }
     }
 
@@ -1950,8 +1961,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
 
     /// <summary>
-    /// Only the data controller is released. The handlers attached to Parent events in the
-    /// constructor stay attached.
+    /// The data controller is released and the handlers attached to Parent events in the
+    /// constructor are detached.
     /// </summary>
     protected virtual void Dispose(bool disposing)
     {
@@ -1959,6 +1970,16 @@ namespace SelnoTix.FlightPlanning.ViewModel
       {
         // free managed resources
         r_DataController?.Dispose();
+        if (Parent != null)
+        {
+          Parent.CalculatedTakeoffLimitChanged -= Parent_CalculatedTakeoffLimitChanged;
+          Parent.CalculatedLandingLimitChanged -= Parent_CalculatedLandingLimitChanged;
+          if (Parent.FlightDataController != null)
+          {
+            Parent.FlightDataController.FlightSpecificationChanged -= RaisePropertyChangedEvents;
+            Parent.FlightDataController.FlightLogChanged -= RaisePropertyChangedEvents;
+          }
+        }
       }
     }
 
