@@ -162,9 +162,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                         {
                             s_Log.Info("Unable to retrieve the user instance of the user '" + m_Parent.User.ToString() + "'");
                             disableRunwayAnalysis(Visibility.Visible);
-                            // This exception is thrown on the background thread, not to the caller
-                            // of InitializeRunwayAnalysisViewModel, which has already returned.
-                            throw new Exception("Unable to retrieve user instance for current user.");
+                            // This runs on the background thread; the caller of
+                            // InitializeRunwayAnalysisViewModel has already returned, so it is only logged.
+                            s_Log.CriticalError("Unable to retrieve user instance for current user.");
                         }
                     }
                 })
@@ -290,8 +290,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
         {
             try
             {
-                // Subscribed on every successful initialisation, so a second call adds a second
-                // handler and each flight log change refreshes the sessions twice.
+                // Any earlier subscription is removed first, so repeated initialisation keeps a
+                // single handler.
+                parent.FlightLogChanged -= new EventHandler(flightLogChanged);
                 parent.FlightLogChanged += new EventHandler(flightLogChanged);
                 DepDialogResult = new RelayCommand<Boolean?>(dr =>
                 {
@@ -807,10 +808,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
                                 RunwayAnalysisEnabled = false;
                                 RunwayAnalysisCheckBoxVisible = Visibility.Hidden;
                                 setControlsEnabled(false);
+                                return;
                             }
 
-                            // An unregistered aircraft disables the controls, but a non-null
-                            // aircraft still passes the block below, which enables them again.
+                            // An unregistered aircraft disables the controls and ends the
+                            // preparation.
                             if ((aircraft == null) || (!m_RWAnalysisManager.IsRegistered(aircraft)))
                             {
                                 setControlsEnabled(false);
@@ -819,8 +821,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                                 if ((aircraft != null) && (aircraft.TailNumber != m_PreviousTestedAircraftTailNumber))
                                 {
                                     m_PreviousTestedAircraftTailNumber = aircraft.TailNumber;
-                                    // m_UserSettings is read here even when it was found null
-                                    // above.
+                                    // m_UserSettings was found non-null above.
                                     if (m_UserSettings.ShouldInformRWANotAvailForAircraft)
                                     {
                                         string infoMessage = "Runway analysis is not available for aircraft";
@@ -830,6 +831,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                                             infoMessage, m_Parent?.FlightSpec?.UniqueId);
                                     }
                                 }
+                                return;
                             }
 
                             if (aircraft != null)
