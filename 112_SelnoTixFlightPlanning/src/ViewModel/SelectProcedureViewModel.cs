@@ -801,9 +801,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
             if (availableApproaches != null && availableApproaches.Any())
             {
-                // The approach shown with a STAR is chosen from the STAR's first path point,
+                // The approach shown with a STAR is chosen from the STAR's last path point,
                 // taking the longest by default.
-                selectedApproach = this.GetSingleApproach(availableApproaches, star.Path.FirstPoint().Identifier);
+                selectedApproach = this.GetSingleApproach(availableApproaches, star.Path.LastPoint().Identifier);
             }
 
             STARDisplayItem result = new()
@@ -909,8 +909,13 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
 
             // Candidates are narrowed to the item's runway; an empty runway keeps only stars with
-            // an empty runway identifier. If none remain, First throws.
+            // an empty runway identifier. If none remain, null is returned.
             stars = stars.Where(s => s.RunwayIdentifier == star.Runway).ToList();
+
+            if (!stars.Any())
+            {
+                return null;
+            }
 
             // Longest by distance is the default; shouldUseLongest false switches to the shortest.
             SidStarWrapper selectedStar = stars.OrderByDescending(s => s.Distance).First();
