@@ -134,7 +134,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     RaisePropertyChanged(() => SingleEngineOpsPdfPath);
                 }
             }
-            else if (raisedEvent.Equals(CFlightDataController.FlightLogChangedEvent) && ShouldRestartPdfGeneration)
+            else if ((raisedEvent.Equals(CFlightDataController.FlightLogChangedEvent) ||
+                      raisedEvent.Equals(CFlightDataController.FlightSpecificationChangedEvent)) && ShouldRestartPdfGeneration)
             {
                 PreviewItem.SignalNewDataAvailable();
             }
