@@ -295,8 +295,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 return;
             }
             
-            // Assumes a destination runway is set whenever the route has an approach.
-            if (route.Approach.RunwayIdentifier != RouteDataController.DestinationRunway.Identifier)
+            // The route is rebuilt only when a destination runway is set and differs from the
+            // approach's runway.
+            if (RouteDataController.DestinationRunway != null && route.Approach.RunwayIdentifier != RouteDataController.DestinationRunway.Identifier)
             {
                 RouteDataController.FlightRouteController.UpdateATCRouteItems(route, null, RouteDataController.DestinationRunway);
             }
@@ -482,7 +483,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // With VFR-then-IFR rules and no " IFR" marker in the selected route's ATC route yet,
             // the rules reformat the flight log's ATC route and write it back.
             if (flightSpecification != null && flightSpecification.FlightRules is SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.VFRThenIFRFlightRule
-                && !this.SelectedRoute.ATCRoute.Contains(" IFR"))
+                && this.SelectedRoute != null && !this.SelectedRoute.ATCRoute.Contains(" IFR"))
             {
                 var fpl = RouteDataController.FlightDataController.FlightLog;
                 string atcRoute = flightSpecification.FlightRules.FormatATCRoute(fpl.CalculatedATCRoute);
@@ -1047,7 +1048,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 SetFlighLevel(editedroute.FlightLevel, editedroute);
 
                 originalRoute.RemoveSid();
-                originalRoute.RemoveSid();
+                originalRoute.RemoveStar();
                 IESIDSTARCalculationSpecification sidStarCalculationSpecification = this.GetSidStarCalculationSpecification();
                 this.RouteDataController.FlightRouteController.UpdateATCRouteItems(originalRoute, editedroute.ATCRoute, sidStarCalculationSpecification, false);
                 originalRoute.SetSIDWithSource(editedroute.SID, editedroute.SidSource);
@@ -1369,7 +1370,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             if (routes.Count() == 1)
             {
                 EFlightRoute route = routes.First();
-                if (route != null && (route is ECustomFlightRoute || route.RouteSource.Equals(FastroutingGenerator.RouteSource)))
+                if (route != null && (route is ECustomFlightRoute || (route.RouteSource != null && route.RouteSource.Equals(FastroutingGenerator.RouteSource))))
                 {
                     this.SelectRoute(route);
                     // Selects whatever the controller now holds as its selected route, which may
