@@ -66,7 +66,7 @@ namespace FlightPlanningSystem
             // DON'T touch! Most of the unhandled exceptions are native and cannot be localized properly.
             showCrashBox();
 
-            Shutdown();
+            Dispatcher.BeginInvoke(new Action(() => Shutdown()));
         }
         private void CurrentDomain_UnhandledException(object sender, UnhandledExceptionEventArgs e)
         {
@@ -349,7 +349,7 @@ namespace FlightPlanningSystem
                 // Only processes started from the same executable path that already have a main
                 // window are picked, so a second instance still starting up is never chosen.
                 var appProcs = Process.GetProcessesByName(curProcess.ProcessName)
-                      .Where(p => p.MainModule.FileName == curProcess.MainModule.FileName
+                      .Where(p => GetMainModuleFileName(p) == curProcess.MainModule.FileName
                       && p.MainWindowHandle != IntPtr.Zero
                       && !(p.Id == curProcess.Id));
 
@@ -359,7 +359,7 @@ namespace FlightPlanningSystem
                     otherProcess = otherInstanceProcess;
                 }
 
-                if (e.Args.Count() > 0)
+                if (e.Args.Count() > 0 || Properties.Contains("DraftFlightOpenPath"))
                 {
                     OpenDraftFlightInMainInstance();
                 }
@@ -382,6 +382,18 @@ namespace FlightPlanningSystem
             }
 
             base.OnStartup(e);
+        }
+
+        private static string GetMainModuleFileName(Process process)
+        {
+            try
+            {
+                return process.MainModule.FileName;
+            }
+            catch (Exception)
+            {
+                return null;
+            }
         }
 
         private void ExitApplication()
@@ -598,9 +610,8 @@ namespace FlightPlanningSystem
                 FlightPlanningSystem.Properties.Settings.Default.Save();
 
                 var telemetryService = WebServiceFactory.WebServiceFactoryContainer.WebServiceFactories.Resolve<ITelemetryServiceFactory>().GetTelemetryService();
-                // GetTelemetryService is not null-checked here, unlike the other call sites. A
-                // null service throws, and the finally block still runs.
-                telemetryService.Flush();
+                // GetTelemetryService may return null, as at the other call sites.
+                telemetryService?.Flush();
             }
             finally
             {
