@@ -39,7 +39,10 @@ namespace FlightPlanningSystem
         {
             try
             {
-                ValidateErrorFileUploadRequest(request);
+                if (!ValidateErrorFileUploadRequest(request))
+                {
+                    throw new ArgumentException("Invalid ErrorFileUploadRequest", "request");
+                }
 
                 // Offline mode is reported as an exception, so the catch block logs it and the
                 // caller sees a failure.
