@@ -36,7 +36,8 @@ namespace FlightPlanningSystem
 
         /// <summary>
         /// Expands environment variables, replaces %ApplicationName% case-insensitively with the
-        /// assembly name, then collapses double backslashes into single ones.
+        /// assembly name, then collapses double backslashes into single ones, keeping a leading
+        /// network share prefix.
         /// </summary>
         private static string ResolveLogFilePathSetting(string logFilePathSetting)
         {
@@ -44,7 +45,12 @@ namespace FlightPlanningSystem
             string pattern = @"\%ApplicationName\%";
             string replacement = GetApplicationName();
 
-            return Regex.Replace(expandedSettting, pattern, replacement, RegexOptions.IgnoreCase).Replace(@"\\", @"\");
+            string resolved = Regex.Replace(expandedSettting, pattern, replacement, RegexOptions.IgnoreCase);
+            if (resolved.StartsWith(@"\\"))
+            {
+                return @"\" + resolved.Substring(1).Replace(@"\\", @"\");
+            }
+            return resolved.Replace(@"\\", @"\");
         }
 
         private static string GetApplicationName()
