@@ -255,8 +255,9 @@ namespace SelnoTix.FlightPlanning
             try
             {
                 var query = "Select * From Win32_Process Where ProcessID = " + processId;
-                var searcher = new ManagementObjectSearcher(query);
-                foreach (ManagementObject managementObject in searcher.Get())
+                using (var searcher = new ManagementObjectSearcher(query))
+                using (var results = searcher.Get())
+                foreach (ManagementObject managementObject in results)
                 {
                     var oArgs = new string[] { string.Empty, string.Empty };
                     var returnValue = Convert.ToInt32(managementObject.InvokeMethod("GetOwner", oArgs));
