@@ -142,8 +142,8 @@ namespace FlightPlanningSystem
                 // instead of the 400 minute one.
                 List<FileInfo> listOfOldTxtFPLFilesInfo = getFilesToDelete(performanceReportPath, "TXT", false, MINUTES_TO_LIVE_PERFORMANCE_REPORT);
                 listOfFileInfo.AddRange(listOfOldTxtFPLFilesInfo);
-                // All files are collected first and deleted in one go; a failing delete stops the
-                // remaining ones for this pass.
+                // All files are collected first and deleted in one go; a failing delete skips only
+                // that file for this pass.
                 deleteFiles(listOfFileInfo);           
             } catch{} 
         }
@@ -210,7 +210,7 @@ namespace FlightPlanningSystem
                     // A folder may already be gone by the time the list is worked through.
                     if (Directory.Exists(path))
                     {
-                        Directory.Delete(path, true);
+                        try { Directory.Delete(path, true); } catch {}
                     }
                 }
             } catch{}
@@ -277,7 +277,7 @@ namespace FlightPlanningSystem
                 {
                     if (fi.Exists)
                     {
-                        fi.Delete();
+                        try { fi.Delete(); } catch {}
                     }
                 }
             }catch{}
