@@ -29,9 +29,10 @@ namespace FlightPlanningSystem.ViewModel
             m_watcher.Filter = "d*.dmi";
             // A single file write can raise several Changed events, so subscribers may be called
             // more than once per file.
-            m_watcher.NotifyFilter = NotifyFilters.LastWrite | NotifyFilters.CreationTime;
+            m_watcher.NotifyFilter = NotifyFilters.LastWrite | NotifyFilters.CreationTime | NotifyFilters.FileName;
             m_watcher.Changed += new FileSystemEventHandler(DmiFileChanged);
             m_watcher.Created += new FileSystemEventHandler(DmiFileChanged);
+            m_watcher.Renamed += new RenamedEventHandler(DmiFileChanged);
             m_watcher.EnableRaisingEvents = true;
         }
 
@@ -64,9 +65,10 @@ namespace FlightPlanningSystem.ViewModel
         /// </summary>
         private void DmiFileChanged(object sender, FileSystemEventArgs e)
         {
-            if (NewDmiData != null)
+            EventHandler handler = NewDmiData;
+            if (handler != null)
             {
-                NewDmiData.Invoke(this, null);
+                handler.Invoke(this, null);
             }
         }
 
