@@ -243,8 +243,10 @@ namespace FlightPlanningSystem.ViewModel
             get
             {
                 if (m_PPSMessages == null)
+                {
                     m_PPSMessages = new ObservableCollection<PPSMessage>();
-                m_PPSMessages.Add(new PPSMessage("No messages available"));
+                    m_PPSMessages.Add(new PPSMessage("No messages available"));
+                }
                 return m_PPSMessages;
             }
         }
@@ -1894,7 +1896,7 @@ namespace FlightPlanningSystem.ViewModel
                 var guid = Guid.NewGuid().ToString();
                 // A fresh GUID names both the temp directory and the zip file, so concurrent
                 // reports do not collide.
-                var errorZipFilePath = Path.Combine(new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetUserTempDir(), guid, true).Name, guid + ".zip");
+                var errorZipFilePath = Path.Combine(new ASDirectory(ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetUserTempDir(), guid, true).Path, guid + ".zip");
 
                
                 if (communicationsFolderInfo.Folder == null || !communicationsFolderInfo.Folder.Exists)
@@ -1999,14 +2001,16 @@ namespace FlightPlanningSystem.ViewModel
                 return false;
             }
 
-            Process generateQZDumpProcess = new Process();
-            generateQZDumpProcess.StartInfo.FileName = qzCopyFile.FullName;
-            generateQZDumpProcess.StartInfo.UseShellExecute = true;
-            
-            generateQZDumpProcess.Start();
-            // The batch file gets at most 10 seconds. Success is judged only by whether the
-            // QzOPENCopy folder exists afterwards, not by the exit code.
-            generateQZDumpProcess.WaitForExit(10000); // Wait up to 10 seconds
+            using (Process generateQZDumpProcess = new Process())
+            {
+                generateQZDumpProcess.StartInfo.FileName = qzCopyFile.FullName;
+                generateQZDumpProcess.StartInfo.UseShellExecute = true;
+
+                generateQZDumpProcess.Start();
+                // The batch file gets at most 10 seconds. Success is judged only by whether the
+                // QzOPENCopy folder exists afterwards, not by the exit code.
+                generateQZDumpProcess.WaitForExit(10000); // Wait up to 10 seconds
+            }
 
             if (!ppsTempSubDir.GetDirectories(qzOpenCopySubFolderName).Any())
             {
