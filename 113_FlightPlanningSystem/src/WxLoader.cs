@@ -15,8 +15,8 @@ namespace FlightPlanningSystem
         #region Methods
 
         /// <summary>
-        /// Returns at once; the weather update runs on a pool thread and its exceptions are not
-        /// caught here, only those from starting it.
+        /// Returns at once; the weather update runs on a pool thread and its exceptions are
+        /// logged when it completes, as are those from starting it.
         /// </summary>
         public static void AsyncLoad()
         {
@@ -27,6 +27,10 @@ namespace FlightPlanningSystem
                 // The worker is not kept or disposed, and no completion is reported to the caller.
                 loaderThread.DoWork += new DoWorkEventHandler((object o, DoWorkEventArgs e) => {
                     AirportWeatherManager.GetInstance().UpdateAirportWXList();
+                });
+                loaderThread.RunWorkerCompleted += new RunWorkerCompletedEventHandler((object o, RunWorkerCompletedEventArgs e) => {
+                    if (e.Error != null)
+                        ASLogManager.Instance.GetLogger(typeof (WxLoader)).CriticalError("Weather update in WxLoader resulted in a critical error", e.Error);
                 });
                 loaderThread.RunWorkerAsync();
             }
