@@ -211,8 +211,23 @@ namespace SelnoTix.FlightPlanningViewBaseClasses
                 // Set before the await so that both this check and CanExecute see the calculation
                 // as running.
                 _recalculeStarted = true;
-                await flightDataController.PerformForceCalculationAsync();
-                _recalculeStarted = false;
+                try
+                {
+                    await flightDataController.PerformForceCalculationAsync();
+                }
+                catch (Exception ex)
+                {
+                    string msg = "Could not recalculate this flight";
+                    m_log.Debug(msg, ex);
+                    CInfoErrorController.Instance.SendMessage(
+                                    CInfoErrorController.ErrorLevel.Grave,
+                                    msg,
+                                    this.flightDataController?.FlightSpec?.UniqueId);
+                }
+                finally
+                {
+                    _recalculeStarted = false;
+                }
             }
         }
 
