@@ -395,7 +395,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite
                         pbnCapabilities.RNAV5GNSS = true;
                         break;
                     case "B3":
-                        pbnCapabilities.RNAV5VORDME = true;
+                        pbnCapabilities.RNAV5DME = true;
                         break;
                     case "B4":
                         pbnCapabilities.RNAV5VORDME = true;
