@@ -270,7 +270,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
         {
             get
             {
-                if (Aircraft == null)
+                if (Aircraft == null || Aircraft.AircraftATCInfo == null)
                     return "";
 
                 return Aircraft.AircraftATCInfo.AircraftEquipment.RadioAndNavEquipment.ToString();
@@ -281,7 +281,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
         {
             get
             {
-                if (Aircraft == null)
+                if (Aircraft == null || Aircraft.AircraftATCInfo == null)
                     return "";
 
                 return Aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ToString();
@@ -957,9 +957,9 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
         /// </summary>
         public void GenerateATCForm()
         {
-            var flightParameters = GenerateATCParameteres();
             try
             {
+                var flightParameters = GenerateATCParameteres();
                 m_log.Debug("Starting ATC PDF Generation");
                 var pdfPath = m_documentMananger.GenerateATCForm(flightParameters);
                 m_log.Debug($"ATC PDF generated at path: {pdfPath}");
@@ -973,10 +973,28 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             catch (ASFlightPDFGenerationException ex)
             {
                 m_log.Warning("Exception during ATC PDF generation", ex);
+                OnATCFormGenerationFailed();
             }
             catch (Exception ex)
             {
                 ASLogManager.Instance.GetLogger(GetType()).CriticalError(ex.Message, ex);
+                OnATCFormGenerationFailed();
+            }
+        }
+
+        private void OnATCFormGenerationFailed()
+        {
+            lock (m_PDFLock)
+            {
+                if (m_ShouldRestartPdfGeneration)
+                {
+                    m_ShouldRestartPdfGeneration = false;
+                    StartATCFormGeneration();
+                }
+                else
+                {
+                    m_IsGeneratingPdf = false;
+                }
             }
         }
 
