@@ -90,14 +90,14 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
 
         private void InsertTestAddresses()
         {
-            // Unmark all addresses for sending and insert TestAFTN
+            // Unmark all addresses for sending except TestAFTN and insert TestAFTN
             foreach( var aftn in AFTNAddresses.OfType<EAFTNAddress>() )
             {
-                aftn.ShouldFileTo = false;
+                aftn.ShouldFileTo = aftn.Code == "EUCHZMFV";
             }
 
-            // The test address is added only once. If it is already present, only the unmarking
-            // above takes effect and its own ShouldFileTo flag stays as it was.
+            // The test address is added only once. If it is already present, the loop above has
+            // already marked it for filing.
             if ( !AFTNAddresses.Any( a => a.Code == "EUCHZMFV" ) )
             {
                 var aftn = new EAFTNAddress( "EUCHZMFV" );
