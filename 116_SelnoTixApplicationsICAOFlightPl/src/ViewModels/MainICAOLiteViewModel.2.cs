@@ -168,12 +168,22 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
         /// </summary>
         private IDictionary<string, IAirport> GetALT2Airports(string searchCriteria, EAirport refAirport, EAirport alt1Airport, bool shouldResultIncludeVFRAirports)
         {
+            IDictionary<string, IAirport> resultAirports;
             if (refAirport == null)
             {
-                return GetAirports(searchCriteria, shouldResultIncludeVFRAirports);
+                resultAirports = GetAirports(searchCriteria, shouldResultIncludeVFRAirports);
+            }
+            else
+            {
+                resultAirports = GetAlternateAirports(searchCriteria, refAirport, shouldResultIncludeVFRAirports);
             }
 
-            return GetAlternateAirports(searchCriteria, refAirport, shouldResultIncludeVFRAirports);
+            if (alt1Airport != null)
+            {
+                resultAirports.Remove(alt1Airport.Identifier);
+            }
+
+            return resultAirports;
         }
 
         /// <summary>
