@@ -93,13 +93,16 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
             }
             set
             {
-                // Null clears ALT1 and unticks the shared ALTN item even if ALT2 is ZZZZ. The ALT2
-                // setter is the one that checks the other alternate.
+                // Null clears ALT1. The shared ALTN item is only unticked when ALT2 is not also
+                // ZZZZ.
                 if (value == null)
                 {
                     m_FlightSpec.ALT1 = null;
                     m_SelectedAlt1Airport = null;
-                    m_OtherAltnAirportItem.IsSelected = false;
+                    if (m_SelectedAlt2Airport == null || !m_SelectedAlt2Airport.Airport.Identifier.Trim().Equals("ZZZZ", StringComparison.InvariantCultureIgnoreCase))
+                    {
+                        m_OtherAltnAirportItem.IsSelected = false;
+                    }
                 }
 
                 if (SelectedALT1Airport != value && value != null)
@@ -113,7 +116,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                     {
                         PromptForUserDefinedAirports("ALTN");
                     }
-                    else
+                    else if (m_SelectedAlt2Airport == null || !m_SelectedAlt2Airport.Airport.Identifier.Trim().Equals("ZZZZ", StringComparison.InvariantCultureIgnoreCase))
                     {
                         AllOtherInfoItems.Single(e => e.ItemIndicator.Contains("ALTN")).IsSelected = false;
                     }
@@ -159,7 +162,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                     {
                         PromptForUserDefinedAirports("ALTN");
                     }
-                    else
+                    else if (m_SelectedAlt1Airport == null || !m_SelectedAlt1Airport.Airport.Identifier.Trim().Equals("ZZZZ", StringComparison.InvariantCultureIgnoreCase))
                     {
                         AllOtherInfoItems.Single(e => e.ItemIndicator.Contains("ALTN")).IsSelected = false;
                     }
