@@ -272,9 +272,9 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                     oldDofString = dof.ToString();
                     dof.IsSelected = true;
                     dof.ItemValue = DepartureDate.ToString("yyMMdd");
-                    // If OtherInfoCode does not already contain the old DOF text, Replace leaves
-                    // it as it was, so the new date is only written into an empty code.
-                    OtherInfoCode = !string.IsNullOrWhiteSpace(OtherInfoCode) ? OtherInfoCode.Replace(oldDofString, dof.ToString()) : dof.ToString();
+                    // If DOF was not ticked or OtherInfoCode does not contain the old DOF text,
+                    // the new DOF entry is appended to it instead.
+                    OtherInfoCode = !string.IsNullOrWhiteSpace(OtherInfoCode) ? (oldDofString != string.Empty && OtherInfoCode.Contains(oldDofString) ? OtherInfoCode.Replace(oldDofString, dof.ToString()) : OtherInfoCode + " " + dof.ToString()) : dof.ToString();
                 }
             }
 
@@ -285,7 +285,7 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
                 airportFieldName = airportFieldName != null ? airportFieldName.ToUpperInvariant() : string.Empty;
                 RadWindow.Prompt(new DialogParameters
                 {
-                    Content = String.Format("Enter name of the userdefined airport", airportFieldName),
+                    Content = String.Format("Enter name of the userdefined airport ({0})", airportFieldName),
                     Header = "Userdefined Airport",
                     Closed = (o, w) =>
                     {
