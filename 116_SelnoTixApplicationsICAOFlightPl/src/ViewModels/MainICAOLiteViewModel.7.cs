@@ -118,11 +118,13 @@ namespace SelnoTix.Applications.ICAOFlightPlanningLite.ViewModels
 
             switch (levelUnit)
             {
-                // There is no case for A, so a filed A comes back as F. A round trip through these
-                // two methods does not preserve A.
+                // A filed A comes back as A, so a round trip through these two methods preserves A.
                 default:
                 case EDTOFlightLevelUnit.F:
                     return Enums.CruisingLevelUnit.F;
+
+                case EDTOFlightLevelUnit.A:
+                    return Enums.CruisingLevelUnit.A;
 
                 case EDTOFlightLevelUnit.V:
                     return Enums.CruisingLevelUnit.V;
