@@ -74,6 +74,8 @@ namespace Implementation
         private void InitializeSingleSource(IGraph graph, IVertex source)
         {
             List<IVertex> vertices = graph.GetListOfVertices();
+            this.shortestPathEstimate.Clear();
+            this.predecessor.Clear();
 
             foreach (IVertex vertex in vertices)
             {
@@ -116,6 +118,8 @@ namespace Implementation
 
         private void InitializeQueue(IGraph graph, IVertex source)
         {
+            this.priorityElements.Clear();
+            PriorityElement.SetShortestPathEstimate(this.shortestPathEstimate);
             foreach (IVertex vertex in graph.GetListOfVertices())
             {
                 PriorityElement element = new PriorityElement() { Vertex = vertex };
