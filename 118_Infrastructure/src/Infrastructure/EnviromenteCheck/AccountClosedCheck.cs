@@ -75,7 +75,7 @@ namespace Infrastructure.EnviromenteCheck
       if ( acc == null )
         return true;
 
-      return String.IsNullOrEmpty( acc.Name );
+      return String.IsNullOrWhiteSpace( acc.Name );
     }
 
     public EnvoirementCheckResult RepairEnvironment()
