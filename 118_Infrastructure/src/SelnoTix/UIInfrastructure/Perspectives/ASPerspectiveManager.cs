@@ -265,8 +265,7 @@ namespace SelnoTix.UIInfrastructure.Perspectives
             state.User = user;
             state.Parrent = parrent;
 
-            // Files are named after the perspective, so two names where one starts with the other
-            // can match the wrong file on read.
+            // Files are named after the perspective.
             string externalLocation = (string)ASConfiguration.EApplication.UserInstance(user).UserSettings.GetUserDataDir(PPSDataType.Default).Path + @"\" + PERSPECTIVE_STATE_FOLDER_NAME + @"\" + parrent.ApplicationModuleName + @"\";
             string externalFile = string.Format(PERSPECTIVE_STATE_FILE_NAME_TEMPLATE, parrent.Name);
 
@@ -285,8 +284,8 @@ namespace SelnoTix.UIInfrastructure.Perspectives
         }
 
         /// <summary>
-        /// Returns the whole matching line or null. The match is a substring test, so one module
-        /// name contained in another can match the other's line.
+        /// Returns the whole matching line or null. The line must start with this module's key
+        /// followed by a space.
         /// </summary>
         private string ReadStateVersion(string applicationName, string stateVersionFile)
         {
@@ -296,7 +295,7 @@ namespace SelnoTix.UIInfrastructure.Perspectives
             {
                 foreach (string setting in settings)
                 {
-                    if (!string.IsNullOrEmpty(setting) && setting.Contains(PERSPECTIVE_STATE_VERSION + applicationName))
+                    if (!string.IsNullOrEmpty(setting) && setting.StartsWith(PERSPECTIVE_STATE_VERSION + applicationName + " "))
                     {
                         stateVersion = setting;
                         break;
@@ -329,7 +328,7 @@ namespace SelnoTix.UIInfrastructure.Perspectives
                 {
                     foreach (string setting in settings)
                     {
-                        if (!string.IsNullOrEmpty(setting) && setting.Contains("_") && !setting.Contains(PERSPECTIVE_STATE_VERSION + applicationName))
+                        if (!string.IsNullOrEmpty(setting) && setting.Contains("_") && !setting.StartsWith(PERSPECTIVE_STATE_VERSION + applicationName + " "))
                         {
                             currentStateVersions.Add(setting);
                         }
@@ -391,6 +390,11 @@ namespace SelnoTix.UIInfrastructure.Perspectives
                     {
                         s_Log.Warning("IOException during delete of perspective version file", ex);
                     }
+                    if (m_perspectives.ContainsKey(applicationName.ToLower()))
+                    {
+                        foreach (ASPerspective p in m_perspectives[applicationName.ToLower()])
+                            m_perspectiveStates[user].Remove(p);
+                    }
                     WriteCurrentVersion(applicationName, user);
                 }
 
@@ -407,9 +411,9 @@ namespace SelnoTix.UIInfrastructure.Perspectives
 
                             foreach (ASPerspective perspective in m_perspectives[folderName.ToLower()])
                             {
-                                // Takes the first file whose name starts with the perspective
-                                // name, not an exact match.
-                                FileInfo matchingFile = perspectiveFiles.Where(f => f.Name.StartsWith(perspective.Name)).FirstOrDefault();
+                                // Takes the file whose name is exactly the perspective's state
+                                // file name.
+                                FileInfo matchingFile = perspectiveFiles.Where(f => f.Name == string.Format(PERSPECTIVE_STATE_FILE_NAME_TEMPLATE, perspective.Name)).FirstOrDefault();
 
                                 if (matchingFile != null)
                                 {
