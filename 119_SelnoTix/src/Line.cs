@@ -140,7 +140,9 @@ namespace SelnoTix
 			Vector3 check = new Vector3(pos.Latitude - m_From.Latitude, pos.Longitude - m_From.Longitude, pos.Elevation - m_From.Elevation);
 			Vector3 cross = vector;
 			cross = cross.CrossProduct(check);
-			return cross.Magnitude < m_Epsilon;
+			clsPosition low = LowerLeft;
+			clsPosition high = UpperRight;
+			return cross.Magnitude < m_Epsilon && pos.Latitude >= low.Latitude && pos.Latitude <= high.Latitude && pos.Longitude >= low.Longitude && pos.Longitude <= high.Longitude;
 		}
 
 		public virtual bool IsColinear(Line line)
@@ -149,9 +151,10 @@ namespace SelnoTix
 			{
 				throw new Exception();
 			}
-			// Exact double comparison of angles, so a rounding difference makes near-parallel
-			// segments not colinear.
-			return (vector.Angle(Vector3.xAxis) == line.vector.Angle(Vector3.xAxis));
+			// Colinear: the directions are parallel, either way round, and the other segment
+			// starts on this segment's line.
+			Vector3 offset = new Vector3(line.m_From.Latitude - m_From.Latitude, line.m_From.Longitude - m_From.Longitude, line.m_From.Elevation - m_From.Elevation);
+			return vector.CrossProduct(line.vector).Magnitude < m_Epsilon && vector.CrossProduct(offset).Magnitude < m_Epsilon;
 		}
 
 		protected virtual bool counterClockWise(clsPosition pos)

@@ -53,11 +53,11 @@ namespace SelnoTix.Tests.Line119
             Assert.True(L(0, 0, 5, 5).Intersects(L(5, 5, 9, 0)));
         }
 
-        // J3: colinear means the same angle against the x axis.
+        // J3: colinear means on the same line, in either direction.
         [Fact]
         public void SameDirectionIsColinear()
         {
-            Assert.True(L(0, 0, 1, 1).IsColinear(L(5, 7, 6, 8)));
+            Assert.True(L(0, 0, 1, 1).IsColinear(L(5, 5, 6, 6)));
             Assert.False(L(0, 0, 1, 1).IsColinear(L(0, 0, 1, 2)));
         }
     }
