@@ -58,9 +58,9 @@ namespace SelnoTix.Setup.MigrationTool
             }
             else
             {
-                // Without rollback, Directory.Delete without recursion fails on a non-empty
-                // folder.
-                Directory.Delete(this.DestinationName);
+                // Without rollback, the folder is deleted recursively together with its
+                // contents.
+                Directory.Delete(this.DestinationName, true);
             }
         }
 
