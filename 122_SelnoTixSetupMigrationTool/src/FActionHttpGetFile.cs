@@ -113,27 +113,32 @@ namespace SelnoTix.Setup.MigrationTool
                         //make HTTP HEAD request for filesize
                         var httpRequest = (HttpWebRequest)WebRequest.Create(m_Address);
                         httpRequest.Proxy = proxy;
-                        // HttpWebRequest.Timeout is in milliseconds, and a value of 0 times out at
-                        // once; the constructor default of 0 therefore needs a real value.
-                        httpRequest.Timeout = m_Timeout;
+                        // m_Timeout is in seconds; a value of 0 keeps the default of the request.
+                        if (m_Timeout > 0)
+                        {
+                            httpRequest.Timeout = m_Timeout * 1000;
+                        }
                         httpRequest.Method = "HEAD";
 
-                        // The HEAD response is never disposed, which keeps its connection open
-                        // until it is collected.
-                        var httpResponse = (HttpWebResponse)httpRequest.GetResponse();
+                        // The HEAD response is disposed at once so its connection is released.
+                        long remoteLength;
+                        using (var httpResponse = (HttpWebResponse)httpRequest.GetResponse())
+                        {
+                            remoteLength = httpResponse.ContentLength;
+                        }
 
                         var fi = new FileInfo(DestinationName);
 
                         // ContentLength is -1 when the server does not send it, so any existing
                         // file is then larger and gets deleted, and the whole file is downloaded
                         // again.
-                        if (fi.Length == httpResponse.ContentLength)
+                        if (fi.Length == remoteLength)
                         {
                             m_AlreadyDownloaded = true;
                             return;
                         }
                         // delete the whole partialy downloaded file
-                        else if (fi.Length > httpResponse.ContentLength)
+                        else if (fi.Length > remoteLength)
                         {
                             // A local file larger than the remote one cannot be a prefix, so the
                             // download starts over; a smaller file is kept and resumed in
@@ -184,7 +189,8 @@ namespace SelnoTix.Setup.MigrationTool
             // existLen.
             if (existLen > 0)
             {
-                saveFileStream = new FileStream(DestinationName, FileMode.Append, FileAccess.Write, FileShare.ReadWrite);
+                saveFileStream = new FileStream(DestinationName, FileMode.Open, FileAccess.Write, FileShare.ReadWrite);
+                saveFileStream.Seek(0, SeekOrigin.End);
             }
             else
             {
@@ -196,13 +202,19 @@ namespace SelnoTix.Setup.MigrationTool
                 // make http request
                 var httpRequest = (HttpWebRequest)WebRequest.Create(m_Address);
                 httpRequest.Proxy = proxy;
-                httpRequest.Timeout = m_Timeout;
-                // The cast to int overflows for existing files of 2 GB or more and gives a wrong
-                // range. If the server ignores Range and returns the whole file with 200, it is
-                // appended after the partial data.
-                httpRequest.AddRange((int)existLen);
+                if (m_Timeout > 0)
+                {
+                    httpRequest.Timeout = m_Timeout * 1000;
+                }
+                // If the server ignores Range and returns the whole file with 200, the partial
+                // data is discarded and the file is written from the start.
+                httpRequest.AddRange(existLen);
 
                 var httpResponse = (HttpWebResponse)httpRequest.GetResponse();
+                if (existLen > 0 && httpResponse.StatusCode != HttpStatusCode.PartialContent)
+                {
+                    saveFileStream.SetLength(0);
+                }
 
                 using (Stream smRespStream = httpResponse.GetResponseStream())
                 {
