@@ -133,9 +133,23 @@ namespace SelnoTix.Setup.MigrationTool
                     FMigrationRollback rollbackLog = FMigrationRollback.DeserializeFromXml(m_args.RollbackXmlFile);
                     cleanUp(rollbackLog);
                 }
-                else if (!install() && m_args.RollBackOnError)
+                else
                 {
-                    rollback();
+                    try
+                    {
+                        install();
+                    }
+                    catch (Exception)
+                    {
+                        if (m_args.RollBackOnError)
+                        {
+                            // The rollback log of this run is still in memory; the file is written on Dispose.
+                            Log.AddCompleted("Rollback running");
+                            m_rollback.RollBack();
+                            Log.AddCompleted("Rollback completed");
+                        }
+                        throw;
+                    }
                 }
             }
             catch (Exception exc)
