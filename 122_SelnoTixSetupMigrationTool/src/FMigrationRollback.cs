@@ -63,9 +63,10 @@ namespace SelnoTix.Setup.MigrationTool
         public void SerializeToXml (string fileName)
         {
             XmlSerializer serializer = new XmlSerializer(typeof(FMigrationRollback));
-            StreamWriter textWriter = new StreamWriter(fileName);
-            serializer.Serialize(textWriter, this);
-            textWriter.Close();
+            using (StreamWriter textWriter = new StreamWriter(fileName))
+            {
+                serializer.Serialize(textWriter, this);
+            }
         }
 
         public static FMigrationRollback DeserializeFromXml(string fileName)
