@@ -40,10 +40,14 @@ namespace SelnoTix.Setup.MigrationTool
             }
             catch (Exception ex)
             {
+                if (ex is AbandonedMutexException)
+                    nLock.ReleaseMutex();
+                nLock.Close();
                 throw new Exception(string.Format("Error while trying to obtain MutexLock '{0}': {1}", m_name, ex.Message));
             }
             if (timeOutReturned)
             {
+                nLock.Close();
                 // Timing out means another process holds the mutex.
                 throw new Exception(string.Format("MutexLock '{0}' is locked to another proces.", m_name));
             }
@@ -64,6 +68,7 @@ namespace SelnoTix.Setup.MigrationTool
             if (m_lock != null)
             {
                 m_lock.ReleaseMutex();
+                m_lock.Close();
                 m_lock = null;
             }
         }
