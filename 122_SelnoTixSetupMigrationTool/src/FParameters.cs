@@ -82,8 +82,8 @@ namespace SelnoTix.Setup.MigrationTool
 
         /// <summary>
         /// Replaces one parameter name per pass and starts again, so values that contain further
-        /// names are expanded too. Mutual references are caught by the recursion check in
-        /// FParameter.
+        /// names are expanded too. A value that refers back to its own name, directly or through
+        /// other values, is refused before it is replaced.
         /// </summary>
         public string ConvertVariablesToValues(string value)
         {
@@ -105,6 +105,7 @@ namespace SelnoTix.Setup.MigrationTool
                         {
                             throw new Exception(String.Format("Parameter {0} has no value", p.Key));
                         }
+                        CheckReferences(p.Key, new List<string>());
                         curValue = curValue.Replace(p.Key, p.Value.GetValue(this));
                         replacedOne = true;
                         break;
@@ -123,6 +124,27 @@ namespace SelnoTix.Setup.MigrationTool
             // also expanded.
             curValue = System.Environment.ExpandEnvironmentVariables(curValue);
             return curValue;
+        }
+
+        private void CheckReferences(string name, List<string> chain)
+        {
+            chain.Add(name);
+            string value = m_parameters[name].GetValue(this);
+            if (value != null)
+            {
+                foreach (KeyValuePair<string, FParameter> p in m_parameters)
+                {
+                    if (value.Contains(p.Key))
+                    {
+                        if (chain.Contains(p.Key))
+                        {
+                            throw new Exception(String.Format("Parameter {0} refers to itself through its value", p.Key));
+                        }
+                        CheckReferences(p.Key, chain);
+                    }
+                }
+            }
+            chain.RemoveAt(chain.Count - 1);
         }
 
         internal string GetValue(string name)
