@@ -239,13 +239,13 @@ namespace SelnoTix.Setup.MigrationTool
 
     protected virtual void FinalizeAction()
     {
-        if (!String.IsNullOrEmpty(m_mutexLock))
+        if (!String.IsNullOrEmpty(m_mutexUnlock))
         {
             // Release goes by the MutexUnlock and FileUnlock names, which can differ from the lock
-            // names, yet whether to release at all is decided by the lock parameter.
+            // names, and whether to release at all is decided by the unlock parameter.
             m_handler.Unlock(m_mutexUnlock);
         }
-        if (!String.IsNullOrEmpty(m_fileLock))
+        if (!String.IsNullOrEmpty(m_fileUnlock))
         {
             m_handler.Unlock(m_fileUnlock);
         }
