@@ -87,6 +87,8 @@ namespace SelnoTix.Setup.MigrationTool
                         catch (Exception error)
                         {
                             MigrationHandler.Log.AddError($"Zip file '{m_Destination}' CRC check failed: {error.Message}");
+                            if (attempt <= m_RetryCount)
+                                File.Delete(m_Destination);
                             success = false;
                         }
                     }
