@@ -145,8 +145,8 @@ namespace SelnoTix.Setup.MigrationTool
                 try
                 {
                     // If the lookup succeeds, the folder belongs to a registered version and is
-                    // kept. The lookup always uses HKLM, whatever Root is configured.
-                    FActionRegistry.GetKeySettings(SelnoTix.Setup.MigrationTool.FActionRegistry.RegistryRoot.HKLM,
+                    // kept. The lookup uses the configured Root.
+                    FActionRegistry.GetKeySettings(root,
                                                    key + "\\" + entryValue, false, false);
                 }
                 catch (SelnoTix.Foundation.ConfigurationsFoundation.Exceptions.SolroTecException)
@@ -181,7 +181,7 @@ namespace SelnoTix.Setup.MigrationTool
                                                         "SqlUserName", "None");
             string password = FActionRegistry.GetValue(FActionRegistry.RegistryRoot.HKLM.ToString(), regRoot,
                                                         "SqlPassword", "None");
-            return Detach($"Server={serverName};Database={name};User Id={username};Password={password}", name);
+            return Detach($"Server={serverName};Database=master;User Id={username};Password={password}", name);
         }
 
         /// <summary>
