@@ -256,6 +256,8 @@ namespace SelnoTix.Setup.MigrationTool
                                     string extractFolder = itemFolder + "\\" + responsekey.Substring(0, responsekey.LastIndexOf(".")).ToUpper();
                                     if (!IsInsideFolder(itemFolder, extractFolder))
                                         throw new IOException(String.Format("The folder {0} is not inside {1}.", extractFolder, itemFolder));
+                                    if (Directory.Exists(extractFolder))
+                                        Directory.Delete(extractFolder, true);
                                     ZipFile.ExtractToDirectory(destinationPath, extractFolder);
                                 }
                                 else
