@@ -143,6 +143,11 @@ namespace SelnoTix.Utility.MainLog.Reader
             {
                var endCodeName = GetEndCodeFromStartCode(code);
                var endIndex = text.IndexOf(endCodeName, index, StringComparison.InvariantCultureIgnoreCase);
+               if (endIndex < 0)
+               {
+                  index = codeEndIndex;
+                  continue;
+               }
                // The section is the text between the start code and its end code, trimmed of
                // line-break characters and spaces.
                var section = text.Substring(codeEndIndex, endIndex - codeEndIndex);
