@@ -38,6 +38,12 @@ namespace NavDatabaseViewer
         /// </summary>
         private void AirportsControl_OnDataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
+            var oldViewModel = e.OldValue as AirportsViewModel;
+            if (oldViewModel != null)
+            {
+                oldViewModel.SIDSTARBestViewChanged -= model_SIDSTARBestViewChanged;
+            }
+
             var viewModel = DataContext as AirportsViewModel;
             if (viewModel != null)
             {
