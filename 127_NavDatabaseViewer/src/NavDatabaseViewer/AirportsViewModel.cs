@@ -225,10 +225,11 @@ namespace NavDatabaseViewer
                     m_SelectedRunwayConnection = value;
                     RaisePropertyChanged(() => SelectedRunwayConnection);
 
-                    // The selection is cleared only when a runway is chosen. Leaving this early
-                    // keeps the previous transition list unchanged.
+                    // When either the runway or the procedure is missing, the transition list is
+                    // cleared before leaving early.
                     if (SelectedRunwayConnection == null || SelectedProcedure == null)
                     {   //Either the connection or procedure is missing - we shouldn't know any transition points.
+                        SelectedSIDSTARList = null;
                         return;
                     }
                     SelectedSIDSTARList = SIDSTARUIWrapper.GetSidStarUIWrapperList(SelectedProcedure.SidStar, SelectedRunwayConnection, ShouldShowMissedApproach);
