@@ -39,6 +39,12 @@ namespace NavDatabaseViewer
         /// </summary>
         private void AirwaysControl_OnDataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
+            var oldModel = e.OldValue as AirwaysViewModel;
+            if (oldModel != null)
+            {
+                oldModel.AirwaysBestViewChanged -= this.model_AirwaysBestViewChanged;
+            }
+
             var _model = DataContext as AirwaysViewModel;
 
             if (_model != null)
