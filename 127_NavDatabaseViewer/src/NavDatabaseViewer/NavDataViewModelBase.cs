@@ -50,9 +50,9 @@ namespace NavDatabaseViewer
                 }
                 else if (!currentLocation.IsEmpty)
                 {
-                    // Keeps the largest latitude and longitude seen. seCorner keeps the smallest.
+                    // Keeps the largest latitude and smallest longitude seen. seCorner keeps the opposite.
                     nwCorner.Latitude = Math.Max(nwCorner.Latitude, currentLocation.Latitude);
-                    nwCorner.Longitude = Math.Max(nwCorner.Longitude, currentLocation.Longitude);
+                    nwCorner.Longitude = Math.Min(nwCorner.Longitude, currentLocation.Longitude);
                 }
 
                 if (seCorner.IsEmpty)
@@ -62,7 +62,7 @@ namespace NavDatabaseViewer
                 else if (!currentLocation.IsEmpty)
                 {
                     seCorner.Latitude = Math.Min(seCorner.Latitude, currentLocation.Latitude);
-                    seCorner.Longitude = Math.Min(seCorner.Longitude, currentLocation.Longitude);
+                    seCorner.Longitude = Math.Max(seCorner.Longitude, currentLocation.Longitude);
                 }
             }
 
