@@ -120,6 +120,9 @@ namespace NavDatabaseViewer
             if (DoesSearchStringContainWildcard(findPointIdentifier))
             {
                 string identifierSearchString = RemoveWildcardsFromSearchString(findPointIdentifier);
+                filteredPoints = from p in allPoints
+                                 where p.Identifier == identifierSearchString
+                                 select p;
                 if (DoesSearchStringEndWithWildcard(findPointIdentifier))
                 {
                     filteredPoints = from p in allPoints
