@@ -209,8 +209,8 @@ namespace NavLookup
         public bool IsUserDefinedWaypoint(string atcRouteElement)
         {
             // Relies on UserData, which stays null when the service was built without a user; such
-            // calls then throw NullReferenceException.
-            return UserData.IsUserDefinedWaypoint(atcRouteElement);
+            // calls then answer false.
+            return UserData != null && UserData.IsUserDefinedWaypoint(atcRouteElement);
         }
 
         /**
