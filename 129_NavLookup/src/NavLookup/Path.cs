@@ -23,7 +23,7 @@ namespace NavLookup
         public double RunwayLon => 0;
 
         /// <summary>
-        /// Setting this appends converted copies to the resolver list without clearing it; a null
+        /// Setting this replaces the resolver list's contents with converted copies; a null
         /// value leaves that list as it was.
         /// </summary>
         public List<IATCRoutePoint> Points
@@ -34,6 +34,7 @@ namespace NavLookup
                 m_Points = value;
                 if (value != null)
                 {
+                    _points?.Clear();
                     foreach (var routePoint in value)
                     {
                         _points.Add(NavLookupConverter.ConvertATCRoutePoint(routePoint));
