@@ -683,8 +683,8 @@ namespace SelnoTix.Domain.NavLookup
         /// <summary>
         /// The reverse chain is stored as ToPoint first, then FromPoint. The entry point has an
         /// empty cruise table. The point reached gets the reverse lower limit and the shared upper
-        /// limit. When shouldAddToPoint is false, only the ToPoint is appended, and that point has
-        /// no limits.
+        /// limit. When shouldAddToPoint is false, only the ToPoint is appended, and it takes this
+        /// segment's cruise table and limits.
         /// </summary>
         private void AddToReverseRoutePortion(AirwaySegment airwaySegment, DirectedRoutePortion reverseRoutePortion, bool shouldAddToPoint)
         {
@@ -702,6 +702,12 @@ namespace SelnoTix.Domain.NavLookup
                     UpperLimit = airwaySegment.UpperLimit,
                 };
                 reverseRoutePortion.ConnectedPoints.Add(airwayNavpointReverseSecond);
+            }
+            else
+            {
+                airwayNavpointReverseFirst.CruiseTable = airwaySegment.ToPoint.CruiseTable;
+                airwayNavpointReverseFirst.LowerLimit = airwaySegment.LowerLimitReverse;
+                airwayNavpointReverseFirst.UpperLimit = airwaySegment.UpperLimit;
             }
         }
 
@@ -729,7 +735,7 @@ namespace SelnoTix.Domain.NavLookup
             if (shouldInsertToPoint)
             {
                 // If this second insert runs, it goes in front of the entry just added, so
-                // FromPoint ends up first. Both existing callers pass false, so it does not run
+                // FromPoint ends up first. The existing caller passes false, so it does not run
                 // today.
                 var airwayNavpointReverseFirst2 = new RoutePoint(airwaySegment.FromPoint)
                 {
@@ -771,10 +777,17 @@ namespace SelnoTix.Domain.NavLookup
         /// <summary>
         /// Puts FromPoint at the head as the new entry point. With shouldInsertToPoint true,
         /// ToPoint is then inserted in front of it, so the final order is ToPoint, FromPoint, old
-        /// chain. The existing head is not cleared or re-limited here, unlike the reverse insert.
+        /// chain. The existing head first takes this segment's cruise table and limits, as in the reverse insert.
         /// </summary>
         private static void InsertForwardRoutePortion(AirwaySegment airwaySegment, DirectedRoutePortion forwardRoutePortion, bool shouldInsertToPoint)
         {
+            var airwayNavpointForwardOldHead = forwardRoutePortion.ConnectedPoints.FirstOrDefault();
+            if (airwayNavpointForwardOldHead != null)
+            {
+                airwayNavpointForwardOldHead.CruiseTable = airwaySegment.ToPoint.CruiseTable;
+                airwayNavpointForwardOldHead.LowerLimit = airwaySegment.LowerLimit;
+                airwayNavpointForwardOldHead.UpperLimit = airwaySegment.UpperLimit;
+            }
             var airwayNavpointForward = new RoutePoint(airwaySegment.FromPoint)
             {
                 CruiseTable = "",
@@ -832,7 +845,11 @@ namespace SelnoTix.Domain.NavLookup
                 {
                     throw new Exception("Segment already on airway!");
                 }
-                InsertForwardRoutePortion(airwaySegment, forwardRoutePortion, true);
+                var forwardHead = forwardRoutePortion.ConnectedPoints.First();
+                forwardHead.CruiseTable = airwaySegment.ToPoint.CruiseTable;
+                forwardHead.LowerLimit = airwaySegment.LowerLimit;
+                forwardHead.UpperLimit = airwaySegment.UpperLimit;
+                forwardRoutePortion.ConnectedPoints.Insert(0, new RoutePoint(airwaySegment.ToPoint) { CruiseTable = "" });
                 return true;
             }
             else if (ComparePoints(forwardRoutePortion.ConnectedPoints.Last(), airwaySegment.FromPoint))
@@ -871,7 +888,12 @@ namespace SelnoTix.Domain.NavLookup
                 {
                     return false;
                 }
-                AddToForwardRoutePortion(airwaySegment, forwardRoutePortion, false);
+                forwardRoutePortion.ConnectedPoints.Add(new RoutePoint(airwaySegment.FromPoint)
+                {
+                    CruiseTable = airwaySegment.ToPoint.CruiseTable,
+                    LowerLimit = airwaySegment.LowerLimit,
+                    UpperLimit = airwaySegment.UpperLimit
+                });
                 return true;
             }
             return false;
@@ -879,8 +901,8 @@ namespace SelnoTix.Domain.NavLookup
 
         /// <summary>
         /// This mirrors the forward version for the reverse chain. Here a Forward-only segment
-        /// cannot extend the tail. Both head cases prepend with shouldInsertToPoint false, so only
-        /// the segment's ToPoint is added in front.
+        /// cannot extend the tail. Each head case prepends only the segment's end that is not
+        /// already the head.
         /// </summary>
         private bool TryAddtoReverseRoutePortion(ref DirectedRoutePortion reverseRoutePortion, AirwaySegment airwaySegment)
         {
@@ -917,7 +939,11 @@ namespace SelnoTix.Domain.NavLookup
                 {
                     throw new Exception("Segment already on airway!");
                 }
-                InsertReverseRoutePortion(airwaySegment, reverseRoutePortion, false);
+                var reverseHead = reverseRoutePortion.ConnectedPoints.First();
+                reverseHead.CruiseTable = airwaySegment.ToPoint.CruiseTable;
+                reverseHead.LowerLimit = airwaySegment.LowerLimitReverse;
+                reverseHead.UpperLimit = airwaySegment.UpperLimit;
+                reverseRoutePortion.ConnectedPoints.Insert(0, new RoutePoint(airwaySegment.FromPoint) { CruiseTable = "" });
                 return true;
             }
             else if (ComparePoints(reverseRoutePortion.ConnectedPoints.Last(), airwaySegment.ToPoint))
@@ -930,7 +956,12 @@ namespace SelnoTix.Domain.NavLookup
                 {
                     return false;
                 }
-                AddToReverseRoutePortion(airwaySegment, reverseRoutePortion, false);
+                reverseRoutePortion.ConnectedPoints.Add(new RoutePoint(airwaySegment.FromPoint)
+                {
+                    CruiseTable = airwaySegment.ToPoint.CruiseTable,
+                    LowerLimit = airwaySegment.LowerLimitReverse,
+                    UpperLimit = airwaySegment.UpperLimit,
+                });
                 return true;
             }
             return false;
