@@ -154,8 +154,9 @@ namespace SelnoTix.Domain.OceanicTrackParser.Converter
             }
 
             var route = new PacotsRoute();
+            route.RouteString = additionalRoute.RouteString;
 
-            // A route with no items still yields an empty PacotsRoute rather than null, so the
+            // A route with no items still yields a PacotsRoute rather than null, so the
             // caller keeps one entry for each non-null source route. Its RouteItems are left as
             // the constructor sets them.
             if (additionalRoute.RouteItems == null || !additionalRoute.RouteItems.Any())
