@@ -23,6 +23,7 @@ namespace SelnoTix.Domain.OceanicTrackParser
             set
             {
                 m_Points = value == null ? null : new List<IATCRoutePoint>();
+                if (_points != null) _points.Clear();
                 if (value != null)
                 {
                     foreach (var t in value)
