@@ -123,8 +123,8 @@ namespace PPS8SettingsManager.ViewModels
 
         public void BrowseSharedDataPath()
         {
-            FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog();
-
+            using (FolderBrowserDialog folderBrowserDialog = new FolderBrowserDialog())
+            {
             var result = folderBrowserDialog.ShowDialog();
 
             // Cancelling leaves SharedDataPath untouched. An accepted folder goes through the
@@ -133,6 +133,7 @@ namespace PPS8SettingsManager.ViewModels
             {
                 string path = folderBrowserDialog.SelectedPath;
                 SharedDataPath = path;
+            }
             }
         }
 
