@@ -435,14 +435,14 @@ namespace PPS8SettingsManager.ViewModels
 				if (m_Settings != null && m_Settings.Users != null && m_Settings.Users.Any())
 				{
 					// Users whose account list contains a "NONE" placeholder (case-insensitive)
-					// have their whole account list emptied: dummyAccounts is a copy of every
-					// account, so RemoveAll matches them all.
+					// have those placeholder entries removed: dummyAccounts holds only the
+					// placeholders, so RemoveAll keeps the real accounts.
 					IEnumerable<EGroupDownloadUserSettings> enumerable = from u in m_Settings.Users
 						where u.Accounts.Any((EGroupDownloadAccountSettings a) => a.Name.ToUpperInvariant() == "NONE")
 						select u;
 					foreach (EGroupDownloadUserSettings item in enumerable)
 					{
-						List<EGroupDownloadAccountSettings> dummyAccounts = item.Accounts.ToList();
+						List<EGroupDownloadAccountSettings> dummyAccounts = item.Accounts.Where((EGroupDownloadAccountSettings a) => a.Name.ToUpperInvariant() == "NONE").ToList();
 						item.Accounts.RemoveAll((EGroupDownloadAccountSettings a) => dummyAccounts.Any((EGroupDownloadAccountSettings d) => a.Name == d.Name));
 					}
 				}
@@ -519,16 +519,15 @@ namespace PPS8SettingsManager.ViewModels
 		private void SaveGroupDownloadSettings()
 		{
 			UpdateCurrentUserProfileSettings();
-			// Zero values are replaced by the 10 default before saving. The saved interval,
-			// however, comes from GroupDownloadInterval, not from m_Settings, so a zero typed into
-			// the screen is stored as is.
+			// Zero values are replaced by the 10 default before saving. The saved interval
+			// comes from GroupDownloadInterval, not from m_Settings, so that value is checked.
 			if (m_Settings.DownloadTimeoutSeconds == 0)
 			{
 				m_Settings.DownloadTimeoutSeconds = 10;
 			}
-			if (m_Settings.TimerIntervalMinutes == 0)
+			if (GroupDownloadInterval == 0)
 			{
-				m_Settings.TimerIntervalMinutes = 10;
+				GroupDownloadInterval = 10;
 			}
 
 			EGroupDownloadSettings settings = new EGroupDownloadSettings
