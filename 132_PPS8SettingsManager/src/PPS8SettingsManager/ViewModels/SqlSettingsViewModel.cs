@@ -141,8 +141,13 @@ namespace PPS8SettingsManager.ViewModels
 
         private void SaveChanges()
         {
-            // The shared settings object is updated before saving, so on failure it keeps the
-            // edited values and Save then stays disabled.
+            // The shared settings object is updated before saving; on failure its previous
+            // values are restored so Save stays enabled.
+            string oldRole = sqlServerSettings.Role;
+            string oldServername = sqlServerSettings.Servername;
+            string oldUsername = sqlServerSettings.Username;
+            string oldPassword = sqlServerSettings.Password;
+            string oldConnectionString = sqlServerSettings.ConnectionString;
             sqlServerSettings.Role = selectedSqlRoleString;
             sqlServerSettings.Servername = SqlServername;
             sqlServerSettings.Username = SqlUsername;
@@ -158,6 +163,12 @@ namespace PPS8SettingsManager.ViewModels
             }
             catch (Exception e)
             {
+                sqlServerSettings.Role = oldRole;
+                sqlServerSettings.Servername = oldServername;
+                sqlServerSettings.Username = oldUsername;
+                sqlServerSettings.Password = oldPassword;
+                sqlServerSettings.ConnectionString = oldConnectionString;
+                SaveChangesCommand.RaiseCanExecuteChanged();
                 string message = "Unable to save the SQL Server Connection settings to the registry.";
                 string caption = "Failed to save SQL settings.";
                 s_log.CriticalError(message, e);
