@@ -55,8 +55,9 @@ namespace PPS8UserManager
         private static bool AppInstanceExists()
         {
             var currentProcess = System.Diagnostics.Process.GetCurrentProcess();
-            var processes = System.Diagnostics.Process.GetProcessesByName(currentProcess.ProcessName);
-            // Only this process is running under the name, so no other instance exists.
+            var processes = System.Diagnostics.Process.GetProcessesByName(currentProcess.ProcessName)
+                .Where(p => p.SessionId == currentProcess.SessionId).ToArray();
+            // Only this process is running under the name in this session, so no other instance exists.
             if (processes.Count() <= 1)
                 return false;
             
