@@ -312,6 +312,7 @@ namespace PPS8UserManager
                 // The list is rebuilt from settings. A user that was only created in memory and
                 // never saved disappears here without any call to RemoveUser.
                 Users = this.GetUsers(SelectedAccount);
+                SelectedUser = null;
                 m_hasCurrentUserBeenSaved = true;
 
                 DeleteUserCommand.RaiseCanExecuteChanged();
@@ -489,14 +490,15 @@ namespace PPS8UserManager
 
                 SaveUserCommand.RaiseCanExecuteChanged();
 
-                // These ids are captured before the lists are reloaded, but they are not used
-                // afterwards.
+                // These ids are captured before the lists are reloaded.
                 var accountId = SelectedAccount.AccountId;
                 var userId = SelectedUser.Id;
                 // Reloading replaces the collections with new objects from settings. The selected
-                // user and account are not looked up again here.
+                // account and user are looked up again by their ids.
                 Accounts = GetAccounts();
                 Users = this.GetUsers(SelectedAccount);
+                SelectedAccount = Accounts.Where(a => a.AccountId == accountId).FirstOrDefault();
+                SelectedUser = Users?.FirstOrDefault(u => object.Equals(u.Id, userId));
 
                 CErrorController.CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.INFO, "User " + PPS8SettingsManager.Properties.Settings.Default.SETTINGS_SAVED);                
             }
