@@ -485,7 +485,7 @@ namespace PPS8UserManager.ViewModels
             if (!validationResult.HasSettingBeenMigrated) {
                 var migrateResult = migrator.Migrate(accountToMigrate);
                 if (!migrateResult.IsSuccess) {
-                    throw new Exception($"Problems with migrate of ScheduledFlightPlanningSettings - {validationResult.Error}");
+                    throw new Exception($"Problems with migrate of ScheduledFlightPlanningSettings - {migrateResult.Error}");
                 }
             }
         }
