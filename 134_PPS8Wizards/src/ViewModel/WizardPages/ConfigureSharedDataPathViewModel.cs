@@ -40,7 +40,7 @@ namespace PPS8Wizards.ViewModel.WizardPages
             BackButtonContent = "_Back";
             CancelButtonContent = "_Cancel";
             AllowNext = false;
-            // A failed lookup of the registered folder is swallowed, leaving the path empty and
+            // A failed lookup of the registered folder or its accounts is swallowed, leaving
             // Next disabled.
             try
             {
@@ -49,7 +49,11 @@ namespace PPS8Wizards.ViewModel.WizardPages
                 // start-up too.
                 SharedDataPath = path;
             }
-            catch (Exception) { }
+            catch (Exception)
+            {
+                AllowNext = false;
+                HasAccounts = false;
+            }
         }
 
         public bool HasAccounts
