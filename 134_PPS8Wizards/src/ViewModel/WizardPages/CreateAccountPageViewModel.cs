@@ -607,7 +607,7 @@ namespace PPS8Wizards.ViewModel.WizardPages
                 UserAccountContext.Instance.RemoveAccountToBeRegistered(SelectedAccountToBeRegistered);
                 RaisePropertyChanged(() => AccountsToBeRegistered);
 
-                CanAddCurrentAccount = !AccountsToBeRegistered.Contains(CurrentAccount);
+                CanAddCurrentAccount = (CurrentAccount != null) && !AccountExists(CurrentAccount);
                 CanImportAllAccounts = !UnregisteredAccounts.All(e => AccountsToBeRegistered.Contains(e));
             }
         }
