@@ -495,8 +495,8 @@ namespace SelnoTix.Business.Logic.Aviation.Route
 
             if (!string.IsNullOrEmpty(previousItem) &&
                 !string.IsNullOrEmpty(lastItem) &&
-                itemContent.StartsWith(previousItem) &&
-                itemContent.EndsWith(lastItem))
+                itemContent.StartsWith(previousItem, StringComparison.OrdinalIgnoreCase) &&
+                itemContent.EndsWith(lastItem, StringComparison.OrdinalIgnoreCase))
             {
                 // LastIndexOf finds the final occurrence, so an item repeated earlier in the route
                 // is not the one replaced.
@@ -509,7 +509,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route
                     result.Action = AtcStringUpdateAction.ReplaceAll;
                 }
             }
-            else if (!string.IsNullOrEmpty(lastItem) && itemContent.StartsWith(lastItem))
+            else if (!string.IsNullOrEmpty(lastItem) && itemContent.StartsWith(lastItem, StringComparison.OrdinalIgnoreCase))
             {
                 var index = text.LastIndexOf(lastItem, StringComparison.Ordinal);
                 if (index >= 0 && index < text.Length)
