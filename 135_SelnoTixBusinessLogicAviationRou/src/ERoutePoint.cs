@@ -115,10 +115,11 @@ namespace SelnoTix.Business.Logic.Aviation.Route
                     {
                         reversed = reversed.Substring(x).Trim();
 
-                        // Throws when no third space from the end exists, since IndexOf then
-                        // returns -1.
+                        // When no third space from the end exists, IndexOf returns -1 and the
+                        // whole remaining text is taken.
+                        var y = reversed.IndexOf(" ", StringComparison.Ordinal);
                         return
-                            new string(reversed.Substring(0, reversed.IndexOf(" ", StringComparison.Ordinal)).Reverse()
+                            new string(reversed.Substring(0, y < 0 ? reversed.Length : y).Reverse()
                                 .ToArray());
                     }
                 }
