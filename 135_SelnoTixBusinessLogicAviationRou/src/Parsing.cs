@@ -67,14 +67,14 @@ namespace SelnoTix.Business.Logic.Aviation.Route
             var matches = Regex.Matches(atcString, InitialStandardSpeedFlightlevelBlockPattern);
             if (matches.Count == 1)
             {
-                retVal = matches[0].Value.Substring(matches[0].Value.IndexOf("F", System.StringComparison.Ordinal));
+                retVal = matches[0].Groups[2].Value;
                 return retVal;
             }
             //machnumber
             matches = Regex.Matches(atcString, InitialMachNumberSpeedFlightlevelBlockPattern);
             if (matches.Count == 1)
             {
-                retVal = matches[0].Value.Substring(matches[0].Value.IndexOf("F", System.StringComparison.Ordinal));
+                retVal = matches[0].Groups[2].Value;
             }
             //metric
             matches = Regex.Matches(atcString, InitialMetricSpeedFlightlevelBlockPattern);
