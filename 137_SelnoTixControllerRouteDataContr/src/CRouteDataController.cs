@@ -654,7 +654,7 @@ namespace SelnoTix.Controller.RouteDataController
 
                         customCloneOfFlightRoute = FlightRouteController.CreateCustomFlightRoute(flightRoute, atcRoute, false, specification);
                         ISidStarWrapper recreatedSid = customCloneOfFlightRoute.SID;
-                        if (atcRoute.Contains(recreatedSid.Identifier))
+                        if (recreatedSid != null && atcRoute.Contains(recreatedSid.Identifier))
                         {
                             if (specification.DepartureRunwayIdentifier != recreatedSid.RunwayIdentifier)
                             {
@@ -684,13 +684,13 @@ namespace SelnoTix.Controller.RouteDataController
 
                         if (specification != null) // switch back
                         {
-                            specification.ForceUseNamedSid = false;
-                            specification.ForceUseNamedStar = false;
+                            specification.ForceUseNamedSid = true;
+                            specification.ForceUseNamedStar = true;
                         }
 
                         customCloneOfFlightRoute = FlightRouteController.CreateCustomFlightRoute(flightRoute, atcRoute, false, specification);
                         ISidStarWrapper recreatedStar = customCloneOfFlightRoute.STAR;
-                        if (atcRoute.Contains(recreatedStar.Identifier))
+                        if (recreatedStar != null && atcRoute.Contains(recreatedStar.Identifier))
                         {
                             if (specification.DestinationRunwayIdentifier != recreatedStar.RunwayIdentifier)
                             {
@@ -807,7 +807,7 @@ namespace SelnoTix.Controller.RouteDataController
             }
 
             // Replace pseudo waypoints in atcRoute, for example NAT track markers (starting with BP**). These must be replaced with A-A points before performing validation.
-            atcRoute = this.GetNavDataHelperInstance()?.ReplacePseudoWaypoints(atcRoute);
+            atcRoute = this.GetNavDataHelperInstance()?.ReplacePseudoWaypoints(atcRoute) ?? atcRoute;
 
             if (flightSpec.User == null)
             {
