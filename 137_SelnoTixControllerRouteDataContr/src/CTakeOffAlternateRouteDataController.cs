@@ -180,9 +180,8 @@ namespace SelnoTix.Controller.RouteDataController
 
         internal override void RaiseRouteChangedEvent(EFlightRoute route)
         {
-            // Notifications raised through this overload carry _Uninitialized as route type, not
-            // TakeOffAlternate.
-            this.RaiseRouteChangedEvent(route, SpecificRouteType._Uninitialized);
+            // Notifications raised through this overload carry TakeOffAlternate as route type.
+            this.RaiseRouteChangedEvent(route, SpecificRouteType.TakeOffAlternate);
         }
         #endregion Methods
     }
