@@ -155,8 +155,8 @@ namespace SelnoTix.Controller.RouteDataController
 
             iniFileContent.AppendLine(string.Format("FLIGHTLEVEL;{0}", Flightlevel.ToString()));
             // Departure time is written as yyyyMMddHHmm, for example 2 March 14:05 of a year Y
-            // becomes Y03021405. It uses the current culture's calendar.
-            iniFileContent.AppendLine(string.Format("STD;{0}", DepartureTime.ToString("yyyyMMddHHmm")));
+            // becomes Y03021405. It uses the invariant culture's Gregorian calendar.
+            iniFileContent.AppendLine(string.Format("STD;{0}", DepartureTime.ToString("yyyyMMddHHmm", CultureInfo.InvariantCulture)));
 
             // If we recieved an atc route, that we should use
             if (string.IsNullOrEmpty(ATCRoute))
