@@ -105,6 +105,7 @@ namespace SelnoTix.Controller.RouteDataController
                     // Cleared before StartRouteLoad, so a GenerateRoutes call made during the new
                     // run can ask for one more restart.
                     ShouldRestart = false;
+                    Routes = new ConcurrentBag<EFlightRoute>();
                     StartRouteLoad();
                 }
             }
@@ -170,6 +171,11 @@ namespace SelnoTix.Controller.RouteDataController
             if (!routeBackgroundUpdateWorker.IsBusy && AreArgsValid(args))
             {
                 routeBackgroundUpdateWorker.RunWorkerAsync(args);
+            }
+            else if (!routeBackgroundUpdateWorker.IsBusy)
+            {
+                IsRouteGenerationInProgress = false;
+                Parent.OnRoutesUpdated(this);
             }
         }
 
