@@ -67,7 +67,7 @@ namespace SelnoTix.RouteEditor.View
             }
 
             // fix text        
-            text = text.Replace(Environment.NewLine, " ");
+            text = text.Replace(Environment.NewLine, " ").Replace("\r\n", " ").Replace("\n", " ").Replace("\r", " ");
             text = text.Replace("  ", " ");  // two spaces not wanted
             text = text.TrimEnd();
 
