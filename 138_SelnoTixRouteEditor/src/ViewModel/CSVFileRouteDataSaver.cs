@@ -218,9 +218,9 @@ namespace SelnoTix.RouteEditor.ViewModel
 
             routeListViewItem.ValidFromDate = navDataSet.ValidFrom;
 
-            // New Id is one more than the highest Id in the list, e.g. Ids 3, 8, 5 give 9; Max
-            // throws on an empty list.
-            var nextId = allRoutesList.Max(i => i.Id) + 1;
+            // New Id is one more than the highest Id in the list, e.g. Ids 3, 8, 5 give 9; an
+            // empty list counts as highest Id 0.
+            var nextId = allRoutesList.Select(i => i.Id).DefaultIfEmpty().Max() + 1;
             routeListViewItem.Id = nextId;
             allRoutesList.Add(routeListViewItem);
 
