@@ -5,6 +5,7 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Windows.Controls;
 using System.Windows.Forms;
 using SelnoTix.Domain.Aircraft;
@@ -431,7 +432,7 @@ namespace SelnoTix.RouteEditor.ViewModel
                 
                 // Numeric text it rejects must be a whole number ending in 0 or 5, e.g. 355 is
                 // accepted and 352 is not.
-                var intValue = Convert.ToInt32(value);
+                var intValue = (int)Convert.ToDouble(value);
                 
                 // case: value contains non-zero decimals 
                 var doubleValue = Convert.ToDouble(value);
@@ -537,10 +538,10 @@ namespace SelnoTix.RouteEditor.ViewModel
 
 
         /// <summary>
-        /// Blocks the calling thread, polling once a second until the external edit ends; the busy
-        /// indicator is set before the wait starts.
+        /// Waits without blocking the calling thread, polling once a second until the external edit
+        /// ends; the busy indicator is set before the wait starts.
         /// </summary>
-        private void EditRouteInFastrouting(RouteListViewItem routeListViewItem)
+        private async void EditRouteInFastrouting(RouteListViewItem routeListViewItem)
         {
             IsBusy = true;
             BusyContent = "Edit route in FastRouting in progress...";
@@ -551,7 +552,7 @@ namespace SelnoTix.RouteEditor.ViewModel
 
                 while (mgr.EditRouteInFastRoutingInProgress)
                 {
-                    Thread.Sleep(1000);
+                    await Task.Delay(1000);
                 }
 
                 if (!mgr.IsSuccess)
@@ -567,6 +568,7 @@ namespace SelnoTix.RouteEditor.ViewModel
             catch (Exception ex)
             {
                 GetLogger().Debug(string.Format("An error occurred during EditRouteInFastrouting: {0}", ex));
+                ErrorMessage = ex.Message;
             }
             finally
             {
