@@ -64,14 +64,6 @@ namespace SelnoTix.RouteEditor.ViewModel.Fastrouting
 
         private void OnFileSystemWatcherChanged(object sender, FileSystemEventArgs e)
         {
-            if(sender is FileSystemWatcher fileSystemWatcher)
-            {
-                // Only the first change notification is handled. Raising stops here and this class
-                // does not turn it on again, because one write to a file can raise Changed several
-                // times.
-                fileSystemWatcher.EnableRaisingEvents = false;
-            }
-
             FillRouteAndFLFromFastRoutingResult(e.FullPath);
         }
 
@@ -97,6 +89,10 @@ namespace SelnoTix.RouteEditor.ViewModel.Fastrouting
                 {
                     return;
                 }
+
+                // Only the first readable result is handled. Raising stops here until the next edit
+                // turns it on again, because one write to a file can raise Changed several times.
+                FileSystemWatcher.EnableRaisingEvents = false;
 
                 FastroutingResult fastroutingResult = GetFastroutingResult(outputFileContent);
 
@@ -221,6 +217,7 @@ namespace SelnoTix.RouteEditor.ViewModel.Fastrouting
             // or this call fails.
             ErrorMessage = string.Empty;
             EditRouteInFastRoutingInProgress = true;
+            FileSystemWatcher.EnableRaisingEvents = true;
             try
             {
                 // Airports are looked up as valid one day after the nav data set starts.
