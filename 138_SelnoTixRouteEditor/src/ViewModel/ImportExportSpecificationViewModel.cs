@@ -457,6 +457,7 @@ namespace SelnoTix.RouteEditor.ViewModel
 
                 RaisePropertyChanged(() => IsFixedWidthFileFormat);
                 RaisePropertyChanged(() => IsDelimitedFileFormat);
+                RaisePropertyChanged(() => CanChangeFieldOrder);
             }
         }
 
@@ -638,7 +639,10 @@ namespace SelnoTix.RouteEditor.ViewModel
         /// </summary>
         private void LoadSpecification(string fileName)
         {
+            if (ImportExportSpecification != null)
+                ImportExportSpecification.FieldsChanged -= ImportExportSpecificationFieldsChanged;
             ImportExportSpecification = Repository.LoadSpecification(fileName);
+            RegisterImportExportSpecificationEvents(ImportExportSpecification);
             RaiseAllPropertyChanged();
 
             if (ImportExportSpecification != null)
