@@ -81,8 +81,10 @@ namespace UI.PPS8SettingsMigrationTool.ViewModel
                     var pages = factory.GeneratePages(out m_WelcomeTitle);
                     WizardPages = new ObservableCollection<WizardPageViewModelBase>(pages);
                 }
-                catch(Exception)
+                catch(Exception fallbackException)
                 {
+                    logger.Error("InitializeWizard", fallbackException);
+                    WizardPages = new ObservableCollection<WizardPageViewModelBase>();
                     errorMessage = string.Format(
                         "An error occurred, when trying to initialize the Wizards with the following config: {0}",
                         wizardConfigPath
