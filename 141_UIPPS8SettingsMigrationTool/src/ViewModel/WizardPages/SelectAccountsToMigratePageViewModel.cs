@@ -46,10 +46,7 @@ namespace UI.PPS8SettingsMigrationTool.ViewModel.WizardPages
 			SettingsMigrationController.AccountsToMigrate = collection;
 			AccountsToMigrate = collection;
 
-			if (AccountsToMigrate.Any(a => a.IsSelected))
-			{
-				AllowNext = true;
-			}
+			AllowNext = AccountsToMigrate.Any(a => a.IsSelected);
 		}
 
 		public string PageDescription
