@@ -23,7 +23,7 @@ namespace UploadDocuments.ViewModel.DocumentRecipients
                 return string.Empty;
             }
 
-            return ScheduledDepartureTime.ToString(ScheduledDepartureTimeFormat);
+            return ScheduledDepartureTime.ToString(ScheduledDepartureTimeFormat, CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -42,9 +42,9 @@ namespace UploadDocuments.ViewModel.DocumentRecipients
                 return;
             }
 
-            // A null provider means the current culture is used, which makes no difference for
-            // this all-numeric format.
-            var isValidDateTime = DateTime.TryParseExact(departureTimeString, ScheduledDepartureTimeFormat, null,
+            // The invariant culture keeps the year digits in the Gregorian calendar whatever the
+            // current culture is.
+            var isValidDateTime = DateTime.TryParseExact(departureTimeString, ScheduledDepartureTimeFormat, CultureInfo.InvariantCulture,
                 DateTimeStyles.None, out var scheduledDepartureTime);
             if (!isValidDateTime)
             {
