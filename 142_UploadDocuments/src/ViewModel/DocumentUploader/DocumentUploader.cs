@@ -26,6 +26,7 @@ namespace UploadDocuments.ViewModel.DocumentUploader
         public async Task<UploadDocumentResult> UploadDocument(DocumentUploadInfo documentUploadInfo, string documentPath)
         {
             UploadDocumentResult retval = new UploadDocumentResult();
+            Stream sourceStream = null;
 
             try
             {
@@ -44,7 +45,6 @@ namespace UploadDocuments.ViewModel.DocumentUploader
                 //When we send the last chunk to the server, this is how many of bytes will remain to be sent
                 var remainder = (int)Math.Round(Convert.ToDouble(sourceInfo.Length) % chunkSize, 0, MidpointRounding.AwayFromZero);
                 //Open the physical file that is to be uploaded (i.e. selected) - Fix for Mantis 4898 
-                Stream sourceStream;
                 try
                 {
                     // FileShare.Read lets other readers keep the file open while it is uploaded.
@@ -127,6 +127,10 @@ namespace UploadDocuments.ViewModel.DocumentUploader
                 retval.ErrorMessage = ERROR_UPLOADING_DOCUMENT + ex.Message;
                 GetLogger().Debug($"{retval.ErrorMessage}{Environment.NewLine}{ex}");
                 return retval;
+            }
+            finally
+            {
+                sourceStream?.Close();
             }
 
             retval.IsSuccess = true;
