@@ -128,17 +128,12 @@ namespace UploadDocuments.ViewModel.Helpers
         {
             var retval = new List<DocumentRecipients.DocumentRecipient>();
 
-            if (string.IsNullOrEmpty(selectedRecipientString) || availableRecipients == null)
+            if (availableRecipients == null)
             {
                 return retval;
             }
 
-            var strings = selectedRecipientString.Split(Separator.ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
-
-            if (!strings.Any())
-            {
-                return retval;
-            }
+            var strings = (selectedRecipientString ?? string.Empty).Split(Separator.ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
 
             var recipients = new List<DocumentRecipients.DocumentRecipient>(availableRecipients);
             var selected = new List<DocumentRecipients.DocumentRecipient>(selectedRecipients);
