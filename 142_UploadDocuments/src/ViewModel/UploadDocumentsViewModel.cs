@@ -508,9 +508,9 @@ namespace UploadDocuments.ViewModel
 
         public RelayCommand UploadDocumentCommand
         {
-            // The command waits synchronously for the whole upload, including the refresh of the
-            // quota figures, before returning.
-            get { return _uploadDocumentCommand ?? (_uploadDocumentCommand = new RelayCommand(() => { UploadDocument().GetAwaiter().GetResult(); }, UploadDocument_CanExecute)); }
+            // The command awaits the whole upload, including the refresh of the quota figures,
+            // without blocking the UI thread.
+            get { return _uploadDocumentCommand ?? (_uploadDocumentCommand = new RelayCommand(async () => { await UploadDocument(); }, UploadDocument_CanExecute)); }
         }
         
         public RelayCommand CancelCommand
@@ -1072,6 +1072,7 @@ namespace UploadDocuments.ViewModel
                 IUploadedDocumentsCustomerInfo customerInfo = await GetUploadedDocumentsCustomerInfoAsync().ConfigureAwait(false); 
                 if (customerInfo == null)
                 {
+                    IsBusy = false;
                     return;
                 }
 
@@ -1386,7 +1387,7 @@ namespace UploadDocuments.ViewModel
             // This mode must be set before the path is assigned, so UpdateDescription keeps the
             // description and the tab setup skips reloading the auto list.
             StartUpMode = StartUpMode.InterModuleCommunication;
-            await UpdateAutoDocumentsList().ConfigureAwait(false);
+            await UpdateAutoDocumentsList();
             
             SetSelectedDocumentPath(fileName);
             // The description is set after the path, because assigning the path runs the
