@@ -56,10 +56,16 @@ Public Class BackEndServerSettings
 
         Try
             ' Opens each key read-only. A missing subkey makes OpenSubKey return Nothing, so the
-            ' chained call throws, the error is swallowed, and Default is returned. A missing
+            ' following call throws, the error is swallowed, and Default is returned. A missing
             ' value also yields Default. A 32-bit process on 64-bit Windows reads the redirected
             ' registry view.
-            Output = CStr(Registry.LocalMachine.OpenSubKey("SOFTWARE", False).OpenSubKey("SELNOTIX", False).OpenSubKey("ServerStrings", False).GetValue(Key, [Default]))
+            Using SoftwareKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", False)
+                Using VendorKey As RegistryKey = SoftwareKey.OpenSubKey("SELNOTIX", False)
+                    Using StringsKey As RegistryKey = VendorKey.OpenSubKey("ServerStrings", False)
+                        Output = CStr(StringsKey.GetValue(Key, [Default]))
+                    End Using
+                End Using
+            End Using
         Catch ex As Exception
             ' Do nothing
         End Try
