@@ -7,10 +7,10 @@ Friend Class BottomTextConverter
     Inherits ExpandableObjectConverter
 
     Public Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-        If destinationType Is GetType(clsBottomText) Then
+        If destinationType Is GetType(String) Then
             Return True
         End If
-        Return MyBase.CanConvertFrom(context, destinationType)
+        Return MyBase.CanConvertTo(context, destinationType)
     End Function
 
     Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
@@ -22,9 +22,9 @@ Friend Class BottomTextConverter
                 Else
                     Temp = .Line1
                 End If
-                If Not (IsNothing(.Line2)) AndAlso .Line2 <> "" AndAlso Temp <> "" Then Temp = Temp & vbCrLf & .Line2
-                If Not (IsNothing(.Line3)) AndAlso .Line3 <> "" AndAlso Temp <> "" Then Temp = Temp & vbCrLf & .Line3
-                If Not (IsNothing(.Line4)) AndAlso .Line4 <> "" AndAlso Temp <> "" Then Temp = Temp & vbCrLf & .Line4
+                If Not (IsNothing(.Line2)) AndAlso .Line2 <> "" Then Temp = If(Temp = "", .Line2, Temp & vbCrLf & .Line2)
+                If Not (IsNothing(.Line3)) AndAlso .Line3 <> "" Then Temp = If(Temp = "", .Line3, Temp & vbCrLf & .Line3)
+                If Not (IsNothing(.Line4)) AndAlso .Line4 <> "" Then Temp = If(Temp = "", .Line4, Temp & vbCrLf & .Line4)
                 Return Temp
             End With
         End If
