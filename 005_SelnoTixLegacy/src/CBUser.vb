@@ -42,7 +42,7 @@ Public Class CBUser
   End Sub
 
   Public Sub New(ByVal sUserName As String)
-    _sUserName = Trim(UCase(Replace(sUserName, "'", "''")))
+    _sUserName = Trim(UCase(sUserName))
     LoadCBLoginData(_sUserName)
   End Sub
 
