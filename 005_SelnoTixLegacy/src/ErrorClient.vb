@@ -43,13 +43,15 @@ Public Class ErrorClient
 		NewError.Body = Body
 		NewError.ErrorDescription = ErrDescription
 		NewError.Time = Now
-		SendError(NewError)
+		Return SendError(NewError)
 
 	End Function
 	Public Shared Function SendError(ByVal NewError As TSErrorStructure) As Boolean
-		Dim Q As MessageQueue = GetQ(".\private$\TSERRORQUE")
-		Q.Formatter = New XmlMessageFormatter(New Type() {GetType(TSErrorStructure)})
-		Q.Send(NewError)
+		Using Q As MessageQueue = GetQ(".\private$\TSERRORQUE")
+			Q.Formatter = New XmlMessageFormatter(New Type() {GetType(TSErrorStructure)})
+			Q.Send(NewError)
+		End Using
+		Return True
 	End Function
 	Public Shared Function GetQ(ByVal queueName As String) As MessageQueue
 		If Not MessageQueue.Exists(queueName) Then
