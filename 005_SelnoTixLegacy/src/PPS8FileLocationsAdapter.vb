@@ -428,7 +428,9 @@ Public Class PPS8FileLocationsAdapter
                 ' absolute.
                 CSVFile = New FileInfo(System.IO.Path.Combine(PPS2CBSettings.CompanyDataDir(User.CurrentAccount), CSVFileName))
             Else
-                CSVFile = New FileInfo(Path.Combine(PPS2CBSettings.CompanyDataDir(User.CurrentAccount), GetCSVFileNameFromCSVCSV(User, CSVFileName)))
+                Dim listedName As String = GetCSVFileNameFromCSVCSV(User, CSVFileName)
+                If String.IsNullOrEmpty(listedName) Then listedName = CSVFileName
+                CSVFile = New FileInfo(Path.Combine(PPS2CBSettings.CompanyDataDir(User.CurrentAccount), listedName))
             End If
         End If
         ' An existing file is never touched. Creation throws when the .csc template is missing,
