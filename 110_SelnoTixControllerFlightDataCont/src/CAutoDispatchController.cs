@@ -2748,10 +2748,9 @@ namespace SelnoTix.Controller.FlightDataController
                 {
                     using (StreamReader reader = new StreamReader(csvFile.FullName))
                     {
-                        // Only the first line of autodisp.csv is read. An empty file makes
-                        // ReadLine return null, and a line without the Disp1 column fails on the
-                        // index. Both are caught below and leave the dispatcher null.
-                        string[] line = reader.ReadLine().Split(new char[] { ',' });
+                        // Only the first line of autodisp.csv is read. An empty file gives no
+                        // dispatcher here, so the user name below is used.
+                        string[] line = (reader.ReadLine() ?? string.Empty).Split(new char[] { ',' });
                         if (!string.IsNullOrWhiteSpace(line[(int)FlightDataRefHelper.Attribute.Disp1]))
                         {
                             disp = line[(int)FlightDataRefHelper.Attribute.Disp1].Replace("\"", "");
