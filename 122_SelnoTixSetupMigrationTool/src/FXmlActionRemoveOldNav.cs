@@ -189,7 +189,7 @@ namespace SelnoTix.Setup.MigrationTool
             string sqlPassword = FActionRegistry.GetValue(FActionRegistry.RegistryRoot.HKLM.ToString(), REGROOT, "SqlPassword", "None");
             SqlConnectionStringBuilder builder = new SqlConnectionStringBuilder();
             builder.DataSource = sqlServer ?? "";
-            builder.InitialCatalog = PNName ?? "";
+            builder.InitialCatalog = "master";
             builder.UserID = sqlUsername ?? "";
             builder.Password = sqlPassword ?? "";
             string ConnectionString = builder.ConnectionString;
