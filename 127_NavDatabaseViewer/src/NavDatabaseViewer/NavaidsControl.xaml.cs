@@ -38,6 +38,12 @@ namespace NavDatabaseViewer
         /// </summary>
         private void NavaidsControl_OnDataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
         {
+            var oldModel = e.OldValue as NavaidsViewModel;
+            if (oldModel != null)
+            {
+                oldModel.NavaidBestViewChanged -= this.model_NavaidBestViewChanged;
+            }
+
             var _model = DataContext as NavaidsViewModel;
 
             if (_model != null)
