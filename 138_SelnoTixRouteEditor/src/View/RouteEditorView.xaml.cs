@@ -644,9 +644,11 @@ namespace SelnoTix.RouteEditor.View
 
             if (!maxLocation.IsEmpty && !minLocation.IsEmpty)
             {
-                // One corner holds the largest latitude and longitude found, the other the
-                // smallest.
-                bestView = new Telerik.Windows.Controls.Map.LocationRect(maxLocation, minLocation);
+                // The north-west corner takes the largest latitude and smallest longitude found,
+                // the south-east corner the opposite.
+                bestView = new Telerik.Windows.Controls.Map.LocationRect(
+                    new Telerik.Windows.Controls.Map.Location(maxLocation.Latitude, minLocation.Longitude),
+                    new Telerik.Windows.Controls.Map.Location(minLocation.Latitude, maxLocation.Longitude));
 
                 // If every label shares one location the rectangle is empty, so a box of
                 // defaultSize is centred on that point. At 50, 10 with 0.01 this gives corners
