@@ -123,6 +123,16 @@ namespace SelnoTix.RouteEditor.View
         private void RouteEditorViewDataContextChanged(object sender,
             DependencyPropertyChangedEventArgs e)
         {
+            var oldModel = e.OldValue as RouteEditorViewModel;
+            if (oldModel != null)
+            {
+                oldModel.RoutesStateChanged -= model_RoutesStateChanged;
+                oldModel.SearchItemFound -= model_SearchItemFound;
+                oldModel.MapPropertiesChanged -= model_MapPropertiesChanged;
+                oldModel.SelectedNavCycleChanged -= model_SelectedNavCycleChanged;
+                oldModel.SelectedRouteChanged -= model_SelectedRouteChanged;
+            }
+
             var model = DataContext as RouteEditorViewModel;
             if (model != null)
             {
