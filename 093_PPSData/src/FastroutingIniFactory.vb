@@ -91,7 +91,7 @@ Public Class FastroutingIniFactory
         sb.AppendLine(String.Format("DEST;{0}", DESTString))
         sb.AppendLine(String.Format("FLIGHTLEVEL;{0}", Flightlevel.ToString))
         ' The departure time is 12 digits, year to minute, in 24-hour form.
-        sb.AppendLine(String.Format("STD;{0}", DepartureTime.ToString("yyyyMMddHHmm")))
+        sb.AppendLine(String.Format("STD;{0}", DepartureTime.ToString("yyyyMMddHHmm", System.Globalization.CultureInfo.InvariantCulture)))
         sb.AppendLine(String.Format("ACFT;{0}", AircraftIdent))
         ' ATCROUTE is written only in Normal mode. An empty route is sent as NewRoute.
         If StartUpMode = FastroutingIniFactory.StartUpMode.Normal Then
