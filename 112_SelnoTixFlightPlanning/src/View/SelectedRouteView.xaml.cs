@@ -58,7 +58,7 @@ namespace SelnoTix.FlightPlanning.View
                 }
             }
 
-            pastedContent = pastedContent.Replace(Environment.NewLine, " ");
+            pastedContent = pastedContent.Replace(Environment.NewLine, " ").Replace('\n', ' ').Replace('\r', ' ');
             // This is a single pass, so a run of four spaces becomes two.
             pastedContent = pastedContent.Replace("  ", " ");
             pastedContent = pastedContent.TrimEnd();
