@@ -14,7 +14,7 @@ namespace SelnoTix.FlightList.RouteOptimization {
 
     public override string FormatAdditional(RouteOptimizationKPIType kpiType, double value, RouteOptimizationUnit unit, double originalValue) {
       // The sign comes from GetSign, e.g. original 100, value 92.5 gives "-7.5".
-      return string.Format("{0}: {1}{2} {3}", kpiType.Description, GetSign(originalValue, value), Math.Round(originalValue - value, 2), unit.Name);
+      return string.Format("{0}: {1}{2} {3}", kpiType.Description, GetSign(originalValue, value), Math.Abs(Math.Round(originalValue - value, 2)), unit.Name);
     }
   }
 }
