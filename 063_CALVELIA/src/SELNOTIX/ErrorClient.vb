@@ -63,7 +63,7 @@ Public Class ErrorClient
         TsErr.Body = Body
         TsErr.ErrorDescription = ErrDescription
         TsErr.Time = Now
-        ErrorClient.SendError(TsErr)
+        Return ErrorClient.SendError(TsErr)
     End Function
 
 
@@ -76,6 +76,8 @@ Public Class ErrorClient
             .Formatter = New XmlMessageFormatter(New Type() {GetType(ErrorClient.TSErrorStructure)})
         End With
         Q.Send(NewError)
+        Q.Dispose()
+        Return True
     End Function
 
 
