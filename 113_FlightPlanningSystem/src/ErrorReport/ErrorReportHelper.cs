@@ -308,7 +308,7 @@ namespace FlightPlanningSystem.ErrorReport
                 // cleanup step can delete the whole folder without touching anything else.
                 var errorFilePath = Path.Combine(new ASDirectory(EApplication.GenericInstance.ApplicationSettings.GetUserTempDir(), 
                                                                                folderGuid, 
-                                                                               true).Name, folderGuid + ".zip");
+                                                                               true).Path, folderGuid + ".zip");
 
                 using (ZipFile errorZipFileOut = new ZipFile())
                 {
