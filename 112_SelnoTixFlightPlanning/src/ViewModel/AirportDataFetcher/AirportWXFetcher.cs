@@ -259,6 +259,8 @@ namespace SelnoTix.FlightPlanning.ViewModel.AirportDataFetcher
             if(disposing)
             {
                 m_BackgroundWorker?.Dispose();
+                foreach (var item in m_Airports.Values)
+                    item.WXUpdated -= AirportWXFetcherItem_WXUpdated;
             }
         }
 
