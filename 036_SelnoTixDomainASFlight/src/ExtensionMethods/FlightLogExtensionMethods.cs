@@ -267,7 +267,7 @@ namespace SelnoTix.Domain.ASFlight.ExtensionMethods
                 if (flightSpec != null && flightSpec.FlightRules != null && flightSpec.FlightRoute != null)
                 {
                     builder.Append(flightSpec.FlightRules.FormatSpeed(fl.ATCSpeed));
-                    if (flightSpec.ForceFilingFlightLevelUnit)
+                    if (flightSpec.ForceFilingFlightLevelUnit && fl.ATCFlightLevel != null)
                     {
                         if (flightSpec.FilingFlightLevelUnit == FilingFlightLevelUnit.StandardMetric)
                         {
