@@ -95,7 +95,7 @@ namespace SelnoTix.Controller.FlightDataController.AmexsyUpload
                 WriteLine("ATCSPEED", spec.FlightRules.FormatSpeed(elog.ATCSpeed));
                 // If a unit is forced, the flight level is converted in place on the log before
                 // formatting, so the log keeps the new unit afterwards.
-                if (spec.ForceFilingFlightLevelUnit)
+                if (spec.ForceFilingFlightLevelUnit && elog.ATCFlightLevel != null)
                 {
                     if (spec.FilingFlightLevelUnit == FilingFlightLevelUnit.M)
                         elog.ATCFlightLevel.ConvertTo(new Meter());
