@@ -80,6 +80,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
         public void HandleGenerationException(ASException ex)
         {
             PreviewItem.SignalDataNotAvailable();
+            PDFRequestData = null;
             m_IsGeneratingPdf = false;
         }
 
