@@ -159,12 +159,13 @@ namespace SelnoTix.FlightPlanning.ViewModel
                                         (FlightSpec as EFlightSpecification).DestinationSingleEngineOpsData.SingleEngineOpsAirportList.Any();
 
         /// <summary>
-        /// A failed generation releases the in-flight flag so a later refresh can retry, but the
-        /// stored snapshot is kept, so only changed data starts another run.
+        /// A failed generation releases the in-flight flag and drops the stored snapshot, so a
+        /// later refresh can retry with the same data.
         /// </summary>
         public void HandleGenerationException(ASException ex)
         {
             PreviewItem.SignalDataNotAvailable();
+            PDFRequestData = null;
             m_IsGeneratingPdf = false;
         }
 
