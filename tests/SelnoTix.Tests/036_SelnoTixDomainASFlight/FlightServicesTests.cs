@@ -97,6 +97,24 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // a flight that starts under visual rules (Z) files VFR as its level, also with a forced filing unit and no
+        // ATC level from its calculation
+        [Fact]
+        public void J23_AVfrThenIfrFlightFilesVfrAsItsLevel()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                flight.FlightRules = new SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules.VFRThenIFRFlightRule();
+                flight.ForceFilingFlightLevelUnit = true;
+                log.ATCFlightLevel = null;
+                Assert.StartsWith("N0180VFR ", SelnoTix.Domain.ASFlight.ExtensionMethods.FlightLogExtensionMethods.GetAtcRouteString(log));
+            }
+        }
+
         [Fact]
         public void J27_ACruiseBelowTheGridMoraOfItsCellIsWarned()
         {

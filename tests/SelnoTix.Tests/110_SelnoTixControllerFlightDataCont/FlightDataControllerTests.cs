@@ -386,6 +386,19 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
+        // J2: with no name from the crew briefing and an empty disp.csv in the account, the dispatcher is the Windows
+        // account.
+        [Fact]
+        public void J2_AnEmptyDispatcherFileFallsBackToTheWindowsAccount()
+        {
+            using (var installed = new InstalledFlight())
+            using (var controller = Controller(installed))
+            {
+                installed.WriteAccountFile("disp.csv");
+                Assert.Equal(Environment.UserName, controller.LoadDispathcerName());
+            }
+        }
+
         // J6: a flight is calculable only with its flight number, aircraft, airports, time and flight level.
         [Fact]
         public void J6_AFlightWithoutFlightNumberOrAircraftIsNotValid()

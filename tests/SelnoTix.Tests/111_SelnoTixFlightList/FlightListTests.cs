@@ -37,6 +37,14 @@ namespace SelnoTix.Tests.FlightList
             Assert.IsType<TimeKPIFormatConverter>(KPIValueFormatConverter.CreateFormatConverter(Domain.ASInterfaces.EntityInterfaces.RouteOptimization.KPIType.FlightTime));
         }
 
+        // J9: an additional KPI whose new value is above the original (a loss) carries the loss sign alone.
+        [Fact]
+        public void J9_AnAdditionalKPILossCarriesOneSign()
+        {
+            var fuel = new RouteOptimizationKPIType { Id = 5, Description = "Fuel" };
+            Assert.Equal("Fuel: +280 kg", KPIValueFormatConverter.CreateFormatConverter(fuel).FormatAdditional(fuel, 5480, new RouteOptimizationUnit { Id = 3, Name = "kg" }, 5200));
+        }
+
         // J2: the period filter's named periods become STD windows of the grid; a name it doesn't know is refused.
         [Fact]
         public void J2_ThePeriodFilterTurnsANamedPeriodIntoAnSTDWindow()
@@ -76,6 +84,15 @@ namespace SelnoTix.Tests.FlightList
             {
                 Network.IsConnected = false;
             }
+        }
+
+        // J10: a flight's FLT text made from its own fields: the alternate's flight level on its own line.
+        [Fact]
+        public void J10_TheAlternateFlightLevelGoesIntoTheFLTText()
+        {
+            var flight = new LegacyFlightListItem("OY-DEM", new DateTime(2026, 12, 20, 9, 15, 0), "EKCH", "ESSA", "ESGG", "", "", "", 350) { FLA1 = "120" };
+            var lines = LegacyFlightListMethods.GetFLTFileContent(flight).Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+            Assert.Equal(new[] { "FL;350", "FLA1;120" }, lines.Where(l => l.StartsWith("FL;") || l.StartsWith("FLA1;")));
         }
 
         // J12: the crew-briefing fuel policy code and value of a flight row; a zero value falls back to the alternate.

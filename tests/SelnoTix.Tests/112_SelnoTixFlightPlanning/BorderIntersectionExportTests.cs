@@ -43,6 +43,25 @@ namespace SelnoTix.Tests.FlightPlanning
             Assert.Contains("," + unnamed.Position.ToIcaoString() + ",", rows[1]);
         }
 
+        // A name holding a comma stays one quoted cell, and a crossing without a position keeps an empty
+        // position cell, so the later columns stay in place.
+        [Fact]
+        public void ACommaInANameOrAMissingPositionShiftsNoColumn()
+        {
+            var crossing = new BorderIntersectionItem
+            {
+                BorderIntersectionItemType = BorderIntersectionItemType.CountryIntersection, EET = new TimeSpan(2, 0, 0),
+                CountryISO = "KR", CountryName = "Korea, Republic of", FIRICAOCode = "RKRR", FIRName = "INCHEON", Permit = "none"
+            };
+            string file = Path.Combine(Path.GetTempPath(), "k112-border-" + Guid.NewGuid().ToString("N") + ".csv");
+
+            CsvFileWriter.WriteCsvFile(file, new[] { crossing });
+
+            string row = File.ReadAllText(file, Encoding.Unicode).TrimEnd();
+            File.Delete(file);
+            Assert.Equal("02:00," + crossing.ETA.ToShortTimeString() + ",,,,KR,\"Korea, Republic of\",RKRR,INCHEON,\"0\",none,", row);
+        }
+
         [Fact]
         public void KmlExportDrawsThePathAndNamesEachPlacemarkByItsKind()
         {

@@ -29,6 +29,36 @@ namespace SelnoTix.Tests.FlightPlanning
             AppDomain.Unload(host);
         }
 
+        // Under a culture whose upper case of "i" is not "I" (Turkish), a first start on a big screen still
+        // finds the built-in big screen layout.
+        [Fact]
+        public void BigScreenLayoutIsFoundUnderATurkishCulture()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), "k112-layouts-" + Guid.NewGuid().ToString("N"));
+            var host = HostDomain.Start();
+            host.SetData("folder", folder);
+            host.DoCallBack(OpenOnABigScreenInTurkish);
+            Assert.Contains("Orientation=\"Horizontal\"", (string)host.GetData("big"));
+            AppDomain.Unload(host);
+        }
+
+        static void OpenOnABigScreenInTurkish()
+        {
+            MelneVoLocator.Helper = new MelneVo();
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("tr-TR");
+            try
+            {
+                var handler = Open((string)AppDomain.CurrentDomain.GetData("folder"), out _);
+                handler.LayoutReadyToApply += xml => AppDomain.CurrentDomain.SetData("big", xml);
+                handler.SetInitialLayout(1080, 1920);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
         static LayoutHandler Open(string folder, out DataAccessManager dataAccessManager)
         {
             var dataProvider = new DataProvider(new FileIO());

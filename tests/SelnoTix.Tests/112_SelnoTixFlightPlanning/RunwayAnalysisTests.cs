@@ -124,6 +124,16 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
+        // J20 web page: each of the flight's values goes into the page's address encoded, so a user name with an
+        // ampersand or a plus stays one value.
+        [Fact]
+        public void J20_TheWebPagesAddressCarriesEachValueWhole()
+        {
+            var page = new RunwayAnalysisWebViewModel();
+            page.OpenRunwayAnalysis(new RunwayAnalysisWebViewModel.OpenRunWayAnalysisParameters { Account = "EDDF", Username = "ops&plan+1", Dep = "EDDF" });
+            Assert.Contains("&ACCOUNT=EDDF&USERNAME=ops%26plan%2B1&", page.RunwayAnalysisUri.OriginalString);
+        }
+
         // J20 licence: the account holds no provider's licence, so its manager has the aircraft registered nowhere, the
         // aircraft has no contamination options, and no report can be fetched.
         [Fact]

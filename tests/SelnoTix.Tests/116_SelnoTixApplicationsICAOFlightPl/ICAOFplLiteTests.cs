@@ -77,6 +77,15 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
             Assert.Throws<ArgumentException>(() => TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D"), null));
         }
 
+        // J6: PBN code B3 (RNAV 5 DME/DME) is sent as that capability, not as B4's VOR/DME.
+        [Fact]
+        public void J6_PBNCodeB3IsSentAsDMEDME()
+        {
+            var times = new EDTOFlightTimes { ActualTime = new EDTOTime { Value = 75, Unit = TimeUnit.Minutes } };
+            var pbn = TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "B3"), times).FlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.PerformanceBasedNavigation;
+            Assert.True(pbn.RNAV5DME && !pbn.RNAV5VORDME);
+        }
+
         // J9: typed AFTN addresses join the dispatch list; dispatch is offered while one of them is marked for filing.
         [Fact]
         public void J9_DispatchIsOfferedWhileAnAFTNAddressIsMarkedForFiling()

@@ -42,6 +42,15 @@ namespace SelnoTix.Tests.Dijkstra
         }
 
         [Fact]
+        public void RunsAgainFromAnotherSource()
+        {
+            var (graph, v) = Network();
+            var dijkstra = new Implementation.Dijkstra(graph).Run(v[0]).Run(v[3]);
+
+            Assert.Equal(new double[] { 9, 3, 4, 0, 2, int.MaxValue }, v.Select(dijkstra.GetShortestPathTo));
+        }
+
+        [Fact]
         public void NegativeWeightStopsTheRun()
         {
             var graph = new Graph();

@@ -22,6 +22,7 @@ namespace SelnoTix.Tests.Infrastructure
         public void AccountWithoutNameIsInvalidAndOpenAccountPasses()
         {
             Assert.Equal(300, new AccountClosedCheck(new EAccount { Name = "" }).CheckEnvironment().Result.Single().ErrorCode);
+            Assert.Equal(300, new AccountClosedCheck(new EAccount { Name = "  " }).CheckEnvironment().Result.Single().ErrorCode);
             Assert.Equal(300, new AccountClosedCheck(null).CheckEnvironment().Result.Single().ErrorCode);
 
             var open = new AccountClosedCheck(new EAccount { Name = "Skyways" }).CheckEnvironment();

@@ -51,6 +51,9 @@ namespace SelnoTix.Tests.Line119
         public void TouchingEndCountsAsIntersection()
         {
             Assert.True(L(0, 0, 5, 5).Intersects(L(5, 5, 9, 0)));
+            // On one line: they meet where they overlap, not across a gap.
+            Assert.True(L(0, 0, 2, 2).Intersects(L(1, 1, 3, 3)));
+            Assert.False(L(0, 0, 1, 1).Intersects(L(2, 2, 3, 3)));
         }
 
         // J3: colinear means on the same line, in either direction.
@@ -59,6 +62,8 @@ namespace SelnoTix.Tests.Line119
         {
             Assert.True(L(0, 0, 1, 1).IsColinear(L(5, 5, 6, 6)));
             Assert.False(L(0, 0, 1, 1).IsColinear(L(0, 0, 1, 2)));
+            Assert.True(L(0, 0, 1, 1).IsColinear(L(3, 3, 2, 2)));
+            Assert.False(L(0, 0, 1, 1).IsColinear(L(5, 7, 6, 8)));
         }
     }
 }

@@ -130,6 +130,19 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.NotEqual(0, Run(In("none.xml")));
         }
 
+        // J2, J11: with the AutoRollback option the failing install undoes at once what ran before.
+        [Fact]
+        public void FailedInstallIsRolledBackWithAutoRollback()
+        {
+            string script = Script("failing.xml", "",
+                Action("CopyFiles", "FromFilename", folder + "/src/a.txt", "ToDirectory", folder + "/dst") +
+                Action("RenameFolder", "FromName", folder + "/missing", "ToName", folder + "/other"));
+            File.WriteAllText(script, File.ReadAllText(script).Replace("<Options>", "<Options><AutoRollback Value=\"true\"/>"));
+            Assert.NotEqual(0, Run(script));
+            Assert.False(File.Exists(In("dst", "a.txt")));
+            Assert.Contains("Rollback completed", Log);
+        }
+
         // J5, J6: registry values, copies and removals in HKCU/HKLM; the old crew-briefing
         // credentials move to the installed accounts and users.
         [Fact]
@@ -202,10 +215,12 @@ namespace SelnoTix.Tests.SetupMigrationTool
             string script = Script("main.xml",
                 "<Registry><RegistryParm Name=\"@Server\" Root=\"HKLM\" Key=\"" + TestKey + "\" ValueName=\"UpdateServer\" ValueDefault=\"\"/></Registry>",
                 Action("HttpGetFile", "Address", "@Server/api/updated-since?contractName=PrinterSettingsContract&amp;since=2001-01-01", "ToFilename", folder + "/updated.json", "Timeout", "10000") +
+                Action("HttpGetFile", "Address", "@Server/api/updated-since?contractName=PrinterSettingsContract&amp;since=2001-01-01", "ToFilename", folder + "/default.json") +
                 Action("ExecuteScript", "Filename", folder + "/scripts/*.xml", "ExecuteOption", "IfNotExecuted"));
 
             Assert.Equal(0, Run(script));
             Assert.Equal("{\"hasChanges\":true}", File.ReadAllText(In("updated.json")));
+            Assert.Equal("{\"hasChanges\":true}", File.ReadAllText(In("default.json")));
             Assert.True(File.Exists(In("fromsub", "a.txt")));
             File.Delete(In("fromsub", "a.txt"));
             Assert.Equal(0, Run(script));

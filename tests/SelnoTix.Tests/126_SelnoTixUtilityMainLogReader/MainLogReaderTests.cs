@@ -54,5 +54,14 @@ namespace SelnoTix.Tests.MainLogReader
             Assert.Equal("WPT1", ((MainLogSection)reader.GetSection("ALT1WAYPOINTS")).Content);
             Assert.Equal("Section not found: X", Assert.IsType<SectionNotFound>(reader.GetSection("X")).Message);
         }
+
+        [Fact]
+        public void TruncatedLogSkipsTheSectionWithoutEndCode()
+        {
+            var reader = FromText("@@ALT 350", "@@STARTROUTE", "ABC DCT XYZ");
+
+            Assert.IsType<SectionNotFound>(reader.GetSection("ROUTE"));
+            Assert.Equal("350", ((MainLogValue)reader.GetValue("ALT")).Content);
+        }
     }
 }

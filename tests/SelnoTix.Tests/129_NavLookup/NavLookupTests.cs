@@ -41,6 +41,8 @@ namespace SelnoTix.Tests.NavLookupService
             Assert.False(service.IsSID("ANEK1A", "EDDM"));
             Assert.True(service.IsSTAR("MIQ1A", "EDDM"));
             Assert.True(service.IsWaypoint("TABUM"));
+            // a service without a user knows no user-defined waypoints
+            Assert.False(service.IsUserDefinedWaypoint("TABUM"));
             Assert.True(service.IsValid(Nav2.ValidTime));
         }
 

@@ -29,6 +29,7 @@ namespace SelnoTix.Tests.OceanicTrackParser
                 Assert.Equal(new DateTime(2024, 3, 1, 21, 0, 0), a.Validity.ValidTo);
                 Assert.Equal(new[] { "ANEKI", "50N010E", "TABUM" }, a.Route.RouteItems.Select(i => i.Identifier));
                 Assert.Equal(new[] { "EDDF", "FFM", "ANEKI" }, a.PostRouteInfo.Routes[0].RouteItems.Select(i => i.Identifier));
+                Assert.Equal("EDDF FFM ANEKI", a.PostRouteInfo.Routes[0].RouteString);
                 Assert.Equal("TEST TRACK", a.PostRouteInfo.Remarks);
                 Assert.Equal(50, a.Route.RouteItems[1].Position.Latitude, 6);
 

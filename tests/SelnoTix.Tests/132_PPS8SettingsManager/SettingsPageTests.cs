@@ -1,8 +1,12 @@
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using ASConfiguration;
 using PPS8SettingsManager.ViewModels;
 using SelnoTix.Business.Configuration;
+using SelnoTix.Domain.ASInterfaces.SettingsInterfaces;
+using SelnoTix.Domain.Configurations.Entity.Settings;
+using SelnoTix.Domain.Configurations.Mediator.Settings;
 using SelnoTix.Domain.ManagerFactory;
 using SelnoTix.Foundation.ASWebServices;
 using SelnoTix.Tests.ASWebServices;
@@ -49,6 +53,37 @@ namespace SelnoTix.Tests.PPS8SettingsManager
                 finally
                 {
                     Config.ResetUserConfiguration(new User(installation.User.UserNameString, installation.User.Password, new Account("EDDF")));
+                }
+            }
+        }
+
+        // J7: a "NONE" placeholder beside a real account is dropped and the account stays enabled; an interval of 0
+        // is saved as the default of 10 minutes.
+        [Fact]
+        public void J7_GroupDownloadKeepsStoredAccountsAndSavesTheDefaultInterval()
+        {
+            using (new Installation())
+            {
+                var manager = MGroupDownloadSettingsManager.Instance();
+                string file = Path.Combine(EApplication.GenericInstance.ApplicationSettings.GetProgramDataDir(PPSDataType.PPS).Path, "Group Download", "GroupDownloadSettings.xml");
+                Directory.CreateDirectory(Path.GetDirectoryName(file));
+                try
+                {
+                    manager.SaveGroupDownloadSettings(new EGroupDownloadSettings { TimerIntervalMinutes = 15, Users = new List<EGroupDownloadUserSettings> {
+                        new EGroupDownloadUserSettings { Name = "All", Accounts = new List<EGroupDownloadAccountSettings> {
+                            new EGroupDownloadAccountSettings { Name = "None" }, new EGroupDownloadAccountSettings { Name = "EDDF", PerformDownload = true } } } } });
+                    var groupDownload = new GroupDownloadViewModel();
+                    Assert.Equal("EDDF", groupDownload.GroupDownloadEnabledAccounts.Single().ICAO_ID);
+
+                    groupDownload.GroupDownloadInterval = 0;
+                    groupDownload.SaveCommand.Execute(null);
+                    EGroupDownloadSettings saved = manager.LoadGroupDownloadSettings();
+                    Assert.Equal(10, saved.TimerIntervalMinutes);
+                    Assert.Equal("EDDF", saved.Users.Single().Accounts.Single().Name);
+                }
+                finally
+                {
+                    File.Delete(file);
                 }
             }
         }

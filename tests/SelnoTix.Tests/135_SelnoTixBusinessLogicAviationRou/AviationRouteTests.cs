@@ -11,6 +11,7 @@ namespace SelnoTix.Tests.AviationRoute
         [Theory]
         [InlineData("EDDF ABC UL", "UL9", "EDDF ABC UL9")]
         [InlineData("EDDF ABC DEF", "ABC UL9 DEF", "EDDF ABC UL9 DEF")]
+        [InlineData("EDDF ABC ul", "UL9", "EDDF ABC UL9")]
         public void GetUpdateAction_CompletesOrAppendsThePickedItem(string text, string item, string expected)
         {
             var helper = new ATCRouteStringHelper(null, "EDDF", "EGLL", 350, null);
@@ -33,6 +34,7 @@ namespace SelnoTix.Tests.AviationRoute
         [InlineData("M082F370 ABC", "F370")]
         [InlineData("K0830S1130 ABC", "K0830S1130")]
         [InlineData("ABC N0450F350", "")]
+        [InlineData("N0450VFR ABC", "")]
         public void GetInitialFlightlevelFromATCString_ReadsTheLeadingGroup(string atc, string expected)
         {
             Assert.Equal(expected, Parsing.GetInitialFlightlevelFromATCString(atc));

@@ -45,17 +45,29 @@ namespace SelnoTix.Tests.RouteDataController
             Directory.Delete(folder.Path, true);
         }
 
-        // J6: a route to build: the flight's airports and aircraft, a new route when none is given, the EROPS
-        // alternates; a missing output folder is refused before anything is written.
+        // J6: a route to build: the flight's airports and aircraft, its time in the Gregorian calendar whatever the
+        // machine's culture, a new route when none is given, the EROPS alternates; a missing output folder is refused
+        // before anything is written.
         [Fact]
         public void NormalFileCarriesTheFlightAndAMissingFolderIsRefused()
         {
             var folder = Folder();
-            string ini = FastRoutingHelper.Instance().GenerateFastRoutingIniFile(FastRoutingHelper.FastroutingStartupMode.Normal, User("pilot1"),
-                Guid.Empty, "EDDF", "EDDM", 350, Std, "B737", folder, true, "EDDK,EDDN", null, "", false, null, new EInstrumentalFlightRules());
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("th-TH"); // Buddhist calendar
+            string ini;
+            try
+            {
+                ini = FastRoutingHelper.Instance().GenerateFastRoutingIniFile(FastRoutingHelper.FastroutingStartupMode.Normal, User("pilot1"),
+                    Guid.Empty, "EDDF", "EDDM", 350, Std, "B737", folder, true, "EDDK,EDDN", null, "", false, null, new EInstrumentalFlightRules());
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
 
             var lines = File.ReadAllLines(ini);
             Assert.Equal("UniqueId;" + Guid.Empty, lines[0]);
+            Assert.Contains("STD;202403011205", lines);
             Assert.Contains("ADEP;EDDF", lines);
             Assert.Contains("ACFT;B737", lines);
             Assert.Contains("ATCROUTE;NewRoute", lines);

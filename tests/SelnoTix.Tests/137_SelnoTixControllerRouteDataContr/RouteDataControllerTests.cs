@@ -185,6 +185,18 @@ namespace SelnoTix.Tests.RouteDataController
                 return announced.Distinct().ToList();
         }
 
+        // J2: a refresh asked while the flight has no aircraft yet ends at once without routes; it does not stay in progress.
+        [Fact]
+        public void RefreshWithoutAircraftEnds()
+        {
+            using (var flight = new Flight(spec => spec.AircraftState = null))
+            using (var controller = flight.Destination())
+            {
+                Assert.Empty(Refresh(controller, RouteTypeFlags.Company));
+                Assert.False(controller.IsRouteGenerationInProgress());
+            }
+        }
+
         /// <summary>A route the back-end stand-in keeps for EDDF-EDDM (its CFMU and route services answer the stored routes).</summary>
         private static void StoreCityRoute(string atcRoute)
         {

@@ -61,6 +61,20 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
+        // J3, J4: a company's first route is added to its empty route list, valid from the NAV cycle's start.
+        [Fact]
+        public void TheFirstRouteIsAddedToAnEmptyRouteList()
+        {
+            using (Nav2.Install())
+            {
+                var navDataSet = NAVDataHelper.GetLatestValidNAV2DataSet(Nav2.ValidTime, true);
+                var route = new RouteListViewItem { Name = "FRAMUC", DepartureAirport = "EDDF", DestinationAirport = "EDDM", ATCRoute = "ANEKI UL975 TABUM" };
+                var added = CSVFileRouteDataSaver.AddCurrentRouteToList(new RouteListViewItem[0], route, navDataSet).Single();
+                Assert.Same(route, added);
+                Assert.Equal(navDataSet.ValidFrom, added.ValidFromDate);
+            }
+        }
+
         // J2: the route filters of the grid: valid routes are those validated with the chosen NAV cycle,
         // routes to validate are the invalid ones and those validated with another cycle.
         [Fact]

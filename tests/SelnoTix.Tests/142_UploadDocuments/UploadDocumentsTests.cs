@@ -1,7 +1,9 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Threading;
 using SelnoTix.Domain.Configurations.Entity.Users;
 using SelnoTix.Domain.Users;
 using SelnoTix.Foundation.ASWebServices;
@@ -77,6 +79,26 @@ namespace SelnoTix.Tests.UploadDocuments
             var flight = (SpecificFlightDocumentRecipient)Assert.Single(recipients);
             Assert.Equal("DEM101 - 202612151230", flight.ToString());
             Assert.Same(flight, Assert.Single(DocumentRecipientHelper.GetUnSelectedItems("DEM101 - 202612151230", new List<DocumentRecipient>(), recipients)));
+            // the text cleared: the selected flight is no longer a recipient
+            Assert.Same(flight, Assert.Single(DocumentRecipientHelper.GetRemovedItems("", new List<DocumentRecipient> { flight }, recipients)));
+        }
+
+        // J3: the departure time is read and written in Gregorian digits whatever calendar the culture counts in.
+        [Fact]
+        public void DepartureTimeKeepsItsDigitsInAnyCulture()
+        {
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("ar-SA");
+            try
+            {
+                var flight = new SpecificFlightDocumentRecipient();
+                flight.SetScheduledDepartureTime("202612151230");
+                Assert.Equal("202612151230", flight.GetScheduledDepartureTime());
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
         }
 
         // J5, J6: the PDF goes up in Base64 parts and is assembled; the account's list then shows it for its airport.

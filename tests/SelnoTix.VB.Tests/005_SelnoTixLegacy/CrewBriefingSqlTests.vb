@@ -24,6 +24,7 @@ Namespace CrewBriefingSql
             SqlServer.Execute(db, user, "@UserName", "CARL", "@PPSName", "OLD AIR", "@Password", "pw3", "@Code", "D4", "@Admin", False, "@Active", True, "@FirstName", "Carl", "@Search", True, "@Write", True)
             SqlServer.Execute(db, user, "@UserName", "DORA", "@PPSName", "LATE AIR", "@Password", "pw4", "@Code", "E5", "@Admin", False, "@Active", True, "@FirstName", "Dora", "@Search", True, "@Write", True)
             SqlServer.Execute(db, user, "@UserName", "EMIL", "@PPSName", "NEXT AIR", "@Password", "pw5", "@Code", "F6", "@Admin", False, "@Active", True, "@FirstName", "Emil", "@Search", True, "@Write", True)
+            SqlServer.Execute(db, user, "@UserName", "O'NEIL", "@PPSName", "LONDON AIR", "@Password", "pw6", "@Code", "G7", "@Admin", False, "@Active", True, "@FirstName", "Sean", "@Search", True, "@Write", True)
             For Each id In {101, 102}
                 SqlServer.Execute(db, "INSERT INTO Flight (IDInt, FlightID, PPSName) VALUES (@Id, @FlightID, 'LONDON AIR')", "@Id", id, "@FlightID", "LON" & id)
             Next
@@ -127,6 +128,16 @@ Namespace CrewBriefingSql
             Assert.Equal(CBUser.UserStatus.VALID, New CBUser("emil").Validate("pw5"))
             Dim unknown = Assert.Throws(Of Exception)(Function() New CBUser("nobody"))
             Assert.Contains("NOBODY", unknown.Message)
+        End Sub
+
+        ' J11: a user name with an apostrophe is looked up as it is written.
+        <Fact>
+        Public Sub UserWithAnApostropheIsLoaded()
+            UseCrewBriefing()
+            Dim user As New CBUser("o'neil")
+
+            Assert.Equal("O'NEIL", user.UserName)
+            Assert.Equal(CBUser.UserStatus.VALID, user.Validate("pw6"))
         End Sub
 
         ' J11: codes are handed out for name and password and checked against the name.
