@@ -94,24 +94,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
           // are ignored.
           if (sendParam == "SetETOPSCircles")
           {
-            if (m_FlightDataController.FlightSpec.ETOPSCirclesStructual != null)
-            {
-              if (IsDefinedETOPSCircle0)
-              {
-                m_TemporaryShowOnCBETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnCB;
-                m_TemporaryShowOnMapETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnMap;
-              }
-              if (IsDefinedETOPSCircle1)
-              {
-                m_TemporaryShowOnCBETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnCB;
-                m_TemporaryShowOnMapETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnMap;
-              }
-              if (IsDefinedETOPSCircle2)
-              {
-                m_TemporaryShowOnCBETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnCB;
-                m_TemporaryShowOnMapETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnMap;
-              }
-            }
+            CopyETOPSCirclesFromSpec();
             // The custom toggle is turned off when the spec has no custom circle. The distance and
             // time copies are not reloaded here.
             if (!IsDefinedETOPSCircleCustom)
@@ -149,6 +132,18 @@ namespace SelnoTix.FlightPlanning.ViewModel
       // The icing value is held locally and only written back to the spec on apply.
       ResetFlightIcingPercentage();
 
+      CopyETOPSCirclesFromSpec();
+
+      // This must run before IsDefinedETOPSCircleCustom is read, so the spec's custom circle
+      // reflects the current settings.
+      m_FlightDataController.UpdateETOPSCircleCustumSettings();
+      CopyETOPSCircleCustomFromSpec();
+      RaisePropertyChangedETOPSCircles();
+    }
+
+    /// <summary>The local copies of the defined circles' CB and map settings, read from the spec.</summary>
+    private void CopyETOPSCirclesFromSpec()
+    {
       if (m_FlightDataController.FlightSpec.ETOPSCirclesStructual != null)
       {
         if (IsDefinedETOPSCircle0)
@@ -167,10 +162,11 @@ namespace SelnoTix.FlightPlanning.ViewModel
           m_TemporaryShowOnMapETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnMap;
         }
       }
+    }
 
-      // This must run before IsDefinedETOPSCircleCustom is read, so the spec's custom circle
-      // reflects the current settings.
-      m_FlightDataController.UpdateETOPSCircleCustumSettings();
+    /// <summary>The local copies of the custom circle's settings, read from the spec; the custom toggle is on when the spec has one.</summary>
+    private void CopyETOPSCircleCustomFromSpec()
+    {
       if (IsDefinedETOPSCircleCustom)
       {
         m_TemporaryShowOnCBETOPSCircleCustom = m_FlightDataController.FlightSpec.ETOPSCircleCustom.ShowOnCB;
@@ -179,10 +175,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
         // 412.
         m_TemporaryNauticalMilesEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightDistance.In(new NauticalMile());
         m_TemporaryTimeEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightTime.TotalMinutes;
-
-        m_ShowETOPSCustom = true;
       }
-      RaisePropertyChangedETOPSCircles();
+      m_ShowETOPSCustom = IsDefinedETOPSCircleCustom;
     }
 
     private void m_AirportWXFetcher_WXUpdated(object sender, EventArgs e)
@@ -1592,32 +1586,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
       // The icing value and the temporary circle settings are restored from the spec. The area and
       // airport selections stay as edited until the window reopens.
       ResetFlightIcingPercentage();
-      if (m_FlightDataController.FlightSpec.ETOPSCirclesStructual != null)
-      {
-        if (IsDefinedETOPSCircle0)
-        {
-          m_TemporaryShowOnCBETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnCB;
-          m_TemporaryShowOnMapETOPSCircle0 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[0].ShowOnMap;
-        }
-        if (IsDefinedETOPSCircle1)
-        {
-          m_TemporaryShowOnCBETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnCB;
-          m_TemporaryShowOnMapETOPSCircle1 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[1].ShowOnMap;
-        }
-        if (IsDefinedETOPSCircle2)
-        {
-          m_TemporaryShowOnCBETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnCB;
-          m_TemporaryShowOnMapETOPSCircle2 = m_FlightDataController.FlightSpec.ETOPSCirclesStructual[2].ShowOnMap;
-        }
-      }
-      if (IsDefinedETOPSCircleCustom)
-      {
-        m_TemporaryShowOnCBETOPSCircleCustom = m_FlightDataController.FlightSpec.ETOPSCircleCustom.ShowOnCB;
-        m_TemporaryShowOnMapETOPSCircleCustom = m_FlightDataController.FlightSpec.ETOPSCircleCustom.ShowOnMap;
-        m_TemporaryNauticalMilesEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightDistance.In(new NauticalMile());
-        m_TemporaryTimeEtopsCircleCustom = (int)m_FlightDataController.FlightSpec.ETOPSCircleCustom.FlightTime.TotalMinutes;
-      }
-      m_ShowETOPSCustom = IsDefinedETOPSCircleCustom;
+      CopyETOPSCirclesFromSpec();
+      CopyETOPSCircleCustomFromSpec();
       RaisePropertyChangedETOPSCircles();
       RaisePropertyChanged(() => TemporaryTimeEtopsCircleCustom);
       // The same event as Apply. It makes the map and briefing drop the temporary preview and show
