@@ -473,8 +473,9 @@ Public Class RecalcRoute
             Dim Fields() As String
             If Not Parser.EndOfData Then
                 Fields = Parser.ReadFields
-                ' Every header field passes through here, including text fields such as STD. A
-                ' text value that looks numeric therefore has its dots turned into commas.
+                ' Every header field passes through here, including text fields such as STD. Text
+                ' fields are therefore read from RawFields, an unconverted copy.
+                Dim RawFields() As String = CType(Fields.Clone(), String())
                 Fields = ReplaceDotWithComma(Fields)
                 ' There is no Case Else. A version other than VER002 or VER003 leaves every member
                 ' unchanged without an error, unlike the route readers, which throw.
@@ -483,21 +484,21 @@ Public Class RecalcRoute
                     ' keep their previous values. Numeric fields here use implicit conversion, not
                     ' GetDoubleFromString.
                     Case "VER002"
-                        ATCIdent = Fields(1)
-                        PPSName = Fields(2)
-                        Acft = Fields(3)
-                        Route = Fields(4)
+                        ATCIdent = RawFields(1)
+                        PPSName = RawFields(2)
+                        Acft = RawFields(3)
+                        Route = RawFields(4)
                         ' Guarded fields fall back to 0 on non-numeric text. Unguarded numeric
                         ' fields throw InvalidCastException on such text.
                         If IsNumeric(Fields(5)) Then FL = Fields(5) Else FL = 0
                         If IsNumeric(Fields(6)) Then Fuel = Fields(6) Else Fuel = 0
                         If IsNumeric(Fields(7)) Then pax = Fields(7) Else pax = 0
-                        STD = Fields(8)
+                        STD = RawFields(8)
                         If IsNumeric(Fields(9)) Then RouteDistNM = Fields(9) Else RouteDistNM = 0
-                        RouteName = Fields(10)
-                        RouteType = Fields(11)
-                        AcftTail = Fields(12)
-                        AcftTOA = Fields(13)
+                        RouteName = RawFields(10)
+                        RouteType = RawFields(11)
+                        AcftTail = RawFields(12)
+                        AcftTOA = RawFields(13)
                         ' A value out of range for the member's type throws OverflowException. For
                         ' example, 40000 in a Short field such as ClimbTime.
                         TotalLoad = Fields(14)
@@ -587,21 +588,21 @@ Public Class RecalcRoute
                             ATCValues(i).ATCData = Fields(0)
                         Next
                     Case "VER003"
-                        ATCIdent = Fields(1)
-                        PPSName = Fields(2)
-                        Acft = Fields(3)
-                        Route = Fields(4)
+                        ATCIdent = RawFields(1)
+                        PPSName = RawFields(2)
+                        Acft = RawFields(3)
+                        Route = RawFields(4)
                         If IsNumeric(Fields(5)) Then FL = Fields(5) Else FL = 0
                         ' From VER003 on, Fuel, TripFuel, HoldFuel and AltFuel go through
                         ' GetDoubleFromString, so either separator in the file is accepted.
                         If IsNumeric(Fields(6)) Then Fuel = GetDoubleFromString(Fields(6)) Else Fuel = 0
                         If IsNumeric(Fields(7)) Then pax = Fields(7) Else pax = 0
-                        STD = Fields(8)
+                        STD = RawFields(8)
                         If IsNumeric(Fields(9)) Then RouteDistNM = Fields(9) Else RouteDistNM = 0
-                        RouteName = Fields(10)
-                        RouteType = Fields(11)
-                        AcftTail = Fields(12)
-                        AcftTOA = Fields(13)
+                        RouteName = RawFields(10)
+                        RouteType = RawFields(11)
+                        AcftTail = RawFields(12)
+                        AcftTOA = RawFields(13)
                         TotalLoad = Fields(14)
                         EmptyWeight = Fields(15)
                         ClimbFuel = Fields(16)
@@ -626,21 +627,21 @@ Public Class RecalcRoute
                         Elw = Fields(33)
                         ' Positions 34 to 36 are read without a length check, so a VER003 header
                         ' needs at least 37 fields.
-                        FuelPolicy = Fields(34)
+                        FuelPolicy = RawFields(34)
                         If IsNumeric(Fields(35)) Then CruisePolicy = Fields(35) Else CruisePolicy = 0
                         If IsNumeric(Fields(36)) Then WeightBalancePolicy = Fields(36) Else WeightBalancePolicy = 0
                         ' Crew is filled only when all ten positions 37 to 46 are present.
                         ' Otherwise it keeps its previous values.
                         If Fields.Length >= 47 Then
                             For i As Short = 37 To 46
-                                Crew(i - 37) = Fields(i)
+                                Crew(i - 37) = RawFields(i)
                             Next
                         End If
                         ' Position 47, the duplicate TripFuel, is skipped. MiscVar is filled only
                         ' when all sixteen positions up to 63 are present.
                         If Fields.Length >= 64 Then
                             For i As Short = 48 To 63
-                                MiscVar(i - 48) = Fields(i)
+                                MiscVar(i - 48) = RawFields(i)
                             Next
                         End If
 
@@ -734,23 +735,24 @@ Public Class RecalcRoute
             Dim Fields() As String
             If Not Parser.EndOfData Then
                 Fields = Parser.ReadFields
+                Dim RawFields() As String = CType(Fields.Clone(), String())
                 Fields = ReplaceDotWithComma(Fields)
                 ' An unknown version leaves every member unchanged without an error.
                 Select Case Fields(0)
                     Case "VER002"
-                        ATCIdent = Fields(1)
-                        PPSName = Fields(2)
-                        Acft = Fields(3)
-                        Route = Fields(4)
+                        ATCIdent = RawFields(1)
+                        PPSName = RawFields(2)
+                        Acft = RawFields(3)
+                        Route = RawFields(4)
                         If IsNumeric(Fields(5)) Then FL = Fields(5) Else FL = 0
                         If IsNumeric(Fields(6)) Then Fuel = Fields(6) Else Fuel = 0
                         If IsNumeric(Fields(7)) Then pax = Fields(7) Else pax = 0
-                        STD = Fields(8)
+                        STD = RawFields(8)
                         If IsNumeric(Fields(9)) Then RouteDistNM = Fields(9) Else RouteDistNM = 0
-                        RouteName = Fields(10)
-                        RouteType = Fields(11)
-                        AcftTail = Fields(12)
-                        AcftTOA = Fields(13)
+                        RouteName = RawFields(10)
+                        RouteType = RawFields(11)
+                        AcftTail = RawFields(12)
+                        AcftTOA = RawFields(13)
                         TotalLoad = Fields(14)
                         EmptyWeight = Fields(15)
                         ClimbFuel = Fields(16)
@@ -836,19 +838,19 @@ Public Class RecalcRoute
                             ATCValues(i).ATCData = Fields(0)
                         Next
                     Case "VER003"
-                        ATCIdent = Fields(1)
-                        PPSName = Fields(2)
-                        Acft = Fields(3)
-                        Route = Fields(4)
+                        ATCIdent = RawFields(1)
+                        PPSName = RawFields(2)
+                        Acft = RawFields(3)
+                        Route = RawFields(4)
                         If IsNumeric(Fields(5)) Then FL = Fields(5) Else FL = 0
                         If IsNumeric(Fields(6)) Then Fuel = GetDoubleFromString(Fields(6)) Else Fuel = 0
                         If IsNumeric(Fields(7)) Then pax = Fields(7) Else pax = 0
-                        STD = Fields(8)
+                        STD = RawFields(8)
                         If IsNumeric(Fields(9)) Then RouteDistNM = Fields(9) Else RouteDistNM = 0
-                        RouteName = Fields(10)
-                        RouteType = Fields(11)
-                        AcftTail = Fields(12)
-                        AcftTOA = Fields(13)
+                        RouteName = RawFields(10)
+                        RouteType = RawFields(11)
+                        AcftTail = RawFields(12)
+                        AcftTOA = RawFields(13)
                         TotalLoad = Fields(14)
                         EmptyWeight = Fields(15)
                         ClimbFuel = Fields(16)
@@ -869,17 +871,17 @@ Public Class RecalcRoute
                         ActCargo = Fields(31)
                         ActTOW = Fields(32)
                         Elw = Fields(33)
-                        FuelPolicy = Fields(34)
+                        FuelPolicy = RawFields(34)
                         If IsNumeric(Fields(35)) Then CruisePolicy = Fields(35) Else CruisePolicy = 0
                         If IsNumeric(Fields(36)) Then WeightBalancePolicy = Fields(36) Else WeightBalancePolicy = 0
                         If Fields.Length >= 47 Then
                             For i As Short = 37 To 46
-                                Crew(i - 37) = Fields(i)
+                                Crew(i - 37) = RawFields(i)
                             Next
                         End If
                         If Fields.Length >= 64 Then
                             For i As Short = 48 To 63
-                                MiscVar(i - 48) = Fields(i)
+                                MiscVar(i - 48) = RawFields(i)
                             Next
                         End If
 
@@ -957,24 +959,25 @@ Public Class RecalcRoute
     End Sub
     ''' <summary>
     ''' Changes the array in place and returns the same array. Leading-dot numbers get a zero, and
-    ''' dots in numeric fields become commas, so that GetDoubleFromString can then convert them for
-    ''' the current culture.
+    ''' dots in numeric fields become the current culture's decimal separator, so that
+    ''' GetDoubleFromString can then convert them for the current culture.
     ''' </summary>
     Function ReplaceDotWithComma(Input() As String) As String()
+        Dim Sep As String = Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator
         For i As Short = 0 To Input.Length - 1
             ' One-character fields skip the leading-dot rewrite and go straight to the IsNumeric
             ' check.
             If Input(i).Length > 1 Then 'Can't easily go out of limits
-                ' A leading dot gets a zero, so ".25" becomes "0,25". Every dot in the field is
-                ' replaced, not just the first.
-                If Mid(Input(i), 1, 1) = "." Then Input(i) = Replace(Input(i), ".", "0,")
+                ' A leading dot gets a zero, so ".25" becomes "0,25" in a comma culture. Every dot
+                ' in the field is replaced, not just the first.
+                If Mid(Input(i), 1, 1) = "." Then Input(i) = Replace(Input(i), ".", "0" & Sep)
                 ' A signed leading dot is not caught by the line above because the first character
-                ' is "-". Here "-.25" becomes "-0,25".
-                If Mid(Input(i), 1, 2) = "-." Then Input(i) = Replace(Input(i), "-.", "-0,")
+                ' is "-". Here "-.25" becomes "-0,25" in a comma culture.
+                If Mid(Input(i), 1, 2) = "-." Then Input(i) = Replace(Input(i), "-.", "-0" & Sep)
             End If
             ' Only fields that IsNumeric accepts in the current culture are changed, for example
-            ' "12.5" to "12,5". Text such as an ident containing letters stays as it is.
-            If IsNumeric(Input(i)) Then Input(i) = Replace(Input(i), ".", ",")
+            ' "12.5" to "12,5" in a comma culture. Text such as an ident containing letters stays.
+            If IsNumeric(Input(i)) Then Input(i) = Replace(Input(i), ".", Sep)
         Next
         Return Input
     End Function
