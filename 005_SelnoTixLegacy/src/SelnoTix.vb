@@ -83,7 +83,7 @@ Public Class PPSDate
             h = 12
         End Try
         If h < 0 Then h = 0
-        If h > 24 Then h = 24
+        If h > 23 Then h = 23
 
         Try
             m1 = Val(Mid(PPSDate, 11, 2))
