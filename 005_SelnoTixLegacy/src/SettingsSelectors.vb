@@ -21,12 +21,13 @@ Public Class RegistrySettingsSelector
         Else
             viewRegistry = RegistryView.Default
         End If
-        Dim oFile As RegistryKey
+        Dim oFile As RegistryKey = Nothing
         Dim oView As RegistryKey
         Dim CurVersion As String
         oView = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, viewRegistry)
-        oFile = oView.OpenSubKey("SOFTWARE")
         Dim myKey As RegistryKey = Nothing
+        Try
+        oFile = oView.OpenSubKey("SOFTWARE")
         Try
             ' A failure while opening the key is treated like a missing key and gives PrePPS8.
             myKey = oFile.OpenSubKey("SELNOTIX")
@@ -49,6 +50,11 @@ Public Class RegistrySettingsSelector
             End If
 
         End If
+        Finally
+            If Not myKey Is Nothing Then myKey.Close()
+            If Not oFile Is Nothing Then oFile.Close()
+            oView.Close()
+        End Try
         Return type
     End Function
 End Class
