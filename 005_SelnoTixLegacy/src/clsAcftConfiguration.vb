@@ -324,9 +324,9 @@ Public Class clsAcftConfiguration
         End Get
     End Property
     ''' <summary>
-    ''' The getter rounds to 2 decimals. The setter stores the raw value and then spreads it over
-    ''' the fuel stations, so it can throw TotalFuelWeightExceededException or
-    ''' TotalFuelWeightLessThanMinReqException.
+    ''' The getter rounds to 2 decimals. The setter spreads the value over the fuel stations and
+    ''' then stores it raw, so it can throw TotalFuelWeightExceededException or
+    ''' TotalFuelWeightLessThanMinReqException, in which case nothing is stored.
     ''' </summary>
     Public Property TotalFuel() As Double
         Get
@@ -334,8 +334,8 @@ Public Class clsAcftConfiguration
         End Get
 
         Set(ByVal Value As Double)
+            MyClass.FillFuelFromTotalFuel(Value)
             Me.pTotalFuel = Value
-            MyClass.FillFuelFromTotalFuel(Me.pTotalFuel)
         End Set
     End Property
     Public Property MinReqFuel() As Integer
@@ -383,8 +383,8 @@ Public Class clsAcftConfiguration
         End Get
 
         Set(ByVal Value As Integer)
+            MyClass.FillPaxFromTotalPax(Value)
             Me.pTotalPax = Value
-            MyClass.FillPaxFromTotalPax(Me.pTotalPax)
         End Set
     End Property
     Public ReadOnly Property TotalPaxWeight() As Double
@@ -512,8 +512,8 @@ Public Class clsAcftConfiguration
         End Get
 
         Set(ByVal Value As Double)
+            MyClass.FillLuggageFromTotalLuggage(Value)
             Me.pTotalWeight = Value
-            MyClass.FillLuggageFromTotalLuggage(Me.pTotalWeight)
         End Set
     End Property
 #End Region
@@ -645,7 +645,7 @@ Public Class clsAcftConfiguration
     ''' <summary>
     ''' Builds one single-seat station per crew member from the crew count. A count of 1 gives Pilot
     ''' and 2 adds Co-Pilot. A count of 3 to 7 adds NbCrew - 2 cabin attendant stations, while 8 or
-    ''' more adds NbCrew - 7 'Add. Crew' stations after the two pilots instead. A count of 0 leaves
+    ''' more adds five cabin attendants and then NbCrew - 7 'Add. Crew' stations. A count of 0 leaves
     ''' the list empty. Example: 5 gives Pilot, Co-Pilot and three Cabin Att., numbered 1 to 5.
     ''' </summary>
     Private Sub MakeCrewStationsList()
@@ -669,7 +669,7 @@ Public Class clsAcftConfiguration
                     NewSt.AddCrew(1, AcftCrewRole.Copilot)
                     pCrewStationsList.Add(NewSt)
                 End If
-                If NbCrew > 2 And NbCrew < 8 Then
+                If NbCrew > 2 Then
                     Dim NbCabinAttd As Integer
                     NbCabinAttd = NbCrew - 2
                     If NbCabinAttd > 5 Then NbCabinAttd = 5
@@ -1552,7 +1552,7 @@ Public Class clsAcftConfiguration
 
                     ' get the max number of pax pr qualified station
                     ' i.e. 7 div 4 = 1
-                    NbPaxStation = CInt(TotalPax / NbStations)
+                    NbPaxStation = TotalPax \ NbStations
 
                     ' if NbPaxstation * NbStations < TotalPax
                     ' then put the rest on the first stations
@@ -1560,11 +1560,9 @@ Public Class clsAcftConfiguration
                     ' NbPaxstation = 1 * 4 = 4
                     ' RemainPaxStation = 7 - 4
                     If NbPaxStation * NbStations < TotalPax Then
-                        ' The per-station share is CInt(TotalPax / NbStations), which rounds the
-                        ' real quotient to the nearest whole number, halves to even, rather than
-                        ' dividing down. 7 pax on 4 stations gives 1.75 → 2, and no remainder
-                        ' because 2 × 4 = 8. 9 on 4 gives 2 with remainder 1. 10 on 4 gives 2.5 →
-                        ' 2 with remainder 2.
+                        ' The per-station share is TotalPax \ NbStations, which divides down.
+                        ' 7 pax on 4 stations gives 1 with remainder 3. 9 on 4 gives 2 with
+                        ' remainder 1. 10 on 4 gives 2 with remainder 2.
                         RemainPaxStation = TotalPax - NbPaxStation * NbStations
                     End If
 
@@ -1607,7 +1605,7 @@ Public Class clsAcftConfiguration
                                     ' fill as much as possible in the current station
                                     If RemainPaxStation + NbPaxStation > PaxSt.MaxPax Then
                                         If RemainPaxNb >= PaxSt.MaxPax - NbPaxStation Then
-                                            PaxSt.UpdatePax(PaxSt.MaxPax - NbPaxStation)
+                                            PaxSt.UpdatePax(PaxSt.MaxPax)
                                             RemainPaxNb = RemainPaxNb - (PaxSt.MaxPax - NbPaxStation)
                                             RemainPaxStation = RemainPaxStation - (PaxSt.MaxPax - NbPaxStation)
                                         ElseIf RemainPaxNb >= PaxSt.MaxPax Then
@@ -1615,7 +1613,7 @@ Public Class clsAcftConfiguration
                                             RemainPaxNb = RemainPaxNb - PaxSt.MaxPax
                                             RemainPaxStation = RemainPaxStation + NbPaxStation
                                         ElseIf RemainPaxNb >= NbPaxStation Then
-                                            PaxSt.UpdatePax(NbPaxStation)
+                                            PaxSt.UpdatePax(PaxSt.PaxNb + NbPaxStation)
                                             RemainPaxNb = RemainPaxNb - NbPaxStation
                                         End If
                                     Else
@@ -1624,7 +1622,7 @@ Public Class clsAcftConfiguration
                                         ' whole remainder of 2, leaving RemainPaxNb 6 and
                                         ' RemainPaxStation 0. Stations 2 to 4 are charged 2 each,
                                         ' ending at 0.
-                                        PaxSt.UpdatePax(RemainPaxStation)
+                                        PaxSt.UpdatePax(PaxSt.PaxNb + RemainPaxStation)
                                         RemainPaxNb = RemainPaxNb - RemainPaxStation
                                         RemainPaxStation = 0
                                     End If
@@ -1645,12 +1643,12 @@ Public Class clsAcftConfiguration
     End Sub
     ''' <summary>
     ''' Orders stations by numeric priority through a SortedList keyed on that number, so keys must
-    ''' be unique. Two stations with the same number make Add throw, and so does more than one
-    ''' station without a numeric priority, since all of those are keyed Integer.MaxValue. The fill
-    ''' then fails with a plain Exception.
+    ''' be unique. Two stations with the same number make Add throw, and the fill then fails with a
+    ''' plain Exception. Stations without a numeric priority follow the sorted ones in list order.
     ''' </summary>
     Private Function OrderByPaxNumberPriority(ByVal PaxStationList As List(Of clsAcftStation)) As List(Of clsAcftStation)
         Dim PaxStationlistby As New SortedList(Of Integer, clsAcftStation)
+        Dim NoPriorityStations As New List(Of clsAcftStation)
         Try
             For Each PaxStation As clsAcftStation In PaxStationList
                 If PaxStation.PaxPriority <> "" Then
@@ -1659,13 +1657,15 @@ Public Class clsAcftConfiguration
                         ' '3' into 3.
                         PaxStationlistby.Add(CInt(PaxStation.PaxPriority), PaxStation)
                     Else
-                        PaxStationlistby.Add(Integer.MaxValue, PaxStation)
+                        NoPriorityStations.Add(PaxStation)
                     End If
                 Else
-                    PaxStationlistby.Add(Integer.MaxValue, PaxStation)
+                    NoPriorityStations.Add(PaxStation)
                 End If
             Next
-            Return New List(Of clsAcftStation)(PaxStationlistby.Values)
+            Dim OrderedStations As New List(Of clsAcftStation)(PaxStationlistby.Values)
+            OrderedStations.AddRange(NoPriorityStations)
+            Return OrderedStations
         Catch ex As Exception
             Throw New Exception(ex.ToString)
         End Try
