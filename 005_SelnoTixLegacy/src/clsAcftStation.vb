@@ -389,6 +389,9 @@ Public Class clsAcftStation
             RaiseWeightChangedEvent = False
             ' Checked against the new total, not current plus added, because the list is replaced.
             If TotalNbOfPax <= pMaxPax Then
+                For Each OldPax In pPaxList
+                    WeightKg = WeightKg - OldPax.Weight
+                Next
                 pPaxList.Clear()
                 If TotalNbOfPax = 0 Then
                     WeightKg = 0
