@@ -34,10 +34,10 @@ Friend Class RoutePercentageConverter
     Inherits ExpandableObjectConverter
 
     Public Overrides Function CanConvertTo(ByVal context As ITypeDescriptorContext, ByVal destinationType As Type) As Boolean
-        If destinationType Is GetType(clsRoutePercentage) Then
+        If destinationType Is GetType(String) Then
             Return True
         End If
-        Return MyBase.CanConvertFrom(context, destinationType)
+        Return MyBase.CanConvertTo(context, destinationType)
     End Function
 
     Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
