@@ -168,7 +168,8 @@ Public Class clsSQLConnection
                 LastStep = "Setting Me.SQLConn.ConnectionString"
                 ' Application Name and Connect Timeout are added only to SQLConn.ConnectionString,
                 ' and ConnectString keeps the text as it was given.
-                If Me.SQLConn.ConnectionString.IndexOf("Application Name") < 0 Then
+                Me.SQLConn.ConnectionString = Me.ConnectString
+                If Me.ConnectString.IndexOf("Application Name") < 0 Then
                     Me.SQLConn.ConnectionString = Me.ConnectString & ";Application Name=Fastrouting"
                 End If
 
@@ -241,12 +242,12 @@ Public Class clsSQLConnection
 
             If Cmd Is Nothing Then Cmd = New SqlClient.SqlCommand
             Cmd.CommandText = strSQLText
-            Cmd.Connection = SQLConn
             ' The command timeout is always 120 seconds. The constructor TimeOut only affects the
             ' Connect Timeout.
             Cmd.CommandTimeout = DefaultTimeOut
 
-            If SQLConn.ConnectionString = "" Then GetConnection()
+            If SQLConn.ConnectionString = "" Then SQLConn.Dispose() : GetConnection()
+            Cmd.Connection = SQLConn
 
             ' Reopens the connection after Close() or after a reader opened with CloseConnection
             ' has been closed.
@@ -276,9 +277,9 @@ Public Class clsSQLConnection
         Try
             If Cmd Is Nothing Then Cmd = New SqlClient.SqlCommand
             Cmd.CommandText = strSQLText
-            Cmd.Connection = SQLConn
             Cmd.CommandTimeout = DefaultTimeOut
-            If SQLConn.ConnectionString = "" Then GetConnection()
+            If SQLConn.ConnectionString = "" Then SQLConn.Dispose() : GetConnection()
+            Cmd.Connection = SQLConn
             If SQLConn.State <> ConnectionState.Open Then SQLConn.Open()
             Return Cmd.ExecuteNonQuery
         Catch ex As Exception
@@ -290,9 +291,9 @@ Public Class clsSQLConnection
         Try
             If Cmd Is Nothing Then Cmd = New SqlClient.SqlCommand
             Cmd.CommandText = strSQLText
-            Cmd.Connection = SQLConn
             Cmd.CommandTimeout = DefaultTimeOut
-            If SQLConn.ConnectionString = "" Then GetConnection()
+            If SQLConn.ConnectionString = "" Then SQLConn.Dispose() : GetConnection()
+            Cmd.Connection = SQLConn
             If SQLConn.State <> ConnectionState.Open Then SQLConn.Open()
             Return Cmd.ExecuteReader(Behaviour)
         Catch ex As Exception
@@ -347,6 +348,7 @@ Public Class clsSQLConnection
             If IsNothing(Cmd) Then Cmd = New SqlClient.SqlCommand
             Cmd.CommandText = SQLCommandText
             Cmd.Connection = SQLConn
+            If SQLConn.State <> ConnectionState.Open Then SQLConn.Open()
             Cmd.ExecuteScalar()
             Return Cmd.Parameters(ParameterName)
         Catch ex As Exception
