@@ -1044,7 +1044,7 @@ Public Class AS_FltInfoPdf
                                                             CSng(g_oFlightInfoDoc.CharWidthPt_ForPPSTextFormat * Len(g_sAccumulatingAreaChrs)), _
                                                             0)
                     Catch ex As Exception
-
+                        AddIndicationForNoImage()
                     End Try
                 Else
                     AddIndicationForNoImage()
@@ -1498,7 +1498,7 @@ Public Class AS_FltInfoPdf
                         "-" & RTrim(sAdditInfo) & vbCrLf & _
                         "-E/" & sEndur & " P/"
 
-            Dim stAnsSE As String = ""
+            Dim stAnsSE As String = sPers
             Select Case Len(sPers)
                 Case 1
                     stAnsSE = "00" & sPers
@@ -1508,7 +1508,7 @@ Public Class AS_FltInfoPdf
                 Case 3
             End Select
 
-            sTAnswer += sPers & " R/" & sSatComRadio
+            sTAnswer += stAnsSE & " R/" & sSatComRadio
 
             Dim boAddS As Boolean = False
             If sSurvEQ <> "" Then
@@ -1575,7 +1575,7 @@ Public Class AS_FltInfoPdf
             sTAnswer += vbCrLf & "A/" & sAccoComp
 
             Dim sTANRMK As String = ""
-            If sRemarks <> "" Then sTANRMK = " N/" & sRemarks
+            If sRemarks <> "" Then sTANRMK = " N/" & sRemarks & " "
             If sPIC = "" Then sPIC = "0"
             sTAnswer += vbCrLf & sTANRMK & "C/" & sPIC & ")"
 
@@ -1684,7 +1684,7 @@ Public Class AS_FltInfoPdf
                     iXPos = 9.95F
                     sEquip &= "/"
                     If Len(sSSR) > 0 Then sEquip &= sSSR
-                    iEquiLen = (sEquip.Length + sSSR.Length)
+                    iEquiLen = sEquip.Length
                     If iEquiLen > 33 Then
                         Select Case iEquiLen
                             Case Is < 37
@@ -1815,7 +1815,7 @@ Public Class AS_FltInfoPdf
                         .AddFullICAOATC_CharLabel("0", 8.5F, 16.37F)
                         .AddFullICAOATC_CharLabel(sPers, 9.0F, 16.37F)
                     Case 2
-                        .AddFullICAOATC_CharLabel("0", 8.0F, 16.44F)
+                        .AddFullICAOATC_CharLabel("0", 8.0F, 16.37F)
                         .AddFullICAOATC_CharLabel(Left(sPers, 1), 8.5F, 16.37F)
                         .AddFullICAOATC_CharLabel(Right(sPers, 1), 9.0F, 16.37F)
                     Case 3
