@@ -543,9 +543,9 @@ Partial Public Class AS_PdfDoc
                         If Not IsNothing(cspSPParams) Then
                             For Each sqlp As SqlParameter In cspSPParams
                                 ' A SqlParameter can belong to one SqlParameterCollection at a
-                                ' time, so parameters still held by another collection make Add
-                                ' throw ArgumentException.
-                                .Parameters.Add(sqlp)
+                                ' time, so each one is cloned before it is added; the original
+                                ' stays in the caller's collection.
+                                .Parameters.Add(CType(CType(sqlp, System.ICloneable).Clone(), SqlParameter))
                             Next
                         End If
                     End With
@@ -824,7 +824,9 @@ Partial Public Class AS_PdfDoc
         If g_boWorkingOnExistingMergeDocPgInsteadOfNewPageToAdd = False Then
 
             'whether used for page break or to finish, make page processing
-            g_PagesToBeAdded.Add(oPageToAdd, "Page " & g_PagesToBeAdded.Count + 1)
+            If oPageToAdd IsNot Nothing Then
+                g_PagesToBeAdded.Add(oPageToAdd, "Page " & g_PagesToBeAdded.Count + 1)
+            End If
 
         Else
 
@@ -1657,6 +1659,10 @@ Partial Public Class AS_PdfDoc
 
         g_boWorkingOnExistingMergeDocPgInsteadOfNewPageToAdd = False
 
+        If oPageToAdd IsNot Nothing Then
+            g_PagesToBeAdded.Add(oPageToAdd, "Page " & g_PagesToBeAdded.Count + 1)
+        End If
+
         oPageToAdd = ImportPage(sFilePath, iPageNumber)
 
     End Sub
@@ -1963,7 +1969,7 @@ Partial Public Class AS_PdfDoc
             End If
             AddSectionHeadingNONApt("FIR   " & _sRlvtFIR & sTextForNoDataFound, , ArabicToRomanFlightRelevanceRef(sFlightRelevanceRef))
 
-            sb.Append("FIR " & _sRlvtFIR & sTextForNoDataFound)
+            g_sTempStr = "FIR " & _sRlvtFIR & sTextForNoDataFound
 
             sb.Append(g_sTempStr)
 
@@ -2361,9 +2367,8 @@ Partial Public Class AS_PdfDoc
         ' If the text cannot be added on the current page...
         If g_sgOnPgYPt + sgTmpTextAreaHgt > g_sgColHPt Then
 
-            ' From here on, drawing goes to oPageToAdd. Any overflow therefore leaves the existing
-            ' merge-document page for good.
-            g_boWorkingOnExistingMergeDocPgInsteadOfNewPageToAdd = False
+            ' Any overflow leaves the existing merge-document page for good, once the part that
+            ' fits has been drawn on it.
 
             ' TRY TO ADD AS MUCH OF THIS BLOCK AS POSSIBLE TO CURRENT PAGE and start rest on new page
             Dim theSwitchColArea As New PageElements.TextArea(sText, g_sgOnLnXPt, g_sgOnPgYPt, g_sgLnWPt - g_sgOnLnXPt, g_sgColHPt - g_sgOnPgYPt, oFont, sgFontSize, oAlign, oTextColor)
@@ -2923,8 +2928,8 @@ Partial Public Class AS_PdfDoc
     ''' <summary>
     ''' Places the reference so it ends at column 90 of the first line. With a 30-character first
     ''' line and "II": 85 − 32 = 53, plus 5 gives 58 spaces, and 30 + 58 + 2 = 90. A first line too
-    ''' long for that gets fewer spaces or none. The rest of the NOTAM is taken from its first CR LF
-    ''' pair.
+    ''' long for that gets fewer spaces or none. The rest of the NOTAM is taken from the end of its
+    ''' first line.
     ''' </summary>
     Private Function AddFlightRelevanceRefToNOTAM(ByVal sNOTAMTextToShow As String, ByVal sFlightRelevanceRef As String) As String
         'PLACES THE FLIGHT RELEVANCE REFERENCE AT THE END OF THE FIRST LINE OF THE NOTAM
@@ -2938,8 +2943,9 @@ Partial Public Class AS_PdfDoc
             sLineBreak = vbCr
         End If
 
-        Dim sFirstLine As String = Left(sNOTAMTextToShow, InStr(sNOTAMTextToShow, sLineBreak) - 1)
-        Dim sRestOfNOTAM As String = Mid(sNOTAMTextToShow, InStr(sNOTAMTextToShow, vbCrLf))
+        Dim sFirstLine As String = sNOTAMTextToShow
+        If sLineBreak <> "" Then sFirstLine = Left(sNOTAMTextToShow, InStr(sNOTAMTextToShow, sLineBreak) - 1)
+        Dim sRestOfNOTAM As String = Mid(sNOTAMTextToShow, Len(sFirstLine) + 1)
         sFlightRelevanceRef = ArabicToRomanFlightRelevanceRef(sFlightRelevanceRef)
         Dim iPadding As Integer = 85 - (Len(sFirstLine) + Len(sFlightRelevanceRef))
         Dim sb As New System.Text.StringBuilder
