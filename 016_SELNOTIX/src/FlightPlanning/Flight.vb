@@ -62,6 +62,7 @@ Public Class Flight
             Me.c_sATCFL = CStr(dr.Item("ATCFL"))
             Me.c_sSTD = CStr(dr.Item("SchTimeDep"))
             Me.c_sFlightLogID = CStr(dr.Item("FlightLogID"))
+            Me.c_iFlightIDInt = iFlightIDInt
         End If
     End Sub
 
@@ -254,19 +255,21 @@ Public Class Flight
         ' Three markers are collapsed before two: four breaks become two markers and then one,
         ' e.g. "A{vbcrlf}{vbcrlf}{vbcrlf}{vbcrlf}B" gives "A{vbcrlf}B".
         sSourceText = sSourceText.Replace("{vbcrlf}{vbcrlf}{vbcrlf}", "{vbcrlf}")
-        sSourceText = sSourceText.Replace("{vbcrlf}{vbcrlf}", "{vbcrlf}")
+        Do While sSourceText.Contains("{vbcrlf}{vbcrlf}")
+            sSourceText = sSourceText.Replace("{vbcrlf}{vbcrlf}", "{vbcrlf}")
+        Loop
         sSourceText = sSourceText.Replace("{vbcrlf}", vbCrLf)
         sSourceText = sSourceText.Replace(Chr(2), "")
         sRetVal = sSourceText
-        If Asc(Microsoft.VisualBasic.Left(sRetVal, 1)) = 10 Then
-            sRetVal = sRetVal.Substring(1)
+        If Microsoft.VisualBasic.Left(sRetVal, 2) = vbCrLf Then
+            sRetVal = sRetVal.Substring(2)
         End If
         ' After the swap a line end is the pair CR LF, so two characters are cut to drop the whole
         ' break.
-        If Asc(Microsoft.VisualBasic.Right(sRetVal, 1)) = 10 Then
+        If Microsoft.VisualBasic.Right(sRetVal, 1) = vbLf Then
             sRetVal = sRetVal.Substring(0, sRetVal.Length - 2)
         End If
-        sRetVal.Substring(0, 1)
+        Microsoft.VisualBasic.Left(sRetVal, 1)
         Microsoft.VisualBasic.Right(sRetVal, 1)
         Return sRetVal
     End Function
@@ -366,14 +369,14 @@ Public Class Flight
     Public ReadOnly Property WXSearchNote() As String
         Get
             Return "(WX search performed " _
-            & Format(Now(), "yyyy-MM-dd HH:mm:ss") & " Z, for METAR, TAF, LONG TAF and SIGMET.)"
+            & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " Z, for METAR, TAF, LONG TAF and SIGMET.)"
         End Get
     End Property
 
     Public ReadOnly Property NOTAMSearchNote() As String
         Get
             Dim sRetVal As String = "(NOTAM search performed " &
-                Format(Now(), "yyyy-MM-dd HH:mm:ss") & " Z." & vbCrLf &
+                Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " Z." & vbCrLf &
                 "Searched for NOTAMs with validity within the time period" _
                 & " STD + 12 hours." & vbCrLf
             ' The flight-level sentence is left out when FIR NOTAMs are hidden.
