@@ -19,7 +19,9 @@ Public Class GraphicsDimensioner : Implements IDisposable
             ' Setting the path opens the file at once, so a missing or unreadable image throws
             ' here. Pixel size and DPI are cached so that the scale calculation needs no further
             ' file access.
-            c_bmpS = New Bitmap(_sSourceFilePath)
+            Dim bmpNew As New Bitmap(_sSourceFilePath)
+            c_bmpS?.Dispose()
+            c_bmpS = bmpNew
             c_sgS_hPx = c_bmpS.Height
             c_sgS_HorRes = c_bmpS.HorizontalResolution
             c_sgS_wPx = c_bmpS.Width
