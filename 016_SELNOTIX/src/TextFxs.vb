@@ -49,8 +49,8 @@ Public Class TextFxs
         End If
         slsFlightLogNames.Add(sFlightLogName)
         slsSTDs.Add(sSTD)
-        ' Called with the default options, since any prefix has already been removed above.
-        slsLabels = TextFxs.GetFlightsLabels(slsFlightLogNames, slsSTDs)
+        ' The ICAO prefix option is left at its default, since any prefix has already been removed above.
+        slsLabels = TextFxs.GetFlightsLabels(slsFlightLogNames, slsSTDs, boUseBulletPrefix)
         If slsLabels.Count = 1 Then
             sLabel = CStr(slsLabels.Item(0))
         Else
@@ -236,18 +236,18 @@ Public Class TextFxs
         ' included. Nothing is returned when no value is found.
         If InStr(sLink, "?") > 0 And InStr(sLink, sQueryStringName) > 0 Then
             Dim sLinksQueryStringOnly As String = Mid(sLink, InStr(sLink, "?") + 1)
-            ' With a single pair, the text after its first "=" is returned without checking the
-            ' pair's name.
+            ' With a single pair, the text after its first "=" is returned when the pair has the
+            ' name.
             If InStr(sLinksQueryStringOnly, "&") > 0 Then     '  i.e. there is more than one QueryStringValue
                 Dim v As Array = Split(sLinksQueryStringOnly, "&")
                 Dim sQSV As String
                 For Each sQSV In v
-                    If InStr(sQSV, sQueryStringName & "=") > 0 Then
+                    If InStr(sQSV, sQueryStringName & "=") = 1 Then
                         sQueryStringValue = Mid(sQSV, InStr(sQSV, "=") + 1)
                         Exit For
                     End If
                 Next
-            Else
+            ElseIf InStr(sLinksQueryStringOnly, sQueryStringName & "=") = 1 Then
                 sQueryStringValue = Mid(sLinksQueryStringOnly, InStr(sLinksQueryStringOnly, "=") + 1)
             End If
         End If
@@ -265,16 +265,17 @@ Public Class TextFxs
 
                 Dim v As Array = Split(sLinksQueryStringOnly, "&")
                 Dim sQSV As String
+                Dim iPairStart As Integer = iPosition + 1
 
                 For Each sQSV In v
-                    If InStr(sQSV, sQueryStringName & "=") > 0 Then
+                    If InStr(sQSV, sQueryStringName & "=") = 1 Then
 
-                        ' The position comes from the first occurrence of the name anywhere in the
-                        ' whole link, and the kept prefix runs through its "=". For
+                        ' The position comes from where the matching pair starts in the
+                        ' link, and the kept prefix runs through its "=". For
                         ' "p.aspx?a=1&id=5&b=2" with name "id" and value "9": position 12 + 2 =
                         ' 14, prefix "p.aspx?a=1&id=", tail from 16 is "&b=2", giving
                         ' "p.aspx?a=1&id=9&b=2".
-                        Dim iStartPosition As Integer = InStr(sLink, sQueryStringName) + Len(sQueryStringName)
+                        Dim iStartPosition As Integer = iPairStart + Len(sQueryStringName)
                         Dim sLinkUpToAndAfterQueryStringName As String = Left(sLink, iStartPosition)
                         Dim sExistingQueryStringValue As String = Mid(sQSV, InStr(sQSV, "=") + 1)
                         Dim sLinkAfterExistingQSV As String = Mid(sLink, Len(sLinkUpToAndAfterQueryStringName) + Len(sExistingQueryStringValue) + 1)
@@ -282,11 +283,14 @@ Public Class TextFxs
 
                         Exit For
                     End If
+                    iPairStart += Len(sQSV) + 1
                 Next
-            Else
-                ' With a single pair, the query string is rebuilt as path?name=value, whatever
-                ' that pair was called.
+            ElseIf InStr(sLinksQueryStringOnly, sQueryStringName & "=") = 1 Then
+                ' With a single pair that starts with the name, the query string is rebuilt as
+                ' path?name=value; otherwise the link is kept.
                 sLinkWithAmendment = sLinksPath & "?" & sQueryStringName & "=" & sReplacementValue
+            Else
+                sLinkWithAmendment = sLink
             End If
         Else
             sLinkWithAmendment = sLink
