@@ -281,6 +281,8 @@ Public Class ZALDEDORToPdf_Creator
                 sAllowPrint = "0"
             End If
         End If
+        Dim sAllowEdit As String = If(htAllParams("sAllowEdit") IsNot Nothing AndAlso htAllParams("sAllowEdit").ToString() = "0", "0", "1")
+        Dim sAllowCopy As String = If(htAllParams("sAllowCopy") IsNot Nothing AndAlso htAllParams("sAllowCopy").ToString() = "0", "0", "1")
         Dim sAddWatermark As String = "0"
         If Not IsNothing(htAllParams("sAddWatermark")) Then
             If htAllParams("sAddWatermark").ToString() = "1" Then
@@ -291,7 +293,7 @@ Public Class ZALDEDORToPdf_Creator
         Select Case pt
             Case enPdfTypes.GeneralPPSTextFormatText, enPdfTypes.PPSFlightLog
                 Try
-                    Dim pdf2file As New ZALDEDORToPdf(htAllParams("sPdfFileName").ToString(), sPPSDir, sAllowPrint, "1", "1", sAddWatermark)
+                    Dim pdf2file As New ZALDEDORToPdf(htAllParams("sPdfFileName").ToString(), sPPSDir, sAllowPrint, sAllowEdit, sAllowCopy, sAddWatermark)
                     sRes = pdf2file.CreatePdfFile(htAllParams, sTargetDir)
 
                 Catch ex As Exception
