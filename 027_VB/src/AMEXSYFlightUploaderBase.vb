@@ -87,14 +87,10 @@ Public Class AMEXSYFlightUploaderBase
             Else
                 Dim errMsg As String = ""
                 ' ValidateATCADDR strips invalid addresses from FPL.ATCAddr in place. A non-empty
-                ' message stops the upload here, even though the rest of the list was kept.
+                ' message is kept for the result and the upload goes on with the rest of the list.
                 errMsg = ValidateATCADDR(FPL)
                 If errMsg <> "" Then
-                    result.Result = CBUploadResult.Failure
-                    result.ResultHeader = "Error filing via AMEXSY"
                     result.ResultMessage = errMsg
-                    result.ErrorDescription = errMsg
-                    Return result
                 End If
 
                 ' ATCAddr now holds only valid addresses, so this rejects an all-invalid or empty
@@ -127,7 +123,7 @@ Public Class AMEXSYFlightUploaderBase
                     result.FPLId = UploadFPLResult.FPLId
                     result.Result = CBUploadResult.Success
                     result.ResultHeader = "Filed via AMEXSY"
-                    result.ResultMessage = UploadFPLResult.FPLMessage
+                    result.ResultMessage = If(String.IsNullOrEmpty(result.ResultMessage), UploadFPLResult.FPLMessage, result.ResultMessage & " " & UploadFPLResult.FPLMessage)
                 End If
             End Using
 

@@ -157,7 +157,7 @@ Namespace FlightUpload
         End Sub
 
         ' J5: the ATC flight plan of the calculated flight is filed through AMEXSY to the EUROCONTROL validation
-        ' address; addresses that are not eight letters stop the filing, and a flight without a callsign is refused.
+        ' address; addresses that are not eight letters are left out of the filing, and a flight without a callsign is refused.
         <Fact>
         Public Sub J5_TheFlightPlanIsFiledThroughAMEXSY()
             Dim spec = ComputedFlight.Flight()
@@ -178,8 +178,9 @@ Namespace FlightUpload
             Dim addresses = AMEXSYFlightUploaderBase.CreateTestAdressCollection()
             addresses.Add(New SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses.EAFTNAddress("EDDF12"))
             result = uploader.UploadAMEXSYFlight(log, addresses)
-            Assert.Equal(CBUploadResult.Failure, result.Result)
+            Assert.Equal(CBUploadResult.Success, result.Result)
             Assert.Contains("EDDF12", result.ResultMessage)
+            Assert.Equal("EUCHZMFV", Records("amexsy_flightplans").Last().Split(";"c)(7))
             spec.ATCCallsign = ""
             Assert.Equal("ATCCallsign is missing from the FlightSpec", uploader.UploadAMEXSYFlight(log, addresses).ResultMessage)
         End Sub
