@@ -210,10 +210,10 @@ Public Class PPS8AMEXSYFlightUploader : Inherits AMEXSYFlightUploaderBase
             FPL.ATCRoute = flightSpec.FlightRules.FormatATCRoute(route)
 
             FPL.ATCInfo = flightSpec.FlightRules.FormatOtherInfo(flog)
-            FPL.RouteKey = flightSpec.FlightRoute.RouteKey
+            If flightSpec.FlightRoute IsNot Nothing Then FPL.RouteKey = flightSpec.FlightRoute.RouteKey
             FPL.AutoMan = flightSpec.AutoManual
             'Make it easy to see what route was used for the filing.
-            If Not (flightSpec.FlightRoute Is Nothing Or flightSpec.FlightRoute.RouteName Is Nothing) Then
+            If Not (flightSpec.FlightRoute Is Nothing OrElse flightSpec.FlightRoute.RouteName Is Nothing) Then
                 If TypeOf (flightSpec.FlightRoute) Is ECompanyFlightRoute Then
                     Dim comproute As ECompanyFlightRoute = DirectCast(flightSpec.FlightRoute, ECompanyFlightRoute)
                     ' Route name padded to 10 characters, followed directly by type and variant. A
