@@ -142,14 +142,16 @@ Namespace VB.SelnoTix.Foundation.ASCBDocumentUploader
             Dim wholePartsCount As Integer = CInt(fileInfo.Length) \ partSize
             Dim lastPartLength As Integer = CInt(fileInfo.Length Mod partSize)
 
-            Dim fileStream = File.Open(m_UploadInfo.FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Using fileStream = File.Open(m_UploadInfo.FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             Dim buffer(partSize - 1) As Byte
             Dim uploadedLength As Integer
             For i = 1 To wholePartsCount
                fileStream.Read(buffer, 0, buffer.Length)
                uploadedLength += buffer.Length
                ' Parts go out in file order, all under the same Guid.
-               UploadDocumentPart(m_UploadInfo.Guid, Convert.ToBase64String(buffer))
+               If Not UploadDocumentPart(m_UploadInfo.Guid, Convert.ToBase64String(buffer)) Then
+                  Throw New ASCBDocumentUploaderException("A document part did not upload to the server")
+               End If
             Next
 
             'Upload last part
@@ -158,9 +160,12 @@ Namespace VB.SelnoTix.Foundation.ASCBDocumentUploader
                ReDim buffer(lastPartLength - 1)
                fileStream.Read(buffer, 0, buffer.Length)
                uploadedLength += lastPartLength
-               UploadDocumentPart(m_UploadInfo.Guid, Convert.ToBase64String(buffer))
+               If Not UploadDocumentPart(m_UploadInfo.Guid, Convert.ToBase64String(buffer)) Then
+                  Throw New ASCBDocumentUploaderException("A document part did not upload to the server")
+               End If
             End If
             fileStream.Close()
+            End Using
 
             If Not AssembleUploadedDocument(m_UploadInfo) Then
                DocumentUploadSucceeded = False
