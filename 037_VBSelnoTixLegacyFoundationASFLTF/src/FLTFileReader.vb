@@ -860,7 +860,7 @@ Public Class FLTFileReader
                 End If
 
                 If LINE.StartsWith("EROPS;") Then
-                    FLTFileReturn.IsEropsEtops = GetValueFromFLTLine("EROPS;", LINE)
+                    FLTFileReturn.EROPS = GetValueFromFLTLine("EROPS;", LINE)
                     GoTo endwhile
                 End If
 
@@ -1392,12 +1392,12 @@ Public Class FLTFileReader
                 End If
 
                 If LINE.StartsWith("CREWIDNUMBERS;") Then
-                    FLTFileReturn.CrewIdNumbers = GetValueFromFLTLine("CREWIDNUMBERS", LINE)
+                    FLTFileReturn.CrewIdNumbers = GetValueFromFLTLine("CREWIDNUMBERS;", LINE)
                     GoTo endwhile
                 End If
 
                 If LINE.StartsWith("CREWROLES;") Then
-                    FLTFileReturn.CrewRoles = GetValueFromFLTLine("CREWROLES", LINE)
+                    FLTFileReturn.CrewRoles = GetValueFromFLTLine("CREWROLES;", LINE)
                     GoTo endwhile
                 End If
 
