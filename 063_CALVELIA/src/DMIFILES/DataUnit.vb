@@ -94,7 +94,7 @@ Public Class DataUnit
 
             If position = ElementsNotWithinTheLevel Then
                 CALVELIA.SELNOTIX.ErrorClient.SendError(CALVELIA.SELNOTIX.ErrorMediaType.Log, " GALVELOR - Grb2dmiConverter ", ControlChars.CrLf + " Illegal parameter or level in the source file " + "Parameter: " + Me.element.ToString + " Level: " + Me.level.ToString, "N/A")
-                FindUnitPositionWithinOneAreaUnits = 999
+                Return 999
             Else
                 unitsAmountInPreviousLevels += position
             End If
