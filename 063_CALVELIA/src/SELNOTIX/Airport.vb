@@ -83,18 +83,22 @@ Public Class Airport
         cmd.Connection = cn
         cmd.CommandText = "SELECT IATA, NAME, VAR, ELEV, RUNW, LAT, LON FROM APTUPD WHERE ICAO=@ICAO"
         cmd.Parameters.AddWithValue("@ICAO", If(Icao, ""))
-        Dim dr As System.Data.SqlClient.SqlDataReader = cmd.ExecuteReader()
-        If dr.Read() = True Then
-            CIata = dr.GetString(0)
-            CName = dr.GetString(1)
-            CVar = dr.GetInt32(2)
-            CElev = dr.GetInt32(3)
-            CRunw = dr.GetInt32(4)
-            CLat = dr.GetDouble(5)
-            CLon = dr.GetDouble(6)
-        End If
-        dr.Close()
-        cn.Close()
+        Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
+        Try
+            dr = cmd.ExecuteReader()
+            If dr.Read() = True Then
+                CIata = dr.GetString(0)
+                CName = dr.GetString(1)
+                CVar = dr.GetInt32(2)
+                CElev = dr.GetInt32(3)
+                CRunw = dr.GetInt32(4)
+                CLat = dr.GetDouble(5)
+                CLon = dr.GetDouble(6)
+            End If
+        Finally
+            If dr IsNot Nothing Then dr.Close()
+            cn.Close()
+        End Try
     End Sub
 
 #End Region
