@@ -12,18 +12,22 @@ Namespace SELNOTIX
         Public Shared Function ReadTextFile2(ByVal Fullpath As String) As String
             Dim CompleteText As New StringBuilder
             Dim s As String
+            Dim sr As StreamReader = Nothing
             Try
-                Dim sr As StreamReader = File.OpenText(Fullpath)
+                sr = File.OpenText(Fullpath)
                 Do
                     s = sr.ReadLine()
+                    If s Is Nothing Then Exit Do
                     CompleteText.Append(s)
                     CompleteText.Append(vbCrLf)
                 Loop Until s Is Nothing
                 sr.Close()
                 Return CompleteText.ToString()
 
-            Catch
+            Catch ex As Exception When TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is DirectoryNotFoundException
                 Throw (New FileNotFoundException("The file " + Fullpath + " was not found"))
+            Finally
+                If sr IsNot Nothing Then sr.Close()
             End Try
         End Function
         Public Shared Function ReadFileFromDisk(ByVal FilePath As String) As Byte()
@@ -60,7 +64,7 @@ Namespace SELNOTIX
             Dim conn As ADODB.Connection = DataBase.ADODBSqlConnection(db)
             Dim rs As New ADODB.Recordset
             SaveFileToDatabase = Nothing
-            MsgBox("Select * from " & TableName & " WHERE FILEID='" & Replace(FileID, "'", "''") & "'")
+            System.Diagnostics.Debug.WriteLine("Select * from " & TableName & " WHERE FILEID='" & Replace(FileID, "'", "''") & "'")
             rs.Open("Select * from " & TableName & " WHERE FILEID='" & Replace(FileID, "'", "''") & "'", conn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.EOF Then
                 rs.AddNew()
@@ -70,6 +74,7 @@ Namespace SELNOTIX
             rs.Fields("FILEDATA").AppendChunk(b)
             rs.Update()
             rs.Close()
+            conn.Close()
         End Function
         Public Shared Function ReadBinFileAsString(ByVal FilePath As String) As String
             Dim br As BinaryReader = Nothing
@@ -99,8 +104,9 @@ Namespace SELNOTIX
         End Enum
 
         Public Shared Function ReadTextFile(ByVal filename As String) As String
-            Dim s As New StreamReader(filename, System.Text.Encoding.Default)
-            Return s.ReadToEnd()
+            Using s As New StreamReader(filename, System.Text.Encoding.Default)
+                Return s.ReadToEnd()
+            End Using
         End Function
         Public Shared Function SaveTextFile(ByVal filename As String, ByVal FileContent As String, ByVal Type As SaveType)
             Dim s As StreamWriter
@@ -144,12 +150,14 @@ Namespace SELNOTIX
             Dim iStream As Byte() = Convert.ConvertStreamToByteBuffer(s)
             FileIO.IOWriteBuffer(FilePath, iStream)
             s.Close()
+            Return True
         End Function
 
         Public Shared Function IOWriteBuffer(ByVal FilePath As String, ByVal b() As Byte) As Boolean
             Dim outStream As System.IO.FileStream = New FileStream(FilePath, FileMode.Create)
             outStream.Write(b, 0, b.Length)
             outStream.Close()
+            Return True
         End Function
 
         Public Shared Function DBReadBuffer(ByRef FileInfo As FileInfoClass) As Byte()
@@ -187,7 +195,9 @@ Namespace SELNOTIX
             conn.Open()
             Dim rs As New ADODB.Recordset
             rs = conn.Execute("SELECT FILEDATA FROM files WHERE FILEID='" & Replace(fileid, "'", "''") & "'")
-            DBReadBuffer = rs.Fields("FILEDATA").GetChunk(rs.Fields("FILEDATA").ActualSize)
+            If Not rs.EOF Then
+                DBReadBuffer = rs.Fields("FILEDATA").GetChunk(rs.Fields("FILEDATA").ActualSize)
+            End If
             rs.Close()
             conn.Close()
         End Function
@@ -220,6 +230,7 @@ Namespace SELNOTIX
             rs.Fields("FileCompressionType").Value = FileInfo.FileCompressionType
             rs.Update()
             rs.Close()
+            conn.Close()
             Return True
         End Function
         Public Shared Function DBWriteBuffer(ByVal b() As Byte, ByVal FileId As String, ByVal Description As String) As Boolean
@@ -228,7 +239,7 @@ Namespace SELNOTIX
             Return FileIO.DBWriteBuffer(b, fileinfo)
         End Function
         Public Shared Function DBWriteStream(ByVal s As String, ByVal FileInfo As FileInfoClass) As Boolean
-            Return FileIO.DBWriteStream(s, FileInfo)
+            Return FileIO.DBWriteBuffer(System.Text.Encoding.Default.GetBytes(s), FileInfo)
         End Function
 
         Public Shared Function DBWriteStream(ByVal s As System.IO.Stream, ByVal FileId As String, ByVal Description As String) As Boolean
@@ -556,7 +567,7 @@ Public Class Calculator
             Dim drift As Double = distance * windSpeed / groundSpeed
 
             'calculate geometrically. (se cosinus-regeln).
-            calvelia = Math.Acos(Math.Cos(distance) * Math.Cos(drift) + Math.Sin(distance) * Math.Sin(drift) * Math.Cos(gamma))
+            calvelia = Math.Acos(Math.Cos(distance / 3437.7467707849396) * Math.Cos(drift / 3437.7467707849396) + Math.Sin(distance / 3437.7467707849396) * Math.Sin(drift / 3437.7467707849396) * Math.Cos(gamma))
 
         Catch e As Exception
             Throw (e)
