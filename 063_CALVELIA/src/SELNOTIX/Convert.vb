@@ -6,7 +6,7 @@ Public Class Convert
 
         ' Only seekable streams are rewound, so the whole content is copied. A non-seekable stream
         ' is read from its current position.
-        If theStream.Position > 0 And theStream.CanSeek = True Then
+        If theStream.CanSeek = True AndAlso theStream.Position > 0 Then
             theStream.Position = 0
         End If
 
