@@ -11,6 +11,7 @@ namespace ADODB
 {
     public enum CursorTypeEnum { adOpenUnspecified = -1, adOpenForwardOnly = 0, adOpenKeyset = 1, adOpenDynamic = 2, adOpenStatic = 3 }
     public enum LockTypeEnum { adLockUnspecified = -1, adLockReadOnly = 1, adLockPessimistic = 2, adLockOptimistic = 3, adLockBatchOptimistic = 4 }
+    public enum ObjectStateEnum { adStateClosed = 0, adStateOpen = 1 }
 
     public class Property
     {
@@ -64,6 +65,7 @@ namespace ADODB
         private SqlDataAdapter _adapter;
         private DataTable _table;
         private int _position;
+        private bool _open;
         /// <summary>Fields of the current row that AppendChunk has written since the row was reached: the first call replaces the value.</summary>
         internal readonly HashSet<string> Appended = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
 
@@ -75,7 +77,10 @@ namespace ADODB
             _adapter.FillSchema(_table, SchemaType.Source);
             _adapter.Fill(_table);
             _position = 0;
+            _open = true;
         }
+
+        public int State => (int)(_open ? ObjectStateEnum.adStateOpen : ObjectStateEnum.adStateClosed);
 
         public bool EOF => _table == null || _position >= _table.Rows.Count;
         public bool BOF => _table == null || _table.Rows.Count == 0;
@@ -90,7 +95,7 @@ namespace ADODB
         }
 
         public void Update() { _adapter.Update(_table); Appended.Clear(); }
-        public void Close() { _table = null; _adapter?.Dispose(); }
+        public void Close() { _table = null; _adapter?.Dispose(); _open = false; }
     }
 
     public class Fields

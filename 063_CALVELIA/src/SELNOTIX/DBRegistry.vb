@@ -30,7 +30,7 @@ Public Class DBRegistry
             Throw ex
 
         Finally
-            rs.Close()
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             ' Luk databaseforbindelse
             cn.Close()
         End Try
@@ -53,7 +53,7 @@ Public Class DBRegistry
             Throw ex
 
         Finally
-            rs.Close()
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
             ' Luk databaseforbindelse
             cn.Close()
         End Try
