@@ -123,10 +123,18 @@ Public Class DataBase
             Case DataBases.ftplog
                 cn.Properties("Data Source").Value = My.Settings.DataBaseServer
                 cn.Properties("Initial Catalog").Value = "FTPLOG"
+            Case DataBases.Fax
+                cn.Properties("Data Source").Value = My.Settings.DataBaseServer
+                cn.Properties("Initial Catalog").Value = "FAX"
         End Select
 
-        cn.Properties("User ID").Value = "SQLUSER"
-        cn.Properties("Password").Value = "<db-password>"
+        If DataBase = DataBases.Fax Then
+            cn.Properties("User ID").Value = "FAXUSER"
+            cn.Properties("Password").Value = "<fax-db-password>"
+        Else
+            cn.Properties("User ID").Value = "SQLUSER"
+            cn.Properties("Password").Value = "<db-password>"
+        End If
 
         cn.Open()
         Return cn
@@ -138,6 +146,8 @@ Public Class DataBase
     Public Shared Sub OutputDbBLOB(ByVal eASDatabase As DataBases, ByVal sSQLTableName As String, ByVal sSQLBLOBFieldName As String, ByVal sSQLWhereClause As String, Optional ByVal eOutputTo As OutputType = OutputType.Http, Optional ByVal sDestFilePath As String = "", Optional ByVal sContentType As String = "Pdf", Optional ByVal iBUFFER_LENGTH As Integer = 32768)
 
         Dim cn As SqlConnection = SqlConnection(eASDatabase)
+        Dim destStream As FileStream = Nothing
+        Try
 
         ' Initialize command object.
         Dim sqlcmd As New SqlCommand
@@ -187,7 +197,6 @@ Public Class DataBase
         imgSize = imageCommand.Parameters.Add("@Size", SqlDbType.Int)
 
         'Hvis det skal streames til en fil så opret fileStreamObjektet
-        Dim destStream As FileStream
         If eOutputTo = OutputType.File Then
             destStream = New FileStream(sDestFilePath, FileMode.Create, FileAccess.Write)
         End If
@@ -242,11 +251,13 @@ Public Class DataBase
 
         Loop While iOffset < lngth.Value
 
+        Finally
         'For filer som soletså luk stream
-        If eOutputTo = OutputType.File Then destStream.Close()
+        If destStream IsNot Nothing Then destStream.Close()
 
         ' Luk databaseforbindelse
         cn.Close()
+        End Try
 
     End Sub
 
