@@ -36,9 +36,9 @@ Public Class FileInfoClass
 
     Public Property FileInfoString() As String
         Get
-            ' FileName is appended without the "| |" replacement, so a "| |" inside it shifts
-            ' every later field when read back.
-            Dim s As New System.Text.StringBuilder(FileName)
+            ' FileName gets the same "| |" replacement as the other fields, so it cannot shift
+            ' later fields when read back.
+            Dim s As New System.Text.StringBuilder(Replace(FileName, "| |", "|_|"))
             s.Append("| |")
             ' Replacing "| |" with "|_|" keeps Split from finding separators inside a field. The
             ' reverse replacement never happens on read.
