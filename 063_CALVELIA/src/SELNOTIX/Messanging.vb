@@ -50,14 +50,16 @@ Public Class Messanging
 
         Try
             'create the connection to the database
-            Dim cn As SqlConnection = CALVELIA.SELNOTIX.DataBase.SqlConnection(DataBases.sms)
+            Using cn As SqlConnection = CALVELIA.SELNOTIX.DataBase.SqlConnection(DataBases.sms)
             'Create sql objekt
-            Dim cmd As New SqlCommand("INSERT INTO SMS_MESSAGE ([USER],NUMBER,MESSAGE,SENT) VALUES ('AS-TECH-SUP',@NUMBER,@MESSAGE,0)", cn)
+            Using cmd As New SqlCommand("INSERT INTO SMS_MESSAGE ([USER],NUMBER,MESSAGE,SENT) VALUES ('AS-TECH-SUP',@NUMBER,@MESSAGE,0)", cn)
             cmd.Parameters.AddWithValue("@NUMBER", If(PhoneNumber, ""))
             cmd.Parameters.AddWithValue("@MESSAGE", If(Text, ""))
 
             'run the query
             cmd.ExecuteNonQuery()
+            End Using
+            End Using
 
         Catch ex As Exception
             Select Case Safe
