@@ -11,19 +11,21 @@ Public Class Registry
     Public Shared Function RegValueProxyEnable() As String
 
 
-        ' OpenSubKey returns Nothing for a missing key, so any absent level makes the chain throw
+        ' OpenSubKey returns Nothing for a missing key, so any absent level makes the lookup throw
         ' a NullReferenceException.
-        Dim Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Internet Settings")
-        ' A missing value falls back to 0, which comes back as the string "0".
-        Return Reg.GetValue("ProxyEnable", 0)
+        Using Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Internet Settings")
+            ' A missing value falls back to 0, which comes back as the string "0".
+            Return Reg.GetValue("ProxyEnable", 0)
+        End Using
 
     End Function
 
     Public Shared Function RegValueProxyServer() As String
 
 
-        Dim Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Internet Settings")
-        Return Reg.GetValue("ProxyServer", 0)
+        Using Reg As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Internet Settings")
+            Return Reg.GetValue("ProxyServer", 0)
+        End Using
 
     End Function
 
