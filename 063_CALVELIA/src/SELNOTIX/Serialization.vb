@@ -28,8 +28,11 @@ Public Class Serialization
         Dim formatter As New SoapFormatter
         Dim st As FileStream = New FileStream(FileName, FileMode.Create, FileAccess.Write)
 
-        formatter.Serialize(st, ObjectToSave)
-        st.Close()
+        Try
+            formatter.Serialize(st, ObjectToSave)
+        Finally
+            st.Close()
+        End Try
     End Sub
 
     Public Shared Function LoadObjectFromFile(ByVal FileName As String) As Object
@@ -37,7 +40,11 @@ Public Class Serialization
         Dim formatter As New SoapFormatter
         Dim st As FileStream = New FileStream(FileName, FileMode.Open, FileAccess.Read)
 
-        Return formatter.Deserialize(st)
+        Try
+            Return formatter.Deserialize(st)
+        Finally
+            st.Close()
+        End Try
     End Function
 
     Public Shared Sub SaveObjectToDatabase(ByVal ObjectToSave As Object, ByVal APPNAME As String, ByVal OBJECTNAME As String)
@@ -64,9 +71,11 @@ Public Class Serialization
         cmd.Parameters.Add("@OBJECTNAME", _
             SqlDbType.VarChar, 100).Value = OBJECTNAME
 
-        cmd.ExecuteNonQuery()
-
-        cn.Close()
+        Try
+            cmd.ExecuteNonQuery()
+        Finally
+            cn.Close()
+        End Try
 
     End Sub
 
@@ -76,16 +85,22 @@ Public Class Serialization
         Dim cn As System.Data.SqlClient.SqlConnection
         cn = DataBase.SqlConnection(DataBases.selnotix)
 
-        ' Load data
-        Dim sqlcmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 OBJECT FROM OBJECTDB WHERE APPNAME=@APPNAME AND OBJECTNAME=@OBJECTNAME", cn)
-        sqlcmd.Parameters.AddWithValue("@APPNAME", If(AppName, ""))
-        sqlcmd.Parameters.AddWithValue("@OBJECTNAME", If(ObjectName, ""))
-        Dim dr As System.Data.SqlClient.SqlDataReader = sqlcmd.ExecuteReader()
-        ' Jump to first (and only) record
-        dr.Read()
-
+        Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
         Dim mydata As Byte()
-        mydata = dr("OBJECT")
+        Try
+            ' Load data
+            Dim sqlcmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 OBJECT FROM OBJECTDB WHERE APPNAME=@APPNAME AND OBJECTNAME=@OBJECTNAME", cn)
+            sqlcmd.Parameters.AddWithValue("@APPNAME", If(AppName, ""))
+            sqlcmd.Parameters.AddWithValue("@OBJECTNAME", If(ObjectName, ""))
+            dr = sqlcmd.ExecuteReader()
+            ' Jump to first (and only) record
+            dr.Read()
+
+            mydata = dr("OBJECT")
+        Finally
+            If dr IsNot Nothing Then dr.Close()
+            cn.Close()
+        End Try
 
         Dim st As New MemoryStream
         st.Write(mydata, 0, mydata.Length)
