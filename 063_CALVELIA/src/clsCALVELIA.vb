@@ -37,11 +37,13 @@ Public Class CALVELIAController
     End Function
 
     Public Function CalculateCALVELIA(ByRef segments As List(Of clsCALVELIA)) As Boolean
+        Dim timedOut As Boolean = False
         Try
             ' use this mutex to force serialization of critical code, so that only
             ' one instance of the application accesses the same code
             ' at the same time.
-            mut.WaitOne(pMutexTimeout)
+            timedOut = Not mut.WaitOne(pMutexTimeout)
+            If timedOut Then Return False
 
             Dim fileNames As List(Of String)
             Dim dtg As List(Of String)
@@ -62,9 +64,11 @@ Public Class CALVELIAController
         Catch
             Return False
         Finally
-            Service.CloseFS()
-            ' release mutex for others to use
-            mut.ReleaseMutex()
+            If Not timedOut Then
+                Service.CloseFS()
+                ' release mutex for others to use
+                mut.ReleaseMutex()
+            End If
         End Try
     End Function
 
@@ -226,9 +230,9 @@ Public Class FcstPointWind
         Dim Fraction As Integer
         ' Whole ten-minute steps since the earlier file's forecast hour, read from characters 6-7
         ' of its name. At 14:35 with hour 12, (2*60+35)/10 = 15.5, and assigning to Integer rounds
-        ' half to even, giving 16. The hour difference is taken without a date, so it is only
-        ' right within one day.
-        Fraction = ((_currentDT.Hour - MinFcstT) * 60 + _currentDT.Minute) / 10
+        ' half to even, giving 16. The hour difference wraps past midnight, so the file is
+        ' assumed to be less than a day older than the segment time.
+        Fraction = ((((_currentDT.Hour - MinFcstT) + 24) Mod 24) * 60 + _currentDT.Minute) / 10
 
         ' INTERPOLATE WIND - direction
         _windDir = InterpolateWindDir(wdws1.wd_data, wdws2.wd_data, Fraction, NUMBER_OF_FRACTIONS)
