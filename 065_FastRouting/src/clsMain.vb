@@ -156,11 +156,11 @@ Public Class clsMain
         Try
             Application.DoEvents()
             Dim frm As frmMain = CType(MainForm, frmMain)
-            frm.LoadForm()
             If frm Is Nothing Then
                 Application.Exit()
                 Exit Sub
             End If
+            frm.LoadForm()
             Application.DoEvents()
             frm.Start()
             Application.DoEvents()
@@ -221,12 +221,13 @@ Public Class clsMain
     End Sub
 
     Private Shared Function LoadStartupDataFromCommandLineArgs(args As String) As FastroutingMode
-        Dim mode As FastroutingMode
+        Dim mode As FastroutingMode = FastroutingMode.Normal
         ' Markers are searched in the upper-cased copy, but values are cut from the original so
         ' they keep their case. Both strings have the same length for ordinary characters, so the
         ' positions match.
         Dim strArgs As String = args.ToUpperInvariant()
         If strArgs.IndexOf("/SHOWROUTE/", StringComparison.Ordinal) >= 0 Then
+            mode = FastroutingMode.ShowRoute
             Map.ViewHandler.ShowRouteWaypoints = True
         End If
         ' The offset 9 is the length of "/ATCADEP/". The value runs to the next "/", so
