@@ -100,7 +100,7 @@ Partial Class frmAirwayInfo
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.AirwayDataGridView.AutoGenerateColumns = False
         Me.AirwayDataGridView.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.AirwayDataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Id, Me.From, Me.[To], Me.FromFIR, Me.ToFIR, Me.Min_FL, Me.Max_Fl, Me.OneWay, Me.RADString})
+        Me.AirwayDataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.Id, Me.From, Me.[To], Me.FromFIR, Me.ToFIR, Me.Min_FL, Me.Min_FL_Reverse, Me.Max_Fl, Me.OneWay, Me.RADString})
         Me.AirwayDataGridView.DataMember = "AWYTable"
         Me.AirwayDataGridView.DataSource = Me.DataSet1
         Me.AirwayDataGridView.Location = New System.Drawing.Point(6, 6)
