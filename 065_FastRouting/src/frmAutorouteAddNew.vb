@@ -43,6 +43,7 @@ Public Class frmAutorouteAddNew
         Try
             ' Runs on every way of closing, including the title-bar close button.
             CType(MainForm, frmMain).SetAutorouteViaNotVia(False)
+            RemoveHandler CType(MainForm, frmMain).AutorouteViaNotViaItemSelected, AddressOf AutorouteViaNotViaItemSelected
         Catch ex As Exception
             CatchError(ex)
         End Try
@@ -78,6 +79,7 @@ Public Class frmAutorouteAddNew
             Me.PictureBox1.Image = New Bitmap(Me.PictureBox1.Width, Me.PictureBox1.Height)
             Dim B As Graphics = Graphics.FromImage(Me.PictureBox1.Image)
             Cursors.Hand.Draw(B, New Rectangle(New Point(0, 0), Me.PictureBox1.Size))
+            B.Dispose()
 
         Catch ex As Exception
             CatchError(ex)
@@ -234,6 +236,7 @@ Public Class frmAutorouteAddNew
                         If F.DialogResult = Windows.Forms.DialogResult.OK Then
                             Res = F.Result
                         End If
+                        F.Dispose()
                     Else
                         Res = List(0)
                     End If
@@ -431,6 +434,7 @@ Public Class frmAutorouteAddNew
 
             Form.Item = Item
             Form.ShowDialog()
+            Form.Dispose()
         Catch ex As Exception
             CatchError(ex)
         End Try
