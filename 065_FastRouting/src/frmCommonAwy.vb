@@ -78,12 +78,14 @@ Public Class frmCommonAwy
 
     Public Sub FindAwy()
         Try
+            lblAwys1.Text = ""
             If txtWayp1.Text <> "" Then
-                ' Zero means the id did not resolve, and the label keeps its current text.
+                ' Zero means the id did not resolve, and the label stays empty.
                 If IsNumeric(txtWayp1Number.Text) AndAlso txtWayp1Number.Text <> 0 Then
                     lblAwys1.Text = GetNAVAwyFromNavNumber(txtWayp1Number.Text)
                 End If
             End If
+            lblAwys2.Text = ""
             If txtWayp2.Text <> "" Then
                 If IsNumeric(txtWayp2Number.Text) AndAlso txtWayp2Number.Text <> 0 Then
                     lblAwys2.Text = GetNAVAwyFromNavNumber(txtWayp2Number.Text)
@@ -145,6 +147,8 @@ Public Class frmCommonAwy
             End If
         Catch ex As Exception
             ErrorHandler.ErrorHandler.CatchError(ex)
+        Finally
+            FormSelNav.Dispose()
         End Try
     End Function
 End Class
