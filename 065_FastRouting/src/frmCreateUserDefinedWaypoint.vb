@@ -122,7 +122,7 @@ Public Class frmCreateUserDefinedWaypoint
                     If CInt(txtBox.Text) > 0 And (CInt(LatDeg.Text) >= 90 Or CInt(LatDeg.Text) <= -90) Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
-                    ElseIf CInt(txtBox.Text) > 59 Then
+                    ElseIf CInt(txtBox.Text) > 59 Or CInt(txtBox.Text) < 0 Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
                     End If
@@ -130,7 +130,7 @@ Public Class frmCreateUserDefinedWaypoint
                     If CInt(txtBox.Text) > 0 And (CInt(LatDeg.Text) >= 90 Or CInt(LatDeg.Text) <= -90) Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
-                    ElseIf CInt(txtBox.Text) > 59 Then
+                    ElseIf CInt(txtBox.Text) > 59 Or CInt(txtBox.Text) < 0 Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
                     End If
@@ -144,7 +144,7 @@ Public Class frmCreateUserDefinedWaypoint
                     If CInt(txtBox.Text) > 0 And (CInt(LonDeg.Text) >= 180 Or CInt(LonDeg.Text) <= -180) Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
-                    ElseIf CInt(txtBox.Text) > 59 Then
+                    ElseIf CInt(txtBox.Text) > 59 Or CInt(txtBox.Text) < 0 Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
                     End If
@@ -152,7 +152,7 @@ Public Class frmCreateUserDefinedWaypoint
                     If CInt(txtBox.Text) > 0 And (CInt(LonDeg.Text) >= 180 Or CInt(LonDeg.Text) <= -180) Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
-                    ElseIf CInt(txtBox.Text) > 59 Then
+                    ElseIf CInt(txtBox.Text) > 59 Or CInt(txtBox.Text) < 0 Then
                         ErrorProvider1.SetError(txtBox, "Not a valid value. Output value out of range")
                         valdationerror = False
                     End If
