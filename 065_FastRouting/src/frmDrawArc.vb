@@ -22,6 +22,7 @@ Public Class frmDrawArc
                 ErrorProvider1.SetError(txtDistance, "Input error. Value must be between 0 and 3000")
                 Exit Sub
             End If
+            ErrorProvider1.SetError(txtDistance, "")
 
             Dim dist = CSng(txtDistance.Text)
 
