@@ -13,6 +13,7 @@ Public Class frmDrawRadial
             ' Radial is checked before distance, so one click flags at most one field. The checks
             ' go empty, then numeric, then range, so CSng only gets text IsNumeric accepted. Both
             ' 0 and 360 pass.
+            ErrorProvider1.Clear()
             If txtRadial.Text = "" Then
                 ErrorProvider1.SetError(txtRadial, "Missing input. Field must have a value")
                 Exit Sub
