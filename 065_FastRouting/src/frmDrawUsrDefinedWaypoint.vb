@@ -15,6 +15,7 @@ Public Class frmDrawUsrDefinedWaypoint
     ''' </summary>
     Private Sub btnDraw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDraw.Click
         Try
+            ErrorProvider1.Clear()
             ' The checks run in this order so CType only sees text that IsNumeric accepted. Only
             ' the first failing field is flagged.
             If txtRadial.Text = "" Then
@@ -82,6 +83,7 @@ Public Class frmDrawUsrDefinedWaypoint
     ''' </summary>
     Private Sub btnCreate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCreate.Click
         Try
+            ErrorProvider1.Clear()
             If txtRadial.Text = "" Then
                 ErrorProvider1.SetError(txtRadial, "Missing input. Field must have a value")
                 Exit Sub
