@@ -78,9 +78,9 @@ Public Class frmRoutes
                 End If
                 For Each Route As clsRoute In Routes
                     For Each Item As String In KeyWords
-                        ' This is a case-insensitive substring match on the route text. A blank
-                        ' term, as in "VES,,GOLUM", matches every route.
-                        If Route.ToString.ToUpper.IndexOf(Item.ToUpper) >= 0 Then
+                        ' This is a case-insensitive substring match on the route text. Terms are
+                        ' trimmed, and a blank term, as in "VES,,GOLUM", is skipped.
+                        If Item.Trim <> "" AndAlso Route.ToString.ToUpper.IndexOf(Item.Trim.ToUpper) >= 0 Then
                             RouteList.Add(Route)
                             ' One match is enough. Leaving here keeps a route from being added
                             ' once per matching keyword.
@@ -97,16 +97,17 @@ Public Class frmRoutes
 
     Private Sub SortRouteData(ByVal RouteList As List(Of clsRoute))
         Try
-            ' Keying by RouteDistance makes Values come out shortest first. Two routes with equal
-            ' distance make Add throw, and the list box then stays empty.
-            Dim SList As New SortedList
+            ' Sorting by RouteDistance puts the shortest route first. Routes with equal
+            ' distance are all kept.
+            Dim SList As New List(Of clsRoute)
             Me.lstRoutes.Items.Clear()
             If RouteList IsNot Nothing Then
                 For Each Route As clsRoute In RouteList
-                    Call SList.Add(Route.RouteDistance, Route)
+                    Call SList.Add(Route)
                 Next
             End If
-            For Each Route As clsRoute In SList.Values
+            SList.Sort(Function(a As clsRoute, b As clsRoute) CDbl(a.RouteDistance).CompareTo(CDbl(b.RouteDistance)))
+            For Each Route As clsRoute In SList
                 Me.lstRoutes.Items.Add(Route)
             Next
         Catch ex As Exception
@@ -124,6 +125,7 @@ Public Class frmRoutes
     End Sub
 
     Private Sub btnShowDetails_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnShowDetails.Click
+        If Me.lstRoutes.SelectedItem Is Nothing Then Exit Sub
         Dim F As New frmRoute
         Try
             F.Route = DirectCast(Me.lstRoutes.SelectedItem, clsRoute)
