@@ -40,8 +40,10 @@ Public Class frmSelectFlightLevel
         Try
             ' Typing before the list is filled does nothing.
             If Not Loading Then
+                Dim Found As Boolean = False
                 For Each item As ListViewItem In ListView1.Items
                     If item.Text = "FL " & FL Then
+                        Found = True
                         item.Checked = True
                         CurrentIndex = item.Index
                         ' The string is converted to Integer on assignment.
@@ -50,7 +52,9 @@ Public Class frmSelectFlightLevel
                         item.Checked = False
                     End If
                 Next
-                cmdOk.PerformClick()
+                If Found Then
+                    cmdOk.PerformClick()
+                End If
             End If
         Catch ex As Exception
             CatchError(ex)
