@@ -55,6 +55,7 @@ Public Class frmSelectNav
             Me.Close()
         Catch ex As Exception
             CatchError(ex)
+            Me.DialogResult = System.Windows.Forms.DialogResult.None
         End Try
     End Sub
 
