@@ -12,6 +12,8 @@ Public Class frmShowActions
 			frm.ShowDialog(Me)
 		Catch ex As Exception
 			CatchError(ex)
+		Finally
+			frm.Dispose()
 		End Try
 	End Sub
 
@@ -41,7 +43,9 @@ Public Class frmShowActions
 			If Not DefaultPrinter Then
 				' Display the Print dialog.
 				printer.PrinterSettings = selectedSettings
-				printer.ShowDialog()
+				If printer.ShowDialog() <> DialogResult.OK Then
+					Exit Sub
+				End If
 				' Set the PrinterSettings property...
 				selectedSettings = printer.PrinterSettings
 
@@ -62,7 +66,11 @@ Public Class frmShowActions
 		Try
 
 			'test all
-			If e.Graphics.MeasureString(sb.ToString, New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8)).Height < e.MarginBounds.Height Then
+			Dim fitsAll As Boolean
+			Using measureFont As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8)
+				fitsAll = e.Graphics.MeasureString(sb.ToString, measureFont).Height < e.MarginBounds.Height
+			End Using
+			If fitsAll Then
 				Printing = sb
 				'all text fits on the page.
 				'print all text and end printing
@@ -100,15 +108,17 @@ Public Class frmShowActions
 			Dim i As Integer
 
 
-			For i = 0 To sb.Length - 1
-				Printing.Append(sb.Chars(i))
-				textSize = e.Graphics.MeasureString(Printing.ToString, New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8))
+			Using measureFont As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8)
+				For i = 0 To sb.Length - 1
+					Printing.Append(sb.Chars(i))
+					textSize = e.Graphics.MeasureString(Printing.ToString, measureFont)
 
-				If textSize.Height >= e.MarginBounds.Height Then
-					Printing.Remove(Printing.Length - 1, 1)
-					Exit For
-				End If
-			Next
+					If textSize.Height >= e.MarginBounds.Height Then
+						Printing.Remove(Printing.Length - 1, 1)
+						Exit For
+					End If
+				Next
+			End Using
 			' After Exit For, i is the count of characters kept: if the 120th character (i = 119)
 			' overflows, Printing keeps 119 and those 119 are removed.
 			sb.Remove(0, i)
