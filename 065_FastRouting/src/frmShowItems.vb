@@ -63,8 +63,9 @@ Public Class frmShowItems
             If Not FormLoading Then
                 ' Only checking the box opens the area-type choice.
                 If (chkRestrAreas.Checked = True) Then
-                    Dim frm As New frmShowRestrAreaTypes
-                    frm.ShowDialog(Me)
+                    Using frm As New frmShowRestrAreaTypes
+                        frm.ShowDialog(Me)
+                    End Using
                 End If
             End If
         Catch ex As Exception
