@@ -452,7 +452,9 @@ Public Class frmStartAutoRoute
         'Autoroute Ask and other windows clean up "," replacing with "/" compressing multiple "/" wich contains no identifier
         Dim avoidFir As String = FastroutingData.StartData.AvoidFIR.ToUpperInvariant.Replace(" ", "/")
         avoidFir = avoidFir.Replace(",", "/")
-        avoidFir = avoidFir.Replace("//", "/")
+        Do While avoidFir.Contains("//")
+            avoidFir = avoidFir.Replace("//", "/")
+        Loop
         avoidFir = avoidFir
 
         autorouteStartData.AvoidFIR = avoidFir
@@ -815,6 +817,8 @@ Public Class frmStartAutoRoute
             testform.ShowDialog(Me)
         Catch ex As Exception
             Call ErrorHandler.ErrorHandler.CatchError(ex)
+        Finally
+            testform.Dispose()
         End Try
     End Sub
 
