@@ -191,7 +191,7 @@ Partial Public Class FormGroupUpload
 
     Public Sub WriteInfo()
         Try
-            Dim writer As StreamWriter = IO.File.CreateText(PPS2CBSettings.AssetsDir(Nothing) & "\Group.nfo")
+            Using writer As StreamWriter = IO.File.CreateText(PPS2CBSettings.AssetsDir(Nothing) & "\Group.nfo")
             writer.Write("Time:" & Now() & ControlChars.CrLf)
             writer.Write("Workstation Description:" & PPS2CBSettings.WorkstationDescription & ControlChars.CrLf)
             writer.Write("Contact Name:" & PPS2CBSettings.ContactName & ControlChars.CrLf)
@@ -203,7 +203,7 @@ Partial Public Class FormGroupUpload
             writer.Write("PC UserName:" & System.Environment.UserName & ControlChars.CrLf)
             writer.Write("PC DomainName:" & System.Environment.UserDomainName & ControlChars.CrLf)
             writer.Write("IP:" & GetIPAddress() & ControlChars.CrLf)
-            writer.Close()
+            End Using
         Catch exc As Exception
         End Try
     End Sub
@@ -227,6 +227,10 @@ Partial Public Class FormGroupUpload
         Catch exc As Exception
         End Try
 
+        ' The parameter named success hides the field, so Me.success is needed here; any
+        ' error log clears the flag that the result balloon in Load reads.
+        If success = False Then Me.success = False
+
         Try
             ' If building the path failed, log is Nothing and this entry is silently lost.
             Dim writer As StreamWriter = File.AppendText(log.FullName)
@@ -234,9 +238,6 @@ Partial Public Class FormGroupUpload
                 writer.Write(Format(Now(), "[MM/dd/yyyy HH:mm:ss]") & " Success    " & LogText & ControlChars.CrLf)
             Else
                 writer.Write(Format(Now(), "[MM/dd/yyyy HH:mm:ss] Error      ") & LogText & ControlChars.CrLf)
-                ' The parameter named success hides the field, so Me.success is needed here; any
-                ' error log clears the flag that the result balloon in Load reads.
-                Me.success = False
             End If
             writer.Close()
         Catch exc As Exception
