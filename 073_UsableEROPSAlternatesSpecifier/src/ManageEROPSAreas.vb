@@ -155,7 +155,7 @@ Public Class ManageEROPSAreas
         Else
             btnAddNewArea.Enabled = False
             btnChangeName.Enabled = False
-            btnDeleteApt.Enabled = True
+            btnDeleteApt.Enabled = dgrApts.CurrentRow IsNot Nothing
         End If
     End Sub
     Private Sub txtNewAptIATAorICAO_TextChanged(sender As Object, e As EventArgs) Handles txtNewAptIATAorICAO.TextChanged
@@ -194,6 +194,10 @@ Public Class ManageEROPSAreas
     Public Sub oWS_GetEROPSAreaNamesFromDBCompleted(ByVal sender As Object, _
                                                    ByVal e As EROPSAltsSpecifierServiceReference.GetEROPSAreaNamesFromDBCompletedEventArgs)
         '* Login credentials check
+        If e.Error IsNot Nothing Then
+            FailureLoadingEROPSAreas()
+            Exit Sub
+        End If
         Main.CheckForWSUserCredentialsRejectionInfo_DS(e.Result)
         c_dsEROPSAreaNames = e.Result
         '* Format ETOPS area name drop down list
@@ -266,7 +270,7 @@ Public Class ManageEROPSAreas
         ' Setting Text from ActiveArea afterwards goes through SelectedIndexChanged and loads that
         ' area when it differs from the current selection.
         c_boInitialLoadOfAreaNames = False
-        If ActiveArea.Length > 0 Then
+        If Len(ActiveArea) > 0 Then
             ddlEROPSArea.Text = ActiveArea
         End If
     End Sub
@@ -1027,12 +1031,16 @@ Public Class ManageEROPSAreas
     Public Sub UpdateSortClmn(Optional ByVal sAptCodeTypeEntered As String = "")
         If dgrApts.SortedColumn IsNot Nothing Then
             Dim oSortDir As System.ComponentModel.ListSortDirection
-            If dgrApts.SortOrder = SortOrder.None Then
+            If dgrApts.SortOrder <> SortOrder.Descending Then
                 oSortDir = System.ComponentModel.ListSortDirection.Ascending
             Else
                 oSortDir = System.ComponentModel.ListSortDirection.Descending
             End If
-            dgrApts.Sort(dgrApts.Columns(sAptCodeTypeEntered), oSortDir)
+            If sAptCodeTypeEntered = "" Then
+                dgrApts.Sort(dgrApts.SortedColumn, oSortDir)
+            Else
+                dgrApts.Sort(dgrApts.Columns(sAptCodeTypeEntered), oSortDir)
+            End If
         Else
             ' No sort applied yet, so sort by ICAO ascending, or by the given column.
             If sAptCodeTypeEntered = "" Then
