@@ -221,6 +221,10 @@ Public Class SpecifyApts
                 strLine = sReader.ReadLine()
             End While
 
+            If String.IsNullOrEmpty(c_CommDir) Then
+                c_CommDir = PPS2CBSettings.PPSTempDir
+            End If
+
             'Use currentListIcaos stored in the ini file to create eropsAlt.txt if it doesn't exist. This is useful for testing as you can store all months icao lists in the ini file without having to delete then all but one eropsAlt.txt files.
             If Not String.IsNullOrEmpty(currentListICAOs) AndAlso Not Me.DoesCurrentListExist Then
                 IO.File.WriteAllText(GetCurrentListFileInfo.FullName, currentListICAOs)
@@ -303,7 +307,7 @@ Public Class SpecifyApts
         End If
 
         c_sPPSName = PPS2CBSettings.PPSName(iAccount)
-        If c_UserName = "" Then
+        If c_sPPSName = "" Then
             InvalidCredentialsMsgAndExitApp()
 
             Exit Sub
@@ -899,7 +903,7 @@ Public Class SpecifyApts
 
                 ' This must run after the heading is appended, because it searches the box for the
                 ' heading text in order to bold it.
-                c_iStartNewHdgSearchAt = ApplyAptHeadingStyle(rtxWXBody, sTheAptHeading)
+                c_iStartNewHdgSearchAt = ApplyAptHeadingStyle(rtxWXBody, sTheAptHeading, c_iStartNewHdgSearchAt)
                 .AppendText(sAllWXForAnApt)
                 .AppendText(vbCrLf)
             Next
@@ -964,7 +968,7 @@ Public Class SpecifyApts
                 .AppendText(vbCrLf)
                 .AppendText(vbCrLf)
 
-                c_iStartNewHdgSearchAt = ApplyAptHeadingStyle(rtxNOTAMsBody, sTheAptHeading)
+                c_iStartNewHdgSearchAt = ApplyAptHeadingStyle(rtxNOTAMsBody, sTheAptHeading, c_iStartNewHdgSearchAt)
                 .AppendText(sAllNOTAMsForAnApt)
                 .AppendText(vbCrLf)
             Next
@@ -1535,9 +1539,10 @@ Public Class SpecifyApts
         Try
             ' The file is overwritten and holds only the current selection, with no trailing line
             ' break.
-            Dim oWStream As New StreamWriter(sTheStrmWriterFullPath, False) 'write over an existing file, do not append to it :-)
-            oWStream.Write(sUsableAlternatesSpecified)
-            oWStream.Close()
+            Using oWStream As New StreamWriter(sTheStrmWriterFullPath, False) 'write over an existing file, do not append to it :-)
+                oWStream.Write(sUsableAlternatesSpecified)
+                oWStream.Close()
+            End Using
 
             bFileWritten = True
         Catch ex As Exception
@@ -1627,7 +1632,9 @@ Public Class SpecifyApts
                 DisplayInfoLabel("")
 
                 With lblAreaHdgLead
-                    .Text += " (OFFLINE - ICAO codes ONLY)"
+                    If InStr(.Text, " (OFFLINE - ICAO codes ONLY)") <= 0 Then
+                        .Text += " (OFFLINE - ICAO codes ONLY)"
+                    End If
                 End With
 
                 btnReloadAreas.Text = "Connect"
@@ -1929,7 +1936,7 @@ Public Class SpecifyApts
             colTheStringSeperatedByLineBreaks = New List(Of String)(New String() {""})
         Else
             If sTheTextToApplyStyleTo.Contains(vbCrLf) Then
-                colTheStringSeperatedByLineBreaks = sTheTextToApplyStyleTo.Split(vbCr.ToCharArray())
+                colTheStringSeperatedByLineBreaks = sTheTextToApplyStyleTo.Split(New String() {vbCrLf}, StringSplitOptions.None)
             ElseIf sTheTextToApplyStyleTo.Contains(vbLf) Then
                 colTheStringSeperatedByLineBreaks = sTheTextToApplyStyleTo.Split(vbLf.ToCharArray())
             Else
