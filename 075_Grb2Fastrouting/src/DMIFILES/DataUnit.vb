@@ -102,7 +102,7 @@ Public Class DataUnit
 
             If unitPosition = 10 Then
                 MsgBox("Illegal parameter value for the level " & .level.ToString)
-                FindUnitPositionWithinOneAreaUnits = 999
+                Return 999
             Else
                 unitInTotal = unitInTotal + unitPosition
             End If
