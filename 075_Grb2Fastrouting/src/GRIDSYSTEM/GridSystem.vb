@@ -16,12 +16,12 @@ Public Class GridSystem
         'All relevant areas is positioned in area 37-44
 
         Dim relevantArea As New GridArea
-        ' Values below -30 get +360 and values in (330, 360] get -360, bringing longitude into the
+        ' Values below -30 get +360 and values in [330, 360] get -360, bringing longitude into the
         ' spans of the area borders. For example, -45 becomes 315 and 345 becomes -15.
         If currentLon < -30 Then
             currentLon = currentLon + 360
         End If
-        If currentLon <= 360 AndAlso currentLon > 330 Then
+        If currentLon <= 360 AndAlso currentLon >= 330 Then
             currentLon = currentLon - 360
         End If
         ' Borders are half-open, start included and end excluded, so at most one area matches and
@@ -69,7 +69,7 @@ Public Class GridSystem
         If currentLon < -30 Then
             currentLon = currentLon + 360
         End If
-        If currentLon <= 360 AndAlso currentLon > 330 Then
+        If currentLon <= 360 AndAlso currentLon >= 330 Then
             currentLon = currentLon - 360
         End If
 
@@ -194,10 +194,11 @@ Public Class GridSystem
                 westPoint = New GridPoint(currentRow.RowLat, closestPoint.PointLon - currentRow.DifBetweenPoints)
                 westPoint.PointNumber = closestPoint.PointNumber - 1
                 westPoint.PointID = currentArea.AreaNumber.ToString() & "/" & westPoint.PointNumber.ToString()
-                ' Stepping west of StartLon wraps to the last point of the same row in the western
-                ' area: numberOfPointsInRowsBefore + NumberOfPoints, e.g. 146 + 73 = 219.
+                ' Stepping west of StartLon wraps to the point before the last of the same row in the
+                ' western area, as its last point lies on StartLon: numberOfPointsInRowsBefore +
+                ' NumberOfPoints - 1, e.g. 146 + 73 - 1 = 218.
                 If westPoint.PointLon < currentArea.StartLon Then
-                    westPoint.PointNumber = numberOfPointsInRowsBefore + currentRow.NumberOfPoints
+                    westPoint.PointNumber = numberOfPointsInRowsBefore + currentRow.NumberOfPoints - 1
                     westPoint.PointID = currentArea.WestNeighbourArea.ToString() & "/" & westPoint.PointNumber.ToString()
                 End If
 
@@ -210,25 +211,25 @@ Public Class GridSystem
                 eastPoint.PointID = currentArea.AreaNumber.ToString() & "/" & eastPoint.PointNumber.ToString()
 
                 ' The test is strict, so an east point exactly on EndLon stays in this area as the
-                ' row's last point. Only a step beyond EndLon moves to the first point of the same
-                ' row in the eastern area.
+                ' row's last point. Only a step beyond EndLon moves to the second point of the same
+                ' row in the eastern area, as its first point lies on EndLon.
                 If (eastPoint.PointLon > currentArea.EndLon) Then
-                    'the first pointnumber in the eatern neigbouring area
-                    eastPoint.PointNumber = numberOfPointsInRowsBefore + 1
+                    'the second pointnumber in the eatern neigbouring area
+                    eastPoint.PointNumber = numberOfPointsInRowsBefore + 2
                     eastPoint.PointID = currentArea.EastNeighbourArea.ToString() & "/" & CStr(eastPoint.PointNumber)
                 End If
 
                 neighbours.Add("east", eastPoint)
-
-                'Find the northern and southern neighbouring area
-                northNeighbouringArea = New GridArea(currentArea.NorthNeighbourArea)
-                southNeighbouringArea = New GridArea(currentArea.SouthNeighbourArea)
 
                 If closestPoint.PointLon = currentArea.EndLon Then
                     'The closest point is equal to the first point in the eastern neighbouring area
                     currentArea = New GridArea(currentArea.EastNeighbourArea)
                     closestPoint.PointLon = currentArea.StartLon
                 End If
+
+                'Find the northern and southern neighbouring area
+                northNeighbouringArea = New GridArea(currentArea.NorthNeighbourArea)
+                southNeighbouringArea = New GridArea(currentArea.SouthNeighbourArea)
                 Select Case currentArea.Hemisphere
                     Case Hemisphere.North
 
@@ -365,7 +366,7 @@ Public Class GridSystem
         If currentLon < -30 Then
             currentLon = currentLon + 360
         End If
-        If currentLon <= 360 AndAlso currentLon > 330 Then
+        If currentLon <= 360 AndAlso currentLon >= 330 Then
             currentLon = currentLon - 360
         End If
         For rowNr As Integer = 1 To 73
