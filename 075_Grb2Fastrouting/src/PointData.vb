@@ -359,8 +359,8 @@ Public Class PointData
     End Function
 
     ''' <summary>
-    ''' Both parts reduce to dU + dV, so the result is √2·|dU + dV|; e.g. dU = 3, dV = −1 gives √8 ≈
-    ''' 2.83.
+    ''' The parts are dU − dV and dU + dV, so the result is √2·√(dU² + dV²); e.g. dU = 3, dV = −1
+    ''' gives √20 ≈ 4.47.
     ''' </summary>
     Private Function GetDeforamtionOneDirection(ByVal currentData As GrbPackage, ByVal neighbour As GridPoint, ByVal fileName As String, ByVal level As Level_Name) As Double
         Dim windUCentral = currentData.U_data
@@ -383,7 +383,7 @@ Public Class PointData
         Dim windUneibur = neighbourPackage.U_data
         Dim windVneibur = neighbourPackage.V_data
 
-        defPartU = (windVCentral - windVneibur) + (windUCentral - windUneibur)
+        defPartU = (windUCentral - windUneibur) - (windVCentral - windVneibur)
         defPartV = (windUCentral - windUneibur) + (windVCentral - windVneibur)
         windSpeedDef = -(windUCentral - windUneibur) - (windVCentral - windVneibur)
 
@@ -417,8 +417,8 @@ Public Class PointData
 
     ''' <summary>
     ''' Wind uses a pair that may include the max-wind level, read from the MaxWind record when not
-    ''' standard. Temperature and deformation use the standard pair, yet deformation is weighted
-    ''' with this wind pair's fraction and n.
+    ''' standard. Temperature and deformation use the standard pair, and deformation is weighted
+    ''' with that standard pair's fraction and n.
     ''' </summary>
     Private Function FindInterpolatedVertically(ByRef fileName As String, ByRef maxWindFL As Integer) As GrbPackage
         'Two closest FL, that encloses FL of custom point
@@ -462,8 +462,9 @@ Public Class PointData
         defFL2 = FindDeformationOneFile(fileName, pUpperLevel)
 
         Dim deformation As Double
+        Dim defFLs = FindTwoFLToInterpolate()
         ' Double overload, so no rounding, unlike wind and temperature.
-        deformation = InterpolateValue(defFL1, defFL2, fraction, n)
+        deformation = InterpolateValue(defFL1, defFL2, _fl - CInt(defFLs(0)), CInt(defFLs(1)) - CInt(defFLs(0)))
 
         Return New GrbPackage(interpolatedDir, interpolatedSpeed, interpolatedTemp, deformation)
     End Function
