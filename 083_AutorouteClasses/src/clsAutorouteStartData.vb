@@ -444,7 +444,7 @@ Public Class clsAutorouteStartData
             Me.UseNATTracks = LoadNAT
             Me.ForceUsingOTS = LoadNAT
         Catch ex As Exception
-            Throw New Exception
+            Throw New Exception(ex.Message, ex)
         End Try
     End Sub
 
