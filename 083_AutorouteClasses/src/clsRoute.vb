@@ -294,7 +294,9 @@ Public Class clsRoute
     Public Sub RemoveLast()
         Try
             Dim index As Integer = Me.RouteSegments.Count - 1
+            Me.RouteDistance = Me.RouteDistance - Me.RouteSegments(index).Dist
             Me.RouteSegments.RemoveAt(index)
+            Me.Complete = False
         Catch ex As Exception
             ErrorHandler.ErrorHandler.CatchError(ex)
         End Try
