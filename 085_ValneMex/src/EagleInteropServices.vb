@@ -108,7 +108,7 @@ Friend Class EagleInteropServices
     Public Property SwitchMessages As ArrayList
         Get
             ' Items are read at positions 1 through Count. Any exception during the read
-            ' yields an empty list, which callers cannot tell apart from having no messages.
+            ' is logged and passed on to the caller.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessages.Count
@@ -116,7 +116,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -135,8 +136,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesToAlt As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesToAlt.Count
@@ -144,7 +145,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -162,8 +164,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesAlt1 As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesAlt1.Count
@@ -171,7 +173,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -189,8 +192,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesAlt2 As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesAlt2.Count
@@ -198,7 +201,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -216,8 +220,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesRefileDest As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesRefileDest.Count
@@ -225,7 +229,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -243,8 +248,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesRefileAlt1 As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesRefileAlt1.Count
@@ -252,7 +257,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -270,8 +276,8 @@ Friend Class EagleInteropServices
     ''' </summary>
     Public Property SwitchMessagesRefileAlt2 As ArrayList
         Get
-            ' Same read as SwitchMessages: positions 1 through Count, and an empty list on any
-            ' failure.
+            ' Same read as SwitchMessages: positions 1 through Count, and any failure is
+            ' logged and passed on.
             Try
                 Dim messages As New ArrayList()
                 For swIdx As Integer = 1 To fpc.SwitchMessagesRefileAlt2.Count
@@ -279,7 +285,8 @@ Friend Class EagleInteropServices
                 Next
                 Return messages
             Catch ex As Exception
-                Return New ArrayList()
+                dbg.Log(ex.Message)
+                Throw
             End Try
         End Get
         Set(value As ArrayList)
@@ -390,7 +397,7 @@ Friend Class EagleInteropServices
 
     Public ReadOnly Property AirportDataRefileAlt2 As String
         Get
-            Return fpc.AirportDataRefileAlt2
+            Return fpc.AirportDataRefileAlt2.Replace(Chr(&HE), Chr(&H7))
         End Get
     End Property
 
@@ -2134,6 +2141,14 @@ Friend Class EagleInteropServices
                             Return 1
                         End If
                     End If
+                Case ApTypes.TakeAlt
+                    If IsNumeric(fpc.QNHToAlt) Then
+                        If fpc.QNHToAlt < 100 Then
+                            Return 2
+                        Else
+                            Return 1
+                        End If
+                    End If
                 Case ApTypes.LandAlt1
                     If IsNumeric(fpc.QNHAlt1) Then
                         If fpc.QNHAlt1 < 100 Then
@@ -2185,8 +2200,7 @@ Friend Class EagleInteropServices
                         End If
                     End If
             End Select
-            ' Reached for TakeAlt, which has no case above, and for any case whose value is
-            ' not numeric. Both give 2.
+            ' Reached for any case whose value is not numeric, which gives 2.
             Return 2
         End Get
     End Property
@@ -2464,10 +2478,11 @@ Friend Class EagleInteropServices
 
     Public Sub ClearAlt()
         Try
-            ' Any exception from the engine is discarded, so callers get no sign that the
-            ' alternate entries were left uncleared.
+            ' Any exception from the engine is logged and passed on to the caller.
             fpc.ClearAltEntries()
         Catch ex As Exception
+            dbg.Log(ex.Message)
+            Throw
         End Try
     End Sub
 
