@@ -551,7 +551,7 @@ Module basMain
                                                     End If
                                                 End If
 
-                                            Case "refileAlt1"
+                                            Case "refilealt1"
                                                 If (xmlDoc.GetElementsByTagName(limitDataParent).Count > 0) Then
                                                     fMain.lblLimitApCodeRefileAlt1.Text = sApCode.Trim()
                                                     If (bShowMrlw) Then
@@ -559,7 +559,7 @@ Module basMain
                                                     End If
                                                 End If
 
-                                            Case "refileAlt2"
+                                            Case "refilealt2"
                                                 If (xmlDoc.GetElementsByTagName(limitDataParent).Count > 0) Then
                                                     fMain.lblLimitApCodeRefileAlt2.Text = sApCode.Trim()
                                                     If (bShowMrlw) Then
