@@ -168,14 +168,15 @@ Class clsTcpServer
             tData = New clsTcpData
 
             tData.Client = _TCPListener.EndAcceptTcpClient(ar)
-            bIsListening = False
             dbg.Log("Connection with Client has been established...", "Ready to receive data...")
             _Message = ""
             _rcvdData = ""
             tData.Start()
             dbg.Log("Waiting for another client...")
             _TCPListener.BeginAcceptTcpClient(New AsyncCallback(AddressOf ListenerCallback), Nothing)
+            bIsListening = True
         Catch ex As Exception
+            bIsListening = False
             dbg.Log("*** ListenerCallback Error: ", "From ListenerCallback - " & ex.Message)
         Finally
         End Try
