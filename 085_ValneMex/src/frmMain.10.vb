@@ -39,6 +39,7 @@ Partial Friend Class frmMain
                     ' The message box is modal, so this call blocks until someone dismisses it. No
                     ' status reply is produced on this path.
                     MessageBox.Show(co_CouldntLoadInterop, co_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    fpcTo = Nothing
                     Return String.Empty
                 End If
             End If
@@ -895,12 +896,12 @@ Partial Friend Class frmMain
                             Case WeightTypes.KG
                                 Select Case dbWeightType
                                     Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single) * 2.2046227
+                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single)
                                 End Select
                             Case WeightTypes.LB
                                 Select Case dbWeightType
                                     Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single) * 0.45359236
+                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single)
                                 End Select
                         End Select
                         fpcTo.CostIndex = CInt(wt)
@@ -926,12 +927,12 @@ Partial Friend Class frmMain
                             Case WeightTypes.KG
                                 Select Case dbWeightType
                                     Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single) * 2.2046227
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single)
                                 End Select
                             Case WeightTypes.LB
                                 Select Case dbWeightType
                                     Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single) * 0.45359236
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single)
                                 End Select
                         End Select
                         fpcTo.CruiseAltInitial = wt
@@ -953,12 +954,12 @@ Partial Friend Class frmMain
                             Case WeightTypes.KG
                                 Select Case dbWeightType
                                     Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single) * 2.2046227
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single)
                                 End Select
                             Case WeightTypes.LB
                                 Select Case dbWeightType
                                     Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single) * 0.45359236
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single)
                                 End Select
                         End Select
                         fpcTo.CruiseWindDirInitial = wt
@@ -980,12 +981,12 @@ Partial Friend Class frmMain
                             Case WeightTypes.KG
                                 Select Case dbWeightType
                                     Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single) * 2.2046227
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single)
                                 End Select
                             Case WeightTypes.LB
                                 Select Case dbWeightType
                                     Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single) * 0.45359236
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single)
                                 End Select
                         End Select
                         fpcTo.CruiseWindSpeedInitial = wt
@@ -1008,12 +1009,12 @@ Partial Friend Class frmMain
                             Case WeightTypes.KG
                                 Select Case dbWeightType
                                     Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single) * 2.2046227
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single)
                                 End Select
                             Case WeightTypes.LB
                                 Select Case dbWeightType
                                     Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single) * 0.45359236
+                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single)
                                 End Select
                         End Select
                         fpcTo.CruiseIsaDevInitial = wt
@@ -1103,8 +1104,11 @@ Partial Friend Class frmMain
                             If CInt(frtnsubmitmsg) > 99 Then
                                 frtnsubmitmsg = CType(99, EagleInteropServices.ErrCodes)
                             End If
+                            xattr.InnerText = CType(frtnsubmitmsg, Integer).ToString
 
-                            xnComments.InnerText = "Unable To Run More Than One W/B on Any Aircraft During Initialization; A W/B request came in while the application was initializing and it would not be able to complete in time. Try again in a minute."
+                            If errParms.Count = 0 AndAlso stabTrimParms.Count = 0 AndAlso warnParms.Count = 0 Then
+                                xnComments.InnerText = "Unable To Run More Than One W/B on Any Aircraft During Initialization; A W/B request came in while the application was initializing and it would not be able to complete in time. Try again in a minute."
+                            End If
                     End Select
                 Else
                     xattr.InnerText = "0"
@@ -1221,6 +1225,8 @@ Partial Friend Class frmMain
                         dbg.Log(sql.LastError)
                         Return "False"
                     End If
+                Else
+                    Return "False"
                 End If
             Else
                 Return msgReply
