@@ -191,9 +191,9 @@ Partial Friend Class frmMain
 
             dbg.Log("End Session ")
             dbg.Log(ex.Message)
-            ' Any exception still reports the Success code with empty error and message. The
+            ' Any exception reports the BadParm code with empty error and message. The
             ' timestamp is UTC to the second, with no zone suffix.
-            Dim sEndSessionReport As String = "<report id =""" & sReportId & """ status=""" & CInt(EagleInteropServices.ErrCodes.Success) & """ error="""" message="""" timestamp=""" & DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss") & """></report>"
+            Dim sEndSessionReport As String = "<report id =""" & sReportId & """ status=""" & CInt(EagleInteropServices.ErrCodes.BadParm) & """ error="""" message="""" timestamp=""" & DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss") & """></report>"
             ' If the request element was never read, this check fails and the report is returned
             ' directly instead of being queued.
             If sUnattended.ToLower() = "true" OrElse (Not xmlRequestParmsE Is Nothing AndAlso xmlRequestParmsE.GetAttribute("reportType").ToLower() = "printrequest") Then
