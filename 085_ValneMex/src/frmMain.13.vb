@@ -225,7 +225,7 @@ Partial Friend Class frmMain
         Catch ex As Exception
             basUdp.dbg.Log("EnrouteButtonClick Exception: ")
             basUdp.dbg.Log(ex.Message)
-            MessageBox.Show("Problem in Enroute processing", "Encountered a problem while processing the Enroute Button. Please try again.", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Encountered a problem while processing the Enroute Button. Please try again.", "Problem in Enroute processing", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Try
         Finally
             ' This runs after success, failure or the early exit, so the form always comes back to
@@ -279,7 +279,7 @@ Partial Friend Class frmMain
         Catch ex As Exception
             basUdp.dbg.Log("btnLanding_Click Exception: ")
             basUdp.dbg.Log(ex.Message)
-            MessageBox.Show("Problem in Landing processing", "Encountered a problem while processing the Landing Button. Please try again.", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("Encountered a problem while processing the Landing Button. Please try again.", "Problem in Landing processing", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' Unlike the en-route handler, this also forces the form visible again.
             Me.Visible = True
