@@ -453,12 +453,12 @@ Partial Friend Class frmMain
 				' only embed if version is 1.6 or greater
 				If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 					ld = report.CreateElement(XML_CROSSWINDCOMP)
-					If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-						Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+					If inboundSpeedType_Dest <> SpeedTypes.None AndAlso dbSpeedType_Dest <> SpeedTypes.None AndAlso inboundSpeedType_Dest <> dbSpeedType_Dest Then
+						Select Case (inboundSpeedType_Dest = SpeedTypes.KT And dbSpeedType_Dest = SpeedTypes.MPS)
 							Case True
 								ld.InnerText = CInt(CInt(fpcLd.CrossWindComp) * 1.94384F)
 							Case Else
-								Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+								Select Case (inboundSpeedType_Dest = SpeedTypes.MPS And dbSpeedType_Dest = SpeedTypes.KT)
 									Case True
 										ld.InnerText = CInt(CInt(fpcLd.CrossWindComp) * 0.514444F)
 									Case Else
@@ -647,12 +647,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_ToAlt <> SpeedTypes.None AndAlso dbSpeedType_ToAlt <> SpeedTypes.None AndAlso inboundSpeedType_ToAlt <> dbSpeedType_ToAlt Then
+							Select Case (inboundSpeedType_ToAlt = SpeedTypes.KT And dbSpeedType_ToAlt = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompToAlt) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_ToAlt = SpeedTypes.MPS And dbSpeedType_ToAlt = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompToAlt) * 0.514444F)
 										Case Else
@@ -838,12 +838,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_RefileDest <> SpeedTypes.None AndAlso dbSpeedType_RefileDest <> SpeedTypes.None AndAlso inboundSpeedType_RefileDest <> dbSpeedType_RefileDest Then
+							Select Case (inboundSpeedType_RefileDest = SpeedTypes.KT And dbSpeedType_RefileDest = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileDest) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_RefileDest = SpeedTypes.MPS And dbSpeedType_RefileDest = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileDest) * 0.514444F)
 										Case Else
@@ -1027,12 +1027,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_RefileAlt1 <> SpeedTypes.None AndAlso dbSpeedType_RefileAlt1 <> SpeedTypes.None AndAlso inboundSpeedType_RefileAlt1 <> dbSpeedType_RefileAlt1 Then
+							Select Case (inboundSpeedType_RefileAlt1 = SpeedTypes.KT And dbSpeedType_RefileAlt1 = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileAlt1) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_RefileAlt1 = SpeedTypes.MPS And dbSpeedType_RefileAlt1 = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileAlt1) * 0.514444F)
 										Case Else
@@ -1215,12 +1215,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_RefileAlt2 <> SpeedTypes.None AndAlso dbSpeedType_RefileAlt2 <> SpeedTypes.None AndAlso inboundSpeedType_RefileAlt2 <> dbSpeedType_RefileAlt2 Then
+							Select Case (inboundSpeedType_RefileAlt2 = SpeedTypes.KT And dbSpeedType_RefileAlt2 = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileAlt2) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_RefileAlt2 = SpeedTypes.MPS And dbSpeedType_RefileAlt2 = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompRefileAlt2) * 0.514444F)
 										Case Else
@@ -1403,12 +1403,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_LandAlt1 <> SpeedTypes.None AndAlso dbSpeedType_LandAlt1 <> SpeedTypes.None AndAlso inboundSpeedType_LandAlt1 <> dbSpeedType_LandAlt1 Then
+							Select Case (inboundSpeedType_LandAlt1 = SpeedTypes.KT And dbSpeedType_LandAlt1 = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompAlt1) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_LandAlt1 = SpeedTypes.MPS And dbSpeedType_LandAlt1 = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompAlt1) * 0.514444F)
 										Case Else
@@ -1593,12 +1593,12 @@ Partial Friend Class frmMain
 					' only embed if version is 1.6 or greater
 					If IsNumeric(reports.GetAttribute(XML_EMBED)) AndAlso CInt(reports.GetAttribute(XML_EMBED)) >= 16 Then
 						ld = report.CreateElement(XML_CROSSWINDCOMP)
-						If inboundSpeedType <> SpeedTypes.None AndAlso dbSpeedType <> SpeedTypes.None AndAlso inboundSpeedType <> dbSpeedType Then
-							Select Case (inboundSpeedType = SpeedTypes.KT And dbSpeedType = SpeedTypes.MPS)
+						If inboundSpeedType_LandAlt2 <> SpeedTypes.None AndAlso dbSpeedType_LandAlt2 <> SpeedTypes.None AndAlso inboundSpeedType_LandAlt2 <> dbSpeedType_LandAlt2 Then
+							Select Case (inboundSpeedType_LandAlt2 = SpeedTypes.KT And dbSpeedType_LandAlt2 = SpeedTypes.MPS)
 								Case True
 									ld.InnerText = CInt(CInt(fpcLd.CrossWindCompAlt2) * 1.94384F)
 								Case Else
-									Select Case (inboundSpeedType = SpeedTypes.MPS And dbSpeedType = SpeedTypes.KT)
+									Select Case (inboundSpeedType_LandAlt2 = SpeedTypes.MPS And dbSpeedType_LandAlt2 = SpeedTypes.KT)
 										Case True
 											ld.InnerText = CInt(CInt(fpcLd.CrossWindCompAlt2) * 0.514444F)
 										Case Else
