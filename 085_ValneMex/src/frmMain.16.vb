@@ -54,7 +54,7 @@ Partial Friend Class frmMain
             End If
 
             nodeRequestRoot = xmlRequest.DocumentElement
-            sOutVer = nodeRequestRoot.GetAttribute("process_request/@output_version")
+            sOutVer = If(xmlRequest.SelectSingleNode("process_request/@output_version") Is Nothing, String.Empty, xmlRequest.SelectSingleNode("process_request/@output_version").Value)
             If nodeRequestRoot.GetAttribute("executive_summary/@show") <> String.Empty AndAlso nodeRequestRoot.GetAttribute("executive_summary/@show").ToLower() = "yes" Then
             End If
             ' Each tag takes its first match anywhere in the request. Because fpcEr is reused
