@@ -143,8 +143,8 @@ Partial Friend Class frmMain
             Else
                 ' Without a TcpSvc, each message opens its own connection to port 2477 on the
                 ' local host and always closes it, whatever CloseConnection says.
-                Dim client As New System.Net.Sockets.TcpClient("127.0.0.1", 2477)
-                Dim Stream As System.IO.Stream = client.GetStream()
+                Using client As New System.Net.Sockets.TcpClient("127.0.0.1", 2477)
+                Using Stream As System.IO.Stream = client.GetStream()
                 ' Encoding.ASCII turns any character above 127 into '?', so text must be plain
                 ' ASCII to arrive unchanged.
                 Dim bmsg() As Byte = System.Text.Encoding.ASCII.GetBytes(msg)
@@ -152,6 +152,8 @@ Partial Friend Class frmMain
                 Stream.Close()
                 client.Close()
                 Return True
+                End Using
+                End Using
             End If
         Catch ex As Exception
             dbg.Log("Core UDP Write ERROR:")
