@@ -217,7 +217,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_ToAlt = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_ToAlt.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_ToAlt = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_ToAlt.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -270,7 +270,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_LandAlt1 = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_LandAlt1.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_LandAlt1 = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_LandAlt1.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -323,7 +323,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_LandAlt2 = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_LandAlt2.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_LandAlt2 = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_LandAlt2.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -376,7 +376,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_RefileDest = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_RefileDest.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_RefileDest = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_RefileDest.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -431,7 +431,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_RefileAlt1 = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_RefileAlt1.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_RefileAlt1 = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_RefileAlt1.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -483,7 +483,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_RefileAlt2 = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_RefileAlt2.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_RefileAlt2 = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_RefileAlt2.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
@@ -535,7 +535,7 @@ Partial Friend Class frmMain
                         If Not (inboundSpeedType_EnrAlt = SpeedTypes.None) Then
                             setting.InnerText = inboundSpeedType_EnrAlt.ToString
                         Else
-                            If Not (dbSpeedType = SpeedTypes.None) Then
+                            If Not (dbSpeedType_EnrAlt = SpeedTypes.None) Then
                                 setting.InnerText = dbSpeedType_EnrAlt.ToString
                             Else
                                 setting.InnerText = _Eg_SpeedType_Standard_
