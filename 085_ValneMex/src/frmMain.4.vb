@@ -629,6 +629,7 @@ Partial Friend Class frmMain
                         End If
 
                         dbg.Log("process MULTIRWY results_calculation: start populating multirwy collection")
+                        Dim addedRunways As New List(Of XmlElement)
 
                         For Each ndRunway As XmlElement In ndRunwaysCalc.GetElementsByTagName("RUNWAY")
                             Dim MinimumRwyLength, MaximumRwyLength As Single
@@ -644,12 +645,13 @@ Partial Friend Class frmMain
                             End If
 
                             ' A failed add is only logged. The result loops below read MultiRwys
-                            ' by position, 1 to n, in the same order as the RUNWAY elements, so
-                            ' they assume every runway was added here.
+                            ' by position, 1 to n, so they walk only the RUNWAY elements that
+                            ' were added here, in the same order.
                             If fpcTo.AddMultiRunway(ndRunway.InnerText, MinimumRwyLength, MaximumRwyLength, stringAllowEnrouteAutoselect = ndRunway.InnerText) = False Then
                                 dbg.Log("failed to add in MULTIRWY collection runway: " & ndRunway.InnerText)
                             Else
                                 dbg.Log("added in MULTIRWY collection the runway: " & ndRunway.InnerText)
+                                addedRunways.Add(ndRunway)
                             End If
                         Next
 
@@ -729,7 +731,7 @@ Partial Friend Class frmMain
                         Dim allSuccessful As Boolean = False
                         Dim numRunway As Integer = 1
 
-                        For Each ndRunway As XmlElement In ndRunwaysCalc.GetElementsByTagName("RUNWAY")
+                        For Each ndRunway As XmlElement In addedRunways
                             ' MultiRwys.item takes a 1-based position as a Short.
                             Dim curr_mrw As AdEagleInterop.clsMultiRunway = fpcTo.MultiRwys.item(CType(numRunway, Short))
                             Select Case resultsModeType
@@ -749,7 +751,7 @@ Partial Friend Class frmMain
                             numRunway = numRunway + 1
                         Next
                         numRunway = 1
-                        For Each ndRunway As XmlElement In ndRunwaysCalc.GetElementsByTagName("RUNWAY")
+                        For Each ndRunway As XmlElement In addedRunways
                             'add substructure RUNWAY
                             'add children
                             '--------------
@@ -1953,7 +1955,7 @@ Partial Friend Class frmMain
             ' This error reply is built by hand. Its ATC_CODE attribute carries reqSystem, the
             ' header's System value, which is empty if the failure came before it was read. The
             ' message timestamp is UTC.
-            strErr_Timeout = "<TCALC_REQ_OUT ERR_CODE = ""20007"" ATC_CODE=""" & reqSystem & """ errCode=""SYSTEM:ERR"">" & _
+            strErr_Timeout = "<TCALC_REQ_OUT ERR_CODE = ""20007"" ATC_CODE=""" & Global.System.Security.SecurityElement.Escape(reqSystem) & """ errCode=""SYSTEM:ERR"">" & _
                 "<ERR_MSG>Critical error TCALC: " & DateTime.UtcNow.ToString("dd-MM-yyyy HH:mm:ss.fff") & "</ERR_MSG>" & _
             "</TCALC_REQ_OUT>"
             ' A caller that passed XML gets the error reply back with a result of False.
