@@ -122,14 +122,14 @@ Partial Friend Class frmMain
             Dim sTemp As String = "<CalcInResults SeqNbr='-1'/>"
             ' xb is checked because a missing FUM element ends up here.
             If strResp.ToLower = "rwslist" OrElse (xb IsNot Nothing AndAlso xb.GetAttribute("Source").ToLower = "rsfc") Then
-                If basMain.SEQ > -1 Then
+                If basMain.SEQ > -1 AndAlso sql IsNot Nothing Then
                     If sql.RunCommand("INSERT INTO PgmState (msg, content, host, SEQ) SELECT 'after CalcIn ', '" & sTemp.Replace("'", "''") & "', '" & Environment.MachineName.Replace("'", "''") & "', " & basMain.SEQ) = 1 Then
                         basUdp.dbg.Log("Set PgmState table")
-                        Return True
+                        Return Nothing
                     Else
                         basUdp.dbg.Log("could not set PgmState table")
                         basUdp.dbg.Log(sql.LastError)
-                        Return False
+                        Return Nothing
                     End If
                 End If
             Else
