@@ -66,7 +66,9 @@ Partial Friend Class frmMain
                 End Select
             Else
                 dbg.Log("INFO: EchoBase64 attribute missing or invalid.  Using default value 0")
-                lMessages.Add("EchoBase64 attribute missing or invalid.  Using default value 0")
+                If sEchoBase64 <> String.Empty Then
+                    lMessages.Add("EchoBase64 attribute missing or invalid.  Using default value 0")
+                End If
             End If
 
             If xmlRequest.GetElementsByTagName(clsXML.XML_E_ATCCODE).Count > 0 Then
@@ -388,7 +390,7 @@ Partial Friend Class frmMain
                 If SEQ > -1 Then
                     If sql.RunCommand("EXEC procxmlcommandhandlerins '" & _
                             xml.OuterXml.Replace("'", "''") & _
-                            "','0'," & Environment.MachineName & "," & SEQ) = 1 Then
+                            "','0','" & Environment.MachineName.Replace("'", "''") & "'," & SEQ) = 1 Then
 
                         dbg.Log("Data Insert into database")
                     Else
@@ -407,10 +409,10 @@ Partial Friend Class frmMain
             Dim s2 As String = "$ERROR"
             If sAction.ToLower = XML_ACTION_RUNONSERVER OrElse _
                     (Not e Is Nothing AndAlso e.GetAttribute(clsXML.XML_ATTRIB_APTYPE).ToLower = XML_APTYPE_ER) Then
-                If SEQ > -1 Then
+                If SEQ > -1 AndAlso Not sql Is Nothing Then
                     If sql.RunCommand("EXEC procxmlcommandhandlerins '" & _
                             s2 & _
-                            "','0'," & Environment.MachineName & "," & SEQ) = 1 Then
+                            "','0','" & Environment.MachineName.Replace("'", "''") & "'," & SEQ) = 1 Then
 
                         dbg.Log("Data Insert into database")
                         Return True
