@@ -284,8 +284,8 @@ Partial Friend Class frmMain
                     Next
 
                     If Not blnFound Then
-                        dbg.Log("Error:  calcExitAreaDistType was not supplied in fpc XML")
-                        lstMissingRequired.Add("calcExitAreaDistType")
+                        dbg.Log("Error:  calcExitAreaEarDistType was not supplied in fpc XML")
+                        lstMissingRequired.Add("calcExitAreaEarDistType")
                     End If
                 End If
 
@@ -532,7 +532,7 @@ Partial Friend Class frmMain
             ' xlSub is checked because the exception may have been raised before the params
             ' element was found.
             If action.ToLower = "save" OrElse (xlSub IsNot Nothing AndAlso xlSub.GetAttribute("reqAction").ToLower = "calculate") Then
-                If SEQ > -1 Then
+                If SEQ > -1 AndAlso sql IsNot Nothing Then
                     sqlCmd = "exec write_pxi_xml " & _
                     "@xml = '" & alertMsg.Replace("'", "''") & "', " & _
                     "@desc = '" & System.Environment.MachineName.Replace("'", "''") & "', " & _
