@@ -506,6 +506,7 @@ Partial Friend Class frmMain
 
             'Results Flag 
             eRetVal = EaglERInteropServices.ErrCodes.Init
+            bSuccessfulEnroute = False
 
             'If No Errors Call EaglER Server to Do Calculations
             If errsErrors.Count = 0 AndAlso errsInformative.Count = 0 AndAlso errsWarning.Count = 0 Then
@@ -615,7 +616,7 @@ Partial Friend Class frmMain
                     If inboundWeightType <> dbWeightType Then
 
                         dbg.Log("[CONVERSION] " & "Converting summary weight values.")
-                        If xmlResponse.GetElementsByTagName("TOTALWGT").Count > 0 Then
+                        If xmlResponse.GetElementsByTagName("TOTALWGT").Count > 0 AndAlso (xmlResponse.GetElementsByTagName("ENDUSUMMARY").Count = 0 OrElse xmlResponse.GetElementsByTagName("TOTALWGT")(0) IsNot CType(xmlResponse.GetElementsByTagName("ENDUSUMMARY")(0), XmlElement).GetElementsByTagName("TOTALWGT")(0)) Then
                             Dim lTotalWeight As Single
                             dbg.Log("[CONVERSION]       TOTALWGT explicit convertion.")
                             lTotalWeight = CType(xmlResponse.GetElementsByTagName("TOTALWGT")(0).InnerText, Single)
@@ -743,7 +744,7 @@ Partial Friend Class frmMain
             dbg.Log(ex.Message)
             ' This fixed reply is used for any exception thrown above, including missing elements
             ' and unparsable numbers, and not only for engine failures.
-            Dim msgresponse As String = "<ENDU_REQUEST REQID=""ERR"" MESSAGE=""" & MestRequestIdIn & """ STATUS=""fail"" STATUS=""1""><REQSERV>EAGLGUY</REQSERV><ERROR_TEXT>Fatal C++ interop exception.</ERROR_TEXT></ENDU_REQUEST>"
+            Dim msgresponse As String = "<ENDU_REQUEST REQID=""ERR"" MESSAGE=""" & System.Security.SecurityElement.Escape(MestRequestIdIn) & """ STATUS=""1""><REQSERV>EAGLGUY</REQSERV><ERROR_TEXT>Fatal C++ interop exception.</ERROR_TEXT></ENDU_REQUEST>"
             ' nodeAgentIn can still be Nothing if the failure came before AGENT was read.
             ' strArinc633 starts as an empty string, so ToLower is always safe to call here.
             If strArinc633.ToLower = "request" OrElse (nodeAgentIn IsNot Nothing AndAlso nodeAgentIn.GetAttribute("DELIVERY").ToLower = "request") Then
