@@ -229,7 +229,7 @@ Public Class clsAcft
 				While EOB = False
 					'Get next block of BUFFERLEN bytes
 					If Bytes.Length < BytesCopied Then Exit Sub
-					Array.Copy(Bytes, BufferPosition, Buffer, 0, BytesCopied)
+					Array.Copy(Bytes, BufferPosition, Buffer, 0, Math.Min(BytesCopied, Bytes.Length - BufferPosition))
 					'Create new configuration and add block
 					AcftConf = New clsAcftConfiguration(Buffer)
 					' The type is assigned from the block number and must be set before the
@@ -243,7 +243,7 @@ Public Class clsAcft
 					'Set pointer to buffer position for next byte
 					BufferPosition += BytesCopied
 					'Clear Buffer array
-					Buffer.Initialize()
+					Array.Clear(Buffer, 0, BUFFERLEN)
 					'Check position against the end of the input data. If near the end it is EOF
 					If BufferPosition >= Bytes.Length - 5 Then
 						EOB = True
