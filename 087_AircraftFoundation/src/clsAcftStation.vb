@@ -486,7 +486,7 @@ Public Class clsAcftStation
     End Function
 
     ''' <summary>
-    ''' Removes the last pax from this station's list.
+    ''' Removes the specified number of pax from the end of this station's list.
     ''' It does raise a PaxNbchanged event.
     ''' </summary>
     ''' <param name="NbOfPax">The number of pax to be removed from the lists.</param>
@@ -500,9 +500,11 @@ Public Class clsAcftStation
             If pPaxList.Count > 0 Then
                 ' The removed passenger's own weight is subtracted, so removing a child takes off
                 ' 77, not 212.
-                Dim Pax = pPaxList.Item(pPaxList.Count - 1)
-                pPaxList.RemoveAt(pPaxList.Count - 1)
-                WeightKg -= Pax.Weight
+                For I As Integer = 1 To Math.Min(NbOfPax, pPaxList.Count)
+                    Dim Pax = pPaxList.Item(pPaxList.Count - 1)
+                    pPaxList.RemoveAt(pPaxList.Count - 1)
+                    WeightKg -= Pax.Weight
+                Next
                 If RaisePaxNbChangedEvent Then
                     RaiseEvent PaxNbChanged()
                 End If
@@ -515,7 +517,7 @@ Public Class clsAcftStation
     End Sub
 
     ''' <summary>
-    ''' Removes the last crew member from this station's list.
+    ''' Removes the specified number of crew members from the end of this station's list.
     ''' </summary>
     ''' <param name="NbOfCrew">The number of crew to be removed from the lists.</param>
     ''' <remarks></remarks>
@@ -524,9 +526,11 @@ Public Class clsAcftStation
             ' Unlike RemovePax, weight events stay enabled here, and crew have no count-changed
             ' event.
             If pCrewList.Count > 0 Then
-                Dim Crew = pCrewList.Item(pCrewList.Count - 1)
-                pCrewList.RemoveAt(pCrewList.Count - 1)
-                WeightKg -= Crew.Weight
+                For I As Integer = 1 To Math.Min(NbOfCrew, pCrewList.Count)
+                    Dim Crew = pCrewList.Item(pCrewList.Count - 1)
+                    pCrewList.RemoveAt(pCrewList.Count - 1)
+                    WeightKg -= Crew.Weight
+                Next
             End If
         Catch ex As Exception
             Throw New Exception(ex.ToString)
@@ -539,7 +543,8 @@ Public Class clsAcftStation
     ''' <remarks></remarks>
     Public Sub ClearWeight()
         Try
-            WeightKg = 0
+            pWeightKg = 0
+            pMomentKgCm = 0
             If RaiseWeightChangedEvent Then
                 RaiseEvent WeightChanged()
             End If
@@ -555,11 +560,13 @@ Public Class clsAcftStation
     ''' <remarks></remarks>
     Public Sub ClearPax()
         Try
-            pPaxList.Clear()
-            ' The flag is muted before ClearWeight so its WeightChanged stays silent, leaving
-            ' PaxNbChanged as the one notification.
+            ' The flag is muted before the weights are taken off so WeightChanged stays silent,
+            ' leaving PaxNbChanged as the one notification.
             RaiseWeightChangedEvent = False
-            ClearWeight()
+            For Each Pax As clsAcftPax In pPaxList
+                WeightKg -= Pax.Weight
+            Next
+            pPaxList.Clear()
             If RaisePaxNbChangedEvent Then
                 RaiseEvent PaxNbChanged()
             End If
@@ -576,9 +583,13 @@ Public Class clsAcftStation
     ''' <remarks></remarks>
     Public Sub ClearCrew()
         Try
+            Dim CrewWeight As Double = 0
+            For Each Crew As clsAcftCrew In pCrewList
+                CrewWeight += Crew.Weight
+            Next
             pCrewList.Clear()
             ' Weight events are not muted here, so WeightChanged can fire.
-            ClearWeight()
+            WeightKg -= CrewWeight
         Catch ex As Exception
             Throw New Exception(ex.ToString)
         End Try
@@ -663,7 +674,7 @@ Public Class clsAcftStation
                 pPaxList.Clear()
 
                 If TotalNbOfPax = 0 Then
-                    WeightKg = 0
+                    ' No passengers to add; other weight on the station is kept.
                 Else
                     ' Each passenger adds its own type weight, e.g. 3 adults add 3 × 212 = 636.
                     ' For a negative total the loop does not run, so the list ends empty.
@@ -705,14 +716,18 @@ Public Class clsAcftStation
                 ' If Number is larger than the number of adults left, every adult is converted and
                 ' no error is raised.
                 If ActualPaxNb > 0 AndAlso PaxList.Count > 0 Then
+                    Dim WeightDelta As Double = 0
                     For Each Pax In PaxList
                         ' Changing Pax.Type also resets that passenger's Weight through the
                         ' clsPerson setter.
                         If intNumber > 0 AndAlso Pax.Type = PersonType.Adult Then
+                            WeightDelta -= Pax.Weight
                             Pax.Type = Type
+                            WeightDelta += Pax.Weight
                             intNumber -= 1
                         End If
                     Next
+                    WeightKg += WeightDelta
                 End If
             End If
         Catch ex As Exception
