@@ -610,13 +610,14 @@ Public Class ClsRouteListItem
 				' Changing the For variable moves the next chunk's start back by the
 				' characters cut from the previous one.
 				LineLengthSplitPosition -= LineLengthSplitIncr
+				LineLengthSplitIncr = 0
 				If Route.Length < LineLengthSplitPosition + (MaxLineLength) Then
 					printFriendlyRoute.Append(Route.Substring(LineLengthSplitPosition))
 					printFriendlyRoute.AppendLine()
 				Else
 					Temp = Route.Substring(LineLengthSplitPosition, MaxLineLength)
 					If Not Temp.EndsWith(" ") Then
-						For J As Integer = 1 To 20
+						For J As Integer = 1 To Math.Min(20, Temp.Length)
 							If Not Temp.Substring(Temp.Length - J, 1) = " " Then
 								Continue For
 							End If
