@@ -284,9 +284,9 @@ Namespace FastroutingData
 
         Public Shared Function GetFL(ByVal AltitudeMeters As Integer) As Integer
             Try
-                ' Example: 1067 / 0.3048 / 100 = 35.007, rounded to 35, times 10 gives 350, so
+                ' Example: 1067 / 0.3048 / 10 = 350.07, rounded to 350, so
                 ' this reverses GetAltitudeMeters.
-                GetFL = Math.Round(AltitudeMeters / 0.3048 / 100, 0) * 10
+                GetFL = Math.Round(AltitudeMeters / 0.3048 / 10, 0)
             Catch ex As Exception
                 Throw New Exception(ex.ToString)
             End Try
