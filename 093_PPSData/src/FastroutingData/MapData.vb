@@ -291,7 +291,11 @@ Public Class MapData
             TypeArray(3) = CByte(1)
             ' Type 1 marks every point as a line point, so the path is the closed outline of the
             ' four corners.
-            MapRegion = New Region(New System.Drawing.Drawing2D.GraphicsPath(PointArray, TypeArray))
+            Dim OldMapRegion As Region = MapRegion
+            Using MapPath As New System.Drawing.Drawing2D.GraphicsPath(PointArray, TypeArray)
+                MapRegion = New Region(MapPath)
+            End Using
+            If OldMapRegion IsNot Nothing Then OldMapRegion.Dispose()
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
@@ -799,9 +803,9 @@ Public Class MapData
 
     Public Shared Function InsideMapArea(ByVal Shape As clsMapShape) As Boolean
         Try
-            ' The shape's own list is passed; the list overload only inserts points when it
+            ' A copy of the shape's list is passed; the list overload inserts points when it
             ' receives exactly two positions.
-            Return InsideMapArea(Shape.Positions)
+            Return InsideMapArea(New List(Of clsPosition)(Shape.Positions))
         Catch ex As Exception
             Throw New Exception(ex.ToString)
         End Try
@@ -819,7 +823,7 @@ Public Class MapData
                 ' A new two-element list is passed each time because the list overload inserts
                 ' points into the list it receives. A null position is skipped and also skips the
                 ' pair that follows it.
-                If Not PrevPos Is Nothing Then
+                If Not PrevPos Is Nothing AndAlso Not Pos Is Nothing Then
                     'GC path vs MapShape test
                     If Not InsideMapArea(New List(Of clsPosition) From {PrevPos, Pos}) Then
                         'GC path not in the MapShape.
@@ -908,10 +912,14 @@ Public Class MapData
             ' This catches a map lying wholly inside a large shape. Reaching the end with no
             ' corner inside returns False, which is the function's default value.
             PosMapRegion = GetRegion(PositionList)
-            For Each Pos In MapShape.Positions
-                MapPoint = NewMapPoint(Pos)
-                If PosMapRegion.IsVisible(MapPoint.x, MapPoint.y) Then Return True
-            Next
+            Try
+                For Each Pos In MapShape.Positions
+                    MapPoint = NewMapPoint(Pos)
+                    If PosMapRegion.IsVisible(MapPoint.x, MapPoint.y) Then Return True
+                Next
+            Finally
+                PosMapRegion.Dispose()
+            End Try
 
         Catch ex As Exception
             Throw New Exception(ex.ToString)
@@ -990,6 +998,7 @@ Public Class MapData
         Try
             ' Cases are checked top down, so exactly 10 falls into the medium band and exactly 5
             ' into the large band.
+            If AwyLabelFont IsNot Nothing Then AwyLabelFont.Dispose()
             Select Case LatGrader
 
                 Case Is > 10
@@ -1163,10 +1172,10 @@ Public Class MapData
             ' The bounds are only ever widened. Setting them to Nothing restarts them from
             ' OrigBLPos and OrigTRPos.
             If BLArrDepPosition Is Nothing Then
-                BLArrDepPosition = OrigBLPos
+                BLArrDepPosition = New clsPosition(OrigBLPos.Latitude, OrigBLPos.Longitude)
             End If
             If TRArrDepPosition Is Nothing Then
-                TRArrDepPosition = OrigTRPos
+                TRArrDepPosition = New clsPosition(OrigTRPos.Latitude, OrigTRPos.Longitude)
             End If
             'Set BL.Longitude
             If OrigBLPos.Longitude < OrigTRPos.Longitude Then
@@ -1318,6 +1327,7 @@ Public Class MapData
                 Next
                 MyGraphicsPath = New Drawing2D.GraphicsPath(PointArray, TypeArray)
                 Region = New Region(MyGraphicsPath)
+                MyGraphicsPath.Dispose()
 
             End If
             Return Region
