@@ -40,14 +40,14 @@ Public Class SIDData
         If NAVDataSet Is Nothing Then
             Throw New ArgumentNullException("NAVDataSet")
         End If
-        If m_Instances.ContainsKey(NAVDataSet) Then
-            Return m_Instances.Item(NAVDataSet)
-        Else
-            SyncLock NAVCycleLock
+        SyncLock NAVCycleLock
+            If m_Instances.ContainsKey(NAVDataSet) Then
+                Return m_Instances.Item(NAVDataSet)
+            Else
                 m_Instances.Add(NAVDataSet, New SIDData(NAVDataSet))
-            End SyncLock
-            Return m_Instances.Item(NAVDataSet)
-        End If
+                Return m_Instances.Item(NAVDataSet)
+            End If
+        End SyncLock
 
     End Function
 
