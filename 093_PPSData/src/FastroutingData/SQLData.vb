@@ -106,9 +106,9 @@ Public Class SQLData
                     ' One longitude above 9000 and the other below -9000 is taken as a box across
                     ' ±180°, so the longitude test is split into two ranges.
                     If Lon1 > 90 * 100 And Lon2 < -90 * 100 Then
-                        Result = Result & " AND ((Lon Between " & Lon1.ToString & " and " & "180" & "00" & ") or (Lon Between " & Lon2.ToString & " and " & "-180" & "00" & ")) "
+                        Result = Result & " AND ((Lon Between " & Lon1.ToString & " and " & "180" & "00" & ") or (Lon Between " & "-180" & "00" & " and " & Lon2.ToString & ")) "
                     ElseIf Lon2 > 90 * 100 And Lon1 < -90 * 100 Then
-                        Result = Result & " AND ((Lon Between " & Lon2.ToString & " and " & "180" & "00" & ") or (Lon Between " & Lon1.ToString & " and " & "-180" & "00" & ")) "
+                        Result = Result & " AND ((Lon Between " & Lon2.ToString & " and " & "180" & "00" & ") or (Lon Between " & "-180" & "00" & " and " & Lon1.ToString & ")) "
                     Else
                         Result = Result & " AND (Lon Between " & Lon1.ToString & " and " & Lon2.ToString & ") "
                     End If

@@ -52,7 +52,7 @@ Namespace FastroutingSharedData
             Dim dataSet As New ENAVDataSet("2612", Date.Today, Date.Today.AddDays(28), Date.Today, "", "Data Source=.")
             Dim sql = SQLData.Instance(dataSet)
             Assert.Equal(" AND (Lat Between 5000 and 5200)  AND (Lon Between 800 and 1300) ", sql.GetMapLatLonKrit(Enums.SQLCriteriaType.SQL, 5000, 800, 5200, 1300))
-            Assert.Contains("(Lon Between 17000 and 18000) or (Lon Between -17000 and -18000)", sql.GetMapLatLonKrit(Enums.SQLCriteriaType.SQL, 5000, 17000, 5200, -17000))
+            Assert.Contains("(Lon Between 17000 and 18000) or (Lon Between -18000 and -17000)", sql.GetMapLatLonKrit(Enums.SQLCriteriaType.SQL, 5000, 17000, 5200, -17000))
             Assert.Equal("5000, 800, 5200, 1300", sql.GetMapLatLonKrit(Enums.SQLCriteriaType.StoredProcedure, 5000, 800, 5200, 1300))
             Dim shape = NAVData.Instance(dataSet).GetMapShape(New clsMapItem(New clsAPT(New clsPosition(50, 8), "EDDF")))
             Assert.NotNull(shape)
