@@ -121,7 +121,7 @@ Public Class FlightListMethods
             ElseIf partReg.Length >= 3 AndAlso File.Exists(Path.Combine(SelnoTix.Legacy.PPS2CBSettings.AssetsDir(Nothing), partReg.Substring(partReg.Length - 3, 3) & ".ac6")) Then
                 FPLAcft = partReg.Substring(partReg.Length - 3, 3)
             ElseIf File.Exists(Path.Combine(SelnoTix.Legacy.PPS2CBSettings.AssetsDir(Nothing), FPL.ATCId & ".ac6")) Then
-                FPLAcft = partReg
+                FPLAcft = FPL.ATCId
             End If
 
             Return FPLAcft
