@@ -116,11 +116,11 @@ Public Class PPSSettings
     ''' <param name="GallonValue">Value to be converted</param>
     ''' <returns>The Liter-value</returns>
     ''' <remarks>
-    ''' <para>Divides a Gallons-value by the <see cref="PPSSettings.pGallonLiterFactor">GallonLiterFactor</see></para></remarks>
+    ''' <para>Multiplies a Gallons-value by the <see cref="PPSSettings.pGallonLiterFactor">GallonLiterFactor</see></para></remarks>
     Public Shared Function GallonsToLiter(ByVal GallonValue As Double) As Double
         'Converts a value in Gallons to the equivalent in Liters.
         Try
-            Return GallonValue / GallonLiterFactor
+            Return GallonValue * GallonLiterFactor
         Catch ex As Exception
             Throw New Exception("PPSSettings", ex)
         End Try
@@ -130,11 +130,11 @@ Public Class PPSSettings
     ''' <param name="LiterValue">Value to be converted</param>
     ''' <returns>The Gallon-value</returns>
     ''' <remarks>
-    ''' <para>Multiplies a Liters-value by the <see cref="PPSSettings.pGallonLiterFactor">GallonLiterFactor</see></para></remarks>
+    ''' <para>Divides a Liters-value by the <see cref="PPSSettings.pGallonLiterFactor">GallonLiterFactor</see></para></remarks>
     Public Shared Function LiterToGallons(ByVal LiterValue As Double) As Double
         'Converts a value in Liter to the equivalent in Gallons.
         Try
-            Return LiterValue * GallonLiterFactor
+            Return LiterValue / GallonLiterFactor
         Catch ex As Exception
             Throw New Exception("PPSSettings", ex)
         End Try
@@ -143,11 +143,11 @@ Public Class PPSSettings
     ''' <param name="LiterValue">Value to be converted</param>
     ''' <returns>The Kg of Jetfuel-value</returns>
     ''' <remarks>
-    ''' <para>Divides a Liter-value by the <see cref="PPSSettings.pJetFuelDensity">JetfuelDensity</see></para></remarks>
+    ''' <para>Multiplies a Liter-value by the <see cref="PPSSettings.pJetFuelDensity">JetfuelDensity</see></para></remarks>
     Public Shared Function JetFuelLiterToKg(ByVal LiterValue As Double) As Double
         'Converts a value in Liter-JetFuel to the equivalent in Kg's.
         Try
-            Return LiterValue / JetFuelDensity
+            Return LiterValue * JetFuelDensity
         Catch ex As Exception
             Throw New Exception("PPSSettings", ex)
         End Try
@@ -156,11 +156,11 @@ Public Class PPSSettings
     ''' <param name="KgValue">Value to be converted</param>
     ''' <returns>The Liters of Jetfuel-value</returns>
     ''' <remarks>
-    ''' <para>Multiplies a Kg-value by the <see cref="PPSSettings.pJetFuelDensity">JetfuelDensity</see></para></remarks>
+    ''' <para>Divides a Kg-value by the <see cref="PPSSettings.pJetFuelDensity">JetfuelDensity</see></para></remarks>
     Public Shared Function JetFuelKgToLiter(ByVal KgValue As Double) As Double
         'Converts a value in Kg JetFuel to the equivalent in Liters.
         Try
-            Return KgValue * JetFuelDensity
+            Return KgValue / JetFuelDensity
         Catch ex As Exception
             Throw New Exception("PPSSettings", ex)
         End Try
