@@ -199,7 +199,8 @@ Public Class clsAcftData
     ''' <summary>
     ''' Returns the speed from block 12 for the key in block 10's level list that this search
     ''' picks. Zero levels before the first positive one are skipped. A level equal to
-    ''' FlightLevel is passed over, and the first level above it is taken. A zero after positive
+    ''' FlightLevel is passed over, and the first level above it is taken unless a level below
+    ''' FlightLevel is strictly nearer, in which case that lower level is taken. A zero after positive
     ''' levels ends the list, and the key before it is used. If the list runs out, the last key
     ''' is used. Example: with {1:200, 2:250, 3:300}, both 250 and 350 give key 3.
     ''' </summary>
@@ -225,8 +226,8 @@ Public Class clsAcftData
                     If CurrFL > 0 Then
                         If CurrFL > FlightLevel Then
 
-                            If Math.Abs(FlightLevel - CurrFL) < Math.Abs(FlightLevel - FlList(Key)) Then
-                                FlIndex = Key
+                            If PrevFL > 0 AndAlso PrevFL < FlightLevel AndAlso Math.Abs(FlightLevel - PrevFL) < Math.Abs(FlightLevel - CurrFL) Then
+                                FlIndex = Key - 1
                             End If
 
                             Exit For
