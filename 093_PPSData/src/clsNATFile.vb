@@ -237,6 +237,8 @@ Public Class clsNATFile
                 If SlashPos > 0 Then
                     timezone = strTmp.Substring(SlashPos)
                     strTmp = Left(strTmp, SlashPos)
+                ElseIf day > 0 Then
+                    timezone = strTmp.Substring(strTmp.LastIndexOf(" "))
                 End If
             End If
 
@@ -245,9 +247,6 @@ Public Class clsNATFile
             End If
             If day <= 31 Then
                 yr = Year(Now)
-                If day = 1 And month = 1 Then
-                    yr = yr - 1
-                End If
                 dtm = DateSerial(yr, month, day)
                 Dim tmpDiff As Long = DateDiff(DateInterval.Day, Date.Now, dtm)
                 ' Moves the date a year when it is more than 200 days from today. For example,
