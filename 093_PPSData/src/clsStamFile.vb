@@ -48,7 +48,7 @@ Public Class clsStamFile
         Dim arr2() As String
         Try
             If System.IO.File.Exists(System.IO.Path.Combine(PPS2CBSettings.CompanyConfigurationDir(CurrentUser.CurrentAccount), "PPSStam.dat")) Then
-                Dim Reader As New Microsoft.VisualBasic.FileIO.TextFieldParser(System.IO.Path.Combine(PPS2CBSettings.CompanyConfigurationDir(CurrentUser.CurrentAccount), "PPSStam.dat"))
+                Using Reader As New Microsoft.VisualBasic.FileIO.TextFieldParser(System.IO.Path.Combine(PPS2CBSettings.CompanyConfigurationDir(CurrentUser.CurrentAccount), "PPSStam.dat"))
                 Reader.SetDelimiters(",")
                 Reader.HasFieldsEnclosedInQuotes = True
                 ' The fields of all records are appended into one flat array, so indexes such as
@@ -68,6 +68,7 @@ Public Class clsStamFile
                     End If
                 Loop
                 Reader.Close()
+                End Using
             Else
                 ' Without the file, 101 empty strings (indexes 0 to 100) keep arr(54) and arr(85)
                 ' valid, and every flag search below finds nothing. An existing file must yield at
