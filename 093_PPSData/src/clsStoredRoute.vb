@@ -22,11 +22,12 @@ Public Class clsStoredRoute
         End Get
         Set(value As String)
             pRoute = value
+            pUniqueRoute = ""
         End Set
     End Property
     Public ReadOnly Property UniqueRoute As String
         Get
-            ' Computed on first read and kept from then on. GetUniqueRoute never returns "" (an
+            ' Computed on first read and kept until Route is set again. GetUniqueRoute never returns "" (an
             ' empty Route gives " "), so it is not recomputed on later reads.
             If pUniqueRoute = "" Then pUniqueRoute = GetUniqueRoute()
             Return pUniqueRoute
