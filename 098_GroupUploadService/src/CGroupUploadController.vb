@@ -242,7 +242,7 @@ Public Class CGroupUploadController
     Private Function ShouldUpload(groupZip As EGroupZip) As Boolean
 
         Dim needsUpdating As Boolean
-        Dim zipFileName As String = groupZip.OldZipFilePath
+        Dim zipFileName As String = groupZip.NewZipFilePath
         Dim tempDirPath As String = groupZip.TempDir.Name
         needsUpdating = False
 
@@ -293,7 +293,7 @@ Public Class CGroupUploadController
             sb.AppendLine("The following files are different: ")
             needsUpdating = True
             For Each item In joinedFiles
-                sb.AppendFormat(item.Path & ":" & vbTab & Integer.Parse(item.CalculateCRCCode(), Globalization.NumberStyles.HexNumber) & vbNewLine)
+                sb.Append(item.Path & ":" & vbTab & Integer.Parse(item.CalculateCRCCode(), Globalization.NumberStyles.HexNumber) & vbNewLine)
             Next
         Else
             sb.Append("All the files are identical ")
@@ -351,7 +351,7 @@ Public Class CGroupUploadController
             'We already have different CRCs but just for formating purposes.
             sb.AppendLine("The following files are different: ")
             For Each item In joinedFiles
-                sb.AppendFormat(item.Path & ":" & vbTab & Integer.Parse(item.CalculateCRCCode(), Globalization.NumberStyles.HexNumber) & vbNewLine)
+                sb.Append(item.Path & ":" & vbTab & Integer.Parse(item.CalculateCRCCode(), Globalization.NumberStyles.HexNumber) & vbNewLine)
             Next
             sb.Append("Compression failed")
             readyToBeUploaded = False
