@@ -44,14 +44,14 @@ Public Class EGroupMetaData
         info = "Account:" + AccountID + System.Environment.NewLine
 
         Dim files As New List(Of String)
-        files = My.Computer.FileSystem.GetFiles(GroupZip.TempDir.Name, FileIO.SearchOption.SearchAllSubDirectories, "*").ToList()
+        files = My.Computer.FileSystem.GetFiles(GroupZip.TempDir.Path, FileIO.SearchOption.SearchAllSubDirectories, "*").ToList()
         FileCount = files.Count - 1 'subtract the group.info file it contains
         info += "File Count:" + FileCount.ToString & System.Environment.NewLine
         Dim filesToAppend As New List(Of String)
         For Each file In files
             ' Strips the staging folder prefix so each entry is relative, e.g.
             ' "<TempDir>\Jan\a.dat" becomes "Jan\a.dat".
-            filesToAppend.Add(file.Replace(GroupZip.TempDir.Name & "\", ""))
+            filesToAppend.Add(file.Replace(GroupZip.TempDir.Path & "\", ""))
         Next
         ' Distinct drops exact duplicate strings only. Paths that differ only in letter case both
         ' stay.
