@@ -98,6 +98,7 @@ Public Class GroupUploadManager
         Exit For
       End If
     Next
+    group.Close()
     m_infoController.ProcessInfo("Expected  value for Registry Key:  " + key + vbNewLine, "Value returned: " + retVal, m_logger)
     Return retVal
   End Function
