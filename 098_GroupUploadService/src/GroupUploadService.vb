@@ -91,7 +91,12 @@ Public Class GroupUploadService
   End Sub
 
   Private Sub OnStopAsynch()
-    thisTimer.Dispose()
+    SyncLock Me
+      If thisTimer IsNot Nothing Then
+        thisTimer.Dispose()
+        thisTimer = Nothing
+      End If
+    End SyncLock
   End Sub
 
   ' the complement to BeginInvoke is EndInvoke.  EndInvoke must always be called
@@ -120,10 +125,14 @@ Public Class GroupUploadService
     ' is stopped during the run, so the next interval is counted from the end of a run, not from
     ' its start.
     SyncLock Me 'To make sure there is no overlap, the sync lock allows the thread to handle the jobs in the sequence as they come.
+      If thisTimer Is Nothing Then Return
       thisTimer.Stop()
-      t = New GroupUploadManager()
-      t.Process()
-    thisTimer.Start()
+      Try
+        t = New GroupUploadManager()
+        t.Process()
+      Finally
+        thisTimer.Start()
+      End Try
     End SyncLock
   End Sub
 #End Region
@@ -132,7 +141,8 @@ Public Class GroupUploadService
     ' 24 * 60 * 60 * 1000 = 86,400,000 ms, which fits in an Integer.
     Dim DefaultInterval As Integer = 24 * 60 * 60 * 1000 '24 Hours
 
-    Dim group As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\SELNOTIX\PPS8\CurrentVersion\Common\InstallRoot", False)
+    Using group As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\SELNOTIX\PPS8\CurrentVersion\Common\InstallRoot", False)
+    If group Is Nothing Then Return DefaultInterval
 
     'Go through value names for the appropriate instance; go through its value/name pairs. Collect data dependening on Value Names
 
@@ -146,6 +156,7 @@ Public Class GroupUploadService
         Exit For
       End If
     Next
+    End Using
 
     ' Zero or negative minutes also keep the default. For example, 30 gives 30 * 60 * 1000 =
     ' 1,800,000 ms.
