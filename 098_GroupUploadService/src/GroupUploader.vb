@@ -45,7 +45,7 @@ Public Class GroupUploader
     Dim firstTime As Boolean
 
 
-    Using fs As New System.IO.FileStream(FileToUploadPath, IO.FileMode.Open)
+    Using fs As New System.IO.FileStream(FileToUploadPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
 
       Using br As New IO.BinaryReader(fs)
         ' The whole file is read into memory. Its length is converted to Integer, so the file must
