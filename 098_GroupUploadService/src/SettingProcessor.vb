@@ -74,10 +74,14 @@ Public Class SettingProcessor
         ' The defaults are read back from disk, so a first run returns the same shape as later
         ' runs, RootFolder included.
         If File.Exists(settingFilePath) Then
-            Return CType(myXmlSerializer.Deserialize(New StreamReader(settingFilePath)), GroupSettings)
+            Using myStreamReader As New StreamReader(settingFilePath)
+                Return CType(myXmlSerializer.Deserialize(myStreamReader), GroupSettings)
+            End Using
         Else
             WriteSettings(settingFilePath)
-            Return CType(myXmlSerializer.Deserialize(New StreamReader(settingFilePath)), GroupSettings)
+            Using myStreamReader As New StreamReader(settingFilePath)
+                Return CType(myXmlSerializer.Deserialize(myStreamReader), GroupSettings)
+            End Using
         End If
     End Function
 
