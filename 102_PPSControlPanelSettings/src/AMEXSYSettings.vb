@@ -57,7 +57,8 @@ Public Class AMEXSYSettings
 
         Catch ex As Exception
             ' A failure here leaves the form open. Whatever controls were filled before the error
-            ' keep their values.
+            ' keep their values, and OK is disabled so they cannot be saved.
+            UiButtonOK.Enabled = False
             MsgBox(ex.ToString)
         End Try
     End Sub
