@@ -327,9 +327,9 @@ Public Class AdvancedSettings
                     Dim SQLServerConfig As New SelnoTix.Legacy.SQLServerConfig
                     Dim XMLReader As System.Xml.Serialization.XmlSerializer
                     XMLReader = New System.Xml.Serialization.XmlSerializer(GetType(SelnoTix.Legacy.SQLServerConfig))
-                    Dim FileStream As New StreamReader(PPSXMLFile.FullName)
-                    SQLServerConfig = DirectCast(XMLReader.Deserialize(FileStream), SelnoTix.Legacy.SQLServerConfig)
-                    FileStream.Close()
+                    Using FileStream As New StreamReader(PPSXMLFile.FullName)
+                        SQLServerConfig = DirectCast(XMLReader.Deserialize(FileStream), SelnoTix.Legacy.SQLServerConfig)
+                    End Using
                     Me.TextBoxExServer.Text = SQLServerConfig.SERVER
                     Me.TextBoxExUsername.Text = SQLServerConfig.USER
                     Me.TextBoxExPassword.Text = SQLServerConfig.PASSWORD
@@ -416,6 +416,10 @@ Public Class AdvancedSettings
 
     Private Sub InitTabErrorhandling()
         Try
+            Me.TextBoxSMTPServer.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPServer
+            Me.TextBoxSMTPUsername.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPUsername
+            Me.TextBoxSMTPPassword.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPPassword
+            Me.TextBoxSMTPErrorMailAddress.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPErrorEmailAddress
             If SelnoTix.Legacy.PPS2CBSettings.SMTPSendErrors Then
                 Me.CheckBoxSendErrors.Enabled = True
                 Me.CheckBoxSendErrors.Checked = True
@@ -423,10 +427,6 @@ Public Class AdvancedSettings
                 Me.CheckBoxSendErrors.Checked = False
                 Me.CheckBoxSendErrors.Enabled = False
             End If
-            Me.TextBoxSMTPServer.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPServer
-            Me.TextBoxSMTPUsername.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPUsername
-            Me.TextBoxSMTPPassword.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPPassword
-            Me.TextBoxSMTPErrorMailAddress.Text = SelnoTix.Legacy.PPS2CBSettings.SMTPErrorEmailAddress
         Catch ex As Exception
             Throw New Exception(ex.ToString())
         End Try
@@ -587,14 +587,14 @@ Public Class AdvancedSettings
 
         Try
 
-            If cbActivateCleanupOldFlight.Checked Then
-                SelnoTix.Legacy.TraySettings.FlightListDraftFlightsCleanUp = CInt(txtDraftFlightsCleanup.Text)
-            End If
-
             If cbActivateCleanupOldFlight.Checked AndAlso txtDraftFlightsCleanup.Text = "0" Then
                 MessageBox.Show("Cleanup days for draft flights can't be 0!")
                 Me.UiTab1.SelectedTab = Me.UiTab1.TabPages("UITabFlightList")
                 Return False
+            End If
+
+            If cbActivateCleanupOldFlight.Checked Then
+                SelnoTix.Legacy.TraySettings.FlightListDraftFlightsCleanUp = CInt(txtDraftFlightsCleanup.Text)
             End If
 
             ReturnVal = True
