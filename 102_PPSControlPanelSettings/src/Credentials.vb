@@ -7,6 +7,7 @@ Public Class Credentials
     Private FirstTimeCalled As Boolean = False
     Private SelectedAccount As ASInterfaces.UserInterfaces.IAccount
     Private SelectedUser As ASInterfaces.UserInterfaces.IUser
+    Private saveSucceeded As Boolean = False
 
     Private Sub Credentials_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Try
@@ -104,6 +105,7 @@ Public Class Credentials
             TbUsername.Text = ""
             TbPassword.Text = ""
             TBppspath.Text = ""
+            SelectedUser = Nothing
         Else
             'there is an existing account.
             TbUsername.Text = MSettingsManager.Instance.Username(SelectedAccount)
@@ -123,6 +125,7 @@ Public Class Credentials
     Private Sub UiButtonOK_Click(sender As Object, e As EventArgs) Handles UiButtonOK.Click
         Try
             SaveUser()
+            If Not saveSucceeded Then Exit Sub
             ' The executable is stored only on first setup, after the credentials were accepted,
             ' and when the file exists.
             If FirstTimeCalled = True And PPSName <> "" And System.IO.File.Exists(TBppspath.Text) Then
@@ -142,6 +145,7 @@ Public Class Credentials
         End Try
     End Sub
     Private Sub SaveUser()
+        saveSucceeded = False
         Try
             ' Failing this check saves nothing at all.
             If CheckDescriptionAndContactName() = False Then Exit Sub
@@ -156,7 +160,6 @@ Public Class Credentials
                 If TbUsername.Text = "" Then
                     'this is wrong but we got here from the cancel. Should be handled in the buttoncancel.click.
                     MSettingsManager.Instance.ClearUser(SelectedAccount)
-                    Me.Dispose()
                     MessageBox.Show("User credentials for this account removed.", "OK", MessageBoxButtons.OK)
                 Else
                     MessageBox.Show("Username/Password not accepted for this account.", "OK", MessageBoxButtons.OK)
@@ -171,11 +174,12 @@ Public Class Credentials
                     ' "ABCDEF" gives "ABC". Fewer than three characters throws, and the exception
                     ' is reported below.
                     Dim Account As ASInterfaces.UserInterfaces.IAccount = New SelnoTix.Legacy.LegacyPPSAccount(
-                        SelectedAccount.AccountId,
+                        If(SelectedAccount Is Nothing, ComboBoxAccount.SelectedIndex + 1, SelectedAccount.AccountId),
                         TbUsername.Text.Substring(0, 3).ToUpper,
                         True,
                         PPSName.ToUpper,
                         New SelnoTix.Utility.ASIoUtility.ASDirectory(TBppspath.Text))
+                    If SelectedAccount Is Nothing Then SelectedAccount = Account
                     Dim MyUser As ASInterfaces.UserInterfaces.IUser
                     ' A new user takes its id from the combo position, while an existing user
                     ' keeps its Id.
@@ -202,6 +206,7 @@ Public Class Credentials
             ' This line is reached on every path, including rejection, so Closing will not prompt
             ' again.
             dirty = False
+            saveSucceeded = (PPSName <> "" OrElse TbUsername.Text = "")
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error saving credentials...")
         End Try
