@@ -396,7 +396,7 @@ Public Class Form1
             Dim usernameForCurrentAccount As String = PPS2CBSettings.Username(currentAccount)
             ' Accounts with no username are skipped. When two accounts share a username, the first
             ' one found is kept.
-            If Not (String.IsNullOrEmpty(usernameForCurrentAccount) Or usernameCurrentAccount.ContainsKey(usernameForCurrentAccount)) Then
+            If Not (String.IsNullOrEmpty(usernameForCurrentAccount) OrElse usernameCurrentAccount.ContainsKey(usernameForCurrentAccount)) Then
               usernameCurrentAccount.Add(usernameForCurrentAccount, currentAccount)
             End If
           Next
@@ -433,6 +433,7 @@ Public Class Form1
               If Not PPS2CBSettings.ForceSilent Then System.Windows.Forms.MessageBox.Show(ex.Message, "Error getting CBUser object from server.")
             End Try
           Else
+            PPSName = ""
             dcmdPPSName.Text = SelnoTix.Legacy.ControlPanelShared.NoPPSNameText
           End If
         Catch ex As Exception
@@ -512,6 +513,7 @@ Public Class Form1
       ClientForm.Close()
     End If
 
+    CBUserObject = Nothing
     CurrentUser = MSettingsManager.Instance.GetUser(account, False)
 
     InitiatePPSEnvironment()
