@@ -104,9 +104,11 @@ Public Class GroupSettings
                         ButtonCreateGroupSchedule.Visible = False
                         ButtonGroupUpload.Visible = False
                     Else
-                        ' Setting the index raises this handler again, so Case 0 runs and deletes
-                        ' both markers.
-                        UiComboBoxGroupMode.SelectedIndex = 0
+                        ' Restoring the saved mode with events off leaves both markers as they
+                        ' are.
+                        HandleEvents = False
+                        SetGroupUI()
+                        HandleEvents = True
                     End If
                 End If
             Case 2
@@ -130,14 +132,16 @@ Public Class GroupSettings
                         ButtonCreateGroupSchedule.Visible = True
                         ButtonGroupUpload.Visible = True
                     Else
-                        UiComboBoxGroupMode.SelectedIndex = 0
+                        HandleEvents = False
+                        SetGroupUI()
+                        HandleEvents = True
                     End If
                 End If
         End Select
     End Sub
 
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
-        Button1.Enabled = True
+        Button1.Enabled = CheckBox1.Checked
     End Sub
 
     ''' <summary>
