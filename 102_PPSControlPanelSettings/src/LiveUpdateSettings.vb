@@ -20,10 +20,8 @@ Public Class LiveUpdateSettings
                 If InStr(i, "NAV") > 0 Then CheckBoxNAV.Checked = True Else CheckBoxNAV.Checked = False
                 If InStr(i, "WIN") > 0 Then CheckBoxWindowsUpdates.Checked = True Else CheckBoxWindowsUpdates.Checked = False
 
-                Dim AreaList As String = ComboBox1.Items.ToString
-                For a = 0 To AreaList.Length - 1
-                    Dim c As String = AreaList(a)
-                    If InStr(i, c) > 0 Then ComboBox1.Text = i
+                For Each c As Object In ComboBox1.Items
+                    If InStr(i, c.ToString) > 0 Then ComboBox1.Text = c.ToString
                 Next
             End If
         Catch ex As Exception
@@ -77,6 +75,7 @@ Public Class LiveUpdateSettings
                 MFileLocationsManager.Instance.SaveLiveupdateUpdateItems(UP)
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Error saving settings")
+                Return
             End Try
             MsgBox("ok", MsgBoxStyle.Information, "Settings saved")
             ' Hidden rather than closed; Cancel closes the form.
@@ -108,7 +107,7 @@ Public Class LiveUpdateSettings
                 ' With nothing deleted this shows just "Files deleted:".
                 MsgBox(l)
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, "Error deleting files", MessageBoxButtons.OK)
             End Try
         End If
     End Sub
