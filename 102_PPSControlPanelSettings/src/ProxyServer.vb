@@ -70,9 +70,8 @@ Public Class ProxyServer
             RadioYes.Checked = MyProxySettings.SpecificProxy
             TextBoxHTTPServer.Text = MyProxySettings.HttpPath
             ' TrackBarTimeout accepts only 3000 to 60000 ms; an IpTimeOut outside that range
-            ' throws, and the Catch then skips every assignment below, leaving designer defaults
-            ' in those controls.
-            TrackBarTimeout.Value = MyProxySettings.IpTimeOut
+            ' is limited to the nearest end of the trackbar range.
+            TrackBarTimeout.Value = Math.Min(TrackBarTimeout.Maximum, Math.Max(TrackBarTimeout.Minimum, MyProxySettings.IpTimeOut))
             TextAddress.Text = MyProxySettings.ProxyAddress
             TextPort.Text = MyProxySettings.ProxyPort
             TextUser.Text = MyProxySettings.ProxyUsername
@@ -122,8 +121,8 @@ Public Class ProxyServer
     End Sub
 
     Private Sub CheckAuth_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckAuth.CheckedChanged
-        TextUser.Enabled = CheckAuth.Checked
-        TextPassword.Enabled = CheckAuth.Checked
+        TextUser.Enabled = (RadioYes.Checked And CheckAuth.Checked)
+        TextPassword.Enabled = (RadioYes.Checked And CheckAuth.Checked)
     End Sub
 
     Private Sub UiButton1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles UiButton1.Click
@@ -147,6 +146,7 @@ Public Class ProxyServer
 
             Catch
             End Try
+            If ConnectionSucceeded Then OldProxySettings = CType(MyProxySettings.Clone, ProxySettings)
 
             'Check if connection succeeded.
             'If not and a old valid proxy setting exists, then try that old proxy setting and try again.
@@ -167,7 +167,7 @@ Public Class ProxyServer
             ' Connectivity is checked again after the test and any rollback.
             If SelnoTix.Legacy.Connectivity.Network.IsConnected Then
                 lblNotConnected.Text = ""
-                LabelMessage.Text = CurrentlyConnectedText
+                If ConnectionSucceeded Then LabelMessage.Text = CurrentlyConnectedText
             Else
                 lblNotConnected.Text = "There is no internet connection!"
             End If
