@@ -60,7 +60,7 @@ Public Class frmDbMngr
                     If (SQLReader.GetString(0).ToLower.StartsWith("pn") Or SQLReader.GetString(0).ToLower.StartsWith("pc") Or SQLReader.GetString(0).ToLower.StartsWith("pf")) Then
                         ' Besides the prefix, the four characters after it must be numeric, e.g.
                         ' pn0042 is listed and pnabcd is not.
-                        If IsNumeric(SQLReader.GetString(0).Substring(2, 4)) Then
+                        If SQLReader.GetString(0).Length >= 6 AndAlso IsNumeric(SQLReader.GetString(0).Substring(2, 4)) Then
                             lstDatabases.Items.Add(SQLReader.GetString(0))
                         End If
                     ElseIf (SQLReader.GetString(0).ToLower.StartsWith(SelnoTix.Legacy.PPS2CBSettings.PPSTempDir.ToLower)) Then
@@ -166,11 +166,12 @@ Public Class frmDbMngr
                 ' left as it is.
                 If service.ServiceName.ToLower = "mssql$" & LCase(InstanceName) AndAlso service.Status = ServiceControllerStatus.Stopped Then
                     service.Start()
-                    ' Waits for Running in the same way, so the caller does not reconnect to a
-                    ' half-started instance.
+                    ' Waits for Running in the same way, or until a failed start falls back to
+                    ' Stopped, so the caller does not reconnect to a half-started instance.
                     Do While Not (service.Status = ServiceControllerStatus.Running)
                         System.Threading.Thread.Sleep(1000)
                         service.Refresh()
+                        If service.Status = ServiceControllerStatus.Stopped Then Exit Do
                     Loop
                 End If
             Next
@@ -202,16 +203,18 @@ Public Class frmDbMngr
 
     Private Sub DeleteDBFile(ByVal Filename As String)
         Try
+            If Filename.ToLower.EndsWith(".mdf") Then
+                Try
+                    DropDatabase(Filename, False)
+                Catch
+                End Try
+            End If
             StopDatabaseServer(txtPPSServerInstanceName.Text)
             Try
                 System.IO.File.Delete(Filename)
             Catch
             End Try
             If Filename.ToLower.EndsWith(".mdf") Then
-                Try
-                    DropDatabase(Filename, False)
-                Catch
-                End Try
                 ' Derives the log file name from the data file name, e.g. C:\Tmp\pn0001.mdf
                 ' becomes c:\tmp\pn0001_log.ldf. The lowercasing does not matter on a
                 ' case-insensitive file system.
