@@ -139,15 +139,6 @@ Public Class AMEXSYCHGMsg
                     Exit Sub
                 End If
             End If
-            ' The preview joins its fields with "-", so a dash inside item 18 would read as a
-            ' field boundary.
-            If txtRmkField18.Text.ToUpper.IndexOf("-") >= 0 Then
-                MsgBox("Invalid character ""-"" in Item 18 field!", MsgBoxStyle.Critical, Me.Text)
-                txtRmkField18.SelectionStart = txtRmkField18.Text.ToUpper.IndexOf("-")
-                txtRmkField18.SelectionLength = 1
-                e.Cancel = True
-                Exit Sub
-            End If
             ' Setting Text here raises TextChanged, which refreshes the preview and menu. The loop
             ' then tests the corrected text against the remaining variants, and the block below
             ' checks it again.
@@ -177,6 +168,15 @@ Public Class AMEXSYCHGMsg
                     End Select
                 End If
             Next
+            ' The preview joins its fields with "-", so a dash inside item 18 would read as a
+            ' field boundary.
+            If txtRmkField18.Text.ToUpper.IndexOf("-") >= 0 Then
+                MsgBox("Invalid character ""-"" in Item 18 field!", MsgBoxStyle.Critical, Me.Text)
+                txtRmkField18.SelectionStart = txtRmkField18.Text.ToUpper.IndexOf("-")
+                txtRmkField18.SelectionLength = 1
+                e.Cancel = True
+                Exit Sub
+            End If
             If txtRmkField18.Text.ToUpper.IndexOf(NewRouteString) >= 0 Then
                 If txtRmkField18.Text.ToUpper.IndexOf(NewRouteString) < 4 Then
                     Select Case MsgBox("Invalid syntax """ & NewRouteString & """ in Item 18 field! The " & NewRouteString & " command must be preceeded with RMK/." & vbCrLf & "Do you want to correct it?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical, Me.Text)
@@ -209,7 +209,7 @@ Public Class AMEXSYCHGMsg
             ' VB Nothing <> "" is False, so validation continues.
             ErrorMessage = TjekSlash()
             If ErrorMessage <> "" Then
-                If MsgBox(ErrorMessage & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, Me.Text) = MsgBoxResult.No Then
+                If MsgBox(ErrorMessage & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, Me.Text) = MsgBoxResult.No Then
                     e.Cancel = True
                     Exit Sub
                 End If
