@@ -116,10 +116,10 @@ Public Class AMEXSYCNLRefile
             If Not SendingInProgress Then
 
                 For Each item As clsCNLRefile In ClsCNLRefileBindingSource
-                    If item.Cancelled And item.NewFPLFiled Then SendingCount = SendingCount + 1
+                    If (item.Cancelled And item.NewFPLFiled) Or item.ErrorOccured Then SendingCount = SendingCount + 1
                 Next
-                ' The timer stops only when every row has both Cancelled and NewFPLFiled set. An
-                ' empty list stops it on the first tick (0 < 0 is false).
+                ' The timer stops only when every row has both Cancelled and NewFPLFiled set, or has
+                ' ErrorOccured set. An empty list stops it on the first tick (0 < 0 is false).
                 If Not SendingCount < ClsCNLRefileBindingSource.Count Then
                     Timer1.Enabled = False
                     Me.Cursor = Cursors.Default
@@ -231,12 +231,18 @@ Public Class AMEXSYCNLRefile
                 Dim AllOutgoingNonCFMUAddresses As String = aSyService.GetAllOutgoingFPLAddressesForFlight(CurrentUser, Item.FPLId)
                 If AllOutgoingNonCFMUAddresses <> "" Then
                     Dim Success As Boolean = aSyService.SendTo(CurrentUser, AllOutgoingNonCFMUAddresses, Item.NewFPLText, Item.FPLId)
+                    If Not Success Then
+                        Item.ErrorOccured = True
+                        Item.ErrorText = "New FPL message was not sent"
+                    End If
                     WriteLOG("FPL message sent")
                     System.Threading.Thread.Sleep(500)
                 End If
 
             End Using
         Catch ex As Exception
+            Item.ErrorOccured = True
+            Item.ErrorText = ex.ToString
             MsgBox(ex.ToString)
         End Try
 
@@ -247,7 +253,7 @@ Public Class AMEXSYCNLRefile
 
         Try
             Item = e.Argument
-            If e.Cancel Then Exit Sub
+            If Cancel OrElse BackgroundWorker1.CancellationPending Then Exit Sub
 
             If Not Item.ErrorOccured Then
 
