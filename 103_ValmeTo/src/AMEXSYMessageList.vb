@@ -220,7 +220,7 @@ Public Class AMEXSYMessageList
                 sbAMEXSYHistoryText.AppendFormat("{0}{1}{1}", amexsyMsg.Text, vbCrLf)
             Next
 
-            sbAMEXSYHistoryText.Remove(sbAMEXSYHistoryText.Length - 9, 9)
+            If sbAMEXSYHistoryText.ToString.EndsWith(vbCrLf & vbCrLf) Then sbAMEXSYHistoryText.Remove(sbAMEXSYHistoryText.Length - 4, 4)
             Return sbAMEXSYHistoryText.ToString
         Catch ex As Exception
             MsgBox(ex.ToString)
