@@ -147,7 +147,10 @@ Public Class AMEXSYNewEOBT
                             NewDayAdd = 1
                         End If
                     Else
-                        If DestHour.Date.ToString("yyMMdd") <> DepHour.Date.ToString("yyMMdd") Then
+                        If DestHour.Date > DepHour.Date Then
+                            DOFNewText = "DOF/" & FPL.ATCDOF.AddDays(1).ToString("yyMMdd")
+                            NewDayAdd = 1
+                        ElseIf DestHour.Date.ToString("yyMMdd") <> DepHour.Date.ToString("yyMMdd") Then
                             DOFNewText = "DOF/" & FPL.ATCDOF.AddDays(-1).ToString("yyMMdd")
                             NewDayAdd = -1
                         End If
