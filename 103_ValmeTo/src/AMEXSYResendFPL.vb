@@ -363,6 +363,8 @@ Public Class AMEXSYResendFPL
             End If
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            frm.Dispose()
         End Try
     End Sub
 
@@ -400,15 +402,6 @@ Public Class AMEXSYResendFPL
                     Exit Sub
                 End If
             End If
-            ' A hyphen would be read as the start of a new item, as the split in FillFPLPreview
-            ' shows.
-            If txtRmkField18.Text.ToUpper.IndexOf("-") >= 0 Then
-                MsgBox("Invalid character ""-"" in Item 18 field!", MsgBoxStyle.Critical, Me.Text)
-                txtRmkField18.SelectionStart = txtRmkField18.Text.ToUpper.IndexOf("-")
-                txtRmkField18.SelectionLength = 1
-                e.Cancel = True
-                Exit Sub
-            End If
             For Each strItem18Code In strInvalidRmk
                 If txtRmkField18.Text.ToUpper.IndexOf(strItem18Code) >= 0 Then
                     strMessage = "Invalid syntax " & strItem18Code & " in Item 18 field! The correct syntax is: " & strIFPS & vbCrLf & "Do you want to correct it?"
@@ -435,6 +428,16 @@ Public Class AMEXSYResendFPL
                     End If
                 End If
             Next
+
+            ' A hyphen would be read as the start of a new item, as the split in FillFPLPreview
+            ' shows.
+            If txtRmkField18.Text.ToUpper.IndexOf("-") >= 0 Then
+                MsgBox("Invalid character ""-"" in Item 18 field!", MsgBoxStyle.Critical, Me.Text)
+                txtRmkField18.SelectionStart = txtRmkField18.Text.ToUpper.IndexOf("-")
+                txtRmkField18.SelectionLength = 1
+                e.Cancel = True
+                Exit Sub
+            End If
 
             ' The correct wording must also follow "RMK/", checked with the same four-character
             ' look-back.
