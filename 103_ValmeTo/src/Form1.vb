@@ -44,7 +44,7 @@ Public Class Form1
             Dim lUser As IUser = GetUserFromIniFile()
             If lUser IsNot Nothing Then
                 lUsername = lUser.UserName.UserName
-                s_Log.DebugFormat("User is found in inifile", lUsername)
+                s_Log.DebugFormat("User is found in inifile: {0}", lUsername)
             End If
             lUserList = GetUserListFromIniFile()
         End If
@@ -362,14 +362,15 @@ Public Class Form1
         ' The viewer is shown only when the subscription check allows it. Otherwise the refresh
         ' panel is cleared.
         If CodeVerify.AMEXSY Then
-            ' With no valid users listed, the current user alone is allowed. The viewer receives
-            ' this same List instance.
-            If ValidUsers.Count = 0 Then
-                ValidUsers.Add(CurrentUser)
+            ' With no valid users listed, the current user alone is allowed. Otherwise the viewer
+            ' receives this same List instance.
+            Dim lValidUsers As List(Of IUser) = ValidUsers
+            If lValidUsers.Count = 0 Then
+                lValidUsers = New List(Of IUser) From {CurrentUser}
             End If
             Dim lValmeTo As New ValmeTo
             lValmeTo.CurrentUser = CurrentUser
-            lValmeTo.ValidUsers = ValidUsers
+            lValmeTo.ValidUsers = lValidUsers
 
             AddHandler lValmeTo.AMEXSYRefreshAction, New ValmeTo.AMEXSYRefreshActionEventHandler(AddressOf ValmeToRefreshAction)
 
@@ -474,6 +475,7 @@ Public Class Form1
 
 
                     Else
+                        PPSName = ""
                         spnlPPSName.Text = ControlPanelShared.NoPPSNameText
                         dcmdPPSName.Text = ControlPanelShared.NoPPSNameText
                     End If
@@ -625,7 +627,7 @@ Public Class Form1
 
         ' Set only once, while still empty: "NO" when ScheduleFlightPlanning is allowed, otherwise
         ' "YES".
-        If PPSSettings.PPSVersion32Bit = String.Empty Then
+        If CodeVerify IsNot Nothing AndAlso PPSSettings.PPSVersion32Bit = String.Empty Then
             If CodeVerify.ScheduleFlightPlanning Then
                 PPSSettings.PPSVersion32Bit = "NO"
             Else
