@@ -45,7 +45,7 @@ Public Class TELREREXConfirmCNL
             ElseIf (Me.Buttons And MsgBoxStyle.Question) = MsgBoxStyle.Question Then
                 Me.PictureBox1.Image = System.Drawing.SystemIcons.Question.ToBitmap
             ElseIf (Me.Buttons And MsgBoxStyle.Critical) = MsgBoxStyle.Critical Then
-                Me.PictureBox1.Image = System.Drawing.SystemIcons.Warning.ToBitmap
+                Me.PictureBox1.Image = System.Drawing.SystemIcons.Error.ToBitmap
             Else
                 Me.PictureBox1.Image = Nothing
                 Me.PictureBox1.Visible = False
@@ -57,7 +57,12 @@ Public Class TELREREXConfirmCNL
         Try
             ' Each test masks whole style values, so styles with more bits must come first.
             ' YesNoCancel would otherwise match the OkCancel test.
-            If (Me.Buttons And MsgBoxStyle.YesNo) = MsgBoxStyle.YesNo Then
+            If (Me.Buttons And MsgBoxStyle.RetryCancel) = MsgBoxStyle.RetryCancel Then
+                Me.Button1.Text = "&Retry"
+                AddHandler Me.Button1.Click, AddressOf ButtonRetryClick
+                Me.Button2.Text = "&Cancel"
+                AddHandler Me.Button2.Click, AddressOf ButtonCancelClick
+            ElseIf (Me.Buttons And MsgBoxStyle.YesNo) = MsgBoxStyle.YesNo Then
                 Me.Button1.Text = "&Yes"
                 AddHandler Me.Button1.Click, AddressOf ButtonYesClick
                 Me.Button2.Text = "&No"
@@ -81,7 +86,8 @@ Public Class TELREREXConfirmCNL
                 Me.Button2.Text = "&Cancel"
                 AddHandler Me.Button2.Click, AddressOf ButtonCancelClick
             End If
-        Catch ignore As Exception
+        Catch ex As Exception
+            Throw
         End Try
     End Sub
 #Region "Cancel"
