@@ -24,9 +24,9 @@ Partial Public Class ValmeTo
                     tsmiAccount.Text = user.CurrentAccount.ICAO_ID & " " & user.UserName.UserName
                     tsmiAccount.Tag = user
                     tsmiAccount.CheckOnClick = True
-                    ' CurrentUser must already be set here. Only the account whose user name
+                    ' When CurrentUser is set, only the account whose user name
                     ' matches it starts checked.
-                    tsmiAccount.Checked = user.UserName.UserName = CurrentUser.UserName.UserName
+                    tsmiAccount.Checked = Not CurrentUser Is Nothing AndAlso user.UserName.UserName = CurrentUser.UserName.UserName
                     AddHandler tsmiAccount.Click, AddressOf AccountClicked
                     AccountsToolStripMenuItem.DropDownItems.Add(tsmiAccount)
                 Next
@@ -431,7 +431,7 @@ Partial Public Class ValmeTo
                     Dim fplItem As AMEXSYServiceReference.FPLListItem = CType(selection.GetRow.DataRow, AMEXSYServiceReference.FPLListItem)
                     SelFPLListItems.Add(fplItem)
                 Else
-                    If TypeOf selection.GetRow.Parent.DataRow Is AMEXSYServiceReference.FPLListItem Then
+                    If Not selection.GetRow.Parent Is Nothing AndAlso TypeOf selection.GetRow.Parent.DataRow Is AMEXSYServiceReference.FPLListItem Then
                         Dim fplItem As AMEXSYServiceReference.FPLListItem = CType(selection.GetRow.Parent.DataRow, AMEXSYServiceReference.FPLListItem)
                         SelFPLListItems.Add(fplItem)
                     End If
