@@ -291,7 +291,7 @@ Partial Public Class ValmeTo
                         If Cancelled = False Then
 
                             'need to edit the FPL and build up the CHG message
-                            Dim CHGMessage As New AMEXSYCHGMsg
+                            Using CHGMessage As New AMEXSYCHGMsg
                             CHGMessage.FPL = item ' pass the row to provide the base for the CHG message
                             CHGMessage.CurrentUser = CurrentUser
 
@@ -306,6 +306,7 @@ Partial Public Class ValmeTo
                                 ' re-enables the menu.
                                 Exit Sub
                             End If
+                            End Using
 
 
                             Id = item.Id
@@ -396,13 +397,14 @@ Partial Public Class ValmeTo
                         'same delay to use for all flights
                         'open new form to get the same delay value to apply to all flights
                         Action = DelayAction.TimeRange
-                        Dim DlaTimes As New AMEXSYNewEOBT
+                        Using DlaTimes As New AMEXSYNewEOBT
                         DlaTimes.Action = Action
                         If DlaTimes.ShowDialog(Me) = DialogResult.Cancel Then
                             Exit Sub
                         End If
                         'get value to apply to each flight
                         Timerange = DlaTimes.txtNewEOBT.Text
+                        End Using
                     Else
                         'user wants to specify a new EOBT for each flight
                         Action = DelayAction.NewEOBT
@@ -437,7 +439,7 @@ Partial Public Class ValmeTo
                                 lineText = AddTimeRangeToATCTime(item.ATCTime, Timerange)
                             Else
                                 'we need to get the new eobt/delay time for this flight
-                                Dim DlaTimes As New AMEXSYNewEOBT
+                                Using DlaTimes As New AMEXSYNewEOBT
                                 DlaTimes.Action = Action
                                 DlaTimes.FPL = item ' pass the row to provide the base for the DLA message
 
@@ -448,6 +450,7 @@ Partial Public Class ValmeTo
                                 End If
                                 'this contains either the new toff OR the delay time
                                 lineText = DlaTimes.txtNewEOBT.Text
+                                End Using
                             End If
 
 
