@@ -267,10 +267,10 @@ Partial Public Class ValmeTo
 
 
     ''' <summary>
-    ''' Handles both the timer tick and the button. Resetting the interval here undoes the short
-    ''' interval set after an action.
+    ''' Handles the button, and timer ticks passed on by Timer1_Tick. Resetting the interval here
+    ''' undoes the short interval set after an action.
     ''' </summary>
-    Private Sub btnRefresh_Click(sender As Object, e As EventArgs) Handles Timer1.Tick, btnRefresh.Click
+    Private Sub btnRefresh_Click(sender As Object, e As EventArgs) Handles btnRefresh.Click
         Try
             Timer1.Interval = DefaultTimerInterval
             SetFormText()
@@ -281,7 +281,7 @@ Partial Public Class ValmeTo
         End Try
     End Sub
 
-    Private Sub Timer1_Tick(sender As Object, e As EventArgs)
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         Try
             If AllowUpdate And Not UpdateInProgress Then
                 Timer1.Interval = DefaultTimerInterval
