@@ -75,6 +75,8 @@ Partial Public Class ValmeTo
                         If Row.Parent.RowType <> Janus.Windows.GridEX.RowType.GroupHeader Then
                             SubRowSelected = True
                             Row = Row.Parent
+                        Else
+                            SubRowSelected = False
                         End If
                     End If
                 Else
@@ -152,20 +154,21 @@ Partial Public Class ValmeTo
                 End If
             ElseIf MessageType = FPLMessageType.ACK.ToString() Then
                 Text = GetSelectedMessageText()
-                If Text.ToUpper.IndexOf("MSGTXT") >= 0 Then
+                If Text.ToUpper.IndexOf("MSGTXT") >= 0 AndAlso Text.IndexOf("(FPL") >= 0 Then
                     ' Parsing starts at the "(FPL" text inside the acknowledged message.
                     Text = Text.ToUpper.Substring(Text.IndexOf("(FPL"))
                     Dim MsgReader As New IO.StringReader(Text)
                     Dim MsgLine As String = MsgReader.ReadLine
                     Route = ""
                     ' Only non-empty lines are counted, starting at the "(FPL" line, and
-                    ' collecting can begin at the third one. A line starting "-N" plus four digits
-                    ' turns collecting on. Any other line starting "-" turns it off. Lines without
+                    ' collecting can begin at the third one. A line starting "-N" or "-K" plus four
+                    ' digits, or "-M" plus three digits, turns collecting on. Any other line starting
+                    ' "-" turns it off. Lines without
                     ' a leading "-" keep the current state, so wrapped route lines are kept.
                     Do While MsgLine IsNot Nothing
                         If MsgLine <> "" Then
                             If LineCount >= 3 Then
-                                If MsgLine.StartsWith("-N") And IsNumeric(MsgLine.Substring(2, 4)) Then
+                                If ((MsgLine.StartsWith("-N") OrElse MsgLine.StartsWith("-K")) AndAlso MsgLine.Length >= 6 AndAlso IsNumeric(MsgLine.Substring(2, 4))) OrElse (MsgLine.StartsWith("-M") AndAlso MsgLine.Length >= 5 AndAlso IsNumeric(MsgLine.Substring(2, 3))) Then
                                     LineOK = True
                                 ElseIf MsgLine.StartsWith("-") Then
                                     LineOK = False
@@ -193,7 +196,7 @@ Partial Public Class ValmeTo
                     Do While MsgLine IsNot Nothing
                         If MsgLine <> "" Then
                             If LineCount >= 3 Then
-                                If MsgLine.StartsWith("-N") And IsNumeric(MsgLine.Substring(2, 4)) Then
+                                If ((MsgLine.StartsWith("-N") OrElse MsgLine.StartsWith("-K")) AndAlso MsgLine.Length >= 6 AndAlso IsNumeric(MsgLine.Substring(2, 4))) OrElse (MsgLine.StartsWith("-M") AndAlso MsgLine.Length >= 5 AndAlso IsNumeric(MsgLine.Substring(2, 3))) Then
                                     LineOK = True
                                 ElseIf MsgLine.StartsWith("-") Then
                                     LineOK = False
@@ -272,7 +275,7 @@ Partial Public Class ValmeTo
                     RouteAvailable = True
                 ElseIf Type = FPLMessageType.ACK.ToString Then
                     If MessageGrid.SelectedItems(0).GetRow.Cells("Text").Value.ToString.ToUpper.IndexOf("MSGTXT") >= 0 Then
-                        RouteAvailable = True
+                        RouteAvailable = MessageGrid.SelectedItems(0).GetRow.Cells("Text").Value.ToString.IndexOf("(FPL") >= 0
                         IsMsgActn = True
                     End If
                 ElseIf Type = FPLMessageType.FPL.ToString Then
@@ -380,9 +383,13 @@ Partial Public Class ValmeTo
             Dim FPLGridRow As GridEXRow
             If FPLGrid.RowCount > 0 Then
                 Dim GridRows() As GridEXRow = FPLGrid.GetRows()
-                ' When the grid is grouped, only the first group's child rows are searched.
+                ' When the grid is grouped, the child rows of every group are searched.
                 If GridRows(0).RowType = RowType.GroupHeader Then
-                    GridRows = GridRows(0).GetChildRows
+                    Dim ChildRows As New List(Of GridEXRow)
+                    For Each GroupRow As GridEXRow In GridRows
+                        ChildRows.AddRange(GroupRow.GetChildRows)
+                    Next
+                    GridRows = ChildRows.ToArray()
                 End If
                 For Each Row As GridEXRow In GridRows
                     ' Rows without an Id are skipped. Nothing is returned when no row has FPLId.
