@@ -56,7 +56,9 @@ Namespace SELNOTIX
             Dim conn As ADODB.Connection = DataBase.ADODBSqlConnection(db)
             Dim rs As New ADODB.Recordset
             rs = conn.Execute("SELECT FILEDATA FROM " & tableName & " WHERE FILEID='" & Replace(FileID, "'", "''") & "'")
-            ReadFileFromDatabase = rs.Fields("FILEDATA").GetChunk(rs.Fields("FILEDATA").ActualSize)
+            If Not rs.EOF Then
+                ReadFileFromDatabase = rs.Fields("FILEDATA").GetChunk(rs.Fields("FILEDATA").ActualSize)
+            End If
             rs.Close()
             conn.Close()
         End Function
@@ -257,6 +259,8 @@ Namespace SELNOTIX
                                        Optional ByVal iBUFFER_LENGTH As Int32 = 32768)
             ' // Open connection to the database
             Dim objConn As SqlClient.SqlConnection = DataBase.SqlConnection(eASDatabase)
+            Dim fsOutputFile As FileStream = Nothing
+            Try
             Dim prmReadPointer As SqlParameter
             Dim prmOffset As SqlParameter
             Dim prmSize As SqlParameter
@@ -287,7 +291,6 @@ Namespace SELNOTIX
             prmSize = cmdReadImage.Parameters.Add("@Size", SqlDbType.Int)
 
             Dim drReader As SqlDataReader
-            Dim fsOutputFile As FileStream = Nothing
 
             ' // If the image will be output to file, create the new file
             If eOutputTo = DataBase.OutputType.File Then
@@ -341,13 +344,15 @@ Namespace SELNOTIX
 
             Loop While nOffsetValue < nLength.Value
 
+            Finally
             ' // Clean up, close all connections...
-            If eOutputTo = DataBase.OutputType.File Then
+            If fsOutputFile IsNot Nothing Then
                 ' // Close file
                 fsOutputFile.Close()
             End If
 
             objConn.Close()
+            End Try
         End Sub
     End Class
 
