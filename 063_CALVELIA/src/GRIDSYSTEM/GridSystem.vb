@@ -24,12 +24,12 @@ Public Class GridSystem
     Public Function FindRelevantArea(ByVal currentLat As Double, ByVal currentLon As Double) As GridArea
         ' If no area matches, an unset GridArea comes back with all borders 0.
         Dim relevantArea As New GridArea
-        ' Maps the longitude into [-30, 330], the span the areas cover, e.g. -45 becomes 315 and
+        ' Maps the longitude into [-30, 330), the span the areas cover, e.g. -45 becomes 315 and
         ' 350 becomes -10.
         If currentLon < -30 Then
             currentLon = 360 + currentLon
         End If
-        If currentLon > 330 And currentLon <= 360 Then
+        If currentLon >= 330 And currentLon <= 360 Then
             currentLon = currentLon - 360
         End If
         ' The last pass, j = numberOfAreas, has no case in SetAreaBorders. Its borders stay 0, so
@@ -79,7 +79,7 @@ Public Class GridSystem
         If currentLon < -30 Then
             currentLon = 360 + currentLon
         End If
-        If currentLon > 330 And currentLon <= 360 Then
+        If currentLon >= 330 And currentLon <= 360 Then
             currentLon = currentLon - 360
         End If
 
