@@ -476,9 +476,7 @@ Public Class clsAutorouteStartData
             Me.UseNATTracks = LoadNAT
 
         Catch ex As Exception
-            ' Any failure in these assignments reaches the caller as a new Exception with no
-            ' message, and the original exception is not attached.
-            Throw New Exception
+            Throw New Exception(ex.Message, ex)
         End Try
     End Sub
 
