@@ -59,7 +59,7 @@ Public Class clsAcftData
                         If ByteArray.Length < BufferSize Then
                             Exit Sub
                         End If
-                        Array.Copy(ByteArray, Index, DataBuffer, 0, BufferSize)
+                        Array.Copy(ByteArray, Index, DataBuffer, 0, Math.Min(BufferSize, ByteArray.Length - Index))
 
                         ConfigD = New clsAcftConfiguration(DataBuffer)
                         ' Record n starts at byte (n - 1) * 1000. For example, record 3 starts
@@ -67,7 +67,7 @@ Public Class clsAcftData
                         Configurations.Add(i, ConfigD)
                         i = i + 1
                         Index = Index + BufferSize
-                        DataBuffer.Initialize()
+                        Array.Clear(DataBuffer, 0, BufferSize)
                         ' Reading ends once fewer than about five bytes remain. A 3000-byte
                         ' file gives a 3001-byte array; after record 3, Index is 3000, which
                         ' is at least 2996, so three records are kept.
