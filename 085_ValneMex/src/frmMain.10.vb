@@ -1212,7 +1212,7 @@ Partial Friend Class frmMain
             ' The fallback reply is built as plain text. Its status attribute carries
             ' co_o13PostErrorAR, and its RequestID is oldTrk, which is empty if the exception came
             ' before RequestID was read.
-            Dim msgReply As String = "<NewARDataStatus Version=""1.0"" RequestID=""" & oldTrk & """ status=""" & co_o13PostErrorAR & """ timestamp=""" & Date.UtcNow.ToString("MM/dd/yyyy hh:mm:ss.ff") & """><Comments>An internal application error occurred</Comments></NewARDataStatus>"
+            Dim msgReply As String = "<NewARDataStatus Version=""1.0"" RequestID=""" & System.Security.SecurityElement.Escape(oldTrk) & """ status=""" & co_o13PostErrorAR & """ timestamp=""" & Date.UtcNow.ToString("MM/dd/yyyy hh:mm:ss.ff") & """><Comments>An internal application error occurred</Comments></NewARDataStatus>"
             ' The same outbound rule applies here: the error reply goes to the audit row, and the
             ' caller gets only "True" or "False".
             If direction.ToLower = "outbound" OrElse (Not xeFplan Is Nothing AndAlso xeFplan.GetAttribute("Direction").ToLower = "outbound") Then
