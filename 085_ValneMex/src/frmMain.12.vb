@@ -19,6 +19,7 @@ Partial Friend Class frmMain
                 fpcTo = New EagleInteropServices()
                 If fpcTo Is Nothing OrElse fpcTo.Initialized = False Then
                     MessageBox.Show(msgFpcInitFailed, "Initialization Failed!", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                    fpcTo = Nothing
                     ' Exit Try skips the report entirely, so the caller gets Nothing rather than
                     ' an error report.
                     Exit Try
@@ -193,7 +194,7 @@ Partial Friend Class frmMain
             dbg.Log(ex.Message)
             ' Any exception reports the BadParm code with empty error and message. The
             ' timestamp is UTC to the second, with no zone suffix.
-            Dim sEndSessionReport As String = "<report id =""" & sReportId & """ status=""" & CInt(EagleInteropServices.ErrCodes.BadParm) & """ error="""" message="""" timestamp=""" & DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss") & """></report>"
+            Dim sEndSessionReport As String = "<report id =""" & System.Security.SecurityElement.Escape(sReportId) & """ status=""" & CInt(EagleInteropServices.ErrCodes.BadParm) & """ error="""" message="""" timestamp=""" & DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ss") & """></report>"
             ' If the request element was never read, this check fails and the report is returned
             ' directly instead of being queued.
             If sUnattended.ToLower() = "true" OrElse (Not xmlRequestParmsE Is Nothing AndAlso xmlRequestParmsE.GetAttribute("reportType").ToLower() = "printrequest") Then
