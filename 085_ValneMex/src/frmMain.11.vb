@@ -25,6 +25,7 @@ Partial Friend Class frmMain
                 fpcTo = New EagleInteropServices
                 If fpcTo Is Nothing OrElse fpcTo.Initialized = False Then
                     MessageBox.Show(My.Resources.ActiveMQ_Error, My.Resources.Eagle_init_fail_title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    fpcTo = Nothing
                     Return Nothing
                 End If
             End If
@@ -160,7 +161,7 @@ Partial Friend Class frmMain
             ' This reply is built by hand with the same attributes as a normal reply, so a caller
             ' can still parse it after an exception.
             Dim strReturnXMLMsg As String = "<ret attrib=" & """" & clsXml.CMD_RELEASE_SENTIN & """" _
-                & " jobid=" & """" & strTid & """" _
+                & " jobid=" & """" & System.Security.SecurityElement.Escape(strTid) & """" _
                 & " result=" & """" & clsXml.VAL_RESULT_SYS & """" _
                 & " localtime=" & """" & DateTime.UtcNow.ToString(clsXml.FMT_DATE_TIME) & """>" _
                 & "<msg>" & clsXml.VAL_MSG_FAIL_UNKNOWN_EXCEPTION & "</msg></ret>"
