@@ -716,7 +716,7 @@ Partial Friend Class frmMain
 
 			' The message is left empty and the exception text goes only to the log. The timestamp
 			' is in UTC.
-			Dim xmlException As String = "<PelvaRexError id=""" & sBriefingPackageID & """ Time = """ & System.DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & """><Message></Message></PelvaRexError>"
+			Dim xmlException As String = "<PelvaRexError id=""" & System.Security.SecurityElement.Escape(sBriefingPackageID) & """ Time = """ & System.DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss") & """><Message></Message></PelvaRexError>"
 
 			' And binds tighter than OrElse, so this reads "diskdirect" OrElse (node present
 			' AndAlso type is "file"). sType is declared inside the Try and is not in scope here,
