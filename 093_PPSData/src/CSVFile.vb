@@ -77,7 +77,8 @@ Public Class CSVFile
         ' index 0 is the line number. The rule and description lists start with an empty entry
         ' for the same reason. For example, a header "A;B" gives LineNumber, A, B, and rules
         ' "r1;r2" give "", r1, r2.
-        Dim ColumnNames As String = "LineNumber;" & GetCSCColumnNames()
+        Dim ColumnNames As String = GetCSCColumnNames()
+        ColumnNames = If(ColumnNames.Length = 0, "LineNumber", "LineNumber;" & ColumnNames)
         pCSCColumns = New List(Of String)(Split(ColumnNames, ";"))
         ColumnNames = ";" & GetCSCValidationRules()
         pCSCValidate = New List(Of String)(Split(ColumnNames, ";"))
@@ -130,9 +131,13 @@ Public Class CSVFile
                     Line = CStr(LineNumber) & ";" & Line
                     Elements2 = Split(Line, ";")
                     ' A row wider than the header, whose width matches the metadata list
-                    ' exactly, rebuilds the columns from the metadata names.
+                    ' exactly, adds the missing columns from the metadata names.
                     If Elements2.Length > CSVDataset.Tables("CSVFile").Columns.Count AndAlso Elements2.Length = CSCColumns.Count Then
-                        CreateDatasetColumns(CSCColumns)
+                        For ColumnIndex As Integer = CSVDataset.Tables("CSVFile").Columns.Count To CSCColumns.Count - 1
+                            Dim NewColumn As New DataColumn(CSCColumns(ColumnIndex) + "[" + CStr(ColumnIndex) + "]")
+                            NewColumn.DefaultValue = String.Empty
+                            CSVDataset.Tables("CSVFile").Columns.Add(NewColumn)
+                        Next
                     End If
 
                     ' Fields beyond the column count are dropped without notice.
@@ -182,8 +187,8 @@ Public Class CSVFile
 
     ''' <summary>
     ''' Existing columns are removed first. Metadata names take priority by position, so header
-    ''' names are used only past the end of the metadata list. The "[index]" suffix keeps
-    ''' repeated names unique, for example "LineNumber[0]" and "Lat[1]".
+    ''' names are used only past the end of the metadata list, and are added to it. The "[index]"
+    ''' suffix keeps repeated names unique, for example "LineNumber[0]" and "Lat[1]".
     ''' </summary>
     Private Sub CreateDatasetColumns(ByVal ColumnNames As List(Of String))
         Dim ColumnNumber As Short = 0
@@ -191,6 +196,8 @@ Public Class CSVFile
         For Each ColumnName As String In ColumnNames
             If CSCColumns IsNot Nothing AndAlso CSCColumns.Count > 0 AndAlso CSCColumns.Count > ColumnNumber Then
                 ColumnName = CSCColumns.Item(ColumnNumber)
+            ElseIf CSCColumns IsNot Nothing AndAlso CSCColumns.Count = ColumnNumber Then
+                CSCColumns.Add(ColumnName)
             End If
             Dim NewColumn As New DataColumn(ColumnName + "[" + CStr(ColumnNumber) + "]")
             NewColumn.DefaultValue = String.Empty
@@ -339,6 +346,7 @@ Public Class CSVFile
     ''' rolled back from "&lt;name&gt;.old".
     ''' </summary>
     Public Sub saveCSV(ByVal FileName As IO.FileInfo)
+        Dim HadOriginal As Boolean = FileName.Exists
         SaveCopyOfFile(FileName)
 
         Try
@@ -372,8 +380,11 @@ Public Class CSVFile
             End Try
             CSVFile.Close()
         Catch ex As Exception
-            ' Any failure, including a lock timeout, replaces the target with the backup.
-            RestoreOldFile(FileName)
+            ' Any failure, including a lock timeout, replaces the target with the backup when
+            ' one was taken.
+            If HadOriginal Then
+                RestoreOldFile(FileName)
+            End If
             Throw New Exception(String.Format("Failed to save file: {0}", FileName), ex)
         End Try
     End Sub
@@ -461,7 +472,7 @@ Public Class CSVFile
     Public Sub AddColumn(ByVal ColumnName As String)
         Try
             If CSVDataset IsNot Nothing AndAlso CSVDataset.Tables("CSVFile") IsNot Nothing Then
-                Dim ColumnNumber As Integer = CSVDataset.Tables("CSVFile").Columns.Count - 1
+                Dim ColumnNumber As Integer = CSVDataset.Tables("CSVFile").Columns.Count
                 Dim NewColumn As New DataColumn(ColumnName + "[" + CStr(ColumnNumber) + "]")
                 NewColumn.DefaultValue = String.Empty
                 Try
