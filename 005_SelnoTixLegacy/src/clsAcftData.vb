@@ -240,9 +240,10 @@ Public Class clsAcftData
 
     ''' <summary>
     ''' Walks the levels in the dictionary's enumeration order. It stops at the first key whose
-    ''' level is above FlightLevel, or one key before the first non-positive level that follows
-    ''' a positive one. Otherwise it ends on the last key. With levels {1:100, 2:200, 3:300} and
-    ''' FlightLevel 250, the speed index is 3. With {1:100, 2:200, 3:0} it is 2. An empty list
+    ''' level is above FlightLevel, and takes the key before it when that lower level is strictly
+    ''' nearer, or one key before the first non-positive level that follows a positive one.
+    ''' Otherwise it ends on the last key. With levels {1:100, 2:200, 3:300} and FlightLevel 250,
+    ''' the speed index is 3, with 220 it is 2. With {1:100, 2:200, 3:0} it is 2. An empty list
     ''' gives index 0.
     ''' </summary>
     Public Function GetCruiseSpeed(ByVal FlightLevel As Integer) As Integer
@@ -258,8 +259,8 @@ Public Class clsAcftData
                     FL1 = FLList(F1)
                     If FL1 > 0 Then
                         If FL1 > FlightLevel Then
-                            If Math.Abs(FlightLevel - FL1) < Math.Abs(FlightLevel - FLList(F1)) Then
-                                FL1Index = F1
+                            If FL2 > 0 AndAlso FL2 < FlightLevel AndAlso Math.Abs(FlightLevel - FL2) < Math.Abs(FlightLevel - FL1) Then
+                                FL1Index = F1 - 1
                             End If
                             Exit For
                         Else
