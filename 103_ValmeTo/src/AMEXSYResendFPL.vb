@@ -472,7 +472,7 @@ Public Class AMEXSYResendFPL
             ' below cannot be overridden.
             strMessage = TjekSlash()
             If strMessage <> "" Then
-                If MsgBox(strMessage & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, Me.Text) = MsgBoxResult.No Then
+                If MsgBox(strMessage & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, Me.Text) = MsgBoxResult.No Then
                     e.Cancel = True
                     Exit Sub
                 End If
