@@ -68,10 +68,13 @@ Partial Public Class ValmeTo
             If FPLGrid.RowCount > 0 Then
 
                 ARows = FPLGrid.GetRows
-                ' When the grid is grouped, the first row is a group header, so only the child
-                ' rows of that first group are searched.
+                ' When the grid is grouped, the child rows of every group are searched.
                 If ARows(0).RowType = RowType.GroupHeader Then
-                    ARows = ARows(0).GetChildRows
+                    Dim ChildRows As New List(Of GridEXRow)
+                    For Each GroupRow As GridEXRow In ARows
+                        ChildRows.AddRange(GroupRow.GetChildRows)
+                    Next
+                    ARows = ChildRows.ToArray()
                 End If
                 For Each Idx In ARows
                     'if we find the record set it as selected item
