@@ -153,6 +153,7 @@ Partial Public Class ValmeTo
                         CNLRefileItem.DayAdd = NewEOBTDlg.DayAdd
                         NewFPLText = NewEOBTDlg.txtFPLPreview.Text
                     End If
+                    NewEOBTDlg.Dispose()
 
                 End If
             End If
@@ -222,6 +223,7 @@ Partial Public Class ValmeTo
                 End If
 
             End If
+            ResendFPL.Dispose()
             ResendFPLGetNewFPLText = NewFPLText
         Catch ex As Exception
             MsgBox(ex.ToString)
