@@ -126,13 +126,13 @@ Public Class clsAcftData
                         Exit Sub
                     End If
 
-                    Array.Copy(AcftByteArray, offset, AcftConfigurationData, 0, AircraftConfigLen)
+                    Array.Copy(AcftByteArray, offset, AcftConfigurationData, 0, Math.Min(AircraftConfigLen, AcftByteArray.Length - offset))
                     Dim AcftConfiguration As New clsAcftConfiguration(AcftConfigurationData)
                     Configurations.Add(count, AcftConfiguration)
 
                     count += 1
                     offset += AircraftConfigLen
-                    AcftConfigurationData.Initialize()
+                    Array.Clear(AcftConfigurationData, 0, AircraftConfigLen)
 
                     ' The array is one byte longer than the file. Example: a 3000-byte file
                     ' gives a 3001-byte array, and after three blocks offset 3000 >= 2996 ends
