@@ -130,11 +130,11 @@ Public Class clsAcftConfiguration
             Return Math.Round(pTotalFuel, 2)
         End Get
         Set(ByVal Value As Double)
-            ' Stored first, then spread over the fuel stations. The fill throws
+            ' Spread over the fuel stations, then stored. The fill throws
             ' TotalFuelWeightExceededException above the summed station maxima and
-            ' TotalFuelWeightLessThanMinReqException below MinReqFuel.
+            ' TotalFuelWeightLessThanMinReqException below MinReqFuel; then nothing is stored.
+            Call FillFuelFromTotalFuel(Value)
             pTotalFuel = Value
-            Call FillFuelFromTotalFuel(pTotalFuel)
         End Set
     End Property
     Public Property TotalPax() As Integer
@@ -143,8 +143,8 @@ Public Class clsAcftConfiguration
             Return pTotalPax
         End Get
         Set(ByVal Value As Integer)
+            Call FillPaxFromTotalPax(Value)
             pTotalPax = Value
-            Call FillPaxFromTotalPax(pTotalPax)
         End Set
     End Property
     Public ReadOnly Property TotalPaxWeight() As Double
@@ -197,9 +197,9 @@ Public Class clsAcftConfiguration
             Return Math.Round(pTotalWeight, 2)
         End Get
         Set(ByVal Value As Double)
-            pTotalWeight = Value
             ' TotalWeight is the luggage total, and setting it refills the luggage stations.
-            Call FillLuggageFromTotalLuggage(pTotalWeight)
+            Call FillLuggageFromTotalLuggage(Value)
+            pTotalWeight = Value
         End Set
     End Property
     Public Property MinReqFuel() As Integer
@@ -1922,9 +1922,8 @@ Public Class clsAcftConfiguration
 
     ''' <summary>
     ''' Gives each station in letter order an even share and carries any shortfall forward. The
-    ''' share is TotalPax / station count rounded by CInt, half to even. For example, 7 over 3
-    ''' stations gives 2 with 1 left in RemainingPaxin, while 8 over 3 gives 3 with nothing left
-    ''' over, since 9 already exceeds 8. A station whose MaxPax is at or below the share is filled
+    ''' share is TotalPax \ station count, divided down. For example, 7 over 3 stations gives 2
+    ''' with 1 left in RemainingPaxin, and 8 over 3 gives 2 with 2 left. A station whose MaxPax is at or below the share is filled
     ''' to MaxPax, and the unused part of its share goes to RemainingPaxin.
     ''' </summary>
     Public Sub FillPaxFromTotalPaxByLetterPriority(TotalPax As Integer)
@@ -1941,7 +1940,7 @@ Public Class clsAcftConfiguration
                 Dim RemainingPaxin As Integer
                 ' For a total of 0 or more with no pax stations, either the equality guard or the
                 ' capacity check stops the method before this division.
-                WeightUnitPerStation = CInt(TotalPax / PaxStationsList.Count)
+                WeightUnitPerStation = TotalPax \ PaxStationsList.Count
                 If WeightUnitPerStation * PaxStationsList.Count < TotalPax Then RemainingPaxin = TotalPax - WeightUnitPerStation * PaxStationsList.Count
 
                 For Each Station In PaxStationsList
@@ -1963,7 +1962,7 @@ Public Class clsAcftConfiguration
                             If RemainingPaxin > 0 Then
                                 If RemainingPaxin + WeightUnitPerStation > Station.MaxPax Then
                                     If TotalAvailablePax >= Station.MaxPax - WeightUnitPerStation Then
-                                        Station.UpdatePax(Station.MaxPax - WeightUnitPerStation)
+                                        Station.UpdatePax(Station.MaxPax)
                                         TotalAvailablePax = TotalAvailablePax - (Station.MaxPax - WeightUnitPerStation)
                                         RemainingPaxin = RemainingPaxin - (Station.MaxPax - WeightUnitPerStation)
                                     ElseIf TotalAvailablePax >= Station.MaxPax Then
@@ -1972,12 +1971,12 @@ Public Class clsAcftConfiguration
                                         RemainingPaxin += WeightUnitPerStation
                                     Else
                                         If TotalAvailablePax >= WeightUnitPerStation Then
-                                            Station.UpdatePax(WeightUnitPerStation)
+                                            Station.UpdatePax(Station.PaxNb + WeightUnitPerStation)
                                             TotalAvailablePax = TotalAvailablePax - WeightUnitPerStation
                                         End If
                                     End If
                                 Else
-                                    Station.UpdatePax(RemainingPaxin)
+                                    Station.UpdatePax(Station.PaxNb + RemainingPaxin)
                                     TotalAvailablePax = TotalAvailablePax - RemainingPaxin
                                     RemainingPaxin = 0
                                 End If
@@ -1997,27 +1996,29 @@ Public Class clsAcftConfiguration
     End Sub
 
     ''' <summary>
-    ''' SortedList keys must be unique. Two stations with the same number, or two with blank or
-    ''' non-numeric priorities (both keyed Integer.MaxValue), make Add throw ArgumentException,
-    ''' which surfaces as a plain Exception. A one-byte record field allows the digits 0 to 9, so
-    ''' each digit can be used by at most one station, plus at most one station without a numeric
-    ''' priority.
+    ''' SortedList keys must be unique. Two stations with the same number make Add throw
+    ''' ArgumentException, which surfaces as a plain Exception. A one-byte record field allows the
+    ''' digits 0 to 9, so each digit can be used by at most one station. Stations with blank or
+    ''' non-numeric priorities follow the sorted ones in list order.
     ''' </summary>
     Private Function OrderByPaxNumberPriority(PaxStationList As List(Of clsAcftStation)) As List(Of clsAcftStation)
         Try
             Dim SortedStationList As New SortedList(Of Integer, clsAcftstation)
+            Dim NoPriorityStations As New List(Of clsAcftStation)
             For Each Station In PaxStationList
                 If Not Station.PaxPriority = "" Then
                     If IsNumeric(Station.PaxPriority) Then
                         SortedStationList.Add(CInt(Station.PaxPriority), Station)
                     Else
-                        SortedStationList.Add(Integer.MaxValue, Station)
+                        NoPriorityStations.Add(Station)
                     End If
                 Else
-                    SortedStationList.Add(Integer.MaxValue, Station)
+                    NoPriorityStations.Add(Station)
                 End If
             Next
-            Return New List(Of clsAcftstation)(SortedStationList.Values)
+            Dim OrderedStations As New List(Of clsAcftstation)(SortedStationList.Values)
+            OrderedStations.AddRange(NoPriorityStations)
+            Return OrderedStations
         Catch ex As Exception
             Throw New Exception(ex.ToString)
         End Try
