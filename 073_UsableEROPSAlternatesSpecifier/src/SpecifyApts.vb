@@ -888,7 +888,7 @@ Public Class SpecifyApts
         txtWXSearchHeading.Clear()
         rtxWXBody.Clear()
 
-        txtWXSearchHeading.Text = "(WX search performed " & Format(Now(), "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for METAR, TAF and LONG TAF.) "
+        txtWXSearchHeading.Text = "(WX search performed " & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for METAR, TAF and LONG TAF.) "
         With rtxWXBody
             For Each dr As DataRow In dt.Rows
                 Dim sAptICAO As String = dr.Item("sAptICAO")
@@ -957,7 +957,7 @@ Public Class SpecifyApts
         txtNOTAMsSearchHeading.Clear()
         rtxNOTAMsBody.Clear()
 
-        txtNOTAMsSearchHeading.Text = "(NOTAMs search performed " & Format(Now(), "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for any apt ICAO NOTAMs.) "
+        txtNOTAMsSearchHeading.Text = "(NOTAMs search performed " & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for any apt ICAO NOTAMs.) "
         With rtxNOTAMsBody
             For Each dr As DataRow In dt.Rows
                 Dim sAptICAO As String = dr.Item("sAptICAO")
@@ -1463,7 +1463,7 @@ Public Class SpecifyApts
         txtWXSearchHeading.Clear()
         rtxWXBody.Clear()
 
-        txtWXSearchHeading.Text = "(WX search performed " & Format(Now(), "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for METAR, TAF and LONG TAF.) "
+        txtWXSearchHeading.Text = "(WX search performed " & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for METAR, TAF and LONG TAF.) "
 
         Dim dsAllAptICAOsOfCurrentArea As DataSet = GetAllAptICAOsOfCurrentArea()
         If dsAllAptICAOsOfCurrentArea.Tables(0).Rows.Count > 0 Then
@@ -1478,7 +1478,7 @@ Public Class SpecifyApts
         txtNOTAMsSearchHeading.Clear()
         rtxNOTAMsBody.Clear()
 
-        txtNOTAMsSearchHeading.Text = "(NOTAMs search performed " & Format(Now(), "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for any apt ICAO NOTAMs.) "
+        txtNOTAMsSearchHeading.Text = "(NOTAMs search performed " & Format(DateTime.UtcNow, "yyyy-MM-dd HH:mm:ss") & " UTC. Searched for any apt ICAO NOTAMs.) "
 
         Dim dsAllAptICAOsOfCurrentArea As DataSet = GetAllAptICAOsOfCurrentArea()
         If dsAllAptICAOsOfCurrentArea.Tables(0).Rows.Count > 0 Then
