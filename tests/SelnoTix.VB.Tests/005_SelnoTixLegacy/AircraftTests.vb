@@ -41,6 +41,7 @@ Namespace LegacyAircraft
                 Assert.Equal(30, acft.GetMaxPax("ECONOMY"))
                 Assert.Equal(300, acft.GetFlList()(3))
                 Assert.Equal(400, acft.GetCruiseSpeed(250))
+                Assert.Equal(350, acft.GetCruiseSpeed(220))
                 Assert.Throws(Of Exception)(Function() acft.GetConfigNameByNumber(3))
             Finally
                 Directory.Delete(dir, True)
@@ -71,6 +72,29 @@ Namespace LegacyAircraft
             conf.MinReqFuel = 100
             Assert.Throws(Of TotalFuelWeightLessThanMinReqException)(Sub() conf.TotalFuel = 50)
             Assert.Equal(650.0, conf.GetTotalFuel())
+        End Sub
+
+        ' J8: a passenger total is placed exactly, by letter priority and by number priority with blank
+        ' priorities beside a numbered one, and each station weighs its own passengers only.
+        <Fact>
+        Public Sub PaxTotalIsPlacedExactlyByPriority()
+            Dim record(999) As Byte
+            For i = 0 To 3
+                PutShort(record, 107 + i * 44, 3)
+                record(113 + i * 44) = CByte(AscW("A"c) + i)
+            Next
+            Dim letters As New clsAcftConfiguration(record)
+            Dim stations = letters.GetPaxStations()
+            letters.TotalPax = 7
+            Assert.Equal(7, stations.Sum(Function(s) s.PaxNb()))
+            For Each station In stations
+                Assert.Equal(station.PaxList.Sum(Function(p) p.Weight), station.WeightKg, 6)
+            Next
+
+            record(113) = AscW("1"c) : record(113 + 44) = 0 : record(113 + 88) = 0 : record(113 + 132) = 0
+            Dim numbers As New clsAcftConfiguration(record)
+            numbers.TotalPax = 7
+            Assert.Equal({3, 3, 1, 0}, numbers.GetPaxStations().Select(Function(s) s.PaxNb()).ToArray())
         End Sub
     End Class
 End Namespace

@@ -69,5 +69,21 @@ Namespace LegacyRecalc
                 IO.File.Delete(file)
             End Try
         End Sub
+
+        ' A text field that looks numeric keeps its dot, and a decimal comes back at its value, not ten times it.
+        <Fact>
+        Public Sub RecalcHeaderKeepsTextAndDecimals()
+            Dim flight As New RecalcRoute With {.STD = "12.30", .ActTOW = 65000.5, .FuelPolicy = "STD"}
+            Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".rcl")
+            Try
+                flight.WriteRecalcFile(file)
+                Dim back As New RecalcRoute()
+                back.LoadRecalcData(IO.File.ReadAllText(file))
+                Assert.Equal("12.30", back.STD)
+                Assert.Equal(65000.5, back.ActTOW, 6)
+            Finally
+                IO.File.Delete(file)
+            End Try
+        End Sub
     End Class
 End Namespace

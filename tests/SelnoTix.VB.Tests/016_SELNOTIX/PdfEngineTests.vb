@@ -158,6 +158,30 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
+        ' J6: a new page before any content, then an imported page: the drawn page stays ahead of the imported one.
+        <Fact>
+        Public Sub DrawnPageIsKeptBeforeAnImportedPage()
+            Dim doc As New SELNOTIX.AS_PdfDoc()
+            doc.NewPage()
+            doc.AddNoteTextArea_PgBreakHandled("COVER", ceTe.DynamicPDF.TextAlign.Left, ceTe.DynamicPDF.Font.Courier, ceTe.DynamicPDF.CmykColor.Black, 10)
+            doc.AddPageFromExistingPDFFile(Path.Combine(Path.GetDirectoryName(GetType(PdfEngineTests).Assembly.Location), "FullFAAATCForm.pdf"))
+            Using read = Open(doc.dpfDocAsByteArray())
+                Assert.Equal(2, read.NumberOfPages)
+                Assert.Contains("COVER", read.GetPage(1).Text)
+                Assert.Contains("FAA", read.GetPage(2).Text)
+            End Using
+        End Sub
+
+        ' J8/J9: runs of line breaks in a filed message become one and a leading one goes, an empty text stays
+        ' empty; the query-string helpers take the pair with the exact name.
+        <Fact>
+        Public Sub MessageBreaksAndQueryStringPairs()
+            Assert.Equal("A" & vbCrLf & "B", SELNOTIX.FlightPlanning.Flight.RemoveAnyExtraLnBreaksEtc(vbLf & "A" & vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf & "B"))
+            Assert.Equal("", SELNOTIX.FlightPlanning.Flight.RemoveAnyExtraLnBreaksEtc(""))
+            Assert.Equal("5", SELNOTIX.TextFxs.ExtractQueryStringValue("p.aspx?xid=1&id=5", "id"))
+            Assert.Equal("p.aspx?xid=1&id=9", SELNOTIX.TextFxs.ReplaceQueryStringValue("p.aspx?xid=1&id=5", "id", "9"))
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
             Directory.Delete(m_Dir, True)
         End Sub

@@ -51,6 +51,17 @@ Namespace LegacyFLTFile
             Assert.Equal("NEXTLEG;KJFK;EKCH", flt.FLTNextLegList.Single().ToFLTLine())
         End Sub
 
+        ' J2: the EROPS line and the crew id number and role lines go into their own fields, and the saver writes
+        ' them so that they are read back.
+        <Fact>
+        Public Sub EropsAndCrewLinesAreReadAndWrittenBack()
+            Dim flt = New FLTFileReader().GetFLTFileFromString("DEP;EKCH" & vbLf & "EROPS;0" & vbLf & "CREWIDNUMBERS;7;8" & vbLf & "CREWROLES;CP;FO")
+            Assert.Equal({"0", "", "7;8", "CP;FO"}, {flt.EROPS, flt.IsEropsEtops, flt.CrewIdNumbers, flt.CrewRoles})
+            flt.IsEropsEtops = "1"
+            Dim back = New FLTFileReader().GetFLTFileFromString(New FLTFileSaver().GetFLTText(flt))
+            Assert.Equal({"0", "1", "7;8", "CP;FO"}, {back.EROPS, back.IsEropsEtops, back.CrewIdNumbers, back.CrewRoles})
+        End Sub
+
         ' J1: a file on disk is read; a missing path or file is reported.
         <Fact>
         Public Sub FileIsLoadedOrReported()

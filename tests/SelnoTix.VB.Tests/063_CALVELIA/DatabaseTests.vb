@@ -28,7 +28,7 @@ Namespace CalveliaWindTests
         End Sub
 
         ' J6: a file is written to the FILES database of the local server by its id and description, and read back with
-        ' them (FileIO names the server "localhost").
+        ' them (FileIO names the server "localhost"); an id with no row reads as Nothing.
         <Fact>
         Public Sub FileIsWrittenToTheFilesDatabaseByItsId()
             UseStandIn()
@@ -40,6 +40,7 @@ Namespace CalveliaWindTests
             Dim info As New CALVELIA.SELNOTIX.FileInfoClass With {.FileID = id}
             Assert.Equal(data, CALVELIA.SELNOTIX.FileIO.DBReadBuffer(info))
             Assert.Equal("Wind table", info.FileDescription)
+            Assert.Null(CALVELIA.SELNOTIX.FileIO.DBReadBuffer(id & "-MISSING"))
         End Sub
 
         ' J6: settings are saved and read back through ADODB (a second save replaces the first, an unknown key gives

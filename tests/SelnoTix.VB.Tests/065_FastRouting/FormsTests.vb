@@ -58,6 +58,23 @@ Namespace FastRoutingTests
                 Click(frm, "btnOK")
                 Assert.Equal(47.5, frm.Pos.Latitude, 4)
                 Assert.Equal(-8.25, frm.Pos.Longitude, 4)
+                ' Negative minutes are out of range: the position stays as it was.
+                Find(Of TextBox)(frm, "LatMin").Text = "-30"
+                Click(frm, "btnOK")
+                Assert.Equal(47.5, frm.Pos.Latitude, 4)
+            End Using
+        End Sub
+
+        ' J7: routes of the same distance are all listed.
+        <Fact>
+        Public Sub RoutesOfEqualDistanceAreAllListed()
+            ValneMexTests.Display.Ensure()
+            Dim segments As New List(Of clsAutoRouteSegment) From {New clsAutoRouteSegment With {.Id = "AAA UL9 BBB", .StartPos = New clsPosition(50, 9), .Dist = 60}}
+            Dim route As New clsRoute(New clsAPT(New clsPosition(50, 8), "EDDF"), "", segments, New clsAPT(New clsPosition(52, 13), "EDDB"), 120, New List(Of clsAutoRouteSegment), False, "")
+            Dim other As New clsRoute(New clsAPT(New clsPosition(50, 8), "EDDF"), "", segments, New clsAPT(New clsPosition(52, 13), "EDDB"), 120, New List(Of clsAutoRouteSegment), False, "")
+            Using frm As New frmRoutes With {.Routes = New List(Of clsRoute) From {route, other}}
+                frm.Show()
+                Assert.Equal(2, Find(Of ListBox)(frm, "lstRoutes").Items.Count)
             End Using
         End Sub
 

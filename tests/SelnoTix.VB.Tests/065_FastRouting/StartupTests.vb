@@ -18,15 +18,15 @@ Namespace FastRoutingTests
         End Function
 
         ' J1: PPS's argument: each marker's value up to the next "/", the route from its marker to the end
-        ' (underscores as spaces), a 12-digit STD, /SHOWROUTE/ switching the waypoints on, and the user's
-        ' aircraft giving the type, the cruise speed at the level and the ETOPS certifications.
+        ' (underscores as spaces), a 12-digit STD, /SHOWROUTE/ choosing show-route mode with the waypoints on,
+        ' and the user's aircraft giving the type, the cruise speed at the level and the ETOPS certifications.
         <Fact>
         Public Sub CommandLineArgumentFillsStartData()
             MainFormTests.InstallAircraft()
             ' (unset, as in a new program: the starts of other tests leave theirs)
             StartData.Speed = 0
             StartData.EtopsCertifications.Clear()
-            Invoke("LoadStartupDataFromCommandLineArgs", "/ATCADEP/EGLL/ATCDEST/LFPG/FLIGHTLEVEL/350/SCHTIMEDEP/202612241530/ACFT/A320TEST/USER/LONanna/SHOWROUTE/ATCROUTE/DVR_UL9_KONAN/")
+            Assert.Equal(PPSData.FastroutingMode.ShowRoute, Invoke("LoadStartupDataFromCommandLineArgs", "/ATCADEP/EGLL/ATCDEST/LFPG/FLIGHTLEVEL/350/SCHTIMEDEP/202612241530/ACFT/A320TEST/USER/LONanna/SHOWROUTE/ATCROUTE/DVR_UL9_KONAN/"))
             Assert.Equal("EGLL", StartData.StrAdep)
             Assert.Equal("LFPG", StartData.StrDest)
             Assert.Equal(350, StartData.FlightLevel)

@@ -96,5 +96,30 @@ Namespace EROPSAlternatesTests
                 Directory.Delete(Path.GetDirectoryName(flight), True)
             End Try
         End Sub
+
+        ' J3: a saved list file with its codes on several lines (Windows line breaks) gives every code.
+        <Fact>
+        Public Sub ListFileOnSeveralLinesGivesEveryCode()
+            ValneMexTests.Display.Ensure()
+            Dim flight = Path.Combine(Path.GetTempPath(), "p073", Guid.NewGuid().ToString("N"), "C:")
+            Directory.CreateDirectory(flight)
+            File.WriteAllLines(Path.Combine(flight, "flt.ini"), {"OUTPUTDIR;" & flight})
+            File.WriteAllText(Path.Combine(flight, MFileLocationsManager.Instance.EROPSAltTxtFileName), "EGLL,KJFK" & vbCrLf & "LFPG" & vbCrLf)
+            Try
+                Using errors As New Dialogs()
+                    Dim form As New UsableEROPSAlternatesSpecifier.SpecifyApts()
+                    form.InitializeCommDir(Path.GetDirectoryName(flight) & "/C:\flt.ini")
+                    Dim grid = Member(Of DataGridView)(form, "dgrApts")
+                    form.BindingContext = New BindingContext()
+                    Dim handle = grid.Handle
+                    form.AddChkBoxClmnToDataGridView()
+                    form.LoadAptICAOsFromFile(True)
+                    Assert.Equal({"EGLL", "KJFK", "LFPG"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("ICAO").Value)).ToArray())
+                    Assert.Empty(errors.Seen)
+                End Using
+            Finally
+                Directory.Delete(Path.GetDirectoryName(flight), True)
+            End Try
+        End Sub
     End Class
 End Namespace

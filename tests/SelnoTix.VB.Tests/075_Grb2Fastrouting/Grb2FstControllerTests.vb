@@ -117,6 +117,19 @@ Namespace Grb2FastroutingTests
             Assert.True(points("north").PointNumber > points("current").PointNumber)
         End Sub
 
+        ' J4: longitude 330 is the European area's western border (-30); a point on an area's border
+        ' has its west or east neighbour one grid step beyond, in the next area, not on the same place.
+        <Fact>
+        Public Sub BorderPointsHaveNeighboursBeyondTheBorder()
+            Dim grid As New GRIDSYSTEM.GridSystem
+            Dim area = grid.FindRelevantArea(55.6, 330)
+            Assert.Equal(-30.0, area.StartLon)
+            Dim west = grid.GetClosestPointWithNeighbours(55.6, 330, area)("west")
+            Dim east = grid.GetClosestPointWithNeighbours(55.6, 59.9, area)("east")
+            Assert.True(New GRIDSYSTEM.GridArea(GRIDSYSTEM.GRID_Area.Area_40).GetAllPointsInTheArea()(west.PointNumber - 1).PointLon < 329)
+            Assert.True(New GRIDSYSTEM.GridArea(GRIDSYSTEM.GRID_Area.Area_38).GetAllPointsInTheArea()(east.PointNumber - 1).PointLon > 61)
+        End Sub
+
         ' J5: wind components to speed (kt) and direction, and the layout of the levels in the file.
         <Fact>
         Public Sub UnitsAndLayout()

@@ -80,6 +80,7 @@ Namespace FastroutingAutorouteClasses
             Assert.Equal(1, route.IndexOf(b))
             Assert.Equal(60.0, route.DistanceToDest(), 0)
             route.RemoveLast()
+            Assert.Equal(60.0, route.RouteDistance)
             Assert.Same(a, route.GetLastSegment())
             Assert.True(route.Contains(a))
         End Sub

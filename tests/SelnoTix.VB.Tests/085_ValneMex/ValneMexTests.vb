@@ -224,6 +224,22 @@ Namespace ValneMexTests
             End Try
         End Sub
 
+        ' J7: the echo attribute is optional; without it the default is used and the parameters are
+        ' taken.
+        <Fact>
+        Public Sub EnrouteParametersWithoutEchoAttributeAreTaken()
+            IO.Directory.CreateDirectory(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "PELVAREX", "bin"))
+            WriteInverted(IO.Path.Combine("PELVAREX", "bin", "pelvarex.sys"), "sciman1@127.0.0.1?1")
+            Try
+                basMain.xmlRequest = Xml("<EnrouteParmData><fpcParms base64=""0"" version=""5""><atcCode>X1</atcCode><flightNum>LH1</flightNum><sdd>20261215</sdd>" &
+                    "<std>1200</std><apCodeOrigin>EDDF</apCodeOrigin><aircraftID>DABYA</aircraftID><aircraftType>B748</aircraftType><engineType>GENX</engineType>" &
+                    "<apCodeDest>KJFK</apCodeDest></fpcParms></EnrouteParmData>")
+                Assert.Equal("success", Xml(basMain.fMain.EParmsIn()).DocumentElement.GetAttribute("code"))
+            Finally
+                IO.Directory.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "PELVAREX"), True)
+            End Try
+        End Sub
+
         ' J9 error path: a report request without its aircraft type is answered with the report's
         ' id, the bad-parameter status and the reason, without a database lookup.
         <Fact>
@@ -233,6 +249,19 @@ Namespace ValneMexTests
             Assert.Equal("r7", reply.DocumentElement.GetAttribute("id"))
             Assert.Equal(CStr(CInt(EagleInteropServices.ErrCodes.BadParm)), reply.DocumentElement.GetAttribute("status"))
             Assert.NotEmpty(reply.GetElementsByTagName("summary")(0).InnerText)
+        End Sub
+
+        ' J9 error path: a report request without its report element is answered with the
+        ' bad-parameter status, not with success.
+        <Fact>
+        Public Sub ReportRequestWithoutReportElementIsNoSuccess()
+            WriteInverted("RIF.DAT", ChrW(&H15) & ChrW(&H16) & "127.0.0.1" & ChrW(&H18) & "1")
+            Try
+                basMain.xmlRequest = Xml("<RetrieveReport/>")
+                Assert.Equal(CStr(CInt(EagleInteropServices.ErrCodes.BadParm)), Xml(basMain.fMain.RetrieveReportIn()).DocumentElement.GetAttribute("status"))
+            Finally
+                IO.File.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RIF.DAT"))
+            End Try
         End Sub
 
         ' J11: the engine wrapper hands the runways on, and the takeoff calculation ranks each.
@@ -246,6 +275,25 @@ Namespace ValneMexTests
             Assert.Equal(EagleInteropServices.ErrCodes.None, engine.CalcTakeoffWeight(EagleInteropServices.FormModes.NonInteract))
             Assert.Equal(2, engine.MultiRwys.item(2).Ranking)
             Assert.Equal(79000.0F, engine.MRTW)
+        End Sub
+
+        ' J4: a multi-runway takeoff request with a runway that the engine refuses (no name) gives
+        ' the results of the runways it took, each under its own name.
+        <Fact>
+        Public Sub MultiRunwayTakeoffAnswersTheRunwaysTheEngineTook()
+            WriteInverted("RIF.DAT", ChrW(&H15) & ChrW(&H16) & "127.0.0.1" & ChrW(&H18) & "1")
+            Try
+                Dim result As String = String.Empty
+                Assert.True(basMain.fMain.TCalcIn_13("<TCALC_REQ_IN System=""S1"" FormMode=""2"" SW=""13""><ATC_CODE>X1</ATC_CODE><FLIGHT_NUMBER>LH1</FLIGHT_NUMBER>" &
+                    "<SCHED_DEP_DATE_TIME>20261215</SCHED_DEP_DATE_TIME><STD>1200</STD><AP_ORIGIN_CODE>EDDF</AP_ORIGIN_CODE><AIRCRAFT_ID>DABCD</AIRCRAFT_ID>" &
+                    "<AIRCRAFT_TYPE>A320</AIRCRAFT_TYPE><ENGINE_TYPE>CFM</ENGINE_TYPE><RUNWAYs><STRUCTURE><UNIT CODE=""DIR"">T</UNIT><UNIT CODE=""PREV"">HPA</UNIT>" &
+                    "<UNIT CODE=""SPEV"">KT</UNIT><UNIT CODE=""TEMV"">C</UNIT><UNIT CODE=""WGHV"">KG</UNIT></STRUCTURE><DATE_OF_DEPARTURE>20261215</DATE_OF_DEPARTURE>" &
+                    "<ESTIMATED_TIME_DEPARTURE>1200</ESTIMATED_TIME_DEPARTURE><RUNWAYS_CALCULATION RESULTS=""All""><RUNWAY>25C</RUNWAY><RUNWAY/><RUNWAY>18</RUNWAY>" &
+                    "</RUNWAYS_CALCULATION></RUNWAYs></TCALC_REQ_IN>", result))
+                Assert.Equal({"25C", "18"}, Xml(result).GetElementsByTagName("RWY_NAME").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray())
+            Finally
+                IO.File.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RIF.DAT"))
+            End Try
         End Sub
 
         ' J13: with every server down the query gives an empty result and says so.

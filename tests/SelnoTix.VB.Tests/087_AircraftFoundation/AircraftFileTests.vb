@@ -48,6 +48,16 @@ Namespace AircraftFoundationFile
             Assert.False(acft.IsProp())
         End Sub
 
+        ' J1: a file whose last block is short still loads, that block as its last configuration.
+        <Fact>
+        Public Sub ShortLastBlockLoads()
+            Dim b = Blocks().Take(10).ToArray()
+            b(9) = b(9).Take(500).ToArray()
+            Dim acft As New clsAcft(WriteFile(b))
+            Assert.Equal(10, acft.Configurations.Count)
+            Assert.Equal(300, acft.MaxFL())
+        End Sub
+
         ' J2: validation names the first empty field.
         <Fact>
         Public Sub ValidationNamesFirstMissingField()
@@ -79,6 +89,23 @@ Namespace AircraftFoundationFile
             Assert.Equal(1000.0, tanks(0).WeightKg)
             Assert.Equal(200.0, tanks(1).WeightKg)
             Assert.Throws(Of TotalFuelWeightExceededException)(Sub() conf.TotalFuel = 2000)
+        End Sub
+
+        ' J5: a station's weight follows its pax: several removed at once, adults made children, and
+        ' the pax cleared while the crew's weight stays.
+        <Fact>
+        Public Sub StationWeightFollowsPaxAndKeepsCrew()
+            Dim station As New clsAcftStation(1, "ROW 1", 1000, AcftstationType.Passenger, 6, "")
+            station.MaxCrew = 1
+            station.AddCrew(1)
+            station.UpdatePax(4)
+            station.RemovePax(2)
+            Assert.Equal(2, station.PaxNb())
+            station.SetPaxCategory(PersonType.Child, 1)
+            Assert.Equal(212.0 + 212 + 77, station.WeightKg)
+            station.ClearPax()
+            Assert.Equal(212.0, station.WeightKg)
+            Assert.Equal(212000.0, station.MomentKgCm)
         End Sub
 
         ' J6: data files are found by name; decimals are written with a comma.

@@ -20,6 +20,8 @@ Namespace FastroutingSharedData
             Assert.Equal("A320 TEST", acft.Name.Trim())
             Assert.Equal("DAIPA", acft.Ident.Trim())
             Assert.Equal(440, acft.Speed)
+            ' 340 lies nearer 330 than 370
+            Assert.Equal(450, acft.GetCruiseSpeed(340))
         End Sub
 
         ' J9: the SID/STAR closures of the company's CSV (a blank Active counts as active, so closed), closures
@@ -47,6 +49,29 @@ Namespace FastroutingSharedData
                 For Each f In installed
                     File.Delete(f)
                 Next
+            End Try
+        End Sub
+
+        ' J9: a CSV file keeps its data when no column definition (.csc) stands beside it and it is saved
+        ' and read again, and when a later row is as wide as the definition but the header is not.
+        <Fact>
+        Public Sub CsvFileKeepsItsData()
+            Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "p093", Guid.NewGuid().ToString("N"))).FullName
+            Try
+                Dim plain = New FileInfo(Path.Combine(dir, "plain.csv"))
+                File.WriteAllText(plain.FullName, "ID;Name" & vbCrLf & "WP1;First" & vbCrLf)
+                Dim csv As New CSVFile()
+                csv.loadCSV(plain)
+                csv.saveCSV()
+                csv.loadCSV(New FileInfo(plain.FullName))
+                Assert.Equal("First", CStr(csv.CSVDataset.Tables(0).Rows(0)(2)))
+                File.WriteAllText(Path.Combine(dir, "wide.csc"), "A;B;C")
+                File.WriteAllText(Path.Combine(dir, "wide.csv"), "A;B" & vbCrLf & "1;2" & vbCrLf & "3;4;5" & vbCrLf)
+                csv.loadCSV(New FileInfo(Path.Combine(dir, "wide.csv")))
+                Dim rows = csv.CSVDataset.Tables(0).Rows
+                Assert.Equal("1;2;;3;4;5", String.Join(";", rows(0).ItemArray.Skip(1)) & ";" & String.Join(";", rows(1).ItemArray.Skip(1)))
+            Finally
+                Directory.Delete(dir, True)
             End Try
         End Sub
 

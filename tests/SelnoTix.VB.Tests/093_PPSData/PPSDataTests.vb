@@ -17,6 +17,7 @@ Namespace FastroutingSharedData
             Assert.Equal(370, Common.GetSpeedKnots(200))
             Assert.Equal(1067, Common.GetAltitudeMeters(350))
             Assert.Equal(350, Common.GetFL(1067))
+            Assert.Equal(355, Common.GetFL(Common.GetAltitudeMeters(355)))
             Common.SetSTDDate(New Date(2026, 12, 15))
             Assert.Equal(New Date(2026, 12, 15), StartData.STDDate)
         End Sub
@@ -87,6 +88,10 @@ Namespace FastroutingSharedData
             Assert.Equal({"A", "NAT NAR N123B", "NAT NAR N125A", "B"}, tracks.Select(Function(t) t.ID))
             Assert.Equal(-30.0F, tracks(0).NATPoints(2).Position.Longitude)
             Assert.Equal(2, tracks(0).NATNAR.NATList.Count)
+            ' the day-first header form
+            reader.LoadNATHeader("(NAT-1/2 TRACKS" & vbCrLf & "15 DEC 0100Z TO 15 DEC 0800Z" & vbCrLf & "PART ONE OF TWO PARTS-" & vbCrLf)
+            Assert.Equal({12, 15, 1}, {reader.ValidFrom.Month, reader.ValidFrom.Day, reader.ValidFrom.Hour})
+            Assert.Equal(8, reader.ValidTo.Hour)
         End Sub
 
         ' J7: a stored route is written as its fixed-width line and read back from it.
@@ -109,6 +114,9 @@ Namespace FastroutingSharedData
         Public Sub UnitFactors()
             Assert.Equal(1000.0, PPSSettings.KgToLbs(PPSSettings.LbsToKg(1000)), 6)
             Assert.Equal(100.0, PPSSettings.LiterToGallons(PPSSettings.GallonsToLiter(100)), 6)
+            Assert.Equal(3.785, PPSSettings.GallonsToLiter(1), 3)
+            Assert.Equal(794.0, PPSSettings.JetFuelLiterToKg(1000), 6)
+            Assert.Equal(1000.0, PPSSettings.JetFuelKgToLiter(794), 6)
         End Sub
     End Class
 End Namespace

@@ -104,6 +104,20 @@ Namespace GroupUploadServiceTests
             Assert.True(IO.File.GetLastWriteTimeUtc(Upload) > uploaded)
         End Sub
 
+        ' J5: a changed file whose name holds a brace is found changed against the archive kept
+        ' from the session before, and uploaded again.
+        <Fact>
+        Public Sub ChangedFileWithABraceInItsNameIsUploaded()
+            Dim braced = Path.Combine(m_Share, m_Account, "GIS", "g{1}.txt")
+            IO.File.WriteAllText(braced, "first")
+            RunOneSession()
+            RunOneSession()
+            Dim uploaded = IO.File.GetLastWriteTimeUtc(Upload)
+            IO.File.WriteAllText(braced, "changed")
+            RunOneSession()
+            Assert.True(IO.File.GetLastWriteTimeUtc(Upload) > uploaded, Log)
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
             m_Run.Dispose()
         End Sub

@@ -73,6 +73,52 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
         End Sub
 
+        ' J9: error mail that is on, through a mail server, stays on when the error handling tab is
+        ' opened and OK pressed.
+        <Fact>
+        Public Sub ErrorMailStaysOnWhenItsTabIsSaved()
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 SelnoTix.Legacy.PPS2CBSettings.SMTPServer = "smtp.londonair.example"
+                                                 SelnoTix.Legacy.PPS2CBSettings.SMTPSendErrors = True
+                                                 Try
+                                                     Using page As New PPSControlPanelSettings.AdvancedSettings()
+                                                         page.Show()
+                                                         OnlineSpecifyAptsTests.Member(Of Janus.Windows.UI.Tab.UITab)(page, "UiTab1").SelectedTab = OnlineSpecifyAptsTests.Member(Of Janus.Windows.UI.Tab.UITabPage)(page, "UITabErrorHandling")
+                                                         OnlineSpecifyAptsTests.Member(Of Button)(page, "UiButtonOK").PerformClick()
+                                                     End Using
+                                                     Assert.True(SelnoTix.Legacy.PPS2CBSettings.SMTPSendErrors)
+                                                 Finally
+                                                     SelnoTix.Legacy.PPS2CBSettings.SMTPSendErrors = False
+                                                     SelnoTix.Legacy.PPS2CBSettings.SMTPServer = ""
+                                                 End Try
+                                                 errors.Seen.Clear()
+                                             End Sub)
+        End Sub
+
+        ' J4: a stored timeout beyond the slider's range leaves the stored proxy address on the page,
+        ' so "Test settings and apply" keeps it.
+        <Fact>
+        Public Sub ProxyAddressIsKeptWithATimeoutOutOfRange()
+            WebServiceFactoryFacade.RegisterControlPanelService(StandIn.Url("ControlPanelService"))
+            OnlineSpecifyAptsTests.TimeBoxed(Sub(replies, errors)
+                                                 Dim timeout = SelnoTix.Legacy.PPS2CBSettings.IPTimeout
+                                                 Dim address = SelnoTix.Legacy.PPS2CBSettings.ProxyAddress
+                                                 SelnoTix.Legacy.PPS2CBSettings.IPTimeout = 120000
+                                                 SelnoTix.Legacy.PPS2CBSettings.ProxyAddress = "proxy.londonair.example"
+                                                 Try
+                                                     Using page As New PPSControlPanelSettings.ProxyServer()
+                                                         page.Show()
+                                                         OnlineSpecifyAptsTests.Member(Of Button)(page, "UiButton1").PerformClick()
+                                                     End Using
+                                                     Assert.Equal("proxy.londonair.example", SelnoTix.Legacy.PPS2CBSettings.ProxyAddress)
+                                                 Finally
+                                                     SelnoTix.Legacy.PPS2CBSettings.IPTimeout = timeout
+                                                     SelnoTix.Legacy.PPS2CBSettings.ProxyAddress = address
+                                                 End Try
+                                                 errors.Seen.Clear()
+                                             End Sub)
+        End Sub
+
         ' J10: the database manager lists the PPS database files (pn/pf/pc .mdf and .ldf) of the PPS
         ' temp folder and deletes them; the local SQL Server instance is no Windows service here, which
         ' it tells in its messages.

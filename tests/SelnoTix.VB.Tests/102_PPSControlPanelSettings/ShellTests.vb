@@ -86,9 +86,9 @@ Namespace ControlPanelSettingsTests
         End Sub
 
         ' J5: the live update page, opened from its item, stops where PPS8 keeps no live update
-        ' folder: Reset, answered Yes, tells nothing more; OK tells that the old files were not
-        ' cleaned up and the choice not saved, then "Settings saved", and hides the page; the
-        ' choice (UpdateItems.txt) is not written.
+        ' folder: Reset, answered Yes, tells that the files were not deleted; OK tells that the old
+        ' files were not cleaned up and the choice not saved, and keeps the page open; the choice
+        ' (UpdateItems.txt) is not written.
         <Fact>
         Public Sub LiveUpdateSettingsStopAtPPS8()
             Dim opened, reset, ok As String()
@@ -100,9 +100,9 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
 
             Assert.Empty(opened)
-            Assert.Equal({"Are you sure?: Everything will be re-downloaded by the next live-update connection.", "shown"}, reset)
+            Assert.Equal({"Are you sure?: Everything will be re-downloaded by the next live-update connection.", "Error deleting files: " & New NotImplementedException().Message, "shown"}, reset)
             Assert.Equal({"Error cleaning up old files: Error deleting old files.. Please manually delete ppsmet*.zip files in pps directory. Error:" & New NotImplementedException().Message,
-                          "Error saving settings: PPSTempDir not supported in PPS8", "Settings saved: ok", "hidden"}, ok)
+                          "Error saving settings: PPSTempDir not supported in PPS8", "shown"}, ok)
             Assert.False(File.Exists(Path.Combine(SelnoTix.Legacy.PPS2CBSettings.PPSTempDir, "UpdateItems.txt")))
         End Sub
     End Class

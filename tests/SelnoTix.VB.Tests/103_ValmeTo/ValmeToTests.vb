@@ -131,6 +131,23 @@ Namespace ValmeToTests
             Assert.Contains(messages, Function(m) m.Type = "ACK")
         End Sub
 
+        ' J4: the route copied from a flight plan whose speed is a Mach number and whose closing
+        ' bracket stands on a line of its own.
+        <Fact>
+        Public Sub CopiesTheRouteOfAMachFlightPlan()
+            File.AppendAllText(Path.Combine(StandIn.DataFolder, "amexsy_messages.txt"), "9201;2;FPL;EUCHZMFP;2026-12-15T09:30:00Z;OUT;(FPL-DEM202-IN\n-B738/M-SDFG/LB1\n-ESSA1600\n-M079F330 DCT ARS DCT\n-ENGM0050\n-DOF/261215\n)" & Environment.NewLine)
+            Dim viewer = Open()
+            Field(Of TabControl)(viewer, "TabControl1").SelectedTab = Field(Of TabPage)(viewer, "tabTest")
+            Application.DoEvents()
+            [Select](viewer, "DEM202")
+            Dim messages = Field(Of Janus.Windows.GridEX.GridEX)(viewer, "MessageGrid")
+            messages.SelectedItems.Clear()
+            messages.SelectedItems.Add(messages.GetRows().First(Function(r) CStr(r.Cells("Text").Value).Contains("-M079F330")).Position)
+            Using errors As New Dialogs()
+                Assert.Equal("DCT ARS DCT", CStr([Call](viewer, "GetRouteFromSelectedMessage")))
+            End Using
+        End Sub
+
         ' J5: CNL for the selected flight, confirmed in its readable form, goes in that form to the
         ' addresses its FPL went to.
         <Fact>
@@ -210,6 +227,20 @@ Namespace ValmeToTests
             End Using
         End Sub
 
+        ' J11: the printed message list keeps the whole text of its last message.
+        <Fact>
+        Public Sub CompleteMessageListPrintKeepsTheLastMessage()
+            Dim viewer = Open()
+            [Select](viewer, "DLH400")
+            [Call](viewer, "CompleteMsgListToolStripMenuItem_Click", Nothing, EventArgs.Empty)
+            Using list = Application.OpenForms.OfType(Of ValmeTo.AMEXSYMessageList)().Single()
+                Control(Of CheckBox)(list, "chkShowArchived").Checked = True
+                Dim messages = CType(Field(Of BindingSource)(list, "ClsFPLMessageBindingSource").DataSource, List(Of FPLMessage))
+                Assert.Contains(messages, Function(m) m.Type = "CHG")
+                Assert.EndsWith(messages.Last().Text, CStr([Call](list, "GetAMEXSYHistoryText")))
+            End Using
+        End Sub
+
         Private Shared Function Control(Of T As Windows.Forms.Control)(ByVal dialog As Form, ByVal name As String) As T
             Return CType(dialog.Controls.Find(name, True).Single(), T)
         End Function
@@ -268,6 +299,21 @@ Namespace ValmeToTests
             Dim fpl = Array.FindIndex(Sent(), Function(l) l.Contains(";2;FPL;EUCHZMFP;") AndAlso l.Contains(";(FPL-DEM202-IN\n-B738/M-SDFG/LB1\n-ESSA1715\n"))
             Assert.True(cnl >= 0 AndAlso fpl > cnl, String.Join(Environment.NewLine, Sent()))
             Assert.Contains("2;1715;", File.ReadAllText(StandIn.Record("amexsy_eobt.txt")))
+        End Sub
+
+        ' J8: the new EOBT of a refile that lies more than two hours back on the plan's date is taken
+        ' as the next day, so the refiled plan gets the next day's DOF.
+        <Fact>
+        Public Sub RefileEobtTakenAsTheNextDayGetsTheNextDof()
+            Dim dof = Date.UtcNow.Date.AddDays(-1)
+            Using dialog As New ValmeTo.AMEXSYNewEOBT With {.FPL = New FPLListItem With {.ATCId = "DEM202", .ATCDep = "ESSA", .ATCTime = "0500", .ATCDest = "ENGM", .ATCDOF = dof}}, answers As New Dialogs()
+                Control(Of MaskedTextBox)(dialog, "txtNewEOBT").Text = "0300"
+                Dim preview = Control(Of TextBox)(dialog, "txtFPLPreview")
+                preview.Text = "(FPL-DEM202-IN" & vbCrLf & "-ESSA0500" & vbCrLf & "-DOF/" & dof.ToString("yyMMdd") & ")"
+                dialog.UpdateFPLPreview()
+                Assert.EndsWith("-DOF/" & dof.AddDays(1).ToString("yyMMdd") & ")", preview.Text)
+                Assert.Equal(1, dialog.DayAdd)
+            End Using
         End Sub
 
         ' J9: the FPL resent to its address after the question whether it goes there again.
