@@ -890,23 +890,6 @@ Partial Friend Class frmMain
             If xmlRequest.GetElementsByTagName("CostIndex").Count > 0 Then
                 If IsNumeric(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText) Then
                     fpcTo.CostIndex = xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText
-                    If inboundWeightType <> dbWeightType Then
-                        Dim wt As Single = xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText
-                        Select Case inboundWeightType
-                            Case WeightTypes.KG
-                                Select Case dbWeightType
-                                    Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single)
-                                End Select
-                            Case WeightTypes.LB
-                                Select Case dbWeightType
-                                    Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText, Single)
-                                End Select
-                        End Select
-                        fpcTo.CostIndex = CInt(wt)
-                        dbg.Log("CostIndex: Old - " & xmlRequest.GetElementsByTagName("CostIndex")(0).InnerText & " New - " & wt)
-                    End If
                 Else
                     dbg.Log("Invalid CostIndex")
                     warnParms.Add("CostIndex")
@@ -921,23 +904,6 @@ Partial Friend Class frmMain
             If xmlRequest.GetElementsByTagName("CruiseAlt").Count > 0 Then
                 If IsNumeric(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText) Then
                     fpcTo.CruiseAltInitial = xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText
-                    If inboundWeightType <> dbWeightType Then
-                        Dim wt As Single = xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText
-                        Select Case inboundWeightType
-                            Case WeightTypes.KG
-                                Select Case dbWeightType
-                                    Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single)
-                                End Select
-                            Case WeightTypes.LB
-                                Select Case dbWeightType
-                                    Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText, Single)
-                                End Select
-                        End Select
-                        fpcTo.CruiseAltInitial = wt
-                        dbg.Log("CruiseAlt: Old - " & xmlRequest.GetElementsByTagName("CruiseAlt")(0).InnerText & " New - " & wt)
-                    End If
                 Else
                     dbg.Log("Invalid CruiseAltInitial")
                     warnParms.Add("CruiseAlt")
@@ -948,23 +914,6 @@ Partial Friend Class frmMain
             If xmlRequest.GetElementsByTagName("CruiseWindDir").Count > 0 Then
                 If IsNumeric(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText) Then
                     fpcTo.CruiseWindDirInitial = xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText
-                    If inboundWeightType <> dbWeightType Then
-                        Dim wt As Single = xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText
-                        Select Case inboundWeightType
-                            Case WeightTypes.KG
-                                Select Case dbWeightType
-                                    Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single)
-                                End Select
-                            Case WeightTypes.LB
-                                Select Case dbWeightType
-                                    Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText, Single)
-                                End Select
-                        End Select
-                        fpcTo.CruiseWindDirInitial = wt
-                        dbg.Log("CruiseWindDir: Old - " & xmlRequest.GetElementsByTagName("CruiseWindDir")(0).InnerText & " New - " & wt)
-                    End If
                 Else
                     dbg.Log("Invalid CruiseWindDirInitial")
                     warnParms.Add("CruiseWindDir")
@@ -975,23 +924,6 @@ Partial Friend Class frmMain
             If xmlRequest.GetElementsByTagName("CruiseWindSpd").Count > 0 Then
                 If IsNumeric(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText) Then
                     fpcTo.CruiseWindSpeedInitial = xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText
-                    If inboundWeightType <> dbWeightType Then
-                        Dim wt As Single = xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText
-                        Select Case inboundWeightType
-                            Case WeightTypes.KG
-                                Select Case dbWeightType
-                                    Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single)
-                                End Select
-                            Case WeightTypes.LB
-                                Select Case dbWeightType
-                                    Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText, Single)
-                                End Select
-                        End Select
-                        fpcTo.CruiseWindSpeedInitial = wt
-                        dbg.Log("CruiseWindSpd: Old - " & xmlRequest.GetElementsByTagName("CruiseWindSpd")(0).InnerText & " New - " & wt)
-                    End If
                 Else
                     dbg.Log("Invalid CruiseWindSpeedInitial")
                     warnParms.Add("CruiseWindSpd")
@@ -1003,23 +935,6 @@ Partial Friend Class frmMain
             If xmlRequest.GetElementsByTagName("CruiseIsaDev").Count > 0 Then
                 If IsNumeric(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText) Then
                     fpcTo.CruiseIsaDevInitial = xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText
-                    If inboundWeightType <> dbWeightType Then
-                        Dim wt As Single = xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText
-                        Select Case inboundWeightType
-                            Case WeightTypes.KG
-                                Select Case dbWeightType
-                                    Case WeightTypes.LB
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single)
-                                End Select
-                            Case WeightTypes.LB
-                                Select Case dbWeightType
-                                    Case WeightTypes.KG
-                                        wt = CType(xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText, Single)
-                                End Select
-                        End Select
-                        fpcTo.CruiseIsaDevInitial = wt
-                        dbg.Log("CruiseIsaDev: Old - " & xmlRequest.GetElementsByTagName("CruiseIsaDev")(0).InnerText & " New - " & wt)
-                    End If
                 Else
                     dbg.Log("Invalid CruiseIsaDevInitial")
                     warnParms.Add("CruiseIsaDev")
