@@ -269,8 +269,6 @@ Public Class Flight
         If Microsoft.VisualBasic.Right(sRetVal, 1) = vbLf Then
             sRetVal = sRetVal.Substring(0, sRetVal.Length - 2)
         End If
-        Microsoft.VisualBasic.Left(sRetVal, 1)
-        Microsoft.VisualBasic.Right(sRetVal, 1)
         Return sRetVal
     End Function
 
