@@ -572,7 +572,9 @@ Public Class Calculator
             Dim drift As Double = distance * windSpeed / groundSpeed
 
             'calculate geometrically. (se cosinus-regeln).
-            calvelia = Math.Acos(Math.Cos(distance / 3437.7467707849396) * Math.Cos(drift / 3437.7467707849396) + Math.Sin(distance / 3437.7467707849396) * Math.Sin(drift / 3437.7467707849396) * Math.Cos(gamma))
+            Dim distanceArc As Double = distance / 3437.7467707849396
+            Dim driftArc As Double = drift / 3437.7467707849396
+            calvelia = Math.Acos(Math.Cos(distanceArc) * Math.Cos(driftArc) + Math.Sin(distanceArc) * Math.Sin(driftArc) * Math.Cos(gamma))
 
         Catch e As Exception
             Throw (e)
