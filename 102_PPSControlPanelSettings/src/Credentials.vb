@@ -7,7 +7,6 @@ Public Class Credentials
     Private FirstTimeCalled As Boolean = False
     Private SelectedAccount As ASInterfaces.UserInterfaces.IAccount
     Private SelectedUser As ASInterfaces.UserInterfaces.IUser
-    Private saveSucceeded As Boolean = False
 
     Private Sub Credentials_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Try
@@ -124,8 +123,7 @@ Public Class Credentials
 
     Private Sub UiButtonOK_Click(sender As Object, e As EventArgs) Handles UiButtonOK.Click
         Try
-            SaveUser()
-            If Not saveSucceeded Then Exit Sub
+            If Not SaveUser() Then Exit Sub
             ' The executable is stored only on first setup, after the credentials were accepted,
             ' and when the file exists.
             If FirstTimeCalled = True And PPSName <> "" And System.IO.File.Exists(TBppspath.Text) Then
@@ -144,11 +142,10 @@ Public Class Credentials
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error saving credentials...")
         End Try
     End Sub
-    Private Sub SaveUser()
-        saveSucceeded = False
+    Private Function SaveUser() As Boolean
         Try
             ' Failing this check saves nothing at all.
-            If CheckDescriptionAndContactName() = False Then Exit Sub
+            If CheckDescriptionAndContactName() = False Then Return False
             ' Description and contact are saved before the online check, so they persist even if
             ' the credentials are rejected.
             SaveDescriptionAndContactInfo()
@@ -206,11 +203,12 @@ Public Class Credentials
             ' This line is reached on every path, including rejection, so Closing will not prompt
             ' again.
             dirty = False
-            saveSucceeded = (PPSName <> "" OrElse TbUsername.Text = "")
+            Return PPSName <> "" OrElse TbUsername.Text = ""
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error saving credentials...")
         End Try
-    End Sub
+        Return False
+    End Function
 
     Private Sub SaveDescriptionAndContactInfo()
         PPS2CBSettings.WorkstationDescription = TextDescription.Text
