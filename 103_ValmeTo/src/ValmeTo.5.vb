@@ -168,7 +168,7 @@ Partial Public Class ValmeTo
                     Do While MsgLine IsNot Nothing
                         If MsgLine <> "" Then
                             If LineCount >= 3 Then
-                                If ((MsgLine.StartsWith("-N") OrElse MsgLine.StartsWith("-K")) AndAlso MsgLine.Length >= 6 AndAlso IsNumeric(MsgLine.Substring(2, 4))) OrElse (MsgLine.StartsWith("-M") AndAlso MsgLine.Length >= 5 AndAlso IsNumeric(MsgLine.Substring(2, 3))) Then
+                                If IsSpeedAndLevelLine(MsgLine) Then
                                     LineOK = True
                                 ElseIf MsgLine.StartsWith("-") Then
                                     LineOK = False
@@ -196,7 +196,7 @@ Partial Public Class ValmeTo
                     Do While MsgLine IsNot Nothing
                         If MsgLine <> "" Then
                             If LineCount >= 3 Then
-                                If ((MsgLine.StartsWith("-N") OrElse MsgLine.StartsWith("-K")) AndAlso MsgLine.Length >= 6 AndAlso IsNumeric(MsgLine.Substring(2, 4))) OrElse (MsgLine.StartsWith("-M") AndAlso MsgLine.Length >= 5 AndAlso IsNumeric(MsgLine.Substring(2, 3))) Then
+                                If IsSpeedAndLevelLine(MsgLine) Then
                                     LineOK = True
                                 ElseIf MsgLine.StartsWith("-") Then
                                     LineOK = False
@@ -382,15 +382,8 @@ Partial Public Class ValmeTo
         Try
             Dim FPLGridRow As GridEXRow
             If FPLGrid.RowCount > 0 Then
-                Dim GridRows() As GridEXRow = FPLGrid.GetRows()
                 ' When the grid is grouped, the child rows of every group are searched.
-                If GridRows(0).RowType = RowType.GroupHeader Then
-                    Dim ChildRows As New List(Of GridEXRow)
-                    For Each GroupRow As GridEXRow In GridRows
-                        ChildRows.AddRange(GroupRow.GetChildRows)
-                    Next
-                    GridRows = ChildRows.ToArray()
-                End If
+                Dim GridRows() As GridEXRow = RowsOfEveryGroup(FPLGrid.GetRows())
                 For Each Row As GridEXRow In GridRows
                     ' Rows without an Id are skipped. Nothing is returned when no row has FPLId.
                     If Row.Cells("Id").Value IsNot Nothing Then
@@ -406,6 +399,25 @@ Partial Public Class ValmeTo
             MsgBox(ex.ToString)
         End Try
         Return Nothing
+    End Function
+    ''' <summary>
+    ''' The child rows of every group when the grid is grouped (its first row is a group header);
+    ''' otherwise the rows as they are.
+    ''' </summary>
+    Private Shared Function RowsOfEveryGroup(ByVal Rows() As GridEXRow) As GridEXRow()
+        If Rows(0).RowType <> RowType.GroupHeader Then Return Rows
+        Dim ChildRows As New List(Of GridEXRow)
+        For Each GroupRow As GridEXRow In Rows
+            ChildRows.AddRange(GroupRow.GetChildRows)
+        Next
+        Return ChildRows.ToArray()
+    End Function
+    ''' <summary>
+    ''' Whether an item-15 line opens with a speed and level group: "-N" or "-K" plus four digits,
+    ''' or "-M" plus three digits.
+    ''' </summary>
+    Private Shared Function IsSpeedAndLevelLine(ByVal MsgLine As String) As Boolean
+        Return ((MsgLine.StartsWith("-N") OrElse MsgLine.StartsWith("-K")) AndAlso MsgLine.Length >= 6 AndAlso IsNumeric(MsgLine.Substring(2, 4))) OrElse (MsgLine.StartsWith("-M") AndAlso MsgLine.Length >= 5 AndAlso IsNumeric(MsgLine.Substring(2, 3)))
     End Function
     Private Sub btnPrintPreview_Click(sender As Object, e As EventArgs) Handles btnPrintPreview.Click
         Try

@@ -67,15 +67,8 @@ Partial Public Class ValmeTo
             'for all rows in the listview
             If FPLGrid.RowCount > 0 Then
 
-                ARows = FPLGrid.GetRows
                 ' When the grid is grouped, the child rows of every group are searched.
-                If ARows(0).RowType = RowType.GroupHeader Then
-                    Dim ChildRows As New List(Of GridEXRow)
-                    For Each GroupRow As GridEXRow In ARows
-                        ChildRows.AddRange(GroupRow.GetChildRows)
-                    Next
-                    ARows = ChildRows.ToArray()
-                End If
+                ARows = RowsOfEveryGroup(FPLGrid.GetRows)
                 For Each Idx In ARows
                     'if we find the record set it as selected item
                     If Idx.Cells("ATCId").Value.ToString.ToLower = ArcId.ToLower Or Idx.Cells("FLTNumber").Value.ToString.ToLower = ArcId.ToLower Then
