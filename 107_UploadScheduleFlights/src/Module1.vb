@@ -123,10 +123,10 @@ Module Module1
                                     flightImport.STD = Convert.ToDateTime(st(L.Position - 1))
                                 End If
                             Case "SDD"
-                                If L.Format.Contains("YYYY") Then
+                                If L.Format.Contains("YY") Then
                                     flightImport.STD = CSchedUploader.GetDateTime(L.Format, st(L.Position - 1), flightImport.STD)
                                 Else
-                                    ' Without YYYY in the format the year is always assumed to be
+                                    ' Without YY in the format the year is always assumed to be
                                     ' two digits in the 2000s.
                                     Dim strDate As String = "20" & st((L.Position - 1))
                                     flightImport.STD = Convert.ToDateTime(strDate)
@@ -206,7 +206,7 @@ Module Module1
                                 ' With Position 10 and vCREW 2, CA1 is st(12), CA2 is st(13), and
                                 ' so on up to CA6; crew beyond six are ignored.
                                 If isRMP And vPAX > 0 Then
-                                    For k = 0 To vPAX
+                                    For k = 0 To vPAX - 1
                                         If k = 0 Then
                                             flightImport.CA1 = st(L.Position + vCREW + k)
                                         End If
