@@ -84,18 +84,22 @@ Partial Public Class clsMap
     Private Function DrawBorderMapShape(MapShape As clsMapShape) As Boolean
 
         Try
-            If ViewHandler.DrawChart AndAlso ViewHandler.DrawChartLine Then
+            If ViewHandler.DrawChart OrElse ViewHandler.DrawChartLine Then
                 If MapData.InsideMapArea(MapShape) Then
 
                     If ViewHandler.DrawChartLine Then
                         Dim PointList As Point() = GetPointList(MapShape)
-                        g.DrawPolygon(New Pen(Colors.ChartLineColor), PointList)
+                        Using ChartPen As New Pen(Colors.ChartLineColor)
+                            g.DrawPolygon(ChartPen, PointList)
+                        End Using
 
                     End If
 
                     If ViewHandler.DrawChart Then
                         Dim PointList As Point() = GetPointList(MapShape)
-                        g.FillPolygon(New SolidBrush(Colors.ChartColor), PointList)
+                        Using ChartBrush As New SolidBrush(Colors.ChartColor)
+                            g.FillPolygon(ChartBrush, PointList)
+                        End Using
 
                     End If
 
@@ -121,8 +125,8 @@ Partial Public Class clsMap
             Dim Prev As clsMapPoint
             Dim nPoints As Integer = 0
             Dim NewPointsList() As Point
-            ' Created once for all tracks and never cleared, so the map-area check below tests
-            ' this track's positions together with those of every earlier track.
+            ' Created once for all tracks and cleared per track, so the map-area check below tests
+            ' only this track's positions.
             Dim PositionList As New List(Of clsPosition)
             Dim NewPoint As Point
             Dim SRSPoint As clsSRSData.clsSRSPoint
@@ -135,6 +139,7 @@ Partial Public Class clsMap
                 Prev = Nothing
                 If IMapItem IsNot Nothing AndAlso IMapItem.Item IsNot Nothing Then
                     n = 0
+                    PositionList.Clear()
                     'Alleen objecttype clsSRSData kunnen verwerken.
                     SRSData = CType(IMapItem.Item, clsSRSData)
                     Fastrouting_Action(String.Format("Processing {0}", SRSData.Identifier))
@@ -176,13 +181,17 @@ Partial Public Class clsMap
                             n = n + 1
                         Next
                         If FastroutingData.MapData.InsideMapArea(PositionList) Then
-                            ' Joins each point to the next one. A track of one point draws no
-                            ' segment.
-                            For index As Integer = 0 To NewPointsList.Length - 2
-                                NewPoint = NewPointsList(index + 1)
-                                'Teken lijnstuk
-                                g.DrawLine(New Pen(Colors.OppositeNATColor, 4), NewPointsList(index), NewPoint)
-                            Next
+                            ' Joins each point to the next one when both have a position. A track
+                            ' of one point draws no segment.
+                            Using TrackPen As New Pen(Colors.OppositeNATColor, 4)
+                                For index As Integer = 0 To NewPointsList.Length - 2
+                                    NewPoint = NewPointsList(index + 1)
+                                    'Teken lijnstuk
+                                    If SRSData.SRSPoints.Item(index).Position IsNot Nothing AndAlso SRSData.SRSPoints.Item(index + 1).Position IsNot Nothing Then
+                                        g.DrawLine(TrackPen, NewPointsList(index), NewPoint)
+                                    End If
+                                Next
+                            End Using
                             If (SRSData.IsMNPSTrack) AndAlso SRSData.Identifier.ToUpper.StartsWith("NAT") Then
                                 'MNPS route, attach a label
                                 Prev = FastroutingData.MapData.NewMapPoint(SRSData.SRSPoints.Item(PointMNPS).Position)
@@ -259,7 +268,9 @@ Partial Public Class clsMap
                                     If FastroutingData.MapData.InsideMapArea(New List(Of clsPosition) From {MapPoint.Position, P.Position}) Then
                                         ' All three opposite-track kinds share the same pen
                                         ' colour.
-                                        g.DrawLine(New Pen(Colors.OppositeNATColor, 4), New Point(MapPoint.x, MapPoint.y), New Point(P.x, P.y))
+                                        Using TrackPen As New Pen(Colors.OppositeNATColor, 4)
+                                            g.DrawLine(TrackPen, New Point(MapPoint.x, MapPoint.y), New Point(P.x, P.y))
+                                        End Using
                                     End If
 
                                 End If
@@ -340,7 +351,9 @@ Partial Public Class clsMap
                                 If MapPoint IsNot Nothing Then
                                     'Alleen als op de kaart tekenen wanneer alle punten op de kaart liggen.
                                     If FastroutingData.MapData.InsideMapArea(New List(Of clsPosition) From {MapPoint.Position, P.Position}) Then
-                                        g.DrawLine(New Pen(Colors.OppositeNATColor, 4), New Point(MapPoint.x, MapPoint.y), New Point(P.x, P.y))
+                                        Using TrackPen As New Pen(Colors.OppositeNATColor, 4)
+                                            g.DrawLine(TrackPen, New Point(MapPoint.x, MapPoint.y), New Point(P.x, P.y))
+                                        End Using
                                     End If
 
                                 End If
