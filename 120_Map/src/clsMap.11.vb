@@ -130,7 +130,7 @@ Partial Public Class clsMap
                     ' The gap from the previous point to the STAR entry is added, then the STAR's
                     ' own length.
                     If star.FirstPoint.Position IsNot Nothing Then
-                        distance += fromPos.GCDistanceTo(star.FirstPoint.Position)
+                        If fromPos IsNot Nothing Then distance += fromPos.GCDistanceTo(star.FirstPoint.Position)
                         fromPos = star.FirstPoint.Position
                     End If
                     distance += star.Dist
@@ -178,7 +178,9 @@ Partial Public Class clsMap
                PPSData.FastroutingData.MapData.InsideMapArea(RouteLine.EndPosition) Then
 
                 ' Draw line
-                g.DrawLine(New Pen(MapItem.RouteColor, RouteLineSize), PointsOnScreen(0), PointsOnScreen(1))
+                Using routePen As New Pen(MapItem.RouteColor, RouteLineSize)
+                    g.DrawLine(routePen, PointsOnScreen(0), PointsOnScreen(1))
+                End Using
 
                 ' Draw Id
                 strLabel = Nothing
@@ -245,7 +247,7 @@ Partial Public Class clsMap
                     PPSData.FastroutingData.DataLists.SRSList.Add(radSRS)
                 Next
 
-                loadProcess.Start("RAD Standard Routes Loaded")
+                loadProcess.Stop("RAD Standard Routes Loaded")
                 RaiseEvent Map_Action(loadProcess.ToString())
 
             End If
@@ -502,9 +504,11 @@ Partial Public Class clsMap
 
                     Do Until CurrPoint >= PointsOnScreen.Length - 1
                         CurrentPointOnScreen = PointsOnScreen(CurrPoint + 1)
-                        ValidDrawPoint = True
+                        ValidDrawPoint = SRS.SRSPoints(CurrPoint).Position IsNot Nothing AndAlso SRS.SRSPoints(CurrPoint + 1).Position IsNot Nothing
                         If ValidDrawPoint Then
-                            g.DrawLine(New Pen(MapItem.Color, lineThickness), PointsOnScreen(CurrPoint), CurrentPointOnScreen)
+                            Using srsPen As New Pen(MapItem.Color, lineThickness)
+                                g.DrawLine(srsPen, PointsOnScreen(CurrPoint), CurrentPointOnScreen)
+                            End Using
                         End If
                         CurrPoint += 1
                     Loop
@@ -608,9 +612,11 @@ Partial Public Class clsMap
                     ActualPositions.Add(SRSPoint.Position)
                 End If
 
-                If PPSData.FastroutingData.MapData.InsideMapArea(ActualPositions) Then
+                If ActualPositions.Count = 2 AndAlso PPSData.FastroutingData.MapData.InsideMapArea(ActualPositions) Then
 
-                    g.DrawLine(New Pen(MapItem.Color, srsLineThickness), Positions(0), Positions(1))
+                    Using arrowPen As New Pen(MapItem.Color, srsLineThickness)
+                        g.DrawLine(arrowPen, Positions(0), Positions(1))
+                    End Using
 
                     ' Draw arrow to indicate direction
                     ' Arrow is made of 2 lines (Arrow rotated 45 degrees)
@@ -658,7 +664,9 @@ Partial Public Class clsMap
 
 
                         Steps = "FillPolygon"
-                        g.FillPolygon(New SolidBrush(MapItem.Color), abc)
+                        Using arrowBrush As New SolidBrush(MapItem.Color)
+                            g.FillPolygon(arrowBrush, abc)
+                        End Using
 
                         Steps = "mx.Reset"
                         ' The transform is reset so drawing after this on g is not moved or
