@@ -166,6 +166,7 @@ Partial Public Class clsMap
         Dim Valid As Boolean
         Dim LastAWS As clsAirWaySegment = Nothing
         Dim CDRClosed As Integer = 0
+        If x > 0 AndAlso AirWay.AwySegments(x - 1).OneWay <> "E" Then LastAWS = AirWay.AwySegments(x - 1)
 
         Try
             Valid = True
@@ -559,16 +560,26 @@ Partial Public Class clsMap
                         ' colour and one built from the same ARGB value would not be equal.
                         If Color.ToArgb = Colors.ConnectingAwyColor.ToArgb Then
                             ConnectingAwy = True
-                            g.DrawLine(New Pen(Color, 2), an0, an1)
+                            Using awyPen As New Pen(Color, 2)
+                                g.DrawLine(awyPen, an0, an1)
+                            End Using
                         ElseIf p(ctr).CDRClosed = 2 Then
-                            g.DrawLine(New Pen(Color.Magenta, 1), an0, an1)
+                            Using awyPen As New Pen(Color.Magenta, 1)
+                                g.DrawLine(awyPen, an0, an1)
+                            End Using
                         ElseIf p(ctr).CDRClosed = 5 Then
-                            g.DrawLine(New Pen(Color.Yellow, 1), an0, an1)
+                            Using awyPen As New Pen(Color.Yellow, 1)
+                                g.DrawLine(awyPen, an0, an1)
+                            End Using
                         Else
                             If p(ctr).Valid = False Then
-                                g.DrawLine(New Pen(Color.Red, 1), an0, an1)
+                                Using awyPen As New Pen(Color.Red, 1)
+                                    g.DrawLine(awyPen, an0, an1)
+                                End Using
                             Else
-                                g.DrawLine(New Pen(Color, 1), an0, an1)
+                                Using awyPen As New Pen(Color, 1)
+                                    g.DrawLine(awyPen, an0, an1)
+                                End Using
                             End If
                         End If
 
