@@ -467,7 +467,7 @@ Partial Public Class clsMap
             Return False
         End If
 
-        Return airway.Segments.Any(Function(s) s.IsEqualToWithOrWithoutReversedTest(segment))
+        Return airway.Segments.Any(Function(s) s.From.PointId = segment.From.PointId AndAlso s.To.PointId = segment.To.PointId)
     End Function
 
 
