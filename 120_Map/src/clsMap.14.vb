@@ -153,7 +153,9 @@ Partial Public Class clsMap
                 Else
                     points = GetPointList(mapShape)
                 End If
-                g.DrawPolygon(New Pen(mapShape.LineColor), points)
+                Using linePen As New Pen(mapShape.LineColor)
+                    g.DrawPolygon(linePen, points)
+                End Using
             End If
 
         Catch ex As Exception
@@ -493,7 +495,9 @@ Partial Public Class clsMap
             Next
             ' Only the first two positions are drawn. With fewer than two the index fails and the
             ' wrapped exception is thrown.
-            g.DrawLine(New Pen(Colors.GridLineColor), P(0), P(1))
+            Using gridPen As New Pen(Colors.GridLineColor)
+                g.DrawLine(gridPen, P(0), P(1))
+            End Using
             ' An N or S after the first character marks a latitude line, labelled at the left
             ' edge. Any other id is labelled at the top edge. Example: "55N" goes left, "010E"
             ' goes on top.
@@ -519,7 +523,9 @@ Partial Public Class clsMap
                 ' The line is drawn if either end is inside the map area. A line with both ends
                 ' outside is not drawn, even if it crosses the view.
                 If FastroutingData.MapData.InsideMapArea(GreatCircleLine.StartPosition) OrElse FastroutingData.MapData.InsideMapArea(GreatCircleLine.EndPosition) Then
-                    g.DrawLine(New Pen(MapItem.Color), Points(0), Points(1))
+                    Using linePen As New Pen(MapItem.Color)
+                        g.DrawLine(linePen, Points(0), Points(1))
+                    End Using
                 End If
             End If
         Catch ex As Exception
@@ -532,8 +538,10 @@ Partial Public Class clsMap
     ''' </summary>
     Private Function DrawBullsEye(P As Point) As Boolean
         Try
-            g.DrawEllipse(New Pen(Color.Red), P.X - 10, P.Y - 10, 20, 20)
-            g.DrawEllipse(New Pen(Color.Yellow), P.X - 15, P.Y - 15, 30, 30)
+            Using innerPen As New Pen(Color.Red), outerPen As New Pen(Color.Yellow)
+                g.DrawEllipse(innerPen, P.X - 10, P.Y - 10, 20, 20)
+                g.DrawEllipse(outerPen, P.X - 15, P.Y - 15, 30, 30)
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
@@ -544,8 +552,10 @@ Partial Public Class clsMap
             Dim f As clsMapPoint = FastroutingData.MapData.NewMapPoint(MapItem.Position)
             ' The computed screen point is stored on the item.
             MapItem.MapPoint = f
-            g.DrawEllipse(New Pen(MapItem.Color), f.x - 10, f.y - 10, 20, 20)
-            g.DrawEllipse(New Pen(Color.Yellow), f.x - 15, f.y - 15, 30, 30)
+            Using innerPen As New Pen(MapItem.Color), outerPen As New Pen(Color.Yellow)
+                g.DrawEllipse(innerPen, f.x - 10, f.y - 10, 20, 20)
+                g.DrawEllipse(outerPen, f.x - 15, f.y - 15, 30, 30)
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
