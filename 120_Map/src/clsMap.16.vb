@@ -245,14 +245,14 @@ Partial Public Class clsMap
                         _Shapes.Add(New clsMap.Shape(True, New Point(0, MainY + 3 * [NEXT]), New Point(MAIN_WIDTH, MainY + 3 * [NEXT]), New Point(0, MainY + 3 * [NEXT] + MAIN_HEIGHT))) ' Go line
                         _Shapes.Add(New clsMap.Shape(New Point(0, MainY + 7 * [NEXT]), New Point(MAIN_WIDTH, MainY + 7 * [NEXT] - MAIN_HEIGHT)))
                         _Shapes.Add(New clsMap.Shape(New Point(0, MainY + 8 * [NEXT]), New Point(MAIN_WIDTH, MainY + 8 * [NEXT] - MAIN_HEIGHT)))
-                    Case 123 To 128
+                    Case 123 To 127
                         ' 1 line + Go line + 2 rect + Half rect
                         _Shapes.Add(New clsMap.Shape(True, New Point(0, MainY), New Point(MAIN_WIDTH, MainY), New Point(0, MainY + MAIN_HEIGHT))) ' 1 line
                         _Shapes.Add(New clsMap.Shape(True, New Point(0, MainY + 3 * [NEXT]), New Point(MAIN_WIDTH, MainY + 3 * [NEXT]), New Point(0, MainY + 3 * [NEXT] + MAIN_HEIGHT))) ' Go line
                         _Shapes.Add(New clsMap.Shape(New Point(0, MainY + 7 * [NEXT]), New Point(MAIN_WIDTH, MainY + 7 * [NEXT] - MAIN_HEIGHT)))
                         _Shapes.Add(New clsMap.Shape(New Point(0, MainY + 8 * [NEXT]), New Point(MAIN_WIDTH, MainY + 8 * [NEXT] - MAIN_HEIGHT)))
                         _Shapes.Add(New clsMap.Shape(New Point(0, MainY + 9 * [NEXT]), New Point(MAIN_MINWIDTH, MainY + 9 * [NEXT] - MAIN_MINHEIGHT)))
-                    Case 129 To 132
+                    Case 128 To 132
                         ' 1 line + Go line + 3 rect
                         _Shapes.Add(New clsMap.Shape(True, New Point(0, MainY), New Point(MAIN_WIDTH, MainY), New Point(0, MainY + MAIN_HEIGHT))) ' 1 line
                         _Shapes.Add(New clsMap.Shape(True, New Point(0, MainY + 3 * [NEXT]), New Point(MAIN_WIDTH, MainY + 3 * [NEXT]), New Point(0, MainY + 3 * [NEXT] + MAIN_HEIGHT))) ' Go line
