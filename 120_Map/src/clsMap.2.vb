@@ -177,15 +177,20 @@ Partial Public Class clsMap
                             'Check 0 longitude
                             Dim l22 As Integer
                             If l2 - CInt(l2) = 0 Then l22 = CInt(l2)
+                            If l22 >= 180 Then l22 = l22 - 360
+                            If l22 < -180 Then l22 = l22 + 360
 
                             Dim k As Integer = GetGridMoraIndex(l11, l22)
                             Dim gridMoraV As Integer = PPSData.FastroutingData.DataLists.GridMoraList(k)
 
-                            If l2 > 180 Then l2 = l2 - 180
+                            If l2 > 180 Then l2 = l2 - 360
 
                             Dim p1 = PPSData.FastroutingData.MapData.NewMapPoint(New clsPosition(l1, l2))
 
-                            Dim strF As SizeF = g.MeasureString(gridMoraV.ToString(), New Font(LabelFont.FontFamily, 15), Size, MoraFormat)
+                            Dim strF As SizeF
+                            Using moraFont As New Font(LabelFont.FontFamily, 15)
+                                strF = g.MeasureString(gridMoraV.ToString(), moraFont, Size, MoraFormat)
+                            End Using
 
                             ' Offsets the label from the corner at p1 by half the line spacing
                             ' minus half the text size, centering it in the square. Example: 80 px
@@ -210,9 +215,9 @@ Partial Public Class clsMap
                                 If (lat1 < 89) Then
                                     For l22 = 0 To 4
                                         Dim lon1 As Integer = l2 + l22
-                                        ' Longitudes past 180 move to the negative side: 181 gives
-                                        ' -180, 182 gives -179.
-                                        If lon1 > 180 Then lon1 = -(180 - (lon1 - 181))
+                                        ' Longitudes from 180 move to the negative side: 180 gives
+                                        ' -180, 181 gives -179.
+                                        If lon1 >= 180 Then lon1 = lon1 - 360
 
                                         Dim k As Integer = GetGridMoraIndex(lat1, lon1)
                                         Dim gridMoraV As Integer = PPSData.FastroutingData.DataLists.GridMoraList(k)
@@ -226,7 +231,10 @@ Partial Public Class clsMap
 
                             Dim p1 = PPSData.FastroutingData.MapData.NewMapPoint(New clsPosition(l1, l2))
 
-                            Dim strF As SizeF = g.MeasureString(maxV.ToString(), New Font(LabelFont.FontFamily, 15), Size, MoraFormat)
+                            Dim strF As SizeF
+                            Using moraFont As New Font(LabelFont.FontFamily, 15)
+                                strF = g.MeasureString(maxV.ToString(), moraFont, Size, MoraFormat)
+                            End Using
 
                             Dim p2 As Point = New Point((LonLineDistance / 2) - (strF.Width / 2), ((-LatLineDistance) / 2) - (strF.Height / 2))
                             DrawLabel(New Point(p1.x, p1.y), maxV.ToString(), 15, p2, Colors.GridMoraColor)
@@ -782,6 +790,7 @@ Partial Public Class clsMap
 
     Public Sub LoadBit()
         Try
+            Dim oldImage As Bitmap = Image
             If _bit Is Nothing Then
                 ' With no snapshot, the map starts from a blank bitmap of the control's size.
                 Image = New Bitmap(MapWidth, MapHeight)
@@ -790,6 +799,8 @@ Partial Public Class clsMap
             End If
             ' g must be rebound because Image now holds a new bitmap, and the old g would draw
             ' onto the replaced one.
+            If g IsNot Nothing Then g.Dispose()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             g = Graphics.FromImage(Image)
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
@@ -814,12 +825,12 @@ Partial Public Class clsMap
                 Image.Save(Filename)
             Else
                 ' This local shadows the field, so the snapshot from SaveBit is untouched.
-                Dim _bit As New Bitmap(PictureSize.Width, PictureSize.Height)
-                Dim g1 As Graphics
-
-                g1 = Graphics.FromImage(_bit)
-                g1.DrawImage(Image, 0, 0, _bit.Width, _bit.Height)
-                _bit.Save(Filename)
+                Using _bit As New Bitmap(PictureSize.Width, PictureSize.Height)
+                    Using g1 As Graphics = Graphics.FromImage(_bit)
+                        g1.DrawImage(Image, 0, 0, _bit.Width, _bit.Height)
+                    End Using
+                    _bit.Save(Filename)
+                End Using
             End If
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
