@@ -259,13 +259,13 @@ Partial Public Class clsMap
                     ' copied into SRSList below. It also adds per-route segments straight to
                     ' SRSList.
                     ProcessAUSOTS()
-                    MPAUSOTSData.Start("AUSOTS data processed")
+                    MPAUSOTSData.Stop("AUSOTS data processed")
 
                     ' Processing AUSOTS Opposite data
                     Dim MPOppAUSOTSData As New MapProcess
                     MPOppAUSOTSData.Start("Processing AUSOTS Opposite data")
                     ProcessOppositeAUSOTS()
-                    MPOppAUSOTSData.Start("AUSOTS Opposite data processed")
+                    MPOppAUSOTSData.Stop("AUSOTS Opposite data processed")
 
                     'Add SRS to list
                     For Each srs As clsSRSData In PPSData.FastroutingData.DataLists.AUSOTSSRSList
