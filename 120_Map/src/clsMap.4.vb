@@ -444,7 +444,7 @@ Partial Public Class clsMap
         Try
             Dim ToNAV As clsMapItem = GetMapItem(toItem)
             Dim SRSData As clsSRSData = FindSRSInSRSList(srsId)
-            CreateRouteBySRS(objects, SRSData, fromItem, ToNAV, performDistanceCalculation)
+            CreateRouteBySRS(objects, SRSData, fromItem, toItem, performDistanceCalculation)
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
