@@ -81,10 +81,9 @@ Partial Public Class clsMap
                         SRSDistance += tmpPt.Position.GCDistanceTo(pt.Position)
                     End If
 
-                    ' Matching here is by ID only, while the candidate list was built with
-                    ' CompareItems, which also checks position.
-                    If pt.ID = fromItem.Id Then Inside = True
-                    If Inside AndAlso pt.ID = toItem.Id AndAlso pt.ID <> fromItem.Id Then
+                    ' Matching uses CompareItems, the same test that built the candidate list.
+                    If CompareItems(pt, fromItem) Then Inside = True
+                    If Inside AndAlso CompareItems(pt, toItem) AndAlso Not CompareItems(pt, fromItem) Then
                         ' UsedDist is stored on the shared list item itself, so it stays on that
                         ' SRS after this call.
                         srsitem.UsedDist = SRSDistance
@@ -280,6 +279,7 @@ Partial Public Class clsMap
             End If
             ' Image was replaced, so g must be rebuilt. The old Graphics would still draw on the
             ' previous bitmap.
+            If g IsNot Nothing Then g.Dispose()
             g = Graphics.FromImage(Image)
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
@@ -297,6 +297,7 @@ Partial Public Class clsMap
             Dim LastMI As clsMapItem
             MI = ToItem
             If ToItem IsNot Nothing Then s_Log.DebugFormat("NewRouteLine - ToItem: {0}", MI.Id)
+            If MI Is Nothing Then Exit Sub
 
             MI.RouteColor = Color
 
