@@ -243,6 +243,7 @@ Partial Public Class clsMap
         Try
             P = GetPath(MapShape)
             GetRegion = New Region(P)
+            P.Dispose()
 
         Catch ex As Exception
             Throw New System.Exception("Map - clsMap", ex)
@@ -319,6 +320,7 @@ Partial Public Class clsMap
             ' The return value is never assigned, so this function and DrawPath always return
             ' False.
             g.FillRegion(B, R)
+            B.Dispose()
 
         Catch ex As Exception
             Throw New System.Exception("Map - clsMap", ex)
@@ -333,6 +335,7 @@ Partial Public Class clsMap
         Try
             P = New Pen(LineColor)
             g.DrawPath(P, GP)
+            P.Dispose()
 
         Catch ex As Exception
             Throw New System.Exception("Map - clsMap", ex)
@@ -383,6 +386,9 @@ Partial Public Class clsMap
         Catch
             Throw New System.Exception()
 
+        Finally
+            If R IsNot Nothing Then R.Dispose()
+
         End Try
 
     End Function
@@ -400,7 +406,9 @@ Partial Public Class clsMap
             ' The dot has a fixed radius of 2, unlike DrawCircle, which uses the common item size.
             Circle = New clsCircle(MapPoint, 2)
             If InsideMapArea(MapPoint.Position) Then
-                g.DrawEllipse(New Pen(MapItem.Color), Circle.TopLeft.X, Circle.TopLeft.Y, Circle.SizeInPixels, Circle.SizeInPixels)
+                Using P As New Pen(MapItem.Color)
+                    g.DrawEllipse(P, Circle.TopLeft.X, Circle.TopLeft.Y, Circle.SizeInPixels, Circle.SizeInPixels)
+                End Using
                 ReturnVal = True
             End If
             Return ReturnVal
@@ -423,7 +431,9 @@ Partial Public Class clsMap
                 MapPoint = NewMapPoint(MapShape.Positions(0))
                 Circle = New clsCircle(MapPoint, FastroutingData.Common.ItemSize)
                 If InsideMapArea(MapPoint.Position) Then
-                    g.DrawEllipse(New Pen(MapShape.LineColor, Width), Circle.TopLeft.X, Circle.TopLeft.Y, Circle.SizeInPixels, Circle.SizeInPixels)
+                    Using P As New Pen(MapShape.LineColor, Width)
+                        g.DrawEllipse(P, Circle.TopLeft.X, Circle.TopLeft.Y, Circle.SizeInPixels, Circle.SizeInPixels)
+                    End Using
                     ReturnVal = True
                 End If
             End If
@@ -504,7 +514,9 @@ Partial Public Class clsMap
                 End If
             End If
 
-            g.DrawString(LabelText, LabelFont, New SolidBrush(Color), Position.X, Position.Y)
+            Using B As New SolidBrush(Color)
+                g.DrawString(LabelText, LabelFont, B, Position.X, Position.Y)
+            End Using
 
 
         Catch ex As Exception
