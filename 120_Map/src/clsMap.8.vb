@@ -35,7 +35,9 @@ Partial Public Class clsMap
                 Dim mapPoint As clsMapPoint = FastroutingData.MapData.NewMapPoint(MapShape.Positions(0))
                 If FastroutingData.MapData.InsideMapArea(mapPoint.Position) Then
                     Dim circle As New clsCircle(mapPoint, FastroutingData.Common.ItemSize)
-                    g.DrawEllipse(New Drawing.Pen(MapShape.LineColor, LineWidth), circle.TopLeft.X, circle.TopLeft.Y, circle.SizeInPixels, circle.SizeInPixels)
+                    Using pen As New Drawing.Pen(MapShape.LineColor, LineWidth)
+                        g.DrawEllipse(pen, circle.TopLeft.X, circle.TopLeft.Y, circle.SizeInPixels, circle.SizeInPixels)
+                    End Using
 
                     result = True
                 End If
@@ -63,7 +65,9 @@ Partial Public Class clsMap
                 If MapShape.Type = MapItemType.Waypoint Then
                     LineWidth = 2
                 End If
-                g.DrawPolygon(New Drawing.Pen(MapShape.LineColor, LineWidth), triangle.Points)
+                Using pen As New Drawing.Pen(MapShape.LineColor, LineWidth)
+                    g.DrawPolygon(pen, triangle.Points)
+                End Using
 
                 result = True
             End If
@@ -81,7 +85,9 @@ Partial Public Class clsMap
             Dim mapPoint As clsMapPoint = FastroutingData.MapData.NewMapPoint(MapShape.Positions(0))
             If FastroutingData.MapData.InsideMapArea(mapPoint.Position) Then
                 Dim star As New clsMNPSStar(mapPoint, FastroutingData.Common.ItemSize)
-                g.DrawPolygon(New Drawing.Pen(MapShape.LineColor), star.Points)
+                Using pen As New Drawing.Pen(MapShape.LineColor)
+                    g.DrawPolygon(pen, star.Points)
+                End Using
 
                 result = True
             End If
@@ -307,7 +313,9 @@ Partial Public Class clsMap
                 Dim mapPoint As clsMapPoint = FastroutingData.MapData.NewMapPoint(MapShape.Positions(0))
                 Dim circle As New clsCircle(mapPoint, FastroutingData.Common.ItemSize)
                 If FastroutingData.MapData.InsideMapArea(mapPoint.Position) Then
-                    g.DrawEllipse(New Drawing.Pen(MapShape.LineColor, LineWidth), circle.TopLeft.X, circle.TopLeft.Y, circle.SizeInPixels, circle.SizeInPixels)
+                    Using pen As New Drawing.Pen(MapShape.LineColor, LineWidth)
+                        g.DrawEllipse(pen, circle.TopLeft.X, circle.TopLeft.Y, circle.SizeInPixels, circle.SizeInPixels)
+                    End Using
 
                     result = True
 
