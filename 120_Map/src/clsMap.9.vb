@@ -44,9 +44,11 @@ Partial Public Class clsMap
                     ' A 0 in either screen coordinate is taken as no usable position, and the
                     ' label is skipped.
                     If Not (p.X = 0 OrElse p.Y = 0) Then
-                        Dim stringFormat As New StringFormat()
                         Dim title As String = sidPoint.ID
-                        Dim size As SizeF = ag.MeasureString(title, New Font(LabelFont.FontFamily, LabelSize), Me.Size, stringFormat)
+                        Dim size As SizeF
+                        Using stringFormat As New StringFormat(), measureFont As New Font(LabelFont.FontFamily, LabelSize)
+                            size = ag.MeasureString(title, measureFont, Me.Size, stringFormat)
+                        End Using
                         If FastroutingData.Common.ItemSize = MapItemSize.Large Then
                             ' With large items only the suffix is drawn. It is placed right of the
                             ' ID's measured width plus 5 pixels, using LabelFont's family at
@@ -231,9 +233,11 @@ Partial Public Class clsMap
                     Dim mItem As New clsMapItem(sp)
                     mItem.Color = Colors.ArrPointsColor
                     If ViewHandler.DrawArrPoints AndAlso Not (Pts(Point_1).X = 0 OrElse Pts(Point_1).Y = 0) Then
-                        Dim stringFormat As New StringFormat()
                         Dim title As String = sp.ID
-                        Dim size As SizeF = ag.MeasureString(title, New Font(LabelFont.FontFamily, LabelSize), Me.Size, stringFormat)
+                        Dim size As SizeF
+                        Using stringFormat As New StringFormat(), measureFont As New Font(LabelFont.FontFamily, LabelSize)
+                            size = ag.MeasureString(title, measureFont, Me.Size, stringFormat)
+                        End Using
                         If FastroutingData.Common.ItemSize = MapItemSize.Large Then
                             ' With large items only " (ARR)" is drawn, offset by the measured ID
                             ' width plus 5 pixels. Small items get the ID and suffix at a fixed
@@ -313,9 +317,11 @@ Partial Public Class clsMap
                     Dim shape As clsMapShape = FastroutingData.STARData.Instance(FastroutingData.StartData.NAVDataSet).GetMapShape(starPoint)
                     DrawMapShape(shape)
                     If Not (p.X = 0 OrElse p.Y = 0) Then
-                        Dim stringFormat As New StringFormat()
                         Dim title As String = starPoint.ID
-                        Dim size As SizeF = ag.MeasureString(title, New Font(LabelFont.FontFamily, LabelSize), Me.Size, stringFormat)
+                        Dim size As SizeF
+                        Using stringFormat As New StringFormat(), measureFont As New Font(LabelFont.FontFamily, LabelSize)
+                            size = ag.MeasureString(title, measureFont, Me.Size, stringFormat)
+                        End Using
                         If FastroutingData.Common.ItemSize = MapItemSize.Large Then
                             DrawLabel(p, " (ARR)", LabelSize, True, False, New Point(CInt(size.Width + 5), -10), Color.Black)
                         Else
