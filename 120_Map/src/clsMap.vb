@@ -236,7 +236,10 @@ Partial Public Class clsMap
             ' can run before the layer bitmaps and their Graphics objects are replaced.
             System.Windows.Forms.Application.DoEvents()
             'Create the base layer that we can draw on top of
+            Dim oldImage As System.Drawing.Image = Image
+            If g IsNot Nothing Then g.Dispose()
             Image = New Bitmap(MapWidth, MapHeight)
+            If oldImage IsNot Nothing AndAlso oldImage IsNot Image Then oldImage.Dispose()
 
             ' This base layer is filled opaque with the water color, and the label and wind layers
             ' are kept separate from it.
@@ -245,6 +248,8 @@ Partial Public Class clsMap
             g.FillRectangle(New SolidBrush(Colors.WaterColor), New Rectangle(0, 0, MapWidth, MapHeight)) ' Fill the entire screen with the water color
 
             'Adding a layer for the labels on the airways
+            If ag IsNot Nothing Then ag.Dispose()
+            If _airwayLabelsBmp IsNot Nothing Then _airwayLabelsBmp.Dispose()
             _airwayLabelsBmp = New Bitmap(MapWidth, MapHeight)
             ag = Graphics.FromImage(_airwayLabelsBmp)
             ag.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
@@ -255,6 +260,8 @@ Partial Public Class clsMap
             InitConnAirwayLabels()
 
             'Adding a layer for wind direction
+            If wg IsNot Nothing Then wg.Dispose()
+            If _WindBmp IsNot Nothing Then _WindBmp.Dispose()
             _WindBmp = New Bitmap(MapWidth, MapHeight)
             wg = Graphics.FromImage(_WindBmp)
             wg.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
@@ -270,6 +277,8 @@ Partial Public Class clsMap
 
     Public Sub InitConnAirwayLabels()
         Try
+            If ConnAg IsNot Nothing Then ConnAg.Dispose()
+            If _ConnAirwayLabelsBmp IsNot Nothing Then _ConnAirwayLabelsBmp.Dispose()
             _ConnAirwayLabelsBmp = New Bitmap(MapWidth, MapHeight)
             ' Unlike the other layers, this Graphics keeps the default smoothing mode.
             ConnAg = Graphics.FromImage(_ConnAirwayLabelsBmp)
