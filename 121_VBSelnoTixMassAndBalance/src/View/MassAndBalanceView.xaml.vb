@@ -51,6 +51,11 @@ Public Class MassAndBalanceView
 
         ' Only attached to RadGridView instances, so the cast holds.
         Dim grid As RadGridView = DirectCast(sender, RadGridView)
+        ' The old DataContext keeps the handler while another grid still uses it.
+        If (TypeOf evArgs.OldValue Is INotifyPropertyChanged) AndAlso Not (cargoGrid.DataContext Is evArgs.OldValue OrElse crewGrid.DataContext Is evArgs.OldValue OrElse paxGrid.DataContext Is evArgs.OldValue OrElse fuelGrid.DataContext Is evArgs.OldValue) Then
+            Dim oldDc As INotifyPropertyChanged = DirectCast(evArgs.OldValue, INotifyPropertyChanged)
+            RemoveHandler oldDc.PropertyChanged, AddressOf Me.HandlePropertyChanged
+        End If
         If (TypeOf grid.DataContext Is INotifyPropertyChanged) Then
             Dim dc As INotifyPropertyChanged = DirectCast(grid.DataContext, INotifyPropertyChanged)
             ' The grids can share one DataContext. Removing the handler first keeps a single
