@@ -59,7 +59,7 @@ Public Class CargoCompartment : Implements INotifyPropertyChanged
             Catch ex As Exception
                 ' A failure is reported as a warning tied to the current flight instead of being
                 ' thrown to the binding.
-                CErrorController.CInfoErrorController.Instance.SendMessage(CErrorController.CInfoErrorController.ErrorLevel.Warning, ex.InnerException.Message, pParent?.FlightDataController?.FlightSpec?.UniqueId)
+                CErrorController.CInfoErrorController.Instance.SendMessage(CErrorController.CInfoErrorController.ErrorLevel.Warning, If(ex.InnerException, ex).Message, pParent?.FlightDataController?.FlightSpec?.UniqueId)
             End Try
         End Set
     End Property
