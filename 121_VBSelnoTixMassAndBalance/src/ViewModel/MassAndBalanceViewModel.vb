@@ -48,6 +48,7 @@ Namespace ViewModel
 
         Private m_ShowFuelCommit As Windows.Visibility
         Private m_CommitFuelCommand As RelayCommand
+        Private m_MassBalanceApplyCommand As RelayCommand
 
         Private pLastConfig As EAircraftStructureProfile
         Private pLastAcftState As EAircraftState
@@ -424,6 +425,7 @@ Namespace ViewModel
 
             Set(value As Integer)
                 If pPaxChangedOutside = False Then
+                    IsDirty = True
                     FlightDataController.SetPax(value, PaxTypes.Infants)
                     RaiseAllPaxNumberPropertyChangedEvents()
                 End If
@@ -643,6 +645,7 @@ Namespace ViewModel
             If (isUpdating = False) Then
 
                 isUpdating = True
+                Try
                 ' The order matters. Pax and crew are mirrored first, then cargo compartments are
                 ' rebuilt before the cargo total is synced, because the flight spec decides
                 ' whether cargo comes from the flight log or the spec. The aircraft state check
@@ -650,6 +653,7 @@ Namespace ViewModel
                 ' typed a total locally.
                 If raisedEvent.Name = "CFlightDataController::FlightSpecChanged" Then
                     If FlightDataController.FlightSpec IsNot Nothing Then
+                        FlightSpec = FlightDataController.FlightSpec
                         GlobalPaxChangedNotified()
                         GlobalCrewChangedNotified()
 
@@ -678,7 +682,9 @@ Namespace ViewModel
                 End If
 
                 pFuelChangedLocally = False
+                Finally
                 isUpdating = False
+                End Try
 
                 result = True
             Else
@@ -1116,7 +1122,10 @@ Namespace ViewModel
 
         Public ReadOnly Property MassBalanceApplyCommand As RelayCommand
             Get
-                Return New RelayCommand(AddressOf ApplyMassBalanceValues, AddressOf ApplyMassBalanceValues_CanExecute)
+                If m_MassBalanceApplyCommand Is Nothing Then
+                    m_MassBalanceApplyCommand = New RelayCommand(AddressOf ApplyMassBalanceValues, AddressOf ApplyMassBalanceValues_CanExecute)
+                End If
+                Return m_MassBalanceApplyCommand
             End Get
         End Property
 
