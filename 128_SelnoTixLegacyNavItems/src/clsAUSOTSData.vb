@@ -101,7 +101,7 @@ Public Class clsAUSOTSData
                 Exit Sub
             End If
             'If the track is not defined, we do not know where to start
-            If sTemp.ToUpperInvariant.Contains(" NO TRACK ") Then
+            If (" " & sTemp).ToUpperInvariant.Contains(" NO TRACK ") Then
                 Exit Sub
             End If
             ' Splitting on spaces only leaves any line breaks inside the words. A word that
@@ -134,7 +134,7 @@ Public Class clsAUSOTSData
                     If prevMod = "" Then
                         Point = New clsAUSOTSPoint(sPnt.Trim)
                         AUSOTSPoints.Add(Point)
-                    ElseIf sPnt.IndexOf(CChar(vbLf)) >= 0 Or sPnt.IndexOf(CChar(vbCr)) > 0 Then
+                    ElseIf sPnt.IndexOf(CChar(vbLf)) >= 0 Or sPnt.IndexOf(CChar(vbCr)) >= 0 Then
 
                         ' The current side route is kept only if it has points. The word with
                         ' the line break becomes the first point of the next route.
