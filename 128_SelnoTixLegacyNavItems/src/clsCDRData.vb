@@ -306,8 +306,7 @@ NextDay:
                 ActiveFrom = ActiveDay.PeriodStart.AddHours(CRAM.ValidFrom.Hour)
                 ActiveFrom = ActiveFrom.AddMinutes(CRAM.ValidFrom.Minute)
             Else
-                ActiveFrom = ActiveDay.PeriodStart.AddHours(CRAM.ValidTo.Hour)
-                ActiveFrom = ActiveFrom.AddMinutes(CRAM.ValidTo.Minute)
+                ActiveFrom = ActiveDay.PeriodStart
             End If
 
             If CRAM.ValidFrom.Day = CRAM.ValidTo.Day Or StorageAvail = True Then
