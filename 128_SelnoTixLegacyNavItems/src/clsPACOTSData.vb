@@ -263,6 +263,9 @@ Public Class clsPACOTSData
                     If Part.Trim.ToUpper.StartsWith("RTS/") Then
                         'This indicate the begin of a partial waypoint route
                         PartialRt = LastPart
+                        If PartialRoute IsNot Nothing AndAlso PartialRoute.PACOTSPoints.Count > 0 Then
+                            Rts.Add(PartialRoute)
+                        End If
                         PartialRoute = New clsPACOTSData
                         PartialRoute.ID = Me.ID & "-Rt " & RtCounter.ToString
                         RtCounter += 1
@@ -279,7 +282,7 @@ Public Class clsPACOTSData
                                 ' After an RTS/ token, a token holding a line break starts another
                                 ' partial route. The break characters are removed from its first
                                 ' point.
-                                If Part.IndexOf(vbLf) >= 0 Or Part.IndexOf(vbCr) > 0 Then
+                                If Part.IndexOf(vbLf) >= 0 Or Part.IndexOf(vbCr) >= 0 Then
                                     'This indicate the begin of a partial waypoint route
                                     If PartialRoute.PACOTSPoints.Count > 0 Then
                                         Rts.Add(PartialRoute)
