@@ -58,8 +58,9 @@ Public Class CFMUTestShared
                         Call Errors.Add(error1)
                         index = Response.ToUpper.IndexOf("-ERROR", index + 1)
                     Else
-                        ' With no later hyphen the scan stops, so only errors followed by another
-                        ' hyphen are collected.
+                        ' With no later hyphen the error runs to the end of the text and the scan
+                        ' stops.
+                        Call Errors.Add(New CFMUTestError(Response.Substring(index).Replace(vbCrLf, "")))
                         index = -1
                     End If
                 Loop
