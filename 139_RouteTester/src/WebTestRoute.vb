@@ -102,6 +102,10 @@ Public Class WebTestRoute
         End If
     End Sub
 
+    Private Sub WebTestRoute_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler My.Computer.Network.NetworkAvailabilityChanged, AddressOf NetworkConnectedChanged
+    End Sub
+
     Private Function IsFormDataValid(ByRef MessageToUser As String) As Boolean
         IsFormDataValid = True
 
@@ -141,6 +145,7 @@ Public Class WebTestRoute
             If Connectivity.Network.IsConnected Then
                 StatusStripOnline.Text = NetworkstatusOnline
                 StatusStripOnline.Image = My.Resources.connect.ToBitmap
+                StatusStripOnline.Font = New Font(StatusStripOnline.Font, FontStyle.Regular)
             Else
                 StatusStripOnline.Text = NetworkstatusNotOnline
                 StatusStripOnline.Image = My.Resources.NoConnect.ToBitmap
@@ -167,6 +172,7 @@ Public Class WebTestRoute
     Private Sub ClearStatus()
         Try
             Response = ""
+            FPLValidationSucceeded = False
             txtResponse.Text = ""
             txtResponse.BackColor = SystemColors.Control
         Catch ex As Exception
@@ -188,7 +194,7 @@ Public Class WebTestRoute
             ' TestRoute needs StartTest to have copied the text. Empty text is reported as an
             ' error without calling the service.
             If FPLText <> "" Then
-                ClearErrors()
+                Me.Invoke(New MethodInvoker(AddressOf ClearErrors))
                 'validate fpl
                 Dim FPLValidationResult = WebServiceFactoryFacade.GetFlightPlanValidationService.ValidateViaFPLString(CurrentUser.CurrentAccount.Name, FPLText)
                 ' When the service returns Nothing, Response stays empty, because ClearStatus
@@ -201,7 +207,7 @@ Public Class WebTestRoute
                         ' This runs on the background worker thread. Results go back through the
                         ' Shared Response and FPLValidationSucceeded fields, which
                         ' RunWorkerCompleted reads.
-                        HandleNMFailedResponse(FPLValidationResult.IfpsErrors.ToList(), FPLValidationResult.InputValidationErrors.ToList)
+                        Me.Invoke(New MethodInvoker(Sub() HandleNMFailedResponse(FPLValidationResult.IfpsErrors.ToList(), FPLValidationResult.InputValidationErrors.ToList)))
                     End If
                 End If
             Else
@@ -498,6 +504,7 @@ Public Class WebTestRoute
                     Dim CFMUPointsSubset As String = CFMUErrorDescription.Substring(LastBracket + 2)
                     For i As Integer = 1 To 3
                         StartChar = CFMUPointsSubset.IndexOf(" ", StartChar + 1)
+                        If StartChar < 0 Then Exit For
                     Next
                     If StartChar > 0 AndAlso CFMUPointsSubset.Length > StartChar Then
                         CFMUPointsSubset = CFMUPointsSubset.Substring(0, StartChar)
