@@ -227,7 +227,7 @@ Public Class AutorouteSRSSegmentsFactory
 
                         ' IsSRSValid and CheckViaNotVia apply the same leg-by-leg CheckNotVia
                         ' test.
-                        If IsSRSValid(AutorouteStartData, oSRSData) AndAlso CheckViaNotVia(AutorouteStartData, oSRSData.SRSPoints) Then
+                        If IsSRSValid(AutorouteStartData, oSRSData) AndAlso CheckViaNotVia(AutorouteStartData, oSRSData.SRSPoints) AndAlso oSRSData.SRSPoints.Count > 0 Then
 
                             Dim srsFirstPoint As clsSRSData.clsSRSPoint = oSRSData.SRSPoints(0)
 
@@ -472,7 +472,7 @@ Public Class AutorouteSRSSegmentsFactory
         ' leaving from or arriving at them. Inner points use Both.
         Dim pos_in_seg As PartOfSegment = PartOfSegment.Both
 
-        Dim SRSTrackPoints As Integer = srsData.SRSPoints.Count - 1
+        Dim SRSTrackPoints As Integer = srsData.SRSPoints.Where(Function(p) p IsNot Nothing AndAlso Not String.IsNullOrEmpty(p.ID) AndAlso Not (Math.Abs(p.Position.Latitude - 0) < Double.Epsilon AndAlso Math.Abs(p.Position.Longitude - 0) < Double.Epsilon)).Count() - 1
 
         For Each srsPoint As clsSRSData.clsSRSPoint In srsData.SRSPoints
 
@@ -486,7 +486,7 @@ Public Class AutorouteSRSSegmentsFactory
             End If
 
             ' i counts only points that pass the filter above. End is assigned when that count
-            ' reaches the last index of the full point list.
+            ' reaches the last index among those points.
             If i = 0 Then
                 pos_in_seg = PartOfSegment.Start
             ElseIf i = SRSTrackPoints Then
@@ -501,7 +501,7 @@ Public Class AutorouteSRSSegmentsFactory
                 count_before = autorouteStartData.AutoRouteSegments.Count
             End If
 
-            RemoveIntersectingARSegments(autorouteStartData, srsPoint.ID, srsPoint.Position, pos_in_seg)
+            RemoveIntersectingARSegments(autorouteStartData, srsPoint.ID, srsPoint.Position, If(pos_in_seg = PartOfSegment.Both, "all", pos_in_seg.ToString()))
 
             If AutorouteShared.RaiseActionEvents Then
 
@@ -971,9 +971,9 @@ Public Class AutorouteSRSSegmentsFactory
 
     Private Shared Function CalculateDistance(ByVal fromPosition As ISphericalCoordinate, ByVal toPosition As clsPosition) As Double
 
-        Dim _position As New clsPosition(toPosition.Latitude, toPosition.Longitude)
+        Dim _position As New clsPosition(fromPosition.Latitude, fromPosition.Longitude)
 
-        Return CalculateDistance(fromPosition, _position)
+        Return CalculateDistance(_position, toPosition)
 
     End Function
 
