@@ -162,8 +162,8 @@ Public Class WebAutoRouteGenerator
             End If
             ' Initialize runs again for each SimpleAutoroute attempt. Removing first keeps at most
             ' one subscription, and removing a handler that is not attached does nothing.
-            RemoveHandler Autoroute_Action, AddressOf Writelog
-            If DebugOutputToLog Then AddHandler Autoroute_Action, AddressOf Writelog
+            RemoveHandler Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
+            If DebugOutputToLog Then AddHandler Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
             If autorouteStartData.ToItem Is Nothing Then
                 Writelog("Setting EndPointID", autorouteStartData)
                 autorouteStartData.EndPointID = autorouteStartData.DEST.Id
@@ -506,8 +506,8 @@ Public Class WebAutoRouteGenerator
                 Writelog("Creating FromItemList", AutorouteStartData)
                 ' The same pattern applies here: the handler is added back only when debug logging
                 ' is on, so it is never attached twice.
-                RemoveHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf Writelog
-                If DebugOutputToLog Then AddHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf Writelog
+                RemoveHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
+                If DebugOutputToLog Then AddHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
                 AutorouteStartData.FromItemList = AutorouteNAVDataHelperInstance.GetFromItemList(AutorouteStartData)
 
                 ' An empty candidate list returns a route with ErrorString instead of throwing.
@@ -552,10 +552,10 @@ Public Class WebAutoRouteGenerator
             ' solution.
             AutorouteNAVDataHelperInstance.SetUseNatTracks(AutorouteStartData)
             Writelog("Loading Data", AutorouteStartData)
-            RemoveHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf Writelog
+            RemoveHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
             If DebugOutputToLog Then
                 AutorouteShared.RaiseActionEvents = True
-                AddHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf Writelog
+                AddHandler AutorouteNAVDataHelperInstance.Autoroute_Action, AddressOf AutorouteNAVDataHelperInstance_Autoroute_Action
             End If
             Dim logger As ILog = LogManager.GetLogger(GetType(WebAutoRouteGenerator))
             logger.DebugFormat("AutorouteStartData.CalcMethod: {0}", AutorouteStartData.CalcMethod.ToString())
