@@ -76,9 +76,9 @@ Public Class clsViaNotVia
     Private Sub Initialize(ByVal [From] As String, ByVal [To] As String, ByVal Via As String, ByVal NotVia As String)
         Try
             If [From] <> "" Then
-                ' A string starting with a comma is never split, because IndexOf returns 0 there;
-                ' ",A,B" is added whole.
-                If [From].IndexOf(",") > 0 Then
+                ' A string starting with a comma is split like any other;
+                ' ",A,B" gives A and B.
+                If [From].IndexOf(",") >= 0 Then
                     Dim lst() As String = [From].Split(New Char() {","c})
                     For Each entry As String In lst
                         If entry <> "" Then
@@ -90,7 +90,7 @@ Public Class clsViaNotVia
                 End If
             End If
             If [To] <> "" Then
-                If [To].IndexOf(",") > 0 Then
+                If [To].IndexOf(",") >= 0 Then
                     Dim lst() As String = [To].Split(New Char() {","c})
                     For Each entry As String In lst
                         If entry <> "" Then
@@ -105,7 +105,7 @@ Public Class clsViaNotVia
             Me.Via = Via
             Me.NotVia = NotVia
             If Via <> "" Then
-                If Via.IndexOf(",") > 0 Then
+                If Via.IndexOf(",") >= 0 Then
                     Dim lst() As String = Via.Split(New Char() {","c})
                     For Each entry As String In lst
                         If entry <> "" Then
@@ -117,7 +117,7 @@ Public Class clsViaNotVia
                 End If
             End If
             If NotVia <> "" Then
-                If NotVia.IndexOf(",") > 0 Then
+                If NotVia.IndexOf(",") >= 0 Then
                     Dim lst() As String = NotVia.Split(New Char() {","c})
                     For Each entry As String In lst
                         If entry <> "" Then
