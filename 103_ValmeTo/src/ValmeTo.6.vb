@@ -18,6 +18,8 @@ Partial Public Class ValmeTo
 
     End Structure
 
+    Private ReadOnly GreenBlinkImage As System.Drawing.Bitmap = My.Resources.Green.ToBitmap
+
     ''' <summary>
     ''' This tick toggles the green Status image on and off for rows whose ActionNeeded is 1, which
     ''' makes them blink. Rows that no longer need action are reformatted once. Any error in a tick
@@ -35,10 +37,10 @@ Partial Public Class ValmeTo
                             If Id.Cells("Status").Image Is Nothing Then
                                 FormatFPLGridRowStatus(Id, False)
                             Else
-                                If ImgCmp.Compare(Id.Cells("Status").Image, My.Resources.Green.ToBitmap) Then
+                                If ImgCmp.Compare(Id.Cells("Status").Image, GreenBlinkImage) Then
                                     Id.Cells("Status").Image = Nothing
                                 Else
-                                    Id.Cells("Status").Image = My.Resources.Green.ToBitmap
+                                    Id.Cells("Status").Image = GreenBlinkImage
                                 End If
                             End If
                         Else
@@ -264,6 +266,9 @@ Partial Public Class ValmeTo
                                 Using SendFPL = WebServiceFactoryFacade.GetAMEXSYService
                                     Dim Result As Boolean
                                     Result = SendFPL.SendTo(SelectedUser, TmpRec.ATCAddr, ResendFPLNewText, TmpRec.Id)
+                                    If Not Result Then
+                                        MsgBox("The FPL message for " & TmpRec.ATCId & " could not be sent.", MsgBoxStyle.Exclamation, "Resend FPL message")
+                                    End If
                                 End Using
                             End If
 
