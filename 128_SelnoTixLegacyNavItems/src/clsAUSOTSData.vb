@@ -118,6 +118,9 @@ Public Class clsAUSOTSData
                     ' Each RTS/ word starts a new side route whose first point is the word
                     ' without its prefix. For track "AB" the routes are named "AUSOTS TRACK
                     ' AB-Rt 1", "AUSOTS TRACK AB-Rt 2" and so on.
+                    If locRoute IsNot Nothing AndAlso locRoute.AUSOTSPoints.Count > 0 Then
+                        Rts.Add(locRoute)
+                    End If
                     locRoute = New clsAUSOTSData()
                     locRoute.ID = ID & "-Rt " & locRouteNum.ToString()
                     locRouteNum += 1
