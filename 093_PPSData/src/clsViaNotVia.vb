@@ -79,9 +79,8 @@ Public Class clsViaNotVia
         Try
 
             If From <> "" Then
-                ' Only a comma after position 0 starts a split. A string that begins with a comma
-                ' and has no later comma is added whole.
-                If From.IndexOf(",") > 0 Then
+                ' Any comma starts a split, also a leading one: ",A,B" gives A and B.
+                If From.IndexOf(",") >= 0 Then
                     For Each item As String In From.Split(","c)
                         ' Empty pieces from ",," or a trailing comma are dropped. Pieces are not
                         ' trimmed, so "A, B" gives "A" and " B".
@@ -93,7 +92,7 @@ Public Class clsViaNotVia
             End If
 
             If [To] <> "" Then
-                If [To].IndexOf(",") > 0 Then
+                If [To].IndexOf(",") >= 0 Then
                     For Each item As String In [To].Split(","c)
                         If item <> "" Then ToList.Add(item)
                     Next
@@ -108,7 +107,7 @@ Public Class clsViaNotVia
 
             '--------------- Via List -------------------
             If Via <> "" Then
-                If Via.IndexOf(",") > 0 Then
+                If Via.IndexOf(",") >= 0 Then
                     For Each item As String In [Via].Split(","c)
                         If item <> "" Then ViaList.Add(item)
                     Next
@@ -119,7 +118,7 @@ Public Class clsViaNotVia
 
             '--------------- NotVia ----------------------
             If NotVia <> "" Then
-                If NotVia.IndexOf(",") > 0 Then
+                If NotVia.IndexOf(",") >= 0 Then
                     For Each item As String In [NotVia].Split(","c)
                         If item <> "" Then NotViaList.Add(item)
                     Next
