@@ -497,6 +497,7 @@ Partial Public Class clsMap
             Position = RefPoint
             Position.Offset(OffsetPoint)
 
+            Dim OldFont As Font = LabelFont
             If Bold Then
                 If Italic Then
                     ' LabelFont is replaced on every call and keeps only the family of the
@@ -513,6 +514,7 @@ Partial Public Class clsMap
                     LabelFont = New Font(LabelFont.FontFamily, FontSize)
                 End If
             End If
+            OldFont.Dispose()
 
             Using B As New SolidBrush(Color)
                 g.DrawString(LabelText, LabelFont, B, Position.X, Position.Y)
