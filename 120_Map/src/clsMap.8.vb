@@ -482,9 +482,11 @@ Partial Public Class clsMap
                         If labelpospix1.X <> 0 Then
                             If labelpospix1.Y <> 0 Then
 
-                                Dim stringFormat As New Drawing.StringFormat
                                 Dim lbltxt As String = sidPoint.ID
-                                Dim textSize As Drawing.SizeF = ag.MeasureString(lbltxt, New Drawing.Font(LabelFont.FontFamily, LabelSize), Me.Size, stringFormat)
+                                Dim textSize As Drawing.SizeF
+                                Using stringFormat As New Drawing.StringFormat, measureFont As New Drawing.Font(LabelFont.FontFamily, LabelSize)
+                                    textSize = ag.MeasureString(lbltxt, measureFont, Me.Size, stringFormat)
+                                End Using
                                 ' With large items, the label holds only " (DEP)", shifted right
                                 ' by the measured width of the point ID plus 5 pixels. With other
                                 ' sizes, the ID and " (DEP)" are drawn together at (10, -10).
