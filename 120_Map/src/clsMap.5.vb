@@ -270,6 +270,7 @@ Partial Public Class clsMap
 
     Public Sub LoadRubberbandBit()
         Try
+            Dim oldImage As Bitmap = Image
             If _RubberbandBit Is Nothing Then
                 Image = New Bitmap(PPSData.FastroutingData.MapData.MapWidth, PPSData.FastroutingData.MapData.MapHeight)
             Else
@@ -280,6 +281,7 @@ Partial Public Class clsMap
             ' Image was replaced, so g must be rebuilt. The old Graphics would still draw on the
             ' previous bitmap.
             If g IsNot Nothing Then g.Dispose()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             g = Graphics.FromImage(Image)
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
