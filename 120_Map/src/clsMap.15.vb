@@ -21,8 +21,10 @@ Partial Public Class clsMap
 
             ' Vertical and horizontal arms reach 10 pixels each way from the point, so the cross
             ' is 20 pixels wide.
-            g.DrawLine(New Pen(MapItem.Color), MapPoint.x, MapPoint.y - 10, MapPoint.x, MapPoint.y + 10)
-            g.DrawLine(New Pen(MapItem.Color), MapPoint.x - 10, MapPoint.y, MapPoint.x + 10, MapPoint.y)
+            Using P As New Pen(MapItem.Color)
+                g.DrawLine(P, MapPoint.x, MapPoint.y - 10, MapPoint.x, MapPoint.y + 10)
+                g.DrawLine(P, MapPoint.x - 10, MapPoint.y, MapPoint.x + 10, MapPoint.y)
+            End Using
 
         Catch ex As Exception
             ' The location label is added and the original exception kept as the inner exception.
@@ -39,7 +41,9 @@ Partial Public Class clsMap
             MapItem.MapPoint = MapPoint
 
             ' Circle of radius 10 centred on the item's position.
-            g.DrawEllipse(New Pen(MapItem.Color), MapPoint.x - 10, MapPoint.y - 10, 20, 20)
+            Using P As New Pen(MapItem.Color)
+                g.DrawEllipse(P, MapPoint.x - 10, MapPoint.y - 10, 20, 20)
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
@@ -148,6 +152,7 @@ Partial Public Class clsMap
                     ' The transparent background keeps the map visible between the red hatch
                     ' lines.
                     FillRegionHatchBrush(region, HatchStyle.Percent50, Color.Transparent, Color.Red)
+                    region.Dispose()
 
                     DrawLabel(Center, MapShape.LabelText, LabelSize, True, True, New Point(0, 0), Color.Black)
 
@@ -250,6 +255,7 @@ Partial Public Class clsMap
                                 'low
                                 FillRegionHatchBrush(region, HatchStyle.Percent50, Color.Transparent, Color.Gray)
                         End Select
+                        region.Dispose()
 
                         ' firstTime is True here, so each shape inside the map area gets its own
                         ' label.
@@ -288,7 +294,9 @@ Partial Public Class clsMap
             If PPSData.FastroutingData.MapData.InsideMapArea(Item.StartPosition) OrElse PPSData.FastroutingData.MapData.InsideMapArea(Item.EndPosition) Then
 
                 ' Line is 3 pixels wide so it stands out from the other route lines.
-                g.DrawLine(New Pen(MapItem.Color, 3), P(0), P(1))
+                Using LinePen As New Pen(MapItem.Color, 3)
+                    g.DrawLine(LinePen, P(0), P(1))
+                End Using
             End If
 
         Catch ex As Exception
