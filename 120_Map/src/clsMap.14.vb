@@ -146,6 +146,7 @@ Partial Public Class clsMap
             If AvoidFIR Then
                 Dim R As Region = GetRegion(mapShape)
                 FillRegionHatchBrush(R, Drawing2D.HatchStyle.Percent50, Color.Transparent, Color.Red)
+                R.Dispose()
             Else
                 Dim points() As Point
                 If MapShapeCrossingDateLine(mapShape) Then
@@ -456,7 +457,9 @@ Partial Public Class clsMap
             ' The end point lies Distance away along Radial from Position.
             Pos = FastroutingData.MapData.NewMapPoint(UserGraphics.Position.DistanceCourse(UserGraphics.Distance, UserGraphics.Radial))
             Points(1) = New Point(Pos.x, Pos.y)
-            g.DrawLine(New Pen(Color.Black, 1), Points(0), Points(1))
+            Using radialPen As New Pen(Color.Black, 1)
+                g.DrawLine(radialPen, Points(0), Points(1))
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
