@@ -31,10 +31,12 @@ Partial Public Class clsMap
                     'Path voor lijn
                     Dim Path As GraphicsPath = Me.GetPath(MapShape)
                     Me.DrawPath(Path, Color.Black)
+                    Path.Dispose()
                 ElseIf MapShape.SubType.ToUpper = ETOPSType.CDA.ToString.ToUpper Then
                     'Region is voor LinePaths
                     Dim Region As Region = Me.GetRegion(MapShape)
                     Me.FillRegionHatchBrush(Region, HatchStyle.Percent50, Color.Transparent, Color.SeaGreen)
+                    Region.Dispose()
                 End If
             End If
         Catch ex As Exception
@@ -416,7 +418,9 @@ Partial Public Class clsMap
             ' again.
             MapItem.MapPoint = MapPoint
             'snelle manier omdat er slechts een punt (en geen label) nodig is.
-            g.DrawEllipse(New Pen(MapItem.RouteColor), New Rectangle(MapPoint.x - 10, MapPoint.y - 10, 20, 20))
+            Using RoutePen As New Pen(MapItem.RouteColor)
+                g.DrawEllipse(RoutePen, New Rectangle(MapPoint.x - 10, MapPoint.y - 10, 20, 20))
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
