@@ -245,7 +245,9 @@ Partial Public Class clsMap
             ' are kept separate from it.
             g = Graphics.FromImage(Image)
             g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-            g.FillRectangle(New SolidBrush(Colors.WaterColor), New Rectangle(0, 0, MapWidth, MapHeight)) ' Fill the entire screen with the water color
+            Using WaterBrush As New SolidBrush(Colors.WaterColor)
+                g.FillRectangle(WaterBrush, New Rectangle(0, 0, MapWidth, MapHeight)) ' Fill the entire screen with the water color
+            End Using
 
             'Adding a layer for the labels on the airways
             If ag IsNot Nothing Then ag.Dispose()
@@ -253,7 +255,9 @@ Partial Public Class clsMap
             _airwayLabelsBmp = New Bitmap(MapWidth, MapHeight)
             ag = Graphics.FromImage(_airwayLabelsBmp)
             ag.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-            ag.FillRectangle(New SolidBrush(Color.Transparent), New Rectangle(0, 0, MapWidth, MapHeight))
+            Using ClearBrush As New SolidBrush(Color.Transparent)
+                ag.FillRectangle(ClearBrush, New Rectangle(0, 0, MapWidth, MapHeight))
+            End Using
 
             ' The connecting-airway label layer is built by its own public method, so it can be
             ' recreated without touching the other layers.
@@ -265,7 +269,9 @@ Partial Public Class clsMap
             _WindBmp = New Bitmap(MapWidth, MapHeight)
             wg = Graphics.FromImage(_WindBmp)
             wg.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-            wg.FillRectangle(New SolidBrush(Color.Transparent), New Rectangle(0, 0, MapWidth, MapHeight))
+            Using ClearBrush As New SolidBrush(Color.Transparent)
+                wg.FillRectangle(ClearBrush, New Rectangle(0, 0, MapWidth, MapHeight))
+            End Using
 
         Catch ex As Exception
             ' Every failure is rethrown as a plain Exception, so callers must read InnerException
@@ -282,7 +288,9 @@ Partial Public Class clsMap
             _ConnAirwayLabelsBmp = New Bitmap(MapWidth, MapHeight)
             ' Unlike the other layers, this Graphics keeps the default smoothing mode.
             ConnAg = Graphics.FromImage(_ConnAirwayLabelsBmp)
-            ConnAg.FillRectangle(New SolidBrush(Color.Transparent), New Rectangle(0, 0, MapWidth, MapHeight))
+            Using ClearBrush As New SolidBrush(Color.Transparent)
+                ConnAg.FillRectangle(ClearBrush, New Rectangle(0, 0, MapWidth, MapHeight))
+            End Using
         Catch ex As Exception
             Throw New Exception("Map - clsMap", ex)
         End Try
