@@ -83,6 +83,24 @@ Namespace SuitePrograms
             End Using
         End Sub
 
+        ' J2, J3: a day-first date with a two-digit year follows its format, and crew names that end
+        ' the line are all read.
+        <Fact>
+        Public Sub RmpLineWithShortDateAndCrewAtItsEndIsUploaded()
+            Dim flt = "S" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            Using run = NewRun()
+                Dim rmp = Path.Combine(run.Folder, "rmp")
+                Directory.CreateDirectory(rmp)
+                File.WriteAllText(Path.Combine(rmp, "a.rmp"), flt & " OY-NEW EKBI EKCH 14/12/26 07:15:00 1 X HANSEN 1 X PEDERSEN" & vbLf)
+                WriteDefinition(run, "RMP", Path.Combine(rmp, "a.rmp"), "SPACE", "PPS-DEMO", "FLT,1", "DEP,3", "DEST,4", "SDD,5,DD/MM/YY", "SDT,6,HH:MM:SS", "RMPPILOT,7", "RMPCREW,10")
+
+                Assert.Equal(0, run.Run())
+
+                Dim flight = Received(flt).Single()
+                Assert.Equal({"2026-12-14T07:15:00", "HANSEN", "PEDERSEN"}, {flight(7), flight(12), flight(14)})
+            End Using
+        End Sub
+
         ' J4, J5: the service's refusal (an unknown PPS name) is logged in ImportERR.txt, and the
         ' RMP files stay for the next run; a line too short for the definition ends the run before
         ' anything is sent.

@@ -42,6 +42,22 @@ Namespace MapTests
             Assert.True(changed > 5, changed & " of 11 points on ANEKI-TABUM drawn")
         End Sub
 
+        ' J3: an airway that ends at the current point is drawn from it as a connecting airway.
+        <Fact>
+        Public Sub ConnectingAirwayIsDrawnFromItsEnd()
+            Dim map = NewMap()
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            StartData.FlightLevel = 350
+            Common.CurrentItem = SelnoTix.NavigationDataManager.NavigationDataHelper.Instance(MapNav2.DataSet()).FindFirstNavMapItemFromNAV2("MIQ")
+            Try
+                map.DrawConnectingAirwaysFromSQL()
+            Finally
+                Common.CurrentItem = Nothing
+            End Try
+            Dim changed = Enumerable.Range(0, 11).Select(Function(i) MapTests.Pixel(map, 48.57 + 0.093 * i, 11.6 - 0.14 * i).ToArgb()).Count(Function(c) c <> water)
+            Assert.True(changed > 5, changed & " of 11 points on MIQ-TABUM drawn")
+        End Sub
+
         ' J5: a point's airway adds its cruise table for the point when the flight leaves its region (Istanbul to
         ' Munich), and a route point on it makes that table the current one; within north-west Europe nothing is added.
         <Fact>
@@ -62,7 +78,8 @@ Namespace MapTests
             Assert.Empty(PPSData.FastroutingData.RouteData.GetCruiseTableListForNavId("ANEKI"))
         End Sub
 
-        ' J4: a route leg to Munich is added to the route objects, announced, and the route distance counted from the departure.
+        ' J4: a route leg to Munich is added to the route objects, announced, and the route distance counted from the departure;
+        ' a leg to no item adds nothing.
         <Fact>
         Public Sub RouteLineIsAddedAndMeasured()
             Dim map = NewMap()
@@ -71,9 +88,44 @@ Namespace MapTests
             Dim objects As New PPSData.clsRouteObjects()
             Dim munich As New clsMapItem(New clsAPT(New clsPosition(48.354, 11.786), "EDDM"))
             map.NewRouteLine(objects, StartData.ADEP.Position, munich, Color.Blue, False, True)
+            map.NewRouteLine(objects, munich.Position, Nothing, Color.Blue, False, True)
             Assert.Same(munich, objects.Items.Single())
             Assert.Same(munich, added.Single())
             Assert.Equal(CInt(Math.Round(StartData.ADEP.Position.GCDistanceTo(munich.Position))), map.CalcRouteDistance(objects))
+        End Sub
+
+        ' J4: without a departure airport, a route of a STAR measures the STAR's own length.
+        <Fact>
+        Public Sub StarIsMeasuredWithoutDeparture()
+            Dim map = NewMap()
+            StartData.ADEP = Nothing
+            Dim star = map.GetSTARFromId("EDDM", "MIQ1A")
+            Dim objects As New PPSData.clsRouteObjects()
+            objects.Add(New clsMapItem(star))
+            Dim distance = map.CalcRouteDistance(objects)
+            Assert.True(star.Dist > 0)
+            Assert.Equal(CInt(Math.Round(star.Dist)), distance)
+        End Sub
+
+        ' J4: a standard-route leg follows the shortest standard route between its points (here the other names them by
+        ' another position form), and one taken by its id to a STAR ends on the STAR.
+        <Fact>
+        Public Sub StandardRouteLegsAreDrawn()
+            Dim map = NewMap()
+            Dim srs = Function(ids As String) New clsSRSData With {.SRSPoints = ids.Split(" "c).Select(Function(i) New clsSRSData.clsSRSPoint With {.ID = i, .Position = clsPosition.GetPositionFromString(i)}).ToList()}
+            Dim list = DataLists.SRSList
+            Dim objects As New PPSData.clsRouteObjects()
+            DataLists.SRSList = New List(Of clsSRSData) From {srs("5000N00800E 52N012E 4900N01000E"), srs("50N008E 49N010E")}
+            Try
+                map.CreateRouteBySRS(objects, New clsMapItem(New clsPosition(50, 8)) With {.Id = "50N008E"}, New clsMapItem(New clsPosition(49, 10)) With {.Id = "49N010E"}, False)
+                Assert.Equal("49N010E", objects.Items.Single().Id)
+                Dim star As New clsStarData("EDDM", "MIQ1A", "26R", 0) With {.ArrPoints = New List(Of clsStarPoint) From {New clsStarPoint("TABUM", New clsPosition(49.5, 10.2), "EDMM")}}
+                objects = New PPSData.clsRouteObjects()
+                map.CreateRouteBySRS(objects, 1, New clsMapItem(New clsPosition(50.054, 8.637)) With {.Id = "FFM"}, New clsMapItem(star) With {.Type = MapItemType.XCHAR}, False)
+                Assert.Equal({"ANEKI", "MIQ1A"}, objects.Items.Select(Function(i) i.Id))
+            Finally
+                DataLists.SRSList = list
+            End Try
         End Sub
 
         ' J11: the start-up airports by their ids: a user airport of the installed user-airport list (before NAV2),

@@ -74,6 +74,59 @@ Namespace MapTests
             IO.File.Delete(file)
         End Sub
 
+        ' J3: with only the chart fill on, the country is filled without its outline.
+        <Fact>
+        Public Sub BorderIsFilledWithoutOutline()
+            Dim map = NewMap()
+            Dim water = Pixel(map, 49.8, 6.1).ToArgb()
+            ViewHandler.DrawChartLine = False
+            map.DrawBorderFromSQL()
+            Assert.NotEqual(water, Pixel(map, 49.8, 6.1).ToArgb())
+        End Sub
+
+        ' J1: a view across the date line up to 89N reads the grid MORA of each square east of 180 from
+        ' its own cell and draws it in that square (here 85-86N, 178-177W, inside its grid lines).
+        <Fact>
+        Public Sub GridMoraAcrossTheDateLine()
+            Dim map = NewMap()
+            map.Initialize(New clsPosition(80, 175), New clsPosition(89, -175), True)
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            DataLists.GridMoraList = Enumerable.Range(0, 64800).ToDictionary(Function(i) i, Function(i) 120)
+            ViewHandler.LoadGRIDMora = True
+            GetType(clsMap).GetMethod("CreateGrid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(map, Nothing)
+            DataLists.GridMoraList.Clear()
+            Dim sw = MapData.NewMapPoint(New clsPosition(85, -178)), ne = MapData.NewMapPoint(New clsPosition(86, -177))
+            Assert.Contains(Enumerable.Range(CInt(sw.x) + 3, CInt(ne.x - sw.x) - 6), Function(x) Enumerable.Range(CInt(ne.y) + 3, CInt(sw.y - ne.y) - 6).Any(Function(y) map.Image.GetPixel(x, y).ToArgb() <> water))
+        End Sub
+
+        ' J3: an airway whose next point lies over 500 NM from the one before is not drawn across that gap;
+        ' its connected part is.
+        <Fact>
+        Public Sub DisconnectedAirwayIsNotDrawnAcrossTheGap()
+            Dim map = NewMap()
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            Dim pts = {New clsPosition(46.6, 4.3), New clsPosition(46.5, 5.5), New clsPosition(53.8, 14.8)}
+            Dim awy As New clsAirWay("UZ1")
+            For Each p In pts
+                awy.AddSegment(New clsAirWaySegment("UZ1", "P" & p.Longitude, "", 100, 460, "", 90, "", "ED", p.Latitude, p.Longitude, "", "EDGG"))
+            Next
+            Dim mode = StartData.StartUpMode
+            StartData.StartUpMode = PPSData.FastroutingMode.Fastrouting
+            StartData.ADEP = New clsAPT(pts(0), "AAAA") With {.FIR = "EDGG"}
+            StartData.DEST = New clsAPT(pts(2), "CCCC") With {.FIR = "EDGG"}
+            StartData.GCRouteDistanceBuffer = 10
+            StartData.FlightLevel = 350
+            ViewHandler.DrawAirway = True
+            Try
+                map.DrawAirWay(awy, Nothing)
+            Finally
+                StartData.StartUpMode = mode
+            End Try
+            Dim drawn = Function(a As clsPosition, b As clsPosition) Enumerable.Range(1, 9).Count(Function(i) Pixel(map, a.Latitude + (b.Latitude - a.Latitude) * i / 10, a.Longitude + (b.Longitude - a.Longitude) * i / 10).ToArgb() <> water)
+            Assert.True(drawn(pts(0), pts(1)) > 5)
+            Assert.Equal(0, drawn(pts(1), pts(2)))
+        End Sub
+
         ' J10: a bull's eye is kept with the user graphics and drawn at its position.
         <Fact>
         Public Sub BullsEyeIsKeptAndDrawn()

@@ -58,6 +58,8 @@ Namespace LegacyNavItems
             cdr.ApplyCRAM(New clsCRAMData With {.AirRouteType = "LCATSRTE", .ValidFrom = monday.AddHours(-2), .ValidTo = monday.AddHours(2)})
             Assert.Equal("4", cdr.GetState(monday))
             Assert.Equal("1", cdr.GetState(monday.AddDays(1)))
+            cdr.ApplyCRAM(New clsCRAMData With {.AirRouteType = "LCATSRTE", .ValidFrom = monday.AddHours(12), .ValidTo = monday.AddHours(16)})
+            Assert.Equal("4", cdr.GetState(monday.AddHours(15)))
             Assert.Equal(hours, cdr.Clone().Monday.ToString())
         End Sub
 
@@ -83,6 +85,7 @@ Namespace LegacyNavItems
             Assert.Equal(2, track.Rts.Count)
             Assert.Equal("PACOTS TRACK C-Rt 2", track.Rts(1).ID)
             Assert.True(clsPosition.IsPosition(track.LastPoint().ID))
+            Assert.Equal(2, New clsPACOTSData("(TDM TRK C 2 JAN FEB KULUR RTS/PAE ALPHA RTS/SEA BRAVO RMK/X)").Rts.Count)
         End Sub
 
         ' J7: an AUSOTS TDM message gives the track, its points and side routes.
@@ -94,6 +97,8 @@ Namespace LegacyNavItems
             Assert.Equal("202402", track.ValidFrom)
             Assert.Equal(New String() {"YPPH", "3000S12000E", "TAMOS"}, track.AUSOTSPoints.Select(Function(p) p.ID).ToArray())
             Assert.Equal(New String() {"YPPH", "PH1"}, track.Rts.Single().AUSOTSPoints.Select(Function(p) p.ID).ToArray())
+            Assert.Equal(2, New clsAUSOTSData("(TDM TRK MY15 2401 2402 2403 YPPH RTS/YPPH PH1 RTS/YMML ML1 RMK/AUSOTS)").Rts.Count)
+            Assert.Empty(New clsAUSOTSData("(TDM TRK MY15 2401 2402 2403 NO TRACK TODAY)").AUSOTSPoints)
         End Sub
 
         ' J8: a passenger-info point gets its position from the given coordinates.

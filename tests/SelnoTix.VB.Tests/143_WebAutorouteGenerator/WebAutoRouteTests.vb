@@ -130,5 +130,21 @@ Namespace WebAutoroute
             Assert.Equal({"SEARCH-ANEKI", "SEARCH-FFM", "SEARCH-MIQ", "SEARCH-TABUM"}, segments.Keys.OrderBy(Function(k) k))
             Assert.All(segments.Values, Sub(s) Assert.Equal(ASType.atAUTOROUTEWaypointTemp, s.Type))
         End Sub
+
+        ' J5: a PACOTS track ANEKI-TABUM, not to be joined or left on the way, takes out of the network the legs
+        ' that leave its first point or reach its last; a PACOTS route without points is passed over.
+        <Fact>
+        Public Sub PacotsTrackTakesOutTheLegsAtItsEnds()
+            Dim data = StartData()
+            Dim generator As New WebAutorouteGenerator.WebAutoRouteGenerator(data)
+            generator.WebAutoRoute(data)
+            Dim leg = data.AutoRouteSegments("ANEKI-TABUM")
+            Dim track As New clsSRSData With {.Identifier = "PACOTS TRACK 1", .IsMNPSTrack = True}
+            track.SRSPoints.AddRange({New clsSRSData.clsSRSPoint(1, leg.FromPoint), New clsSRSData.clsSRSPoint(2, leg.ToPoint)})
+            data.PACOTSSRSList.AddRange({track, New clsSRSData With {.Identifier = "PACOTS ROUTE 2"}})
+            Call New AutorouteSRSSegmentsFactory(data, New AutorouteNAVDataHelper(s_Nav2.Value)).CreateAutorouteSegmentsFromSRS()
+            Assert.False(data.AutoRouteSegments.ContainsKey("ANEKI-TABUM"))
+            Assert.True(data.AutoRouteSegments.ContainsKey("FFM-ANEKI"))
+        End Sub
     End Class
 End Namespace
