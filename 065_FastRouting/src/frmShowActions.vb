@@ -66,11 +66,7 @@ Public Class frmShowActions
 		Try
 
 			'test all
-			Dim fitsAll As Boolean
-			Using measureFont As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8)
-				fitsAll = e.Graphics.MeasureString(sb.ToString, measureFont).Height < e.MarginBounds.Height
-			End Using
-			If fitsAll Then
+			If e.Graphics.MeasureString(sb.ToString, clsMain.PrintFont).Height < e.MarginBounds.Height Then
 				Printing = sb
 				'all text fits on the page.
 				'print all text and end printing
@@ -108,17 +104,15 @@ Public Class frmShowActions
 			Dim i As Integer
 
 
-			Using measureFont As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 8)
-				For i = 0 To sb.Length - 1
-					Printing.Append(sb.Chars(i))
-					textSize = e.Graphics.MeasureString(Printing.ToString, measureFont)
+			For i = 0 To sb.Length - 1
+				Printing.Append(sb.Chars(i))
+				textSize = e.Graphics.MeasureString(Printing.ToString, clsMain.PrintFont)
 
-					If textSize.Height >= e.MarginBounds.Height Then
-						Printing.Remove(Printing.Length - 1, 1)
-						Exit For
-					End If
-				Next
-			End Using
+				If textSize.Height >= e.MarginBounds.Height Then
+					Printing.Remove(Printing.Length - 1, 1)
+					Exit For
+				End If
+			Next
 			' After Exit For, i is the count of characters kept: if the 120th character (i = 119)
 			' overflows, Printing keeps 119 and those 119 are removed.
 			sb.Remove(0, i)
