@@ -442,7 +442,6 @@ Partial Public Class clsMap
 
     Public Overloads Sub CreateRouteBySRS(ByVal objects As PPSData.clsRouteObjects, ByVal srsId As Integer, ByVal fromItem As clsMapItem, ByVal toItem As clsMapItem, ByVal performDistanceCalculation As Boolean)
         Try
-            Dim ToNAV As clsMapItem = GetMapItem(toItem)
             Dim SRSData As clsSRSData = FindSRSInSRSList(srsId)
             CreateRouteBySRS(objects, SRSData, fromItem, toItem, performDistanceCalculation)
         Catch ex As Exception
