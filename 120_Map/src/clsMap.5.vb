@@ -298,8 +298,8 @@ Partial Public Class clsMap
             Dim MI As clsMapItem
             Dim LastMI As clsMapItem
             MI = ToItem
-            If ToItem IsNot Nothing Then s_Log.DebugFormat("NewRouteLine - ToItem: {0}", MI.Id)
             If MI Is Nothing Then Exit Sub
+            s_Log.DebugFormat("NewRouteLine - ToItem: {0}", MI.Id)
 
             MI.RouteColor = Color
 
@@ -318,7 +318,6 @@ Partial Public Class clsMap
             ' Map_RouteObjectAdded is raised.
             If CheckCruiseTables Then DoCheckCruiseTables(MI)
 
-            If MI Is Nothing Then Exit Sub
             s_Log.DebugFormat("Adding RouteObject: {0}", MI.Id)
             RouteObjects.Add(MI)
             If PerformDistanceCalculation Then RouteDistance = CalcRouteDistance(RouteObjects)
