@@ -239,7 +239,7 @@ Partial Public Class clsMap
             Dim oldImage As System.Drawing.Image = Image
             If g IsNot Nothing Then g.Dispose()
             Image = New Bitmap(MapWidth, MapHeight)
-            If oldImage IsNot Nothing AndAlso oldImage IsNot Image Then oldImage.Dispose()
+            If oldImage IsNot Nothing Then oldImage.Dispose()
 
             ' This base layer is filled opaque with the water color, and the label and wind layers
             ' are kept separate from it.
