@@ -536,7 +536,6 @@ Partial Friend Class frmMain
 
                 Else
                     dbg.Log("Calculation Error: " & eRetVal.ToString)
-                    bSuccessfulEnroute = False
                 End If
             End If
 
