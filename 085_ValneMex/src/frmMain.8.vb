@@ -615,7 +615,9 @@ Partial Friend Class frmMain
                     If inboundWeightType <> dbWeightType Then
 
                         dbg.Log("[CONVERSION] " & "Converting summary weight values.")
-                        If xmlResponse.GetElementsByTagName("TOTALWGT").Count > 0 AndAlso (xmlResponse.GetElementsByTagName("ENDUSUMMARY").Count = 0 OrElse xmlResponse.GetElementsByTagName("TOTALWGT")(0) IsNot CType(xmlResponse.GetElementsByTagName("ENDUSUMMARY")(0), XmlElement).GetElementsByTagName("TOTALWGT")(0)) Then
+                        Dim nodeOData As XmlElement
+                        nodeOData = CType(xmlResponse.GetElementsByTagName("ENDUSUMMARY")(0), XmlElement)
+                        If xmlResponse.GetElementsByTagName("TOTALWGT").Count > 0 AndAlso (nodeOData Is Nothing OrElse xmlResponse.GetElementsByTagName("TOTALWGT")(0) IsNot nodeOData.GetElementsByTagName("TOTALWGT")(0)) Then
                             Dim lTotalWeight As Single
                             dbg.Log("[CONVERSION]       TOTALWGT explicit convertion.")
                             lTotalWeight = CType(xmlResponse.GetElementsByTagName("TOTALWGT")(0).InnerText, Single)
@@ -637,8 +639,6 @@ Partial Friend Class frmMain
                             xmlResponse.GetElementsByTagName("TOTALWGT")(0).InnerText = CStr(lTotalWeight)
                         End If
 
-                        Dim nodeOData As XmlElement
-                        nodeOData = CType(xmlResponse.GetElementsByTagName("ENDUSUMMARY")(0), XmlElement)
                         ' Only the TOTALWGT directly searched under ENDUSUMMARY, and the C_PPCTWT
                         ' options under C_ENDURANCE stations, are converted back. Other weights
                         ' stay in the database unit.
