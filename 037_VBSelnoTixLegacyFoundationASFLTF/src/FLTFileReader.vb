@@ -859,11 +859,6 @@ Public Class FLTFileReader
                     GoTo endwhile
                 End If
 
-                If LINE.StartsWith("EROPS;") Then
-                    FLTFileReturn.EROPS = GetValueFromFLTLine("EROPS;", LINE)
-                    GoTo endwhile
-                End If
-
                 If LINE.StartsWith("EROPSALT;") Then
                     FLTFileReturn.EtopsAlternates = GetValueFromFLTLine("EROPSALT;", LINE)
                     GoTo endwhile
