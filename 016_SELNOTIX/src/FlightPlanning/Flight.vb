@@ -252,9 +252,8 @@ Public Class Flight
         sSourceText = sSourceText.Replace(vbLf & vbLf, "{vbcrlf}")
         sSourceText = sSourceText.Replace(vbLf, "{vbcrlf}")
         sSourceText = sSourceText.Replace(vbCr, "{vbcrlf}")
-        ' Three markers are collapsed before two: four breaks become two markers and then one,
-        ' e.g. "A{vbcrlf}{vbcrlf}{vbcrlf}{vbcrlf}B" gives "A{vbcrlf}B".
-        sSourceText = sSourceText.Replace("{vbcrlf}{vbcrlf}{vbcrlf}", "{vbcrlf}")
+        ' Every run of markers is collapsed to one, e.g. "A{vbcrlf}{vbcrlf}{vbcrlf}{vbcrlf}B" gives
+        ' "A{vbcrlf}B".
         Do While sSourceText.Contains("{vbcrlf}{vbcrlf}")
             sSourceText = sSourceText.Replace("{vbcrlf}{vbcrlf}", "{vbcrlf}")
         Loop
