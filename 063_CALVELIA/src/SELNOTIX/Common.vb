@@ -20,8 +20,7 @@ Namespace SELNOTIX
                     If s Is Nothing Then Exit Do
                     CompleteText.Append(s)
                     CompleteText.Append(vbCrLf)
-                Loop Until s Is Nothing
-                sr.Close()
+                Loop
                 Return CompleteText.ToString()
 
             Catch ex As Exception When TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is DirectoryNotFoundException
