@@ -129,7 +129,7 @@ Public Class clsDatFile
 
         Try
             strFilename = GetFilename(Filename)
-            If strFilename = "" OrElse Not System.IO.File.Exists(strFilename) Then
+            If Not System.IO.File.Exists(strFilename) Then
                 If IsFileRequired(Filename) Then
                     Throw (New Exception("The file " & Filename & " doesn't exist." + vbNewLine + "The file is required for the program to start."))
                 End If
