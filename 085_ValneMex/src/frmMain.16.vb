@@ -54,7 +54,8 @@ Partial Friend Class frmMain
             End If
 
             nodeRequestRoot = xmlRequest.DocumentElement
-            sOutVer = If(xmlRequest.SelectSingleNode("process_request/@output_version") Is Nothing, String.Empty, xmlRequest.SelectSingleNode("process_request/@output_version").Value)
+            Dim nodeOutVer As XmlNode = xmlRequest.SelectSingleNode("process_request/@output_version")
+            sOutVer = If(nodeOutVer Is Nothing, String.Empty, nodeOutVer.Value)
             If nodeRequestRoot.GetAttribute("executive_summary/@show") <> String.Empty AndAlso nodeRequestRoot.GetAttribute("executive_summary/@show").ToLower() = "yes" Then
             End If
             ' Each tag takes its first match anywhere in the request. Because fpcEr is reused
