@@ -673,17 +673,13 @@ Public Class clsAcftStation
                 Next
                 pPaxList.Clear()
 
-                If TotalNbOfPax = 0 Then
-                    ' No passengers to add; other weight on the station is kept.
-                Else
-                    ' Each passenger adds its own type weight, e.g. 3 adults add 3 × 212 = 636.
-                    ' For a negative total the loop does not run, so the list ends empty.
-                    For I = 1 To TotalNbOfPax
-                        Pax = New clsAcftPax(Type)
-                        pPaxList.Add(Pax)
-                        WeightKg += Pax.Weight
-                    Next
-                End If
+                ' Each passenger adds its own type weight, e.g. 3 adults add 3 × 212 = 636.
+                ' For a zero or negative total the loop does not run, so the list ends empty.
+                For I = 1 To TotalNbOfPax
+                    Pax = New clsAcftPax(Type)
+                    pPaxList.Add(Pax)
+                    WeightKg += Pax.Weight
+                Next
                 If RaisePaxNbChangedEvent Then
                     RaiseEvent PaxNbChanged()
                 End If
