@@ -472,18 +472,12 @@ Public Class AutorouteSRSSegmentsFactory
         ' leaving from or arriving at them. Inner points use Both.
         Dim pos_in_seg As PartOfSegment = PartOfSegment.Both
 
-        Dim SRSTrackPoints As Integer = srsData.SRSPoints.Where(Function(p) p IsNot Nothing AndAlso Not String.IsNullOrEmpty(p.ID) AndAlso Not (Math.Abs(p.Position.Latitude - 0) < Double.Epsilon AndAlso Math.Abs(p.Position.Longitude - 0) < Double.Epsilon)).Count() - 1
+        ' Points without an ID, or lying exactly at latitude 0 and longitude 0, are
+        ' skipped and do not advance i.
+        Dim TrackPoints = srsData.SRSPoints.Where(Function(p) p IsNot Nothing AndAlso Not String.IsNullOrEmpty(p.ID) AndAlso Not (Math.Abs(p.Position.Latitude - 0) < Double.Epsilon AndAlso Math.Abs(p.Position.Longitude - 0) < Double.Epsilon)).ToList()
+        Dim SRSTrackPoints As Integer = TrackPoints.Count - 1
 
-        For Each srsPoint As clsSRSData.clsSRSPoint In srsData.SRSPoints
-
-            ' Points without an ID, or lying exactly at latitude 0 and longitude 0, are
-            ' skipped and do not advance i.
-            If srsPoint Is Nothing OrElse
-                String.IsNullOrEmpty(srsPoint.ID) OrElse
-                (Math.Abs(srsPoint.Position.Latitude - 0) < Double.Epsilon AndAlso
-                 Math.Abs(srsPoint.Position.Longitude - 0) < Double.Epsilon) Then
-                Continue For
-            End If
+        For Each srsPoint As clsSRSData.clsSRSPoint In TrackPoints
 
             ' i counts only points that pass the filter above. End is assigned when that count
             ' reaches the last index among those points.
