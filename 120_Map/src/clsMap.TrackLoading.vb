@@ -779,7 +779,6 @@ Partial Public Class clsMap
         Return Nothing
     End Function
 
-    Private _NATLoaderPlaceholderUnused As Boolean = False
 #End Region
 
 End Class
