@@ -94,10 +94,10 @@ namespace SelnoTix.Utility.ASGeometry.Primitives.Angles
         /// </summary>
         public long Revolutions
         {
-            get => (m_Angle / 360);
+            get => (m_Angle / s_360_Degree);
 
             // The remainder is taken before m_Angle is assigned, so the old remainder is used.
-            set => m_Angle = (m_Angle % 360) + (value * 360);
+            set => m_Angle = (m_Angle % s_360_Degree) + (value * s_360_Degree);
         }
 
         /// <summary>
