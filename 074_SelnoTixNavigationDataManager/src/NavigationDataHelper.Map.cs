@@ -294,7 +294,7 @@ namespace SelnoTix.NavigationDataManager
 
         private static bool Names(string entry, string value)
         {
-            return string.IsNullOrEmpty(entry) || entry.Equals("ALL", StringComparison.OrdinalIgnoreCase)
+            return string.IsNullOrEmpty(entry) || entry.Equals(AllString, StringComparison.OrdinalIgnoreCase)
                 || string.Equals(entry, value, StringComparison.OrdinalIgnoreCase);
         }
 
