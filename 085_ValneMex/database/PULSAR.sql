@@ -1,6 +1,6 @@
--- PULSAR, the database of 085's login (its SQL names these tables without a catalog, and the release-sent
--- procedure as [PULSAR].[dbo].[ReleaseSentIn]): the tables of the release (J8), of the unit look-ups (J10), of the
--- customer settings (J2) and of the results that requests leave (J6, J7, J9), and the procedure in the form that
+-- PULSAR, the database of ValneMex's login (its SQL names these tables without a catalog, and the release-sent
+-- procedure as [PULSAR].[dbo].[ReleaseSentIn]): the tables of the release, of the unit look-ups, of the
+-- customer settings and of the results that requests leave, and the procedure in the form that
 -- the SQL Server stand-in (stubs/SqlServerStandIn) runs. Batches are separated by GO lines.
 
 -- Requests and their replies: an outbound release's reply is written into the row of its sequence number.
@@ -17,15 +17,15 @@ CREATE TABLE tblRelease (SerialTo bigint NOT NULL PRIMARY KEY, TagValid nvarchar
 -- landing, en-route: OptT, OptL, OptR for the COM interface's request, UseMrtw, UseMrlw, UseEnroute for the TCP one).
 CREATE TABLE custsettings (Operator nvarchar(10) NOT NULL PRIMARY KEY, OptT nvarchar(1), OptL nvarchar(1), OptR nvarchar(1), UseMrtw nvarchar(1), UseMrlw nvarchar(1), UseEnroute nvarchar(1));
 
--- Results that a combined calculation for a runway list or an RSFC request leaves under its sequence number (J6).
+-- Results that a combined calculation for a runway list or an RSFC request leaves under its sequence number.
 CREATE TABLE PgmState (msg nvarchar(64), content nvarchar(max), host nvarchar(64), SEQ int);
 
 -- Database owners and their operator code, and the report requests whose result (unattended or print) is written
--- into the row of their sequence number (J9).
+-- into the row of their sequence number.
 CREATE TABLE dbowners_active (dbOwnerId int NOT NULL PRIMARY KEY, icao nvarchar(10), active int);
 CREATE TABLE oew_queue (SEQ int NOT NULL PRIMARY KEY, result nvarchar(max), ResultComputerHost nvarchar(64));
 
--- Replies of en-route calculations for a briefing package on disk (J7).
+-- Replies of en-route calculations for a briefing package on disk.
 CREATE TABLE xUcsResponse (Response nvarchar(max), [Machine Name] nvarchar(64), ServiceSequence int);
 GO
 -- ReleaseSentIn: the release of the serial is marked sent in with its tag flag; @Op 1 ends after the update.
