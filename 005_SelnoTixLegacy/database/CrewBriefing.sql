@@ -1,4 +1,4 @@
--- Crew-briefing database: the tables that 005's CrewBriefing helpers (CBUser, Validation, DataBase) read through
+-- Crew-briefing database: the tables that the legacy CrewBriefing helpers (CBUser, Validation, DataBase) read through
 -- their stored procedures, and those procedures. The procedure bodies are in the form that the SQL Server
 -- stand-in (stubs/SqlServerStandIn) runs: statements separated by ';', SQLite expressions.
 -- Batches are separated by GO lines.

@@ -1,4 +1,4 @@
--- NAV2 navigation database: the tables and columns that SqlReader (009) reads, in their plainest form.
+-- NAV2 navigation database: the tables and columns that SqlReader reads, in their plainest form.
 -- Coordinates of Point are degrees; RAD/SRS/CDR/PaxInfo positions are integers scaled by positionfactor.
 -- Loaded batch by batch (batches separated by GO lines), e.g. into the SQL Server stand-in (stubs/SqlServerStandIn).
 CREATE TABLE [dbo].[SystemParameters] (Id int PRIMARY KEY, positionfactor smallint NOT NULL DEFAULT 100, ValidFrom datetime NULL, ValidTo datetime NULL, ProductionToolVersion nvarchar(50) NOT NULL DEFAULT '');

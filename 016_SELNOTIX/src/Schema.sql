@@ -1,4 +1,4 @@
--- Tables that 016 reads (FlightPlanning.Airport and Flight, AS_PdfDoc, AS_FltInfoPdf), and the stored procedures
+-- Tables that SELNOTIX reads (FlightPlanning.Airport and Flight, AS_PdfDoc, AS_FltInfoPdf), and the stored procedures
 -- it calls, their bodies in the form that the SQL Server stand-in (stubs/SqlServerStandIn) runs: statements
 -- separated by ';', SQLite expressions. Batches are separated by GO lines. The procedure that stores a drawn PDF
 -- (AS_PdfDoc.DrawToDataBase) is named by its caller and is not part of this file.

@@ -13,7 +13,7 @@ namespace SelnoTix.Utility.ATCRoute
         Terminal,
         Unknown,
         UserDefined,
-        // the types that 130 gives the points of 129's look-up
+        // the types that the oceanic track parser gives the points of NavLookup's look-up
         Airport,
         FlightLevelChange,
         Position,
@@ -35,7 +35,7 @@ namespace SelnoTix.Utility.ATCRoute
         Departure,
         Destination,
         Unknown,
-        // the sources that 130 gives the points of 129's look-up
+        // the sources that the oceanic track parser gives the points of NavLookup's look-up
         StandardSar, CustomSar, LocalSar, Nav, Nav1, Nav2, PseudoNamed, Predefined, UserDefined
     }
 }

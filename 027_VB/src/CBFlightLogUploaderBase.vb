@@ -4,7 +4,7 @@ Imports SelnoTix.Foundation.ASWebServices.Interfaces
 Imports SelnoTix.Foundation.ASWebServices.PPSToCrewBriefingServiceReference
 
 ''' <summary>
-''' What an uploader of computed flights to the crew-briefing back end offers its callers (110).
+''' What an uploader of computed flights to the crew-briefing back end offers its callers (the flight data controller).
 ''' </summary>
 Public Interface ICBFlightlogUploader
     Property IsFMSUploadEnabled As Boolean
@@ -12,7 +12,7 @@ End Interface
 
 ''' <summary>
 ''' Base of the upload handlers: the user they work for and the crew-briefing credentials of an account
-''' (005's PPS2CBSettings).
+''' (the legacy PPS2CBSettings).
 ''' </summary>
 Public MustInherit Class CBUploadHandlerBase
     Public Property CurrentUser As IUser

@@ -163,7 +163,7 @@ namespace SelnoTix.Domain.Configurations
 
         /// <summary>
         /// The default configuration templates stand in the installation's System folder; the PPS
-        /// calculation program in "PPS Console", where 005 and 070 look for it.
+        /// calculation program in "PPS Console", where the legacy code and ASLocation look for it.
         /// </summary>
         public ASDirectory GetProgramFilesDir(PPSPrograms Program)
         {

@@ -8,7 +8,7 @@ namespace SelnoTix.Domain.DraftFlight
         NoError,
         FlightLogNull,
         FlightPlanError,
-        // 112's names: the ARINC 633 plan was not made; no flight log to save the draft from
+        // FlightPlanning's names: the ARINC 633 plan was not made; no flight log to save the draft from
         ErrorSavingToArinc633 = FlightPlanError,
         ErrorSavingToMetadata = FlightLogNull
     }

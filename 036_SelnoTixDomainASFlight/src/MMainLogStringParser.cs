@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASFlight
 {
     /// <summary>
     /// Reads the values (@@CODE value) and sections (@@STARTCODE ... @@ENDCODE) of a PPS main log
-    /// (scanned by 126's MainLogReader) into the flight's figures. Masses are in the weight unit the
+    /// (scanned by the MainLogReader) into the flight's figures. Masses are in the weight unit the
     /// log names (@@WU, kilograms when it starts with K, else pounds); times are minutes, "HHMM" or
     /// "H:MM"; list lines separate their fields with ';'.
     /// </summary>

@@ -53,7 +53,7 @@ namespace SelnoTix.Domain.ASNAV
 
         /// <summary>
         /// The waypoints and navaids of the data set with this identifier (terminal points too when asked); the
-        /// user's own waypoints are not part of a NAV2 data set and come from 129's look-up.
+        /// user's own waypoints are not part of a NAV2 data set and come from NavLookup's look-up.
         /// </summary>
         public IEnumerable<IPoint> GetAllWaypointsByIdentifier(string identifier, bool shouldIncludeTerminalPoints = false, bool shouldIncludeUserDefinedWaypoints = false, IUser user = null)
         {

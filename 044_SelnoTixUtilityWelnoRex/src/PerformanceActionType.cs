@@ -42,7 +42,7 @@ namespace SelnoTix.Utility.WelnoRex
         SelectTotalPax,
         UploadFlight,
         UploadFlightToCB_Total,
-        // 112's actions; the report prints the name, so they are not aliases of the older ones.
+        // FlightPlanning's actions; the report prints the name, so they are not aliases of the older ones.
         General,
         Other,
         EditFlight,
@@ -55,11 +55,11 @@ namespace SelnoTix.Utility.WelnoRex
         SingleEngineOps = PerformSingleEngineCalculation,
         GridMoraCheck = PerformGridMoreCalculation,
         UploadFlightToAMEXSY = ATCFiling,
-        // 112's module names.
+        // FlightPlanning's module names.
         NewFlight = NewFlightPlan,
         CloneFlight = CloneFlightPlan,
         UploadToCrewBriefing = UploadToCrewbriefing,
-        // the dispatch's crew briefing upload, which 110 stops when the upload is done
+        // the dispatch's crew briefing upload, which the flight data controller stops when the upload is done
         Upload = UploadFlightToCB_Total
     }
 }

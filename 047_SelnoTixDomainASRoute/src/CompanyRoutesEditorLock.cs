@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.ASRoute
         PPS8 = 2,
         Administration = 3,
         RouteEditor = 4,
-        // the planning program under the names the route data controllers (137) give it
+        // the planning program under the names the route data controllers give it
         PlanningClient = PPS8,
         SpaceAppsClient = PPS8
     }

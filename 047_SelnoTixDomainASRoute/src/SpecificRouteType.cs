@@ -2,7 +2,7 @@ namespace SelnoTix.Domain.ASRoute
 {
     /// <summary>
     /// The role of a route in a flight (EFlightRoute.SpecificRuteType, DraftRoute). No file of this
-    /// part names a value; the values come in with the parts that set them (036, 110, 112, 137).
+    /// part names a value; the values come in with the parts that set them (ASFlight, the flight data controller, FlightPlanning, the route data controllers).
     /// </summary>
     public enum SpecificRouteType
     {
@@ -24,20 +24,20 @@ namespace SelnoTix.Domain.ASRoute
         CheapestRouteToDestination,
         StandardAlternate,
         StandardAlternateRoute,
-        // the reclearance-in-flight leg (112's route view)
+        // the reclearance-in-flight leg (FlightPlanning's route view)
         RCFRoute,
         Alt1 = Alternate1,
         Alt2 = Alternate2,
         TakeoffAlternateRoute = TakeOffAlternate,
         Dalternate = DaltRoute,
         PrimaryRoute = DepartureToDestination,
-        // 036's flight (FlightRouteExtensionMethods) names the legs of the route data controllers (137) so
+        // ASFlight's flight (FlightRouteExtensionMethods) names the legs of the route data controllers so
         DepartureRoute = Destination,
         DestinationRoute = Alternate1,
         DestinationAlternateRoute = Alternate2,
         BADA = TakeOffAlternate,
         DCTDepartureRoute = PDP,
-        // 112's flight and route views (a changed runway names the leg whose routes it updates)
+        // FlightPlanning's flight and route views (a changed runway names the leg whose routes it updates)
         Original = Destination,
         Alt1LandingRoute = Alternate1,
         Alt2LandingRoute = Alternate2,

@@ -1,4 +1,4 @@
--- Tables that 063's legacy helpers read and write, per database of DataBases, and the stored procedure they call,
+-- Tables that CALVELIA's legacy helpers read and write, per database of DataBases, and the stored procedure they call,
 -- its body in the form that the SQL Server stand-in (stubs/SqlServerStandIn) runs. Batches are separated by GO lines.
 
 -- SELNOTIX: DBRegistry settings and Serialization objects (saved through the stored procedure sp_UpdateObject)

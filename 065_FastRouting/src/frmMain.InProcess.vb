@@ -3,7 +3,7 @@ Imports SelnoTix.Domain.OceanicTrackParser.Entities
 Imports SelnoTix.Legacy.Navigation
 
 ''' <summary>
-''' FastRouting started inside the planning program (137's route data controller, 138's route
+''' FastRouting started inside the planning program (the route data controller, the route
 ''' editor) on the ini file that program wrote, instead of as a program of its own.
 ''' </summary>
 Partial Public Class frmMain

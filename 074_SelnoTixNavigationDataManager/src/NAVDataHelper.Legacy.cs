@@ -51,7 +51,7 @@ namespace SelnoTix.Domain.ASNAV
             return point == null ? 0 : point.PointId;
         }
 
-        /// <summary>Of the points with this identifier, the one nearest to the position (112's PDP points).</summary>
+        /// <summary>Of the points with this identifier, the one nearest to the position (FlightPlanning's PDP points).</summary>
         public IPoint FindClosestWaypoint(string id, clsPosition referencePosition, bool shouldIncludeTerminalPoints)
         {
             return Legacy.FindClosestWaypoint(id, referencePosition, shouldIncludeTerminalPoints);

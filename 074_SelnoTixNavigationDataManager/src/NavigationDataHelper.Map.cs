@@ -13,7 +13,7 @@ using SelnoTix.NavigationDatabase.Interfaces;
 namespace SelnoTix.NavigationDataManager
 {
     /// <summary>
-    /// The look-ups the legacy map (120) makes in a NAV2 data set, under the names it calls them
+    /// The look-ups the legacy map makes in a NAV2 data set, under the names it calls them
     /// (it knew this class as NAVDataHelper).
     /// </summary>
     public partial class NavigationDataHelper

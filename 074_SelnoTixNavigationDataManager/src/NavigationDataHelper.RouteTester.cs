@@ -5,7 +5,7 @@ using SelnoTix.Legacy.MapItems;
 
 namespace SelnoTix.NavigationDataManager
 {
-    /// <summary>The look-ups the route tester (139) makes in a NAV2 data set.</summary>
+    /// <summary>The look-ups the route tester makes in a NAV2 data set.</summary>
     public partial class NavigationDataHelper
     {
         /// <summary>True for the identifier of an enroute navaid or waypoint.</summary>

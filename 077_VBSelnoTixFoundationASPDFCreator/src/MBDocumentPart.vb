@@ -9,7 +9,7 @@ Public Enum MBDocumentPart
     COMMENTS = 5
     FOOTER_LEFT = 6
     FOOTER_RIGHT = 7
-    ' 112's load sheet: the basic items' table, the commander's signature and the dispatcher
+    ' FlightPlanning's load sheet: the basic items' table, the commander's signature and the dispatcher
     DocumentHeader = BODY
     DocumentFooter = FOOTER_LEFT
     DocumentFooterTxt = FOOTER_RIGHT

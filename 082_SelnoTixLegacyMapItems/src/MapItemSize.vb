@@ -5,7 +5,7 @@ Public Enum MapItemSize As Integer
     Small = 0
     Medium = 1
     Large = 2
-    ' Names the map (120) uses.
+    ' Names the map uses.
     Normal = Medium
     Big = Large
 End Enum

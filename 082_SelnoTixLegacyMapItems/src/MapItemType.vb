@@ -40,7 +40,7 @@ Public Enum MapItemType As Integer
     Label = 35
     PaxInfo = 36
     VulcAshArea = 37
-    ' Names 093 uses for the kinds above.
+    ' Names PPSData uses for the kinds above.
     RVSMFix = RVSM
     MNPS = MNPSPoint
     RestrictedArea = RestrArea
@@ -51,7 +51,7 @@ Public Enum MapItemType As Integer
     vectortosid = 39
     vectortostar = 40
     Position = 41
-    ' Names 120 (the map) uses: the route stay, SID and STAR items under their older names, and the kinds
+    ' Names the map uses: the route stay, SID and STAR items under their older names, and the kinds
     ' only the map draws.
     itmRouteStayItem = STAY
     itmSIDData = Sid
@@ -66,7 +66,7 @@ Public Enum MapItemType As Integer
     AWY = 49
     GCTRACK = 50
     TRACK = 51
-    ' Names 065 uses: the kinds of a chosen point (airport, navaid, airway fix, track point, user
+    ' Names FastRouting uses: the kinds of a chosen point (airport, navaid, airway fix, track point, user
     ' waypoint, oceanic or soft fix, reporting point) and the procedure items of a route.
     Airport = APT
     Navaid = VOR

@@ -29,7 +29,7 @@ Public Class clsAutoRouteSegment
     Public Property Course As Double
     Public Property DistanceToDest As Double
     Public Property DistanceToSegment As Double
-    ' The leg kinds and calculation methods of SelnoTix.Legacy.AutorouteClasses, which 058 converts to and from.
+    ' The leg kinds and calculation methods of SelnoTix.Legacy.AutorouteClasses, which the auto-fastrouting wrapper converts to and from.
     Public Property Type As SelnoTix.Legacy.AutorouteClasses.ASType
     Public Property CalcMethod As SelnoTix.Legacy.AutorouteClasses.AutorouteCalcMethod
     Public Property Flightlevel As Integer

@@ -58,7 +58,7 @@ Public Enum ETOPSType
     Min0
     Min1
     Min2
-    ' The area kinds the map (120) draws, and the rings of the aircraft's first, second and third
+    ' The area kinds the map draws, and the rings of the aircraft's first, second and third
     ' ETOPS certification that it draws as them.
     EROPS
     ELOPS
@@ -75,7 +75,7 @@ Public Enum FastroutingMode
     Normal = 0
     ShowAirway = 1
     ShowRoute = 2
-    ' The modes FastRouting and its map (120) start in.
+    ' The modes FastRouting and its map start in.
     Fastrouting = 3
     Direct = 4
     Viewer = 5

@@ -74,7 +74,7 @@ Public Class clsStoredRoute
     Public Property SIDIdent As String = ""
     Public Property STARIdent As String = ""
     Public Property LastUsedDate As Date
-    ' Id of the optimized route that this route came from (047's optimized-route generator), 0 for any other route.
+    ' Id of the optimized route that this route came from (ASRoute's optimized-route generator), 0 for any other route.
     Public Property OptimizedRouteId As Integer
     Public Property UseSpecifiedATCRoutingForFiling As Boolean?
 
@@ -165,7 +165,7 @@ Public Class clsStoredRoute
             MinFL = PPSStoredRoute.Substring(80, 5).Trim           '5
             MaxFL = PPSStoredRoute.Substring(85, 5).Trim           '5
             DOW = PPSStoredRoute.Substring(90, 10).Trim            '10
-            ' Company route file (047): unique id at 168..203, "use specified ATC routing" flag at 205,
+            ' Company route file (ASRoute): unique id at 168..203, "use specified ATC routing" flag at 205,
             ' SID at 207..214 and STAR at 216..223.
             RouteUniqueId = PPSStoredRoute.Substring(167, 36).Trim
             Dim filingFlag As String = PPSStoredRoute.Substring(204, 1).Trim

@@ -19,7 +19,7 @@ Public Enum ASType
     ORG = NAT
     AusotsTrack = AUSOTS
     PacotsTrack = PACOTS
-    ' A leg over a standard route (SID, STAR or airport-to-airport route), as the route converter (021) reads it.
+    ' A leg over a standard route (SID, STAR or airport-to-airport route), as the route converter reads it.
     SID = SRS
     ' Legs the route finder adds: arrival legs, the seed leg of a start route, and a leg to a
     ' temporary user waypoint.
@@ -78,7 +78,7 @@ Public Enum AutorouteLimitSetting
     Normal = 0
     Quick = 1
     [Default] = 2
-    ' The name the wrapper (058) gives the widest search.
+    ' The name the auto-fastrouting wrapper gives the widest search.
     Extensive = [Default]
 End Enum
 

@@ -10,7 +10,7 @@ namespace SelnoTix.Domain.ASEnrouteTerrainAnalysis
         EnrouteTerrainAnalysisServiceMessage,
         EnrouteTerrains,
         Takeoff,
-        // The log message that 112's driftdown page hints at; its Message is the analysis' result message.
+        // The log message that FlightPlanning's driftdown page hints at; its Message is the analysis' result message.
         LogMessage,
         Message = EnrouteTerrainAnalysisResultMessage,
     }

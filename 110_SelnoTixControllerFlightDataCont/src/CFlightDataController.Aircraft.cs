@@ -71,7 +71,7 @@ namespace SelnoTix.Controller.FlightDataController
 
         public ASMass AircraftDryOperatingMass => OrZero(FlightSpec?.DryOperatingMass);
 
-        /// <summary>112's name of AircraftDryOperatingMass: the user's, when given, else the aircraft's.</summary>
+        /// <summary>FlightPlanning's name of AircraftDryOperatingMass: the user's, when given, else the aircraft's.</summary>
         public ASMass DryOperatingMass => AircraftDryOperatingMass;
 
         /// <summary>The payload: zero fuel mass less the dry operating mass.</summary>

@@ -3,7 +3,7 @@ using SelnoTix.Domain.ASFlight.FlightLog;
 
 namespace SelnoTix.Controller.FlightDataController
 {
-    // Added for the flight list (111): its manual ATC sheet calculates the flight anew before it sends the flight log.
+    // For the flight list: its manual ATC sheet calculates the flight anew before it sends the flight log.
     public partial class CFlightDataController
     {
         /// <summary>

@@ -6,7 +6,7 @@ using SelnoTix.Utility.ASUnits.ASMass;
 
 namespace SelnoTix.Controller.FlightDataController
 {
-    // Added for the mass-and-balance page (121): its fuel commit hands the tanks' fuel and ballast to the flight.
+    // For the mass-and-balance page: its fuel commit hands the tanks' fuel and ballast to the flight.
     public partial class CFlightDataController
     {
         /// <summary>

@@ -16,7 +16,7 @@ namespace SelnoTix.Controller.FlightDataController
     /// The data of one runway analysis session of a flight (departure, destination, an alternate):
     /// its airport, runways and weather, the weights to analyse within the aircraft's limits, the
     /// results and report, and whether the provider takes the flight's aircraft and the airport.
-    /// The provider is reached through the user's runway analysis manager (050).
+    /// The provider is reached through the user's runway analysis manager.
     /// </summary>
     public class CRunwayAnalysisDataController : IDisposable
     {

@@ -19,7 +19,7 @@ namespace SelnoTix.Controller.FlightDataController
 		YesNo,
 		YesNoCancel,
 		NoOkCancel,
-		// 112's calculation error dialog: one Close button, which cancels
+		// FlightPlanning's calculation error dialog: one Close button, which cancels
 		Close
 	}
 
@@ -37,9 +37,9 @@ namespace SelnoTix.Controller.FlightDataController
 		No,
 		Ok,
 		Cancel,
-		// 112's warning dialog's name.
+		// FlightPlanning's warning dialog's name.
 		NotSet = Undetermined,
-		// 112's name of the calculation error dialog's Close/Cancel.
+		// FlightPlanning's name of the calculation error dialog's Close/Cancel.
 		DialogCancel = Cancel
 	}
 	#endregion Enums

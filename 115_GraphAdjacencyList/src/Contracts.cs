@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 
-// The graph contracts shared by GraphAdjacencyList (115), Implementation's Dijkstra (117) and the
-// path calculator (090). They live in this project so that 117 and 090 reference 115 without a cycle.
+// The graph contracts shared by GraphAdjacencyList, Implementation's Dijkstra and the
+// path calculator. They live in this project so that Implementation and the path calculator reference GraphAdjacencyList without a cycle.
 namespace Contracts
 {
     public interface IVertex

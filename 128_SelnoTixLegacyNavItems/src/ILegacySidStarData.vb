@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Marks the legacy departure (clsSidData) and arrival (clsStarData) procedures that the
-''' navigation data manager (074) caches per airport as the longest SID and STAR.
+''' navigation data manager caches per airport as the longest SID and STAR.
 ''' </summary>
 Public Interface ILegacySidData
 End Interface

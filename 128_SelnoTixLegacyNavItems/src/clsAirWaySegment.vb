@@ -56,7 +56,7 @@ Public Class clsAirWaySegment
         DrawSegment = True
     End Sub
 
-    ''' <summary>A segment that is neither closed nor a weekend route (074 converts NAV2 segments this way).</summary>
+    ''' <summary>A segment that is neither closed nor a weekend route (the navigation data manager converts NAV2 segments this way).</summary>
     Public Sub New(Id As String, PtId As String, Comp As String, MinFl As Integer, MaxFl As Integer, Mea As String, Curs As Double, OneWay As String, Icao As String, Lat As Double, Lon As Double, Direction As String, FIR As String)
         Me.New(Id, PtId, Comp, MinFl, MaxFl, Mea, Curs, OneWay, Icao, Lat, Lon, Direction, FIR, False, False)
     End Sub

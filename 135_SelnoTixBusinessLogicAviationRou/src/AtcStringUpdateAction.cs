@@ -9,7 +9,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route
         Append,
         ReplaceLast,
         ReplaceAll,
-        // The name the ATC route box (054) checks for the resulting text.
+        // The name the ATC route box checks for the resulting text.
         Replace = ReplaceAll
     }
 }

@@ -10,7 +10,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route
 {
     /// <summary>
     /// Validates an ATC route between two airports by resolving it through the nav look-up
-    /// (ATCRouteResolverManager). Used by 047's CompanyRoutesEditorManager.ValidateRoute.
+    /// (ATCRouteResolverManager). Used by ASRoute's CompanyRoutesEditorManager.ValidateRoute.
     /// </summary>
     public class RouteValidator : IRouteValidator
     {

@@ -1268,7 +1268,7 @@ namespace SelnoTix.Controller.RouteDataController
                     ContinuousRouteFetcher routeServiceRoutesFactory = new ContinuousRouteFetcher(this, m_settings.MaxNumberOfRouteServiceRoutes);
                     m_RouteFactories.Add(routeServiceRoutesFactory);
 
-                    // Asked for only when the route types include theirs (112's route views add them)
+                    // Asked for only when the route types include theirs (FlightPlanning's route views add them)
                     m_RouteFactories.Add(new CFMURouteFetcher(this));
                     m_RouteFactories.Add(new AutoRouteFetcher(this));
                 }

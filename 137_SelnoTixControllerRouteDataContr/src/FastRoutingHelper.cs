@@ -35,7 +35,7 @@ namespace SelnoTix.Controller.RouteDataController
             Normal = 0,
             ShowRoute = 1,
             ShowAirway = 2,
-            // 138's route editor opens FastRouting in this mode; the file is written as in Normal.
+            // RouteEditor opens FastRouting in this mode; the file is written as in Normal.
             FileExtendsionBasedOnParentForm = 3,
         }
         

@@ -14,7 +14,7 @@ namespace SelnoTix.RouteEditor
             // Starts the application with this tool's manager factory, ahead of configuration and
             // web service registration.
             ASConfiguration.EApplication.StartApplication(SelnoTix.RouteEditor.RouteEditorManagerFactory.Instance);
-            // The legacy settings (005) and the routes (047) reach the application and the route helper through these, as in the shell.
+            // The legacy settings and the routes reach the application and the route helper through these, as in the shell.
             SelnoTix.Legacy.EApplicationAccessor.SetApplicationInstance(ASConfiguration.EApplication.Instance);
             SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper.FlightRouteHelperLocator.Helper = new SelnoTix.Domain.ASRoute.FlightRouteController.FlightRouteHelper.FlightRouteHelper();
             ConfigurationUtilities.ConfigurationHelper.ConfigInitialize();

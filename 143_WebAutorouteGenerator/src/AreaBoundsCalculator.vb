@@ -3,7 +3,7 @@ Imports PPSData.FastroutingData
 
 ''' <summary>
 ''' The area the engine loads NAV2 data for: the corners around departure and destination, as
-''' Fastrouting's map computes them (093's MapData).
+''' Fastrouting's map computes them (PPSData's MapData).
 ''' </summary>
 Public Module AreaBoundsCalculator
     Public Function GetStartEndPos(ByVal Pos1 As clsPosition, ByVal Pos2 As clsPosition) As List(Of clsPosition)

@@ -1,6 +1,6 @@
-// WriteRegistryData.exe: the suite's helper that 046 RegistryUtility.WriteRegistryDataAsAdministrator
+// WriteRegistryData.exe: the suite's helper that RegistryUtility.WriteRegistryDataAsAdministrator
 // starts (elevated, from the current directory). It writes each (key, name, value, type) group of its
-// arguments, parsed as 046 parses them, so that 046's read-back check finds the values.
+// arguments, parsed as ASRegistryDataUtility parses them, so that its read-back check finds the values.
 using Microsoft.Win32;
 using SelnoTix.Utility.ASRegistryDataUtility;
 

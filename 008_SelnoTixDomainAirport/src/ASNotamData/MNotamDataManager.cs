@@ -6,7 +6,7 @@ using SelnoTix.Foundation.ASWebServices.Interfaces;
 namespace ASNotamData.Mediator
 {
     /// <summary>
-    /// The NOTAM data manager that 008 and 112 ask for the NOTAMs of airports. It asks the back-end's
+    /// The NOTAM data manager that the airport domain and FlightPlanning ask for the NOTAMs of airports. It asks the back-end's
     /// airport NOTAM call (of the EROPS alternates service) with the user's credentials.
     /// </summary>
     public class MNotamDataManager

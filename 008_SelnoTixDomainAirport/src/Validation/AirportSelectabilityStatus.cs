@@ -7,7 +7,7 @@ namespace SelnoTix.Domain.Airport.Validation
     {
         Valid,
         InvalidRunwayLength,
-        // The names the airport pickers' callers (112, 116) give the valid status.
+        // The names the airport pickers' callers (FlightPlanning, ICAOFlightPlanningLite) give the valid status.
         OK = Valid,
         Selectable = Valid,
         SELECTABLE = Valid

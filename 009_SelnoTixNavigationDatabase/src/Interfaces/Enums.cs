@@ -14,7 +14,7 @@ namespace SelnoTix.NavigationDatabase.Interfaces
 
     /// <summary>
     /// How a SID/STAR part may be flown, from the ByATC column: freely, only when cleared by ATC,
-    /// or both. Several names stand for one value, as the callers write them; 143 reads NoATC as a
+    /// or both. Several names stand for one value, as the callers write them; WebAutorouteGenerator reads NoATC as a
     /// part the auto-route may not plan over, one flown by ATC.
     /// </summary>
     public enum ByATCType

@@ -18,10 +18,10 @@ namespace SelnoTix.Utility.AtcRouteResolver.Contract
         /// </summary>
         Departure = 8,
         Destination,
-        // the sources that 129 and 135 map to and from the domain's NavPointSource
+        // the sources that NavLookup and the route resolver map to and from the domain's NavPointSource
         Area, Department, FIR, Flow, SID, Star, Database, User,
         ARINC_424, EUR_DABS, ICAO, NAV_CANADA, SYSTEM_ACCOUNT, ADMIN, AIXM_2_0, AIXM_4_5, AIXM_5_1,
-        // and those that 130 maps to 019's NavPointSource
+        // and those that the oceanic track parser maps to ATCRoute's NavPointSource
         Standard_SAR, Custom_SAR, Local_SAR, Nav, Nav1, Nav2, PseudoNamed, Predefined, UserDefined,
     }
 

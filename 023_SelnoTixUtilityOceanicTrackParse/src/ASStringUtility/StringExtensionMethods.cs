@@ -3,7 +3,7 @@ using System.Text.RegularExpressions;
 
 namespace SelnoTix.Utility.ASStringUtility
 {
-    /// <summary>The string helpers that the track parsers (130) use.</summary>
+    /// <summary>The string helpers that the oceanic track parsers use.</summary>
     public static class StringExtensionMethods
     {
         /// <summary>Runs of white space become one space; the ends are trimmed.</summary>
@@ -19,7 +19,7 @@ namespace SelnoTix.Utility.ASStringUtility
                 yield return text.Substring(i, System.Math.Min(length, text.Length - i));
         }
 
-        /// <summary>The text with the given number of characters from start on replaced by the replacement (142's document types).</summary>
+        /// <summary>The text with the given number of characters from start on replaced by the replacement (the upload documents' types).</summary>
         public static string Stuff(this string text, int start, int length, string replacement)
         {
             return text.Remove(start, length).Insert(start, replacement);

@@ -15,9 +15,9 @@ namespace SelnoTix.Domain.BorderIntersection.Entity
         /// </summary>
         CountryAndFirIntersection,
         Airport,
-        // A waypoint where the route enters another country (112's country filter).
+        // A waypoint where the route enters another country (FlightPlanning's country filter).
         WayPointCountryCrossing,
-        // The names 112's exports and permits give the item types.
+        // The names FlightPlanning's exports and permits give the item types.
         Country = CountryIntersection,
         FirCrossing = FirIntersection,
         CountryFirCrossing = CountryAndFirIntersection,

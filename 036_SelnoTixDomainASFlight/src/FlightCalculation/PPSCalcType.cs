@@ -26,7 +26,7 @@ namespace SelnoTix.Domain.ASFlight.FlightCalculation
         PPS8,
         RecalcPPS8,
         WebDispatch = 5,
-        // 056: the auto-upload managers set this type
+        // The schedule flights upload: its auto-upload managers set this type
         USER,
         AutoUploadSchedule = AutoDispatch,
         AUTO = AutoDispatch,

@@ -14,12 +14,12 @@ namespace SelnoTix.Domain.ASRoute.Entity
         Database = 6,
         FlightPlan = 7,
         Unknown = 8,
-        // the procedure as the ATC route (the flight plan) has it (137)
+        // the procedure as the ATC route (the flight plan) has it (the route data controllers)
         AtcRoute = FlightPlan,
-        // 112's route names.
+        // FlightPlanning's route names.
         AutoSelect = AutoSelected,
         Manual = ManuallySelected,
-        // 112's procedure selection: the user's pick, the user's "no SID/STAR", none given
+        // FlightPlanning's procedure selection: the user's pick, the user's "no SID/STAR", none given
         USER = ManuallySelected,
         USER_REMOVED = NotSelected,
         NOT_SET = Unassigned

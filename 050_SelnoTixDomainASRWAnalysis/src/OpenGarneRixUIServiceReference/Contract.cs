@@ -1,6 +1,6 @@
 // The rest of the client of the GarneRix UI wrapper's ICallUIService (see Reference.cs): its contract
 // and the data contracts that it sends and gets, named on the wire as the service's own
-// (SelnoTix.UIWrapperService.DataContracts, 006/108).
+// (SelnoTix.UIWrapperService.DataContracts).
 using System;
 using System.Runtime.Serialization;
 using System.ServiceModel;

@@ -14,7 +14,7 @@ namespace SelnoTix.Domain.ASRWAnalysis.Translation
 {
     /// <summary>
     /// Turns a runway-analysis request into the GarneRix runway-analysis service's messages and its
-    /// replies into results. Units are named as the GarneRix UI wrapper (108) names them: masses go as
+    /// replies into results. Units are named as the GarneRix UI wrapper names them: masses go as
     /// "Kilogram", times as "Minutes".
     /// </summary>
     public static class RWATranslation

@@ -25,7 +25,7 @@ namespace SelnoTix.Business.Configuration.Model
         [Description("Fuel type 2")]
         FaaVariant1,
         CommercialOperation, DeadHeadFlight, Nothing,
-        // The fuel rule is set for the user and not chosen (112's fuel page).
+        // The fuel rule is set for the user and not chosen (FlightPlanning's fuel page).
         AUTOMATED
     }
 

@@ -22,7 +22,7 @@ namespace ASFlightAgenda.Mediator
         }
     }
 
-    /// <summary>RPL files (ICAO repetitive flight plan listings) read by 049's RplFileReader; the own one is FlightAgenda.rpl of a folder.</summary>
+    /// <summary>RPL files (ICAO repetitive flight plan listings) read by the RplFileReader; the own one is FlightAgenda.rpl of a folder.</summary>
     public class MRPLFileAdapter : IMRPLAdapter
     {
         private readonly string m_FileName;

@@ -13,9 +13,9 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Enums
         MassAndBalance,
         BorderIntersection,
         Dispatch,
-        // The border intersection step under the name its view model (112) gives it.
+        // The border intersection step under the name its view model (FlightPlanning) gives it.
         Map = BorderIntersection,
-        // The names 112's flight view model registers and switches on.
+        // The names FlightPlanning's flight view model registers and switches on.
         FlightPlanning_Flight = FlightData,
         FlightPlanning_Route = Route,
         FlightPlanning_Crew = Crew,

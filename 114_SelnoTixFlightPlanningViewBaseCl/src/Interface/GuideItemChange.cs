@@ -7,7 +7,7 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Interface
     {
         Next,
         Previous,
-        // 112's guide names.
+        // FlightPlanning's guide names.
         NextItem = Next,
         PreviousItem = Previous
     }

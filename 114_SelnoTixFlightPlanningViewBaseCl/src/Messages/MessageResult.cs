@@ -9,7 +9,7 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Messages
 
         Save,
 
-        // The answers of 112's confirmation dialogs (web views and their view models).
+        // The answers of FlightPlanning's confirmation dialogs (web views and their view models).
         Yes,
         No,
         OK = Yes,

@@ -11,22 +11,22 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Validation
 
         Error,
 
-        // The names of the mass-and-balance page (121).
+        // The names of the mass-and-balance page.
         StopWarning,
-        // The guide's mass-and-balance step when the load type has none (112).
+        // The guide's mass-and-balance step when the load type has none (FlightPlanning).
         Skip,
         None = NotSet,
         Success = Ok,
-        // 116's name.
+        // ICAOFlightPlanningLite's name.
         Valid = Ok,
-        // The names the guide items (112) give the states.
+        // The names FlightPlanning's guide items give the states.
         Default = NotSet,
         NotCompleted = AwatingInput,
         Completed = Ok,
-        // The names of the guide and the border intersection page (112).
+        // The names of the guide and the border intersection page (FlightPlanning).
         Invalid = Error,
         InProgress = AwatingInput,
-        // The names of 112's crew, route, fuel, dispatch and flight pages.
+        // The names of FlightPlanning's crew, route, fuel, dispatch and flight pages.
         NO_INPUT = NotSet,
         Unset = NotSet,
         NotValidated = NotSet,

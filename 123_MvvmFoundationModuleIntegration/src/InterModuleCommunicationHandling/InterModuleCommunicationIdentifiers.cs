@@ -6,7 +6,7 @@ namespace MvvmFoundation.ModuleIntegration.InterModuleCommunicationHandling
     public static class InterModuleCommunicationIdentifiers
     {
         /// <summary>
-        /// The upload-documents module (142) subscribes under this identifier.
+        /// The upload-documents module subscribes under this identifier.
         /// </summary>
         public const string UploadFlowDocument = "UploadFlowDocument";
     }

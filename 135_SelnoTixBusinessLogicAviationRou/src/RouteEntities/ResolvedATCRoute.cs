@@ -35,7 +35,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route.RouteEntities
         Shortest,
         None,
         SelectClosestToDepartureOrArrival,
-        // 112's route views; the resolver (020) takes them, as any strategy but these four, as Homebrew
+        // FlightPlanning's route views; the resolver takes them, as any strategy but these four, as Homebrew
         PreferFms,
         FirstAccessible,
         USE_SID_IDS,

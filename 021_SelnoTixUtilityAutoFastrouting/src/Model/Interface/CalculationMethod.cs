@@ -10,7 +10,7 @@ namespace SelnoTix.Utility.AutoFastrouting.Model.Interface
         ShortestTime,
         Distance = ShortestDistance,
         CALVELIA = ShortestTime,
-        // The names the wrapper (058) reads: Random for the wind-corrected method, City for the distance.
+        // The names the auto-fastrouting wrapper reads: Random for the wind-corrected method, City for the distance.
         Random = ShortestTime,
         City = ShortestDistance
     }

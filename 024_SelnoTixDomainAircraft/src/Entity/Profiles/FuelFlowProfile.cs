@@ -11,7 +11,7 @@ namespace SelnoTix.Domain.Aircraft.Entity.Profiles
         ABHOLDFF_KG_PER_HOUR = 3,
         ABHOLDFF_PERCENTAGE_OF_CRUISE_FF = 4,
         Average = 5,
-        // 112's fuel view: the two holding profiles it offers, and Both (which keeps the flight's)
+        // FlightPlanning's fuel view: the two holding profiles it offers, and Both (which keeps the flight's)
         BEST_ENDURANCE,
         OPERATIONAL,
         Both,

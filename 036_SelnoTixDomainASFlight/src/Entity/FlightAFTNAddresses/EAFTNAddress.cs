@@ -5,7 +5,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightAFTNAddresses
 {
     /// <summary>
     /// An AFTN address of a flight's filing list, with whether the flight plan is filed to it
-    /// (AFTNAddressesCollection writes only those). A change of that flag is told to the dispatch page (116) that
+    /// (AFTNAddressesCollection writes only those). A change of that flag is told to the dispatch page (ICAOFlightPlanningLite) that
     /// lists the addresses.
     /// </summary>
     public class EAFTNAddress : ICAOAFTNAddress, INotifyPropertyChanged

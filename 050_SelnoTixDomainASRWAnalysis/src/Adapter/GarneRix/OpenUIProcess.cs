@@ -5,7 +5,7 @@ using System.IO;
 namespace SelnoTix.Domain.ASRWAnalysis.Adapter.GarneRix
 {
     /// <summary>
-    /// The GarneRix UI launcher (071's ConsoleHost.exe, beside the program), which hosts the
+    /// The GarneRix UI launcher (ConsoleHost.exe, beside the program), which hosts the
     /// wrapper's CallUIService on the user's pipe. Close ends only a launcher that this object started.
     /// </summary>
     internal class OpenUIProcess

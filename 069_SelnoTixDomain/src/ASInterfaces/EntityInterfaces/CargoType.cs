@@ -7,7 +7,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     {
         Luggage, Cargo,
         Load = 2,
-        // The mass-and-balance page's (121) names: a compartment's weight as entered, heavy cargo and luggage. The
+        // The mass-and-balance page's names: a compartment's weight as entered, heavy cargo and luggage. The
         // weight entered is the hold's cargo: the page then turns standard luggage off, which clears all luggage.
         Precise = Cargo,
         CargoHeavy = Cargo,

@@ -54,7 +54,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         RIFF,
         RVSM,
         SIC,
-        // Keys of 116's item-18 rules that no indicator names: its equipment rule's C branch and a DOF case of its own.
+        // Keys of ICAOFlightPlanningLite's item-18 rules that no indicator names: its equipment rule's C branch and a DOF case of its own.
         C,
         DOF_STUB,
     }
@@ -81,7 +81,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Terminal,
         Unknown,
         UserDefined,
-        // the types that 129, 130 and 135 give route points
+        // the types that NavLookup, the oceanic track parser and the route resolver give route points
         Airport,
         Fix,
         Navaid,
@@ -107,7 +107,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         Departure,
         Destination,
         Unknown,
-        // the sources that 129 and 135 map to and from the resolver's PointSource
+        // the sources that NavLookup and the route resolver map to and from the resolver's PointSource
         Area, Department, FIR, Flow, SID, Star, Database, User,
         Arinc424, EurDABS, Icao, NavCanada, SystemAccount, Admin, Aixm20, Aixm45, Aixm51
     }

@@ -7,7 +7,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
     {
         LegacyUploadScheduleFlight,
         FLTNextLegFlight,
-        // 056's upload: the schedule's next-leg line, none, or the extended schedule line
+        // The schedule flights upload: the schedule's next-leg line, none, or the extended schedule line
         Persistent,
         NoData,
         SchedNextLegExt

@@ -43,13 +43,13 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces
         [Description("AIRAC Routes")]
         AIRACRoutes = 64,
 
-        // The names the route data controllers (137) give the same flags
+        // The names the route data controllers give the same flags
         None = Inapplicable,
         StandardRoute = Company,
         DirectRoute = RouteService,
         Auto = AutoRoute,
         P = FastRouting,
-        // 112's route type selector
+        // FlightPlanning's route type selector
         CompanyRoute = Company,
         SavedRoute = Custom
     }

@@ -35,11 +35,11 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         Auto = ByCalculator,
         Automatic = ByCalculator,
         Fpl = ByExternalData,
-        // a level the user sets on a leg's route view (137's route data controllers)
+        // a level the user sets on a leg's route view (the route data controllers)
         UserInput = ByUserSelection,
         Manual = ByUserSelection,
         Destination = ByUserSelection,
-        // 112's flight view: the level a user picks there, the selected route's level (110 sets it
+        // FlightPlanning's flight view: the level a user picks there, the selected route's level (the flight data controller sets it
         // as FlightRouteFL), the optimum and the level of a flight already filed to crew briefing
         FlightPlanningView = ByUserSelection,
         FlightPlanning = ByUserSelection,

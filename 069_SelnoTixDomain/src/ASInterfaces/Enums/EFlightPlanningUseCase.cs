@@ -26,12 +26,12 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         None = NotSet,
         NextLeg = CreateNextLeg,
         DraftFlight = CreateFromDraft,
-        // Names the flight list (111) uses.
+        // Names the flight list uses.
         CloneFlight = CopyFromPreviouslyFiled,
         OpenExistingCrewBriefingFlight = OpenPreviouslyFiled,
         OpenExistingScheduledFlight = CreateFromScheduled,
         ReclearanceInFlight = CreateReclearanceInFlight,
-        // 112's names: a new flight planning module's flight, a next leg flight
+        // FlightPlanning's names: a new flight planning module's flight, a next leg flight
         FLIGHT_PLANNING = CreateEmpty,
         LegFlight = CreateNextLeg,
     }

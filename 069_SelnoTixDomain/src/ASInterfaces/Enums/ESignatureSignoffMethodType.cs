@@ -16,12 +16,12 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         //signoff, revision or FDPL via SignoffHelper, called by RecalcWH and SignoffWH
         //UploadWithoutSignature is the ONLY signed/send trigger by the server
         UploadWithoutSignature = 3,
-        // the captain's signature file (036's flight log PDF), as the dispatch (112) uploads with it
+        // the captain's signature file (ASFlight's flight log PDF), as FlightPlanning's dispatch uploads with it
         CaptainSignatureType = UploadWithSignature,
         Daytime = 5,
         AutoSignature,
         PPS,
-        // 112's dispatch: signature shown, neither option chosen yet
+        // FlightPlanning's dispatch: signature shown, neither option chosen yet
         UploadedWithSignatureButPilotNotReady = MethodUnknown,
         UploadedWithSignature = UploadWithSignature,
         UploadedWithoutSignature = UploadWithoutSignature,

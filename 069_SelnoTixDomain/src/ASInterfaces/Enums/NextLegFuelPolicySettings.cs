@@ -33,7 +33,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         TakeoffMissionPlusNextLeg,
         None = NotDefined,
         NotConsidered = NotDefined,
-        // 112: the fuel view's policy (as 110's SetFuelPolicy) and a next leg flight's fuel on board
+        // FlightPlanning: the fuel view's policy (as the flight data controller's SetFuelPolicy) and a next leg flight's fuel on board
         Carry = Appropriately,
         NextLegFuel = FuelOnBoartd,
     }

@@ -11,7 +11,7 @@ namespace SelnoTix.Domain.ASInterfaces.Enums
         ///used in strict mode
         TotalFuelComparer = 1,
 
-        // The names 112's PDP comparer factory gives them.
+        // The names FlightPlanning's PDP comparer factory gives them.
         TripContingencyFinalReservesFuel = TripContingencyFinalReservesFuelComparer,
         TotalFuel = TotalFuelComparer,
         Default = TripContingencyFinalReservesFuelComparer

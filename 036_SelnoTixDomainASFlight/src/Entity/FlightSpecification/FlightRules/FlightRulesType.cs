@@ -14,13 +14,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightSpecification.FlightRules
         VFR = V,
         IFRThenVFR = Y,
         VFRThenIFR = Z,
-        // Special and defense VFR, which 116's dispatch maps to the DTO's flight rules.
+        // Special and defense VFR, which ICAOFlightPlanningLite's dispatch maps to the DTO's flight rules.
         SVFR = 4,
         DVFR = 5,
-        // 112's ATC info names.
+        // FlightPlanning's ATC info names.
         IFR_Then_VFR = Y,
         VFR_Then_IFR = Z,
-        // 112's flight data names.
+        // FlightPlanning's flight data names.
         Ifr = I,
         Vfr = V,
         IfrThenVfr = Y,

@@ -14,7 +14,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         FlightList,
         [EnumMember]
         None,
-        // 112's names (no EnumMember: they go out as the member they stand for)
+        // FlightPlanning's names (no EnumMember: they go out as the member they stand for)
         Database = FlightList,
         StandAlone = None
     }

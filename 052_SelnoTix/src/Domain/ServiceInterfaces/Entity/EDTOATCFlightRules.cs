@@ -16,12 +16,12 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         IFR_THEN_VFR,
         [EnumMember]
         VFR_THEN_IFR,
-        // The ICAO letters of item 8 that 139 uses; not [EnumMember]s, so the wire keeps the names above.
+        // The ICAO letters of item 8 that RouteTester uses; not [EnumMember]s, so the wire keeps the names above.
         I = IFR,
         V = VFR,
         Y = IFR_THEN_VFR,
         Z = VFR_THEN_IFR,
-        // The names 036's validation uses; off the wire as well.
+        // The names ASFlight's validation uses; off the wire as well.
         Visual = VFR,
         IFRFirst = IFR_THEN_VFR,
         VFRFirst = VFR_THEN_IFR,
@@ -29,7 +29,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         VFRThenIFR = VFR_THEN_IFR,
         YFlightsIFRfirst = IFR_THEN_VFR,
         ZFlightsVFRfirst = VFR_THEN_IFR,
-        // The names 116's ATC form uses, off the wire; its dispatch also maps special and defense VFR, which no ICAO
+        // The names ICAOFlightPlanningLite's ATC form uses, off the wire; its dispatch also maps special and defense VFR, which no ICAO
         // plan holds.
         IFRToVFR = IFR_THEN_VFR,
         VFRToIFR = VFR_THEN_IFR,

@@ -22,16 +22,16 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         CALL = 5,
         [EnumMember]
         FERRY = 6,
-        // The name 139 uses for Other (ICAO type X); off the wire.
+        // The name RouteTester uses for Other (ICAO type X); off the wire.
         SPECIALFLIGHT = Other,
-        // 036's names of the flights that ICAO files as type X; off the wire.
+        // ASFlight's names of the flights that ICAO files as type X; off the wire.
         Special = Other,
         Informational = Other,
         Lifeguard = 7,
         PrivateFlight,
         VIP,
         VitalFlight,
-        // 116's names, off the wire; INVALID is its ICAO type X.
+        // ICAOFlightPlanningLite's names, off the wire; INVALID is its ICAO type X.
         GENERAL_AVIATION = General,
         NON_SCHEDULED = NonScheduled,
         INVALID = Other,

@@ -20,7 +20,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
 		[DataMember]
 		public double Elevation { get; set; }
 
-		/// <summary>The name 036's validation gives the identifier; not a member of the contract.</summary>
+		/// <summary>The name ASFlight's validation gives the identifier; not a member of the contract.</summary>
 		public string ICAOCode { get => Identifier; set => Identifier = value; }
 	}
 }

@@ -18,7 +18,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         StandardMetricLevel,
         [EnumMember]
         PlaintAltitude_M,
-        // 116's ICAO unit letters, off the wire.
+        // ICAOFlightPlanningLite's ICAO unit letters, off the wire.
         F = FlightLevel,
         V = VisualFlightRules,
         A = PlainAltitude,

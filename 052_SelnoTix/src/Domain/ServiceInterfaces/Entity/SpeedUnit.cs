@@ -16,12 +16,12 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         KilometersHour,
         // Knot is the name the callers use; not an [EnumMember], so the wire keeps "Knots".
         Knot = Knots,
-        // Kilometers is the name 101 uses for KilometersHour, also off the wire.
+        // Kilometers is the name the en-route terrain analysis uses for KilometersHour, also off the wire.
         Kilometers = KilometersHour,
-        // Names 139 uses, off the wire.
+        // Names RouteTester uses, off the wire.
         MachNumber = Mach,
         KilometersPerHour = KilometersHour,
-        // Names 116 uses, off the wire.
+        // Names ICAOFlightPlanningLite uses, off the wire.
         KTS = Knots,
         MACH = Mach,
         KT = Knots,

@@ -14,7 +14,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Minutes,
         [EnumMember]
         Hours,
-        // Names 139 uses; off the wire, as is DecimalHour.
+        // Names RouteTester uses; off the wire, as is DecimalHour.
         Minute = Minutes,
         Hour = Hours,
         DecimalHour

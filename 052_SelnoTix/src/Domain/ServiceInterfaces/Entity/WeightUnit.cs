@@ -14,7 +14,7 @@ namespace SelnoTix.Domain.ServiceInterfaces.Entity
         Kilogram,
         [EnumMember]
         Tonnes,
-        // The plural names that 034, 036 and 101 use; not [EnumMember]s, so the wire keeps the singular names.
+        // The plural names that the draft flight, ASFlight and the en-route terrain analysis use; not [EnumMember]s, so the wire keeps the singular names.
         Pounds = Pound,
         Kilograms = Kilogram
     }

@@ -20,7 +20,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces.Aircraft
         Zero,
         FAA,
         NotSpecified = 5,
-        // the rules 112's fuel view picks a holding profile for
+        // the rules FlightPlanning's fuel view picks a holding profile for
         CAPT_2900_24,
         NAVY_5600,
         PILATUS_PC12_15,

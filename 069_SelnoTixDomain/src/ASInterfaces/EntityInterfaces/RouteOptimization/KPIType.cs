@@ -47,7 +47,7 @@ namespace SelnoTix.Domain.ASInterfaces.EntityInterfaces.RouteOptimization
         OverFlightCost = 6,
         TotalCost = 7,
 
-        // The names the flight list (111) gives the same KPIs.
+        // The names the flight list gives the same KPIs.
         FlightTime = Time,
         CO2Savings = Fuel,
         OverflightCosts = OverFlightCost,

@@ -91,30 +91,30 @@ namespace SelnoTix.FlightPlanningViewBaseClasses.Utility
         General = Default,
         ToolbarIcon = RibbonImage,
         NavigationAids = Map,
-        // Names 116 uses: its ribbon launch logo and the validation result icons.
+        // Names ICAOFlightPlanningLite uses: its ribbon launch logo and the validation result icons.
         Logo24x24 = RibbonImage,
         ValidationImages = Validation,
-        // 111's ribbon and grid icons.
+        // The flight list's ribbon and grid icons.
         ColoredBitmap24x24 = RibbonImage,
-        // The airport picker's (054) weather and airport-of-entry icons.
+        // The airport picker's weather and airport-of-entry icons.
         LARGE_DAY_ICONS = AirportSelectorImage,
-        // The route grid (112) for its airport icons.
+        // FlightPlanning's route grid for its airport icons.
         Airport = AirportSelectorImage,
-        // 109's ribbon launch image.
+        // FlightAgenda's ribbon launch image.
         XLarge32 = RibbonImage,
-        // The error, info and warning icons of 112's warning dialog.
+        // The error, info and warning icons of FlightPlanning's warning dialog.
         ApplicationImages = InfoErrorWarning,
-        // 112's guide step colours (red error, amber warning, grey unfilled, blue validated).
+        // FlightPlanning's guide step colours (red error, amber warning, grey unfilled, blue validated).
         RedImage = GuideErrorImage,
         AmberImage = GuideWarningImage,
         GreyscaleImage = GuideUnfilledImage,
         BlueImage = GuideValidatedImage,
-        // 112's draft status icons (the Images folder itself) and its route map's symbols.
+        // FlightPlanning's draft status icons (the Images folder itself) and its route map's symbols.
         ApplicationGraphics = Default,
         MapIcon = Map,
         Route = Map,
         RouteView = Map,
-        // 064's launch button and its ribbon buttons.
+        // EtopsAreaManager's launch button and its ribbon buttons.
         Toolbar = RibbonImage,
         PngLarge = RibbonImage
     }
