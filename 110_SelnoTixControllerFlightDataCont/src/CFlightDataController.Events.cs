@@ -293,7 +293,6 @@ namespace SelnoTix.Controller.FlightDataController
             fuelRules = FuelRulesManager.GetFuelRules(FlightSpec).Values.OrderBy(x => x.RuleName);
         }
         /// <summary>
-        /// PPS-4337
         /// Changed to read-only and using manager for getting fuel rules
         /// </summary>
         public IEnumerable<IEFuelRule> FuelRules
@@ -753,7 +752,6 @@ namespace SelnoTix.Controller.FlightDataController
             // combined remarks.
             UpdateMelSpecification();
             MinimumEquipmentListHandler.SendWarnings(FlightSpec);
-            //PPS-3184
             //OAT check-  verify flight level is met throughout flight route
             m_FlightRouteOATValid = OATValidateFlightRoute(FlightSpec);
 
@@ -763,7 +761,7 @@ namespace SelnoTix.Controller.FlightDataController
             if (FlightSpec.IsReclearenceFlight || FlightSpec.IsReducedContingencyFuel)
                 ATCRemarksManager.AppendRIF(FlightSpec);
 
-            // PPS-1384 When the flightlog changes (or is calculated), update the mainlog information
+            // When the flightlog changes (or is calculated), update the mainlog information
             if (m_FlightLog.MainLogContent != null)
             {
                 ProcessMainlogData(m_FlightLog.MainLogContent);

@@ -47,7 +47,6 @@ namespace SelnoTix.Controller.FlightDataController
     public partial class CFlightDataController : CThreadedDataController, IObserver, INotifyPropertyTransactionEnabledObject, ITransactionEnabledObject, INotifyPropertyChanged, IFlightDataController
     {
         /// <summary>
-        /// PPS-3395
         /// let user select routes based on Nav validation and null the nav validation values.
         /// </summary>
         private string NavValidateSelectedRoutes()

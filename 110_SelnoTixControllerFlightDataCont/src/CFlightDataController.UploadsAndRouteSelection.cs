@@ -195,7 +195,6 @@ namespace SelnoTix.Controller.FlightDataController
 
         /// <summary>
         /// Raises the route compare in progress event
-        /// FP-1745 [UpdateId:28]
         /// </summary>
         /// <param name="guid"></param>
         protected void RaiseRouteCompareInProgressEvent(Guid guid)
@@ -216,7 +215,6 @@ namespace SelnoTix.Controller.FlightDataController
 
         /// <summary>
         /// Raises the route compare Completed event
-        /// FP-1745 [UpdateId:28]
         /// </summary>
         /// <param name="guid"></param>
         protected void RaiseRouteCompareCompletedEvent(Guid guid)
@@ -346,7 +344,6 @@ namespace SelnoTix.Controller.FlightDataController
 
         #region Flight Valid Check Sub Methods
 
-        //FP-1463
         private void SetFlightATC18NotValidWarning()
         {
             // The previous warning is removed first, so at most one item 18 warning is shown and a
@@ -460,7 +457,7 @@ namespace SelnoTix.Controller.FlightDataController
             if (!IsUserAirportValid(airport))
             {
                 airportNotValid = true;
-                // (FP-1027) User specified AD or ALT not valid.
+                // User specified AD or ALT not valid.
                 m_LastWarningMessageUserAirportNotValidGuid = CInfoErrorController.Instance.SendMessage(
                     CInfoErrorController.ErrorLevel.warning,
                     string.Format(m_UserAirportNotValidMessage, airport.ICAO),
@@ -564,7 +561,7 @@ namespace SelnoTix.Controller.FlightDataController
             catch (Exception ex)
             {
                 global::SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(typeof(CFlightDataController)).CriticalError("OpenLoadSheet", ex);
-                // LOADSHEET: CrewBriefing info errors -> Unable to open LoadSheet file [UpdateId:66]
+                // LOADSHEET: CrewBriefing info errors -> Unable to open LoadSheet file
                 CInfoErrorController.Instance.SendMessage(
                     CInfoErrorController.ErrorLevel.warning,
                     "Unable to open Load Sheet file",
@@ -589,7 +586,7 @@ namespace SelnoTix.Controller.FlightDataController
                     return;
                 }
 
-                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                 if (global::SelnoTix.ASDocumentUpload.Mediator.MPPSDocumentUploadManager.UploadLoadSheetDocument(FlightSpec, LoadSheetFilePath))
                 {
                     CInfoErrorController.Instance.SendMessage(
@@ -599,7 +596,7 @@ namespace SelnoTix.Controller.FlightDataController
                 }
                 else
                 {
-                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                     CInfoErrorController.Instance.SendMessage(
                         CInfoErrorController.ErrorLevel.warning,
                         "Upload of " + uploadFileString + " to CrewBriefing failed",
@@ -609,7 +606,7 @@ namespace SelnoTix.Controller.FlightDataController
             catch (Exception ex)
             {
                 global::SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(typeof(CFlightDataController)).CriticalError("UploadLoadSheetToCrewBriefing", ex);
-                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                 CInfoErrorController.Instance.SendMessage(
                     CInfoErrorController.ErrorLevel.warning,
                     "Upload of " + uploadFileString + " to CrewBriefing failed",
@@ -643,7 +640,7 @@ namespace SelnoTix.Controller.FlightDataController
                     return;
                 }
 
-                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                 if (global::SelnoTix.ASDocumentUpload.Mediator.MPPSDocumentUploadManager.UploadDocumentToFlight(
                     FlightSpec, path))
                 {
@@ -654,7 +651,7 @@ namespace SelnoTix.Controller.FlightDataController
                 }
                 else
                 {
-                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                     CInfoErrorController.Instance.SendMessage(
                         CInfoErrorController.ErrorLevel.warning,
                         "Upload of " + uploadFileString + " to CrewBriefing failed",
@@ -664,7 +661,7 @@ namespace SelnoTix.Controller.FlightDataController
             catch (Exception ex)
             {
                 global::SelnoTix.Utility.ASErrorHandling.ASLogManager.Instance.GetLogger(typeof(CFlightDataController)).CriticalError("UploadRaimPredictionToCrewBriefing", ex);
-                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                 CInfoErrorController.Instance.SendMessage(
                     CInfoErrorController.ErrorLevel.warning,
                     "Upload of " + uploadFileString + " to CrewBriefing failed",
@@ -694,7 +691,7 @@ namespace SelnoTix.Controller.FlightDataController
                     return;
                 }
 
-                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                 if (global::SelnoTix.ASDocumentUpload.Mediator.MPPSDocumentUploadManager.UploadSingleEngineOpsDocument(
                     FlightSpec, path))
                 {
@@ -705,7 +702,7 @@ namespace SelnoTix.Controller.FlightDataController
                 }
                 else
                 {
-                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments [UpdateId:63]
+                    // LOADSHEET: CrewBriefing info errors -> Upload to CrewBriefing of attachments
                     CInfoErrorController.Instance.SendMessage(
                         CInfoErrorController.ErrorLevel.warning,
                         "Upload of Single Engine Ops report to CrewBriefing failed",
@@ -966,9 +963,8 @@ namespace SelnoTix.Controller.FlightDataController
 
                 if (value == null)
                 {
-                    m_log.Debug("FP-2170 - Alt1 route is set to null"); // FP-2170
+                    m_log.Debug("FP-2170 - Alt1 route is set to null");
                 }
-                // FP-1421 [UpdateId:40]
                 UpdateFlightlevelAlt1FromFlightRoute(FlightSpec.ALT1Route);
 
                 // Raised on every assignment, including null, and also when the level did not
@@ -978,7 +974,6 @@ namespace SelnoTix.Controller.FlightDataController
         }
 
         /// <summary>
-        /// FP-2170
         /// Update flightlevel for Alt-1 from route. 
         /// If not the same and setting not disabled, update the flightlevel!
         /// </summary>
@@ -1029,7 +1024,6 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 FlightSpec.ALT2Route = value;
 
-                // FP-1421 [UpdateId:40]
                 UpdateFlightlevelAlt2FromFlightRoute(FlightSpec.ALT2Route);
 
                 RaiseAlternateRouteChanged();
@@ -1037,7 +1031,6 @@ namespace SelnoTix.Controller.FlightDataController
         }
 
         /// <summary>
-        /// FP-2170
         /// Update flightlevel for Alt-2 from route. 
         /// If not the same and setting not disabled, update the flightlevel!
         /// </summary>
@@ -1080,7 +1073,6 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 FlightSpec.DALTRoute = value;
 
-                // FP-1421 [UpdateId:40]
                 UpdateFlightlevelDAltFromFlightRoute(FlightSpec.DALTRoute);
 
                 RaiseAlternateRouteChanged();
@@ -1088,7 +1080,6 @@ namespace SelnoTix.Controller.FlightDataController
         }
 
         /// <summary>
-        /// FP-2170
         /// Update flightlevel for DAlt from route. 
         /// If not the same and setting not disabled, update the flightlevel!
         /// </summary>

@@ -4,7 +4,7 @@ using SelnoTix.Domain.ASRoute;
 namespace SelnoTix.Controller.FlightDataController
 {
     /// <summary>
-    /// PPS-4599: this class is for an event that is passed to the mile detail Viewmodel when changes are made in the Flight Route Item Viewmodel
+    /// This class is for an event that is passed to the mile detail Viewmodel when changes are made in the Flight Route Item Viewmodel
     /// </summary>
 
     public class RouteChangedEventArgs : EventArgs
