@@ -124,7 +124,7 @@ namespace SelnoTix.Domain.ASFlight
 
 						//Set current date/time
 						//Determine sign off string
-						//##492 : added replacement of signoff over maximum based on signature configuration
+						//added replacement of signoff over maximum based on signature configuration
 						MainLogDataHelperWorkLog workLog;
 						// The format gives 15 characters, for example "20240131 - 0945", which
 						// matches the field width of 15 passed below.
@@ -134,7 +134,7 @@ namespace SelnoTix.Domain.ASFlight
 					else
 					{
 						base64Signature = GetResourceImageAsBase64("SelnoTix.Domain.ASFlight.Ressources.SignatureEmpty.png");
-						//##492 : added replacement of signoff over maximum based on signature configuration
+						//added replacement of signoff over maximum based on signature configuration
 						MainLogDataHelperWorkLog workLog;
 						// Fifteen spaces blank the signoff field to the same width as a real date
 						// and time.
@@ -148,7 +148,7 @@ namespace SelnoTix.Domain.ASFlight
 				flightSpec.SignatureAsBase64 = base64Signature;
 
 
-				//#1475 - From 0.0.4.44 + Get base64 company logo based on selected configuration
+				//Get base64 company logo based on selected configuration
 				string base64CompanyLogo = null;
 				// The company logo is optional. When the file is absent the creator receives null,
 				// not an empty string.
@@ -274,7 +274,7 @@ namespace SelnoTix.Domain.ASFlight
 		/// <returns><c>true</c> if this instance [can generate route analysis] the specified flightlog; otherwise, <c>false</c>.</returns>
 		public bool CanGenerateRouteAnalysis(EFlightLog flightlog)
 		{
-            //#1664 : earlier the MainLogContent was checked as well,
+            //earlier the MainLogContent was checked as well,
             //note that when errors are being skipped, the mainlog is still parsed and
             //empty data is used
             if (flightlog.MainLogContent?.MainlogFileContent == null)
@@ -501,7 +501,7 @@ namespace SelnoTix.Domain.ASFlight
 					//we always need signifcant weather documents
 					BriefingDocument.Entity.BriefingDocumentSpecification.ESignificantWeatherDocumentSpecification significantWeatherDocumentSpec = new BriefingDocument.Entity.BriefingDocumentSpecification.ESignificantWeatherDocumentSpecification();
 
-					//#1628: As this is the RSC for post flight documents (only used for Flight Delivery)
+					//As this is the RSC for post flight documents (only used for Flight Delivery)
 					//It should always generate the Vertical Cross Section 
 					BriefingDocument.Entity.BriefingDocumentSpecification.EVerticalCrossSectionDocumentSpecification vertCrossSectionSpec = new BriefingDocument.Entity.BriefingDocumentSpecification.EVerticalCrossSectionDocumentSpecification();
 

@@ -74,7 +74,6 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             flightSpecification.ShouldInitializeFlightlevel =
                 flightListSourceEnum == FlightListSource.Scheduled_Flights;
 
-            // PPS-15281 ToFlightSpec: moving it to the beginning of the method (2024 10 01
             if (flightSpecification.FlightLevelOptimizationSpecification != null
                 && flightListSourceEnum == FlightListSource.Scheduled_Flights)
             {
@@ -238,7 +237,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                  // Only the first TAXI followed by four digits is found, but Replace then changes
                  // every identical occurrence. For example, "TAXI0015" becomes "TAXI:0015". A
                  // fifth digit is not part of the match, so "TAXI00150" becomes "TAXI:00150".
-                 var match = Regex.Match(output, "TAXI\\d{4}");//PPS-10949
+                 var match = Regex.Match(output, "TAXI\\d{4}");
                  if (match.Success && !string.IsNullOrEmpty(match.Value) && match.Value.Length == 8)
                  {
                      output = output.Replace(match.Value, $"TAXI:{match.Value.Substring(4)}");
@@ -247,7 +246,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 // specification, whatever the file contains.
                 flightSpecification.ATCOtherInfoItem18.Append(output);
 
-                //PPS-4958 add FLTCompute to filter TOW
+                //add FLTCompute to filter TOW
                 flightSpecification.ATCOtherInfoItem18.RemoveRMKData("TOW");
 
                 //after append, verify field
@@ -509,9 +508,9 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             flightSpecification.CommercialFlightNumber = FLT.CommercialFlightNumber;
 
-            // PPS-7252 - add support for URF military id in flt
+            // add support for URF military id in flt
             flightSpecification.URFMilitaryId = FLT.URFMilitaryId;
-            //PPS-7368 - Support for passing URF_ID into FLTCompute 
+            //Support for passing URF_ID into FLTCompute 
             flightSpecification.URFId = FLT.URFId;
 
             SetErrorResultErrorCodeAndErrorString(ref errorResult,
@@ -737,7 +736,6 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     //Depending on setting for filing, check if filing point includes sid and star, or both, or none
                     //It is either simple or complex in such a sense that there exists a setting for each AD
-                    //PPS-6533
                     eFlightRoute = FlightRouteExtensionMethods.CreateCompanyFlightRoute(flightSpecification,
                         FLT.UseSpecifiedATCRoutingForFiling,
                         returnString, FLT.RouteId, FLT.RouteName, "", FLT.RouteRemark, FLT.SIDId, FLT.STARId, false);
@@ -1507,7 +1505,6 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
             flightSpecification.ShouldAlternate2BeUsedAsInfoOnly = FLT.UseALT2AsInfoOnly;
 
-            //PPS-1893
             flightSpecification.ShouldUseIsolatedAerodromeProcedure = FLT.UseIsolatedAerodromeProcedure;
 
             // Only tokens that pass ICAO AFTN address verification are kept. The collection is

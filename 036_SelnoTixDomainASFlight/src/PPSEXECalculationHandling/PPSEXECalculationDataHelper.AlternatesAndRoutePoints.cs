@@ -42,7 +42,6 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                 return;
 
             
-            //bug 539596 use greater dateTime
             DateTime dateToUse = flightSpec.EstimatedArrivalTime;
             // The latest of estimated arrival, scheduled arrival and departure time is used. This
             // picks the navigation data that the alternate routes are resolved against.
@@ -288,7 +287,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
                     }
                     // Crew entries stay in place as zeros, so the count of entries still matches
                     // the compartments.
-                    if (retval.LoadType == "3") //Paxload, hoffentlich immer richtig. Siehe Bug #244590, PPSEX 1.2
+                    if (retval.LoadType == "3") //Paxload, hoffentlich immer richtig.
                     {
                         stream += "0";
                     }
@@ -363,7 +362,6 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             bool first = true;
             foreach (var atcRoutePoint in points)
             {
-                //bugfix #416607 
                 if (!first)
                 {
                     // The first kept point keeps a leg distance and running total of zero. Each

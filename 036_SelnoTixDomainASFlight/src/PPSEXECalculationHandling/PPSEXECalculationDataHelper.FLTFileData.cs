@@ -180,7 +180,7 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             // only for lookups that succeeded. Failed lookups leave those fields unset.
             if(flightCalculationType == EFlightCalculationType.Main)
             {
-                // PPS-2567 Adding DST offset and timezone offset
+                // Adding DST offset and timezone offset
                 if(flightSpec.DestintationLocalTime != null && flightSpec.DestintationLocalTime.Succes)
                 {
                     retval.DESTDaylightSavingInSec = flightSpec.DestintationLocalTime.DaylightSavingsOffset;
