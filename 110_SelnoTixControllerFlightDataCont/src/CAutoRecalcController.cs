@@ -76,7 +76,7 @@ namespace SelnoTix.Controller.FlightDataController
             // The as cast yields null when the route manager is of another type;
             // FindRouteForFlight checks for that.
             this.m_RouteManager = ASConfiguration.EApplication.UserInstance(this.m_User).RouteManager as MRouteManager;
-            this.m_log.DebugFormat("CAutoRecalcController: {0}", (object)this.m_User.UserName);
+            this.m_log.DebugFormat("CAutoRecalcController: {0}", this.m_User.UserName);
         }
 
         public MRouteManager RouteManager
@@ -134,7 +134,7 @@ namespace SelnoTix.Controller.FlightDataController
                 // remaining list instead of being reported as a failed flight.
                 this.StoppingOfAutoRecalcControllerRequested();
                 string str = "???";
-                EFlightSpecification flightSpec = (EFlightSpecification)null;
+                EFlightSpecification flightSpec = null;
                 try
                 {
                     // Counted before preparation so progress starts at 1, for example "Flight 1 of
@@ -151,21 +151,21 @@ namespace SelnoTix.Controller.FlightDataController
                     if (!this.ShouldUploadAfterCalculation(flightSpec, flightLog, out uploadReason))
                         throw new Exception(uploadReason);
                     if (this.UploadFlight(flightSpec, flightLog))
-                        this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.CompleteRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} -  Recalculated and uploaded to CrewBriefing", (object)str), listOfFlight.SW);
+                        this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.CompleteRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} -  Recalculated and uploaded to CrewBriefing", str), listOfFlight.SW);
                     else
-                        this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - See ASAutoRecalcService log", (object)str), listOfFlight.SW);
+                        this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - See ASAutoRecalcService log", str), listOfFlight.SW);
                 }
                 catch (ASFlightException ex)
                 {
                     // This catch must stay before the general one. Its job message leaves out the
                     // exception text, which appears only in the progress event.
-                    this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - Throw an ASFlightException - see ASAutoRecalcService log", (object)str), listOfFlight.SW);
-                    this.RaiseProgressEvent(str, string.Format("Skip flight: '{0}' ", (object)ex.Message));
+                    this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - Throw an ASFlightException - see ASAutoRecalcService log", str), listOfFlight.SW);
+                    this.RaiseProgressEvent(str, string.Format("Skip flight: '{0}' ", ex.Message));
                 }
                 catch (Exception ex)
                 {
-                    this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - {1}", (object)str, (object)ex.Message), listOfFlight.SW);
-                    this.RaiseProgressEvent(str, string.Format("Skip flight: '{0}' ", (object)ex.Message));
+                    this.RaiseUpdateJobStatusEvent(UpdateJobStatusType.FailRecalculationJob, listOfFlight.JobId, string.Format("Flight: {0} - {1}", str, ex.Message), listOfFlight.SW);
+                    this.RaiseProgressEvent(str, string.Format("Skip flight: '{0}' ", ex.Message));
                 }
             }
             // With flights in the list, the stop check already ran at the top of each pass. An
@@ -178,18 +178,18 @@ namespace SelnoTix.Controller.FlightDataController
         private IFlightLog PrepareToUploadFlight(EFlightSpecification flightSpec, IFlightLog flightLog)
         {
             // Any signature setting other than Hide makes the flight use the PPS sign-off method.
-            if (!ConfigurationHelper.GetConfiguration(this.m_User).Features.SignatureSetting.Equals((object)SignatureSettings.Hide))
+            if (!ConfigurationHelper.GetConfiguration(this.m_User).Features.SignatureSetting.Equals(SignatureSettings.Hide))
                 flightSpec.SignatureSignoffMethod = ESignatureSignoffMethodType.PPS;
             // Fills OFP fuel data from the calculated log into the specification before the upload
             // check and the upload run.
-            this.m_FlightDataCompleterEngine.GetAndFillData(FillerDataTypes.OFPFuel, (IEFlightSpecification)flightSpec, flightLog, (IEFlightDataFillerHandler)null);
+            this.m_FlightDataCompleterEngine.GetAndFillData(FillerDataTypes.OFPFuel, flightSpec, flightLog, null);
             return flightLog;
         }
 
         private EFlightSpecification PrepareToRecalculateFlight(IERecalcFlightSpecification recalcFlight, int numberOfFlight, int numberOfFlights)
         {
-            this.RaiseProgressEvent("???", string.Format("Prepare to recalculate - Flight {0} of {1}", (object)numberOfFlight, (object)numberOfFlights));
-            EFlightSpecification flightSpecification = (EFlightSpecification)null;
+            this.RaiseProgressEvent("???", string.Format("Prepare to recalculate - Flight {0} of {1}", numberOfFlight, numberOfFlights));
+            EFlightSpecification flightSpecification = null;
             // An empty FLT string is rejected before any conversion. The specification is
             // converted and validated first, then receives the version, the next-leg data and the
             // alternate routes.
@@ -207,7 +207,7 @@ namespace SelnoTix.Controller.FlightDataController
                 throw new Exception("Unknown error while converting to FlightSpecification!");
             // Parsing the member's own name returns the same member, so the footer holds the
             // decimal integer value of AutoUploadSchedule.
-            flightSpecification.FooterTextPart = string.Format("{0}", (object)(int)Enum.Parse(typeof(PPSCalcUploadType), PPSCalcUploadType.AutoUploadSchedule.ToString()));
+            flightSpecification.FooterTextPart = string.Format("{0}", (int)Enum.Parse(typeof(PPSCalcUploadType), PPSCalcUploadType.AutoUploadSchedule.ToString()));
             return flightSpecification;
         }
 
@@ -221,7 +221,7 @@ namespace SelnoTix.Controller.FlightDataController
             catch (ASDataAccessException ex)
             {
                 string message = "An error occured while trying to access data. Please check if user data has been succesfully located at correct data paths.";
-                this.m_log.CriticalError((object)message, (Exception)ex);
+                this.m_log.CriticalError(message, ex);
                 // Rethrown as a plain Exception, so calculation errors reach
                 // CalculateAndUploadFlights through its general catch with this message, never
                 // through its ASFlightException catch.
@@ -229,8 +229,8 @@ namespace SelnoTix.Controller.FlightDataController
             }
             catch (Exception ex)
             {
-                string message = string.Format("FLight: {1} - An error occured during flight recalculation for account: {0} \n \r", (object)this.m_User.CurrentAccount.Name, (object)flightSpec.MagicStringWithTime);
-                this.m_log.CriticalError((object)message, ex);
+                string message = string.Format("FLight: {1} - An error occured during flight recalculation for account: {0} \n \r", this.m_User.CurrentAccount.Name, flightSpec.MagicStringWithTime);
+                this.m_log.CriticalError(message, ex);
                 throw new Exception(message);
             }
         }
@@ -247,29 +247,29 @@ namespace SelnoTix.Controller.FlightDataController
             {
                 try
                 {
-                    return this.GetFlightCalculator(flightSpec).CalculateFlightLog((IEFlightSpecification)flightSpec, flightSpec.FlightRoute, EFlightCalculationType.AutoUploadSchedule);
+                    return this.GetFlightCalculator(flightSpec).CalculateFlightLog(flightSpec, flightSpec.FlightRoute, EFlightCalculationType.AutoUploadSchedule);
                 }
                 catch (ASFlightLogCalculationException ex)
                 {
                     if (!flag)
                     {
                         flag = true;
-                        this.m_log.Info("Flight calculation error occoured, trying to restart PPS exe", (Exception)ex);
+                        this.m_log.Info("Flight calculation error occoured, trying to restart PPS exe", ex);
                     }
                     else
                     {
-                        this.m_log.Info("Flight calculation error occoured", (Exception)ex);
+                        this.m_log.Info("Flight calculation error occoured", ex);
                         throw;
                     }
                 }
                 catch (ASFlightParserException ex)
                 {
-                    this.m_log.CriticalError((object)"Error during parsing of flightlog result", (Exception)ex);
+                    this.m_log.CriticalError("Error during parsing of flightlog result", ex);
                     throw;
                 }
                 catch (Exception ex)
                 {
-                    this.m_log.CriticalError((object)"Flight calculation error occoured", ex);
+                    this.m_log.CriticalError("Flight calculation error occoured", ex);
                     throw;
                 }
             }
@@ -285,14 +285,14 @@ namespace SelnoTix.Controller.FlightDataController
         {
             if (this.ProgressUpdated == null)
                 return;
-            this.ProgressUpdated((object)this, new AutoRecalcProgressEventArgs(flight, message));
+            this.ProgressUpdated(this, new AutoRecalcProgressEventArgs(flight, message));
         }
 
         private void RaiseUpdateJobStatusEvent(UpdateJobStatusType jobStatusType, Guid jobId, string statusMessage, Stopwatch sw)
         {
             if (this.ProgressUpdateJobStatus == null)
                 return;
-            this.ProgressUpdateJobStatus((object)this, new AutoRecalcUpdateJobStatusEventArgs(jobStatusType, jobId, statusMessage, sw));
+            this.ProgressUpdateJobStatus(this, new AutoRecalcUpdateJobStatusEventArgs(jobStatusType, jobId, statusMessage, sw));
         }
 
         private bool UploadFlightToCrewBriefing(IFlightLog log, EFlightSpecification flightSpec)
@@ -352,7 +352,7 @@ namespace SelnoTix.Controller.FlightDataController
         {
             // Overwrites any existing file. The content is the current local date and time in the
             // current culture's short formats.
-            System.IO.File.WriteAllText(this.getSignalWinFileName(), string.Format("{0} {1}", (object)DateTime.Now.ToShortDateString(), (object)DateTime.Now.ToShortTimeString()));
+            System.IO.File.WriteAllText(this.getSignalWinFileName(), string.Format("{0} {1}", DateTime.Now.ToShortDateString(), DateTime.Now.ToShortTimeString()));
             return true;
         }
 
@@ -367,22 +367,22 @@ namespace SelnoTix.Controller.FlightDataController
             // real shared data directory is set right after. For ppsName "ABC" the user name is
             // "ASAutoUploadUser_ABC".
             EAccount eaccount = new EAccount(1L, icaoId, ppsName, new ASDirectory("."), false);
-            ASDirectory sharedDataDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir((IAccount)eaccount);
+            ASDirectory sharedDataDir = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(eaccount);
             eaccount.Path = sharedDataDir;
-            return (IUser)new EUser(1L, (IUserName)new EUserName("ASAutoUploadUser_" + ppsName), "####", (IAccount)eaccount);
+            return new EUser(1L, new EUserName("ASAutoUploadUser_" + ppsName), "####", eaccount);
         }
 
         private EFlightSpecification ConvertToFlightSpec(FLTFile FLTFile, IUser user, IERecalcFlightSpecification recalcFlight)
         {
-            EFlightSpecification specification = (EFlightSpecification)null;
+            EFlightSpecification specification = null;
             MFlightFLTLoader mflightFltLoader = new MFlightFLTLoader(user);
             this.RaiseProgressEvent(FLTFile.MagicStringWithTime(), "Convert to flightspecification...");
             this.ShowReceivedRoute(FLTFile);
             FlightSpecificationErrorResult result = mflightFltLoader.ValidateFLTFile(FLTFile, "CrewBriefing", out specification, recalcFlight);
             // A null result or ErrorCode None counts as a successful conversion.
             if (result != null && result.ErrorCode != FlightSpecificationErrorCode.None)
-                throw new Exception(string.Format("Error converting FLT to flightspecification. ErrorCode: {0} - ErrorString: {1}", (object)result.ErrorCode, (object)result.ErrorString));
-            ASConfiguration.EApplication.UserInstance(user).TaxiManager.Recalculate((IEFlightSpecification)specification);
+                throw new Exception(string.Format("Error converting FLT to flightspecification. ErrorCode: {0} - ErrorString: {1}", result.ErrorCode, result.ErrorString));
+            ASConfiguration.EApplication.UserInstance(user).TaxiManager.Recalculate(specification);
             this.ValidateFlightSpec(specification);
             return specification;
         }
@@ -395,23 +395,20 @@ namespace SelnoTix.Controller.FlightDataController
             // is set.
             if (specification != null && !specification.IsValidFlightLevel(flightSpec.Flightlevel))
             {
-                this.m_log.WarningFormat("Flightlevel {0} is not valid - setting flightlevel to calculated initial flightlevel", new object[1]
-                {
-          (object) flightSpec?.Flightlevel
-                });
+                this.m_log.WarningFormat("Flightlevel {0} is not valid - setting flightlevel to calculated initial flightlevel", flightSpec?.Flightlevel);
                 int initialFlightlevel = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, flightSpec.DepartureAirport, flightSpec.DestinationAirport, false);
                 flightSpec.SetFlightLevel(initialFlightlevel, EFlightLevelSource.Auto);
                 this.m_log.Debug("Setting ShouldInitializeFlightlevel to true");
                 flightSpec.ShouldInitializeFlightlevel = true;
             }
             if (!FMSProviderHandler.ValidateFMSProviderSettings(flightSpec, this.UserSettings))
-                throw new Exception(string.Format("FlightSpecification is not valid. ErrorCode: {0} - ErrorString: {1}", (object)FlightSpecificationErrorCode.ErrorFMSProviders, (object)FlightSpecificationErrorTexts.ErrorFMSProviders));
+                throw new Exception(string.Format("FlightSpecification is not valid. ErrorCode: {0} - ErrorString: {1}", FlightSpecificationErrorCode.ErrorFMSProviders, FlightSpecificationErrorTexts.ErrorFMSProviders));
             if (!flightSpec.IsValid || !flightSpec.IsLocalFlightValid)
             {
                 string validationError = flightSpec.GetValidationError();
                 // 10000 is the code reported for a general validation failure; the FMS provider
                 // check above reports its own code.
-                throw new Exception(string.Format("FlightSpecification is not valid. ErrorCode: {0} - ErrorString: {1}", (object)10000, (object)validationError));
+                throw new Exception(string.Format("FlightSpecification is not valid. ErrorCode: {0} - ErrorString: {1}", 10000, validationError));
             }
         }
 
@@ -433,18 +430,18 @@ namespace SelnoTix.Controller.FlightDataController
             }
             catch (CBAddFlightException ex)
             {
-                string message = string.Format("FLight: {0} - An error occured during uploading to CrewBriefing for account: {1}\n\rErrorCode: {2}\n\r{3} \n\r", (object)flightSpec.MagicStringWithTime, (object)this.m_User.CurrentAccount.Name, string.IsNullOrEmpty(ex.ErrorCode) ? (object)"???" : (object)ex.ErrorCode, (object)ex.Message);
-                this.m_log.CriticalError((object)message, (Exception)ex);
+                string message = string.Format("FLight: {0} - An error occured during uploading to CrewBriefing for account: {1}\n\rErrorCode: {2}\n\r{3} \n\r", flightSpec.MagicStringWithTime, this.m_User.CurrentAccount.Name, string.IsNullOrEmpty(ex.ErrorCode) ? "???" : ex.ErrorCode, ex.Message);
+                this.m_log.CriticalError(message, ex);
             }
             catch (ASDataAccessException ex)
             {
                 string message = "An error occured while trying to access data. Please check if user data has been succesfully located at correct data paths.";
-                this.m_log.CriticalError((object)message, (Exception)ex);
+                this.m_log.CriticalError(message, ex);
             }
             catch (Exception ex)
             {
-                string message = string.Format("FLight: {1} - An error occured during uploading to CrewBriefing for account: {0} \n \r", (object)this.m_User.CurrentAccount.Name, (object)flightSpec.MagicStringWithTime);
-                this.m_log.CriticalError((object)message, ex);
+                string message = string.Format("FLight: {1} - An error occured during uploading to CrewBriefing for account: {0} \n \r", this.m_User.CurrentAccount.Name, flightSpec.MagicStringWithTime);
+                this.m_log.CriticalError(message, ex);
             }
             return flag;
         }
@@ -461,7 +458,7 @@ namespace SelnoTix.Controller.FlightDataController
             EFlightLog eflightLog = iFlightLog as EFlightLog;
             if (eflightLog != null)
             {
-                ASMass mass = (ASMass)null;
+                ASMass mass = null;
                 IMassUnit weightUnit = eflightLog.Aircraft.Type.WeightUnit;
                 string ut = eflightLog.MainLogContent.MainLog.UT;
                 string under = eflightLog.MainLogContent.MainLog.UNDER;
@@ -471,9 +468,9 @@ namespace SelnoTix.Controller.FlightDataController
                     // toward zero. For example, UNDER "-2500" with a kilogram unit is about
                     // -1133.98 kg, giving -1133 and the reason "overloaded with 1133 ...". A
                     // deficit smaller than one unit truncates to 0 and is accepted.
-                    int num = (int)(double)((SelnoTix.Utility.ASUnits.Measurement<IMassUnit>)mass).In((SelnoTix.Utility.ASUnits.IUnit)weightUnit);
+                    int num = (int)mass.In(weightUnit);
                     if (num < 0)
-                        uploadReason = string.Format("No valid flight - overloaded with {0} {1} <{2}>", (object)-num, (object)weightUnit.Abrevation, (object)ut);
+                        uploadReason = string.Format("No valid flight - overloaded with {0} {1} <{2}>", -num, weightUnit.Abrevation, ut);
                     else
                         flag1 = true;
                 }
@@ -491,9 +488,9 @@ namespace SelnoTix.Controller.FlightDataController
             // Invariant culture with NumberStyles.Float accepts a sign, a decimal point, an
             // exponent and surrounding white space, but no thousands separator. So "1,200" fails,
             // and the caller treats the flight as uploadable.
-            if (!double.TryParse(valueString, NumberStyles.Float, (IFormatProvider)CultureInfo.InvariantCulture, out result))
+            if (!double.TryParse(valueString, NumberStyles.Float, CultureInfo.InvariantCulture, out result))
             {
-                mass = (ASMass)null;
+                mass = null;
                 return false;
             }
             mass = ASMass.Create<Pound>(result);
@@ -510,16 +507,16 @@ namespace SelnoTix.Controller.FlightDataController
             // an alternate and the specification has no route for it.
             if (!string.IsNullOrEmpty(recalcFlight.Alt1) && flightSpec.ALT1Route == null)
             {
-                this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate1 route - '{0}'", (object)recalcFlight.Alt1));
+                this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate1 route - '{0}'", recalcFlight.Alt1));
                 string str1 = flightSpec.DestinationRunway == null ? string.Empty : flightSpec.DestinationRunway.Identifier;
                 string str2 = flightSpec.ALT1Runway == null ? string.Empty : flightSpec.ALT1Runway.Identifier;
-                IESIDSTARCalculationSpecification calculationSpecification = ((IEFlightSpecification)flightSpec).GetSidStarCalculationSpecification(str1, str2);
-                Dictionary<string, List<string>> noUseSids = ((EFlightSpecification)flightSpec).GetNoUseSids(flightSpec.DestinationAirport);
-                Dictionary<string, List<string>> noUseStars = ((EFlightSpecification)flightSpec).GetNoUseStars(flightSpec.ALT1);
+                IESIDSTARCalculationSpecification calculationSpecification = flightSpec.GetSidStarCalculationSpecification(str1, str2);
+                Dictionary<string, List<string>> noUseSids = flightSpec.GetNoUseSids(flightSpec.DestinationAirport);
+                Dictionary<string, List<string>> noUseStars = flightSpec.GetNoUseStars(flightSpec.ALT1);
                 FeaturesSettings feature = ConfigurationHelper.GetConfiguration(flightSpec.User).Features;
                 calculationSpecification.ShouldAlwaysConnectApproachesToStars = feature.ShouldAlwaysConnectApproachesToStarsBool;
                 calculationSpecification.ShouldAddApproachEnrouteTransitionsToSTARList = feature.AllowUsingEnrouteTransitionApproachesInsteadOfSTARsBool;
-                EFlightRoute route = this.GetRoute(flightSpec, "Y", flightSpec.DestinationAirport, flightSpec.ALT1, EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, (IEFlightSpecification)flightSpec), calculationSpecification, noUseSids, noUseStars);
+                EFlightRoute route = this.GetRoute(flightSpec, "Y", flightSpec.DestinationAirport, flightSpec.ALT1, EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, flightSpec), calculationSpecification, noUseSids, noUseStars);
                 if (route != null)
                 {
                     flightSpec.ALT1Route = route;
@@ -529,17 +526,17 @@ namespace SelnoTix.Controller.FlightDataController
                     flightSpec.SetFlightLevelAlt1(legalFlightLevel, EFlightLevelSource.Auto);
                     flightSpec.ALT1Route.FlightLevel = legalFlightLevel;
                 }
-                string message = flightSpec.ALT1Route == null ? EFlightRoute.DCTString : string.Format("{0} - {1}", (object)flightSpec.ALT1Route.FMSId, (object)flightSpec.ALT1Route.ATCRoute);
-                this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate1 route - '{0}'", (object)message));
+                string message = flightSpec.ALT1Route == null ? EFlightRoute.DCTString : string.Format("{0} - {1}", flightSpec.ALT1Route.FMSId, flightSpec.ALT1Route.ATCRoute);
+                this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate1 route - '{0}'", message));
                 // When no company route is found (the progress line shows the DCT text), a route
                 // is built from the alternate flight rules. A named first alternate therefore
                 // always leaves here with an ALT1 route.
                 if (flightSpec.ALT1Route == null)
-                    flightSpec.ALT1Route = flightSpec.ALT1FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, (IEFlightSpecification)flightSpec));
+                    flightSpec.ALT1Route = flightSpec.ALT1FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate1, flightSpec));
             }
             if (string.IsNullOrEmpty(recalcFlight.Alt2) || flightSpec.ALT2Route != null)
                 return;
-            this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate2 route - '{0}'", (object)recalcFlight.Alt2));
+            this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate2 route - '{0}'", recalcFlight.Alt2));
             IAirport airport = flightSpec.DestinationAirport;
             string str3 = flightSpec.DestinationRunway == null ? string.Empty : flightSpec.DestinationRunway.Identifier;
             // The second alternate route normally starts at the destination. With NONJAR
@@ -550,15 +547,15 @@ namespace SelnoTix.Controller.FlightDataController
                 str3 = flightSpec.ALT1Runway == null ? string.Empty : flightSpec.ALT1Runway.Identifier;
             }
             string str4 = flightSpec.ALT2Runway == null ? string.Empty : flightSpec.ALT2Runway.Identifier;
-            IESIDSTARCalculationSpecification calculationSpecification1 = ((IEFlightSpecification)flightSpec).GetSidStarCalculationSpecification(str3, str4);
-            Dictionary<string, List<string>> noUseSids1 = ((EFlightSpecification)flightSpec).GetNoUseSids(airport);
-            Dictionary<string, List<string>> noUseStars1 = ((EFlightSpecification)flightSpec).GetNoUseStars(flightSpec.ALT2);
+            IESIDSTARCalculationSpecification calculationSpecification1 = flightSpec.GetSidStarCalculationSpecification(str3, str4);
+            Dictionary<string, List<string>> noUseSids1 = flightSpec.GetNoUseSids(airport);
+            Dictionary<string, List<string>> noUseStars1 = flightSpec.GetNoUseStars(flightSpec.ALT2);
             FeaturesSettings feature1 = ConfigurationHelper.GetConfiguration(flightSpec.User).Features;
             calculationSpecification1.ShouldAlwaysConnectApproachesToStars = feature1.ShouldAlwaysConnectApproachesToStarsBool;
             calculationSpecification1.ShouldAddApproachEnrouteTransitionsToSTARList = feature1.AllowUsingEnrouteTransitionApproachesInsteadOfSTARsBool;
             // Missed-approach use is set only for the second alternate search, not for the first.
             calculationSpecification1.ShouldUseMissedApproachForAlternateRoutes = feature1.ShouldUseMissedApproachForAlternateRoutesBool;
-            EFlightRoute route1 = this.GetRoute(flightSpec, "Y", airport, flightSpec.ALT2, EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, (IEFlightSpecification)flightSpec), calculationSpecification1, noUseSids1, noUseStars1);
+            EFlightRoute route1 = this.GetRoute(flightSpec, "Y", airport, flightSpec.ALT2, EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, flightSpec), calculationSpecification1, noUseSids1, noUseStars1);
             if (route1 != null)
             {
                 flightSpec.ALT2Route = route1;
@@ -566,11 +563,11 @@ namespace SelnoTix.Controller.FlightDataController
                 flightSpec.SetFlightLevelAlt2(legalFlightLevel, EFlightLevelSource.Auto);
                 flightSpec.ALT2Route.FlightLevel = legalFlightLevel;
             }
-            string message1 = flightSpec.ALT2Route == null ? EFlightRoute.DCTString : string.Format("{0} - {1}", (object)flightSpec.ALT2Route.FMSId, (object)flightSpec.ALT2Route.ATCRoute);
-            this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate2 route - '{0}'", (object)message1));
+            string message1 = flightSpec.ALT2Route == null ? EFlightRoute.DCTString : string.Format("{0} - {1}", flightSpec.ALT2Route.FMSId, flightSpec.ALT2Route.ATCRoute);
+            this.RaiseProgressEvent(flightSpec.MagicStringWithTime, string.Format("Finding Alternate2 route - '{0}'", message1));
             if (flightSpec.ALT2Route != null)
                 return;
-            flightSpec.ALT2Route = flightSpec.ALT2FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, (IEFlightSpecification)flightSpec));
+            flightSpec.ALT2Route = flightSpec.ALT2FlightRouteController.CreateFlightRoute(EFlightRule.GetFlightRules(SpecificRouteType.Alternate2, flightSpec));
         }
 
         /// <summary>
@@ -580,7 +577,7 @@ namespace SelnoTix.Controller.FlightDataController
         /// </summary>
         private EFlightRoute GetRoute(EFlightSpecification flightSpec, string iRouteTo, IAirport departureAirport, IAirport destinationAirport, IEFlightRules flightRules, IESIDSTARCalculationSpecification sidStarCalculationSpecification, Dictionary<string, List<string>> noUseSids, Dictionary<string, List<string>> noUseStars)
         {
-            EFlightRoute eflightRoute1 = (EFlightRoute)null;
+            EFlightRoute eflightRoute1 = null;
             try
             {
                 List<EFlightRoute> companyRoutes = this.RouteManager.GetCompanyRoutes(flightSpec.Aircraft, flightSpec.DepartureTime, departureAirport, destinationAirport, flightRules, iRouteTo, sidStarCalculationSpecification, noUseSids, noUseStars, this.m_log);
@@ -600,7 +597,7 @@ namespace SelnoTix.Controller.FlightDataController
             }
             catch (Exception ex)
             {
-                this.m_log.DebugFormat("GetRoute: {0}", (object)ex.Message);
+                this.m_log.DebugFormat("GetRoute: {0}", ex.Message);
             }
             return eflightRoute1;
         }
@@ -612,13 +609,13 @@ namespace SelnoTix.Controller.FlightDataController
             string str1 = string.IsNullOrEmpty(FLTFile.ATCRoute) ? "??" : FLTFile.ATCRoute;
             string str2 = string.IsNullOrEmpty(FLTFile.SIDId) ? "??" : FLTFile.SIDId;
             string str3 = string.IsNullOrEmpty(FLTFile.STARId) ? "??" : FLTFile.STARId;
-            this.m_log.InfoFormat("Flight: {0} - ATCRoute='{1}' SIDId='{5}' STARId='{6}' SIDInATCRoute={2} SIDSTARInATCRoute={3} STARInATCRoute={4}", (object)FLTFile.MagicStringWithTime(), (object)str1, (object)FLTFile.IncludeSIDInATCRoute, (object)FLTFile.IncludeSIDSTARInATCRoute, (object)FLTFile.IncludeSTARInATCRoute, (object)str2, (object)str3);
+            this.m_log.InfoFormat("Flight: {0} - ATCRoute='{1}' SIDId='{5}' STARId='{6}' SIDInATCRoute={2} SIDSTARInATCRoute={3} STARInATCRoute={4}", FLTFile.MagicStringWithTime(), str1, FLTFile.IncludeSIDInATCRoute, FLTFile.IncludeSIDSTARInATCRoute, FLTFile.IncludeSTARInATCRoute, str2, str3);
         }
 
         private void ShowRouteAfterCalc(string magicStringWithTime, IFlightLog iFlightLog)
         {
             EFlightLog eflightLog = iFlightLog as EFlightLog;
-            this.m_log.InfoFormat("Flight: {0} - ATCRoute='{1}' CalculatedATCRoute='{2}'", (object)magicStringWithTime, (object)eflightLog.Route.ATCRoute, (object)eflightLog.CalculatedATCRoute);
+            this.m_log.InfoFormat("Flight: {0} - ATCRoute='{1}' CalculatedATCRoute='{2}'", magicStringWithTime, eflightLog.Route.ATCRoute, eflightLog.CalculatedATCRoute);
         }
 
         protected virtual void Dispose(bool disposing)
@@ -635,7 +632,7 @@ namespace SelnoTix.Controller.FlightDataController
         public void Dispose()
         {
             this.Dispose(true);
-            GC.SuppressFinalize((object)this);
+            GC.SuppressFinalize(this);
         }
     }
 }
