@@ -277,7 +277,6 @@ namespace SelnoTix.Controller.FlightDataController
 
         private IFlightCalculator GetFlightCalculator(EFlightSpecification flightSpec)
         {
-            IUser user = flightSpec.User;
             return MFlightCalculatorFactory.Instance.CreateCalculator(FlightCalculatorType.PPS, flightSpec);
         }
 
@@ -389,11 +388,10 @@ namespace SelnoTix.Controller.FlightDataController
 
         private void ValidateFlightSpec(EFlightSpecification flightSpec)
         {
-            EFlightSpecification specification = flightSpec;
             // An invalid flight level is not an error. It is replaced by the initial level
             // computed from departure to destination, marked Auto, and ShouldInitializeFlightlevel
             // is set.
-            if (specification != null && !specification.IsValidFlightLevel(flightSpec.Flightlevel))
+            if (flightSpec != null && !flightSpec.IsValidFlightLevel(flightSpec.Flightlevel))
             {
                 this.m_log.WarningFormat("Flightlevel {0} is not valid - setting flightlevel to calculated initial flightlevel", flightSpec?.Flightlevel);
                 int initialFlightlevel = MFlightLevelCalculator.GetInitialFlightlevel(flightSpec, flightSpec.DepartureAirport, flightSpec.DestinationAirport, false);
