@@ -468,7 +468,7 @@ namespace SelnoTix.Controller.FlightDataController
                     // deficit smaller than one unit truncates to 0 and is accepted.
                     int num = (int)mass.In(weightUnit);
                     if (num < 0)
-                        uploadReason = string.Format("No valid flight - overloaded with {0} {1} <{2}>", -num, weightUnit.Abrevation, ut);
+                        uploadReason = string.Format(FLIGHTOVERLOADED, -num, weightUnit.Abrevation, ut);
                     else
                         flag1 = true;
                 }
@@ -476,7 +476,7 @@ namespace SelnoTix.Controller.FlightDataController
                     flag1 = true;
             }
             else
-                uploadReason = "No valid flightlog";
+                uploadReason = NOVALIDFLIGHTLOG;
             return flag1;
         }
 
