@@ -46,7 +46,7 @@ namespace SelnoTix.Controller.FlightDataController
 
             try
             {
-                 ATCTypeOfFlight = ATCRemarksManager.GetATCTypeOfFlight((IEFlightSpecification)this.FlightSpec);
+                 ATCTypeOfFlight = ATCRemarksManager.GetATCTypeOfFlight(this.FlightSpec);
             }
             catch (Exception ex)
             {
