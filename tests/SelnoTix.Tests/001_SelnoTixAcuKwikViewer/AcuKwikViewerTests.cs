@@ -14,7 +14,7 @@ namespace SelnoTix.Tests.AcuKwikViewer
     [Collection(Installation.Collection)]
     public class AcuKwikViewerTests
     {
-        // J2: IATA codes become ICAO codes through the airport manager, other lengths are dropped; the
+        // IATA codes become ICAO codes through the airport manager, other lengths are dropped; the
         // control-panel service's link for the user and codes is fetched into the view's document.
         [Fact]
         public void TheCodesBecomeTheDocumentOfTheServicesLink()

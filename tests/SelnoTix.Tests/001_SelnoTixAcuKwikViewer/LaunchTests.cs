@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.AcuKwikViewer
     [Collection(Installation.Collection)]
     public class LaunchTests
     {
-        // J1: the ribbon's AC-U-KWIK button is off while the application runs offline.
+        // The ribbon's AC-U-KWIK button is off while the application runs offline.
         [Fact]
         public void TheViewerCannotStartOffline()
         {

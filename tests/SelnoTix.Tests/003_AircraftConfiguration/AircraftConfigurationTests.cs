@@ -29,7 +29,7 @@ namespace SelnoTix.Tests.AircraftConfiguration
             File.WriteAllBytes(Path.Combine(folder, fileName + ".ac6"), first.Concat(second).ToArray());
         }
 
-        // J2 (and the name the shell registers the module under): the module's list holds the user's aircraft files with their directory, version, type and tail.
+        // The module's list (and the name the shell registers the module under) holds the user's aircraft files with their directory, version, type and tail.
         [Fact]
         public void ListsTheUsersAircraft()
         {
@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.AircraftConfiguration
             }
         }
 
-        // J2, J9: without the aircraft folder the list is empty and the error goes to this module's banner.
+        // Without the aircraft folder the list is empty and the error goes to this module's banner.
         [Fact]
         public void MissingFolderGoesToTheBanner()
         {

@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.AircraftConfiguration
             return viewModel;
         }
 
-        // J3-J6: an administrator (the user service's admin right gives the editor right, ScpuEditor) may edit, copy,
+        // An administrator (the user service's admin right gives the editor right, ScpuEditor) may edit, copy,
         // rename and delete; copying opens the copy dialog, whose copy waits for a new name. (The file operations ask
         // with WPF message boxes, which don't run here.)
         [Fact]
@@ -47,7 +47,7 @@ namespace SelnoTix.Tests.AircraftConfiguration
             }
         }
 
-        // J3-J6: a user without the administrator's right may not edit, copy, rename or delete: the commands stay
+        // A user without the administrator's right may not edit, copy, rename or delete: the commands stay
         // disabled and the file stays.
         [Fact]
         public void FileCommandsNeedTheEditorRight()

@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.AirportInformation
             return new DataAccessManager(new DataProvider(installation.User, controlPanel, fileIO, new WPFModule.AirportInformation.Services.DataAccess.NavigationDataManager(), new DataObjectManager()), new DataObjectManager());
         }
 
-        // J3, J4, J6, J7: NAV2 airports and the account's user airports in one list; an airport's remarks and a new
+        // NAV2 airports and the account's user airports in one list; an airport's remarks and a new
         // contact saved to AirportInfos.xml and merged in again; its sheet as a PDF.
         [Fact]
         public void AirportsAreMergedEditedSavedAndPrinted()
@@ -63,7 +63,7 @@ namespace SelnoTix.Tests.AirportInformation
             }
         }
 
-        // J3, J6: a user airport written in lower case is listed, and what is saved for it comes back; a user airport row
+        // A user airport written in lower case is listed, and what is saved for it comes back; a user airport row
         // without coordinates keeps the NAV2 position; the airport the save hands back is a copy, not the list's entry.
         [Fact]
         public void UserAirportsInLowerCaseOrWithoutPositionAreMergedAndSaved()
@@ -87,7 +87,7 @@ namespace SelnoTix.Tests.AirportInformation
             }
         }
 
-        // J8: the AC-U-KWIK document of the airport, from the link the control-panel service gives the user, is saved in the PDF folder.
+        // The AC-U-KWIK document of the airport, from the link the control-panel service gives the user, is saved in the PDF folder.
         [Fact]
         public void TheAcuKwikDocumentOfTheAirportIsDownloaded()
         {

@@ -31,7 +31,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             new UnitsTypeUnit { Type = UnitsTypeUnitType.ElapsedTime, Value = "T" },
         };
 
-        // J1
         [Fact]
         public void TakeoffAndLandingRequestsCarryTheirUnitsAndAirports()
         {
@@ -62,7 +61,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal(new[] { "KJFK", "KEWR" }, loadedLanding.Landing.ApCodes.Select(a => a.ApCode));
         }
 
-        // J2
         [Fact]
         public void RunwayAnalysisRequestStatesItsModeAsAnAttribute()
         {
@@ -77,7 +75,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal(Sent, loaded.DTS);
         }
 
-        // J3
         [Fact]
         public void EnrouteCalculationCarriesProfileAirportsAndWaypoints()
         {
@@ -111,7 +108,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal(-50, waypoint.WindTemps.Single().Temp);
         }
 
-        // J4
         [Fact]
         public void ReleaseDataNamesEachAirportByItsRole()
         {
@@ -134,7 +130,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal("ABC1", sent.FlightNum);
         }
 
-        // J5
         [Fact]
         public void SessionAndReportMessages()
         {
@@ -147,7 +142,7 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Equal("dispatch", xml.Element(Fpc + "Username").Value);
         }
 
-        // J6: the message that 108's translator fills for the performance UI.
+        // The message that 108's translator fills for the performance UI.
         [Fact]
         public void InteractiveUiMessagesUseThePerformanceServiceNamespace()
         {
@@ -173,7 +168,6 @@ namespace SelnoTix.Tests.PerformanceMessages
             Assert.Null(calc.AllaNorLCalcIn);
         }
 
-        // J7
         [Fact]
         public void ResponsesAreReadFromTheServiceXml()
         {

@@ -18,7 +18,7 @@ namespace SelnoTix.Tests.DomainAirport
         private static Installation Install() => Nav2.Install("ZZZA;Farm Strip;49.8;9.1;2;500;20;ZZA;;EDGG\r\n");
 
         [Fact]
-        public void J1_J2_TheManagerMergesNav2AndUserAirports()
+        public void TheManagerMergesNav2AndUserAirports()
         {
             using (var installation = Install())
             {
@@ -33,7 +33,7 @@ namespace SelnoTix.Tests.DomainAirport
         }
 
         [Fact]
-        public void J3_J4_SpatialSearch_Runways_AndStars()
+        public void SpatialSearch_Runways_AndStars()
         {
             using (var installation = Install())
             {
@@ -48,7 +48,7 @@ namespace SelnoTix.Tests.DomainAirport
         }
 
         [Fact]
-        public void J6_AdditionalAirportInformationFromTheAccountsFiles()
+        public void AdditionalAirportInformationFromTheAccountsFiles()
         {
             using (var installation = Install())
             {
@@ -65,10 +65,10 @@ namespace SelnoTix.Tests.DomainAirport
             }
         }
 
-        // J7: the flight's pre-calculation filler (036) takes the SID/STAR rules and extra distances of its airports;
+        // The flight's pre-calculation filler (036) takes the SID/STAR rules and extra distances of its airports;
         // a distance that is no number counts as 0.
         [Fact]
-        public void J7_TheFlightTakesItsAirportsSidStarDistances()
+        public void TheFlightTakesItsAirportsSidStarDistances()
         {
             using (var installed = new SelnoTix.Tests.DomainASFlight.InstalledFlight())
             {
@@ -85,7 +85,7 @@ namespace SelnoTix.Tests.DomainAirport
         }
 
         [Fact]
-        public void J5_AMissingUserAirportFileIsReported()
+        public void AMissingUserAirportFileIsReported()
         {
             string dir = Path.Combine(Path.GetTempPath(), "p008", Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
@@ -96,7 +96,7 @@ namespace SelnoTix.Tests.DomainAirport
         [InlineData("EDDF", true)]
         [InlineData("EDD", false)]
         [InlineData(null, false)]
-        public void J10_AirportIdentifiers(string identifier, bool valid)
+        public void AirportIdentifiers(string identifier, bool valid)
         {
             Assert.Equal(valid, AirportIdentifierValidation.IsAirportIdentifierValid(identifier));
         }

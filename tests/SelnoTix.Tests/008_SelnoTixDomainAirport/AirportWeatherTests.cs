@@ -15,7 +15,7 @@ namespace SelnoTix.Tests.DomainAirport
     public class AirportWeatherTests
     {
         [Fact]
-        public void J8_TheWeatherOfEachAirportFromTheFeeds()
+        public void TheWeatherOfEachAirportFromTheFeeds()
         {
             WebServiceFactoryFacade.RegisterPPSToCrewBriefingService(StandIn.Url("PPSToCrewBriefingService"));
             Network.IsConnected = true;
@@ -37,20 +37,20 @@ namespace SelnoTix.Tests.DomainAirport
             }
         }
 
-        // J8: the temperature and wind that the runway analysis (112) takes from a METAR with a runway visual range and
+        // The temperature and wind that the runway analysis (112) takes from a METAR with a runway visual range and
         // wind in metres per second.
         [Fact]
-        public void J8_TemperatureAndWindOfAMetarWithRunwayVisualRange()
+        public void TemperatureAndWindOfAMetarWithRunwayVisualRange()
         {
             var wx = new EAirportWX("LOWW", "LOWW 150050Z 29006MPS 0800 R29/0900N FG 12/11 Q1013", "", "");
             Assert.Equal(12, wx.TemperatureC);
             Assert.Equal("290/06", wx.WindString);
         }
 
-        // J9: an airport's NOTAMs, as the airport pickers (112, 116) ask the weather manager for them, come from the
+        // An airport's NOTAMs, as the airport pickers (112, 116) ask the weather manager for them, come from the
         // back-end's airport NOTAM call with the user's credentials, under a line with the airport's code.
         [Fact]
-        public void J9_TheNotamsOfAnAirportFromTheBackEnd()
+        public void TheNotamsOfAnAirportFromTheBackEnd()
         {
             WebServiceFactoryFacade.RegisterEROPSAltsSpecifierService(StandIn.Url("EROPSAltsSpecifierService"));
             var user = new EUser(1, new EUserName("pilot1"), "secret1", null);

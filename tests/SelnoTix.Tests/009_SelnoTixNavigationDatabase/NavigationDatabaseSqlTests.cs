@@ -67,7 +67,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J1_NavigationManagerLoadsTheNav2DataSet()
+        public void NavigationManagerLoadsTheNav2DataSet()
         {
             NavigationRepository repository = s_Manager.Value.Repository;
 
@@ -94,14 +94,14 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J1_ImportFailsOnADatabaseWithoutTheNav2Tables()
+        public void ImportFailsOnADatabaseWithoutTheNav2Tables()
         {
             string empty = SqlServer.NewDatabase("EMPTY");
             Assert.ThrowsAny<Exception>(() => new NavigationManager(SqlServer.ConnectionString(empty)));
         }
 
         [Fact]
-        public void J3_DctSegmentsAreLoadedWithTheirTypeAndFilteredByFlightLevelAndBox()
+        public void DctSegmentsAreLoadedWithTheirTypeAndFilteredByFlightLevelAndBox()
         {
             NavigationRepository repository = s_Manager.Value.Repository;
 
@@ -124,7 +124,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J4_ProcedureListsForAnAirportComeWithTheirPathsAndRunways()
+        public void ProcedureListsForAnAirportComeWithTheirPathsAndRunways()
         {
             NavigationRepository repository = s_Manager.Value.Repository;
 
@@ -147,7 +147,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J4_ProceduresThatShareAPartEachGetItsPoints()
+        public void ProceduresThatShareAPartEachGetItsPoints()
         {
             var sids = s_Manager.Value.Repository.GetSIDListForAirport("EDDF").ToList();
 
@@ -156,7 +156,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J9_NextIdsFollowTheHighestStoredOnes()
+        public void NextIdsFollowTheHighestStoredOnes()
         {
             var reader = new SqlReader(SqlServer.ConnectionString(s_Nav2.Value));
             Assert.Equal(8, reader.GetNextAirwayId());

@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.NavigationDatabase
 {
     /// <summary>
     /// Jobs of 009 that need no NAV2 database: filters, route parsing, procedure geometry and
-    /// the entity model. Loading (J1), repository queries (J2-J5) and the id helpers (J9) read
+    /// the entity model. Loading, repository queries and the id helpers read
     /// SQL Server.
     /// </summary>
     public class NavigationDatabaseTests
@@ -42,7 +42,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         static double Nm(ASLength l) => l.In(new NauticalMile());
 
         [Fact]
-        public void J2_RepositoryBoxFilterHandlesTheDateLine()
+        public void RepositoryBoxFilterHandlesTheDateLine()
         {
             Assert.True(NavigationRepository.IsWithinLimits(A, 49, 11, 51, 9));
             Assert.False(NavigationRepository.IsWithinLimits(B, 49, 11, 51, 9.5));
@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J5_ApproachesAreThoseStartingAtTheRoutesLastPoint()
+        public void ApproachesAreThoseStartingAtTheRoutesLastPoint()
         {
             var (apt, rwy) = Frankfurt();
             var viaC = Procedure(apt, rwy, 30, "I25C", ESIDSTAR.SIDSTARType.Approach, ESIDSTARPart.TransitionType.ILSApproach, SP(C), SP(rwy, "G  M"));
@@ -71,7 +71,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J6_AtcRouteIsSplitWithoutSpeedLevelBlocksAndOuterDct()
+        public void AtcRouteIsSplitWithoutSpeedLevelBlocksAndOuterDct()
         {
             var route = new Route("ANEKI/N0450F350 Y163 NATOR/N0440F360IFR UN850 TRA DCT", "EDDF", "LSZH");
             Assert.Equal(new[] { "ANEKI", "Y163", "NATOR", "UN850", "TRA" }, route.SplitAtcRouteIntoRouteParts(route.AtcRoute));
@@ -80,7 +80,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J7_StarDistancesAndConnectionToTheApproach()
+        public void StarDistancesAndConnectionToTheApproach()
         {
             var (apt, rwy) = Frankfurt();
             var star = new SidStarWrapper(Procedure(apt, rwy, 20, "AAA1A", ESIDSTAR.SIDSTARType.SimpleArrival,
@@ -101,7 +101,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J7_SidPathEndsAtItsEnroutePointInTheLaterPart()
+        public void SidPathEndsAtItsEnroutePointInTheLaterPart()
         {
             var (apt, rwy) = Frankfurt();
             var sid = new ESIDSTAR(40, apt, "BBB1A", "BBB1A", (int)ESIDSTAR.SIDSTARType.MultiDeparture);
@@ -118,7 +118,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J8_EntitiesReadTheirStoredCodes()
+        public void EntitiesReadTheirStoredCodes()
         {
             var (apt, rwy) = Frankfurt();
             Assert.Equal(2.0, apt.MagneticVariation);
@@ -139,7 +139,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J8_ProcedurePointFlagsComeFromTheDescriptionCode()
+        public void ProcedurePointFlagsComeFromTheDescriptionCode()
         {
             var missedApproachPoint = SP(A, "G  M");
             Assert.True(missedApproachPoint.IsRunwayAsWaypoint);
@@ -156,7 +156,7 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
-        public void J8_GridMoraCellIndexAndShape()
+        public void GridMoraCellIndexAndShape()
         {
             var cell = new EGridMora(50, 8, "045");
             Assert.Equal(EGridMora.GetGridMoraIndexFromPosition(A.Position) - 2, cell.Index);

@@ -9,7 +9,7 @@ namespace SelnoTix.Tests.OverflightCost
     public class OverflightCostCalculatorTests
     {
         [Fact]
-        public void J1_J8_TwoFirSegmentsArePricedByTheirAuthoritiesFormulas()
+        public void TwoFirSegmentsArePricedByTheirAuthoritiesFormulas()
         {
             var refs = new Dictionary<string, Guid> { { "authorities", Guid.NewGuid() } };
             var calc = OfcTestData.Calculator(references: refs);
@@ -29,7 +29,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J1_SegmentWithoutAuthorityOrWithFailingFormulaFailsAloneWithZeroCost()
+        public void SegmentWithoutAuthorityOrWithFailingFormulaFailsAloneWithZeroCost()
         {
             var calc = OfcTestData.Calculator();
             var result = calc.Calculate(new[]
@@ -49,7 +49,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J2_TerminalChargeOfAnAirportUsesItsAirportAuthority()
+        public void TerminalChargeOfAnAirportUsesItsAirportAuthority()
         {
             var calc = OfcTestData.Calculator();
             var p = new TerminalChargeParameters("eddf");
@@ -64,7 +64,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J3_ParametersAreFoundByCodeOrByDefinitionAndUnit()
+        public void ParametersAreFoundByCodeOrByDefinitionAndUnit()
         {
             var calc = OfcTestData.Calculator();
             Assert.Equal("DISTANCE_KM", calc.FindParameter("DISTANCE", "km").Code);
@@ -74,7 +74,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J4_ContextRefusesASecondValueForTheSameQuantity()
+        public void ContextRefusesASecondValueForTheSameQuantity()
         {
             var calc = OfcTestData.Calculator();
             var result = calc.Calculate(OfcTestData.Segment(calc, "EDGG", ("DISTANCE_NM", 300), ("DISTANCE_KM", 555.6)));
@@ -84,7 +84,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J5_MissingValuesAreSpeculated()
+        public void MissingValuesAreSpeculated()
         {
             var calc = OfcTestData.Calculator();
             var result = calc.Calculate(new[]
@@ -100,7 +100,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J7_EachRunLogsItsRulePathAndCostUnderItsIds()
+        public void EachRunLogsItsRulePathAndCostUnderItsIds()
         {
             var calc = OfcTestData.Calculator();
             var lines = new List<string>();
@@ -122,7 +122,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J9_UnknownParameterThrowsWhenAskedTo()
+        public void UnknownParameterThrowsWhenAskedTo()
         {
             var repository = new SelnoTix.OverflightCost.XmlSource.XmlParameterRepository(OfcTestData.Source());
             Assert.Equal(Parameter.UNKNOWN, repository.GetParameter("WIND").Code);

@@ -11,7 +11,7 @@ namespace SelnoTix.Tests.OverflightCost
     public class DataSetSerializerTests
     {
         [Fact]
-        public void J1_J2_DataSetsTravelAsXmlDraftsAndBack()
+        public void DataSetsTravelAsXmlDraftsAndBack()
         {
             var serializer = new DefaultXmlDataSetSerializer();
             var firs = OfcTestData.Firs();
@@ -28,7 +28,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J3_SerializerIsRegisteredAsOneSingleton()
+        public void SerializerIsRegisteredAsOneSingleton()
         {
             var services = new ServiceCollection();
             services.AddDataSetSerializer(null);
@@ -62,7 +62,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public async Task J4_ApprovingADraftSetsItApprovedOnce()
+        public async Task ApprovingADraftSetsItApprovedOnce()
         {
             var storage = new Storage();
             var xml = new DefaultXmlDataSetSerializer().Serialize(DataSetTypes.FIRMapping, OfcTestData.Firs(), null);

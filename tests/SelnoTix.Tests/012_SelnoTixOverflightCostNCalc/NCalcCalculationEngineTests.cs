@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J1_FormulasCallCustomFunctionsWithTheirContext()
+        public void FormulasCallCustomFunctionsWithTheirContext()
         {
             var source = OfcTestData.Source(OfcTestData.Authorities("PerFirLetter([DISTANCE_NM] / 100) + Max([FIXED_CHARGES], 1)"));
             var calc = OfcTestData.Calculator(source, new[] { new PerFirLetter() });

@@ -12,7 +12,7 @@ namespace SelnoTix.Tests.OverflightCost
         static string NewPath() => Path.Combine(Path.GetTempPath(), "ofc013-" + Guid.NewGuid().ToString("N"), "tariff.zip");
 
         [Fact]
-        public void J1_J2_J3_PackageAssetsAreDecryptedAndRead()
+        public void PackageAssetsAreDecryptedAndRead()
         {
             var stamp = new DateTime(2026, 3, 1, 0, 0, 0, DateTimeKind.Utc);
             var package = PackageLoader.Load(OfcTestData.WritePackage(NewPath(), stamp), true);
@@ -25,7 +25,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J4_MissingAssetMakesThePackageInvalid()
+        public void MissingAssetMakesThePackageInvalid()
         {
             var path = OfcTestData.WritePackage(NewPath(), DateTime.UtcNow, "EXCHANGE_RATES");
             var package = PackageLoader.Load(path);

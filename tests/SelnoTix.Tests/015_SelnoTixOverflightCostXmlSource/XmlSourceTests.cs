@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.OverflightCost
     public class XmlSourceTests
     {
         [Fact]
-        public void J1_TheFiveDataFilesLoadIntoOneProvider()
+        public void TheFiveDataFilesLoadIntoOneProvider()
         {
             var dir = Path.Combine(Path.GetTempPath(), "ofc015-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
@@ -31,7 +31,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J2_AuthoritiesAreFoundByFirAirportAndCodeWithTheirRuleTree()
+        public void AuthoritiesAreFoundByFirAirportAndCodeWithTheirRuleTree()
         {
             var source = OfcTestData.Source();
             var repository = new XmlAuthorityRepository(source, source, source);
@@ -48,9 +48,9 @@ namespace SelnoTix.Tests.OverflightCost
             Assert.Null(repository.GetCountryByFIR("KZNY"));
         }
 
-        // J6: authorities written back to the XML schema keep their category.
+        // Authorities written back to the XML schema keep their category.
         [Fact]
-        public void J6_AuthoritiesWrittenBackKeepTheirCategory()
+        public void AuthoritiesWrittenBackKeepTheirCategory()
         {
             var converter = new DefaultXmlAuthorityConverter();
             var back = converter.FromAuthoritySet(converter.ToAuthoritySet(converter.FromAuthoritySet(OfcTestData.Authorities())));
@@ -58,7 +58,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J3_FirsAreFoundByCodeAndByAuthority()
+        public void FirsAreFoundByCodeAndByAuthority()
         {
             var repository = new XmlFIRRepository(OfcTestData.Source());
             Assert.True(repository.GetFIR("LFOO").IsOceanic);
@@ -69,7 +69,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J4_ParameterCatalogueTakesDefinitionsAndDefaults()
+        public void ParameterCatalogueTakesDefinitionsAndDefaults()
         {
             var repository = new XmlParameterRepository(OfcTestData.Source());
             var exempt = repository.GetParameter("EXEMPT");
@@ -87,7 +87,7 @@ namespace SelnoTix.Tests.OverflightCost
         }
 
         [Fact]
-        public void J5_UnitsConvertByTheirDefinedRates()
+        public void UnitsConvertByTheirDefinedRates()
         {
             var converter = new XmlConfigurationBasedValueConverter(OfcTestData.Source());
             Assert.Equal(185.2, converter.Convert("NM", "KM", 100), 6);

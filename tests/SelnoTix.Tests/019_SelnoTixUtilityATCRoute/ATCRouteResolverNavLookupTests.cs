@@ -13,7 +13,7 @@ namespace SelnoTix.Tests.ATCRoute
     public class ATCRouteResolverNavLookupTests
     {
         [Fact]
-        public void J1_J4_ResolvesTheRouteIntoPointsAndItsFixedText()
+        public void ResolvesTheRouteIntoPointsAndItsFixedText()
         {
             using (Nav2.Install())
             {
@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.ATCRoute
                 Assert.Contains("ANEKI UL975 TABUM", route.FixedATCroute);
                 Assert.Throws<ATCRouteException>(() => resolver.ResolveATCRoute("EDDF", "EDDM", "ANEKI XQZ99 TABUM"));
 
-                // J4: the SID and STAR are expanded into their points
+                // The SID and STAR are expanded into their points
                 var withProcedures = resolver.ResolveATCRoute("EDDF", "EDDM", "ANEK1A ANEKI UL975 TABUM MIQ1A",
                     new SidStarInfo { SidStrategey = SidStarStrategyType.Longest, StarStrategy = SidStarStrategyType.Longest });
                 var ids = withProcedures.Route.Select(p => p.Identifier).ToList();

@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.AtcRouteResolver
     public class RouteResolverNavLookupTests
     {
         [Fact]
-        public void J1_J2_ResolvesSidAirwayAndStarIntoTheirPoints()
+        public void ResolvesSidAirwayAndStarIntoTheirPoints()
         {
             var resolver = new RouteResolver(new NavLookup.NavLookupService(Nav2.ConnectionString));
             var result = Assert.IsType<ResolveSuccess>(resolver.ResolveAtcRoute("EDDF", "EDDM", "ANEK1A ANEKI UL975 TABUM MIQ1A",
@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.AtcRouteResolver
         }
 
         [Fact]
-        public void J1_AnUnknownAirportFails()
+        public void AnUnknownAirportFails()
         {
             var resolver = new RouteResolver(new NavLookup.NavLookupService(Nav2.ConnectionString));
             Assert.IsType<ResolveFailure>(resolver.ResolveAtcRoute("EDDF", "QQQQ", "ANEKI UL975 TABUM"));

@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.AutoFastrouting
         private static string Legs(IEnumerable<AutorouteSegment> path) =>
             string.Join(" ", path.Select(s => s.FromPoint.Identifier + "-" + s.ToPoint.Identifier));
 
-        // J1: the request becomes the engine's start data: airports from NAV2 (or from the request's
+        // The request becomes the engine's start data: airports from NAV2 (or from the request's
         // position), via points by id, FIRs to avoid, tracks by point id, the wind method.
         [Fact]
         public void RequestBecomesStartData()
@@ -77,7 +77,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal(new[] { "FFM", "MIQ" }, data.PACOTSSRSList.Single().SRSPoints.Select(p => p.ID));
         }
 
-        // J2: a search runs the engine, which reports its steps and the route it found.
+        // A search runs the engine, which reports its steps and the route it found.
         [Fact]
         public void AutoRouteRunsTheEngine()
         {
@@ -87,7 +87,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal("EDDM", run.Found.Single().Dest.Id);
         }
 
-        // J3: the shortest route leaves EDDF by its SID to ANEKI (not direct to a point nearby), goes on UL975 to
+        // The shortest route leaves EDDF by its SID to ANEKI (not direct to a point nearby), goes on UL975 to
         // FFM, follows route 1 to MIQ and ends at EDDM; the result carries its legs with their points and flight level.
         [Fact]
         public void ShortestRouteAndResult()
@@ -104,7 +104,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Null(generator.GetRouteGenerationResult("", "EDDF", "EDDM", route.FullPath));
         }
 
-        // J4: the ATC route names the points and airways of the standard route, not its number.
+        // The ATC route names the points and airways of the standard route, not its number.
         [Fact]
         public void AtcRouteOfTheShortestRoute()
         {
@@ -113,7 +113,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Null(generator.GetATCRouteFromRoute(null, NavigationDataHelper.Instance(Nav2.ConnectionString)));
         }
 
-        // J2 (rules): a via point is the only way out of EDDF; a via after which EDDM is out of reach gives no
+        // The search's rules: a via point is the only way out of EDDF; a via after which EDDM is out of reach gives no
         // route; a search to a waypoint runs to it (and on by EDDM's arrival route from TABUM).
         [Fact]
         public void ViaPointAndEndWaypoint()
@@ -137,7 +137,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal("EDDF-ANEKI ANEKI-TABUM TABUM-EDDM", Legs(generator.GetShortestRoute().FullPath));
         }
 
-        // J5: a service request converts to start data: a user-defined departure airport, via points by
+        // A service request converts to start data: a user-defined departure airport, via points by
         // identifier, FIRs to avoid, a user-defined start point; a request without a flight level fails.
         [Fact]
         public void ServiceRequestBecomesStartData()
@@ -175,7 +175,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal("Error initializing Departure Airport", Assert.Throws<Exception>(() => converter.ConvertToAutorouteStartData(Nav2.ConnectionString, request)).Message);
         }
 
-        // J6: tracks handed in later replace the start data's; debug settings reach the engine.
+        // Tracks handed in later replace the start data's; debug settings reach the engine.
         [Fact]
         public void TracksAndDebugOptions()
         {
@@ -190,7 +190,7 @@ namespace SelnoTix.Tests.AutoFastrouting
             Assert.Equal("FFM-MIQ", generator.DebugSegmentIdentifierMatch);
         }
 
-        // J7 and J1's errors: no NAV2 connection string; a leg without its points cannot become a route segment.
+        // Errors, also of the run's preparation: no NAV2 connection string; a leg without its points cannot become a route segment.
         [Fact]
         public void Errors()
         {

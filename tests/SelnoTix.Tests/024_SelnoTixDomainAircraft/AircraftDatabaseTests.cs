@@ -9,7 +9,7 @@ using Xunit;
 namespace SelnoTix.Tests.DomainAircraft
 {
     /// <summary>
-    /// J9: the database adapter as a program runs it: in a domain whose .config names the AircraftData
+    /// The database adapter as a program runs it: in a domain whose .config names the AircraftData
     /// connection (a database of the SQL Server stand-in with 024's schema), on rows the test inserts.
     /// </summary>
     public class AircraftDatabaseTests
@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.DomainAircraft
                 "@Id", id, "@Legacy", legacy, "@EntityData", entityData, "@Name", name, "@Directory", directory, "@Entity", entity);
         }
 
-        // J9: a legacy row gives an AC6 aircraft from EntityData; its file name and folder come from the row's columns.
+        // A legacy row gives an AC6 aircraft from EntityData; its file name and folder come from the row's columns.
         [Fact]
         public void LegacyRowGivesTheAC6AircraftWithTheRowsFileAndFolder()
         {
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal("EAC6Aircraft B737 OY-KAA 1,2,250 B737.ac6 /data/Assets", Run.Aircraft(1));
         }
 
-        // J9: any other row gives an aircraft entity from the entity column.
+        // Any other row gives an aircraft entity from the entity column.
         [Fact]
         public void OtherRowGivesTheAircraftEntity()
         {
@@ -40,7 +40,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal("EAircraft A320 OY-KAB 12.5", Run.Aircraft(2));
         }
 
-        // J9: an ID without a row gives no aircraft.
+        // An ID without a row gives no aircraft.
         [Fact]
         public void MissingRowGivesNoAircraft()
         {

@@ -39,7 +39,7 @@ namespace SelnoTix.Tests.DomainAircraft
             File.WriteAllBytes(Path.Combine(folder, fileName + ".ac6"), first.Concat(second).ToArray());
         }
 
-        // J1: the user's aircraft manager reads the AC6 files of the account's Assets folder.
+        // The user's aircraft manager reads the AC6 files of the account's Assets folder.
         [Fact]
         public void AircraftManagerReadsTheAccountsAC6Files()
         {
@@ -68,7 +68,7 @@ namespace SelnoTix.Tests.DomainAircraft
             }
         }
 
-        // J2: an aircraft is identified by its name; taxi fuel is the burn rate times the time.
+        // An aircraft is identified by its name; taxi fuel is the burn rate times the time.
         [Fact]
         public void AircraftIdentityAndTaxiFuel()
         {
@@ -81,7 +81,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Empty(aircraft.GetEtopsCertificates());
         }
 
-        // J3: the capacities of a structure are the sums over its tanks and compartments.
+        // The capacities of a structure are the sums over its tanks and compartments.
         [Fact]
         public void StructureCapacities()
         {
@@ -96,7 +96,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(900, specification.MaximumCargoCapacity().In<Kilogram>(), 6);
         }
 
-        // J4, J5, J6: a state of the aircraft takes fuel and passengers through its load
+        // A state of the aircraft takes fuel and passengers through its load
         // strategies; its weight is the sum of what it holds.
         [Fact]
         public void StateTakesFuelAndPassengers()
@@ -137,7 +137,7 @@ namespace SelnoTix.Tests.DomainAircraft
             return aircraft.CreateStateObject();
         }
 
-        // J5, J6: fuel added goes on top of what the tanks hold, in tank order; more than their room is refused.
+        // Fuel added goes on top of what the tanks hold, in tank order; more than their room is refused.
         [Fact]
         public void AddedFuelGoesOnTopOfTheTanksFuel()
         {
@@ -149,7 +149,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(10000, tanks.TotalFuelWeight().In<Kilogram>(), 0);
         }
 
-        // J5: ballast set again replaces the tanks' ballast; a tank that holds fuel is filled up to its capacity, and
+        // Ballast set again replaces the tanks' ballast; a tank that holds fuel is filled up to its capacity, and
         // only what does not fit is left over.
         [Fact]
         public void BallastSetAgainAndTankFillingReplaceWhatTheTanksHold()
@@ -166,7 +166,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(5000, first.CurrentFuelAmount.In<Kilogram>(), 0);
         }
 
-        // J5: a crew compartment takes a member for each of its roles, and all crew can be removed again.
+        // A crew compartment takes a member for each of its roles, and all crew can be removed again.
         [Fact]
         public void CrewCompartmentTakesAMemberForEachRoleAndIsEmptiedAgain()
         {
@@ -184,7 +184,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(0, crew.NumberOfCrew());
         }
 
-        // J5, J6: the best-CG strategy seats passengers of the default type in the adult loads the compartments
+        // The best-CG strategy seats passengers of the default type in the adult loads the compartments
         // start with, as the sequential one does; more than the free seats is refused.
         [Fact]
         public void BestCGStrategySeatsDefaultPassengers()
@@ -198,7 +198,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Equal(6, pax.TotalNumberOfPax());
         }
 
-        // J7: the CG envelope in a weight unit; at a weight, its middle is the best CG and its
+        // The CG envelope in a weight unit; at a weight, its middle is the best CG and its
         // width the room around it; a weight outside gives NaN.
         [Fact]
         public void EnvelopeGivesBestCGAndWidth()
@@ -219,7 +219,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.ThrowsAny<ASAircraftException>(() => new EAircraftEnvelope().GetEnvelopeShape(new Kilogram()));
         }
 
-        // J8: performance between two stored flight levels is interpolated; climb data also between
+        // Performance between two stored flight levels is interpolated; climb data also between
         // weights; a weight that is not stored is refused for other profiles.
         [Fact]
         public void PerformanceIsInterpolated()
@@ -241,7 +241,7 @@ namespace SelnoTix.Tests.DomainAircraft
             Assert.Throws<ASAircraftConstraintException>(() => descent.GetPerformanceData(weight, new ASISAPoint(new ASFeetFlightLevel(400), 0)));
         }
 
-        // J8: a point set written by the aircraft serializer and read back keeps its levels and deviations.
+        // A point set written by the aircraft serializer and read back keeps its levels and deviations.
         [Fact]
         public void ISAPointSetKeepsItsPointsWhenSerialized()
         {
@@ -259,7 +259,7 @@ namespace SelnoTix.Tests.DomainAircraft
             return new EDescendPerformance() { DescendFuel = ASMass.Create<Kilogram>(fuel), DescendTime = ASTime.Create<Minute>(minutes), DistanceCovered = ASLength.Create<NauticalMile>(miles) };
         }
 
-        // J10: aircraft errors carry their severity.
+        // Aircraft errors carry their severity.
         [Fact]
         public void AircraftErrors()
         {

@@ -14,10 +14,10 @@ namespace SelnoTix.Tests.Arinc633
     {
         private static readonly XNamespace Ns = MArinc633Adapter.Arinc633NameSpace;
 
-        // J1: the flight log of a calculated flight EDDF-EDDM as an ARINC 633 plan that the schema check accepts, with
+        // The flight log of a calculated flight EDDF-EDDM as an ARINC 633 plan that the schema check accepts, with
         // the schema's location on the root and no xsd namespace.
         [Fact]
-        public void J1_ACalculatedFlightAsArinc633()
+        public void ACalculatedFlightAsArinc633()
         {
             using (var installed = new InstalledFlight())
             {
@@ -40,9 +40,9 @@ namespace SelnoTix.Tests.Arinc633
             }
         }
 
-        // J3: a plan read back; a main log embedded as Base64 comes out as text in the code page it names.
+        // A plan read back; a main log embedded as Base64 comes out as text in the code page it names.
         [Fact]
-        public void J3_APlanIsReadWithItsMainLogDecoded()
+        public void APlanIsReadWithItsMainLogDecoded()
         {
             string mainLog = "@@ATC;FFM UL975 MIQ\r\n@@CAPT;Jørgen";
             string xml = "<FlightPlan xmlns=\"" + MArinc633Adapter.Arinc633NameSpace + "\" flightPlanId=\"FP7\"><FlightInfo aTCCallsign=\"SKY123\"/>" +
@@ -55,9 +55,9 @@ namespace SelnoTix.Tests.Arinc633
             Assert.Equal(mainLog, plan.Any.InnerText);
         }
 
-        // J3: a plan read back whose extra element is a container keeps the elements inside it.
+        // A plan read back whose extra element is a container keeps the elements inside it.
         [Fact]
-        public void J3_APlansExtraContainerKeepsItsElements()
+        public void APlansExtraContainerKeepsItsElements()
         {
             string xml = "<FlightPlan xmlns=\"" + MArinc633Adapter.Arinc633NameSpace + "\" flightPlanId=\"FP8\"><ASData><PPSVersion>8.0</PPSVersion></ASData></FlightPlan>";
 

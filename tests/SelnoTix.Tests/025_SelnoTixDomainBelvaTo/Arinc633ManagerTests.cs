@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.Arinc633
 {
     public class Arinc633ManagerTests
     {
-        // J4: the manager checks a plan against the ARINC 633 schema; an attribute the schema does not know, or a value
+        // The manager checks a plan against the ARINC 633 schema; an attribute the schema does not know, or a value
         // not of its type, fails it.
         [Fact]
         public void ValidateFlightPlanAcceptsAWrittenPlanAndRefusesAnUnknownElement()

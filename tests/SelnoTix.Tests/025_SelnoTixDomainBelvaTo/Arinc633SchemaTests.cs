@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.Arinc633
         private static WeightType Kilograms(float value) =>
             new WeightType { Value = new WeightTypeValue { unit = weightUnitType.kg, Text = new[] { value.ToString(System.Globalization.CultureInfo.InvariantCulture) } } };
 
-        // J5: the schema classes written and read as the adapters do it (057's XmlSerialization in the ARINC 633 namespace).
+        // The schema classes written and read as the adapters do it (057's XmlSerialization in the ARINC 633 namespace).
         [Fact]
         public void FlightPlanWritesAndReadsItsArinc633Elements()
         {

@@ -42,10 +42,10 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         };
 
-        // J2: the request of the flight EDDF FFM UL975 MIQ EDDM is answered with its airports (in their FIRs), waypoints
+        // The request of the flight EDDF FFM UL975 MIQ EDDM is answered with its airports (in their FIRs), waypoints
         // and the border of the FIRs asked for between them, in distance order.
         [Fact]
-        public void J2_RequestOfAFlightIsAnsweredWithItsBordersInRouteOrder()
+        public void RequestOfAFlightIsAnsweredWithItsBordersInRouteOrder()
         {
             using (var installed = new InstalledFlight())
             {
@@ -67,11 +67,11 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J2 to its end: the calculated flight EDDF MIQ EDDM (PPS calculation stand-in) gets its items in route order, from
+        // The calculation to its end: the calculated flight EDDF MIQ EDDM (PPS calculation stand-in) gets its items in route order, from
         // EDDF to EDDM, each with the time and level of the flight log's nav events at its distance; the border (10E) lies
         // before the first route point and takes its time from the departure in proportion to distance.
         [Fact]
-        public void J2_TheBordersOfACalculatedFlightGetTheTimesOfItsLog()
+        public void TheBordersOfACalculatedFlightGetTheTimesOfItsLog()
         {
             using (var installed = new InstalledFlight())
             {
@@ -92,9 +92,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J2 for a flight without a log: the service's answer gives no items.
+        // The calculation for a flight without a log: the service's answer gives no items.
         [Fact]
-        public void J2_AFlightWithoutLogGetsNoItems()
+        public void AFlightWithoutLogGetsNoItems()
         {
             using (var installed = new InstalledFlight())
             {
@@ -107,9 +107,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J2's error path: a flight the service can't place is refused with its fault, which the callback gets.
+        // The calculation's error path: a flight the service can't place is refused with its fault, which the callback gets.
         [Fact]
-        public void J2_ServiceFaultGoesToTheCallback()
+        public void ServiceFaultGoesToTheCallback()
         {
             using (var installed = new InstalledFlight())
             {
@@ -122,9 +122,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J1: no licence is granted here (offline, and refused online), so no account is licensed; nor is a missing one.
+        // No licence is granted here (offline, and refused online), so no account is licensed; nor is a missing one.
         [Fact]
-        public void J1_AnAccountWithoutLicenceIsNotLicensed()
+        public void AnAccountWithoutLicenceIsNotLicensed()
         {
             Assert.False(BorderIntersectionManager.IsLicensed(new EAccount { Name = "Nordic Air" }));
             Assert.False(BorderIntersectionManager.IsLicensed((global::ASInterfaces.UserInterfaces.IUser)null));

@@ -20,10 +20,10 @@ namespace SelnoTix.Tests.DomainBorderIntersection
     {
         private const string Header = "STS;TOA;FLTNR;FROM;TO;WEEKDAYS;DEPCOUNTRY;COUNTRY;DESTCOUNTRY;ENTRY;ATCROUTE;EXIT;PERMIT";
 
-        // J5: the rows become permits (lists upper-cased and split at spaces, the end date to the end of its day), a
+        // The rows become permits (lists upper-cased and split at spaces, the end date to the end of its day), a
         // missing file fails the adapter, and a change of the file reloads them.
         [Fact]
-        public void J5_PermitFileRowsBecomePermitsAndReloadOnChange()
+        public void PermitFileRowsBecomePermitsAndReloadOnChange()
         {
             using (var installation = new Installation())
             {
@@ -49,9 +49,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J5: the integrity check of the start compares the account's permit.csv with its column definition (permit.csc).
+        // The integrity check of the start compares the account's permit.csv with its column definition (permit.csc).
         [Fact]
-        public void J5_IntegrityCheckComparesThePermitFileWithItsDefinition()
+        public void IntegrityCheckComparesThePermitFileWithItsDefinition()
         {
             using (var installation = new Installation())
             {
@@ -66,11 +66,11 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J4: the user's permits manager gives the permits whose every criterion fits the flight (an empty criterion
+        // The user's permits manager gives the permits whose every criterion fits the flight (an empty criterion
         // always fits): aircraft type, STS of item 18, departure dates and weekday; the static STS list comes from
         // the XML file the program's setting names.
         [Fact]
-        public void J4_PermitsForAFlightAreThoseWhoseCriteriaAllFit()
+        public void PermitsForAFlightAreThoseWhoseCriteriaAllFit()
         {
             using (var installed = new InstalledFlight())
             {
@@ -92,9 +92,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J4: each manager reads the permits of its own user's account.
+        // Each manager reads the permits of its own user's account.
         [Fact]
-        public void J4_EachManagerReadsItsOwnAccountsPermits()
+        public void EachManagerReadsItsOwnAccountsPermits()
         {
             foreach (string permit in new[] { "FIRST", "SECOND" })
             {
@@ -106,9 +106,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             }
         }
 
-        // J6: the values of an item 18 key, split at spaces; no item gives none.
+        // The values of an item 18 key, split at spaces; no item gives none.
         [Fact]
-        public void J6_Item18ValuesOfAKeyAreSplitAtSpaces()
+        public void Item18ValuesOfAKeyAreSplitAtSpaces()
         {
             var item18 = new EFlightATCItem18();
             item18.Append("STS/HOSP MEDEVAC RMK/PERMIT AT-123");

@@ -14,10 +14,10 @@ namespace SelnoTix.Tests.DomainBorderIntersection
     [Collection(Installation.Collection)]
     public class TranslationTests
     {
-        // J3: the flight as the border service takes it (the translation of an answer needs the flight log's events: see README): aircraft, airports, level, the trimmed ATC route and, with no
+        // The flight as the border service takes it (the translation of an answer needs the flight log's events: see README): aircraft, airports, level, the trimmed ATC route and, with no
         // SID/STAR options of the flight, the longest SID/STAR; only a single-leg flight is taken.
         [Fact]
-        public void J3_FlightSpecificationBecomesTheServicesFlight()
+        public void FlightSpecificationBecomesTheServicesFlight()
         {
             using (var installed = new InstalledFlight())
             {
@@ -46,9 +46,9 @@ namespace SelnoTix.Tests.DomainBorderIntersection
 
         private static readonly DateTime Nav2Time = new DateTime(2024, 3, 1, 12, 0, 0);
 
-        // J7: the labels of a border: one-sided towards international airspace, an unnamed area as "Unknown".
+        // The labels of a border: one-sided towards international airspace, an unnamed area as "Unknown".
         [Fact]
-        public void J7_BorderLabelsNameBothSidesOrTheInternationalSide()
+        public void BorderLabelsNameBothSidesOrTheInternationalSide()
         {
             var germany = new NationalAirspace { Name = "Germany", CountryCode = "DE" };
             var austria = new NationalAirspace { Name = "", CountryCode = "AT" };
@@ -59,10 +59,10 @@ namespace SelnoTix.Tests.DomainBorderIntersection
             Assert.Equal("Germany - Unknown", BorderUtility.GetCountryNameIntersection(germany, austria));
         }
 
-        // J7: an item's EET shares the total time in proportion to distance; its level gives its elevation in metres
+        // An item's EET shares the total time in proportion to distance; its level gives its elevation in metres
         // and only a changed value is notified.
         [Fact]
-        public void J7_ItemTimesFollowDistanceAndLevelNotifiesChanges()
+        public void ItemTimesFollowDistanceAndLevelNotifiesChanges()
         {
             var item = new BorderIntersectionItem { DistanceFromStart = 300 };
             Assert.Equal(TimeSpan.FromMinutes(54), item.CalculateEET(TimeSpan.FromMinutes(30), 100, 1000, TimeSpan.FromHours(2)));

@@ -49,7 +49,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Directory.Delete(shared, true);
         }
 
-        // J2 (and 060's J2): a user's settings join the domain folders, the company's
+        // A user's settings (also through 060's configuration for a logged-in user) join the domain folders, the company's
         // CorporateSettings.xml and ppsstam.dat and the defaults; the configuration service cannot
         // be reached here (the token service is), so nothing comes from it.
         [Fact]
@@ -76,7 +76,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Null(settings.SettingsInstance(new EUser(8, new EUserName("FRA"), "x", account)));
         }
 
-        // J7: company settings are saved by division into the account's CorporateSettings.xml (the
+        // Company settings are saved by division into the account's CorporateSettings.xml (the
         // first change keeps a .bck of the file as it was) and read back by the division adapters.
         [Fact]
         public void CorporateSettingsDivisionsAreSavedAndReadBack()
@@ -98,7 +98,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal(1.25, new MCurrencySettingsAdapter(tree).GetSettings().EuroRate.In<Dollar>(), 6);
         }
 
-        // J8: the three printer layouts of ppsprt.pps, and written back by UpdateSettings.
+        // The three printer layouts of ppsprt.pps, and written back by UpdateSettings.
         [Fact]
         public void PrinterLayoutsAreReadAndWrittenBack()
         {
@@ -130,7 +130,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Contains("expected number of values", error.Message);
         }
 
-        // J10: rights come from the crew briefing user service; the modules' editing rights are the administrator's;
+        // Rights come from the crew briefing user service; the modules' editing rights are the administrator's;
         // a user it does not know gets none.
         [Fact]
         public void UserRightsComeFromTheCrewBriefingUserService()
@@ -145,7 +145,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Throws<ArgumentNullException>(() => MUserRightsManager.Instance.IsRight(null, "pw", EUserRightType.AdminRights));
         }
 
-        // J14: user names split after the account prefix; users are valid with a name part and an
+        // User names split after the account prefix; users are valid with a name part and an
         // account.
         [Fact]
         public void UserNamesAndUsers()

@@ -123,7 +123,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Directory.Delete(shared, true);
         }
 
-        // J1, J3, J4: the program starts the application with its factory; the settings manager is
+        // The program starts the application with its factory; the settings manager is
         // found, builds the domain settings from both registry trees, and a user saved through them
         // is in the settings built after the registry change.
         [Fact]
@@ -234,7 +234,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.Equal("FRAanna", settings.CurrentUser.UserNameString);
         }
 
-        // 060 J1 and J3: the configuration system needs an existing shared data path and the web
+        // 060's configuration setup: the configuration system needs an existing shared data path and the web
         // configurations address; an account's configuration borrows an installed user of it.
         [Fact]
         public void ConfigurationSetupNeedsTheSharedPathTheEndpointAndAnInstalledUser()
@@ -253,7 +253,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             Directory.CreateDirectory(shared);
         }
 
-        // J12: the account's CSV files are checked against the column headers (.csc) in the
+        // The account's CSV files are checked against the column headers (.csc) in the
         // program data's Configuration folder; a missing file needs repair.
         [Fact]
         public void AccountCsvFilesAreCheckedAgainstTheirColumnHeaders()
@@ -285,7 +285,7 @@ namespace SelnoTix.Tests.DomainConfigurations
             }
         }
 
-        // J11: the group download settings are written to and read from the program data's
+        // The group download settings are written to and read from the program data's
         // "Group Download" folder; a user's account downloads when "All" or its own entry lists it.
         [Fact]
         public void GroupDownloadSettingsAreSavedReadAndDecideTheDownload()

@@ -81,7 +81,7 @@ namespace SelnoTix.Tests.DocumentUpload
                 Thread.Sleep(100);
         }
 
-        // J2, J3: a local document is stored for the user's account; the quota counts it (no other test keeps a
+        // A local document is stored for the user's account; the quota counts it (no other test keeps a
         // NORDIC document).
         [Fact]
         public void LocalDocumentIsStoredAndCounted()
@@ -95,7 +95,7 @@ namespace SelnoTix.Tests.DocumentUpload
             Assert.Equal("Invalid username or password", Assert.Throws<Exception>(() => Manager.GetCustomerState("doc1", "wrong")).Message);
         }
 
-        // J3: a standard document goes in through the stored procedure, without file data.
+        // A standard document goes in through the stored procedure, without file data.
         [Fact]
         public void StandardDocumentGoesThroughTheProcedure()
         {
@@ -107,7 +107,7 @@ namespace SelnoTix.Tests.DocumentUpload
             Assert.Equal(0, Manager.GetCustomerState("doc2", "pw2").MaxMB);
         }
 
-        // J4: a generated PDF is attached to a flight log and removed again by its special type.
+        // A generated PDF is attached to a flight log and removed again by its special type.
         [Fact]
         public void FlightDocumentIsAttachedToItsFlightLog()
         {
@@ -120,7 +120,7 @@ namespace SelnoTix.Tests.DocumentUpload
             Assert.Equal("0", Count("FlightLogIdInt = 401"));
         }
 
-        // J5: recipients per upload type (airports named with their IATA code, only flights still to come), standard
+        // Recipients per upload type (airports named with their IATA code, only flights still to come), standard
         // documents in display order, and delete by guid only within the account.
         [Fact]
         public void RecipientsStandardDocumentsAndDelete()
@@ -143,7 +143,7 @@ namespace SelnoTix.Tests.DocumentUpload
             Assert.Equal("0", Count("GUID = @Guid", "@Guid", guid));
         }
 
-        // J1, J6, J7: the client uploads over the service contract to DocumentUploadService.svc, reads the quota,
+        // The client uploads over the service contract to DocumentUploadService.svc, reads the quota,
         // the recipients and deletes.
         [Fact]
         public void ClientUploadsThroughTheDocumentUploadService()
@@ -168,8 +168,8 @@ namespace SelnoTix.Tests.DocumentUpload
 
         }
 
-        // J9: the manager of the logged-in user turns an IATA code into the ICAO code of the newest NAV2 data set, and
-        // uploads a document for that airport (J6) whose viewer URL it then gives (J7).
+        // The manager of the logged-in user turns an IATA code into the ICAO code of the newest NAV2 data set, and
+        // uploads a document for that airport whose viewer URL it then gives.
         [Fact]
         public void ManagerLooksUpIcaoAndUploadsForTheAirport()
         {
@@ -196,7 +196,7 @@ namespace SelnoTix.Tests.DocumentUpload
             }
         }
 
-        // J11: airport recipients are checked as IATA (three letters) or ICAO codes; wildcards pass.
+        // Airport recipients are checked as IATA (three letters) or ICAO codes; wildcards pass.
         [Fact]
         public void AirportRecipientsAreCheckedCodes()
         {
@@ -215,7 +215,7 @@ namespace SelnoTix.Tests.DocumentUpload
     {
         static readonly EUser Pilot = new EUser(1, new EUserName("pilot1"), "secret1", null);
 
-        // J10: generated PDFs go to the flight (by its Gufi) through the PPS document upload service (the flight
+        // Generated PDFs go to the flight (by its Gufi) through the PPS document upload service (the flight
         // specification is 036's, not built yet); the account's document list then holds them.
         [Fact]
         public void GeneratedPdfsAreUploadedToTheFlight()
@@ -236,11 +236,11 @@ namespace SelnoTix.Tests.DocumentUpload
             Assert.Equal(new[] { "LoadSheet", "Document" }, stored.Select(r => r[2]));
             Assert.Equal("Loadsheet", stored[0][4]);
             Assert.StartsWith("2030-05-02T10:00:00", stored[0][7]);
-            // J7: the account's document list (a client made without the server address, which this list does not use)
+            // The account's document list (a client made without the server address, which this list does not use)
             Assert.Contains(new MDocumentUploadClientAdapter("pilot1", "secret1", true).GetUploadedDocuments(), d => d.Description == "Loadsheet" && d.Size == 5);
         }
 
-        // J8: auto documents are the local PDFs of the folder and the server's standard documents; upload types by id.
+        // Auto documents are the local PDFs of the folder and the server's standard documents; upload types by id.
         [Fact]
         public void AutoDocumentsAndUploadTypes()
         {

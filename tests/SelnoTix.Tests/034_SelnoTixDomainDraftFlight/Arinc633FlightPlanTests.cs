@@ -12,11 +12,11 @@ namespace SelnoTix.Tests.DraftFlight
     [Collection(Installation.Collection)]
     public class Arinc633FlightPlanTests
     {
-        // J3: a calculated flight is written as an ARINC 633 flight plan (025), valid by the schema that the programs
+        // A calculated flight is written as an ARINC 633 flight plan (025), valid by the schema that the programs
         // ship in their folder "PPS"; the schema is then copied beside it from the running program's folder, which is
         // the SDK's test host here, so the copy fails after the plan is written. Without a flight log nothing is written.
         [Fact]
-        public void J3_ACalculatedFlightIsSavedAsAnArinc633FlightPlan()
+        public void ACalculatedFlightIsSavedAsAnArinc633FlightPlan()
         {
             using (var installed = new InstalledFlight())
             {

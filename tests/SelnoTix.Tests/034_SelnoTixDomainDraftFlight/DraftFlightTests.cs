@@ -48,7 +48,7 @@ namespace SelnoTix.Tests.DraftFlight
         }
 
         [Fact]
-        public void J1_J2_J5_J6_DraftIsSavedLoadedBackAndListedAsRecent()
+        public void DraftIsSavedLoadedBackAndListedAsRecent()
         {
             var spec = new EFlightSpecification(installation.User, Guid.NewGuid());
             spec.ATCCallsign = "DLH123";
@@ -70,7 +70,7 @@ namespace SelnoTix.Tests.DraftFlight
         }
 
         [Fact]
-        public void J4_SharedDraftIsWrittenToTheOutboxWithItsAttachment()
+        public void SharedDraftIsWrittenToTheOutboxWithItsAttachment()
         {
             var path = Path.Combine(folder, "EDDF-EGLL.fplx");
             File.WriteAllText(path, "<draft/>");

@@ -19,7 +19,7 @@ namespace SelnoTix.Tests.DomainASFlight
     public class FlightCalculationTests
     {
         [Fact]
-        public void J4_TheFactorysCalculatorStartsThePPSProgramFromTheInstallationsPPSConsoleFolder()
+        public void TheFactorysCalculatorStartsThePPSProgramFromTheInstallationsPPSConsoleFolder()
         {
             using (var installed = new InstalledFlight())
             {
@@ -36,7 +36,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J7_TheFLTInputCarriesTheFlightAndTheSettingCodesAndIsSanitizedOfItsIds()
+        public void TheFLTInputCarriesTheFlightAndTheSettingCodesAndIsSanitizedOfItsIds()
         {
             using (var installed = new InstalledFlight())
             {
@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J7_InputWithoutAircraftIsRefusedBeforeTheMainChecks()
+        public void InputWithoutAircraftIsRefusedBeforeTheMainChecks()
         {
             using (var installed = new InstalledFlight())
             {
@@ -65,11 +65,11 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
-        // J11: with offloading off, the calculated flight keeps its log, and its fuel is recorded for the next offload
+        // With offloading off, the calculated flight keeps its log, and its fuel is recorded for the next offload
         // check; the payload path recalculates first, through the calculator adapter, which starts the PPS program from
         // the running program's folder: the test host's holds none, so it stops at the program start.
         [Fact]
-        public void J11_WithoutOffloadingTheCalculatedLogIsKept_AndThePayloadPathRecalculates()
+        public void WithoutOffloadingTheCalculatedLogIsKept_AndThePayloadPathRecalculates()
         {
             using (var installed = new InstalledFlight())
             {
@@ -90,7 +90,7 @@ namespace SelnoTix.Tests.DomainASFlight
 
 
         [Fact]
-        public void J6_AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()
+        public void AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()
         {
             using (var installed = new InstalledFlight())
             {
@@ -118,7 +118,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J6_AForcedCalculationGoesFirstAndAbortsTheModulesQueuedMainCalculations()
+        public void AForcedCalculationGoesFirstAndAbortsTheModulesQueuedMainCalculations()
         {
             using (var installed = new InstalledFlight())
             {

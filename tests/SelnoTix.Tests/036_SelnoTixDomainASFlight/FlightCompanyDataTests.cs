@@ -19,7 +19,7 @@ namespace SelnoTix.Tests.DomainASFlight
     public class FlightCompanyDataTests
     {
         [Fact]
-        public void J1_AFlightOfTheUserValidatesAndNamesItself()
+        public void AFlightOfTheUserValidatesAndNamesItself()
         {
             using (var installed = new InstalledFlight())
             {
@@ -40,7 +40,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J33_CallsignRowsMatchOnFlightNumberDayAndDeparture()
+        public void CallsignRowsMatchOnFlightNumberDayAndDeparture()
         {
             var rows = new[]
             {
@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J13_CallsignCsvReplacesTheFlightNumberPattern()
+        public void CallsignCsvReplacesTheFlightNumberPattern()
         {
             using (var installed = new InstalledFlight())
             {
@@ -66,7 +66,7 @@ namespace SelnoTix.Tests.DomainASFlight
     
 
         [Fact]
-        public void J14_StandardAlternatesComeFromTheDestinationsActiveRow()
+        public void StandardAlternatesComeFromTheDestinationsActiveRow()
         {
             using (var installed = new InstalledFlight())
             {
@@ -78,7 +78,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J15_TaxiRowsOfTheAirportsGiveTaxiOutAndIn()
+        public void TaxiRowsOfTheAirportsGiveTaxiOutAndIn()
         {
             using (var installed = new InstalledFlight())
             {
@@ -93,7 +93,7 @@ namespace SelnoTix.Tests.DomainASFlight
     
 
         [Fact]
-        public void J16_AircraftConfigurationOfTheTypeAndAirportsGivesTheDefaults()
+        public void AircraftConfigurationOfTheTypeAndAirportsGivesTheDefaults()
         {
             using (var installed = new InstalledFlight())
             {
@@ -111,7 +111,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
     
         [Fact]
-        public void J12_PreFillersCompleteTheFlightFromTheAccountsFiles()
+        public void PreFillersCompleteTheFlightFromTheAccountsFiles()
         {
             using (var installed = new InstalledFlight())
             {
@@ -128,7 +128,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J12_AFillerWhoseCompanyDataIsMissingIsReportedAndLeftOut()
+        public void AFillerWhoseCompanyDataIsMissingIsReportedAndLeftOut()
         {
             using (var installed = new InstalledFlight())
             {
@@ -142,11 +142,11 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
-        // J12 (after the calculation, as 110's auto-dispatch asks for them): the route filler checks the flight's
+        // After the calculation, as 110's auto-dispatch asks for them, the route filler checks the flight's
         // routes against the MEL's maximum flight level, and the CSV data filler writes the flight's FMS upload choice
         // into the main log.
         [Fact]
-        public void J12_TheRouteFillerChecksTheRoutesAgainstTheMel_AndTheCSVDataFillerSetsTheFMSFlag()
+        public void TheRouteFillerChecksTheRoutesAgainstTheMel_AndTheCSVDataFillerSetsTheFMSFlag()
         {
             using (var installed = new InstalledFlight())
             {
@@ -175,7 +175,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J17_AnActiveMelItemOfTheTailLimitsTheFlightLevel()
+        public void AnActiveMelItemOfTheTailLimitsTheFlightLevel()
         {
             using (var installed = new InstalledFlight())
             {
@@ -191,9 +191,9 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
-        // J17: of two active items of the tail, the stricter (lower) take-off and landing mass limits apply.
+        // Of two active items of the tail, the stricter (lower) take-off and landing mass limits apply.
         [Fact]
-        public void J17_TwoActiveMelItemsGiveTheLowerMassLimits()
+        public void TwoActiveMelItemsGiveTheLowerMassLimits()
         {
             using (var installed = new InstalledFlight())
             {
@@ -210,7 +210,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J18_StandardViaAndNotViaPointsOfTheCityPair()
+        public void StandardViaAndNotViaPointsOfTheCityPair()
         {
             using (var installed = new InstalledFlight())
             {
@@ -222,7 +222,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J33_RowsEndingOnTheDepartureDayMatchALaterDepartureThatDay()
+        public void RowsEndingOnTheDepartureDayMatchALaterDepartureThatDay()
         {
             using (var installed = new InstalledFlight())
             {
@@ -238,7 +238,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J21_ALevelAboveTheCruiseTableGivesItsTopLevel()
+        public void ALevelAboveTheCruiseTableGivesItsTopLevel()
         {
             using (var installed = new InstalledFlight())
             {

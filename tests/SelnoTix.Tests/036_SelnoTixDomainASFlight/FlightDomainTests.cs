@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.DomainASFlight
             "@@ENDWINERRORWARNING\r\n@@STARTROUTE\r\nDVR UL9 KONAN\r\n@@ENDROUTE\r\nTRIP **FUEL*** LBS \r\n<\\MAINLOG>\r\n";
 
         [Fact]
-        public void J32_FlightRulesFileTheLevelAsTheirRulesAsk()
+        public void FlightRulesFileTheLevelAsTheirRulesAsk()
         {
             var ifr = new EInstrumentalFlightRules();
             Assert.Equal("F350", ifr.FormatFlightLevel(new ASFeetFlightLevel(350)));
@@ -34,7 +34,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J25_MainLogStarAndAtAtCodesAreReplaced()
+        public void MainLogStarAndAtAtCodesAreReplaced()
         {
             var helper = new SelnoTix.Domain.ASFlight.MainLogDataHelper.MainLogDataHelper();
             string withFuel = helper.ReplaceStarCodeWithValue(MainLog, "**FUEL***", "7500", 9, true, out MainLogDataHelperWorkLog starLog);
@@ -47,7 +47,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J8_MainLogValuesAndSectionsAreParsed()
+        public void MainLogValuesAndSectionsAreParsed()
         {
             var parser = new MMainLogStringParser(MainLog);
             Assert.True(parser.ParseGuid(out Guid guid));
@@ -64,14 +64,14 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J21_EvenLevelsFollowTheTrackAndTheDepartureFir()
+        public void EvenLevelsFollowTheTrackAndTheDepartureFir()
         {
             Assert.True(MFlightLevelCalculator.UseEvenFlightLevel(300, 0, "LPPC"));
             Assert.False(MFlightLevelCalculator.UseEvenFlightLevel(120, 0, "LPPC"));
         }
 
         [Fact]
-        public void J30_LocalTimeAddsZoneAndDaylightOffsets()
+        public void LocalTimeAddsZoneAndDaylightOffsets()
         {
             var localTime = new LocalTime { TimezoneOffsetInSeconds = "3600", DaylightSavingsOffset = "3600" };
             Assert.Equal("14:00", localTime.GetLocalTimeString(new DateTime(2026, 6, 1, 12, 0, 0, DateTimeKind.Utc)));
@@ -79,7 +79,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J13_AnItem18WithTheDashPrefixKeepsItsValuesAndPrefixInItsClone()
+        public void AnItem18WithTheDashPrefixKeepsItsValuesAndPrefixInItsClone()
         {
             var item18 = new SelnoTix.Domain.ASFlight.Entity.FlightATCItem18.EFlightATCItem18();
             item18.Append("-DOF/240301 RMK/TCAS");
@@ -88,7 +88,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J8_AMainLogWithoutFltSectionKeepsNumberedCodes_AndFltListsKeepTheirSeparators()
+        public void AMainLogWithoutFltSectionKeepsNumberedCodes_AndFltListsKeepTheirSeparators()
         {
             var log = new SelnoTix.Domain.ASFlight.Entity.PPSEXE.MainLog("<MAINLOG>\r\nFLIGHT LOG\r\n@@DISTALT1 1\r\n<\\MAINLOG>\r\n");
             Assert.Null(log.STARTFLT);
@@ -97,7 +97,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J2_TheFuelPackageTotalsItsParts_AndANewTripFuelKeepsTheTotal()
+        public void TheFuelPackageTotalsItsParts_AndANewTripFuelKeepsTheTotal()
         {
             var fuel = new SelnoTix.Domain.ASFlight.Entity.ECalculatedFuelPackage(false, false)
             {
@@ -110,7 +110,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J25_ACodeOnTheLastLineIsReplaced_AndAnOrphanLeavesLongerCodesWhole()
+        public void ACodeOnTheLastLineIsReplaced_AndAnOrphanLeavesLongerCodesWhole()
         {
             var helper = new SelnoTix.Domain.ASFlight.MainLogDataHelper.MainLogDataHelper();
             Assert.Equal("FLIGHT LOG\n@@SIGNEDBY JD" + Environment.NewLine,
@@ -122,7 +122,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J8_ALogRowShorterThanItsFieldsIsRefused()
+        public void ALogRowShorterThanItsFieldsIsRefused()
         {
             // the 40 fields of the row shown in FFlightLogElementData, one short of the 41 that it reads
             Assert.False(FFlightLogElementData.TryParse("007470;5800246;75.96337;429.531;75.96337390;2972;3691;5615;-395;1332;TULSA VOR;GBR;;;;;;;;;;;;;;;235;286;-23129;-23020;71;-393;  ;363;404;354;   0;  0;  0;", out var element));

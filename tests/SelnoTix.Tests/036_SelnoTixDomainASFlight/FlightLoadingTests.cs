@@ -15,7 +15,7 @@ namespace SelnoTix.Tests.DomainASFlight
     public class FlightLoadingTests
     {
         [Fact]
-        public void J3_AnFltFileBecomesAFlightOfTheAccount()
+        public void AnFltFileBecomesAFlightOfTheAccount()
         {
             using (var installed = new InstalledFlight())
             {
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.DomainASFlight
     
 
         [Fact]
-        public void J29_TheLicenceCheckOfAFlightRefusesAnUnlicensedUser()
+        public void TheLicenceCheckOfAFlightRefusesAnUnlicensedUser()
         {
             using (var installed = new InstalledFlight())
             {
@@ -47,7 +47,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J3_AnFltFileWithATooShortDepartureTimeIsRefusedWithTheTimeError()
+        public void AnFltFileWithATooShortDepartureTimeIsRefusedWithTheTimeError()
         {
             using (var installed = new InstalledFlight())
             {

@@ -9,13 +9,13 @@ using Xunit;
 namespace SelnoTix.Tests.DomainASFlight
 {
     /// <summary>
-    /// The dispatched flights of a location as MFlightManager hands them out (J31).
+    /// The dispatched flights of a location as MFlightManager hands them out.
     /// </summary>
     [Collection(Installation.Collection)]
     public class FlightRepositoryTests
     {
         [Fact]
-        public void J31_ALocationGivesTheFlightsStoredAtItsAddress_ASequenceAComposite()
+        public void ALocationGivesTheFlightsStoredAtItsAddress_ASequenceAComposite()
         {
             string localData = Environment.GetEnvironmentVariable("XDG_DATA_HOME");
             // the flights' directory is in the user's local profile: kept in a temporary folder here

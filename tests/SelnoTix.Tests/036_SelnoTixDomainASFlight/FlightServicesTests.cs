@@ -14,7 +14,7 @@ namespace SelnoTix.Tests.DomainASFlight
     public class FlightServicesTests
     {
         [Fact]
-        public void J19_TheRunwaysOfTheFlightsAirportsComeFromTheRunwayService()
+        public void TheRunwaysOfTheFlightsAirportsComeFromTheRunwayService()
         {
             using (var installed = new InstalledFlight())
             {
@@ -30,7 +30,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
     
         [Fact]
-        public void J20_J28_ACustomRouteIsCalculatedAndItsWaypointsGetARiskAssessment()
+        public void ACustomRouteIsCalculatedAndItsWaypointsGetARiskAssessment()
         {
             using (var installed = new InstalledFlight())
             {
@@ -57,7 +57,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J22_TheNetworkManagerValidatesTheFlightItIsSent()
+        public void TheNetworkManagerValidatesTheFlightItIsSent()
         {
             using (var installed = new InstalledFlight())
             {
@@ -82,7 +82,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J23_TheCalculatedFlightIsWrittenAsAnICAOFlightPlan()
+        public void TheCalculatedFlightIsWrittenAsAnICAOFlightPlan()
         {
             using (var installed = new InstalledFlight())
             {
@@ -100,7 +100,7 @@ namespace SelnoTix.Tests.DomainASFlight
         // a flight that starts under visual rules (Z) files VFR as its level, also with a forced filing unit and no
         // ATC level from its calculation
         [Fact]
-        public void J23_AVfrThenIfrFlightFilesVfrAsItsLevel()
+        public void AVfrThenIfrFlightFilesVfrAsItsLevel()
         {
             using (var installed = new InstalledFlight())
             {
@@ -116,7 +116,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J27_ACruiseBelowTheGridMoraOfItsCellIsWarned()
+        public void ACruiseBelowTheGridMoraOfItsCellIsWarned()
         {
             using (var installed = new InstalledFlight())
             {

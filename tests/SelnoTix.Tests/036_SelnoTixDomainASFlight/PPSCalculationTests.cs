@@ -18,7 +18,7 @@ namespace SelnoTix.Tests.DomainASFlight
     {
 
         [Fact]
-        public void J5_TheLaunchedProgramAnswersItsAliveCheck()
+        public void TheLaunchedProgramAnswersItsAliveCheck()
         {
             using (var installed = new InstalledFlight())
             using (var process = new FPPSProcess(EFlightCalculationType.Main))
@@ -39,7 +39,7 @@ namespace SelnoTix.Tests.DomainASFlight
     
 
         [Fact]
-        public void J8_J2_J9_TheCalculatedOutputBecomesAFlightLogAndItsSequence()
+        public void TheCalculatedOutputBecomesAFlightLogAndItsSequence()
         {
             using (var installed = new InstalledFlight())
             {
@@ -51,7 +51,7 @@ namespace SelnoTix.Tests.DomainASFlight
                 // about 166 NM along the points at 450 kt
                 Assert.InRange(flightLog.FlightDestinationTime.In<SelnoTix.Utility.ASUnits.Time.Minute>(), 21, 23);
 
-                // J9: the destination sequence file (version PPS 11, the default major version of the app setting
+                // The destination sequence file (version PPS 11, the default major version of the app setting
                 // ppsConsoleMajorVersion, which the test host does not set) gets its parser by content and version, and
                 // the flight log takes its sequence: nav events, the landing state and the flight path along the points
                 Assert.NotEmpty(flightLog.NavEvents);
@@ -61,9 +61,9 @@ namespace SelnoTix.Tests.DomainASFlight
         }
     
 
-        // J24: the PDF flight log of a calculated flight is the printed log of its main log (the log's PDF specification)
+        // The PDF flight log of a calculated flight is the printed log of its main log (the log's PDF specification)
         [Fact]
-        public void J24_ThePDFFlightLogOfACalculatedFlightPrintsItsMainLog()
+        public void ThePDFFlightLogOfACalculatedFlightPrintsItsMainLog()
         {
             using (var installed = new InstalledFlight())
             {
@@ -75,10 +75,10 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
-        // J26: the single-engine glide ranges of a calculated flight: the adequate airports within glide range of the
+        // The single-engine glide ranges of a calculated flight: the adequate airports within glide range of the
         // route, from the flight log's nav events
         [Fact]
-        public void J26_TheSingleEngineOpsOfACalculatedFlightFindTheAirportsInGlideRange()
+        public void TheSingleEngineOpsOfACalculatedFlightFindTheAirportsInGlideRange()
         {
             using (var installed = new InstalledFlight())
             {
@@ -99,7 +99,7 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
         [Fact]
-        public void J10_ADraftEstimateTakesTheDistanceAtCruiseSpeed()
+        public void ADraftEstimateTakesTheDistanceAtCruiseSpeed()
         {
             using (var installed = new InstalledFlight())
             {
@@ -112,9 +112,9 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
-        // J2: the landing mass is the mass at landing, not at on-block after the taxi-in
+        // The landing mass is the mass at landing, not at on-block after the taxi-in
         [Fact]
-        public void J2_TheLandingMassOfACalculatedFlightIsNotItsOnBlockMass()
+        public void TheLandingMassOfACalculatedFlightIsNotItsOnBlockMass()
         {
             using (var installed = new InstalledFlight())
             {

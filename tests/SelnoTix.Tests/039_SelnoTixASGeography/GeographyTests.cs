@@ -55,7 +55,6 @@ namespace SelnoTix.Tests.ASGeography
 
         static ASPoint Geo(double lat, double lon) => new ASPoint(new ASSphereCoord2D(lat, lon));
 
-        // J1
         [Fact]
         public void ApplicationResolvesOneGISManager()
         {
@@ -63,7 +62,7 @@ namespace SelnoTix.Tests.ASGeography
                 Assert.Same(Manager(), EApplication.GenericInstance.ResolveManager(typeof(IMGISManager)));
         }
 
-        // J2: territories are read once and again on a forced update.
+        // Territories are read once and again on a forced update.
         [Fact]
         public void TerritoriesAreCachedUntilAForcedUpdate()
         {
@@ -79,7 +78,7 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J3, J5: the kind of country follows its type and, for a geo unit, its admin and sovereign metadata.
+        // The kind of country follows its type and, for a geo unit, its admin and sovereign metadata.
         [Fact]
         public void CountriesTakeTheirKindAndTerritory()
         {
@@ -97,7 +96,6 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J4
         [Fact]
         public void EconomicZoneBelongsToItsCountry()
         {
@@ -110,7 +108,7 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J6, J7: a point is located in its country; a leg from Denmark into Sweden crosses their border at 13E, where
+        // A point is located in its country; a leg from Denmark into Sweden crosses their border at 13E, where
         // each country's crossing names its neighbour too.
         [Fact]
         public void PointsAndBorderCrossings()
@@ -128,7 +126,7 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J8: the route engine's calculators: countries crossed by a leg, and the territory of a point (the
+        // The route engine's calculators: countries crossed by a leg, and the territory of a point (the
         // international one outside all land).
         [Fact]
         public void CalculatorsForTheRouteEngine()
@@ -146,7 +144,7 @@ namespace SelnoTix.Tests.ASGeography
             }
         }
 
-        // J9: metadata to XML and back; a lone quote is doubled, and a key is taken once only.
+        // Metadata to XML and back; a lone quote is doubled, and a key is taken once only.
         [Fact]
         public void MetaDataMapRoundTrip()
         {

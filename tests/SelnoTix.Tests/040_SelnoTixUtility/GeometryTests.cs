@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.Geometry
     {
         static ASPoint Geo(double lat, double lon) => new ASPoint(new ASSphereCoord2D(lat, lon));
 
-        [Fact] // J1
+        [Fact]
         public void SphereCoordinateSplitsIntoHemisphereDegreesAndMinutes()
         {
             var c = new ASSphereCoord2D(50.5, -8.75);
@@ -33,7 +33,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(13.0, new ASCoord2D<double>(0, 0).CalcDistanceTo(new ASCoord3D<double>(3, 4, 12)), 9);
         }
 
-        [Fact] // J2
+        [Fact]
         public void AnglesAddInRadiansAndConvertWithRevolutions()
         {
             Assert.True(ASAngle.Angle090 + ASAngle.Angle090 == ASAngle.AnglePi);
@@ -41,7 +41,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(-130.8, ASAngle.ConvertRadian2Degree(4, true), 1);
         }
 
-        [Fact] // J3
+        [Fact]
         public void PointFromWktReadsLongitudeThenLatitude()
         {
             ASPoint p = ASPoint.FromWKT("8.5 50.25");
@@ -51,7 +51,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.False(new ASPoint(3, 4).IsCloseTo(new ASPoint(0, 0), 4.9));
         }
 
-        [Fact] // J4
+        [Fact]
         public void GreatCircleArcsMeetPolewardOfTheRhumbLine()
         {
             // The arc between 10N 10W and 10N 10E bulges north: it crosses the prime meridian at
@@ -65,7 +65,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(10.151, arc.CalculateIntermediatePoint(0.5).SpherePos2D.Latitude, 3);
         }
 
-        [Fact] // J4 arc shape
+        [Fact] // arc shape
         public void GreatCircleArcShapeMeasuresAndCrossesOnTheSphere()
         {
             var arc = new SelnoTix.Utility.ASGeometry.Shapes.Curve_shapes.ASGreatCircleArc(new ASSphereCoord2D(10, -10), new ASSphereCoord2D(10, 10));
@@ -76,7 +76,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(2189.8, arc.Length / 1000, 1); // 19.693° of arc on the mean earth radius
         }
 
-        [Fact] // J4 planar
+        [Fact] // planar
         public void PlanarSegmentsCrossAtTheirParametricIntersection()
         {
             var a = new ASSegment(new ASPoint(0, 0), new ASPoint(2, 2));
@@ -87,7 +87,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(a.IsLeftOf(new ASPoint(0, 1)) != a.IsLeftOf(new ASPoint(1, 0)));
         }
 
-        [Fact] // J4 distance
+        [Fact] // distance
         public void ParallelSegmentsLieTheirSeparationApart()
         {
             var a = new ASSegment(new ASPoint(0, 0), new ASPoint(4, 0));
@@ -95,7 +95,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(3.0, a.ComputeDistance(new ASSegment(new ASPoint(0, 3), new ASPoint(4, 3)), false), 9);
         }
 
-        [Fact] // J5
+        [Fact]
         public void PolylineSplitsIntoLinesAndFindsItsCentre()
         {
             var line = new ASPolyline(new[] { new ASPoint(0, 0), new ASPoint(4, 0), new ASPoint(4, 0), new ASPoint(4, 4) });
@@ -107,7 +107,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(line.Intersects(new ASSegment(new ASPoint(2, -1), new ASPoint(2, 1))));
         }
 
-        [Fact] // J6
+        [Fact]
         public void MultiPolygonFromWktTellsInsideFromOutside()
         {
             ASSurfaceSet set = ASSurfaceSet.FromWKT("MULTIPOLYGON (((0 0, 10 0, 10 10, 0 10, 0 0)), ((20 20, 30 20, 30 30, 20 30, 20 20)))");
@@ -117,7 +117,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.False(set.IsInside(Geo(15, 15)));
         }
 
-        [Fact] // J6 border crossings
+        [Fact] // border crossings
         public void SegmentLeavingAPolygonCrossesItsBorderOnce()
         {
             ASSurface square = ASSurface.FromWKT("POLYGON ((0 0, 10 0, 10 10, 0 10, 0 0))");
@@ -127,7 +127,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(5.019, p.SpherePos2D.Latitude, 3); // great circle between 5N 5E and 5N 15E
         }
 
-        [Fact] // J7
+        [Fact]
         public void BoundingBoxAcrossTheDateLineHoldsPointsOnBothSides()
         {
             var box = new ASBoundingBox(new ASSphereCoord2D(10, 170), new ASSphereCoord2D(20, -170));
@@ -138,7 +138,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(box.Intersects(new ASBoundingBox(new ASSphereCoord2D(12, 175), new ASSphereCoord2D(18, 178))));
         }
 
-        [Fact] // J8
+        [Fact]
         public void GeographyLineStringImportsAsPolyline()
         {
             var geo = SqlGeography.Parse(new SqlString("LINESTRING (8 50, 9 51, 10 52)"));
@@ -150,7 +150,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.IsType<ASSegment>(Assert.Single(ASPolyline.FromGeography(two)));
         }
 
-        [Fact] // J10
+        [Fact]
         public void LineOverTheDateLineCrosses180AndOneOverGreenwichDoesNot()
         {
             Assert.True(CrossingCalculator.IsGreatCircleLineCrossing180(new ASSphereCoord2D(0, 170), new ASSphereCoord2D(10, -170)));
@@ -160,7 +160,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.False(GeoUtils.IsCrossing180MeridianLine(new ASPolyline(new[] { Geo(0, 10), Geo(5, 20) })));
         }
 
-        [Fact] // J11
+        [Fact]
         public void CoordinatesAreWrittenIcaoAndUserNavStyle()
         {
             Assert.Equal("5030N00845E", new ASSphereCoord2D(50.5, 8.75).ToIcaoString());
@@ -171,7 +171,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal("N51° 49' 23\" W00° 21' 14\"", c.ToDMSString());
         }
 
-        [Fact] // J12
+        [Fact]
         public void ConvexHullOfASquareWithInnerPointsIsTheSquare()
         {
             var set = new ASPositionSet();
@@ -183,7 +183,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.DoesNotContain(hull.Boundary.PointSet, p => p.Pos2D.X == 2 && p.Pos2D.Y == 2);
         }
 
-        [Fact] // J12 repeated point
+        [Fact] // repeated point
         public void HullSkipsARepeatedPoint()
         {
             var set = new ASPositionSet();
@@ -193,7 +193,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Equal(16.0, set.ComputeConvexHull.ComputeArea, 9);
         }
 
-        [Fact] // J13
+        [Fact]
         public void TileCollectionAddsEnumeratesAndRemovesPositions()
         {
             var tiles = new TileCollection<ASPosition>(100);
@@ -212,7 +212,7 @@ namespace SelnoTix.Tests.Geometry
             Assert.Empty(tiles);
         }
 
-        [Fact] // J14
+        [Fact]
         public void FlatCourseAndDistanceBetweenTwoVectors()
         {
             Assert.Equal(90.0, AS2DCourseCalculator.CalculateCourse(new ASVector2(0, 0), new ASVector2(0, 10)), 6);

@@ -41,7 +41,7 @@ namespace SelnoTix.Tests.DomainASNAV
                 "END OF PART TWO OF TWO PARTS)");
         }
 
-        // J2, J3: the parts of a message give one publication: validity and levels from the first
+        // The parts of a message give one publication: validity and levels from the first
         // header, the tracks of all parts with their points and levels.
         [Fact]
         public void WestboundMessageGivesOnePublication()
@@ -67,7 +67,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Equal(new[] { "EUR RTS WEST NIL", "NAR N464C N470C" }, tracks[0].ConnectingRouteDefinitions.Select(c => c.Definition));
         }
 
-        // J2: the year comes from the parser's date, also across the turn of the year; a text
+        // The year comes from the parser's date, also across the turn of the year; a text
         // without a NAT message is refused.
         [Fact]
         public void EastboundYearAndRefusal()
@@ -81,7 +81,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Throws<Exception>(() => new MEastboundNATTrackParser(DateTime.UtcNow).ParseFileContent("no tracks today"));
         }
 
-        // J1: the manager reads the current messages of both directions from the weather data
+        // The manager reads the current messages of both directions from the weather data
         // folder's NAT folder.
         [Fact]
         public void ManagerReadsTheCurrentMessages()

@@ -35,7 +35,7 @@ namespace SelnoTix.Tests.DomainASNAV
             return new SelnoTix.Domain.ASNAV.ERADFLLimit() { Id = id, DepList = dep, DestList = dest, Flightlevel = new ASFeetFlightLevel(level), Description = "Limit " + id + "\nChange: new in this edition" };
         }
 
-        // J4: the lowest limit whose departure and destination lists name the airports, their
+        // The lowest limit whose departure and destination lists name the airports, their
         // one- or two-letter prefixes, their FIRs or ALL.
         [Fact]
         public void LowestApplicableRADLimit()
@@ -57,7 +57,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Equal(3, repository.GetAllRADFLLimit().Count);
         }
 
-        // J5: navaids are kept by number and found by code.
+        // Navaids are kept by number and found by code.
         [Fact]
         public void NavaidSetByNumberAndCode()
         {
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Empty(set.GetByName("XYZ"));
         }
 
-        // J6: the full route is the start path joined to the route path, whose first leg is left
+        // The full route is the start path joined to the route path, whose first leg is left
         // out where the start path ends at its beginning; reading it changes neither path.
         [Fact]
         public void AutorouteFullPathJoinsStartAndRoute()
@@ -101,7 +101,7 @@ namespace SelnoTix.Tests.DomainASNAV
             return procedure;
         }
 
-        // J7: the longest way through a SID ends at its farthest end point, through a STAR it
+        // The longest way through a SID ends at its farthest end point, through a STAR it
         // starts at its farthest start point; the other kind of procedure is refused.
         [Fact]
         public void LongestSIDAndSTAR()
@@ -119,7 +119,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Throws<Exception>(() => sid.GetLongestSTAR());
         }
 
-        // J8: coordinate-named pseudo waypoints are replaced by the ICAO position of the one point
+        // Coordinate-named pseudo waypoints are replaced by the ICAO position of the one point
         // of that name; speed/level blocks and line breaks are not taken for them.
         [Fact]
         public void PseudoWaypointsBecomeIcaoPositions()
@@ -132,7 +132,7 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Equal(string.Empty, helper.ReplacePseudoWaypoints(null));
         }
 
-        // J9: a data set's legacy name.
+        // A data set's legacy name.
         [Fact]
         public void LegacyDataSetName()
         {

@@ -32,11 +32,11 @@ namespace SelnoTix.Tests.RaimPrediction
         private static EAircraftRaimSettings Receiver(string algorithm) =>
             new EAircraftRaimSettings { AircraftName = "FBO450", Receiver = "145_146", Algorithm = algorithm, BaroAided = true };
 
-        // J1, J2, J3: the account's provider (DW International) gives the manager its adapter, one manager per user; the
+        // The account's provider (DW International) gives the manager its adapter, one manager per user; the
         // RAIM module licence (072's check, which refuses here) keeps prediction off, so the request is answered with
         // nothing and no flight data is read or sent.
         [Fact]
-        public void J1_J2_J3_TheAccountsProviderIsTaken_AndTheLicenceKeepsThePredictionOff()
+        public void TheAccountsProviderIsTaken_AndTheLicenceKeepsThePredictionOff()
         {
             using (var installed = Install())
             {
@@ -48,10 +48,10 @@ namespace SelnoTix.Tests.RaimPrediction
             }
         }
 
-        // J4: the request that would be sent for a calculated flight: the account's provider login, receiver and
+        // The request that would be sent for a calculated flight: the account's provider login, receiver and
         // algorithm, the destination route from the departure airport, and the airports with their times and RNP.
         [Fact]
-        public void J4_TheRequestOfACalculatedFlight()
+        public void TheRequestOfACalculatedFlight()
         {
             using (var installed = Install())
             {
@@ -89,9 +89,9 @@ namespace SelnoTix.Tests.RaimPrediction
             }
         }
 
-        // J5: the Volpe provider is not written.
+        // The Volpe provider is not written.
         [Fact]
-        public void J5_TheVolpeProviderIsNotAvailable()
+        public void TheVolpeProviderIsNotAvailable()
         {
             var adapter = new MRaimPredictionAdapterVolpe(null, null);
             Assert.Throws<NotImplementedException>(() => adapter.GetRaimPrediction(null));

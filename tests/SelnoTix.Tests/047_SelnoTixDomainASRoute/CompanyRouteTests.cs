@@ -15,7 +15,7 @@ namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
     /// The company route file PPSRoute.pps of a route folder, written and read through the
-    /// repository as the route editor does (J8), and its rotating backups (J9).
+    /// repository as the route editor does, and its rotating backups.
     /// </summary>
     [Collection(Installation.Collection)]
     public class CompanyRouteTests
@@ -76,7 +76,7 @@ namespace SelnoTix.Tests.DomainASRoute
 namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
-    /// The route editor's lock file PPSRoute.lock in the account's shared folder (J10).
+    /// The route editor's lock file PPSRoute.lock in the account's shared folder.
     /// </summary>
     [Collection(Installation.Collection)]
     public class CompanyRoutesEditorLockTests

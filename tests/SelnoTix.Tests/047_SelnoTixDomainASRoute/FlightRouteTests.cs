@@ -19,8 +19,8 @@ using static SelnoTix.Tests.DomainASRoute.RouteManagerTests;
 namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
-    /// Flight routes made by the controller that the route layer creates for a flight (J12, J13), the route entity
-    /// (J16) and the SID/STAR specification helpers (J18). Procedures (J13, J14) take their extra distances from 036's
+    /// Flight routes made by the controller that the route layer creates for a flight, the route entity
+    /// and the SID/STAR specification helpers. Procedures take their extra distances from 036's
     /// manager, which reads the account's flight plan data set.
     /// </summary>
     [Collection(Installation.Collection)]
@@ -31,7 +31,7 @@ namespace SelnoTix.Tests.DomainASRoute
             FlightRouteHelperLocator.Helper = new FlightRouteHelper();
         }
 
-        // J12, J13: the controller makes plain, custom, company, PDP and RCF routes from an ATC string and keeps its
+        // The controller makes plain, custom, company, PDP and RCF routes from an ATC string and keeps its
         // items.
         [Fact]
         public void ControllerMakesRoutesOfEachKind()
@@ -60,7 +60,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J13, J14: between airports with procedures, the controller lists the SID and STAR of NAV2 (less those the
+        // Between airports with procedures, the controller lists the SID and STAR of NAV2 (less those the
         // account does not use), finds them in the route text, and takes the SID out and back in.
         [Fact]
         public void ControllerFindsAndChangesTheRoutesProcedures()
@@ -94,7 +94,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J18: where a SID of NAV2 ends and where a STAR begins.
+        // Where a SID of NAV2 ends and where a STAR begins.
         [Fact]
         public void SidEndsAndStarBeginsAtTheirPoints()
         {
@@ -108,7 +108,7 @@ namespace SelnoTix.Tests.DomainASRoute
             Assert.Throws<Exception>(() => star.DoesSIDEndInPoint("TABUM"));
         }
 
-        // J14 (112's STAR selection): the paths of an airport's STAR by its identifier, for the runway given.
+        // 112's STAR selection: the paths of an airport's STAR by its identifier, for the runway given.
         [Fact]
         public void ConverterGivesTheStarsPathsForTheRunway()
         {
@@ -121,7 +121,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J16: route messages grouped by type, distance order, and the STAY item of item 18.
+        // Route messages grouped by type, distance order, and the STAY item of item 18.
         [Fact]
         public void RouteEntityKeepsMessagesAndOrdersByDistance()
         {
@@ -155,7 +155,7 @@ namespace SelnoTix.Tests.DomainASRoute
             Assert.Equal("", new EStay { StayNumber = 2, Information = " " }.GetFullSTAYItem18Code());
         }
 
-        // J18: a flight's SID/STAR options and its runways make the calculation specification; without options the
+        // A flight's SID/STAR options and its runways make the calculation specification; without options the
         // defaults stay.
         [Fact]
         public void CalculationSpecificationTakesTheFlightsOptionsAndRunways()

@@ -23,9 +23,9 @@ using Xunit;
 namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
-    /// The route manager of a user as the application resolves it (J1), its route sources: company routes of the
-    /// account's PPSRoute.pps (J2), standard routes of NAV2 (J3), recently filed AMEXSY routes (J5), US preferred
-    /// routes (J6) and the optimized route of a crew-briefing flight (J7), from the back-end stand-in. The flight rules
+    /// The route manager of a user as the application resolves it, its route sources: company routes of the
+    /// account's PPSRoute.pps, standard routes of NAV2, recently filed AMEXSY routes, US preferred
+    /// routes and the optimized route of a crew-briefing flight, from the back-end stand-in. The flight rules
     /// and the flight specification are 036's (not built yet): mocks stand for them.
     /// </summary>
     [Collection(Installation.Collection)]
@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.DomainASRoute
             return Assert.IsType<MRouteManager>(ASConfiguration.EApplication.UserInstance(installation.User).RouteManager);
         }
 
-        // J1, J2, J17: the user's route manager reads the company routes of the city pair; "Y" gives them all, an FMS id
+        // The user's route manager reads the company routes of the city pair; "Y" gives them all, an FMS id
         // only its route.
         [Fact]
         public void CompanyRoutesOfTheCityPairBecomeFlightRoutes()
@@ -90,7 +90,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J11: a route saved by the route editor is validated against NAV2; a valid one (here into the STAR MIQ1A, no
+        // A route saved by the route editor is validated against NAV2; a valid one (here into the STAR MIQ1A, no
         // runway given) takes the cycle and its distance, an invalid one its error, and a route that was valid and now
         // fails is marked so.
         [Fact]
@@ -151,7 +151,7 @@ namespace SelnoTix.Tests.DomainASRoute
                 (field.GetValue(CompanyRoutesEditorManager.Instance) as System.Collections.IDictionary)?.Clear();
         }
 
-        // J3: standard routes are the airport-to-airport SRS routes of the newest valid NAV2 data set.
+        // Standard routes are the airport-to-airport SRS routes of the newest valid NAV2 data set.
         [Fact]
         public void StandardRoutesComeFromNav2()
         {
@@ -164,7 +164,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J4: the route generation service's routes of the city pair, at most the number asked, at the requested level;
+        // The route generation service's routes of the city pair, at most the number asked, at the requested level;
         // a reply that names an error becomes the route layer's CFMU validation error.
         [Fact]
         public void CfmuRoutesComeFromTheRouteGenerationService()
@@ -186,7 +186,7 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
-        // J5, J6, J7: recently filed, US preferred and optimized routes from the back-end stand-in.
+        // Recently filed, US preferred and optimized routes from the back-end stand-in.
         [Fact]
         public void SuggestedRoutesComeFromTheServices()
         {

@@ -6,8 +6,8 @@ using Xunit;
 namespace SelnoTix.Tests.DomainASRoute
 {
     /// <summary>
-    /// ATC route strings through the helper that the shell registers (J15), and a company route
-    /// line read by the legacy record (J19).
+    /// ATC route strings through the helper that the shell registers, and a company route
+    /// line read by the legacy record.
     /// </summary>
     public class RouteTextTests
     {

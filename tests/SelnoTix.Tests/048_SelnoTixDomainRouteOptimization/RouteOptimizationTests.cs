@@ -30,7 +30,6 @@ namespace SelnoTix.Tests.RouteOptimization
 
         static string Stored(string sql, int id) => Run.Query(sql, id);
 
-        // J1
         [Fact]
         public void RouteChallengesAreTheOpenRoutesWithTheirTrigger()
         {
@@ -40,7 +39,6 @@ namespace SelnoTix.Tests.RouteOptimization
             Assert.DoesNotContain(Run.Challenges(), c => c.StartsWith("102 "));
         }
 
-        // J2
         [Fact]
         public void SaveResultStoresRouteAndKPIValuesTogether()
         {
@@ -61,7 +59,6 @@ namespace SelnoTix.Tests.RouteOptimization
             Assert.Equal("3", run.Query("SELECT IFNULL(ATCRoute, '') || StatusId FROM FlightLogOptimizedRoute WHERE Id = @Id", 202));
         }
 
-        // J3
         [Fact]
         public void MarkChangesTheStatusOfOneRoute()
         {
@@ -75,7 +72,6 @@ namespace SelnoTix.Tests.RouteOptimization
             Assert.Throws<ArgumentOutOfRangeException>(() => Run.Mark("Closed", 0));
         }
 
-        // J4
         [Fact]
         public void AvoidFIRsAreThoseOfTheAccountsCityPair()
         {
@@ -85,7 +81,7 @@ namespace SelnoTix.Tests.RouteOptimization
             Assert.Throws<ArgumentOutOfRangeException>(() => Run.AvoidFIRs("", "EKCH", "RJTT"));
         }
 
-        // J5 up to the refusal: with no licence granted (offline here, refused online) the account is not licensed.
+        // The licence check up to the refusal: with no licence granted (offline here, refused online) the account is not licensed.
         [Fact]
         public void AccountWithoutLicenceIsNotLicensed()
         {
@@ -93,7 +89,6 @@ namespace SelnoTix.Tests.RouteOptimization
             Assert.False(MRouteOptimizationManager.Instance.IsLicensed(null));
         }
 
-        // J6
         [Fact]
         public void KPIValueTakesTheDefinitionsType()
         {

@@ -76,7 +76,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J1, J2, J7: the shell's user managers make the manager; the licence check (072) refuses the account,
+        // The shell's user managers make the manager; the licence check (072) refuses the account,
         // so no provider's generator is made and every provider query says no.
         [Fact]
         public void ManagerOfAnUnlicensedAccountHasNoProvider()
@@ -99,7 +99,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J3, J6: the GarneRix generator keeps the licence check in force and calculates nothing for the account.
+        // The GarneRix generator keeps the licence check in force and calculates nothing for the account.
         [Fact]
         public void GarneRixGeneratorRefusesAnUnlicensedAccount()
         {
@@ -112,14 +112,14 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
                 Assert.Null(generator.CalculateTLRRunwayAnalysis(Request(installed, flight, RunwayAnalysisFlightPhase.Landing)));
                 Assert.Null(generator.GetReport(Request(installed, flight, RunwayAnalysisFlightPhase.Landing)));
                 Assert.Equal("", generator.CalculateRunwayAnalysis(Request(installed, flight, RunwayAnalysisFlightPhase.Null)).ErrorText);
-                // J6: the airports of the navigation data
+                // The airports of the navigation data
                 Assert.True(generator.IsAirportAvailable("EDDF"));
                 Assert.False(generator.IsAirportAvailable("ZZZZ"));
                 Assert.False(generator.IsAirportAvailable(" "));
             }
         }
 
-        // J3: takeoff, landing and both go to the service, which queues the flight with its airports.
+        // Takeoff, landing and both go to the service, which queues the flight with its airports.
         [Fact]
         public void CalculationsAreQueuedForTheFlight()
         {
@@ -139,7 +139,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J3, J5, J6: errors come back as the result's text, an empty airport list; nothing is thrown.
+        // Errors come back as the result's text, an empty airport list; nothing is thrown.
         [Fact]
         public void UnreachableServiceGivesErrorText()
         {
@@ -157,7 +157,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J4, J5, J6: once the results are stored, the report, the polled result and the status carry them.
+        // Once the results are stored, the report, the polled result and the status carry them.
         [Fact]
         public void StoredResultsComeBackAsTakeoffAndLandingLimits()
         {
@@ -187,7 +187,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J5 (APG): the data service's report of the flight's departure; its integration stays refused.
+        // APG: the data service's report of the flight's departure; its integration stays refused.
         [Fact]
         public void APGReportOfTheDeparture()
         {
@@ -211,7 +211,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J9: the UI wrapper's request carries the flight, its times and the weather; the limits come back as masses.
+        // The UI wrapper's request carries the flight, its times and the weather; the limits come back as masses.
         [Fact]
         public void RequestForTheGarneRixUI()
         {
@@ -241,7 +241,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J9: of several limits the smaller stands; any unit but kilograms and tonnes is pounds.
+        // Of several limits the smaller stands; any unit but kilograms and tonnes is pounds.
         [Fact]
         public void WeightsFromTheGarneRixUI()
         {
@@ -254,7 +254,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             Assert.Throws<ArgumentNullException>(() => OpenGarneRixUITranslator.GetMass(null));
         }
 
-        // J10: the integrator signs in for the account at the address of the program's settings; a new proxy signs
+        // The integrator signs in for the account at the address of the program's settings; a new proxy signs
         // in anew; the service's refusal of the account's name is the authentication failure.
         [Fact]
         public void APGProxySignsInForTheAccount()
@@ -311,7 +311,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J11: without APG's performance data of the tail there are no flaps and no contamination options.
+        // Without APG's performance data of the tail there are no flaps and no contamination options.
         [Fact]
         public void AircraftWithoutAPGDataHasNoFlaps()
         {
@@ -326,7 +326,7 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             }
         }
 
-        // J12: a job takes only plausible weather of the request; the wind is read from "direction/speed".
+        // A job takes only plausible weather of the request; the wind is read from "direction/speed".
         [Fact]
         public void JobTakesPlausibleWeather()
         {
@@ -346,7 +346,6 @@ namespace SelnoTix.Tests.DomainASRWAnalysis
             Assert.Equal(0, new EAirportMetCondition { WindString = "/x" }.WindSpeed);
         }
 
-        // J13
         [Fact]
         public void FQDNStartsWithTheHostName()
         {

@@ -26,7 +26,7 @@ namespace SelnoTix.Tests.ServiceDtos
             }
         }
 
-        // J1: the draft flight is written to a file and read back as 034's save/load commands do.
+        // The draft flight is written to a file and read back as 034's save/load commands do.
         [Fact]
         public void DraftFlightIsSavedToAFileAndLoadedBack()
         {
@@ -60,7 +60,6 @@ namespace SelnoTix.Tests.ServiceDtos
             finally { File.Delete(path); }
         }
 
-        // J2
         [Fact]
         public void FlightSpecificationCrossesTheWireUnderItsContractName()
         {
@@ -88,7 +87,7 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal("K0082", spec.GetATCSpeed());
         }
 
-        // J3: ICAO item 10 codes are read into the equipment DTOs and written back.
+        // ICAO item 10 codes are read into the equipment DTOs and written back.
         [Fact]
         public void AircraftEquipmentCodesAreReadAndWrittenBack()
         {
@@ -116,7 +115,6 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Throws<ArgumentException>(() => new EDTOPerformanceBasedNavigationCapabilities("A1B"));
         }
 
-        // J4
         [Fact]
         public void FlightLogWithItsWaypointsRoundTrips()
         {
@@ -140,7 +138,6 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal(TimeSpan.FromMinutes(12), loaded.FlightTimes.TaxiTime.AsTimeSpan());
         }
 
-        // J5
         [Fact]
         public void LoadsCrewAndUserRoundTrip()
         {
@@ -165,7 +162,7 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal("ABC", loaded.User.Account.AccountICAO);
         }
 
-        // J6: weights go to and from 055's mass type with their unit.
+        // Weights go to and from 055's mass type with their unit.
         [Fact]
         public void WeightsConvertToAndFromTheMassUnits()
         {
@@ -181,7 +178,6 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal(TimeSpan.MinValue, new EDTOTime { Value = 1, Unit = (TimeUnit)99 }.AsTimeSpan());
         }
 
-        // J7
         [Fact]
         public void DraftStatusesHaveTheirTexts()
         {
@@ -190,7 +186,6 @@ namespace SelnoTix.Tests.ServiceDtos
             Assert.Equal("Permit missing", DTOFlightDraft.GetDraftFlightStatusAsString(DraftFlightStatus.PermitMissing));
         }
 
-        // J8
         [Fact]
         public void EscapeRoutingContractDescribesItsFourOperations()
         {
@@ -201,7 +196,6 @@ namespace SelnoTix.Tests.ServiceDtos
                 contract.Operations.Select(o => o.Name).OrderBy(n => n));
         }
 
-        // J9
         [Fact]
         public void DriftDownRequestAndResponseRoundTrip()
         {

@@ -7,7 +7,7 @@ namespace SelnoTix.Tests.UIUtilities
 {
     public class AirportPickerTests
     {
-        // J1: an airport's NOTAM is fetched once through its delegate, on opening, and announced as "Notam".
+        // An airport's NOTAM is fetched once through its delegate, on opening, and announced as "Notam".
         [Fact]
         public void TheNotamIsFetchedWhenAsked()
         {
@@ -27,7 +27,7 @@ namespace SelnoTix.Tests.UIUtilities
             Assert.Contains("Notam", raised);
         }
 
-        // J1: a failed fetch still ends the update (the picker waits for "Notam"), with no NOTAM.
+        // A failed fetch still ends the update (the picker waits for "Notam"), with no NOTAM.
         [Fact]
         public void AFailedNotamFetchStillEndsTheUpdate()
         {

@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.UIUtilities
 {
     public class CompositeCollectionTests
     {
-        // J18: the composite lists its sources in the order they were added and passes their changes on; a removed
+        // The composite lists its sources in the order they were added and passes their changes on; a removed
         // source is no longer listed nor heard.
         [Fact]
         public void SourcesAreListedInOrderAndTheirChangesPassedOn()

@@ -12,7 +12,7 @@ namespace SelnoTix.Tests.UIUtilities
 {
     public class DisplayItemTests
     {
-        // J2: a runway's procedures and its no-use list are read through their delegates in the background, then announced.
+        // A runway's procedures and its no-use list are read through their delegates in the background, then announced.
         [Fact]
         public void RunwayProceduresAreLoadedInTheBackground()
         {
@@ -30,7 +30,7 @@ namespace SelnoTix.Tests.UIUtilities
             Assert.Same(noUse, runway.NoUseProcedureList);
         }
 
-        // J16: a route point is listed with its identifier and its position in degrees, minutes and seconds.
+        // A route point is listed with its identifier and its position in degrees, minutes and seconds.
         [Fact]
         public void RoutePointsShowTheirPosition()
         {

@@ -6,7 +6,7 @@ namespace SelnoTix.Tests.UIUtilities
 {
     public class InFlightWaypointTests
     {
-        // J15: a typed decision point is a coordinate in decimal degrees; out of range or no number is refused.
+        // A typed decision point is a coordinate in decimal degrees; out of range or no number is refused.
         [Fact]
         public void ATypedCoordinateMustBeInRange()
         {
@@ -27,7 +27,7 @@ namespace SelnoTix.Tests.UIUtilities
             Assert.Null(dialog.GetCoordinate());
         }
 
-        // J15: in waypoint mode a NAV point must be chosen.
+        // In waypoint mode a NAV point must be chosen.
         [Fact]
         public void WaypointModeNeedsAChosenPoint()
         {

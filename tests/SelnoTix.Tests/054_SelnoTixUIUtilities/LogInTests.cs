@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.UIUtilities
     [Collection(Installation.Collection)]
     public class LogInTests
     {
-        // J8: an installed user with the right password is logged in; a wrong password or a name too short to hold an account prefix is refused.
+        // An installed user with the right password is logged in; a wrong password or a name too short to hold an account prefix is refused.
         [Fact]
         public void TheInstalledUserLogsInWithItsPassword()
         {

@@ -5,7 +5,7 @@ namespace SelnoTix.Tests.UIUtilities
 {
     public class OtherInfoTests
     {
-        // J6: a selected Item 18 entry reads "indicator/value"; the copy kept for Cancel does not follow later edits.
+        // A selected Item 18 entry reads "indicator/value"; the copy kept for Cancel does not follow later edits.
         [Fact]
         public void SelectedItemsGiveTheirTextAndCopiesStayApart()
         {

@@ -15,7 +15,6 @@ namespace SelnoTix.Tests.Units
 {
     public class AviationAndUnitSystemTests
     {
-        // J7
         [Fact]
         public void DistanceOverTimeGivesKnotsFeetPerMinuteAndMach()
         {
@@ -48,7 +47,6 @@ namespace SelnoTix.Tests.Units
             Assert.Equal(0.0, ((ASLength)null).InNauticalMiles());
         }
 
-        // J8
         [Fact]
         public void UnitSystemsOfferTheirUnitTypes()
         {

@@ -12,7 +12,7 @@ namespace SelnoTix.Tests.Units
 {
     public class MeasurementTests
     {
-        // J1: text -> registered unit -> measurement -> converted value.
+        // Text -> registered unit -> measurement -> converted value.
         [Fact]
         public void ParsesTextThroughTheUnitRegistryAndConverts()
         {
@@ -69,7 +69,7 @@ namespace SelnoTix.Tests.Units
             Assert.Equal(2, (ASLength.Create<Meter>(6) / ASLength.Create<Meter>(3)).BaseValue);
         }
 
-        // J9: the error texts come from the embedded TextResources.
+        // The error texts come from the embedded TextResources.
         [Fact]
         public void ErrorPathsCarryTheResourceTexts()
         {

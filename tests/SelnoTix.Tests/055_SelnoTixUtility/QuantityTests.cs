@@ -11,7 +11,6 @@ namespace SelnoTix.Tests.Units
 {
     public class QuantityTests
     {
-        // J2
         [Fact]
         public void LengthsConvertAndAddInMetres()
         {
@@ -26,7 +25,6 @@ namespace SelnoTix.Tests.Units
             Assert.Throws<DivideByZeroException>(() => sum / 0);
         }
 
-        // J3
         [Fact]
         public void MassesConvertAndCompareInPounds()
         {
@@ -38,7 +36,6 @@ namespace SelnoTix.Tests.Units
             Assert.True((ASMass.Create<Kilogram>(5) - null).IsZero());
         }
 
-        // J4
         [Fact]
         public void FlightLevelsParseAndGiveAltitudes()
         {
@@ -81,7 +78,6 @@ namespace SelnoTix.Tests.Units
             Assert.StartsWith("Illegal flight level", error.Message);
         }
 
-        // J5
         [Fact]
         public void IsaPointsCompareByLevelAndDeviation()
         {
@@ -94,7 +90,6 @@ namespace SelnoTix.Tests.Units
             Assert.NotEqual(point, new ASISAPoint(null, 10));
         }
 
-        // J6
         [Fact]
         public void TemperaturesAndTimesCombineInTheirBaseUnits()
         {

@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
     [Collection(Installation.Collection)]
     public class FlightScheduleLoaderTests
     {
-        // J4: a scheduled flight becomes a flight specification of the user: STA before STD moves to the
+        // A scheduled flight becomes a flight specification of the user: STA before STD moves to the
         // next day, the airports come from the NAV data set; an unknown airport ends it with the airports
         // error, an aircraft the user does not have ends it at the aircraft.
         [Fact]
@@ -62,7 +62,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             }
         }
 
-        // J5: the unattended upload's manager set: its managers are the user's, the default aircraft
+        // The unattended upload's manager set: its managers are the user's, the default aircraft
         // configuration one for a user's upload.
         [Fact]
         public void AutoUploadManagerSetServesTheUser()

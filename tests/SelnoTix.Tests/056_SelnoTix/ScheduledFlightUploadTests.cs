@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             if (Directory.Exists(shared)) Directory.Delete(shared, true);
         }
 
-        // J1: the scheduled-flight source takes the account's flights (the old service: the feature
+        // The scheduled-flight source takes the account's flights (the old service: the feature
         // setting is off by default) with the crew briefing's data beside them.
         [Fact]
         public void ScheduledFlightsAreListedWithTheirCrewBriefing()
@@ -73,7 +73,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             Assert.True(flights.Items.Zip(flights.Items.Skip(1), (a, b) => a.Std >= b.Std).All(x => x));
         }
 
-        // J2: the new service's record and the crew briefing's plan become one flight; its next-leg
+        // The new service's record and the crew briefing's plan become one flight; its next-leg
         // line carries the schedule's date, times and airports.
         [Fact]
         public void ScheduleAndCrewBriefingAreMergedPerFlight()
@@ -89,7 +89,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             Assert.Equal(line.Take(33).Append("120"), flight.NextLegFLTData.Split(';').Take(34));
         }
 
-        // J3: of the flights, those inside the upload window go for calculation: a new one, or one
+        // Of the flights, those inside the upload window go for calculation: a new one, or one
         // whose aircraft changed since the crew briefing's calculation; one beyond it waits.
         [Fact]
         public void FlightsReadyForUploadAreChosen()
@@ -106,7 +106,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             Assert.Equal(CalculationState.NothingToDo, late.CalculationOfFlight);
         }
 
-        // J8: a flight skipped for want of an aircraft is mailed, through the crew-briefing service,
+        // A flight skipped for want of an aircraft is mailed, through the crew-briefing service,
         // to the address that the account's email.txt gives for that type, from its sender address.
         [Fact]
         public void SkippedFlightIsMailedToTheAccountsAddress()

@@ -25,7 +25,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             Directory.Delete(root, true);
         }
 
-        // J6: the folders come from HKLM ServerStrings; a customer's UploadSettings.xml gives its parser
+        // The folders come from HKLM ServerStrings; a customer's UploadSettings.xml gives its parser
         // and input files, is read again once it changed, and must name the customer of its folder.
         [Fact]
         public void CustomerUploadSettingsAreReadFromItsFolder()
@@ -60,7 +60,7 @@ namespace SelnoTix.Tests.UploadScheduleFlight
             }
         }
 
-        // J7: an import definition's rule tree picks the parser by type and cleans a field's value by
+        // An import definition's rule tree picks the parser by type and cleans a field's value by
         // its extract, remove, replace, insert and trim rules in that order.
         [Fact]
         public void ImportRulesCleanFieldValues()

@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
     {
         private static readonly clsAPT Eddf = new clsAPT(new clsPosition(50.03, 8.57), "EDDF"), Eddb = new clsAPT(new clsPosition(52.36, 13.5), "EDDB");
 
-        // J6: Fastrouting's request becomes the wrapper input, the wind method kept.
+        // Fastrouting's request becomes the wrapper input, the wind method kept.
         [Fact]
         public void RequestBecomesWrapperInput()
         {
@@ -36,7 +36,7 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
             Assert.Equal("Data Source=127.0.0.1", input.NavDataConnectionString);
         }
 
-        // J6: a found route becomes the wrapper route and back a Fastrouting route, which starts with a
+        // A found route becomes the wrapper route and back a Fastrouting route, which starts with a
         // direct leg from the departure airport.
         [Fact]
         public void FoundRouteRoundTrip()
@@ -63,7 +63,7 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
             Assert.Equal(Engine.ASType.NAT, back.RouteSegments[2].Type);
         }
 
-        // J6: a route that failed carries only its error text.
+        // A route that failed carries only its error text.
         [Fact]
         public void FailedRouteKeepsOnlyItsError()
         {
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.AutoFastroutingWrapper
             Assert.Null(wrapped.RouteSegments);
         }
 
-        // J6: only a point the user picked carries its identifier and position to the wrapper.
+        // Only a point the user picked carries its identifier and position to the wrapper.
         [Fact]
         public void StartItemsOfUserPoints()
         {

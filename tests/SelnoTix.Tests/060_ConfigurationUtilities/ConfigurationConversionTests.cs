@@ -16,7 +16,7 @@ namespace SelnoTix.Tests.ConfigurationHelpers
 {
     public class ConfigurationConversionTests
     {
-        // J6: the configuration service's groups become the planner's settings entities.
+        // The configuration service's groups become the planner's settings entities.
         [Fact]
         public void SettingsGroupsBecomeDomainSettings()
         {
@@ -33,7 +33,7 @@ namespace SelnoTix.Tests.ConfigurationHelpers
             Assert.Null(FuelPriceSettingsConverter.ConvertSettings(null));
         }
 
-        // J5: enums go over by member name, every value the web configuration can hold among them; a value without a
+        // Enums go over by member name, every value the web configuration can hold among them; a value without a
         // case gets the fallback.
         [Fact]
         public void EnumsGoOverByNameWithAFallback()
@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.ConfigurationHelpers
     [Collection("WebServiceFactories")]
     public class MapSettingsTests
     {
-        // J2, J4: the map type that the account's company settings give the user reaches the map settings (a type with
+        // The map type that the account's company settings give the user reaches the map settings (a type with
         // the FIR map shows it). The tile addresses come from the flight planning program's MapSources settings, which
         // this machine has none of.
         [Fact]

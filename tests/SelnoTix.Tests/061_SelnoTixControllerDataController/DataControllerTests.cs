@@ -34,7 +34,7 @@ namespace SelnoTix.Tests.ControllerDataController
             public object Aircraft { get { return AircraftManager; } }
         }
 
-        // J1: the controller reaches the managers of its user through the running application, and
+        // The controller reaches the managers of its user through the running application, and
         // tells its observers when its initialisation changes.
         [Fact]
         public void ControllerReachesTheUsersManagersAndReportsInitialisation()
@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.ControllerDataController
             }
         }
 
-        // J2, J3: loading runs on its own thread; readers wait for it, or give up after their timeout.
+        // Loading runs on its own thread; readers wait for it, or give up after their timeout.
         [Fact]
         public void BackgroundLoadBlocksReadersUntilDone()
         {
@@ -81,7 +81,7 @@ namespace SelnoTix.Tests.ControllerDataController
             }
         }
 
-        // J3: a background load that fails is not reported as loaded data.
+        // A background load that fails is not reported as loaded data.
         [Fact]
         public void FailedBackgroundLoadIsNotReportedAsInitialised()
         {
@@ -92,7 +92,7 @@ namespace SelnoTix.Tests.ControllerDataController
             }
         }
 
-        // J2: a synchronous load that fails at construction aborts it.
+        // A synchronous load that fails at construction aborts it.
         [Fact]
         public void FailedSynchronousLoadAtConstructionThrows()
         {
@@ -106,7 +106,7 @@ namespace SelnoTix.Tests.ControllerDataController
             protected override bool initialiseData() { return false; }
         }
 
-        // J4: the accessor hands out its value once the controller's data is there, refuses after
+        // The accessor hands out its value once the controller's data is there, refuses after
         // Invalidate, and is usable again after SetInstance.
         [Fact]
         public void DelayedAccessorRefusesInvalidatedData()

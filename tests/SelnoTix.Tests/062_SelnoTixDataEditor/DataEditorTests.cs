@@ -28,7 +28,7 @@ namespace SelnoTix.Tests.DataEditor
     [Collection(Installation.Collection)]
     public class DataEditorTests
     {
-        // J2, J3, J6: the listed table is found in the company data, read under its schema with line
+        // The listed table is found in the company data, read under its schema with line
         // numbers from 10, and saved back without them.
         [Fact]
         public void TableIsListedReadAndSaved()
@@ -79,7 +79,7 @@ namespace SelnoTix.Tests.DataEditor
             }
         }
 
-        // J3: a schema naming a column, then that name with a number, then the name again, still loads.
+        // A schema naming a column, then that name with a number, then the name again, still loads.
         [Fact]
         public void RepeatedColumnNamesGetFreeSuffixes()
         {
@@ -88,7 +88,7 @@ namespace SelnoTix.Tests.DataEditor
             Assert.Equal(new[] { "A", "A1", "A2" }, dataSet.ColumnNames.Skip(1));
         }
 
-        // J5: the schema's rule keys give the rules; values are checked, FIRs against the NAV2 data set.
+        // The schema's rule keys give the rules; values are checked, FIRs against the NAV2 data set.
         [Fact]
         public void CellsAreValidatedByTheSchemasRules()
         {

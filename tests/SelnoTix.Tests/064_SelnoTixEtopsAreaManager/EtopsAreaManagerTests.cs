@@ -7,7 +7,7 @@ namespace SelnoTix.Tests.EtopsAreaManager
 {
     public class EtopsAreaManagerTests
     {
-        // J2, J4, J6: the names listed in order, a new area edited on a clone, its name checked, then saved into the sorted list.
+        // The names listed in order, a new area edited on a clone, its name checked, then saved into the sorted list.
         [Fact]
         public void AnEditedAreaIsCheckedAndSavedIntoTheSortedList()
         {

@@ -9,7 +9,7 @@ namespace SelnoTix.Tests.DomainContracts
 {
     public class ContractsTests
     {
-        // ICAO codes (J9/J14 shapes): format checks are separate from construction; equality
+        // ICAO codes: format checks are separate from construction; equality
         // ignores case and kind matters.
         [Fact]
         public void IcaoCodesVerifyFormatAndCompareByKindAndText()

@@ -28,7 +28,7 @@ namespace SelnoTix.Tests.DomainASLocation
             return Assert.IsAssignableFrom<MDirectoryAddress>(address).Path.Replace('\\', Path.DirectorySeparatorChar);
         }
 
-        // J1: a locator dispatches on the kind of location; kinds it does not support, and invalid
+        // A locator dispatches on the kind of location; kinds it does not support, and invalid
         // locations, are refused.
         [Fact]
         public void ResolveLocationDispatchesOnTheLocationKind()
@@ -45,7 +45,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.NotNull(locator.CurrentDomain);
         }
 
-        // J2: a default location stands for its actual location, which the locator resolves.
+        // A default location stands for its actual location, which the locator resolves.
         [Fact]
         public void DefaultLocationsResolveThroughTheirActualLocation()
         {
@@ -55,7 +55,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(Path.Combine(installation.AccountPath, "Assets", "B737"), PathOf(MCrewLocator.Instance.ResolveLocation(crewForAircraft)));
         }
 
-        // J3: addresses check their own validity and refuse to give an invalid path.
+        // Addresses check their own validity and refuse to give an invalid path.
         [Fact]
         public void AddressesReportTheirValidity()
         {
@@ -66,7 +66,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(@"Software\BraraFen PPS3 System//Settings", new MRegistryAddress("Settings").Path);
         }
 
-        // J4: company rule files lie in the account's shared folder.
+        // Company rule files lie in the account's shared folder.
         [Fact]
         public void RuleFileLocatorsGiveTheAccountFolder()
         {
@@ -75,7 +75,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(installation.AccountPath, PathOf(new MFuelRulesLocator().ResolveLocation(location)));
         }
 
-        // J5: assets lie in the account's Assets folder, aircraft-specific ones below it.
+        // Assets lie in the account's Assets folder, aircraft-specific ones below it.
         [Fact]
         public void AssetLocatorsGiveTheAssetsFolder()
         {
@@ -84,7 +84,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(Path.Combine(assets, "A320"), PathOf(MCrewLocator.Instance.ResolveLocation(new MAircraftSpecificSharedLocation("A320", installation.Account))));
         }
 
-        // J6: the navigation database is the newest data set valid at the departure time; GIS data
+        // The navigation database is the newest data set valid at the departure time; GIS data
         // lie in the account's AirportData folder.
         [Fact]
         public void NavigationLocationGivesTheDataSetValidAtDeparture()
@@ -96,7 +96,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(Path.Combine(installation.AccountPath, "AirportData"), PathOf(MAdditionalAirportInformationLocator.Instance.ResolveLocation(new MSharedCorporateLocation(installation.Account))));
         }
 
-        // J7: settings live under the registry root; the console program in the program folder.
+        // Settings live under the registry root; the console program in the program folder.
         [Fact]
         public void SettingsAndProgramLocators()
         {
@@ -108,7 +108,7 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.EndsWith("PPS Console", program.Path);
         }
 
-        // J8: a command-handler group names the assembly and the factory type to load.
+        // A command-handler group names the assembly and the factory type to load.
         [Fact]
         public void CommandHandlerLocationGivesAssemblyAndFactory()
         {

@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.ConsoleHost
     /// </summary>
     public class ConsoleHostTests
     {
-        // J1: the host of CallUIService opens on the user's pipe address, keeps serving until a key
+        // The host of CallUIService opens on the user's pipe address, keeps serving until a key
         // is pressed, and then closes and ends.
         [Fact]
         public void HostRunsUntilAKeyIsPressed()
@@ -43,7 +43,7 @@ namespace SelnoTix.Tests.ConsoleHost
             }
         }
 
-        // J2: 050's client reaches the host at the user's pipe address over the named-pipe binding;
+        // 050's client reaches the host at the user's pipe address over the named-pipe binding;
         // Mono's WCF has no client channel for that binding (README), so the call stops there.
         [Fact]
         public void ClientStopsAtMonosMissingNamedPipeChannel()

@@ -20,7 +20,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         private static NavigationDataHelper Helper => NavigationDataHelper.Instance(Nav2.ConnectionString);
 
         [Fact]
-        public void J1_OneHelperAndManagerPerConnection_AndTheDataSetValidAtATime()
+        public void OneHelperAndManagerPerConnection_AndTheDataSetValidAtATime()
         {
             Assert.Same(Helper, NavigationDataHelper.Instance(Nav2.ConnectionString));
             using (var installation = Nav2.Install())
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J2_FindApt_ConvertsTheNav2Airport()
+        public void FindApt_ConvertsTheNav2Airport()
         {
             clsAPT apt = Helper.FindApt("EDDF");
             Assert.Equal("FRA", apt.Iata);
@@ -42,7 +42,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J3_FindAWY_GivesTheSegmentsBetweenTwoPoints_ForwardAndReversed()
+        public void FindAWY_GivesTheSegmentsBetweenTwoPoints_ForwardAndReversed()
         {
             clsAirWay forward = Helper.FindAWY("UL975", "FFM", "MIQ", 350, false);
             Assert.Equal(new[] { "FFM", "ANEKI", "TABUM", "MIQ" }, forward.AwySegments.Select(s => s.PtId));
@@ -53,7 +53,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J4_TheCdrSegmentIsMarked_AndItsEntryIsActiveOnlyInItsPeriod()
+        public void TheCdrSegmentIsMarked_AndItsEntryIsActiveOnlyInItsPeriod()
         {
             clsAirWay airway = Helper.FindAirway("UL975", 350, false);
             Assert.Equal(new[] { false, true, false, false }, airway.AwySegments.Select(s => s.CDR));
@@ -62,7 +62,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J5_PointsById_ByPosition_AndAsMapItems()
+        public void PointsById_ByPosition_AndAsMapItems()
         {
             Assert.Equal("ANEKI", Helper.LoadPointFromSQL(10).Identifier);
             Assert.Null(Helper.LoadPointFromSQL(0));
@@ -73,7 +73,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J6_UserWaypoints_AreKeptPerAccount_AndTakeTheFirOfTheNearestNavaid()
+        public void UserWaypoints_AreKeptPerAccount_AndTakeTheFirOfTheNearestNavaid()
         {
             var point = new EPoint(-1, 49.9, 8.95, "", "", "UWP1", "", "", "", "UWP1");
             Helper.SetUserWaypoints("ACC74", new List<IUserWaypoint> { new EUserWaypoint(point, "U", 6) });
@@ -83,7 +83,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J7_ProcessNAT_ResolvesTheTrackPointsIntoAnMnpsRoute()
+        public void ProcessNAT_ResolvesTheTrackPointsIntoAnMnpsRoute()
         {
             var nat = new clsNATData("A ANEKI TABUM");
             List<clsSRSData> routes = Helper.ProcessNAT(Helper.FindApt("EDDF"), Helper.FindApt("EDDM"), new List<clsNATData> { nat }, 350, false, null, null);
@@ -94,7 +94,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J8_SrsRoutesOfTheCityPair_WithinTheirLevels()
+        public void SrsRoutesOfTheCityPair_WithinTheirLevels()
         {
             clsSRSData srs = Assert.Single(Helper.GetSRSItems(Helper.FindApt("EDDF"), Helper.FindApt("EDDM"), 350));
             Assert.Equal(4, srs.SRSPoints.Count);
@@ -103,7 +103,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         }
 
         [Fact]
-        public void J9_StarsOfTheAirport()
+        public void StarsOfTheAirport()
         {
             Assert.Equal("MIQ1A", Assert.Single(Helper.GetSTARsForAirport("EDDM")).Identifier);
         }
@@ -114,7 +114,7 @@ namespace SelnoTix.Tests.NavigationDataManager
         [InlineData("UNLTD", true, 999)]
         [InlineData("", true, 0)]
         [InlineData("high", false, 0)]
-        public void J10_FlightLevelTexts(string text, bool ok, int level)
+        public void FlightLevelTexts(string text, bool ok, int level)
         {
             Assert.Equal(ok, NavigationDataHelper.TryGetFlightlevelAsInteger(text, out int result));
             Assert.Equal(level, result);

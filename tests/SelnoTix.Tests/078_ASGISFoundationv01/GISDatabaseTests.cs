@@ -7,7 +7,6 @@ namespace SelnoTix.Tests.GISFoundation
 {
     public class GISDatabaseTests
     {
-        // J1
         [Fact]
         public void CountryTypesSkipEmptyNames()
         {
@@ -19,7 +18,7 @@ namespace SelnoTix.Tests.GISFoundation
             Assert.Equal(new[] { "1 Geo unit", "2 Sovereign country" }, types.Select(t => t.Key + " " + t.Value.CountryType).OrderBy(t => t));
         }
 
-        // J2, J5: the outline comes back as a surface; a country whose outline is no surface is left out.
+        // The outline comes back as a surface; a country whose outline is no surface is left out.
         [Fact]
         public void CountriesWithTheirOutlines()
         {
@@ -33,7 +32,7 @@ namespace SelnoTix.Tests.GISFoundation
             Assert.True(denmark.Surface.IsInside(new SelnoTix.Utility.ASGeometry.Primitives.ASPoint(new SelnoTix.Utility.ASGeometry.Coordinates.ASSphereCoord2D(56, 10))));
         }
 
-        // J3: unlike countries, a bad outline stops the whole read.
+        // Unlike countries, a bad outline stops the whole read.
         [Fact]
         public void TerritoriesAndABadOutlineAborts()
         {
@@ -46,7 +45,7 @@ namespace SelnoTix.Tests.GISFoundation
             Assert.ThrowsAny<System.Exception>(() => new FGISDatabase(gis.ConnectionString).GetTerritoriesMap());
         }
 
-        // J4: a zone needs a country id of 1 or more.
+        // A zone needs a country id of 1 or more.
         [Fact]
         public void EconomicZonesOfCountries()
         {

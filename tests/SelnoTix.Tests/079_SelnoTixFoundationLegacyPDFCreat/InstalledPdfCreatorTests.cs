@@ -27,7 +27,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
             EApplicationAccessor.SetApplicationInstance(EApplication.Instance);
         }
 
-        // J2: the ICAO flight plan fields are written over the template from the configuration folder into
+        // The ICAO flight plan fields are written over the template from the configuration folder into
         // "Full ICAO ATC Flightlogs"; empty fields are sent as a space.
         [Fact]
         public void AtcFormIsFilledInOverTheTemplate()
@@ -60,7 +60,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
             Assert.Contains("JENSEN", text);
         }
 
-        // J4: the text PDF is written to the user's documents (PPSToPdf) and handed to the default reader,
+        // The text PDF is written to the user's documents (PPSToPdf) and handed to the default reader,
         // which this machine does not have.
         [Fact]
         public void TextPdfIsWrittenForTheReader()

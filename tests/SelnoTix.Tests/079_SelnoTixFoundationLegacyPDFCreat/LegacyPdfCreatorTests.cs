@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
     {
         private readonly string m_Path = Path.Combine(Path.GetTempPath(), "p079", Guid.NewGuid().ToString("N"));
 
-        // J1: the flight log goes to "PDF Flightlogs" under the path, named by a GUID.
+        // The flight log goes to "PDF Flightlogs" under the path, named by a GUID.
         [Fact]
         public void FlightLogPdfIsWrittenToItsFolder()
         {
@@ -21,7 +21,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
             Assert.Contains("2340", PdfUtilitiesTests.PdfUtilitiesTests.PdfText(file));
         }
 
-        // J3: the route analysis gets the portrait header and goes to its own folder.
+        // The route analysis gets the portrait header and goes to its own folder.
         [Fact]
         public void RouteAnalysisPdfIsPortrait()
         {
@@ -37,7 +37,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
             }
         }
 
-        // J5: an output folder that cannot be made maps to the folder error, the engine's message kept inside.
+        // An output folder that cannot be made maps to the folder error, the engine's message kept inside.
         [Fact]
         public void FolderProblemMapsToTheOutputFolderError()
         {
@@ -50,7 +50,7 @@ namespace SelnoTix.Tests.LegacyPdfCreatorTests
             Assert.StartsWith("Folder existance problem:", ex.InnerException.Message);
         }
 
-        // J5: anything else is the general generation error: here a fixed key given twice.
+        // Anything else is the general generation error: here a fixed key given twice.
         [Fact]
         public void OtherFailuresMapToTheGeneralError()
         {

@@ -30,7 +30,7 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
             using (var doc = UglyToad.PdfPig.PdfDocument.Open(pdf)) return doc.NumberOfPages;
         }
 
-        // J1: the console program turns a text report into a PDF in %TEMP%\SELNOTIX\PPS8; the viewer it then
+        // The console program turns a text report into a PDF in %TEMP%\SELNOTIX\PPS8; the viewer it then
         // asks for is not there, which is only printed.
         [Fact]
         public void MainWritesThePdfOfTheTextFile()
@@ -47,7 +47,7 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
             Assert.Contains("0341", PdfText(made[0]));
         }
 
-        // J1: no argument or a missing file makes no PDF and throws nothing.
+        // No argument or a missing file makes no PDF and throws nothing.
         [Fact]
         public void MainWithoutAnExistingFileDoesNothing()
         {
@@ -59,7 +59,7 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
             Assert.Equal(before, OutputPdfs());
         }
 
-        // J2: the text becomes a PDF under a fresh GUID name in the folder given.
+        // The text becomes a PDF under a fresh GUID name in the folder given.
         [Fact]
         public void TextBecomesAPdfInTheFolder()
         {
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.PdfUtilitiesTests
             Assert.Contains("A1234/24", text);
         }
 
-        // J3: none gives null, one is handed back as is, three become one PDF with all their pages.
+        // None gives null, one is handed back as is, three become one PDF with all their pages.
         [Fact]
         public void MergeJoinsThePages()
         {

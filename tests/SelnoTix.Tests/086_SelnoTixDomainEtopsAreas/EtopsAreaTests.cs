@@ -25,7 +25,7 @@ namespace SelnoTix.Tests.DomainEtopsAreas
             manager = new MEtopsAreaManager(new EUser(1, new EUserName("dispatch1"), "secret3", null));
         }
 
-        // J1, J2, J5: an added area is listed and gives its airports with codes and names.
+        // An added area is listed and gives its airports with codes and names.
         [Fact]
         public void AddedAreaIsListedWithItsAirports()
         {
@@ -40,7 +40,7 @@ namespace SelnoTix.Tests.DomainEtopsAreas
             Assert.True(manager.DeleteArea(area));
         }
 
-        // J3: renamed areas keep their airports; deleting stops at the first area that fails.
+        // Renamed areas keep their airports; deleting stops at the first area that fails.
         [Fact]
         public void RenameAndDelete()
         {
@@ -54,7 +54,7 @@ namespace SelnoTix.Tests.DomainEtopsAreas
             Assert.DoesNotContain(area + " 2", manager.GetAreaNames());
         }
 
-        // J4: the area's airports are replaced; an unknown area or user is refused with false.
+        // The area's airports are replaced; an unknown area or user is refused with false.
         [Fact]
         public void UpdateAirports()
         {
@@ -69,7 +69,7 @@ namespace SelnoTix.Tests.DomainEtopsAreas
             Assert.True(manager.DeleteArea(area));
         }
 
-        // J5 asynchronously: the event brings the same airports.
+        // An area's airports read asynchronously: the event brings the same airports.
         [Fact]
         public void AsyncReadRaisesTheEvent()
         {

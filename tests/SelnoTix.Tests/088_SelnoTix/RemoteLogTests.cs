@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.RemoteLogging
         private static string[] Received(string text) =>
             StandIn.Records("errors").Where(l => l.Contains(text)).ToArray();
 
-        // J1 + J2: as 027's TrayLogUploadHandler reports an upload failure.
+        // As 027's TrayLogUploadHandler reports an upload failure.
         [Fact]
         public void RemoteLoggerSendsEachEntryToTheErrorFeedbackService()
         {
@@ -53,7 +53,6 @@ namespace SelnoTix.Tests.RemoteLogging
             Assert.ThrowsAny<CommunicationException>(() => log.Info(text));
         }
 
-        // J3 + J5
         [Fact]
         public void CreatorBuildsANewLoggerForClassesOnly()
         {
@@ -66,7 +65,6 @@ namespace SelnoTix.Tests.RemoteLogging
             Assert.Throws<Exception>(() => ASRemoteLogManager.Instance.GetRemoteLogger(typeof(DayOfWeek), "u", "p", "a"));
         }
 
-        // J4
         [Fact]
         public void LevelNamesAndSeveritiesMapToLog4NetLevels()
         {

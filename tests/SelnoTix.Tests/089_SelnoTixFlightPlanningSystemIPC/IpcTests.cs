@@ -8,7 +8,7 @@ namespace SelnoTix.Tests.IPC
 {
     public class IpcTests
     {
-        // J1: as 113's MainViewModel opens it at start.
+        // As 113's MainViewModel opens it at start.
         [Fact]
         public void HostOpensTheNamedPipeEndpointWithoutSecurity()
         {
@@ -20,7 +20,7 @@ namespace SelnoTix.Tests.IPC
             FlightPlanningSystemIPCHoster.Instance.Open();
         }
 
-        // J2 and J3: the handler that the service host creates for each call raises the hoster's events.
+        // The handler that the service host creates for each call raises the hoster's events.
         [Fact]
         public void CallsReachingTheHostRaiseTheApplicationsEvents()
         {
@@ -51,7 +51,7 @@ namespace SelnoTix.Tests.IPC
             new FlightPlanningIPCHandler().OpenDraftFlightFromFile("/flights/dropped.dft");
         }
 
-        // J4: the client takes the hoster's named-pipe binding; Mono's WCF has no client channel
+        // The client takes the hoster's named-pipe binding; Mono's WCF has no client channel
         // for it (README), so the call stops at the channel.
         [Fact]
         public void ClientStopsAtMonosMissingNamedPipeChannel()
@@ -60,7 +60,6 @@ namespace SelnoTix.Tests.IPC
             Assert.Contains("IDuplexSessionChannel", error.Message);
         }
 
-        // J5
         [Fact]
         public void OpenFromFileNotificationCarriesOnlyTheSender()
         {

@@ -44,7 +44,7 @@ namespace SelnoTix.Tests.PathCalculation
             return calculator.CreateRouteOptSolution(data);
         }
 
-        // J1: the solution refuses to run before Initialize.
+        // The solution refuses to run before Initialize.
         [Fact]
         public void SolutionNeedsInitialize()
         {
@@ -52,7 +52,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Contains("not initialized", ex.Message);
         }
 
-        // J2: the network gets one end segment from CCC to the destination.
+        // The network gets one end segment from CCC to the destination.
         [Fact]
         public void NetworkAddsTheEndSegment()
         {
@@ -63,7 +63,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Contains(data.AutoRouteSegments.Values, s => s.FromPoint.Identifier == "EDDF" && s.ToPoint.Identifier == "AAA");
         }
 
-        // J3 + J4: the shortest route takes UL1; its distance is the great-circle sum of its legs.
+        // The shortest route takes UL1; its distance is the great-circle sum of its legs.
         [Fact]
         public void ShortestRouteTakesTheShorterAirway()
         {
@@ -77,7 +77,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Equal(expected, route.RouteDistance, 1);
         }
 
-        // J3: a via point forces the detour over DDD.
+        // A via point forces the detour over DDD.
         [Fact]
         public void ViaPointForcesTheDetour()
         {
@@ -88,7 +88,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.DoesNotContain(route.RouteSegments, s => s.ToPoint.Identifier == "BBB");
         }
 
-        // J3: a via that leads nowhere (AAA-EEE, no leg on) leaves the destination unreachable: no route, with the error.
+        // A via that leads nowhere (AAA-EEE, no leg on) leaves the destination unreachable: no route, with the error.
         [Fact]
         public void DestinationUnreachableAfterTheVia()
         {
@@ -102,7 +102,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Contains("unreachable", route.ErrorString);
         }
 
-        // J3: forced onto each AUSOTS track in turn (DDD first, then BBB), the shortest of the routes is kept.
+        // Forced onto each AUSOTS track in turn (DDD first, then BBB), the shortest of the routes is kept.
         [Fact]
         public void ForcedTracksKeepTheShortestRoute()
         {
@@ -116,7 +116,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Equal("AAA BBB CCC EDDB", string.Join(" ", route.RouteSegments.Select(s => s.ToPoint.Identifier)));
         }
 
-        // J5: vias are ordered by the least accumulated distance from ADEP to DEST.
+        // Vias are ordered by the least accumulated distance from ADEP to DEST.
         [Fact]
         public void ViasOrderedByDistance()
         {
@@ -125,7 +125,7 @@ namespace SelnoTix.Tests.PathCalculation
             Assert.Equal(new[] { "AAA", "BBB", "CCC" }, ordered.Select(p => p.Identifier));
         }
 
-        // J6: nodes get their own ids; an edge keeps its ends and weight.
+        // Nodes get their own ids; an edge keeps its ends and weight.
         [Fact]
         public void GraphElements()
         {

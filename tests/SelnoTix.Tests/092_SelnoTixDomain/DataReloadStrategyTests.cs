@@ -9,7 +9,7 @@ namespace SelnoTix.Tests.DomainPlumbing
 {
     public class DataReloadStrategyTests
     {
-        // J4: a change to the watched file raises DataChanged once the file can be opened.
+        // A change to the watched file raises DataChanged once the file can be opened.
         [Fact]
         public void ChangedFileRaisesDataChanged()
         {

@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.DomainPlumbing
             protected override void FinalizeExecution() => Record("final");
         }
 
-        // J5: queued operations run in order between init and commit.
+        // Queued operations run in order between init and commit.
         [Fact]
         public void ExecuteReplaysOperationsInOrderThenCommits()
         {
@@ -46,7 +46,7 @@ namespace SelnoTix.Tests.DomainPlumbing
             }
         }
 
-        // J5: a failing operation rolls back and is rethrown; an empty queue runs no hook.
+        // A failing operation rolls back and is rethrown; an empty queue runs no hook.
         [Fact]
         public void FailureRollsBackAndEmptyQueueDoesNothing()
         {

@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.DomainPlumbing
 {
     public class ManagersRepositoryTests
     {
-        // J1: the application-wide registry accepts only manager types and generic managers.
+        // The application-wide registry accepts only manager types and generic managers.
         [Fact]
         public void GenericRepositoryRejectsNonManagersAndNonGenericManagers()
         {
@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.DomainPlumbing
             Assert.Equal(SeverityLevel.Assert, e.SeverityLevel);
         }
 
-        // J2: a per-user repository needs a user.
+        // A per-user repository needs a user.
         [Fact]
         public void UserInstanceNeedsAUser()
         {

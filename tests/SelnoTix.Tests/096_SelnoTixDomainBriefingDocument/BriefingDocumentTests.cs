@@ -80,7 +80,6 @@ namespace SelnoTix.Tests.BriefingDocument
                 return string.Join("\n", document.GetPages().Select(p => p.Text));
         }
 
-        // J1
         [Fact]
         public void EachUserHasOneManager()
         {
@@ -90,7 +89,7 @@ namespace SelnoTix.Tests.BriefingDocument
             Assert.NotSame(MBriefingDocumentManager.Instance(m_User), MBriefingDocumentManager.Instance(other));
         }
 
-        // J2, J4, J7: one chart document per chart the service made for the route; NOTAM and
+        // One chart document per chart the service made for the route; NOTAM and
         // weather specifications give no single documents.
         [Fact]
         public void SingleDocumentsAreTheRouteChartsOfTheRequest()
@@ -107,7 +106,7 @@ namespace SelnoTix.Tests.BriefingDocument
             Assert.Contains("Flight DLH123", Text(documents[1].Data));
         }
 
-        // J3, J5, J6: the charts, the NOTAM PDF and the weather PDF in one document.
+        // The charts, the NOTAM PDF and the weather PDF in one document.
         [Fact]
         public void BriefingPackageMergesChartsNotamsAndWeather()
         {

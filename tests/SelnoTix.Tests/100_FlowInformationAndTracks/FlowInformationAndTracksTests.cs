@@ -34,7 +34,7 @@ namespace SelnoTix.Tests.FlowInformationAndTracks
             Directory.Delete(wxFolder, true);
         }
 
-        // J3, J7: the list holds the messages the weather data folder has, named by the module's texts.
+        // The list holds the messages the weather data folder has, named by the module's texts.
         [Fact]
         public void ListsTheMessagesOfTheWeatherFolder()
         {
@@ -44,7 +44,7 @@ namespace SelnoTix.Tests.FlowInformationAndTracks
             Assert.Equal("Flow Information & Tracks", TextResources.ModuleName);
         }
 
-        // J4, J6: the toggled messages become one PDF, a long message running over further pages.
+        // The toggled messages become one PDF, a long message running over further pages.
         [Fact]
         public void SelectedMessagesMakeOnePdf()
         {
@@ -67,7 +67,7 @@ namespace SelnoTix.Tests.FlowInformationAndTracks
             }
         }
 
-        // J5: the PDF of the selected messages goes to the shell's upload with their descriptions as link text.
+        // The PDF of the selected messages goes to the shell's upload with their descriptions as link text.
         [Fact]
         public void SelectedMessagesAreUploaded()
         {

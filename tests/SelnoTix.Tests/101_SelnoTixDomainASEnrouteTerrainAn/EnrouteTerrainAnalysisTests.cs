@@ -57,7 +57,7 @@ namespace SelnoTix.Tests.DomainASEnrouteTerrainAnalysis
         private EnrouteTerrainAnalysisResult Calculate(EDTOFlightLog log, string type, int maxDepress, params EDTOAirport[] airports) =>
             manager.CalculateEnrouteTerrainAnalysis(user, log, airports, "TRUE", "optimum", type, maxDepress, 200);
 
-        // J1, J2, J4, J5: a route within reach of the escape airports keeps its take-off weight, with the report.
+        // A route within reach of the escape airports keeps its take-off weight, with the report.
         [Fact]
         public void CoveredRouteGivesReportAndMaxTakeOffWeight()
         {
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.DomainASEnrouteTerrainAnalysis
             Assert.NotEmpty(result.GetMessage(EnrouteTerrainAnalysisResultMessageTypes.EnrouteTerrainAnalysisServiceMessage));
         }
 
-        // J4: the service's error state comes back as the result's error; no weight.
+        // The service's error state comes back as the result's error; no weight.
         [Fact]
         public void UncoveredPointIsAnError()
         {
@@ -85,7 +85,7 @@ namespace SelnoTix.Tests.DomainASEnrouteTerrainAnalysis
             Assert.Null(result.MaxTakeOffWeight);
         }
 
-        // J2, J4 error paths: no airports, tonnes and a validation fault become error results.
+        // Error paths of the request and the service call: no airports, tonnes and a validation fault become error results.
         [Fact]
         public void FailuresBecomeErrorResults()
         {
@@ -97,7 +97,7 @@ namespace SelnoTix.Tests.DomainASEnrouteTerrainAnalysis
             Assert.Contains("FaultException<ValidationFault> - The flight has no route points.", empty.Error);
         }
 
-        // J3: option strings in any case; unknown text gives NoValue.
+        // Option strings in any case; unknown text gives NoValue.
         [Fact]
         public void OptionStrings()
         {
@@ -107,7 +107,7 @@ namespace SelnoTix.Tests.DomainASEnrouteTerrainAnalysis
             Assert.Equal(CalculationType.NoValue, Converter.ConvertToCalculationType("both"));
         }
 
-        // J6: a weight keeps its unit on the way to and from ASMass.
+        // A weight keeps its unit on the way to and from ASMass.
         [Fact]
         public void WeightToASMass()
         {

@@ -26,7 +26,7 @@ namespace SelnoTix.Tests.UserAirports104
             return path;
         }
 
-        // J1 + J4: rows in UserAptColumns order become airports; rows without a position are skipped.
+        // Rows in UserAptColumns order become airports; rows without a position are skipped.
         [Fact]
         public void LoadReadsAirportsAndSkipsRowsWithoutPosition()
         {
@@ -52,7 +52,7 @@ namespace SelnoTix.Tests.UserAirports104
             Assert.Equal("PPSData - clsNAVData", ex.Message);
         }
 
-        // J2: the record's text line takes the latitude and longitude from the DMS position text.
+        // The record's text line takes the latitude and longitude from the DMS position text.
         [Fact]
         public void RecordTextHoldsIdAndPosition()
         {
@@ -61,7 +61,7 @@ namespace SelnoTix.Tests.UserAirports104
             Assert.StartsWith("EDDX   FieldN52:30.0W013:15.0", text);
         }
 
-        // J3: the column descriptions come from the .csc beside each loaded file, whatever the case of its extension.
+        // The column descriptions come from the .csc beside each loaded file, whatever the case of its extension.
         [Fact]
         public void EachLoadReadsTheMetadataOfItsOwnFile()
         {
@@ -77,7 +77,7 @@ namespace SelnoTix.Tests.UserAirports104
             Assert.All(csv.CSCDescription, d => Assert.Equal("", d));
         }
 
-        // J3: saving keeps the previous file as <file>.old.
+        // Saving keeps the previous file as <file>.old.
         [Fact]
         public void SaveKeepsBackupOfPreviousFile()
         {

@@ -25,7 +25,7 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
             Network.IsConnected = false;
         }
 
-        // J1: one "ICAO;METAR" line per station, characters that are not plain ASCII left out.
+        // One "ICAO;METAR" line per station, characters that are not plain ASCII left out.
         [Fact]
         public void AllMetarsComeAsOneLinePerStation()
         {
@@ -35,7 +35,6 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
             Assert.Contains("KJFK;KJFK 150051Z 31010KT 10SM SCT250 M02/M09 A3012 RMK AO2 T10221089\n", metars);
         }
 
-        // J2, J3
         [Fact]
         public void AllTafsAndLtasComeFromTheirFeeds()
         {
@@ -54,7 +53,6 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
             Assert.Null(WX_NOTAM_Fetcher.GetAllTafs());
         }
 
-        // J5
         [Fact]
         public void RetiredAirportLookupsThrow()
         {
@@ -67,7 +65,7 @@ namespace SelnoTix.Tests.WXNOTAMFetcher
 namespace SelnoTix.Tests.WXNOTAMFetcher
 {
     /// <summary>
-    /// J4: the newest grid wind file in the MET folder of the installation that the program's
+    /// The newest grid wind file in the MET folder of the installation that the program's
     /// application settings describe (a minimal one in the registry, removed afterwards).
     /// </summary>
     [Collection(DomainASLocation.Installation.Collection)]

@@ -38,7 +38,7 @@ namespace SelnoTix.Tests.DomainCrew
             installation.Dispose();
         }
 
-        // J1, J2: the user's manager repository creates the crew manager; its repository for the
+        // The user's manager repository creates the crew manager; its repository for the
         // account's default crew location reads the account's crew.csv; members are found by ID.
         [Fact]
         public void CrewManagerReadsTheAccountsCrewFile()
@@ -56,7 +56,7 @@ namespace SelnoTix.Tests.DomainCrew
             Assert.Null(repository.GetCrewMember("XX9"));
         }
 
-        // J3: saving appends a row; a missing file and a malformed file are refused.
+        // Saving appends a row; a missing file and a malformed file are refused.
         [Fact]
         public void AdapterAppendsAndRefusesMissingOrMalformedFiles()
         {
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.DomainCrew
             Assert.Throws<ASCrewInvalidCrewFileException>(() => new MCrewCSVAdapter(crewFile).GetAllData().ToList());
         }
 
-        // J4: a change to the file is passed on as DataChanged until the adapter is cleaned.
+        // A change to the file is passed on as DataChanged until the adapter is cleaned.
         [Fact]
         public void FileChangeRaisesDataChanged()
         {
@@ -84,7 +84,7 @@ namespace SelnoTix.Tests.DomainCrew
             adapter.Clean();
         }
 
-        // J5: the account's crew file is checked against the column definition (crew.csc).
+        // The account's crew file is checked against the column definition (crew.csc).
         [Fact]
         public void IntegrityCheckComparesTheFileWithItsDefinition()
         {
@@ -97,7 +97,7 @@ namespace SelnoTix.Tests.DomainCrew
             Assert.Throws<PelroVoException>(() => MCrewCSVAdapter.IntegrityCheck(installation.SharedPath, configuration, installation.Account));
         }
 
-        // J6: members are equal by their fields; a role without a name takes its type's name.
+        // Members are equal by their fields; a role without a name takes its type's name.
         [Fact]
         public void CrewEntities()
         {
@@ -114,7 +114,7 @@ namespace SelnoTix.Tests.DomainCrew
             Assert.Equal("Additional Crew Member", new ECrewRole() { Type = CrewType.Other }.Name);
         }
 
-        // J7: a flight's crew list gives a member's data by index, "" when there is none.
+        // A flight's crew list gives a member's data by index, "" when there is none.
         [Fact]
         public void CrewListGivesMemberDataByIndex()
         {
@@ -126,7 +126,7 @@ namespace SelnoTix.Tests.DomainCrew
             Assert.Equal("", ((List<IECrew>)null).GetCrewMemberName(0));
         }
 
-        // J8: the crew texts come from the part's resources.
+        // The crew texts come from the part's resources.
         [Fact]
         public void ErrorsCarryTheResourceTexts()
         {

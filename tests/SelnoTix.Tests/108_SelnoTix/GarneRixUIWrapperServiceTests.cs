@@ -57,7 +57,7 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             return condition();
         }
 
-        // J2, J4 and J5: the analysis is opened on the server, the translated request (AllaNorUIIn) opens
+        // The analysis is opened on the server, the translated request (AllaNorUIIn) opens
         // the GarneRix UI in-process on the flight's airports; its user calculates takeoff and landing
         // and is done, and the UI's reply (AllaNorUIOut) becomes the airport results stored on the
         // server (the engine stand-in gives the B748's structural limits); request and reply are logged.
@@ -78,7 +78,7 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             Assert.Contains(StandIn.Records("rwa-log"), r => r.StartsWith(flight + ";DLH;ReqResp") && r.Contains("<AllaNorUIOut"));
         }
 
-        // J2 error path: a request without user is refused before the server is asked.
+        // Error path: a request without user is refused before the server is asked.
         [Fact]
         public void RequestWithoutUserIsRefused()
         {
@@ -90,14 +90,13 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             Assert.DoesNotContain(StandIn.Records("rwa-analyses"), r => r.EndsWith(flight.ToString()));
         }
 
-        // J3
         [Fact]
         public void ServiceAnswersAlive()
         {
             Assert.True(Runner().Alive());
         }
 
-        // J5: the UI's takeoff result becomes a departure airport result, its weight in the unit
+        // The UI's takeoff result becomes a departure airport result, its weight in the unit
         // that the result's units name (KG), its QNH in hectopascal.
         [Fact]
         public void TakeoffResultOfTheUiBecomesTheDepartureResult()
@@ -126,7 +125,7 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             Assert.Contains("Wet runway.", response.Message);
         }
 
-        // J5 rule: a UI reply with return code 1 is a cancel.
+        // Translation rule: a UI reply with return code 1 is a cancel.
         [Fact]
         public void CancelledUiGivesACancelledResponse()
         {
@@ -137,7 +136,7 @@ namespace SelnoTix.Tests.GarneRixUIWrapperService
             Assert.Equal("User cancelled", response.Error);
         }
 
-        // J1: the Windows service starts under mono-service, opens its host and stops on TERM.
+        // The Windows service starts under mono-service, opens its host and stops on TERM.
         [Fact]
         public void ServiceRunsUnderMonoServiceAndStops()
         {

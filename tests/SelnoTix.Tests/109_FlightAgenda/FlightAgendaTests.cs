@@ -46,10 +46,10 @@ namespace SelnoTix.Tests.FlightAgenda
             => new EFlightAgendaItem { Id = 1, FlightNumber = flightNumber, Days = days, FromDate = new DateTime(2026, 12, 14), ToDate = new DateTime(2026, 12, 27),
                 Std = new TimeSpan(23, 0, 0), Sta = new TimeSpan(1, 0, 0), DepartureAirport = "EKCH", ArrivalAirport = "ESSA", Aircraft = "OY-DEM", Pic = "ABE", Route = "DCT" };
 
-        // J1/J3: the user's agenda manager of the shell's factory opens the account's agenda (empty before the first
+        // The user's agenda manager of the shell's factory opens the account's agenda (empty before the first
         // save); the saved agenda is in the account's Assets folder and opens again after a restart.
         [Fact]
-        public void J1_J3_TheSavedAgendaOpensAgainFromTheAccountsAssets()
+        public void TheSavedAgendaOpensAgainFromTheAccountsAssets()
         {
             using (var installation = new Installation())
             {
@@ -78,9 +78,9 @@ namespace SelnoTix.Tests.FlightAgenda
             }
         }
 
-        // J1: the agenda manager's RPL repository reads the account's RPL file, and any other RPL file by its path.
+        // The agenda manager's RPL repository reads the account's RPL file, and any other RPL file by its path.
         [Fact]
-        public void J1_TheRPLRepositoryReadsTheAccountsRPLFile()
+        public void TheRPLRepositoryReadsTheAccountsRPLFile()
         {
             using (var installation = new Installation())
             {
@@ -108,9 +108,9 @@ namespace SelnoTix.Tests.FlightAgenda
             }
         }
 
-        // J2: a new row, and the bulk fields that set the days and the period of every row; all-zero days change nothing.
+        // A new row, and the bulk fields that set the days and the period of every row; all-zero days change nothing.
         [Fact]
-        public void J2_BulkFieldsSetEveryRowAndAddAppendsARow()
+        public void BulkFieldsSetEveryRowAndAddAppendsARow()
         {
             var viewModel = ViewModelOver(new EFlightAgenda());
             Call(viewModel, "ExecuteAddCommand");
@@ -126,10 +126,10 @@ namespace SelnoTix.Tests.FlightAgenda
             Assert.All(viewModel.FlightAgenda.Flights, f => Assert.Equal(new object[] { "1111100", new DateTime(2027, 1, 4), new DateTime(2027, 1, 10) }, new object[] { f.Days, f.FromDate, f.ToDate }));
         }
 
-        // J4: the agenda's recurring flight expanded into the dated flights that are uploaded; a night arrival is on
+        // The agenda's recurring flight expanded into the dated flights that are uploaded; a night arrival is on
         // the next day.
         [Fact]
-        public void J4_ARecurringFlightExpandsIntoItsDatedFlights()
+        public void ARecurringFlightExpandsIntoItsDatedFlights()
         {
             var flights = new FlightAgendaCalculator().Calculate(new[] { Item("SX101") }).ToList();
 
@@ -142,10 +142,10 @@ namespace SelnoTix.Tests.FlightAgenda
     [Collection("WebServiceFactories")]
     public class FlightAgendaUploadTests
     {
-        // J4: the dated flights, as the view model hands them to the scheduled-flight service, land in the account's
+        // The dated flights, as the view model hands them to the scheduled-flight service, land in the account's
         // flight list; a user of another account is refused.
         [Fact]
-        public void J4_DatedFlightsUploadToTheAccountsFlightList()
+        public void DatedFlightsUploadToTheAccountsFlightList()
         {
             WebServiceFactoryFacade.RegisterScheduledFlightService(StandIn.Url("ScheduledFlightService"));
             WebServiceFactoryFacade.RegisterRetrieveScheduledFlightService(StandIn.Url("RetrieveScheduledFlightService"));

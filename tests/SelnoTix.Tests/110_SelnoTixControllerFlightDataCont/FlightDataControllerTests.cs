@@ -87,10 +87,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             return controller;
         }
 
-        // J3: a calculated flight log ends the calculation cycle: listeners hear of it, and its main log's FMS upload
+        // A calculated flight log ends the calculation cycle: listeners hear of it, and its main log's FMS upload
         // flag follows the flight's own choice, made after the calculation.
         [Fact]
-        public void J3_ACalculatedFlightLogIsTakenAndItsMainLogProcessed()
+        public void ACalculatedFlightLogIsTakenAndItsMainLogProcessed()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -107,10 +107,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J8: the PDF flight log of a calculated flight is made from its log's PDF specification (the printed log of the
+        // The PDF flight log of a calculated flight is made from its log's PDF specification (the printed log of the
         // main log). The route analysis needs the route's overflight costs: none, no PDF.
         [Fact]
-        public void J8_ThePDFFlightLogIsMadeFromThePrintedLogOfTheCalculation()
+        public void ThePDFFlightLogIsMadeFromThePrintedLogOfTheCalculation()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -122,10 +122,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J9: the briefing documents (NOTAMs, weather, route charts) of a calculated flight come from the briefing
+        // The briefing documents (NOTAMs, weather, route charts) of a calculated flight come from the briefing
         // services as PDF files.
         [Fact]
-        public void J9_BriefingDocumentsOfACalculatedFlightArePDFs()
+        public void BriefingDocumentsOfACalculatedFlightArePDFs()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -144,9 +144,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J11: a load sheet is there once its file is; it goes to the flight on the crew briefing as its load sheet.
+        // A load sheet is there once its file is; it goes to the flight on the crew briefing as its load sheet.
         [Fact]
-        public void J11_TheLoadSheetIsUploadedToTheFlight()
+        public void TheLoadSheetIsUploadedToTheFlight()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -166,10 +166,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J13: one PDP (isolated aerodrome) warning at a time, and none once no new PDP calculation is needed; the
+        // One PDP (isolated aerodrome) warning at a time, and none once no new PDP calculation is needed; the
         // PDP point calculation is awaited between its start and its end.
         [Fact]
-        public void J13_OnePDPWarningAtATime_AndThePDPCalculationIsAwaited()
+        public void OnePDPWarningAtATime_AndThePDPCalculationIsAwaited()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -193,10 +193,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J14: the RAIM prediction stays off behind its licence (refused here); a prediction file goes to the flight on
+        // The RAIM prediction stays off behind its licence (refused here); a prediction file goes to the flight on
         // the crew briefing only once the flight is there.
         [Fact]
-        public void J14_RaimPredictionBehindItsLicence_AndItsFileGoesToAnUploadedFlight()
+        public void RaimPredictionBehindItsLicence_AndItsFileGoesToAnUploadedFlight()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -220,9 +220,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J16: the risk assessment of the calculated flight's route, once made, is fetched as a PDF on a worker.
+        // The risk assessment of the calculated flight's route, once made, is fetched as a PDF on a worker.
         [Fact]
-        public void J16_TheRiskAssessmentOfTheRouteIsAPDF()
+        public void TheRiskAssessmentOfTheRouteIsAPDF()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -247,11 +247,11 @@ namespace SelnoTix.Tests.ControllerFlightDataController
         }
 
 
-        // J21: the auto-dispatch worker's run over the account's scheduled flights: the flight inside the upload window
+        // The auto-dispatch worker's run over the account's scheduled flights: the flight inside the upload window
         // is chosen and loaded into a flight specification; the test's aircraft (024's AC6 file) has no structure
         // profile to seat the flight's crew in, so the flight is skipped there and the run goes on.
         [Fact]
-        public void J21_TheScheduledFlightIsChosenAndLoaded_AndOneThatCannotBeLoadedIsSkipped()
+        public void TheScheduledFlightIsChosenAndLoaded_AndOneThatCannotBeLoadedIsSkipped()
         {
             using (var installed = new InstalledFlight())
             {
@@ -296,9 +296,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J4: the flight's ATC route between its airports is resolved on the NAV data of its time.
+        // The flight's ATC route between its airports is resolved on the NAV data of its time.
         [Fact]
-        public void J4_TheFlightsATCRouteIsResolved()
+        public void TheFlightsATCRouteIsResolved()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -310,9 +310,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J6: the calculated flight's route and waypoint distances agree with its log.
+        // The calculated flight's route and waypoint distances agree with its log.
         [Fact]
-        public void J6_TheCalculatedFlightsDistancesAreValid()
+        public void TheCalculatedFlightsDistancesAreValid()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -322,10 +322,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J10: the AFTN addresses of a new calculation become the flight's; an address the user added stays, and one
+        // The AFTN addresses of a new calculation become the flight's; an address the user added stays, and one
         // the user stopped filing to stays off.
         [Fact]
-        public void J10_TheUsersAFTNAddressChoicesSurviveANewCalculation()
+        public void TheUsersAFTNAddressChoicesSurviveANewCalculation()
         {
             using (var installed = new InstalledFlight())
             using (var controller = CalculatedController(installed))
@@ -354,9 +354,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
         }
 
 
-        // J1: the controller loads the account's aircraft and its calculator, and waits idle.
+        // The controller loads the account's aircraft and its calculator, and waits idle.
         [Fact]
-        public void J1_ANewControllerLoadsItsDataAndStartsIdle()
+        public void ANewControllerLoadsItsDataAndStartsIdle()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -367,10 +367,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J2: the flight rules chosen for the flight become the specification's rules; an unknown choice throws and
+        // The flight rules chosen for the flight become the specification's rules; an unknown choice throws and
         // keeps the rules it had.
         [Fact]
-        public void J2_FlightRulesAreSetOnTheSpecification()
+        public void FlightRulesAreSetOnTheSpecification()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -386,10 +386,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J2: with no name from the crew briefing and an empty disp.csv in the account, the dispatcher is the Windows
+        // With no name from the crew briefing and an empty disp.csv in the account, the dispatcher is the Windows
         // account.
         [Fact]
-        public void J2_AnEmptyDispatcherFileFallsBackToTheWindowsAccount()
+        public void AnEmptyDispatcherFileFallsBackToTheWindowsAccount()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -399,9 +399,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J6: a flight is calculable only with its flight number, aircraft, airports, time and flight level.
+        // A flight is calculable only with its flight number, aircraft, airports, time and flight level.
         [Fact]
-        public void J6_AFlightWithoutFlightNumberOrAircraftIsNotValid()
+        public void AFlightWithoutFlightNumberOrAircraftIsNotValid()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -419,9 +419,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J10: the ATC form is generated from its parameters on a worker; without any it throws.
+        // The ATC form is generated from its parameters on a worker; without any it throws.
         [Fact]
-        public void J10_TheATCFormNeedsItsParameters()
+        public void TheATCFormNeedsItsParameters()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -430,9 +430,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J15: the driftdown (GarneRix) feature is licensed per user; the licence check refuses here.
+        // The driftdown (GarneRix) feature is licensed per user; the licence check refuses here.
         [Fact]
-        public void J15_DriftdownStopsAtTheLicenceCheck()
+        public void DriftdownStopsAtTheLicenceCheck()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -441,9 +441,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J17: an aircraft without FMS providers passes the FMS provider check whatever the user's settings.
+        // An aircraft without FMS providers passes the FMS provider check whatever the user's settings.
         [Fact]
-        public void J17_FMSProviderSettingsOfAnAircraftWithoutProvidersAreValid()
+        public void FMSProviderSettingsOfAnAircraftWithoutProvidersAreValid()
         {
             using (var installed = new InstalledFlight())
             {
@@ -455,10 +455,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J18: the next legs of the tail are the crew briefing's registered flights of the following 36 hours, earliest
+        // The next legs of the tail are the crew briefing's registered flights of the following 36 hours, earliest
         // first; recalculated plans and other tails are left out.
         [Fact]
-        public void J18_NextLegsComeFromTheRegisteredFlightsOfTheTail()
+        public void NextLegsComeFromTheRegisteredFlightsOfTheTail()
         {
             string shared = Path.Combine(Path.GetTempPath(), "p110", Guid.NewGuid().ToString("N"));
             try
@@ -490,9 +490,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J19: the controller tells its listeners of a changed specification and of its temporary map items.
+        // The controller tells its listeners of a changed specification and of its temporary map items.
         [Fact]
-        public void J19_ListenersHearOfSpecificationAndMapItemChanges()
+        public void ListenersHearOfSpecificationAndMapItemChanges()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -508,10 +508,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J20: the filing type follows the user's and the aircraft's CFMU settings; the tray uploader has none, and a
+        // The filing type follows the user's and the aircraft's CFMU settings; the tray uploader has none, and a
         // flight log without its flight is not filed.
         [Fact]
-        public void J20_AmexsyFilingTypeAndRefusedUploads()
+        public void AmexsyFilingTypeAndRefusedUploads()
         {
             using (var installed = new InstalledFlight())
             {
@@ -526,9 +526,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J5: NAV data airports are always valid for a flight; recently used airports start empty.
+        // NAV data airports are always valid for a flight; recently used airports start empty.
         [Fact]
-        public void J5_NavAirportsAreValidAndNoAirportWasUsedYet()
+        public void NavAirportsAreValidAndNoAirportWasUsedYet()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -538,10 +538,10 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J12: the en-route alternates (ERA) are searched around a point of the calculated flight path, three quarters
+        // The en-route alternates (ERA) are searched around a point of the calculated flight path, three quarters
         // along it (between TABUM and EDDM); a flight not yet calculated has none.
         [Fact]
-        public void J12_TheEnrouteAlternatesDecisionPointLiesOnTheCalculatedFlightPath()
+        public void TheEnrouteAlternatesDecisionPointLiesOnTheCalculatedFlightPath()
         {
             using (var installed = new InstalledFlight())
             {
@@ -558,9 +558,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J4: an ATC route is resolved only for a route between two airports; without one the result is a failure.
+        // An ATC route is resolved only for a route between two airports; without one the result is a failure.
         [Fact]
-        public void J4_ARouteWithoutItsAirportsIsNotResolved()
+        public void ARouteWithoutItsAirportsIsNotResolved()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -571,9 +571,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J7: a flight that cannot be calculated is not dispatched: nothing is uploaded to the crew briefing.
+        // A flight that cannot be calculated is not dispatched: nothing is uploaded to the crew briefing.
         [Fact]
-        public void J7_AFlightThatCannotBeCalculatedIsNotDispatched()
+        public void AFlightThatCannotBeCalculatedIsNotDispatched()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -589,9 +589,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J22: each recalculation job reports its end; a job without the flight's FLT text fails with the reason.
+        // Each recalculation job reports its end; a job without the flight's FLT text fails with the reason.
         [Fact]
-        public void J22_ARecalculationJobWithoutItsFlightFails()
+        public void ARecalculationJobWithoutItsFlightFails()
         {
             using (var installed = new InstalledFlight())
             {
@@ -611,9 +611,9 @@ namespace SelnoTix.Tests.ControllerFlightDataController
             }
         }
 
-        // J22: a stop file ends the run before the next job and is removed.
+        // A stop file ends the run before the next job and is removed.
         [Fact]
-        public void J22_AStopFileEndsTheRun()
+        public void AStopFileEndsTheRun()
         {
             using (var installed = new InstalledFlight())
             {

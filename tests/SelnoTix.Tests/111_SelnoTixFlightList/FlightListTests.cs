@@ -23,7 +23,7 @@ namespace SelnoTix.Tests.FlightList
             => new EUser(1, new EUserName("pilot1"), "secret1", new EAccount(1, "EKCH", "PPS-DEMO", new ASDirectory(Path.GetTempPath()), false));
 
         [Fact]
-        public void J9_OptimizedRouteKPIsOfTheAccountAreFormatted()
+        public void OptimizedRouteKPIsOfTheAccountAreFormatted()
         {
             WebServiceFactoryFacade.RegisterPPSToCrewBriefingService(StandIn.Url("PPSToCrewBriefingService"));
             OptimizedRoute route;
@@ -37,17 +37,17 @@ namespace SelnoTix.Tests.FlightList
             Assert.IsType<TimeKPIFormatConverter>(KPIValueFormatConverter.CreateFormatConverter(Domain.ASInterfaces.EntityInterfaces.RouteOptimization.KPIType.FlightTime));
         }
 
-        // J9: an additional KPI whose new value is above the original (a loss) carries the loss sign alone.
+        // An additional KPI whose new value is above the original (a loss) carries the loss sign alone.
         [Fact]
-        public void J9_AnAdditionalKPILossCarriesOneSign()
+        public void AnAdditionalKPILossCarriesOneSign()
         {
             var fuel = new RouteOptimizationKPIType { Id = 5, Description = "Fuel" };
             Assert.Equal("Fuel: +280 kg", KPIValueFormatConverter.CreateFormatConverter(fuel).FormatAdditional(fuel, 5480, new RouteOptimizationUnit { Id = 3, Name = "kg" }, 5200));
         }
 
-        // J2: the period filter's named periods become STD windows of the grid; a name it doesn't know is refused.
+        // The period filter's named periods become STD windows of the grid; a name it doesn't know is refused.
         [Fact]
-        public void J2_ThePeriodFilterTurnsANamedPeriodIntoAnSTDWindow()
+        public void ThePeriodFilterTurnsANamedPeriodIntoAnSTDWindow()
         {
             DateTime tomorrow = DateTime.UtcNow.Date.AddDays(1);
             var filter = new DateTimeFilterItem(Strings.FlightListView_PeriodFilterDescriptor_Tomorrow);
@@ -58,7 +58,7 @@ namespace SelnoTix.Tests.FlightList
         }
 
         [Fact]
-        public void J10_UploadedFlightsOfTheAccountBecomeFLTText()
+        public void UploadedFlightsOfTheAccountBecomeFLTText()
         {
             WebServiceFactoryFacade.RegisterLegacyScheduledFlightService(StandIn.Url("LegacyScheduledFlightService"));
             string flightNumber = "T" + Guid.NewGuid().ToString("N").Substring(0, 6).ToUpperInvariant();
@@ -86,18 +86,18 @@ namespace SelnoTix.Tests.FlightList
             }
         }
 
-        // J10: a flight's FLT text made from its own fields: the alternate's flight level on its own line.
+        // A flight's FLT text made from its own fields: the alternate's flight level on its own line.
         [Fact]
-        public void J10_TheAlternateFlightLevelGoesIntoTheFLTText()
+        public void TheAlternateFlightLevelGoesIntoTheFLTText()
         {
             var flight = new LegacyFlightListItem("OY-DEM", new DateTime(2026, 12, 20, 9, 15, 0), "EKCH", "ESSA", "ESGG", "", "", "", 350) { FLA1 = "120" };
             var lines = LegacyFlightListMethods.GetFLTFileContent(flight).Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
             Assert.Equal(new[] { "FL;350", "FLA1;120" }, lines.Where(l => l.StartsWith("FL;") || l.StartsWith("FLA1;")));
         }
 
-        // J12: the crew-briefing fuel policy code and value of a flight row; a zero value falls back to the alternate.
+        // The crew-briefing fuel policy code and value of a flight row; a zero value falls back to the alternate.
         [Fact]
-        public void J12_FuelPolicyCodeAndValueOfAFlightRow()
+        public void FuelPolicyCodeAndValueOfAFlightRow()
         {
             Assert.Equal(Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.TotalFuel, FlightListItemHandler.getFuelPolicyType("3"));
             Assert.Equal(Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.Unknown, FlightListItemHandler.getFuelPolicyType("x"));

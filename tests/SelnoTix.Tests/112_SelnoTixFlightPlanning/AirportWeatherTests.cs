@@ -11,7 +11,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// J22: the weather of the airports in view, fetched in the background from the WX data service (the
+    /// The weather of the airports in view, fetched in the background from the WX data service (the
     /// stand-in's METARs and TAFs) for the signed-in user (pilot1 of the stand-in's users).
     /// </summary>
     [Collection(Installation.Collection)]

@@ -9,7 +9,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// J14: the border crossings of a route exported as CSV, as the border intersection view model's export
+    /// The border crossings of a route exported as CSV, as the border intersection view model's export
     /// writes them: one row per crossing (EET, ETA, waypoint or its position, airway, position, country, FIR,
     /// quoted distance, permit), in UTF-16.
     /// </summary>

@@ -12,7 +12,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// The driftdown (J18) and risk assessment (J21) pages of a flight EDDF FFM UL975 TABUM EDDM in the load sheet
+    /// The driftdown and risk assessment pages of a flight EDDF FFM UL975 TABUM EDDM in the load sheet
     /// tests' aircraft that the PPS calculation stand-in calculated (its main log leaves each waypoint's temperature
     /// and grid MORA empty: given here), over the back-end's stand-ins.
     /// </summary>
@@ -40,10 +40,10 @@ namespace SelnoTix.Tests.FlightPlanning
             return controller;
         }
 
-        // J18: the analysis of the flight's driftdown airports is the flight's report; the page closes and tells the
+        // The analysis of the flight's driftdown airports is the flight's report; the page closes and tells the
         // analysis' result, and the flight takes the analysis' take-off limit.
         [Fact]
-        public void J18_TheDriftdownAnalysisOfTheFlightIsItsReport()
+        public void TheDriftdownAnalysisOfTheFlightIsItsReport()
         {
             using (var installed = new InstalledFlight())
             {
@@ -63,10 +63,10 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J21: the risk assessment page opens the assessment's session of the calculated route; a route that was not
+        // The risk assessment page opens the assessment's session of the calculated route; a route that was not
         // calculated has nothing to assess, and the page refuses to open.
         [Fact]
-        public void J21_TheRiskAssessmentPageOpensTheSessionOfTheCalculatedRoute()
+        public void TheRiskAssessmentPageOpensTheSessionOfTheCalculatedRoute()
         {
             using (var installed = new InstalledFlight())
             {

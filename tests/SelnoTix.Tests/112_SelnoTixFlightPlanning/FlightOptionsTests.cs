@@ -14,7 +14,7 @@ namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
     /// The flight's option dialogs of 112 over the controller of a flight EDDF-EDDM of the installed user, as
-    /// FlightViewModel creates them: customized historical winds (J24) and adequate airports (J16).
+    /// FlightViewModel creates them: customized historical winds and adequate airports.
     /// </summary>
     [Collection(Installation.Collection)]
     public class FlightOptionsTests
@@ -28,11 +28,11 @@ namespace SelnoTix.Tests.FlightPlanning
             return controller;
         }
 
-        // J24: the months picked form one range, across the turn of the year too; a gap is refused with a warning.
+        // The months picked form one range, across the turn of the year too; a gap is refused with a warning.
         // Accepting gives the flight's wind type the range from its first month and the probability; no month at
         // all goes back to forecasted winds.
         [Fact]
-        public void J24_CustomizedWindsTakeOneRangeOfMonthsAndAProbability()
+        public void CustomizedWindsTakeOneRangeOfMonthsAndAProbability()
         {
             using (var installed = new InstalledFlight())
             {
@@ -63,11 +63,11 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J16: the route's adequate airports are listed with runways at least as long as asked (EKCH, 11800 ft, is
+        // The route's adequate airports are listed with runways at least as long as asked (EKCH, 11800 ft, is
         // not), nearest to the departure first; an airport added by its IATA code joins them, and the selected ones
         // become the flight's own list.
         [Fact]
-        public void J16_AdequateAirportsAreFilteredByRunwayLengthAndAppliedToTheFlight()
+        public void AdequateAirportsAreFilteredByRunwayLengthAndAppliedToTheFlight()
         {
             using (var installed = new InstalledFlight())
             {

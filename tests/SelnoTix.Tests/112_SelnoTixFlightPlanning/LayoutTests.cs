@@ -9,7 +9,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// J28: screen layouts of the flight view, kept as *.Layout files in the layout folder, joined as
+    /// Screen layouts of the flight view, kept as *.Layout files in the layout folder, joined as
     /// FlightPlanningModule.InitializeModule joins them. Runs in a started program's domain, as the layout
     /// files carry the program's version.
     /// </summary>

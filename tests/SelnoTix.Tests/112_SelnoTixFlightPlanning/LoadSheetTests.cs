@@ -17,7 +17,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// The crew page (J9) and the load sheet (J12) of a flight EDDF-EDDM whose aircraft OY-KAA has a flight deck for
+    /// The crew page and the load sheet of a flight EDDF-EDDM whose aircraft OY-KAA has a flight deck for
     /// the commander, a cabin crew seat, a cabin, a hold and two tanks (kg); the account's crew.csv lists two
     /// members.
     /// </summary>
@@ -70,10 +70,10 @@ namespace SelnoTix.Tests.FlightPlanning
             return controller;
         }
 
-        // J9: one line per crew seat, grouped as pilots and cabin attendants, offering the account's crew; a member
+        // One line per crew seat, grouped as pilots and cabin attendants, offering the account's crew; a member
         // picked for a second seat leaves the first, and an unknown ID is a custom crew member.
         [Fact]
-        public void J9_CrewSeatsOfferTheAccountsCrewOnce()
+        public void CrewSeatsOfferTheAccountsCrewOnce()
         {
             using (var installed = new InstalledFlight())
             {
@@ -92,10 +92,10 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J12: the load sheet of a calculated flight is a PDF in the user's output folder, which the controller
+        // The load sheet of a calculated flight is a PDF in the user's output folder, which the controller
         // then offers for upload.
         [Fact]
-        public void J12_TheLoadSheetOfACalculatedFlightIsAPDF()
+        public void TheLoadSheetOfACalculatedFlightIsAPDF()
         {
             using (var installed = new InstalledFlight())
             {

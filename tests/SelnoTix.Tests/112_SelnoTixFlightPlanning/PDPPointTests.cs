@@ -10,7 +10,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// J17: the flight log's waypoints become PDP points on the navigation data valid at departure: a known
+    /// The flight log's waypoints become PDP points on the navigation data valid at departure: a known
     /// waypoint is the data set's point nearest to the logged position, an unknown one a point of its own.
     /// </summary>
     [Collection(Installation.Collection)]
@@ -35,7 +35,7 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J17: the PDP calculation's initial route is the calculated route's en-route waypoints, each with the ATC
+        // The PDP calculation's initial route is the calculated route's en-route waypoints, each with the ATC
         // route flown up to it and its distance along the route; the whole route ends at the destination.
         [Fact]
         public void TheInitialRouteHoldsTheATCRouteAndDistanceToEachWaypoint()

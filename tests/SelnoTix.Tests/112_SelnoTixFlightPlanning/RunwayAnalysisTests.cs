@@ -16,7 +16,7 @@ using Xunit;
 namespace SelnoTix.Tests.FlightPlanning
 {
     /// <summary>
-    /// J20: runway analysis of a flight EDDF-EDDM in B737 of the installed user (account EDDF, which holds no runway
+    /// Runway analysis of a flight EDDF-EDDM in B737 of the installed user (account EDDF, which holds no runway
     /// analysis licence). The session view models are WPF types and do not load here; their requests (RWARequestFactory)
     /// and their data controller (110's CRunwayAnalysisDataController) do.
     /// </summary>
@@ -33,10 +33,10 @@ namespace SelnoTix.Tests.FlightPlanning
             return controller;
         }
 
-        // J20 calculate: a session's request for its airport's weather goes to the GarneRix service, which queues the
+        // Calculate: a session's request for its airport's weather goes to the GarneRix service, which queues the
         // flight with its airports (the provider is reached behind the account's licence, as its generator hands on).
         [Fact]
-        public void J20_TheSessionsRequestIsQueuedForTheFlight()
+        public void TheSessionsRequestIsQueuedForTheFlight()
         {
             using (var installed = new InstalledFlight())
             {
@@ -57,10 +57,10 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J20 TLR: each limit of the report's request is the lower of its own and the other's, less or plus the trip fuel;
+        // TLR: each limit of the report's request is the lower of its own and the other's, less or plus the trip fuel;
         // a runway analysis limit of the flight counts among them.
         [Fact]
-        public void J20_TheTakeoffAndLandingReportTakesTheLowerLimits()
+        public void TheTakeoffAndLandingReportTakesTheLowerLimits()
         {
             using (var installed = new InstalledFlight())
             {
@@ -79,11 +79,11 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J20 session data: the weights to analyse lie between the type's empty mass and its limits; the
+        // Session data: the weights to analyse lie between the type's empty mass and its limits; the
         // takeoff alternate's session always analyses the maximum landing weight; the calculation state is told once
         // per change.
         [Fact]
-        public void J20_TheSessionsWeightsLieWithinTheAircraftsLimits()
+        public void TheSessionsWeightsLieWithinTheAircraftsLimits()
         {
             using (var installed = new InstalledFlight())
             {
@@ -124,20 +124,20 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
-        // J20 web page: each of the flight's values goes into the page's address encoded, so a user name with an
+        // Web page: each of the flight's values goes into the page's address encoded, so a user name with an
         // ampersand or a plus stays one value.
         [Fact]
-        public void J20_TheWebPagesAddressCarriesEachValueWhole()
+        public void TheWebPagesAddressCarriesEachValueWhole()
         {
             var page = new RunwayAnalysisWebViewModel();
             page.OpenRunwayAnalysis(new RunwayAnalysisWebViewModel.OpenRunWayAnalysisParameters { Account = "EDDF", Username = "ops&plan+1", Dep = "EDDF" });
             Assert.Contains("&ACCOUNT=EDDF&USERNAME=ops%26plan%2B1&", page.RunwayAnalysisUri.OriginalString);
         }
 
-        // J20 licence: the account holds no provider's licence, so its manager has the aircraft registered nowhere, the
+        // Licence: the account holds no provider's licence, so its manager has the aircraft registered nowhere, the
         // aircraft has no contamination options, and no report can be fetched.
         [Fact]
-        public void J20_AnUnlicensedAccountGetsNoAnalysisOfItsAircraft()
+        public void AnUnlicensedAccountGetsNoAnalysisOfItsAircraft()
         {
             using (var installed = new InstalledFlight())
             {

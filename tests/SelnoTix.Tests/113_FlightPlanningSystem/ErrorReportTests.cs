@@ -15,7 +15,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
     [Collection(Installation.Collection)]
     public class ErrorReportTests
     {
-        // J13: after a module closed unexpectedly, the newest calculation folder of the user (found by the account
+        // After a module closed unexpectedly, the newest calculation folder of the user (found by the account
         // named in its flight file) is zipped and sent to the error feedback service with the report's text.
         [Fact]
         public void ReportOfAClosedModuleSendsTheUsersCalculationFolder()

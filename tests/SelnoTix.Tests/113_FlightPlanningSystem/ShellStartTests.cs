@@ -66,7 +66,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
         private static readonly Lazy<Shell> s_Shell = new Lazy<Shell>(() =>
             (Shell)StandIn.ProgramDomain("113_FlightPlanningSystem", "FlightPlanningSystem.exe").CreateInstanceAndUnwrap(typeof(Shell).Assembly.FullName, typeof(Shell).FullName));
 
-        // J5: the modules' back-end services as the shell registers them from its settings: 116's AMEXSY dispatch (110, 027),
+        // The modules' back-end services as the shell registers them from its settings: 116's AMEXSY dispatch (110, 027),
         // 105's crew-briefing feeds (008's airport weather), 111's registered and scheduled flights, 112's airport weather,
         // 088's error feedback and 086's ETOPS areas (064, 112).
         [Fact]
@@ -85,7 +85,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
             Assert.Contains(StandIn.Records("errors"), l => l.Contains(";pilot1;PPS-DEMO;") && l.Contains(text));
         }
 
-        // J6: opening flight planning (112's layouts) and 054's grids keep their settings below the user's application
+        // Opening flight planning (112's layouts) and 054's grids keep their settings below the user's application
         // data, in the folder that the shell's settings name.
         [Fact]
         public void ViewsKeepTheirSettingsInTheShellsUserInterfaceFolder()

@@ -26,7 +26,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
     [Collection(Installation.Collection)]
     public class ShellTests
     {
-        // J18: the shell's factory gives the application its managers: the crew and the runway analysis
+        // The shell's factory gives the application its managers: the crew and the runway analysis
         // managers through its Create methods, and the standard aircraft resolver.
         [Fact]
         public void ManagerFactoryCreatesTheUsersManagers()
@@ -51,7 +51,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
             }
         }
 
-        // J15: a pass of the clean-up deletes the expired GUID folders and flight plan files of the
+        // A pass of the clean-up deletes the expired GUID folders and flight plan files of the
         // communications folder and keeps what is younger than 400 minutes; one cleaner per user.
         [Fact]
         public void TempFileCleanerDeletesExpiredCommunicationFiles()
@@ -89,7 +89,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
             }
         }
 
-        // J14: the log folder is the LogFilePath setting with environment variables and %ApplicationName%
+        // The log folder is the LogFilePath setting with environment variables and %ApplicationName%
         // resolved, one folder per program below it.
         [Fact]
         public void LogFolderResolvesTheSettingForTheProgram()
@@ -111,7 +111,7 @@ namespace SelnoTix.Tests.FlightPlanningSystem
     [Collection("WebServiceFactories")]
     public class ErrorFileUploaderTests
     {
-        // J13: the error report file goes to the error feedback service in base64 chunks under a new
+        // The error report file goes to the error feedback service in base64 chunks under a new
         // error id, and is then saved under its name.
         [Fact]
         public void ErrorFileIsUploadedInChunksAndSaved()

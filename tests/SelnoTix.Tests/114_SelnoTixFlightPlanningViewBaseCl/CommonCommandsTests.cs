@@ -34,10 +34,10 @@ namespace SelnoTix.Tests.FlightPlanningViewBaseClasses
             flight.SetFlightLevel(350, SelnoTix.Domain.ASInterfaces.Enums.EFlightLevelSource.ByUserSelection);
         }
 
-        // J2: a flight is calculated only when it is valid; the forced recalculation also waits while the main
+        // A flight is calculated only when it is valid; the forced recalculation also waits while the main
         // calculation is switched off.
         [Fact]
-        public void J2_CalculationCommandsNeedAValidFlight()
+        public void CalculationCommandsNeedAValidFlight()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -58,11 +58,11 @@ namespace SelnoTix.Tests.FlightPlanningViewBaseClasses
             }
         }
 
-        // J3: the route analysis needs a flight log besides the route.
+        // The route analysis needs a flight log besides the route.
         // (A flight log's arrival makes the controller work out the grid MORA, of which the NAV2 data set of the
         // stand-in holds none, so the test stops at this gate.)
         [Fact]
-        public void J3_RouteAnalysisNeedsAFlightLog()
+        public void RouteAnalysisNeedsAFlightLog()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))
@@ -78,10 +78,10 @@ namespace SelnoTix.Tests.FlightPlanningViewBaseClasses
             }
         }
 
-        // J4: the chart commands are open for a valid flight while the controller is idle; without a calculated
+        // The chart commands are open for a valid flight while the controller is idle; without a calculated
         // flight log no chart is asked for and no file is written.
         [Fact]
-        public void J4_ChartCommandsNeedAValidIdleFlight()
+        public void ChartCommandsNeedAValidIdleFlight()
         {
             using (var installed = new InstalledFlight())
             using (var controller = Controller(installed))

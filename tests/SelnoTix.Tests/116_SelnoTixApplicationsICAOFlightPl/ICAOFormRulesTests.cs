@@ -10,13 +10,13 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
 {
     /// <summary>
     /// The rules under 116's form that run without WPF (its view model is a WPF type and doesn't load under Mono):
-    /// item 18 text read back into the selector's items (J5, J2), and the ICAO letters the form files its units and
-    /// flight type under, as the short ATC text (J7) writes them (J3).
+    /// item 18 text read back into the selector's items, and the ICAO letters the form files its units and
+    /// flight type under, as the short ATC text writes them.
     /// </summary>
     public class ICAOFormRulesTests
     {
         [Fact]
-        public void J5_Item18TextTicksTheSelectorItemsAndReadsBackTheSame()
+        public void Item18TextTicksTheSelectorItemsAndReadsBackTheSame()
         {
             var items = new List<ASOtherInfoItem>
             {
@@ -80,9 +80,9 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
             return new EDTOFlightLog { FlightSpecification = spec, FlightTimes = times };
         }
 
-        // J3/J7: a blank form files a general-aviation flight (G), knots as N and the ICAO level letters as their units.
+        // A blank form files a general-aviation flight (G), knots as N and the ICAO level letters as their units.
         [Fact]
-        public void J7_TheShortATCCarriesTheFormsICAOLetters()
+        public void TheShortATCCarriesTheFormsICAOLetters()
         {
             string atc = DTOFlightLogConverter.GenerateShortATC(BlankForm(EDTOATCFlightType.GENERAL_AVIATION, SpeedUnit.KT, EDTOFlightLevelUnit.F, 95));
             Assert.StartsWith("(FPL-DEM101-IG\n-C172/L-", atc);

@@ -13,8 +13,8 @@ using Xunit;
 namespace SelnoTix.Tests.ICAOFlightPlanningLite
 {
     /// <summary>
-    /// 116's form data as J6 sends it for validation: TempHelper builds the flight log that the flight-plan
-    /// validation service (the stand-in) receives; J9's AMEXSY dispatch list (the upload itself runs under WPF's wait
+    /// 116's form data as its validation command sends it: TempHelper builds the flight log that the flight-plan
+    /// validation service (the stand-in) receives; the AMEXSY dispatch list (the upload itself runs under WPF's wait
     /// cursor).
     /// </summary>
     [Collection("WebServiceFactories")]
@@ -54,7 +54,7 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
         }
 
         [Fact]
-        public void J6_TheFormIsSentAsAFlightLogAndValidated()
+        public void TheFormIsSentAsAFlightLogAndValidated()
         {
             var times = new EDTOFlightTimes { ActualTime = new EDTOTime { Value = 75, Unit = TimeUnit.Minutes } };
             var log = TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D2"), times);
@@ -72,23 +72,23 @@ namespace SelnoTix.Tests.ICAOFlightPlanningLite
         }
 
         [Fact]
-        public void J6_AnOddPBNCodeStopsTheFlightLog()
+        public void AnOddPBNCodeStopsTheFlightLog()
         {
             Assert.Throws<ArgumentException>(() => TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "A1D"), null));
         }
 
-        // J6: PBN code B3 (RNAV 5 DME/DME) is sent as that capability, not as B4's VOR/DME.
+        // PBN code B3 (RNAV 5 DME/DME) is sent as that capability, not as B4's VOR/DME.
         [Fact]
-        public void J6_PBNCodeB3IsSentAsDMEDME()
+        public void PBNCodeB3IsSentAsDMEDME()
         {
             var times = new EDTOFlightTimes { ActualTime = new EDTOTime { Value = 75, Unit = TimeUnit.Minutes } };
             var pbn = TempHelper.CreateEDTOFlightLog(Form("NEXEN DCT TOSLA", "B3"), times).FlightSpecification.Aircraft.AircraftATCInfo.AircraftEquipment.PerformanceBasedNavigation;
             Assert.True(pbn.RNAV5DME && !pbn.RNAV5VORDME);
         }
 
-        // J9: typed AFTN addresses join the dispatch list; dispatch is offered while one of them is marked for filing.
+        // Typed AFTN addresses join the dispatch list; dispatch is offered while one of them is marked for filing.
         [Fact]
-        public void J9_DispatchIsOfferedWhileAnAFTNAddressIsMarkedForFiling()
+        public void DispatchIsOfferedWhileAnAFTNAddressIsMarkedForFiling()
         {
             var dispatch = new DispatchViewModel(new EDTOFlightLog { FlightSpecification = new EDTOFlightSpecification { FLTNumber = "DEM123" } });
             Assert.False(dispatch.DispatchFlightToAmexsyCommand.CanExecute(null));

@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.Infrastructure
     [Collection(Installation.Collection)]
     public class InstallationCheckTests
     {
-        // J9: a module opens only with a NAV2 data set valid at the date.
+        // A module opens only with a NAV2 data set valid at the date.
         [Fact]
         public void NavDataMustBeValidAtTheDate()
         {
@@ -24,7 +24,7 @@ namespace SelnoTix.Tests.Infrastructure
             }
         }
 
-        // J9: the modules' NAV2 check (111, 112) connects to the newest data set valid at the date: it passes with its
+        // The modules' NAV2 check (111, 112) connects to the newest data set valid at the date: it passes with its
         // server running and fails when nothing answers there.
         [Fact]
         public void NavConnectionCheckConnectsToTheNav2Server()
@@ -40,7 +40,7 @@ namespace SelnoTix.Tests.Infrastructure
             }
         }
 
-        // J9: when the server of the set that the check tries first is down, another set valid at the date is tried: the
+        // When the server of the set that the check tries first is down, another set valid at the date is tried: the
         // check passes with warning 107 only if that set connects, and is refused when it is down too.
         [Theory]
         [InlineData(true)]
@@ -67,7 +67,7 @@ namespace SelnoTix.Tests.Infrastructure
             }
         }
 
-        // J7: the installed user passes; without a user the check fails with 20.
+        // The installed user passes; without a user the check fails with 20.
         [Fact]
         public void TheUserMustBeSetAndInstalled()
         {

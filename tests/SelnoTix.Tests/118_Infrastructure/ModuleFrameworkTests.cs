@@ -11,11 +11,11 @@ namespace SelnoTix.Tests.Infrastructure
     [Collection(Installation.Collection)]
     public class ModuleFrameworkTests
     {
-        // J8: before the flight list opens, its checks ask for the account's shared data with its Assets, GIS and
+        // Before the flight list opens, its checks ask for the account's shared data with its Assets, GIS and
         // Configuration folders (an account whose folder is missing fails with 200 alone), and for its CSV files: an
         // account without them is offered the repair.
         [Fact]
-        public void J8_CorporateDataChecksOfTheFlightListModule()
+        public void CorporateDataChecksOfTheFlightListModule()
         {
             using (var installation = new Installation())
             {

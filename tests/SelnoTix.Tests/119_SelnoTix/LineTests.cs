@@ -11,7 +11,7 @@ namespace SelnoTix.Tests.Line119
             return new SelnoTix.Line(new clsPosition(lat1, lon1), new clsPosition(lat2, lon2));
         }
 
-        // J1: corners, length and angle against the x (latitude) axis.
+        // Corners, length and angle against the x (latitude) axis.
         [Fact]
         public void SegmentGivesCornersLengthAndAngle()
         {
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.Line119
             Assert.Throws<Exception>(() => new SelnoTix.Line().Length);
         }
 
-        // J2: crossing segments meet at their common point; parallel ones do not.
+        // Crossing segments meet at their common point; parallel ones do not.
         [Fact]
         public void CrossingSegmentsGiveTheirIntersection()
         {
@@ -56,7 +56,7 @@ namespace SelnoTix.Tests.Line119
             Assert.False(L(0, 0, 1, 1).Intersects(L(2, 2, 3, 3)));
         }
 
-        // J3: colinear means on the same line, in either direction.
+        // Colinear means on the same line, in either direction.
         [Fact]
         public void SameDirectionIsColinear()
         {

@@ -76,9 +76,9 @@ namespace SelnoTix.Tests.SetupMigrationTool
 
         private string Log => File.ReadAllText(In("migration.log"));
 
-        // J1, J2, J3, J4, J12, J14: parameters from the command line, the script, the registry and a
+        // Parameters from the command line, the script, the registry and a
         // condition; file actions in order (behind a mutex and a file lock), one skipped by its condition; each
-        // step logged and kept for rollback. J11: the rollback run undoes them from that log.
+        // step logged and kept for rollback. The rollback run undoes them from that log.
         [Fact]
         public void InstallRunsFileActionsAndRollbackUndoesThem()
         {
@@ -114,7 +114,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.True(Directory.Exists(In("ren")));
         }
 
-        // J2, J11: a failing action stops the install with its error; what ran before stays in the
+        // A failing action stops the install with its error; what ran before stays in the
         // rollback log, which a /rollback run undoes. A missing script fails the start.
         [Fact]
         public void FailedInstallStopsAndIsRolledBack()
@@ -130,7 +130,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.NotEqual(0, Run(In("none.xml")));
         }
 
-        // J2, J11: with the AutoRollback option the failing install undoes at once what ran before.
+        // With the AutoRollback option the failing install undoes at once what ran before.
         [Fact]
         public void FailedInstallIsRolledBackWithAutoRollback()
         {
@@ -143,7 +143,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.Contains("Rollback completed", Log);
         }
 
-        // J5, J6: registry values, copies and removals in HKCU/HKLM; the old crew-briefing
+        // Registry values, copies and removals in HKCU/HKLM; the old crew-briefing
         // credentials move to the installed accounts and users.
         [Fact]
         public void RegistryActionsAndCredentialMove()
@@ -161,7 +161,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.Contains("RegistryValue 'Server=db1' created", Log);
         }
 
-        // J7, J8: a script's SQL runs on the server its connection string names; an old NAV data set
+        // A script's SQL runs on the server its connection string names; an old NAV data set
         // past its days is detached from the installation's SQL server (server role, the server
         // named in the registry), its folder and registry key removed.
         [Fact]
@@ -202,7 +202,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.NotNull(Registry.LocalMachine.OpenSubKey(TestKey + @"\NAV\2"));
         }
 
-        // J9, J10: a file is downloaded from the address a setting gives (the stand-in back-end's
+        // A file is downloaded from the address a setting gives (the stand-in back-end's
         // web configurations API); a sub-script runs once, later runs pass it by.
         [Fact]
         public void DownloadFromSettingAndSubScriptsRunOnce()
@@ -227,7 +227,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.False(File.Exists(In("fromsub", "a.txt")));
         }
 
-        // J6: the crew-briefing credentials of the old program become installed accounts (ICAO code
+        // The crew-briefing credentials of the old program become installed accounts (ICAO code
         // from the user name) and users of this machine.
         [Fact]
         public void OldCredentialsMoveToAccountsAndUsers()
@@ -273,7 +273,7 @@ namespace SelnoTix.Tests.SetupMigrationTool
             }
         }
 
-        // J13: /liveupdate fetches the data packages whose SHA1 differs from the server's list (the
+        // /liveupdate fetches the data packages whose SHA1 differs from the server's list (the
         // stand-in's live-update server, which its .exe.config names) and unpacks them; unchanged
         // packages are not fetched again.
         [Fact]

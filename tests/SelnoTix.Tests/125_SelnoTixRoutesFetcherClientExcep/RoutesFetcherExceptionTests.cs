@@ -6,7 +6,7 @@ namespace SelnoTix.Tests.RoutesFetcherClientExceptions
 {
     public class RoutesFetcherExceptionTests
     {
-        // J1: a routes-fetcher failure keeps the underlying error for its callers.
+        // A routes-fetcher failure keeps the underlying error for its callers.
         [Fact]
         public void FailureKeepsTheUnderlyingError()
         {

@@ -13,7 +13,7 @@ namespace SelnoTix.Tests.NavDatabaseViewer
     [Collection(Installation.Collection)]
     public class NavDatabaseViewerTests
     {
-        // J2, J4, J6: the chosen data set's repository; a SID's path from its runway to the enroute point;
+        // The chosen data set's repository; a SID's path from its runway to the enroute point;
         // the airways through two points and the arrow of a segment half way along it.
         [Fact]
         public void TheChosenCycleShowsProceduresAndAirways()

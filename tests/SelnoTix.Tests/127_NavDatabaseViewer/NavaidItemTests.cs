@@ -12,7 +12,7 @@ namespace SelnoTix.Tests.NavDatabaseViewer
     [Collection(Installation.Collection)]
     public class NavaidItemTests
     {
-        // J3: a waypoint of the chosen cycle is listed with its FIR and its type spelt out, one line for each
+        // A waypoint of the chosen cycle is listed with its FIR and its type spelt out, one line for each
         // position of the type code (type, utilization, reporting use).
         [Fact]
         public void WaypointsAreListedWithTheirTypeSpeltOut()

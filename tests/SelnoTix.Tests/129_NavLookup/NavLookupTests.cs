@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.NavLookupService
         private static NavLookup.NavLookupService Service => new NavLookup.NavLookupService(Nav2.ConnectionString);
 
         [Fact]
-        public void J1_J6_TheServiceForATime_WithTheUsersWaypointsAndAirports()
+        public void TheServiceForATime_WithTheUsersWaypointsAndAirports()
         {
             using (var installation = Nav2.Install("ZZZB;Hill Strip;49.5;9.5;2;900;20;ZZB;;EDGG\r\n", "MYWP1;ED;0;N49:55;E008:57;2;U;My point;;\r\n"))
             {
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.NavLookupService
         }
 
         [Fact]
-        public void J2_ClassifiesRouteElements()
+        public void ClassifiesRouteElements()
         {
             var service = Service;
             Assert.True(service.IsAirway("UL975"));
@@ -47,7 +47,7 @@ namespace SelnoTix.Tests.NavLookupService
         }
 
         [Fact]
-        public void J3_ResolvesAirportsAndNavPoints()
+        public void ResolvesAirportsAndNavPoints()
         {
             var service = Service;
             RoutePoint airport = service.GetAirport("EDDF");
@@ -59,7 +59,7 @@ namespace SelnoTix.Tests.NavLookupService
         }
 
         [Fact]
-        public void J4_AnAirwayIsGivenAsDirectedPortions()
+        public void AnAirwayIsGivenAsDirectedPortions()
         {
             var airway = Service.GetAirway("UL975");
             Assert.Contains(airway.DirectedRoutePortions, p => p.ConnectedPoints.Select(x => x.Identifier).SequenceEqual(new[] { "FFM", "ANEKI", "TABUM", "MIQ" }));
@@ -69,7 +69,7 @@ namespace SelnoTix.Tests.NavLookupService
         }
 
         [Fact]
-        public void J5_ProceduresAsPaths()
+        public void ProceduresAsPaths()
         {
             var sid = Assert.Single(Service.GetSid("ANEK1A", "ANEKI", "EDDF", "RW25C"));
             Assert.Equal("ANEKI", sid.Points.Last().Identifier);
@@ -78,7 +78,7 @@ namespace SelnoTix.Tests.NavLookupService
         }
 
         [Fact]
-        public void J7_J8_PointsConvertBothWays_AndAirportsHaveADisplayName()
+        public void PointsConvertBothWays_AndAirportsHaveADisplayName()
         {
             var vor = new RoutePoint { Identifier = "FFM", Type = PointType.VOR, Source = PointSource.Airway, Latitude = 50, Longitude = 8 };
             IATCRoutePoint domain = NavLookupConverter.ConvertATCRoutePoint(vor);

@@ -18,7 +18,7 @@ namespace SelnoTix.Tests.OceanicTrackParser
             "(TDM TRK 2 240301000002\r\nSOON\r\nANEKI NOWHERE\r\nRMK/NONE)";
 
         [Fact]
-        public void J1_J2_J3_J4_ParsesTheTracksAndResolvesTheirPoints()
+        public void ParsesTheTracksAndResolvesTheirPoints()
         {
             using (Nav2.Install())
             {
@@ -46,9 +46,9 @@ namespace SelnoTix.Tests.OceanicTrackParser
             }
         }
 
-        // J5, with the user waypoints of the application's current user
+        // The legacy nav look-up, with the user waypoints of the application's current user
         [Fact]
-        public void J5_TheLegacyLookupAnswersIn019sTypes()
+        public void TheLegacyLookupAnswersIn019sTypes()
         {
             using (Nav2.Install(userWaypoints: "MYWP1;ED;0;N49:55;E008:57;2;U;My point;;\r\n"))
             {

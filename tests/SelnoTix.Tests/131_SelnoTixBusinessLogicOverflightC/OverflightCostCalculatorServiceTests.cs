@@ -54,7 +54,7 @@ namespace SelnoTix.Tests.OverflightCost
     public class OverflightCalculationLoggerTests
     {
         [Fact]
-        public void J4_CalculationLogGoesToTheOfcLogWithItsPrefix()
+        public void CalculationLogGoesToTheOfcLogWithItsPrefix()
         {
             // the program configures logging at its start; 035's test log does it here
             var file = Path.Combine(SelnoTix.Tests.ErrorHandling.LogFile.Folder, "ofc.log");
@@ -75,7 +75,7 @@ namespace SelnoTix.Tests.OverflightCost
     public class PPS8OverflightCostCalculatorTests
     {
         [Fact]
-        public void J1_J2_J3_RouteChargesPerFirOfTheResolvedRoute()
+        public void RouteChargesPerFirOfTheResolvedRoute()
         {
             string conn = NavigationDataManager.Nav2.ConnectionString;
             Assert.Equal(new[] { "EDGG", "EDMM" }, new AirspaceLookup(conn).GetAllAreas().Select(a => a.Info.Code).OrderBy(c => c));

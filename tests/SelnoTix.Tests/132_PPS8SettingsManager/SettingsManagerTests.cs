@@ -9,7 +9,7 @@ namespace SelnoTix.Tests.PPS8SettingsManager
     [Collection(Installation.Collection)]
     public class SettingsManagerTests
     {
-        // J5, J9: the corporate data folder is saved to the machine's install root only when it is an
+        // The corporate data folder is saved to the machine's install root only when it is an
         // existing folder; the banner timeout (0 stands for 10 seconds) is saved for the user.
         [Fact]
         public void CorporateDataFolderAndBannerTimeoutAreSaved()

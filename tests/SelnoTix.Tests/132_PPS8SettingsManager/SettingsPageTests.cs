@@ -26,10 +26,10 @@ namespace SelnoTix.Tests.PPS8SettingsManager
             EApplication.StartApplication(MManagerFactory.Instance);
         }
 
-        // J6: the account's euro rate takes '.' and ',' alike; a changed rate enables Save and is saved to the
+        // The account's euro rate takes '.' and ',' alike; a changed rate enables Save and is saved to the
         // account's corporate settings.
         [Fact]
-        public void J6_EuroRateIsSavedForTheAccount()
+        public void EuroRateIsSavedForTheAccount()
         {
             using (var installation = new Installation())
             {
@@ -57,10 +57,10 @@ namespace SelnoTix.Tests.PPS8SettingsManager
             }
         }
 
-        // J7: a "NONE" placeholder beside a real account is dropped and the account stays enabled; an interval of 0
+        // A "NONE" placeholder beside a real account is dropped and the account stays enabled; an interval of 0
         // is saved as the default of 10 minutes.
         [Fact]
-        public void J7_GroupDownloadKeepsStoredAccountsAndSavesTheDefaultInterval()
+        public void GroupDownloadKeepsStoredAccountsAndSavesTheDefaultInterval()
         {
             using (new Installation())
             {
@@ -88,10 +88,10 @@ namespace SelnoTix.Tests.PPS8SettingsManager
             }
         }
 
-        // J8: the account chosen for scheduled flight planning is saved as active; its settings are not migrated
+        // The account chosen for scheduled flight planning is saved as active; its settings are not migrated
         // while the machine names no auto-dispatch user for it.
         [Fact]
-        public void J8_ActiveAutoUploadAccountIsSavedAndWaitsForItsDispatchUser()
+        public void ActiveAutoUploadAccountIsSavedAndWaitsForItsDispatchUser()
         {
             using (new Installation())
             {
@@ -113,10 +113,10 @@ namespace SelnoTix.Tests.PPS8SettingsManager
             }
         }
 
-        // J10: the live-update proxy is saved to the machine's settings, the password kept encoded, and read back
+        // The live-update proxy is saved to the machine's settings, the password kept encoded, and read back
         // as it was typed; Save is off again until the next change.
         [Fact]
-        public void J10_ProxySettingsAreSavedAndReadBack()
+        public void ProxySettingsAreSavedAndReadBack()
         {
             using (new Installation())
             {
@@ -138,9 +138,9 @@ namespace SelnoTix.Tests.PPS8SettingsManager
             }
         }
 
-        // J11: the SQL Server role and server are saved to the installation and read back.
+        // The SQL Server role and server are saved to the installation and read back.
         [Fact]
-        public void J11_SqlServerSettingsAreSavedAndReadBack()
+        public void SqlServerSettingsAreSavedAndReadBack()
         {
             using (new Installation())
             {

@@ -151,7 +151,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
             return (MigrationProgram)program.CreateInstanceAndUnwrap(typeof(MigrationProgram).Assembly.FullName, typeof(MigrationProgram).FullName);
         }
 
-        // J1, J2, J3: the registry's accounts with their users; the configuration API already holds
+        // The registry's accounts with their users; the configuration API already holds
         // EDDF's printer settings, so only EKCH is pending; with no master user this machine migrates.
         [Fact]
         public void PreparationFindsPendingAccounts()
@@ -160,7 +160,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
                 StartProgram().Prepare());
         }
 
-        // J2: a master user on any account leaves the migration to the master's machine.
+        // A master user on any account leaves the migration to the master's machine.
         [Fact]
         public void MasterUserStopsMigrationOnThisMachine()
         {
@@ -168,7 +168,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
             Assert.Equal("this machine False", StartProgram().Prepare().Last());
         }
 
-        // J4, J5, J7: EKCH's ppsprt.pps goes to the import of the configuration API with the token
+        // EKCH's ppsprt.pps goes to the import of the configuration API with the token
         // of its first user; validated again, it is migrated.
         [Fact]
         public void MigrationWritesLegacyPrinterSettings()
@@ -183,7 +183,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
             Assert.Contains("PPS-CARGO;PriceOfferPrinter.PageLengthLines;60", kept);
         }
 
-        // J4, J5, J7: a missing ppsprt.pps, a user the configuration API refuses and a user the token
+        // A missing ppsprt.pps, a user the configuration API refuses and a user the token
         // service gives no token each fail the account's migration with their reason.
         [Fact]
         public void MigrationFailuresAreReported()
@@ -195,7 +195,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
             Assert.Empty(StandIn.Records("printerimport"));
         }
 
-        // J6, J4: the machine's auto-upload settings become the scheduled flight planning contract and
+        // The machine's auto-upload settings become the scheduled flight planning contract and
         // are imported for the account (the stand-in already holds PPS-CARGO's, so it counts as migrated).
         [Fact]
         public void ScheduledFlightPlanningSettingsAreReadAndImported()
@@ -204,7 +204,7 @@ namespace SelnoTix.Tests.PPS8SettingsMigration
             Assert.Contains("PPS-CARGO;UploadHours;6,12", StandIn.Records("scheduledflightplanningimport"));
         }
 
-        // J3, J8: an account is checked for name, ICAO code and users before its validator runs; the
+        // An account is checked for name, ICAO code and users before its validator runs; the
         // helpers decode stored passwords and take the first user.
         [Fact]
         public void AccountChecksAndHelpers()

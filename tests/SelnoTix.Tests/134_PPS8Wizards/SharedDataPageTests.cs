@@ -10,7 +10,7 @@ namespace SelnoTix.Tests.PPS8Wizards
     [Collection(Installation.Collection)]
     public class SharedDataPageTests
     {
-        // J3: the page starts at the installation's shared data folder; a missing folder holds the wizard back;
+        // The page starts at the installation's shared data folder; a missing folder holds the wizard back;
         // a chosen folder becomes the wizard's folder and lists the accounts found in it, those not yet registered
         // on this machine marked so.
         [Fact]

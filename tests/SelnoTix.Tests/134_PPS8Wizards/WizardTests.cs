@@ -13,7 +13,7 @@ namespace SelnoTix.Tests.PPS8Wizards
     [Collection(Installation.Collection)]
     public class WizardTests
     {
-        // J1, J8: the user wizard that the shell starts is built from its XML file; its user page lists
+        // The user wizard that the shell starts is built from its XML file; its user page lists
         // the accounts registered on this machine.
         [Fact]
         public void WizardIsBuiltFromItsXml()
@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.PPS8Wizards
             }
         }
 
-        // J5: the crew briefing user is tested online; one that the service refuses is not queued for
+        // The crew briefing user is tested online; one that the service refuses is not queued for
         // registration. (A valid one is committed to the registry by CommitChanges, whose error path shows
         // a WPF message box, so it does not run here.)
         [Fact]

@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.AviationRoute
         private static ATCRouteResolverManager Manager => new ATCRouteResolverManager(new NavLookup.NavLookupService(Nav2.ConnectionString));
 
         [Fact]
-        public void J1_J4_J7_ResolvesARouteIntoTypedPointsAndItsDistance()
+        public void ResolvesARouteIntoTypedPointsAndItsDistance()
         {
             IATCRouteResolverResult result = Manager.ResolveAtcRoute("EDDF", "EDDM", "ANEKI UL975 TABUM", 350, null);
             Assert.True(result.ResolveSuccess, result.ResolveError);
@@ -31,7 +31,7 @@ namespace SelnoTix.Tests.AviationRoute
 
         // The airway's points are typed by the look-up, and a route into a STAR resolves with no runway given.
         [Fact]
-        public void J1_J7_ARouteAlongAnAirwayIntoAStar()
+        public void ARouteAlongAnAirwayIntoAStar()
         {
             IATCRouteResolverResult result = Manager.ResolveAtcRoute("EDDF", "EDDM", "FFM UL975 TABUM MIQ1A", 350);
             Assert.True(result.ResolveSuccess, result.ResolveError);
@@ -42,7 +42,7 @@ namespace SelnoTix.Tests.AviationRoute
         }
 
         [Fact]
-        public void J1_AnUnknownElementFailsWithItsError()
+        public void AnUnknownElementFailsWithItsError()
         {
             IATCRouteResolverResult result = Manager.ResolveAtcRoute("EDDF", "EDDM", "ANEKI XQZ99 TABUM", 350, null);
             Assert.False(result.ResolveSuccess);
@@ -52,7 +52,7 @@ namespace SelnoTix.Tests.AviationRoute
         }
 
         [Fact]
-        public void J2_QuestionsAboutTheRouteNetwork()
+        public void QuestionsAboutTheRouteNetwork()
         {
             var manager = Manager;
             Assert.True(manager.IsAirway("UL975"));
@@ -64,7 +64,7 @@ namespace SelnoTix.Tests.AviationRoute
         }
 
         [Fact]
-        public void J5_TheEditorHelperSuggestsTheNextElementsFromTheNetwork()
+        public void TheEditorHelperSuggestsTheNextElementsFromTheNetwork()
         {
             var helper = new SelnoTix.Business.Logic.Aviation.Route.ATCRouteStringHelper(Manager, "EDDF", "EDDM", 350, null);
             Assert.True(helper.IsValid);
@@ -72,7 +72,7 @@ namespace SelnoTix.Tests.AviationRoute
         }
 
         [Fact]
-        public void J3_TheFirsAlongTheRoute()
+        public void TheFirsAlongTheRoute()
         {
             using (var installation = Nav2.Install())
             {
@@ -83,7 +83,7 @@ namespace SelnoTix.Tests.AviationRoute
         }
 
         [Fact]
-        public void J7_UnknownPointsTakeTheirTypeFromTheLookup()
+        public void UnknownPointsTakeTheirTypeFromTheLookup()
         {
             var route = ATCRouteConverter.ConvertATCRoute(new[] { new RoutePoint { Identifier = "FFM", Type = PointType.Unknown, Latitude = 50, Longitude = 8.6 } },
                 new NavLookup.NavLookupService(Nav2.ConnectionString));

@@ -17,7 +17,7 @@ namespace SelnoTix.Tests.RouteCalculationManagerTests
     public class RouteCalculationTests
     {
         [Fact]
-        public void J1_J2_OneInitialisedCalculatorPerUserAndNav2DataSet()
+        public void OneInitialisedCalculatorPerUserAndNav2DataSet()
         {
             using (var installation = Nav2.Install())
             {

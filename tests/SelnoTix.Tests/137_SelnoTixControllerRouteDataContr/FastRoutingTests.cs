@@ -12,7 +12,7 @@ namespace SelnoTix.Tests.RouteDataController
 {
     /// <summary>
     /// The FastRouting start file (Fastrouting.ini) that the route data controller writes for FastRouting (065), which
-    /// it then runs in its own process: to show a route (J7) and to build one (J6).
+    /// it then runs in its own process: to show a route and to build one.
     /// </summary>
     public class FastRoutingTests
     {
@@ -27,7 +27,7 @@ namespace SelnoTix.Tests.RouteDataController
             return folder;
         }
 
-        // J7: a route to show: SHOWROUTE first, the airports and aircraft left out, the route, level, time and user.
+        // A route to show: SHOWROUTE first, the airports and aircraft left out, the route, level, time and user.
         [Fact]
         public void ShowRouteFileCarriesTheRouteOnly()
         {
@@ -45,7 +45,7 @@ namespace SelnoTix.Tests.RouteDataController
             Directory.Delete(folder.Path, true);
         }
 
-        // J6: a route to build: the flight's airports and aircraft, its time in the Gregorian calendar whatever the
+        // A route to build: the flight's airports and aircraft, its time in the Gregorian calendar whatever the
         // machine's culture, a new route when none is given, the EROPS alternates; a missing output folder is refused
         // before anything is written.
         [Fact]

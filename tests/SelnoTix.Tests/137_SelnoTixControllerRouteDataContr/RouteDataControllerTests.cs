@@ -66,7 +66,7 @@ namespace SelnoTix.Tests.RouteDataController
                 (field.GetValue(CompanyRoutesEditorManager.Instance) as System.Collections.IDictionary)?.Clear();
         }
 
-        // J1: the destination leg's controller reads the flight's airports, level and time; the route types to fetch
+        // The destination leg's controller reads the flight's airports, level and time; the route types to fetch
         // follow the automatic loading settings.
         [Fact]
         public void DestinationControllerFollowsTheFlight()
@@ -83,7 +83,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J8: an ATC route is resolved against NAV2 between the leg's airports; an unknown airway is an error.
+        // An ATC route is resolved against NAV2 between the leg's airports; an unknown airway is an error.
         [Fact]
         public void AtcRouteIsParsedAndChecked()
         {
@@ -101,7 +101,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J10, J9: a custom route takes the leg's level and the custom source; added, it is announced and its NAV
+        // A custom route takes the leg's level and the custom source; added, it is announced and its NAV
         // validity set (a route inside Germany is subject to NM validation).
         [Fact]
         public void CustomRouteIsAnnouncedAndValidated()
@@ -129,7 +129,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J11: a route saved as a company route lands in the account's route file; the next one of the pair gets the
+        // A route saved as a company route lands in the account's route file; the next one of the pair gets the
         // next variant.
         [Fact]
         public void RouteIsSavedAsCompanyRoute()
@@ -147,7 +147,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J2, J3: a refresh fetches the company routes of the city pair in the background and announces them.
+        // A refresh fetches the company routes of the city pair in the background and announces them.
         [Fact]
         public void RefreshFetchesTheCompanyRoutes()
         {
@@ -185,7 +185,7 @@ namespace SelnoTix.Tests.RouteDataController
                 return announced.Distinct().ToList();
         }
 
-        // J2: a refresh asked while the flight has no aircraft yet ends at once without routes; it does not stay in progress.
+        // A refresh asked while the flight has no aircraft yet ends at once without routes; it does not stay in progress.
         [Fact]
         public void RefreshWithoutAircraftEnds()
         {
@@ -205,7 +205,7 @@ namespace SelnoTix.Tests.RouteDataController
                 File.AppendAllText(Path.Combine(records, "cityroutes.txt"), "EDDF;EDDM;" + atcRoute + ";120.0" + Environment.NewLine);
         }
 
-        // J2, J12: the route service routes of the city pair come from the routes-fetcher service, asked with the
+        // The route service routes of the city pair come from the routes-fetcher service, asked with the
         // flight's request (the stand-in keeps who asked).
         [Fact]
         public void RefreshFetchesTheRouteServiceRoutes()
@@ -223,7 +223,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J4, J5: the CFMU and the auto routes of the leg, asked of the controller as 112's route views add their types,
+        // The CFMU and the auto routes of the leg, asked of the controller as 112's route views add their types,
         // come from the route generation service (the CFMU ones through 047's generator) with their sources; the auto
         // routes carry the leg's rules.
         [Fact]
@@ -245,7 +245,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J4: a reclearance-in-flight destination fetches only CFMU routes (047's generator asks the route generation
+        // A reclearance-in-flight destination fetches only CFMU routes (047's generator asks the route generation
         // service); company routes are not asked for.
         [Fact]
         public void ReclearanceFlightFetchesCfmuRoutes()
@@ -328,7 +328,7 @@ namespace SelnoTix.Tests.RouteDataController
             });
         }
 
-        // J6: FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
+        // FastRouting runs in this process on the flight's ini file, in an output folder inside a folder named as a
         // drive ("C:", the README's way under Mono); closing its window hands the route built on the map back in
         // ATCOUT.PPS.
         [Fact]
@@ -351,8 +351,8 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J7: a route to show: FastRouting runs in this process, as the helper starts it, on the show-route ini file
-        // that the helper writes (into a folder named as a drive, as for J6), and takes the route to show.
+        // A route to show: FastRouting runs in this process, as the helper starts it, on the show-route ini file
+        // that the helper writes (into a folder named as a drive, as for building a route), and takes the route to show.
         [Fact]
         public void FastRoutingShowsTheRouteOfTheShowRouteFile()
         {
@@ -372,7 +372,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J1: each leg's controller takes its own airports from the flight: alternate 1 from the destination to
+        // Each leg's controller takes its own airports from the flight: alternate 1 from the destination to
         // ALT1, the take-off alternate from the departure to the take-off alternate; a custom route of a leg carries
         // the leg's level.
         [Fact]
@@ -396,7 +396,7 @@ namespace SelnoTix.Tests.RouteDataController
             }
         }
 
-        // J9: a VFR flight is never subject to NM validation, nor is a route without airports.
+        // A VFR flight is never subject to NM validation, nor is a route without airports.
         [Fact]
         public void VfrFlightIsNotSubjectToNmValidation()
         {
@@ -423,7 +423,7 @@ namespace SelnoTix.Tests.RouteDataController
             public void OnExceptionoccurred(SelnoTix.Utility.ASErrorHandling.ASException ex) { }
         }
 
-        // J11: a variant that is no single letter or digit is refused by the route file and named to the user.
+        // A variant that is no single letter or digit is refused by the route file and named to the user.
         [Fact]
         public void InvalidRouteVariantIsNamed()
         {

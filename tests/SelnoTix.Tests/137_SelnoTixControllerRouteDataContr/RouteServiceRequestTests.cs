@@ -13,7 +13,7 @@ using Xunit;
 namespace SelnoTix.Tests.RouteDataController
 {
     /// <summary>
-    /// J12: the request of the route service routes: the flight and the aircraft's item 10/18 equipment as the
+    /// The request of the route service routes: the flight and the aircraft's item 10/18 equipment as the
     /// routes-fetcher client's request objects, and the rules of the equipment codes.
     /// </summary>
     public class RouteServiceRequestTests
@@ -30,7 +30,7 @@ namespace SelnoTix.Tests.RouteDataController
 
         private static IEFlightRules Rules(string shortName) => Mock.Of<IEFlightRules>(r => r.ShortName == shortName);
 
-        // J12: the request carries the city pair, the aircraft and its equipment, the flight's rules, type and levels.
+        // The request carries the city pair, the aircraft and its equipment, the flight's rules, type and levels.
         [Fact]
         public void FlightAndAircraftEquipmentBecomeTheRoutesRequest()
         {

@@ -22,7 +22,7 @@ namespace SelnoTix.Tests.RouteEditor
     [Collection(Installation.Collection)]
     public class RouteEditorTests
     {
-        // J5: each route validated through 047's CompanyRoutesEditorManager (135's validator over the NAV2 data set);
+        // Each route validated through 047's CompanyRoutesEditorManager (135's validator over the NAV2 data set);
         // the outcome and the cycle go back onto the grid row.
         [Fact]
         public void ValidatingRoutesMarksThemWithTheCycle()
@@ -43,7 +43,7 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J3, J11: the edited route's ATC text resolved through 135 for the route's fields and its map line.
+        // The edited route's ATC text resolved through 135 for the route's fields and its map line.
         [Fact]
         public void TheRouteTextResolvesIntoPointsOrItsError()
         {
@@ -61,7 +61,7 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J3, J4: a company's first route is added to its empty route list, valid from the NAV cycle's start.
+        // A company's first route is added to its empty route list, valid from the NAV cycle's start.
         [Fact]
         public void TheFirstRouteIsAddedToAnEmptyRouteList()
         {
@@ -75,7 +75,7 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J2: the route filters of the grid: valid routes are those validated with the chosen NAV cycle,
+        // The route filters of the grid: valid routes are those validated with the chosen NAV cycle,
         // routes to validate are the invalid ones and those validated with another cycle.
         [Fact]
         public void RouteFiltersSplitRoutesByTheChosenNavCycle()
@@ -98,7 +98,7 @@ namespace SelnoTix.Tests.RouteEditor
             Assert.Equal(routes, routes.Where(all.SatisfiesFilter));
         }
 
-        // J9: an export specification's delimited fields moved up and down in the specification editor.
+        // An export specification's delimited fields moved up and down in the specification editor.
         [Fact]
         public void ExportFieldsMoveUpAndDown()
         {
@@ -119,7 +119,7 @@ namespace SelnoTix.Tests.RouteEditor
             Assert.False(viewModel.MoveFieldUpCommand.CanExecute(null));
         }
 
-        // J7, J8: marked routes written with an export specification and read back with an import specification
+        // Marked routes written with an export specification and read back with an import specification
         // made from that file.
         [Fact]
         public void ExportedRoutesImportWithASpecificationFromTheFile()
@@ -154,7 +154,7 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J10: edit in FastRouting: the editor writes the route's ini file into the FastRouting folder of the temp
+        // Edit in FastRouting: the editor writes the route's ini file into the FastRouting folder of the temp
         // communications folder and hands it to FastRouting in this process, its path written as FastRouting takes it
         // (with backslashes, as 137 hands it). FastRouting opens an ini file only from a folder named as a drive (the
         // README's temp folder in "C:"), and the test host's temp folder is none, so here FastRouting refuses the file,
@@ -202,7 +202,7 @@ namespace SelnoTix.Tests.RouteEditor
             }
         }
 
-        // J4, J2: from the editor's start, the grid's routes saved to the account's company route file through 047 and read
+        // From the editor's start, the grid's routes saved to the account's company route file through 047 and read
         // back by the loader.
         [Fact]
         public void SavedRoutesLoadBackFromTheCompanyRouteFile()

@@ -13,7 +13,7 @@ namespace SelnoTix.Tests.UIPPS8SettingsMigrationTool
 {
     public class MigrationWizardTests
     {
-        // J1: the wizard XML that ships with the program gives its title and its pages in order; texts
+        // The wizard XML that ships with the program gives its title and its pages in order; texts
         // the XML leaves out come from the program's default strings.
         [Fact]
         public void WizardIsBuiltFromItsXml()
@@ -34,7 +34,7 @@ namespace SelnoTix.Tests.UIPPS8SettingsMigrationTool
             return new AccountToMigrate(account, new[] { new EUser(account) { UserName = new EUserName(userName) } }) { Settings = settings };
         }
 
-        // J4, J5: an account lists the settings still to migrate and can be chosen; the confirmation page
+        // An account lists the settings still to migrate and can be chosen; the confirmation page
         // shows the chosen ones. An account that failed validation, or has a master user, is not ready.
         [Fact]
         public void AccountsAreChosenForMigration()

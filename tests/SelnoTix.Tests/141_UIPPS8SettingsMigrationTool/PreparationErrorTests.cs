@@ -6,7 +6,7 @@ namespace SelnoTix.Tests.UIPPS8SettingsMigrationTool
 {
     public class PreparationErrorTests
     {
-        // J2, J3: an error of the preparation is shown on the preparation and welcome pages, and the welcome page
+        // An error of the preparation is shown on the preparation and welcome pages, and the welcome page
         // then lets the user go no further; without one the welcome page goes on.
         [Fact]
         public void PreparationErrorHoldsTheWizard()

@@ -56,7 +56,7 @@ namespace SelnoTix.Tests.UploadDocuments
             return path;
         }
 
-        // J4: description length, the recipient type's characters and a readable PDF.
+        // Description length, the recipient type's characters and a readable PDF.
         [Fact]
         public void UploadDataIsValidated()
         {
@@ -71,7 +71,7 @@ namespace SelnoTix.Tests.UploadDocuments
             Assert.Equal("Please select a document recipient type", UploadValidator.ValidateUploadData(pdf, "Crew notice", RecipientTypes.NotSelected, "").ErrorMessage);
         }
 
-        // J3: the account's specific flights become recipients, picked again from the typed text.
+        // The account's specific flights become recipients, picked again from the typed text.
         [Fact]
         public void SpecificFlightsAreRecipients()
         {
@@ -83,7 +83,7 @@ namespace SelnoTix.Tests.UploadDocuments
             Assert.Same(flight, Assert.Single(DocumentRecipientHelper.GetRemovedItems("", new List<DocumentRecipient> { flight }, recipients)));
         }
 
-        // J3: the departure time is read and written in Gregorian digits whatever calendar the culture counts in.
+        // The departure time is read and written in Gregorian digits whatever calendar the culture counts in.
         [Fact]
         public void DepartureTimeKeepsItsDigitsInAnyCulture()
         {
@@ -101,7 +101,7 @@ namespace SelnoTix.Tests.UploadDocuments
             }
         }
 
-        // J5, J6: the PDF goes up in Base64 parts and is assembled; the account's list then shows it for its airport.
+        // The PDF goes up in Base64 parts and is assembled; the account's list then shows it for its airport.
         [Fact]
         public void DocumentIsUploadedInPartsAndListed()
         {
