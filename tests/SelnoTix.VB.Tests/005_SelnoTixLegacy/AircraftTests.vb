@@ -1,7 +1,7 @@
 Imports System.Text
 
 Namespace LegacyAircraft
-    ' J7/J8: the .ac6 aircraft file (1000-byte records) and the mass-and-balance configuration.
+    ' The .ac6 aircraft file (1000-byte records) and the mass-and-balance configuration.
     Public Class AircraftTests
         Private Shared Sub PutShort(record As Byte(), offset As Integer, value As Short)
             BitConverter.GetBytes(value).CopyTo(record, offset)
@@ -11,7 +11,7 @@ Namespace LegacyAircraft
             BitConverter.GetBytes(value).CopyTo(record, offset)
         End Sub
 
-        ' J7: records are read from <acft>.ac6 in the assets dir; names, pax, FL list and cruise speed come from them.
+        ' Records are read from <acft>.ac6 in the assets dir; names, pax, FL list and cruise speed come from them.
         <Fact>
         Public Sub Ac6FileGivesConfigurationsPaxAndCruiseSpeed()
             Dim records(12)() As Byte
@@ -48,7 +48,7 @@ Namespace LegacyAircraft
             End Try
         End Sub
 
-        ' J8: total fuel is spread over the tanks in order; more than they hold is refused.
+        ' Total fuel is spread over the tanks in order; more than they hold is refused.
         <Fact>
         Public Sub TotalFuelFillsTanksInOrderAndRefusesOverCapacity()
             Dim record(999) As Byte
@@ -74,7 +74,7 @@ Namespace LegacyAircraft
             Assert.Equal(650.0, conf.GetTotalFuel())
         End Sub
 
-        ' J8: a passenger total is placed exactly, by letter priority and by number priority with blank
+        ' A passenger total is placed exactly, by letter priority and by number priority with blank
         ' priorities beside a numbered one, and each station weighs its own passengers only.
         <Fact>
         Public Sub PaxTotalIsPlacedExactlyByPriority()

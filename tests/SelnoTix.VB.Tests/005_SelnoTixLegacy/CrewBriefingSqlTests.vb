@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports SelnoTix.VB.Tests.SqlServerStandIn
 
 Namespace CrewBriefingSql
-    ' J10-J12 against the SQL Server stand-in: a crew-briefing database made from 005's schema script with its
+    ' Crew-briefing SQL and border connection against the SQL Server stand-in: a crew-briefing database made from 005's schema script with its
     ' procedures, a few companies, users and flights. The back-end connection strings are the machine's
     ' ServerStrings (HKLM SOFTWARE\SELNOTIX\ServerStrings), pointed at the stand-in.
     Public Class CrewBriefingSqlTests
@@ -41,7 +41,7 @@ Namespace CrewBriefingSql
             Return connection
         End Function
 
-        ' J10: the connection string comes from the machine's server strings; the crew codes of a flight come
+        ' The connection string comes from the machine's server strings; the crew codes of a flight come
         ' from as_WebCB_GetCrewCodesForFlight.
         <Fact>
         Public Sub CrewCodesOfAFlightComeFromTheCrewBriefingDatabase()
@@ -52,7 +52,7 @@ Namespace CrewBriefingSql
             Assert.Empty(DataBase.GetCrewCodesForFlight(999))
         End Sub
 
-        ' J10: a flight's messages are collected from its flight id, crew codes, airports, TOA and aircraft through
+        ' A flight's messages are collected from its flight id, crew codes, airports, TOA and aircraft through
         ' as_PdfMaker_GetMsgsToRecipient/GetMsgRecord: each message once, expired ones and other companies' left out;
         ' a message with remarks marks the caller's first row important.
         <Fact>
@@ -89,7 +89,7 @@ Namespace CrewBriefingSql
             Assert.Equal("CHECK FLUID", table.Rows(2)(9))
         End Sub
 
-        ' J10: a BLOB column is read in chunks into a stream (the customer logo of AS_DB's PPSCustomers, as 016 reads
+        ' A BLOB column is read in chunks into a stream (the customer logo of AS_DB's PPSCustomers, as 016 reads
         ' it); no row gives an empty stream.
         <Fact>
         Public Sub BlobIsReadAsStream()
@@ -102,7 +102,7 @@ Namespace CrewBriefingSql
             Assert.Equal(0, DataBase.GetBLOBAsStream(DataBases.AS_DB, "PPSCustomers", "LogoFile", "PPSName = 'NOBODY'").Length)
         End Sub
 
-        ' J11: a user's login data are loaded by as_CBUser_GetData and the password is checked without case.
+        ' A user's login data are loaded by as_CBUser_GetData and the password is checked without case.
         <Fact>
         Public Sub UserIsLoadedAndValidated()
             UseCrewBriefing()
@@ -118,7 +118,7 @@ Namespace CrewBriefingSql
             Assert.Equal(CBUser.UserStatus.USER_PASSWORD_INVALID, user.Validate("pw2"))
         End Sub
 
-        ' J11: the account and company rules of Validate, and an unknown user.
+        ' The account and company rules of Validate, and an unknown user.
         <Fact>
         Public Sub ValidateRefusesInactiveUsersAndClosedOrTimedOutCompanies()
             UseCrewBriefing()
@@ -130,7 +130,7 @@ Namespace CrewBriefingSql
             Assert.Contains("NOBODY", unknown.Message)
         End Sub
 
-        ' J11: a user name with an apostrophe is looked up as it is written.
+        ' A user name with an apostrophe is looked up as it is written.
         <Fact>
         Public Sub UserWithAnApostropheIsLoaded()
             UseCrewBriefing()
@@ -140,7 +140,7 @@ Namespace CrewBriefingSql
             Assert.Equal(CBUser.UserStatus.VALID, user.Validate("pw6"))
         End Sub
 
-        ' J11: codes are handed out for name and password and checked against the name.
+        ' Codes are handed out for name and password and checked against the name.
         <Fact>
         Public Sub CodesAreHandedOutAndChecked()
             UseCrewBriefing()
@@ -151,7 +151,7 @@ Namespace CrewBriefingSql
             Assert.Null(Validation.CheckCode("anna", "C3"))
         End Sub
 
-        ' J11: a validation id is written once and accepted once; flights are alive only when all ids are found.
+        ' A validation id is written once and accepted once; flights are alive only when all ids are found.
         <Fact>
         Public Sub ValidationIdsAreGoodOnceAndFlightRecordsAreChecked()
             UseCrewBriefing()
@@ -165,7 +165,7 @@ Namespace CrewBriefingSql
             Assert.False(Validation.FlightRecordsStillAliveCheck("101-999"))
         End Sub
 
-        ' J12: the border connection of the installed border data set opens on the stand-in, and
+        ' The border connection of the installed border data set opens on the stand-in, and
         ' clsSQLConnection runs parameterised SQL on it.
         <Fact>
         Public Sub BorderConnectionComesFromTheInstalledBorderDataSet()

@@ -1,5 +1,5 @@
 Namespace LegacyEncryption
-    ' J15: stored passwords go through ASEncode and come back through ASDecode.
+    ' Stored passwords go through ASEncode and come back through ASDecode.
     Public Class EncryptionTests
         <Theory>
         <InlineData("a")>

@@ -1,7 +1,7 @@
 Imports System.Messaging
 
 Namespace LegacyErrorReporting
-    ' J13: an error report goes to the private queue TSERRORQUE with the flags of its media type.
+    ' An error report goes to the private queue TSERRORQUE with the flags of its media type.
     ' Needs a message queue: under Mono, System.Messaging's RabbitMQ provider and a RabbitMQ server on this machine.
     Public Class ErrorClientTests
         <Fact>

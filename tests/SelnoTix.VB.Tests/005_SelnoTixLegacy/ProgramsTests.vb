@@ -1,5 +1,5 @@
 Namespace LegacyPrograms
-    ' J5: other programs are started with their working folder and arguments.
+    ' Other programs are started with their working folder and arguments.
     Public Class ProgramsTests
         <Fact>
         Public Sub ProgramStartsInItsWorkingFolderWithItsArguments()

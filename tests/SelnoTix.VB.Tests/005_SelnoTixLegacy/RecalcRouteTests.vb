@@ -1,5 +1,5 @@
 Namespace LegacyRecalc
-    ' J9: the positional route and recalc files written for and read back from PPS.
+    ' The positional route and recalc files written for and read back from PPS.
     Public Class RecalcRouteTests
         <Fact>
         Public Sub RouteFileRoundTripsThePoints()

@@ -1,7 +1,7 @@
 Imports TaskScheduler
 
 Namespace LegacySchedule
-    ' J14: a scheduled task (daily every interval minutes and on logon); here kept by the Task Scheduler stand-in.
+    ' A scheduled task (daily every interval minutes and on logon); here kept by the Task Scheduler stand-in.
     Public Class ScheduleTests
         <Fact>
         Public Sub ScheduleRunsEveryIntervalThroughTheDayAndOnLogon()

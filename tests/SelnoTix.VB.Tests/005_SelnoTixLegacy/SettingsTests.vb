@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 
 Namespace LegacySettings
-    ' J1/J2: settings kept under HKCU Software\SELNOTIX\Legacy (Mono's file-backed registry here).
+    ' Settings kept under HKCU Software\SELNOTIX\Legacy (Mono's file-backed registry here).
     <Collection("HKCU SELNOTIX")>
     Public Class SettingsTests
         Private Const Base As String = "Software\SELNOTIX\Legacy\"
@@ -12,7 +12,7 @@ Namespace LegacySettings
             GetType(MSettingsManager).GetField("m_Instance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
         End Sub
 
-        ' J1: a setting is written under App\Section and read back; a missing one gives the default.
+        ' A setting is written under App\Section and read back; a missing one gives the default.
         <Fact>
         Public Sub SavedSettingIsReadBackAndUpdated()
             Dim app = "VBTest" & Guid.NewGuid().ToString("N")
@@ -29,14 +29,14 @@ Namespace LegacySettings
             End Try
         End Sub
 
-        ' J1: the local-machine app variables of PPS8 answer only USESERVERNAVCONNECT.
+        ' The local-machine app variables of PPS8 answer only USESERVERNAVCONNECT.
         <Fact>
         Public Sub LocalMachineAppVarsAnswerOnlyNavConnect()
             Assert.Equal("FALSE", MSettingsManager.Instance().GetLocalMachineAppVarSetting("USESERVERNAVCONNECT", "TRUE"))
             Assert.Throws(Of NotSupportedException)(Function() MSettingsManager.Instance().GetLocalMachineAppVarSetting("CONNECT_CB"))
         End Sub
 
-        ' J2: the typed facade keeps the SMTP password encoded in the store and hands it back clear.
+        ' The typed facade keeps the SMTP password encoded in the store and hands it back clear.
         <Fact>
         Public Sub SmtpSettingsGoThroughTheStoreAndThePasswordIsKeptEncoded()
             Dim key = Registry.CurrentUser.CreateSubKey(Base & "PPS\PPS2CB")

@@ -1,7 +1,7 @@
 Imports SelnoTix.Utility.ASIoUtility
 
 Namespace LegacyUsers
-    ' J3: legacy users and accounts as the suite's IUser/IAccount.
+    ' Legacy users and accounts as the suite's IUser/IAccount.
     Public Class UserTests
         <Fact>
         Public Sub UserNameSplitsIntoAccountPrefixAndNameAndUsersSortByAccountThenName()

@@ -62,7 +62,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J3: the flight-log item of a flight: its PPS text from as_WebCB_GetPdfLogTxt and, for the logo code,
+        ' The flight-log item of a flight: its PPS text from as_WebCB_GetPdfLogTxt and, for the logo code,
         ' the company's latest logo from as_WebCB_GetFlightLogLogo.
         <Fact>
         Public Sub FlightLogItemComesFromTheDatabase()
@@ -77,7 +77,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J3: a flight without log text says so in the PDF, and a company without a logo gets the no-image mark.
+        ' A flight without log text says so in the PDF, and a company without a logo gets the no-image mark.
         <Fact>
         Public Sub MissingLogTextAndLogoAreShown()
             UseBriefingDatabase()
@@ -92,7 +92,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J3 and J5: the full ICAO flight plan of a flight is filled in from its flight-log row.
+        ' The full ICAO flight plan of a flight is filled in from its flight-log row.
         <Fact>
         Public Sub FullAtcItemComesFromTheFlightLog()
             UseBriefingDatabase()
@@ -105,7 +105,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J3 with J7: the WX and NOTAM items of a flight list its airports (departure, destination, alternates) with their
+        ' The WX and NOTAM items of a flight list its airports (departure, destination, alternates) with their
         ' reports and NOTAMs, or that there are none; an ad hoc flight's WX item lists the airports it names.
         <Fact>
         Public Sub WxAndNotamItemsListTheFlightsAirports()
@@ -128,7 +128,7 @@ Namespace PdfEngineTests
             Assert.Matches("ADHOC1.*ENGM-OSL-GARDERMOEN.*Q1015", PdfText(adHoc))
         End Sub
 
-        ' J3: the messages item of a flight holds its filed flight-plan messages in the order received. No constructor
+        ' The messages item of a flight holds its filed flight-plan messages in the order received. No constructor
         ' makes a messages item, so the test's item sets its type as the constructors of AS_FltInfoPdf_WinDB set theirs.
         <Fact>
         Public Sub MessagesItemHoldsTheFlightsFiledMessages()
@@ -160,7 +160,7 @@ Namespace PdfEngineTests
             End Using
         End Function
 
-        ' J8: a flight's airports with name, elevation, runways and country, its alternates (four letters each,
+        ' A flight's airports with name, elevation, runways and country, its alternates (four letters each,
         ' an unknown one kept with placeholders), FIRs and levels; an IATA code is turned into ICAO; the AMEXSY
         ' EOBT and CTOT are appended to the flight label.
         <Fact>
@@ -187,7 +187,7 @@ Namespace PdfEngineTests
             Assert.Null(New SELNOTIX.FlightPlanning.Flight(999).DepartureAirport)
         End Sub
 
-        ' J7: an airport's METAR and TAF are written under its heading, an airport without reports says so, and
+        ' An airport's METAR and TAF are written under its heading, an airport without reports says so, and
         ' NOTAMs get the description of their Q code from as_WebCB_GetQCodeDescriptions.
         <Fact>
         Public Sub WeatherAndNotamSections()

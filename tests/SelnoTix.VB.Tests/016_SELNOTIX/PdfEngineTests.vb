@@ -3,7 +3,7 @@ Imports UglyToad.PdfPig
 
 Namespace PdfEngineTests
     ' The briefing-PDF engine on text, images and forms that the test makes; the PDFs are read back with PdfPig.
-    ' Its database items (J3 flight items, J7 WX/NOTAM sections, J8 airports and flights) are in DatabaseItemsTests.
+    ' Its database items (flight items, WX/NOTAM sections, airports and flights) are in DatabaseItemsTests.
     Public Class PdfEngineTests
         Implements IDisposable
 
@@ -27,7 +27,7 @@ Namespace PdfEngineTests
             Return PdfDocument.Open(pdf)
         End Function
 
-        ' J1 and J4: PPS text with a bold code, box-drawing characters, the company logo code and a page
+        ' PPS text with a bold code, box-drawing characters, the company logo code and a page
         ' break becomes a landscape PDF in the target folder; the box characters are drawn, not written.
         <Fact>
         Public Sub PpsTextBecomesPdf()
@@ -56,7 +56,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J1: a watermark puts the "not valid" picture behind every page.
+        ' A watermark puts the "not valid" picture behind every page.
         <Fact>
         Public Sub WatermarkIsOnEveryPage()
             Dim file As String
@@ -69,7 +69,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J3: an unknown item gives the error note PDF naming the flight.
+        ' An unknown item gives the error note PDF naming the flight.
         <Fact>
         Public Sub ErrorNoteNamesTheFlight()
             Dim item As New SELNOTIX.AS_FltInfoPdf("NORDIC WINGS LTD", "NWL123", "20240520 1200", "17", "", "anna", 0)
@@ -81,7 +81,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J5: the full ICAO flight plan is written over the form template, field by field.
+        ' The full ICAO flight plan is written over the form template, field by field.
         <Fact>
         Public Sub FullIcaoFormIsFilledIn()
             Dim ht As New Hashtable
@@ -106,7 +106,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J6: text that does not fit continues on new pages, which are numbered "n of m" (adding the bookmark
+        ' Text that does not fit continues on new pages, which are numbered "n of m" (adding the bookmark
         ' hands the pages so far to the document); a bookmark leads to the first page, an existing PDF adds
         ' its page, and the half-size copy puts two pages on each sheet.
         <Fact>
@@ -138,7 +138,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J9: text helpers and the picture scale for a target height.
+        ' Text helpers and the picture scale for a target height.
         <Fact>
         Public Sub TextAndPictureHelpers()
             Assert.Equal("Flight Log", SELNOTIX.TextFxs.FlightInfoItemAsClearText("1"))
@@ -158,7 +158,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J6: a new page before any content, then an imported page: the drawn page stays ahead of the imported one.
+        ' A new page before any content, then an imported page: the drawn page stays ahead of the imported one.
         <Fact>
         Public Sub DrawnPageIsKeptBeforeAnImportedPage()
             Dim doc As New SELNOTIX.AS_PdfDoc()
@@ -172,7 +172,7 @@ Namespace PdfEngineTests
             End Using
         End Sub
 
-        ' J8/J9: runs of line breaks in a filed message become one and a leading one goes, an empty text stays
+        ' Runs of line breaks in a filed message become one and a leading one goes, an empty text stays
         ' empty; the query-string helpers take the pair with the exact name.
         <Fact>
         Public Sub MessageBreaksAndQueryStringPairs()

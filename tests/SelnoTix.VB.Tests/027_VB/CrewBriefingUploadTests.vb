@@ -27,10 +27,10 @@ Namespace FlightUpload
             Return If(IO.File.Exists(file), IO.File.ReadAllLines(file), New String() {})
         End Function
 
-        ' J1, J4: the main log is uploaded for the account, then the ETOPS, FMS and recalc/route handlers send theirs
+        ' The main log is uploaded for the account, then the ETOPS, FMS and recalc/route handlers send theirs
         ' under the flight log id it got.
         <Fact>
-        Public Sub J1_TheFlightLogAndItsHandlersDataAreUploaded()
+        Public Sub TheFlightLogAndItsHandlersDataAreUploaded()
             Dim spec = ComputedFlight.Flight()
             Dim log = ComputedFlight.Log(spec, "@@FMSUPLOAD ARINC", "@@FMSTEXT FPN/RI:DA:EGLL:AA:EDDM", "@@STARTETOPS", "TYPE,NAME,LAT,LON,DIST,MIN",
                                          "APT,EINN,N5242.1,W00855.5,120,45", "POINT,ETP-1,0912,EINN/BIKF,58.5,-20.25", "@@END")
@@ -53,10 +53,10 @@ Namespace FlightUpload
             Assert.Contains("<AcftTail>OY-FBO</AcftTail>", recalc)
         End Sub
 
-        ' J1, J8: the flight log of a flight that the PPS calculation calculated (its main log's lines end in CR LF) is
+        ' The flight log of a flight that the PPS calculation calculated (its main log's lines end in CR LF) is
         ' uploaded with the PPS name and flight number read from its main log (FMS upload as the flight asks: none).
         <Fact>
-        Public Sub J1_TheCalculatedFlightLogIsUploaded()
+        Public Sub TheCalculatedFlightLogIsUploaded()
             Dim spec = ComputedFlight.Flight()
             Dim result = New PPS8CBFlightlogUploader() With {.IsFMSUploadEnabled = spec.ShouldUploadFMS}.UploadFlightlog(ComputedFlight.Calculated(spec))
             Assert.True(CBUploadResult.Success = result.Result, result.ErrorDescription)
@@ -65,9 +65,9 @@ Namespace FlightUpload
             Assert.Contains("@@FLT SK123", uploaded(4))
         End Sub
 
-        ' J1: a flight log without its recalc file is not committed.
+        ' A flight log without its recalc file is not committed.
         <Fact>
-        Public Sub J1_AFlightLogWithoutItsRecalcFileIsNotUploaded()
+        Public Sub AFlightLogWithoutItsRecalcFileIsNotUploaded()
             Dim log = ComputedFlight.Log(ComputedFlight.Flight())
             log.MainLogContent.RecalcFileContent = ""
             Dim count = Records("flightlogs").Length
@@ -76,11 +76,11 @@ Namespace FlightUpload
             Assert.Equal(count, Records("flightlogs").Length)
         End Sub
 
-        ' J1: the back end refuses the main log of a user whose account has no crew-briefing login (an account not
+        ' The back end refuses the main log of a user whose account has no crew-briefing login (an account not
         ' installed here); its fault comes out as the web exception, and the validation text shown is the fault's
         ' message (under Mono's WCF the server's generic text, not the stand-in's own).
         <Fact>
-        Public Sub J1_AMainLogTheBackEndRefusesGivesItsValidationError()
+        Public Sub AMainLogTheBackEndRefusesGivesItsValidationError()
             Dim uploader As New PPS8CBFlightlogUploader() With {
                 .CurrentUser = New SelnoTix.Domain.Users.EUser(New SelnoTix.Domain.Users.EAccount With {.AccountId = 990001, .ICAO_ID = "UNK", .Name = "Unknown Air"})}
             Dim count = Records("flightlogs").Length
@@ -92,10 +92,10 @@ Namespace FlightUpload
             Assert.Equal(count, Records("flightlogs").Length)
         End Sub
 
-        ' J2: with the user's legacy setting on, the user is asked before a calculated flight that someone downloaded from the
+        ' With the user's legacy setting on, the user is asked before a calculated flight that someone downloaded from the
         ' crew briefing is uploaded again; a flight nobody downloaded is not asked about.
         <Fact>
-        Public Sub J2_AFlightThatWasDownloadedIsAskedAbout()
+        Public Sub AFlightThatWasDownloadedIsAskedAbout()
             Dim before As Object
             Using legacy = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\SELNOTIX\Legacy")
                 before = legacy.GetValue("CheckIfFlightsWereDownloadedBeforeUpload")
@@ -124,10 +124,10 @@ Namespace FlightUpload
             End Try
         End Sub
 
-        ' J4: a critical handler that fails fails the upload (an FMS upload without its text); FMS upload can be
+        ' A critical handler that fails fails the upload (an FMS upload without its text); FMS upload can be
         ' switched off, and a handler type is held once.
         <Fact>
-        Public Sub J4_AFailingFMSHandlerFailsTheUploadUnlessFMSUploadIsOff()
+        Public Sub AFailingFMSHandlerFailsTheUploadUnlessFMSUploadIsOff()
             Dim uploader As New PPS8CBFlightlogUploader()
             Dim log = ComputedFlight.Log(ComputedFlight.Flight(), "@@FMSUPLOAD ARINC")
             Dim result = uploader.UploadFlightlog(log)
@@ -146,9 +146,9 @@ Namespace FlightUpload
             Assert.Single(handlers.UploadHandlers)
         End Sub
 
-        ' J3: the tray log line of the flight: account, aircraft, its type and tail, MTOW in pounds, route and times.
+        ' The tray log line of the flight: account, aircraft, its type and tail, MTOW in pounds, route and times.
         <Fact>
-        Public Sub J3_TheTrayLogLineOfTheFlightIsUploaded()
+        Public Sub TheTrayLogLineOfTheFlightIsUploaded()
             Dim spec = ComputedFlight.Flight()
             Dim result = New TrayLogUploadHandler().DoWork(ComputedFlight.Log(spec), False)
             Assert.Equal(CBUploadResult.Success, result.Result)
@@ -156,10 +156,10 @@ Namespace FlightUpload
             Assert.Equal({"London Air", "", "FBO450", If(spec.AircraftType.ICAOId, ""), "OY-FBO", "174165", "SK123-EGLL-EDDM", "EGLL", "EDDM", "202612200730"}, line.Take(10))
         End Sub
 
-        ' J5: the ATC flight plan of the calculated flight is filed through AMEXSY to the EUROCONTROL validation
+        ' The ATC flight plan of the calculated flight is filed through AMEXSY to the EUROCONTROL validation
         ' address; addresses that are not eight letters are left out of the filing, and a flight without a callsign is refused.
         <Fact>
-        Public Sub J5_TheFlightPlanIsFiledThroughAMEXSY()
+        Public Sub TheFlightPlanIsFiledThroughAMEXSY()
             Dim spec = ComputedFlight.Flight()
             spec.Aircraft.ATCInfo.WakeTurbulenceCategory = "M"
             CType(spec.Aircraft.Type, SelnoTix.Domain.Aircraft.EAircraftType).ICAOId = "B738"
@@ -185,10 +185,10 @@ Namespace FlightUpload
             Assert.Equal("ATCCallsign is missing from the FlightSpec", uploader.UploadAMEXSYFlight(log, addresses).ResultMessage)
         End Sub
 
-        ' J6: a document goes to the crew briefing's flight with the flight's number, time and airports, in parts
+        ' A document goes to the crew briefing's flight with the flight's number, time and airports, in parts
         ' that the back end assembles.
         <Fact>
-        Public Sub J6_ADocumentIsUploadedToTheRegisteredFlight()
+        Public Sub ADocumentIsUploadedToTheRegisteredFlight()
             Dim spec = ComputedFlight.Flight()
             IO.File.AppendAllText(IO.Path.Combine(StandIn.DataFolder, "registeredflights.txt"),
                                   vbLf & "London Air;7;OY-FBO;SK123-EGLL-EDDM;EGLL;EDDM;;;2026-12-20T07:30:00;2026-12-20T09:30:00;350;DCT;;0;0;0;false;" & vbLf)
@@ -209,10 +209,10 @@ Namespace FlightUpload
             Assert.False(New Global.VB.SelnoTix.Foundation.ASCBDocumentUploader.CBDocumentUploader(spec, pdf).IsCurrentFlightUploaded)
         End Sub
 
-        ' J7: an e-mail file (To, Subject, From, body) is sent through the service with the account's login and the
+        ' An e-mail file (To, Subject, From, body) is sent through the service with the account's login and the
         ' program named in its body.
         <Fact>
-        Public Sub J7_AnEmailFileIsSentThroughTheService()
+        Public Sub AnEmailFileIsSentThroughTheService()
             Dim mail = IO.Path.Combine(StandIn.DataFolder, "mail.txt")
             IO.File.WriteAllText(mail, String.Join(vbNewLine, "ops@example.com", "Error report", "pps@example.com", "Something failed", "Program: PPS32Tray", "Regards"))
             Call New VBNameSpaceSucks.ASEmailer().Email(mail)

@@ -21,7 +21,7 @@ Namespace LegacyFLTFile
             "ENDSEOPSSEQ;" & vbLf &
             "ATC;N0450F350 DCT"
 
-        ' J2 + J3: keys and sections are read into the file's fields and lists.
+        ' Keys and sections are read into the file's fields and lists.
         <Fact>
         Public Sub TextGivesKeysAndSections()
             Dim flt = New FLTFileReader().GetFLTFileFromString(Sample)
@@ -39,7 +39,7 @@ Namespace LegacyFLTFile
             Assert.Null(New FLTFileReader().GetFLTFileFromString(""))
         End Sub
 
-        ' J3: a single line is parsed into its item.
+        ' A single line is parsed into its item.
         <Fact>
         Public Sub SectionLinesBecomeItems()
             Dim flt As New FLTFile()
@@ -51,7 +51,7 @@ Namespace LegacyFLTFile
             Assert.Equal("NEXTLEG;KJFK;EKCH", flt.FLTNextLegList.Single().ToFLTLine())
         End Sub
 
-        ' J2: the EROPS line and the crew id number and role lines go into their own fields, and the saver writes
+        ' The EROPS line and the crew id number and role lines go into their own fields, and the saver writes
         ' them so that they are read back.
         <Fact>
         Public Sub EropsAndCrewLinesAreReadAndWrittenBack()
@@ -62,7 +62,7 @@ Namespace LegacyFLTFile
             Assert.Equal({"0", "1", "7;8", "CP;FO"}, {back.EROPS, back.IsEropsEtops, back.CrewIdNumbers, back.CrewRoles})
         End Sub
 
-        ' J1: a file on disk is read; a missing path or file is reported.
+        ' A file on disk is read; a missing path or file is reported.
         <Fact>
         Public Sub FileIsLoadedOrReported()
             Dim file = Path.GetTempFileName()
@@ -78,7 +78,7 @@ Namespace LegacyFLTFile
             Assert.IsType(Of ArgumentNullException)(noPath.InnerException)
         End Sub
 
-        ' J4: the identity key of the flight.
+        ' The identity key of the flight.
         <Fact>
         Public Sub IdentityKeyNeedsCallsignAndAirports()
             Dim flt = New FLTFileReader().GetFLTFileFromString(Sample)

@@ -16,7 +16,7 @@ Namespace CalveliaWindTests
             DmiTestFile.Write(Path.Combine(m_Dir, DmiTestFile.FileName(m_Noon.AddHours(6))), 0, 30, -40)
         End Sub
 
-        ' J1: flying north into a 35 kt wind from the north the still-air distance is longer by
+        ' Flying north into a 35 kt wind from the north the still-air distance is longer by
         ' TAS/(TAS-35); flying south it is shorter; a second call on the same controller reads the files again.
         <Fact>
         Public Sub StillAirDistanceOfSegments()
@@ -32,7 +32,7 @@ Namespace CalveliaWindTests
             Assert.Equal(distance * 450 / (450 + 35), south.CALVELIA, 6)
         End Sub
 
-        ' J1: without a forecast file for the time the segment gets 0; the flight level is kept within 50-530.
+        ' Without a forecast file for the time the segment gets 0; the flight level is kept within 50-530.
         <Fact>
         Public Sub NoFileGivesZeroAndLevelsAreClamped()
             Dim high As New clsCALVELIA(55.0, 57.0, 12.6, 12.6, 600, m_Noon, 450)
@@ -45,7 +45,7 @@ Namespace CalveliaWindTests
             Assert.Equal(0.0, late.CALVELIA)
         End Sub
 
-        ' J2: the wind at a point, interpolated in time between the two files, or from the nearest file.
+        ' The wind at a point, interpolated in time between the two files, or from the nearest file.
         <Fact>
         Public Sub PointWindInTime()
             Dim controller As New CALVELIAController(m_Dir, True)
@@ -60,7 +60,7 @@ Namespace CalveliaWindTests
             Assert.Equal(35, nearest.WindSpeed)
         End Sub
 
-        ' J3: which forecast times a time needs, their file names, and the rounding to the minute.
+        ' Which forecast times a time needs, their file names, and the rounding to the minute.
         <Fact>
         Public Sub ForecastTimesAndFileNames()
             Assert.Equal({"24052012", "24052018"}, GrbwDate.FindDmiFileTimes(New DateTime(2024, 5, 20, 14, 20, 0), True))
@@ -73,7 +73,7 @@ Namespace CalveliaWindTests
             Assert.False(Service.CoverageOK(DMIFILES.Coverage.NORTH, 10, 0, -1, 0))
         End Sub
 
-        ' J4: the DMI area of a position and the nearest grid point's number in it.
+        ' The DMI area of a position and the nearest grid point's number in it.
         <Fact>
         Public Sub GridAreaAndPoint()
             Dim grid As New GRIDSYSTEM.GridSystem
@@ -86,7 +86,7 @@ Namespace CalveliaWindTests
             Assert.NotEqual(point, grid.FindClosestGridPoint(56.9, 12.6, area))
         End Sub
 
-        ' J5: great-circle distance and course, and the head/tail wind component.
+        ' Great-circle distance and course, and the head/tail wind component.
         <Fact>
         Public Sub GreatCircleAndWind()
             Assert.Equal(60.0, Calculator.FindGCDistanceInNM(0, 0, 1, 0), 1)
@@ -97,7 +97,7 @@ Namespace CalveliaWindTests
             Assert.Equal(100 * 400 / 380, Calculator.FindCALVELIA(400, 20, 270, 90, 100), 6)
         End Sub
 
-        ' J8: application variables are kept in the VB program settings with the list of their names.
+        ' Application variables are kept in the VB program settings with the list of their names.
         <Fact>
         Public Sub AppVarsAreKeptByName()
             Dim name = "CalveliaTest" & Guid.NewGuid().ToString("N")
@@ -120,7 +120,7 @@ Namespace CalveliaWindTests
     ' 005's error-queue test reads the same queue, so this class runs in its collection, one after the other.
     <Collection("Test collection for SelnoTix.VB.Tests.LegacyErrorReporting.ErrorClientTests")>
     Public Class CalveliaErrorQueueTests
-        ' J7: an error report goes to the private queue TSERRORQUE with the flags of its media type
+        ' An error report goes to the private queue TSERRORQUE with the flags of its media type
         ' (under Mono, System.Messaging hands the queue to RabbitMQ). Mail is not sent from here.
         <Fact>
         Public Sub ErrorIsQueued()

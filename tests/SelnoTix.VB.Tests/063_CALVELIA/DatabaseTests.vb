@@ -27,7 +27,7 @@ Namespace CalveliaWindTests
             Assert.True(s_Loaded.Value)
         End Sub
 
-        ' J6: a file is written to the FILES database of the local server by its id and description, and read back with
+        ' A file is written to the FILES database of the local server by its id and description, and read back with
         ' them (FileIO names the server "localhost"); an id with no row reads as Nothing.
         <Fact>
         Public Sub FileIsWrittenToTheFilesDatabaseByItsId()
@@ -43,7 +43,7 @@ Namespace CalveliaWindTests
             Assert.Null(CALVELIA.SELNOTIX.FileIO.DBReadBuffer(id & "-MISSING"))
         End Sub
 
-        ' J6: settings are saved and read back through ADODB (a second save replaces the first, an unknown key gives
+        ' Settings are saved and read back through ADODB (a second save replaces the first, an unknown key gives
         ' the default), objects are saved with sp_UpdateObject and loaded back (SOAP), and an airport is read from WX.
         <Fact>
         Public Sub SettingsObjectsAndAirportsAreKeptInTheDatabases()
@@ -63,7 +63,7 @@ Namespace CalveliaWindTests
             Assert.Equal(55.62, airport.Lat)
         End Sub
 
-        ' J7: an SMS is queued as a row of SMS_MESSAGE for the sender AS-TECH-SUP; when the database can't be
+        ' An SMS is queued as a row of SMS_MESSAGE for the sender AS-TECH-SUP; when the database can't be
         ' reached the error is thrown, or swallowed when the call is safe. (Mail is never sent from here.)
         <Fact>
         Public Sub SmsIsQueuedInTheSmsDatabase()

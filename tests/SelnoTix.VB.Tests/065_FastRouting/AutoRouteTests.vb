@@ -13,7 +13,7 @@ Namespace FastRoutingTests
     ' installed CSV configuration.
     <Collection(InstalledSuite.Name)>
     Public Class AutoRouteTests
-        ' J5: the dialog reads the closures (a STAR closed at Munich is not to be used), searches and
+        ' The dialog reads the closures (a STAR closed at Munich is not to be used), searches and
         ' closes; the shortest route found runs from Frankfurt to Munich.
         <Fact>
         Public Sub AutoRouteDialogFindsTheRoute()

@@ -19,7 +19,7 @@ Namespace FastRoutingTests
             Application.DoEvents()
         End Sub
 
-        ' J7: a found route listed segment by segment with the distance flown so far (the first also as
+        ' A found route listed segment by segment with the distance flown so far (the first also as
         ' the leg from departure).
         <Fact>
         Public Sub RouteDialogListsTheSegments()
@@ -38,7 +38,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J10: a user waypoint's position from degrees, minutes and seconds (west as the E/W choice), and a
+        ' A user waypoint's position from degrees, minutes and seconds (west as the E/W choice), and a
         ' given position shown rounded to the minute.
         <Fact>
         Public Sub UserWaypointDialogMakesThePosition()
@@ -65,7 +65,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J7: routes of the same distance are all listed.
+        ' Routes of the same distance are all listed.
         <Fact>
         Public Sub RoutesOfEqualDistanceAreAllListed()
             ValneMexTests.Display.Ensure()
@@ -78,7 +78,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J12: the restricted-area types to draw, one letter each, from the check boxes.
+        ' The restricted-area types to draw, one letter each, from the check boxes.
         <Fact>
         Public Sub RestrictedAreaTypesDialogSetsTheLetters()
             ValneMexTests.Display.Ensure()
@@ -95,7 +95,7 @@ Namespace FastRoutingTests
             Assert.Equal("PR", Map.ViewHandler.DrawRestrAreaTypes)
         End Sub
 
-        ' J14: the logged actions listed, and cleared from the list and the main form.
+        ' The logged actions listed, and cleared from the list and the main form.
         <Fact>
         Public Sub ActionsDialogClearsTheLog()
             ValneMexTests.Display.Ensure()
@@ -112,7 +112,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J14: the selected actions copied to the clipboard, one a line; a double-clicked action
+        ' The selected actions copied to the clipboard, one a line; a double-clicked action
         ' (the first selected) shown in full in the text window. (Printing needs a printer, which this machine has not.)
         <Fact>
         Public Sub ActionsDialogCopiesAndShowsTheActions()
@@ -139,7 +139,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J15: the XML navigator visits every node of a path at any depth; the program's manager factory.
+        ' The XML navigator visits every node of a path at any depth; the program's manager factory.
         <Fact>
         Public Sub XmlNavigatorIteratesThePath()
             Dim nav As New clsXMLNavigator(New StringReader("<Routes><Route><Leg>DVR</Leg><Leg>KONAN</Leg></Route><Route><Leg>SNU</Leg></Route></Routes>"))

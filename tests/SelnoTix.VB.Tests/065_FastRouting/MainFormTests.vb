@@ -97,7 +97,7 @@ Namespace FastRoutingTests
             Return FormsTests.Find(Of T)(frm, name)
         End Function
 
-        ' J6: a typed id is looked up in the map's area (its first area, kept as the start made it) and
+        ' A typed id is looked up in the map's area (its first area, kept as the start made it) and
         ' added to the via list; the via points can also be checked among the route's points.
         <Fact>
         Public Sub ViaPointsFromTheMapAreaAndTheRoute()
@@ -125,7 +125,7 @@ Namespace FastRoutingTests
             Assert.Equal({"ANEKI FFM", "FFM ANEKI TABUM MIQ EDDM", "FFM ANEKI TABUM"}, vias)
         End Sub
 
-        ' J9: an id that several navaids share (the navigation tests' data set, valid now: FFM at
+        ' An id that several navaids share (the navigation tests' data set, valid now: FFM at
         ' Frankfurt and in Thailand) is chosen among them; Find and Select makes the chosen one the
         ' selected point.
         <Fact>
@@ -156,7 +156,7 @@ Namespace FastRoutingTests
         End Sub
         Private Shared s_NavigationTestsIn As Object
 
-        ' J8: the airways through the selected point are offered (ANEKI lies on UL975 only); the chosen
+        ' The airways through the selected point are offered (ANEKI lies on UL975 only); the chosen
         ' one is drawn on the map, which holds no airways before (no route was given).
         <Fact>
         Public Sub AirwayThroughTheSelectedPointIsDrawn()
@@ -184,7 +184,7 @@ Namespace FastRoutingTests
             Assert.True(drawn > 4, drawn & " of 9 points between ANEKI and TABUM drawn")
         End Sub
 
-        ' J10, 120 J10: from the route's last point (Munich), a radial and an arc are kept with the user
+        ' User-defined waypoints and drawing aids, with 120's user items: from the route's last point (Munich), a radial and an arc are kept with the user
         ' graphics and drawn; a waypoint at a radial and distance is drawn, and created as the route's
         ' next point.
         <Fact>
@@ -212,7 +212,7 @@ Namespace FastRoutingTests
             Assert.Equal(New clsPosition(48.354, 11.786).DistanceCourse(50, 90).Longitude, created.Position.Longitude, 3)
         End Sub
 
-        ' J11: the levels of the cruise table are offered (the start makes the lists), the flight's
+        ' The levels of the cruise table are offered (the start makes the lists), the flight's
         ' checked; the one checked then becomes the flight's level.
         <Fact>
         Public Sub FlightLevelIsChosen()
@@ -228,7 +228,7 @@ Namespace FastRoutingTests
             Assert.Equal(370, StartData.FlightLevel)
         End Sub
 
-        ' J5: with the flight's route drawn and no point selected, the auto-route searches from the
+        ' With the flight's route drawn and no point selected, the auto-route searches from the
         ' departure; the route found is drawn in its place leg by leg: the SID ANEK1A to ANEKI, UL975 back
         ' to FFM, the standard route 1 with its points ANEKI and TABUM to MIQ, and EDDM. Route > Exit hands
         ' that route back in the output folder's ATCOUT.PPS, its airway leg by its airway.
@@ -253,7 +253,7 @@ Namespace FastRoutingTests
             End Try
         End Sub
 
-        ' J5, J7: the routes that the auto-routes of a start found are listed shortest first, each with
+        ' The routes that the auto-routes of a start found are listed shortest first, each with
         ' its distance, and each once: the same search twice finds one route, a search not via FFM
         ' another (by UL975 to TABUM and the STAR); the chosen one is drawn again.
         <Fact>
@@ -287,7 +287,7 @@ Namespace FastRoutingTests
             Assert.Equal({True, True, False, True, True}, replaced)
         End Sub
 
-        ' J15: a double click on a row of the route's grid shows its point on the map (a cross around
+        ' A double click on a row of the route's grid shows its point on the map (a cross around
         ' ANEKI); an arrow on the map's edge moves the map that way.
         <Fact>
         Public Sub RouteGridAndArrows()

@@ -41,7 +41,7 @@ Namespace FastRoutingTests
             StartData.NAVDataSet = New ENAVDataSet("2612", Date.Today.AddDays(-3), Date.Today.AddDays(25), Date.Today, "", s_Nav2.Value)
         End Sub
 
-        ' J9: a waypoint id resolves to its one point (0 when unknown), two points' airways give the
+        ' A waypoint id resolves to its one point (0 when unknown), two points' airways give the
         ' common ones; all navaids of an id are listed for the choice.
         <Fact>
         Public Sub CommonAirwayAndNavaidChoice()
@@ -67,7 +67,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J8: the airways of the data set in the combo; the chosen one's segments with their points,
+        ' The airways of the data set in the combo; the chosen one's segments with their points,
         ' FIRs and levels.
         <Fact>
         Public Sub AirwayInfoListsTheSegments()

@@ -30,7 +30,7 @@ Namespace FastRoutingTests
             Return program
         End Function
 
-        ' J3, J4: the data sets valid at the STD are chosen and the map window opens in normal mode with
+        ' The data sets valid at the STD are chosen and the map window opens in normal mode with
         ' the user's basic data.
         <Fact>
         Public Sub StartsFromPpsArgumentsAndOpensTheMap()
@@ -49,7 +49,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J4: started to show an airway, the map window opens over the airway, titled with it.
+        ' Started to show an airway, the map window opens over the airway, titled with it.
         <Fact>
         Public Sub ShowsTheAirwayItWasStartedFor()
             Using program = NewRun(StandIn)
@@ -73,7 +73,7 @@ Namespace FastRoutingTests
             StandIn = backEnd
         End Sub
 
-        ' J1, J4: the route given on the command line is built on the map; closing the window (Route,
+        ' The route given on the command line is built on the map; closing the window (Route,
         ' Exit) ends the program and hands the route back in OUTPUTDIR's ATCOUT.PPS as 137's FastroutingGenerator reads it: the
         ' airway with the point where it is left, the direct point after it, the level, no SID/STAR,
         ' the distance and the target level reached.
@@ -105,7 +105,7 @@ Namespace FastRoutingTests
             End Using
         End Sub
 
-        ' J15: the network manager's routes for the flight (the stand-in's CFMU route service at the
+        ' The network manager's routes for the flight (the stand-in's CFMU route service at the
         ' endpoint of the program's settings, a route stored for the pair) are listed with their lengths
         ' (Route, CFMU route assistance); the chosen one replaces the route, which is handed back.
         <Fact>

@@ -19,7 +19,7 @@ Namespace FastRoutingTests
             StandIn = backEnd
         End Sub
 
-        ' J13: METAR and TAF, and the NOTAMs of the airport, for the user's account.
+        ' METAR and TAF, and the NOTAMs of the airport, for the user's account.
         <Fact>
         Public Sub AirportDialogShowsWeatherAndNotams()
             ValneMexTests.Display.Ensure()

@@ -17,7 +17,7 @@ Namespace FastRoutingTests
             End Try
         End Function
 
-        ' J1: PPS's argument: each marker's value up to the next "/", the route from its marker to the end
+        ' PPS's argument: each marker's value up to the next "/", the route from its marker to the end
         ' (underscores as spaces), a 12-digit STD, /SHOWROUTE/ choosing show-route mode with the waypoints on,
         ' and the user's aircraft giving the type, the cruise speed at the level and the ETOPS certifications.
         <Fact>
@@ -45,7 +45,7 @@ Namespace FastRoutingTests
             Assert.Throws(Of Exception)(Sub() Invoke("SetSTD", "0301AB00"))
         End Sub
 
-        ' J2: an ini file that PPS wrote (on a drive-qualified path) is a normal, show-route or show-airway
+        ' An ini file that PPS wrote (on a drive-qualified path) is a normal, show-route or show-airway
         ' file by its keys; other arguments are no ini file.
         <Fact>
         Public Sub IniFilesFillStartData()

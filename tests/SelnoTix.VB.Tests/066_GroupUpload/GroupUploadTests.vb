@@ -33,7 +33,7 @@ Namespace GroupUploadTests
             End Get
         End Property
 
-        ' J1, J2, J3, J4, J5: the group's selection less its exclusions, and the workstation's info
+        ' The group's selection less its exclusions, and the workstation's info
         ' file, are zipped and sent in Base64 parts of 8000 characters under the group's file name;
         ' each step is logged as a success.
         <Fact>
@@ -62,7 +62,7 @@ Namespace GroupUploadTests
             End Try
         End Sub
 
-        ' J1, J5: a user the control panel refuses gets no group; the failure is logged and
+        ' A user the control panel refuses gets no group; the failure is logged and
         ' nothing is zipped.
         <Fact>
         Public Sub RefusedUserIsLoggedAsAnError()

@@ -5,7 +5,7 @@ Imports SelnoTix.Domain.Aircraft
 Imports SelnoTix.VB.Tests.FastroutingSharedData
 
 Namespace TrayTests
-    ' J9: the tray's manager factory builds 024's aircraft manager for the user of the installation that
+    ' The tray's manager factory builds 024's aircraft manager for the user of the installation that
     ' the Fastrouting tests run on (account EGLL); the manager reads the AC6 files of the account's Assets folder.
     <Collection(InstalledSuite.Name)>
     Public Class TrayManagerFactoryTests

@@ -82,7 +82,7 @@ Namespace TrayTests
             Return seen
         End Function
 
-        ' J3: opening the menu shows the crew briefing and the settings entries and the exit; the PPS
+        ' Opening the menu shows the crew briefing and the settings entries and the exit; the PPS
         ' main program, price calc and live update entries stay out while their programs are not
         ' installed.
         <Fact>
@@ -106,14 +106,14 @@ Namespace TrayTests
             Assert.DoesNotContain("PPS LiveUpdate", entries)
         End Sub
 
-        ' J4, J8: the PPS main program, not installed, is told of in the tray's balloon, which the
+        ' The PPS main program, not installed, is told of in the tray's balloon, which the
         ' log keeps.
         <Fact>
         Public Sub MissingFlightPlanningSystemIsNotified()
             Assert.Contains("Notify Error PPS FlightPlanningSystem not found Error", Click("PPS"))
         End Sub
 
-        ' J4, J7: with their programs in the PPS8 program folder, the PPS main program and the settings
+        ' With their programs in the PPS8 program folder, the PPS main program and the settings
         ' entries start them there, in that folder (the test's programs write where they run).
         <Fact>
         Public Sub EntriesStartTheirProgramsInTheirFolder()
@@ -140,7 +140,7 @@ Namespace TrayTests
             End Try
         End Sub
 
-        ' J5: the CrewBriefing entry starts the link that the control panel service gives for the current user.
+        ' The CrewBriefing entry starts the link that the control panel service gives for the current user.
         ' Mono starts no browser for a URL (README), so the test's back-end gives as the link a program of the
         ' test's, named for the user, that marks that it was started.
         <Fact>
@@ -161,19 +161,19 @@ Namespace TrayTests
             Assert.True(File.Exists(opened), "the user's crew briefing link was not started")
         End Sub
 
-        ' J6: price calc for the user stops at its missing program, which the balloon tells.
+        ' Price calc for the user stops at its missing program, which the balloon tells.
         <Fact>
         Public Sub MissingPriceCalcIsNotified()
             Assert.Contains(Click("PriceCalc"), Function(line) line.StartsWith("Notify Error running PPS Program"))
         End Sub
 
-        ' J7: the control panel settings program, missing, is told in a message.
+        ' The control panel settings program, missing, is told in a message.
         <Fact>
         Public Sub MissingSettingsProgramIsReported()
             Assert.Contains(Click("Settings"), Function(line) line.StartsWith("Unable to run the SELNOTIX Control Panel Settings program.: Unable to start PPSControlPanelSettings program"))
         End Sub
 
-        ' J8: exit asks first; answered No, the tray goes on; a double click on the icon tells how to
+        ' Exit asks first; answered No, the tray goes on; a double click on the icon tells how to
         ' open the menu.
         <Fact>
         Public Sub ExitAsksFirst()

@@ -18,7 +18,7 @@ Namespace CodeVerify
             StandIn = backEnd
         End Sub
 
-        ' J1 up to the refusal: a code file without its fetch date is not trusted, so the account's
+        ' The verification up to the refusal: a code file without its fetch date is not trusted, so the account's
         ' codes are asked for anew; the licence server refuses, so no module is granted and no code
         ' file is written.
         <Fact>
@@ -47,7 +47,7 @@ Namespace CodeVerify
             End Try
         End Sub
 
-        ' J4: with no network the check leaves the out-of-date notice for the account and grants nothing.
+        ' With no network the check leaves the out-of-date notice for the account and grants nothing.
         <Fact>
         Public Sub OfflineCheckLeavesTheOutOfDateNotice()
             Dim codes As New Verify("Offline Air")

@@ -74,7 +74,7 @@ Namespace EROPSAlternatesTests
             End Try
         End Sub
 
-        ' J4, J8: the current list of the flight is loaded with the METAR, TAF and NOTAMs of each of
+        ' The current list of the flight is loaded with the METAR, TAF and NOTAMs of each of
         ' its airports under the airport's heading; the user's company-settings admin right opens
         ' "Manage areas".
         <Fact>
@@ -96,7 +96,7 @@ Namespace EROPSAlternatesTests
                        End Sub)
         End Sub
 
-        ' J2: for a flight without a current list, an area of the account (kept by the service) chosen
+        ' For a flight without a current list, an area of the account (kept by the service) chosen
         ' in the list shows its airports with their IATA codes and names, none ticked usable yet.
         <Fact>
         Public Sub ChosenAreaListsItsAirports()
@@ -120,7 +120,7 @@ Namespace EROPSAlternatesTests
                        End Sub)
         End Sub
 
-        ' J5: an IATA code typed in is looked up and its airport added to the list; a code of other
+        ' An IATA code typed in is looked up and its airport added to the list; a code of other
         ' characters is refused with a message.
         <Fact>
         Public Sub TypedAirportIsLookedUpAndAdded()
@@ -143,7 +143,7 @@ Namespace EROPSAlternatesTests
                            End Try
                        End Sub)
         End Sub
-        ' J9: in the area manager a new area is added to the account's areas and chosen; an airport
+        ' In the area manager a new area is added to the account's areas and chosen; an airport
         ' typed in is looked up and added, and Apply stores the area's airports with the service and
         ' tells the specifier's window (its hidden label) the area it changed.
         <Fact>
@@ -178,7 +178,7 @@ Namespace EROPSAlternatesTests
                       End Sub)
         End Sub
 
-        ' J10: the module's helpers: a result that says the credentials were rejected (the marker
+        ' The module's helpers: a result that says the credentials were rejected (the marker
         ' text in a one-row table or alone, or -99) is told in a message, other results are not; an
         ' airport code passes only of letters A-Z; the grid's table has the columns of its mode.
         <Fact>
@@ -207,7 +207,7 @@ Namespace EROPSAlternatesTests
                       End Sub)
         End Sub
 
-        ' J11: the menu's About shows the product with its version.
+        ' The menu's About shows the product with its version.
         <Fact>
         Public Sub AboutBoxShowsTheVersion()
             TimeBoxed(Sub(replies, errors)

@@ -30,7 +30,7 @@ Namespace EROPSAlternatesTests
             End Using
         End Function
 
-        ' J1, J3: the ini file makes the flight's output folder the list's folder and writes its
+        ' The ini file makes the flight's output folder the list's folder and writes its
         ' current airport list there; with the installation's credentials the window opens for the
         ' current flight.
         <Fact>
@@ -43,7 +43,7 @@ Namespace EROPSAlternatesTests
             Assert.DoesNotContain("Invalid User Credentials", windows)
         End Sub
 
-        ' J1 rule: a user without password is told that the credentials are rejected.
+        ' Credential check rule: a user without password is told that the credentials are rejected.
         <Fact>
         Public Sub MissingPasswordIsRejected()
             Dim list As String = Nothing
@@ -63,7 +63,7 @@ Namespace EROPSAlternatesTests
             Return CType(form.GetType().GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form), T)
         End Function
 
-        ' J3, J6, J7: without the service the current list of the flight comes from its file; Select
+        ' Without the service the current list of the flight comes from its file; Select
         ' All ticks every airport, a second click clears them; the ticked airports are written back
         ' over the file.
         <Fact>
@@ -97,7 +97,7 @@ Namespace EROPSAlternatesTests
             End Try
         End Sub
 
-        ' J3: a saved list file with its codes on several lines (Windows line breaks) gives every code.
+        ' A saved list file with its codes on several lines (Windows line breaks) gives every code.
         <Fact>
         Public Sub ListFileOnSeveralLinesGivesEveryCode()
             ValneMexTests.Display.Ensure()

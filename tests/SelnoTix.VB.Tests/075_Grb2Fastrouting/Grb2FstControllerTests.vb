@@ -16,7 +16,7 @@ Namespace Grb2FastroutingTests
             DmiTestFile.Write(Path.Combine(m_Dir, DmiTestFile.FileName(m_Noon.AddHours(6))), 270, 30, -28)
         End Sub
 
-        ' J1: at a standard time and level the values of that level come back (FL300 is the 6th level).
+        ' At a standard time and level the values of that level come back (FL300 is the 6th level).
         <Fact>
         Public Sub OnePositionAtStandardTimeAndLevel()
             Dim controller As New Grb2FstController(m_Dir)
@@ -31,7 +31,7 @@ Namespace Grb2FastroutingTests
             Assert.Equal(40, controller.MetPointData.WindSpeed)
         End Sub
 
-        ' J1: between two forecast times the values are interpolated in time; outside the files or
+        ' Between two forecast times the values are interpolated in time; outside the files or
         ' outside the European area all three are 999.
         <Fact>
         Public Sub InterpolatesInTimeAndGives999WithoutData()
@@ -49,7 +49,7 @@ Namespace Grb2FastroutingTests
             Assert.Equal(999, noFile.MetPointData.Temperature)
         End Sub
 
-        ' J2: a list of points comes back in its order, with 999 where a point has no data.
+        ' A list of points comes back in its order, with 999 where a point has no data.
         <Fact>
         Public Sub ListOfPoints()
             Dim points As New ArrayList From {
@@ -66,7 +66,7 @@ Namespace Grb2FastroutingTests
             Assert.Equal(60.2, CType(result(2), MetPoint).LAT)
         End Sub
 
-        ' J1 clamp and vertical interpolation: FL20 is read at FL50; FL320 lies between FL300 (35 kt) and FL340 (40 kt);
+        ' Clamp and vertical interpolation: FL20 is read at FL50; FL320 lies between FL300 (35 kt) and FL340 (40 kt);
         ' FL510 (the max-wind level, 70 kt) and FL550 stay inside the levels of the file, FL550 read just below
         ' the top one, FL530 (55 kt), and neither gives 999.
         <Fact>
@@ -85,7 +85,7 @@ Namespace Grb2FastroutingTests
             Assert.Equal(-40, controller.MetPointData.Temperature)
         End Sub
 
-        ' J3: the file names for a time, the coverage judged from the file size, and what it covers.
+        ' The file names for a time, the coverage judged from the file size, and what it covers.
         <Fact>
         Public Sub FileNamesAndCoverage()
             Dim reader As New GrbFileReader(m_Dir)
@@ -102,7 +102,7 @@ Namespace Grb2FastroutingTests
             Assert.True(reader.CalculationImpossible)
         End Sub
 
-        ' J4: a position finds its DMI area and the nearest grid point with its four neighbours.
+        ' A position finds its DMI area and the nearest grid point with its four neighbours.
         <Fact>
         Public Sub GridAreaAndNeighbours()
             Dim grid As New GRIDSYSTEM.GridSystem
@@ -117,7 +117,7 @@ Namespace Grb2FastroutingTests
             Assert.True(points("north").PointNumber > points("current").PointNumber)
         End Sub
 
-        ' J4: longitude 330 is the European area's western border (-30); a point on an area's border
+        ' Longitude 330 is the European area's western border (-30); a point on an area's border
         ' has its west or east neighbour one grid step beyond, in the next area, not on the same place.
         <Fact>
         Public Sub BorderPointsHaveNeighboursBeyondTheBorder()
@@ -130,7 +130,7 @@ Namespace Grb2FastroutingTests
             Assert.True(New GRIDSYSTEM.GridArea(GRIDSYSTEM.GRID_Area.Area_38).GetAllPointsInTheArea()(east.PointNumber - 1).PointLon > 61)
         End Sub
 
-        ' J5: wind components to speed (kt) and direction, and the layout of the levels in the file.
+        ' Wind components to speed (kt) and direction, and the layout of the levels in the file.
         <Fact>
         Public Sub UnitsAndLayout()
             Dim wind = CustomFilesCalculator.ConvertWindData(3, 4)
@@ -144,7 +144,7 @@ Namespace Grb2FastroutingTests
             Assert.Equal(3 * 35 * DmiTestFile.PointsPerUnit, CustomFilesCalculator.GetAreaOffset(Grb2Fastrouting.DMIFILES.GRID_Area.Area_40))
         End Sub
 
-        ' J6: a point's data with its turbulence index; a field that is the same at every grid point has
+        ' A point's data with its turbulence index; a field that is the same at every grid point has
         ' no deformation and so no turbulence, one whose speed changes from point to point has both.
         <Fact>
         Public Sub PointDataWithEllrodIndex()

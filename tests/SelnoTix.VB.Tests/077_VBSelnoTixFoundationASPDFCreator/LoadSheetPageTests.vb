@@ -51,7 +51,7 @@ Namespace LoadSheetTests
             Return page.GetWords().First(Function(w) w.Text = word).BoundingBox.Top
         End Function
 
-        ' J1: one A4 page with the title, the items, the load distribution and the mass table.
+        ' One A4 page with the title, the items, the load distribution and the mass table.
         <Fact>
         Public Sub LoadManifestIsWritten()
             Dim page = Create("")
@@ -65,7 +65,7 @@ Namespace LoadSheetTests
             Assert.True(Top(page, "MANIFEST") > Top(page, "41234"))
         End Sub
 
-        ' J2: the default layout prints every mass value; layout "1" leaves the non-editable fields of DOM out.
+        ' The default layout prints every mass value; layout "1" leaves the non-editable fields of DOM out.
         <Fact>
         Public Sub LayoutOneLeavesNonEditableFieldsOut()
             Dim full = Create("0")
@@ -79,7 +79,7 @@ Namespace LoadSheetTests
             Assert.Contains("61400", crossed.Text)
         End Sub
 
-        ' J3: body items go to the table at the top, footer items below the mass table, unplaced items nowhere.
+        ' Body items go to the table at the top, footer items below the mass table, unplaced items nowhere.
         <Fact>
         Public Sub ItemsArePlacedByDocumentPart()
             Dim page = Create("")
@@ -90,7 +90,7 @@ Namespace LoadSheetTests
             Assert.DoesNotContain("UNPLACED", page.Text)
         End Sub
 
-        ' J1: any failure comes back as ASPDFCreatorException with the cause inside.
+        ' Any failure comes back as ASPDFCreatorException with the cause inside.
         <Fact>
         Public Sub FailureIsWrapped()
             Dim page As New LoadSheetPage(Nothing, New List(Of LoadSheetBasicItem), New List(Of LoadSheetMassItem), New List(Of LoadDistributionItemCollection)) With {

@@ -5,7 +5,7 @@ Imports SelnoTix.Legacy.NavItems
 
 Namespace LegacyMapItems
     Public Class MapItemsTests
-        ' J1: a nav object becomes a map item with its id, type, position and colour.
+        ' A nav object becomes a map item with its id, type, position and colour.
         <Fact>
         Public Sub NavObjectsBecomeMapItems()
             Dim fix As New clsAWYFix(New clsPosition(50, 8), "RAKVA") With {.Icao = "ED", .Awy = "UL602/UN850"}
@@ -24,7 +24,7 @@ Namespace LegacyMapItems
             Assert.Equal(MapItemType.SRS, New clsMapItem(New clsSRSData With {.Identifier = "SRS1"}).Type)
         End Sub
 
-        ' J2: a nav database row (scaled coordinates, frequency in hundredths) becomes the right class.
+        ' A nav database row (scaled coordinates, frequency in hundredths) becomes the right class.
         <Fact>
         Public Sub DatabaseRowBecomesNavItemOfItsType()
             Dim vor = MapItems.GetNavItem("V", "FFM", 500500, 86000, "ED", "Frankfurt", "", 11420, 1, 42, "EDGG", "", "", 10000)
@@ -39,7 +39,7 @@ Namespace LegacyMapItems
             Assert.Null(MapItems.GetNavItem("Z", "Y", 0, 0, "", "", "", 0, 0, 1, "", "", "", 1))
         End Sub
 
-        ' J3 + J6: route drawing primitives; the triangle size comes from MapItemSize.
+        ' Route drawing primitives; the triangle size comes from MapItemSize.
         <Fact>
         Public Sub TriangleAndMapPointAreDrawnAroundTheCentre()
             Dim t As New clsTriangle(New clsMapPoint(100, 100), MapItemSize.Medium)
@@ -54,7 +54,7 @@ Namespace LegacyMapItems
             Assert.Equal(MapItemType.RouteLine, New clsMapItem(New clsRouteLine(New clsPosition(0, 0), New clsPosition(1, 1), "L")).Type)
         End Sub
 
-        ' J4: area levels from text, and the world datum across the date line.
+        ' Area levels from text, and the world datum across the date line.
         <Fact>
         Public Sub AreaLevelsAndWorldDatum()
             Dim area As New clsRestrAreas("R1", "ED", "095", "UNL", "D", New List(Of clsPosition))
@@ -66,7 +66,7 @@ Namespace LegacyMapItems
             Assert.Equal(0, clsWorldShape.WorldDatum)
         End Sub
 
-        ' J5: a route leg crosses an area outline or stays clear of it.
+        ' A route leg crosses an area outline or stays clear of it.
         <Fact>
         Public Sub RouteLegCrossesAreaOutline()
             Dim fir As New clsFIRShape With {.ID = "F"}

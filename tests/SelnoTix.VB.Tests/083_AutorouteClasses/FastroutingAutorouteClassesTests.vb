@@ -15,7 +15,7 @@ Namespace FastroutingAutorouteClasses
                                              New clsAPT(New clsPosition(52, 13), "EDDB"), method, 451.5, False, True)
         End Function
 
-        ' J1: the request keeps airports and options; loading NAT tracks also forces the tracks.
+        ' The request keeps airports and options; loading NAT tracks also forces the tracks.
         <Fact>
         Public Sub RequestKeepsAirportsAndOptions()
             Dim data = StartData(AutorouteCalcMethod.Distance)
@@ -26,13 +26,13 @@ Namespace FastroutingAutorouteClasses
             Assert.Equal("EDDB", data.DEST.Id)
         End Sub
 
-        ' J2: Distance gives the great-circle calculator (the wind one, on the installation's met folder, in J4).
+        ' Distance gives the great-circle calculator (the wind one, on the installation's met folder, below).
         <Fact>
         Public Sub CalcMethodPicksTheCalculator()
             Assert.IsType(Of GCDistanceCalculator)(StartData(AutorouteCalcMethod.Distance).GetDistanceCalculator())
         End Sub
 
-        ' J3: great-circle distance; a segment missing an end keeps its distance.
+        ' Great-circle distance; a segment missing an end keeps its distance.
         <Fact>
         Public Sub GreatCircleDistance()
             Dim s = Seg("AAA", New clsPosition(50, 8), "BBB", New clsPosition(51, 8), ASType.Airway, "UL1")
@@ -43,7 +43,7 @@ Namespace FastroutingAutorouteClasses
             Assert.Equal(7.0, open.Dist)
         End Sub
 
-        ' J4: the wind distance from the DMI files; without a file NAT legs keep theirs, others fall back to GC.
+        ' The wind distance from the DMI files; without a file NAT legs keep theirs, others fall back to GC.
         <Fact>
         Public Sub WindCorrectedDistance()
             Dim dir = Path.Combine(Path.GetTempPath(), "p083", Guid.NewGuid().ToString("N"))
@@ -65,7 +65,7 @@ Namespace FastroutingAutorouteClasses
             Assert.Equal(340, calc.GetESADFL(330))
         End Sub
 
-        ' J5: a route adds, finds, reverses and removes its legs and measures to the destination.
+        ' A route adds, finds, reverses and removes its legs and measures to the destination.
         <Fact>
         Public Sub RouteEditing()
             Dim route As New clsRoute(New clsAPT(New clsPosition(50, 8), "EDDF"), New List(Of clsAutoRouteSegment), New clsAPT(New clsPosition(53, 8), "EDDH"))
@@ -85,7 +85,7 @@ Namespace FastroutingAutorouteClasses
             Assert.True(route.Contains(a))
         End Sub
 
-        ' J6: the route as rows of airway and point; one airway joins its points, a level change follows
+        ' The route as rows of airway and point; one airway joins its points, a level change follows
         ' the cruise table of the next point.
         <Fact>
         Public Sub RouteAsDataSetAndCruiseTables()
@@ -109,7 +109,7 @@ Namespace FastroutingAutorouteClasses
             Assert.Equal(350, route.GetSegment(1).Flightlevel)
         End Sub
 
-        ' J7: the enum values the settings and graph use.
+        ' The enum values the settings and graph use.
         <Fact>
         Public Sub EnumValues()
             Assert.Equal(6, CInt(ASType.PACOTS))

@@ -39,7 +39,7 @@ Namespace ValneMexTests
             "<Ac>A320</Ac><EngType>CFM</EngType><Orig>EDDF</Orig><Dest>KJFK</Dest><TOLDW>70000</TOLDW><DestLDW>62000</DestLDW><MFPTOW>73500</MFPTOW>" &
             "<MaxTakeoffWt>73500</MaxTakeoffWt><TaxiFuel>200</TaxiFuel><TripFuel>5000</TripFuel><MinTotalFuel>6000</MinTotalFuel><MaxTotalFuel>18000</MaxTotalFuel>"
 
-        ' J8: an outbound release is taken by the engine, and its NewARDataStatus reply goes into the
+        ' An outbound release is taken by the engine, and its NewARDataStatus reply goes into the
         ' event-log row of the request's sequence number.
         <Fact>
         Public Sub OutboundReleaseReplyIsWrittenToItsEventLogRow()
@@ -52,7 +52,7 @@ Namespace ValneMexTests
             Assert.Equal(Environment.MachineName, SqlServer.Scalar("PULSAR", "SELECT MachineName FROM tblEventLog WHERE SEQ = @Seq", "@Seq", 41))
         End Sub
 
-        ' J8: a release-sent report (as the COM interface takes it) marks the release of its serial
+        ' A release-sent report (as the COM interface takes it) marks the release of its serial
         ' through the procedure [PULSAR].[dbo].[ReleaseSentIn], and is answered ok with its job id.
         <Fact>
         Public Sub ReleaseSentInMarksTheRelease()
@@ -63,7 +63,7 @@ Namespace ValneMexTests
             Assert.Equal("Y", SqlServer.Scalar("PULSAR", "SELECT TagValid FROM tblRelease WHERE SerialTo = @Serial", "@Serial", 9001))
         End Sub
 
-        ' J8 error paths: an inbound release without its aircraft is not submitted, and its reply names
+        ' Release data error paths: an inbound release without its aircraft is not submitted, and its reply names
         ' the missing field; a release-sent report for a serial that no release has is answered with
         ' the system error of the procedure.
         <Fact>
@@ -79,7 +79,7 @@ Namespace ValneMexTests
             Assert.Equal("Internal error executing stored procedure/function.", sent.InnerText)
         End Sub
 
-        ' J2: the custsettings row of the operator code gives the functions that its limits screens
+        ' The custsettings row of the operator code gives the functions that its limits screens
         ' allow (COM interface: OptT, OptL, OptR; TCP: UseMrtw, UseMrlw, UseEnroute); another code has none.
         <Fact>
         Public Sub CustomerSettingsAreReadForTheOperator()
@@ -90,7 +90,7 @@ Namespace ValneMexTests
             Assert.Null(basMain.fMain.GetCustSettings("ZZR", servers))
         End Sub
 
-        ' J6: a combined request of the RSFC flight manager leaves its results in PgmState under the
+        ' A combined request of the RSFC flight manager leaves its results in PgmState under the
         ' request's sequence number.
         <Fact>
         Public Sub RsfcCombinedResultIsKeptInPgmState()
@@ -100,7 +100,7 @@ Namespace ValneMexTests
             Assert.Equal("64000", kept.GetElementsByTagName("mrlw")(0).InnerText)
         End Sub
 
-        ' J9: an unattended report request is answered into its oew_queue row, with the machine that
+        ' An unattended report request is answered into its oew_queue row, with the machine that
         ' answered it.
         <Fact>
         Public Sub UnattendedReportIsWrittenToItsQueueRow()
@@ -119,7 +119,7 @@ Namespace ValneMexTests
             Return ValneMexTests.Xml(result)
         End Function
 
-        ' J10: the operator's AircraftCodes rows give the configuration's units (weight by aircraft,
+        ' The operator's AircraftCodes rows give the configuration's units (weight by aircraft,
         ' speed by origin): the engine gets the wind in m/s, the reply gives it back in knots, and a
         ' spec version above 11 adds the units block.
         <Fact>
@@ -131,7 +131,7 @@ Namespace ValneMexTests
             Assert.Equal(1, reply.GetElementsByTagName("Units").Count)
         End Sub
 
-        ' J10 rules: an operator without AircraftCodes rows keeps the request's units, and a spec
+        ' Unit rules: an operator without AircraftCodes rows keeps the request's units, and a spec
         ' version of 11 or less gets no units block.
         <Fact>
         Public Sub WithoutAircraftCodesTheRequestUnitsStand()
@@ -140,7 +140,7 @@ Namespace ValneMexTests
             Assert.Equal(0, reply.GetElementsByTagName("Units").Count)
         End Sub
 
-        ' J10: with the MEL/CDL option 12 of ATRIFA.dat, a takeoff request of revision 16 or later has
+        ' With the MEL/CDL option 12 of ATRIFA.dat, a takeoff request of revision 16 or later has
         ' its MEL items named "M" + item + original category, its CDL items "C" + item + category.
         <Fact>
         Public Sub MelCdlItemsAreNamedByTheOption()

@@ -22,7 +22,7 @@ Namespace ValneMexTests
             Return doc
         End Function
 
-        ' J1, J2, J12, J5 as the program runs on its own (basStart, stand-alone): over its TCP port a
+        ' As the program runs on its own (basStart, stand-alone): over its TCP port a
         ' request before Init is refused with its RequestId; a processed Init is answered on its
         ' connection, which then takes a landing request and gets its result.
         <Fact>
@@ -74,7 +74,7 @@ Namespace ValneMexTests
             End Using
         End Function
 
-        ' J1: outside stand-alone mode the request is dispatched by its element: its Seq becomes
+        ' Outside stand-alone mode the request is dispatched by its element: its Seq becomes
         ' SEQ and the landing calculation runs on it.
         <Fact>
         Public Sub RequestIsDispatchedByItsElement()
@@ -83,7 +83,7 @@ Namespace ValneMexTests
             Assert.Equal("LandingData", basMain.xmlRequest.DocumentElement.Name)
         End Sub
 
-        ' J2: the byte-inverted ATRIFA.dat gives the database servers, the customer code and the
+        ' The byte-inverted ATRIFA.dat gives the database servers, the customer code and the
         ' active configuration.
         <Fact>
         Public Sub SettingsFileGivesServersCustomerAndConfiguration()
@@ -97,7 +97,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J2 rules: Init is processed with a lane and a downstream of 7 or more; without a lane it
+        ' Init rules: Init is processed with a lane and a downstream of 7 or more; without a lane it
         ' is incomplete, and a downstream below 7 reads as the database being down.
         <Fact>
         Public Sub InitAnswerFollowsLaneAndDownstream()
@@ -117,7 +117,7 @@ Namespace ValneMexTests
         End Sub
 
 
-        ' J3: a DisplayUI request opens the limits screen with its airports, each alternate in the
+        ' A DisplayUI request opens the limits screen with its airports, each alternate in the
         ' row of its type, and the buttons its elements allow; Cancel closes it.
         <Fact>
         Public Sub DisplayUiOpensTheLimitsScreenForTheRequestAirports()
@@ -153,7 +153,7 @@ Namespace ValneMexTests
             Assert.False(basMain.fMain.btnEnroute.Enabled)
         End Sub
 
-        ' J4: a takeoff request goes to the engine with its origin and weight and gives the
+        ' A takeoff request goes to the engine with its origin and weight and gives the
         ' limiting takeoff weight (the unit lookups find no database and keep the request's units).
         <Fact>
         Public Sub TakeoffRequestGivesTheTakeoffLimit()
@@ -171,7 +171,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J5: a landing request gives the limiting landing weight of its destination.
+        ' A landing request gives the limiting landing weight of its destination.
         <Fact>
         Public Sub LandingRequestGivesTheLandingLimit()
             Dim result As String = String.Empty
@@ -182,7 +182,7 @@ Namespace ValneMexTests
             Assert.Equal("64500", doc.GetElementsByTagName("mrlw")(0).InnerText)
         End Sub
 
-        ' J5 error path: without a destination nothing is calculated and the reply names it.
+        ' Landing error path: without a destination nothing is calculated and the reply names it.
         <Fact>
         Public Sub LandingRequestWithoutDestinationNamesIt()
             Dim result As String = String.Empty
@@ -191,7 +191,7 @@ Namespace ValneMexTests
         End Sub
 
 
-        ' J6: a combined request hands its landing part to the landing calculation and returns both
+        ' A combined request hands its landing part to the landing calculation and returns both
         ' under CalcInResults with the flight's sequence number.
         <Fact>
         Public Sub CombinedRequestReturnsTheLandingResultOfTheFlight()
@@ -202,7 +202,7 @@ Namespace ValneMexTests
             Assert.Equal("64000", doc.GetElementsByTagName("mrlw")(0).InnerText)
         End Sub
 
-        ' J7: an en-route parameter request with the flight's data goes to the en-route engine and is
+        ' An en-route parameter request with the flight's data goes to the en-route engine and is
         ' answered with success; a missing element is named in the reply, with the code of a calculation
         ' that never ran (Init, 6).
         <Fact>
@@ -224,7 +224,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J7: the echo attribute is optional; without it the default is used and the parameters are
+        ' The echo attribute is optional; without it the default is used and the parameters are
         ' taken.
         <Fact>
         Public Sub EnrouteParametersWithoutEchoAttributeAreTaken()
@@ -240,7 +240,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J9 error path: a report request without its aircraft type is answered with the report's
+        ' Report error path: a report request without its aircraft type is answered with the report's
         ' id, the bad-parameter status and the reason, without a database lookup.
         <Fact>
         Public Sub ReportRequestWithoutAircraftTypeIsRefused()
@@ -251,7 +251,7 @@ Namespace ValneMexTests
             Assert.NotEmpty(reply.GetElementsByTagName("summary")(0).InnerText)
         End Sub
 
-        ' J9 error path: a report request without its report element is answered with the
+        ' Report error path: a report request without its report element is answered with the
         ' bad-parameter status, not with success.
         <Fact>
         Public Sub ReportRequestWithoutReportElementIsNoSuccess()
@@ -264,7 +264,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J11: the engine wrapper hands the runways on, and the takeoff calculation ranks each.
+        ' The engine wrapper hands the runways on, and the takeoff calculation ranks each.
         <Fact>
         Public Sub EngineWrapperRanksTheRunwaysItWasGiven()
             Dim engine As New EagleInteropServices
@@ -277,7 +277,7 @@ Namespace ValneMexTests
             Assert.Equal(79000.0F, engine.MRTW)
         End Sub
 
-        ' J4: a multi-runway takeoff request with a runway that the engine refuses (no name) gives
+        ' A multi-runway takeoff request with a runway that the engine refuses (no name) gives
         ' the results of the runways it took, each under its own name.
         <Fact>
         Public Sub MultiRunwayTakeoffAnswersTheRunwaysTheEngineTook()
@@ -296,7 +296,7 @@ Namespace ValneMexTests
             End Try
         End Sub
 
-        ' J13: with every server down the query gives an empty result and says so.
+        ' With every server down the query gives an empty result and says so.
         <Fact>
         Public Sub QueryWithAllServersDownSaysSo()
             Dim sql As New clsSql(New List(Of String) From {"127.0.0.1"}) With {.Port = 1}

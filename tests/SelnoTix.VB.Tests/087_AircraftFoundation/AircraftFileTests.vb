@@ -35,7 +35,7 @@ Namespace AircraftFoundationFile
             Return b
         End Function
 
-        ' J1 + J3 + J4: the file gives configurations, names and the FL table.
+        ' The file gives configurations, names and the FL table.
         <Fact>
         Public Sub FileGivesConfigurationsNamesAndLevels()
             Dim acft As New clsAcft(WriteFile(Blocks()))
@@ -48,7 +48,7 @@ Namespace AircraftFoundationFile
             Assert.False(acft.IsProp())
         End Sub
 
-        ' J1: a file whose last block is short still loads, that block as its last configuration.
+        ' A file whose last block is short still loads, that block as its last configuration.
         <Fact>
         Public Sub ShortLastBlockLoads()
             Dim b = Blocks().Take(10).ToArray()
@@ -58,7 +58,7 @@ Namespace AircraftFoundationFile
             Assert.Equal(300, acft.MaxFL())
         End Sub
 
-        ' J2: validation names the first empty field.
+        ' Validation names the first empty field.
         <Fact>
         Public Sub ValidationNamesFirstMissingField()
             Dim b = Blocks()
@@ -71,7 +71,7 @@ Namespace AircraftFoundationFile
             Assert.Equal("Dinghie Capacity is missing", acft.ValidationError)
         End Sub
 
-        ' J5: fuel is spread over the tanks in order, within their maximum.
+        ' Fuel is spread over the tanks in order, within their maximum.
         <Fact>
         Public Sub FuelFillsTanksInOrderWithinCapacity()
             Dim block = New Byte(999) {}
@@ -91,7 +91,7 @@ Namespace AircraftFoundationFile
             Assert.Throws(Of TotalFuelWeightExceededException)(Sub() conf.TotalFuel = 2000)
         End Sub
 
-        ' J5: a station's weight follows its pax: several removed at once, adults made children, and
+        ' A station's weight follows its pax: several removed at once, adults made children, and
         ' the pax cleared while the crew's weight stays.
         <Fact>
         Public Sub StationWeightFollowsPaxAndKeepsCrew()
@@ -108,7 +108,7 @@ Namespace AircraftFoundationFile
             Assert.Equal(212000.0, station.MomentKgCm)
         End Sub
 
-        ' J6: data files are found by name; decimals are written with a comma.
+        ' Data files are found by name; decimals are written with a comma.
         <Fact>
         Public Sub DataFileNamesAndDecimals()
             Dim dat As New clsDatFile()
@@ -118,7 +118,7 @@ Namespace AircraftFoundationFile
             Assert.Equal("3,25", dat.FormatDecimal("3.25"))
         End Sub
 
-        ' J7: legacy exceptions carry their message; enums keep their codes.
+        ' Legacy exceptions carry their message; enums keep their codes.
         <Fact>
         Public Sub LegacyExceptionsAndEnums()
             Assert.Equal("too many", New TotalPaxExceededException("too many").Message)

@@ -7,7 +7,7 @@ Imports SelnoTix.NavigationDatabase.Interfaces
 Imports SelnoTix.Utility.ASIoUtility
 
 Namespace FastroutingSharedData
-    ' J11: the Fastrouting start file written for a flight, handed back quoted as Fastrouting's argument.
+    ' The Fastrouting start file written for a flight, handed back quoted as Fastrouting's argument.
     Public Class FastroutingIniTests
         Implements IDisposable
 

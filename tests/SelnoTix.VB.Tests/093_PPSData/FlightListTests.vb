@@ -6,7 +6,7 @@ Imports SelnoTix.Foundation.ASWebServices.AMEXSYServiceReference
 Imports SelnoTix.Utility.ASIoUtility
 
 Namespace FastroutingSharedData
-    ' J12: the flight list's helpers; the aircraft of a flight comes from the REG/ of its latest filed plan,
+    ' The flight list's helpers; the aircraft of a flight comes from the REG/ of its latest filed plan,
     ' which the AMEXSY stand-in holds for flights 4711 and 9004 (stubs/ASWebServicesStandIn/data/amexsy_messages.txt).
     <Collection(InstalledSuite.Name)>
     Public Class FlightListTests

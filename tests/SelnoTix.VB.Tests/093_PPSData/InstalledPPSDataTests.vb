@@ -9,7 +9,7 @@ Namespace FastroutingSharedData
             Return New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
         End Function
 
-        ' J8: an aircraft file of 1000-byte blocks: name (block 1), ident (block 2), the level table
+        ' An aircraft file of 1000-byte blocks: name (block 1), ident (block 2), the level table
         ' (block 10) and speeds (block 12) give the cruise speed.
         <Fact>
         Public Sub AircraftProfileFile()
@@ -24,7 +24,7 @@ Namespace FastroutingSharedData
             Assert.Equal(450, acft.GetCruiseSpeed(340))
         End Sub
 
-        ' J9: the SID/STAR closures of the company's CSV (a blank Active counts as active, so closed), closures
+        ' The SID/STAR closures of the company's CSV (a blank Active counts as active, so closed), closures
         ' for all SIDs after the specific ones. The
         ' installer's column definitions (.csc) and CSV list stand in the program data configuration folder.
         <Fact>
@@ -52,7 +52,7 @@ Namespace FastroutingSharedData
             End Try
         End Sub
 
-        ' J9: a CSV file keeps its data when no column definition (.csc) stands beside it and it is saved
+        ' A CSV file keeps its data when no column definition (.csc) stands beside it and it is saved
         ' and read again, and when a later row is as wide as the definition but the header is not.
         <Fact>
         Public Sub CsvFileKeepsItsData()

@@ -10,7 +10,7 @@ Namespace FastroutingSharedData
     Public Class PPSDataTests
         Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath(), "p093", Guid.NewGuid().ToString("N"))
 
-        ' J1: speeds, levels and altitudes convert both ways; the STD date is the session's.
+        ' Speeds, levels and altitudes convert both ways; the STD date is the session's.
         <Fact>
         Public Sub SessionUnitsAndSTD()
             Assert.Equal(200, Common.GetSpeedKmt(370))
@@ -22,7 +22,7 @@ Namespace FastroutingSharedData
             Assert.Equal(New Date(2026, 12, 15), StartData.STDDate)
         End Sub
 
-        ' J2: the map box around two positions; a position inside it is on the map, one far away is not.
+        ' The map box around two positions; a position inside it is on the map, one far away is not.
         <Fact>
         Public Sub MapScaleAndArea()
             Dim list = MapData.GetStartEndPos(New clsPosition(50, 8), New clsPosition(52, 13), True)
@@ -34,7 +34,7 @@ Namespace FastroutingSharedData
             Assert.False(MapData.InsideMapArea(New clsPosition(-30, 150)))
         End Sub
 
-        ' J3: the route data set keeps airway, point and levels per row; rows can be read and deleted.
+        ' The route data set keeps airway, point and levels per row; rows can be read and deleted.
         <Fact>
         Public Sub RouteDataSet()
             Dim ds = RouteData.CreateRouteDataSet()
@@ -47,7 +47,7 @@ Namespace FastroutingSharedData
             Assert.Equal(1, ds.Tables(0).Rows.Count)
         End Sub
 
-        ' J4: the lat/lon criterion of a data set, across the date line too; the map shape of a nav item.
+        ' The lat/lon criterion of a data set, across the date line too; the map shape of a nav item.
         <Fact>
         Public Sub NavDataPerDataSet()
             Dim dataSet As New ENAVDataSet("2612", Date.Today, Date.Today.AddDays(28), Date.Today, "", "Data Source=.")
@@ -59,7 +59,7 @@ Namespace FastroutingSharedData
             Assert.NotNull(shape)
         End Sub
 
-        ' J5: user waypoints: the nearest one within the search precision, and the temporary-id check.
+        ' User waypoints: the nearest one within the search precision, and the temporary-id check.
         <Fact>
         Public Sub UserWaypoints()
             FastroutingData.DataLists.UDWPList.Clear()
@@ -72,7 +72,7 @@ Namespace FastroutingSharedData
             Assert.False(UDWPData.IsUDWP("XYZ"))
         End Sub
 
-        ' J6: a NAT message gives its tracks and the NAR routes, and the header the validity.
+        ' A NAT message gives its tracks and the NAR routes, and the header the validity.
         <Fact>
         Public Sub OrganisedTrackMessages()
             Directory.CreateDirectory(m_Dir)
@@ -94,7 +94,7 @@ Namespace FastroutingSharedData
             Assert.Equal(8, reader.ValidTo.Hour)
         End Sub
 
-        ' J7: a stored route is written as its fixed-width line and read back from it.
+        ' A stored route is written as its fixed-width line and read back from it.
         <Fact>
         Public Sub StoredRouteLineRoundTrip()
             Dim item As New ClsRouteListItem() With {.Adep = "EDDF", .Dest = "EDDB", .RouteName = "FRABER", .Flightlevel = "350",
@@ -109,7 +109,7 @@ Namespace FastroutingSharedData
             Assert.Equal("EDDF UL602 ABC EDDB", read.Route)
         End Sub
 
-        ' J10: unit factors.
+        ' Unit factors.
         <Fact>
         Public Sub UnitFactors()
             Assert.Equal(1000.0, PPSSettings.KgToLbs(PPSSettings.LbsToKg(1000)), 6)

@@ -5,7 +5,7 @@ Namespace AvailabilitySlots
     Public Class AvailabilityTests
         Private Shared ReadOnly Day As New Date(2024, 3, 4)
 
-        ' J1: a day of 24 slots filled with the default.
+        ' A day of 24 slots filled with the default.
         <Fact>
         Public Sub DayPeriodGivesTwentyFourDefaultSlots()
             Dim a As New clsAvailability(AvailPeriod.Day, Day, AvailType.CDR1)
@@ -17,7 +17,7 @@ Namespace AvailabilitySlots
             Assert.Equal(7, w.Length)
         End Sub
 
-        ' J2 + J5: a schedule string is read into slots and written back unchanged.
+        ' A schedule string is read into slots and written back unchanged.
         <Fact>
         Public Sub ScheduleStringRoundTrips()
             Dim a As New clsAvailability(Day, Day.AddDays(1), "012345")
@@ -25,7 +25,7 @@ Namespace AvailabilitySlots
             Assert.Equal("012345", a.ToString())
         End Sub
 
-        ' J3: slots whose end lies in (start, end] are marked.
+        ' Slots whose end lies in (start, end] are marked.
         <Fact>
         Public Sub WindowMarksSlotsEndingInside()
             Dim a As New clsAvailability(Day, Day.AddDays(1))
@@ -42,7 +42,7 @@ Namespace AvailabilitySlots
             Assert.Equal("Start time must be before End time", ex.InnerException.Message)
         End Sub
 
-        ' J4: single slots by index; setting the length rebuilds all slots.
+        ' Single slots by index; setting the length rebuilds all slots.
         <Fact>
         Public Sub SlotsAreReadAndWrittenByIndex()
             Dim a As New clsAvailability(Day, Day.AddDays(1), 4)

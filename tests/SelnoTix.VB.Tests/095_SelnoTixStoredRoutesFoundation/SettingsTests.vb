@@ -1,5 +1,5 @@
 Namespace StoredRoutesSettings
-    ' J1: the "validate only syntax" switch kept as text in My.Settings.
+    ' The "validate only syntax" switch kept as text in My.Settings.
     Public Class SettingsTests
         <Fact>
         Public Sub SwitchIsKeptAsText()

@@ -15,7 +15,7 @@ Namespace LegacyAutorouteClasses
                                              New clsAPT(New clsPosition(52, 13), "EDDB"), method, 450.5, True, False)
         End Function
 
-        ' J1: the start data keep the airports and options; the map box is the ADEP-DEST rectangle until a
+        ' The start data keep the airports and options; the map box is the ADEP-DEST rectangle until a
         ' complete corner pair replaces it.
         <Fact>
         Public Sub StartDataBuildTheMapBox()
@@ -34,7 +34,7 @@ Namespace LegacyAutorouteClasses
             Assert.Empty(data.SRSList)
         End Sub
 
-        ' J2: CALVELIA gives the wind calculator, anything else great circle.
+        ' CALVELIA gives the wind calculator, anything else great circle.
         <Fact>
         Public Sub CalcMethodPicksTheCalculator()
             Assert.IsType(Of GCDistanceCalculator)(DistanceCalculator.GetDistanceCalculator(StartData(AutorouteCalcMethod.Distance)))
@@ -44,7 +44,7 @@ Namespace LegacyAutorouteClasses
             Assert.IsType(Of CALVELIADistanceCalculator)(DistanceCalculator.GetDistanceCalculator(calvelia))
         End Sub
 
-        ' J3: great-circle distances; NAT and SRS segments are left alone unless all are allowed.
+        ' Great-circle distances; NAT and SRS segments are left alone unless all are allowed.
         <Fact>
         Public Sub GreatCircleDistances()
             Dim awy As New clsAutoRouteSegment(Pt(1, "AAA", 50, 8), Pt(2, "BBB", 51, 8), AutorouteCalcMethod.Distance, 350, 350, ASType.Airway)
@@ -57,7 +57,7 @@ Namespace LegacyAutorouteClasses
             Assert.Equal(60.0, nat.Dist, 0)
         End Sub
 
-        ' J4: wind-corrected distance from the met files; a head wind makes the leg longer, no file falls
+        ' Wind-corrected distance from the met files; a head wind makes the leg longer, no file falls
         ' back to the great-circle distance; the wind time and ESAD levels.
         <Fact>
         Public Sub CalveliaDistances()
@@ -82,7 +82,7 @@ Namespace LegacyAutorouteClasses
             Assert.Equal(530, calc.GetESADFL(600))
         End Sub
 
-        ' J5: a route sums its segments, drops a leg to itself, clones and prints its points.
+        ' A route sums its segments, drops a leg to itself, clones and prints its points.
         <Fact>
         Public Sub RouteHoldsSegments()
             Dim adep As New clsAPT(New clsPosition(50, 8), "EDDF")
@@ -101,7 +101,7 @@ Namespace LegacyAutorouteClasses
             Assert.Throws(Of NullReferenceException)(Sub() route.CalculateDistance())
         End Sub
 
-        ' J6: app variables from the VB settings store; only "NO" turns special encoding off.
+        ' App variables from the VB settings store; only "NO" turns special encoding off.
         <Fact>
         Public Sub LegacySettings()
             SaveSetting("AS", "AppVars", "P097_KEY", "value")
@@ -113,7 +113,7 @@ Namespace LegacyAutorouteClasses
             Assert.False(RegistrySettingsAdapter.SpecialTextEncoding)
         End Sub
 
-        ' J7: the enums keep the values the stored settings use.
+        ' The enums keep the values the stored settings use.
         <Fact>
         Public Sub EnumValues()
             Assert.Equal(19, CInt(AwyColumns.CruiseTable))

@@ -68,7 +68,7 @@ Namespace GroupUploadServiceTests
             Return QuickZip.GetZipContents(Upload, "*").Select(Function(i) i.FullName.Replace(Path.DirectorySeparatorChar, "/"c)).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray()
         End Function
 
-        ' J1, J2, J3, J4, J6, J7: the first session finds the share in the registry, writes the
+        ' The first session finds the share in the registry, writes the
         ' default group settings (every three-letter account folder, all of it), stages the
         ' account with its info file, zips it and uploads the zip in parts; each step is logged.
         <Fact>
@@ -81,7 +81,7 @@ Namespace GroupUploadServiceTests
             Assert.Contains(m_Account & " Group data uploaded", Log)
         End Sub
 
-        ' J3, J4, J5: an account limited to some folders keeps only those (and its own files); a
+        ' An account limited to some folders keeps only those (and its own files); a
         ' session whose staged files match the archive kept from the session before uploads
         ' nothing, and a changed file is uploaded again.
         <Fact>
@@ -104,7 +104,7 @@ Namespace GroupUploadServiceTests
             Assert.True(IO.File.GetLastWriteTimeUtc(Upload) > uploaded)
         End Sub
 
-        ' J5: a changed file whose name holds a brace is found changed against the archive kept
+        ' A changed file whose name holds a brace is found changed against the archive kept
         ' from the session before, and uploaded again.
         <Fact>
         Public Sub ChangedFileWithABraceInItsNameIsUploaded()

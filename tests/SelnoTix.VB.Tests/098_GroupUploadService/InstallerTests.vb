@@ -4,7 +4,7 @@ Imports System.ServiceProcess
 
 Namespace GroupUploadServiceTests
     Public Class InstallerTests
-        ' J8: the install tool (InstallUtil) finds the installers of the service's exe by their
+        ' The install tool (InstallUtil) finds the installers of the service's exe by their
         ' RunInstaller attribute; they install the service to run as LocalSystem and to start
         ' automatically, under its display name.
         <Fact>

@@ -21,7 +21,7 @@ Namespace ControlPanelSettingsTests
             End Using
         End Function
 
-        ' J1: the page named on the command line (the credentials) opens inside the main
+        ' The page named on the command line (the credentials) opens inside the main
         ' window for the installation's user, online; no message is shown.
         <Fact>
         Public Sub CredentialsPageOpens()

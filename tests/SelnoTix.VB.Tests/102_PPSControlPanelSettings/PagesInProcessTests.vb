@@ -21,7 +21,7 @@ Namespace ControlPanelSettingsTests
             WebServiceFactoryFacade.RegisterCustomerCodeService(backEnd.Url("CustomerCodeService"))
         End Sub
 
-        ' J7: the PPS program page shows the account's program settings file (ppsstam.dat of its
+        ' The PPS program page shows the account's program settings file (ppsstam.dat of its
         ' configuration folder) in its property grid; Save writes what was changed back.
         <Fact>
         Public Sub ProgramSettingsAreLoadedAndSaved()
@@ -46,7 +46,7 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
         End Sub
 
-        ' J8: the AMEXSY page lists the message types the service notifies of and the account's
+        ' The AMEXSY page lists the message types the service notifies of and the account's
         ' settings (the SMS tab stays out: the licence grants no AMEXSY SMS); the e-mail types chosen
         ' with the address are saved with the service by OK.
         <Fact>
@@ -73,7 +73,7 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
         End Sub
 
-        ' J9: error mail that is on, through a mail server, stays on when the error handling tab is
+        ' Error mail that is on, through a mail server, stays on when the error handling tab is
         ' opened and OK pressed.
         <Fact>
         Public Sub ErrorMailStaysOnWhenItsTabIsSaved()
@@ -95,7 +95,7 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
         End Sub
 
-        ' J4: a stored timeout beyond the slider's range leaves the stored proxy address on the page,
+        ' A stored timeout beyond the slider's range leaves the stored proxy address on the page,
         ' so "Test settings and apply" keeps it.
         <Fact>
         Public Sub ProxyAddressIsKeptWithATimeoutOutOfRange()
@@ -119,7 +119,7 @@ Namespace ControlPanelSettingsTests
                                              End Sub)
         End Sub
 
-        ' J10: the database manager lists the PPS database files (pn/pf/pc .mdf and .ldf) of the PPS
+        ' The database manager lists the PPS database files (pn/pf/pc .mdf and .ldf) of the PPS
         ' temp folder and deletes them; the local SQL Server instance is no Windows service here, which
         ' it tells in its messages.
         <Fact>

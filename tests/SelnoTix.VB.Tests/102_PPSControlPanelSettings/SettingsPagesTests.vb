@@ -68,7 +68,7 @@ Namespace ControlPanelSettingsTests
                 Function(f) Xml.Linq.XDocument.Load(f).Root.Elements("value").Select(Function(v) v.Attribute("name").Value & "=" & v.Value)))
         End Function
 
-        ' J4: the proxy page tests the connection to the control panel service when it opens and
+        ' The proxy page tests the connection to the control panel service when it opens and
         ' shows the service's endpoint; a specific proxy server with the port typed in is kept in
         ' the user's settings by "Test settings and apply".
         <Fact>
@@ -86,7 +86,7 @@ Namespace ControlPanelSettingsTests
             End Using
         End Sub
 
-        ' J2: the status bar's list of the installed accounts (by their users) drops down on a click; the
+        ' The status bar's list of the installed accounts (by their users) drops down on a click; the
         ' account chosen there has its user validated and its PPS name shown.
         <Fact>
         Public Sub AccountChosenFromTheStatusBar()
@@ -101,7 +101,7 @@ Namespace ControlPanelSettingsTests
             End Using
         End Sub
 
-        ' J3: on an installation with legacy settings (the workstation's description and contact), a user
+        ' On an installation with legacy settings (the workstation's description and contact), a user
         ' saved for the account on the credentials page is validated by the control panel service at the
         ' next start, which shows the account's PPS name.
         <Fact>
@@ -120,7 +120,7 @@ Namespace ControlPanelSettingsTests
             End Using
         End Sub
 
-        ' J9: on an installation with legacy settings (the document upload folder), the advanced settings
+        ' On an installation with legacy settings (the document upload folder), the advanced settings
         ' save the tabs that were opened: "Force Silent-mode", ticked by an admin on the flight-log upload
         ' tab (the first, opened with the page), and "Prompt for file name when printing to PDF", ticked on
         ' the document upload tab chosen by its header, are kept in the user's settings by OK.
@@ -140,7 +140,7 @@ Namespace ControlPanelSettingsTests
             End Using
         End Sub
 
-        ' J6: an installation that uploads its group (group.srv in the account's assets, as the group
+        ' An installation that uploads its group (group.srv in the account's assets, as the group
         ' mode "Group Server" leaves it, and 066's GroupUpload.exe in the PPS8 program folder) shows
         ' the uploader's buttons behind the confirmation of the implications; "Create Group Upload
         ' Schedule" makes the 30-minute task that starts GroupUpload, and "Group Upload" starts it in

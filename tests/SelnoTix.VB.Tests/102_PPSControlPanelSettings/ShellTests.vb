@@ -74,7 +74,7 @@ Namespace ControlPanelSettingsTests
             Return s_Shell
         End Function
 
-        ' J11: PPS Miscellaneous starts the PPS32 program for the user; not installed here, its start
+        ' PPS Miscellaneous starts the PPS32 program for the user; not installed here, its start
         ' is refused with a message.
         <Fact>
         Public Sub PPSMiscellaneousStartsTheProgram()
@@ -85,7 +85,7 @@ Namespace ControlPanelSettingsTests
             Assert.Contains(seen, Function(m) m.StartsWith("Unable to start"))
         End Sub
 
-        ' J5: the live update page, opened from its item, stops where PPS8 keeps no live update
+        ' The live update page, opened from its item, stops where PPS8 keeps no live update
         ' folder: Reset, answered Yes, tells that the files were not deleted; OK tells that the old
         ' files were not cleaned up and the choice not saved, and keeps the page open; the choice
         ' (UpdateItems.txt) is not written.

@@ -14,7 +14,7 @@ Namespace ValmeToTests
             StandIn = backEnd
         End Sub
 
-        ' J1 up to the licence refusal: the user of the ini file is found among the installed
+        ' Start-up up to the licence refusal: the user of the ini file is found among the installed
         ' users and the program goes online; the licence server refuses the account's codes, so the
         ' AMEXSY subscription is blocked and the monitor is not loaded.
         <Fact>

@@ -109,7 +109,7 @@ Namespace ValmeToTests
             Return If(File.Exists(record), File.ReadAllLines(record), New String() {})
         End Function
 
-        ' J3: the live flight plans of the user's account; the test tab lists those in validation mode.
+        ' The live flight plans of the user's account; the test tab lists those in validation mode.
         <Fact>
         Public Sub ListsTheAccountsLiveAndTestFlightPlans()
             Dim viewer = Open()
@@ -120,7 +120,7 @@ Namespace ValmeToTests
             Assert.Equal({"DEM202"}, Listed(viewer))
         End Sub
 
-        ' J4: the messages of the selected flight, and the help text of a message type.
+        ' The messages of the selected flight, and the help text of a message type.
         <Fact>
         Public Sub SelectedFlightShowsItsMessageHistory()
             Dim viewer = Open()
@@ -131,7 +131,7 @@ Namespace ValmeToTests
             Assert.Contains(messages, Function(m) m.Type = "ACK")
         End Sub
 
-        ' J4: the route copied from a flight plan whose speed is a Mach number and whose closing
+        ' The route copied from a flight plan whose speed is a Mach number and whose closing
         ' bracket stands on a line of its own.
         <Fact>
         Public Sub CopiesTheRouteOfAMachFlightPlan()
@@ -148,7 +148,7 @@ Namespace ValmeToTests
             End Using
         End Sub
 
-        ' J5: CNL for the selected flight, confirmed in its readable form, goes in that form to the
+        ' CNL for the selected flight, confirmed in its readable form, goes in that form to the
         ' addresses its FPL went to.
         <Fact>
         Public Sub CancelSendsCnlToTheFlightPlansAddresses()
@@ -161,7 +161,7 @@ Namespace ValmeToTests
             Assert.Contains(Sent(), Function(l) l.Contains(";4711;CAN;EDDFZPZX;") AndAlso l.Contains(";Cancel flight DLH400 from EDDF at 0800 to EDDB"))
         End Sub
 
-        ' J6: DLA with the new EOBT typed in the dialog; nothing is sent when the dialog is cancelled.
+        ' DLA with the new EOBT typed in the dialog; nothing is sent when the dialog is cancelled.
         <Fact>
         Public Sub DelaySendsDlaWithTheNewTime()
             Dim viewer = Open()
@@ -186,7 +186,7 @@ Namespace ValmeToTests
             Assert.Equal(before, Sent().Length)
         End Sub
 
-        ' J12: a flight marked as needing action is saved with its mark.
+        ' A flight marked as needing action is saved with its mark.
         <Fact>
         Public Sub MarkedFlightIsSavedAsNeedingAction()
             Dim viewer = Open()
@@ -195,7 +195,7 @@ Namespace ValmeToTests
             Assert.Contains("1;1;", File.ReadAllText(StandIn.Record("amexsy_actions.txt")))
         End Sub
 
-        ' J2, J10: the account menu lists the users to choose from, the current one checked; the
+        ' The account menu lists the users to choose from, the current one checked; the
         ' crew-briefing flights of the account without a flight plan show the warning link.
         ' Unchecking the account takes its flights and that warning away.
         <Fact>
@@ -215,7 +215,7 @@ Namespace ValmeToTests
             Assert.Equal("AMEXSY - none selected account!", viewer.Parent.Text)
         End Sub
 
-        ' J11: a flight found by its ATC id; the complete message list of that id.
+        ' A flight found by its ATC id; the complete message list of that id.
         <Fact>
         Public Sub FindsAFlightByItsAtcId()
             Dim viewer = Open()
@@ -227,7 +227,7 @@ Namespace ValmeToTests
             End Using
         End Sub
 
-        ' J11: the printed message list keeps the whole text of its last message.
+        ' The printed message list keeps the whole text of its last message.
         <Fact>
         Public Sub CompleteMessageListPrintKeepsTheLastMessage()
             Dim viewer = Open()
@@ -245,7 +245,7 @@ Namespace ValmeToTests
             Return CType(dialog.Controls.Find(name, True).Single(), T)
         End Function
 
-        ' J7: CHG for the selected flight: item 18 of its last FPL, edited in the dialog, goes after
+        ' CHG for the selected flight: item 18 of its last FPL, edited in the dialog, goes after
         ' the confirmation to the addresses of its FPL.
         <Fact>
         Public Sub ChangeSendsChgWithTheEditedItem18()
@@ -265,7 +265,7 @@ Namespace ValmeToTests
             Assert.Contains(Sent(), Function(l) l.Contains(";1;CHG;EUCHZMFP EKCHZPZX;") AndAlso l.Contains(";(CHG-DEM101-EKCH1230-ESSA-DOF/261215-18/PBN/") AndAlso l.EndsWith(" RMK/NEW CREW)"))
         End Sub
 
-        ' J8: CNL and refile of the test flight: the CNL goes first; the FPL with the EOBT of the
+        ' CNL and refile of the test flight: the CNL goes first; the FPL with the EOBT of the
         ' dialog follows once the minute after the CNL has passed, and the new EOBT is kept.
         <Fact>
         Public Sub CancelAndRefileSendsCnlThenTheNewFpl()
@@ -301,7 +301,7 @@ Namespace ValmeToTests
             Assert.Contains("2;1715;", File.ReadAllText(StandIn.Record("amexsy_eobt.txt")))
         End Sub
 
-        ' J8: the new EOBT of a refile that lies more than two hours back on the plan's date is taken
+        ' The new EOBT of a refile that lies more than two hours back on the plan's date is taken
         ' as the next day, so the refiled plan gets the next day's DOF.
         <Fact>
         Public Sub RefileEobtTakenAsTheNextDayGetsTheNextDof()
@@ -316,7 +316,7 @@ Namespace ValmeToTests
             End Using
         End Sub
 
-        ' J9: the FPL resent to its address after the question whether it goes there again.
+        ' The FPL resent to its address after the question whether it goes there again.
         <Fact>
         Public Sub ResendSendsTheFplAgain()
             Dim viewer = Open()
@@ -338,7 +338,7 @@ Namespace ValmeToTests
             Assert.Contains(Sent(), Function(l) l.Contains(";4711;FPL;EDDFZPZX;") AndAlso l.Contains(";(FPL-DLH400-IS\n") AndAlso l.Contains("REG/DAIBA EET/EDWW0030"))
         End Sub
 
-        ' J13: the Print preview button prints the history of each selected flight, its messages with
+        ' The Print preview button prints the history of each selected flight, its messages with
         ' their times, a page of its own each: 016's creator writes the PDF into My Documents\PPSToPdf
         ' (under Mono the HOME that the process started with), then opens it in the default reader,
         ' which Mono 6.8 can't start here, so the program tells of an unknown launch error.
@@ -371,7 +371,7 @@ Namespace ValmeToTests
             End Try
         End Sub
 
-        ' J14: after a change of the display settings a window that is no longer on the display it
+        ' After a change of the display settings a window that is no longer on the display it
         ' was last on moves to the top-left corner of the first screen, whose name is kept.
         <Fact>
         Public Sub WindowMovesToTheFirstScreenWhenItsDisplayIsGone()

@@ -37,7 +37,7 @@ Namespace SuitePrograms
             Return IO.File.ReadAllLines(file).Select(Function(l) l.Split(";"c)).Where(Function(r) r(1).StartsWith(prefix)).ToList()
         End Function
 
-        ' J1, J3, J4, J5: a ';'-separated schedule becomes flights (date and time fields joined,
+        ' A ';'-separated schedule becomes flights (date and time fields joined,
         ' replace rules applied) that reach the service in one call; the success is logged.
         <Fact>
         Public Sub ScheduleFileIsUploadedAsFlights()
@@ -59,7 +59,7 @@ Namespace SuitePrograms
             End Using
         End Sub
 
-        ' J2, J3, J5: of the RMP folder's files only the newest is read, with its crew blocks after
+        ' Of the RMP folder's files only the newest is read, with its crew blocks after
         ' the counts; after the upload every RMP file of the folder is deleted.
         <Fact>
         Public Sub NewestRmpFileIsReadAndTheFolderEmptied()
@@ -83,7 +83,7 @@ Namespace SuitePrograms
             End Using
         End Sub
 
-        ' J2, J3: a day-first date with a two-digit year follows its format, and crew names that end
+        ' A day-first date with a two-digit year follows its format, and crew names that end
         ' the line are all read.
         <Fact>
         Public Sub RmpLineWithShortDateAndCrewAtItsEndIsUploaded()
@@ -101,7 +101,7 @@ Namespace SuitePrograms
             End Using
         End Sub
 
-        ' J4, J5: the service's refusal (an unknown PPS name) is logged in ImportERR.txt, and the
+        ' The service's refusal (an unknown PPS name) is logged in ImportERR.txt, and the
         ' RMP files stay for the next run; a line too short for the definition ends the run before
         ' anything is sent.
         <Fact>
@@ -125,7 +125,7 @@ Namespace SuitePrograms
             End Using
         End Sub
 
-        ' J1: without ImportDef.xml the run does nothing and writes no log.
+        ' Without ImportDef.xml the run does nothing and writes no log.
         <Fact>
         Public Sub WithoutDefinitionNothingHappens()
             Using run = NewRun()
@@ -136,7 +136,7 @@ Namespace SuitePrograms
             End Using
         End Sub
 
-        ' J3: the parts of a date or time are read by their places in the format; MM after HH is
+        ' The parts of a date or time are read by their places in the format; MM after HH is
         ' the minute, parts the format lacks stay, and a value that does not fit is refused.
         <Fact>
         Public Sub DateAndTimeFieldsFollowTheirFormat()

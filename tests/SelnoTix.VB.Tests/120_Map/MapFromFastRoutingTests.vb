@@ -19,7 +19,7 @@ Namespace MapTests
             StandIn = backEnd
         End Sub
 
-        ' J9: an ETOPS flight with Munich as its ETOPS airport gets the circles of the aircraft's ETOPS
+        ' An ETOPS flight with Munich as its ETOPS airport gets the circles of the aircraft's ETOPS
         ' distances around it: a position 27 NM from Munich is inside, one 130 NM away is not.
         <Fact>
         Public Sub EtopsCirclesOfTheFlight()
@@ -34,7 +34,7 @@ Namespace MapTests
             Assert.Equal({True, False}, inside)
         End Sub
 
-        ' J7: a transatlantic flight (Frankfurt to New York in 40 days at 10:00, FL350) crosses 30W
+        ' A transatlantic flight (Frankfurt to New York in 40 days at 10:00, FL350) crosses 30W
         ' within the westbound tracks' validity (11:30 to 19:00: the aircraft's cruise speed times the
         ' crossing); track A of TRACKE.PPS becomes an organised track through its points of the data set.
         <Fact>

@@ -31,7 +31,7 @@ Namespace MapTests
             Return MapTests.NewMap()
         End Function
 
-        ' J3: the airways of the installed data set are drawn between their points.
+        ' The airways of the installed data set are drawn between their points.
         <Fact>
         Public Sub AirwaysAreDrawnFromTheInstalledDataSet()
             Dim map = NewMap()
@@ -42,7 +42,7 @@ Namespace MapTests
             Assert.True(changed > 5, changed & " of 11 points on ANEKI-TABUM drawn")
         End Sub
 
-        ' J3: an airway that ends at the current point is drawn from it as a connecting airway.
+        ' An airway that ends at the current point is drawn from it as a connecting airway.
         <Fact>
         Public Sub ConnectingAirwayIsDrawnFromItsEnd()
             Dim map = NewMap()
@@ -58,7 +58,7 @@ Namespace MapTests
             Assert.True(changed > 5, changed & " of 11 points on MIQ-TABUM drawn")
         End Sub
 
-        ' J5: a point's airway adds its cruise table for the point when the flight leaves its region (Istanbul to
+        ' A point's airway adds its cruise table for the point when the flight leaves its region (Istanbul to
         ' Munich), and a route point on it makes that table the current one; within north-west Europe nothing is added.
         <Fact>
         Public Sub CruiseTableOfTheAirwayIsTaken()
@@ -78,7 +78,7 @@ Namespace MapTests
             Assert.Empty(PPSData.FastroutingData.RouteData.GetCruiseTableListForNavId("ANEKI"))
         End Sub
 
-        ' J4: a route leg to Munich is added to the route objects, announced, and the route distance counted from the departure;
+        ' A route leg to Munich is added to the route objects, announced, and the route distance counted from the departure;
         ' a leg to no item adds nothing.
         <Fact>
         Public Sub RouteLineIsAddedAndMeasured()
@@ -94,7 +94,7 @@ Namespace MapTests
             Assert.Equal(CInt(Math.Round(StartData.ADEP.Position.GCDistanceTo(munich.Position))), map.CalcRouteDistance(objects))
         End Sub
 
-        ' J4: without a departure airport, a route of a STAR measures the STAR's own length.
+        ' Without a departure airport, a route of a STAR measures the STAR's own length.
         <Fact>
         Public Sub StarIsMeasuredWithoutDeparture()
             Dim map = NewMap()
@@ -107,7 +107,7 @@ Namespace MapTests
             Assert.Equal(CInt(Math.Round(star.Dist)), distance)
         End Sub
 
-        ' J4: a standard-route leg follows the shortest standard route between its points (here the other names them by
+        ' A standard-route leg follows the shortest standard route between its points (here the other names them by
         ' another position form), and one taken by its id to a STAR ends on the STAR.
         <Fact>
         Public Sub StandardRouteLegsAreDrawn()
@@ -128,7 +128,7 @@ Namespace MapTests
             End Try
         End Sub
 
-        ' J11: the start-up airports by their ids: a user airport of the installed user-airport list (before NAV2),
+        ' The start-up airports by their ids: a user airport of the installed user-airport list (before NAV2),
         ' the other from NAV2.
         <Fact>
         Public Sub StartupAirportsComeFromTheUserAirportList()

@@ -22,7 +22,7 @@ Namespace MapTests
             StandIn = backEnd
         End Sub
 
-        ' J11: the FIRs to avoid come from the configuration; the home path options (flat field 54:
+        ' The FIRs to avoid come from the configuration; the home path options (flat field 54:
         ' the fields count on across the file's lines) and the chart options (field 85: TACAN routes,
         ' FIRs, grid MORA; no airway labels) from the file.
         <Fact>

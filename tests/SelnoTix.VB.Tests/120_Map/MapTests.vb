@@ -54,7 +54,7 @@ Namespace MapTests
             Return map.Image.GetPixel(CInt(p.x), CInt(p.y))
         End Function
 
-        ' J1, J3: FIR outlines and country borders come from their databases onto the bitmap, which is saved as a picture.
+        ' FIR outlines and country borders come from their databases onto the bitmap, which is saved as a picture.
         <Fact>
         Public Sub FirAndBorderAreDrawnAndSaved()
             Dim map = NewMap()
@@ -74,7 +74,7 @@ Namespace MapTests
             IO.File.Delete(file)
         End Sub
 
-        ' J3: with only the chart fill on, the country is filled without its outline.
+        ' With only the chart fill on, the country is filled without its outline.
         <Fact>
         Public Sub BorderIsFilledWithoutOutline()
             Dim map = NewMap()
@@ -84,7 +84,7 @@ Namespace MapTests
             Assert.NotEqual(water, Pixel(map, 49.8, 6.1).ToArgb())
         End Sub
 
-        ' J1: a view across the date line up to 89N reads the grid MORA of each square east of 180 from
+        ' A view across the date line up to 89N reads the grid MORA of each square east of 180 from
         ' its own cell and draws it in that square (here 85-86N, 178-177W, inside its grid lines).
         <Fact>
         Public Sub GridMoraAcrossTheDateLine()
@@ -99,7 +99,7 @@ Namespace MapTests
             Assert.Contains(Enumerable.Range(CInt(sw.x) + 3, CInt(ne.x - sw.x) - 6), Function(x) Enumerable.Range(CInt(ne.y) + 3, CInt(sw.y - ne.y) - 6).Any(Function(y) map.Image.GetPixel(x, y).ToArgb() <> water))
         End Sub
 
-        ' J3: an airway whose next point lies over 500 NM from the one before is not drawn across that gap;
+        ' An airway whose next point lies over 500 NM from the one before is not drawn across that gap;
         ' its connected part is.
         <Fact>
         Public Sub DisconnectedAirwayIsNotDrawnAcrossTheGap()
@@ -127,7 +127,7 @@ Namespace MapTests
             Assert.Equal(0, drawn(pts(1), pts(2)))
         End Sub
 
-        ' J10: a bull's eye is kept with the user graphics and drawn at its position.
+        ' A bull's eye is kept with the user graphics and drawn at its position.
         <Fact>
         Public Sub BullsEyeIsKeptAndDrawn()
             Dim map = NewMap()
@@ -139,7 +139,7 @@ Namespace MapTests
             Assert.NotEqual(before, map.Image.GetPixel(CInt(centre.x) + 15, CInt(centre.y)).ToArgb())
         End Sub
 
-        ' J8: the standard routes between the airports at the flight level, from NAV2.
+        ' The standard routes between the airports at the flight level, from NAV2.
         <Fact>
         Public Sub StandardRoutesAreLoaded()
             Dim map = NewMap()
@@ -153,7 +153,7 @@ Namespace MapTests
             Assert.Equal({"FFM", "ANEKI", "TABUM", "MIQ"}, srs.SRSPoints.Select(Function(p) p.ID))
         End Sub
 
-        ' J12: courses, distances and flight times.
+        ' Courses, distances and flight times.
         <Fact>
         Public Sub GeometryHelpers()
             Dim map = NewMap()
@@ -162,7 +162,7 @@ Namespace MapTests
             Assert.Equal(80, map.TimeDistance(600, 450), 6)
         End Sub
 
-        ' J6: the SIDs and STARs of the airports from NAV2 (the longest SID to a point, a STAR given by ATC only);
+        ' The SIDs and STARs of the airports from NAV2 (the longest SID to a point, a STAR given by ATC only);
         ' a closed SID is not available on the days its closure applies, another SID is.
         <Fact>
         Public Sub SidStarAvailability()
@@ -187,7 +187,7 @@ Namespace MapTests
             GetType(Windows.Forms.Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(map.PBox, {New Windows.Forms.MouseEventArgs(button, 1, x, y, 0)})
         End Sub
 
-        ' J2: once the map has loaded, a press and release is a click at the position under the
+        ' Once the map has loaded, a press and release is a click at the position under the
         ' pointer; a press, a move beyond the drag box with the button down and a release is a drop
         ' at the release point, and no click.
         <Fact>
@@ -213,7 +213,7 @@ Namespace MapTests
             Assert.Equal(MapData.NewMapPoint(New clsPoint(160, map.MapHeight - 100)).Position.Longitude, dropped.Single().Longitude, 6)
         End Sub
 
-        ' J11: the airports are found in NAV2 by their ids (an unknown id gives none); with both
+        ' The airports are found in NAV2 by their ids (an unknown id gives none); with both
         ' given, the start lays the great circle between them on the map and keeps its course.
         <Fact>
         Public Sub StartupDrawsTheGreatCircleBetweenTheAirports()

@@ -6,7 +6,7 @@ Imports SelnoTix.Legacy.NavItems
 
 Namespace MapTests
     Public Class MapTracksTests
-        ' J7 rule: the Pacific tracks are loaded only when both airports lie beyond 90 degrees east
+        ' Organised tracks rule: the Pacific tracks are loaded only when both airports lie beyond 90 degrees east
         ' or west (Tokyo to San Francisco), not for a flight that ends in Europe, nor without a
         ' position.
         <Fact>
@@ -18,7 +18,7 @@ Namespace MapTests
             Assert.False(clsMap.ShouldUsePACOTS(CType(Nothing, clsPosition), New clsPosition(37.62, -122.38)))
         End Sub
 
-        ' J7: an opposite NAT track and a standard route join only their points that have a
+        ' An opposite NAT track and a standard route join only their points that have a
         ' position; a point without one draws no line to the map's corner.
         <Fact>
         Public Sub TrackPointWithoutPositionDrawsNoLine()

@@ -75,10 +75,10 @@ Namespace MassAndBalance
             End Get
         End Property
 
-        ' J2: a total typed on the page goes to the cabins as adults; a count typed in a cabin after the switch to
+        ' A total typed on the page goes to the cabins as adults; a count typed in a cabin after the switch to
         ' standard load sets that cabin's passengers of the type.
         <Fact>
-        Public Sub J2_PassengersGoToTheCabins()
+        Public Sub PassengersGoToTheCabins()
             m_Controller.SetTotalAdultPax(100)
             Assert.Equal(100, m_Controller.TotalPax)
             Dim cabins = CType(Loaded.PaxCompartmentList, EPaxCompartmentList)
@@ -92,10 +92,10 @@ Namespace MassAndBalance
             Assert.Equal(880, front.calculateWeight().In(Of Kilogram)(), 3)
         End Sub
 
-        ' J3: a hold's weight typed on the page replaces its cargo and turns standard luggage off; a total load is
+        ' A hold's weight typed on the page replaces its cargo and turns standard luggage off; a total load is
         ' spread over the holds.
         <Fact>
-        Public Sub J3_HoldWeightsAndTheTotalLoad()
+        Public Sub HoldWeightsAndTheTotalLoad()
             Dim holds = CType(Loaded.CargoCompartmentList, ECargoCompartmentList)
             Dim forward = holds.First(Function(c) c.Specification.Identifier = "H1")
             holds.SetWeight(forward, ASMass.Create(), SelnoTix.Domain.ASInterfaces.EntityInterfaces.CargoType.CargoLuggage)
@@ -108,11 +108,11 @@ Namespace MassAndBalance
             Assert.True(m_Controller.HasUserOverridenDefaultAircraftConfiguration)
         End Sub
 
-        ' J4, J5: the tanks' fuel committed from the page (tanks of a copy of the state, as the page makes one from the
+        ' The tanks' fuel committed from the page (tanks of a copy of the state, as the page makes one from the
         ' calculated flight's ramp state) goes into the flight's tanks and becomes its manually set fuel; the flight is
         ' calculated anew (here with the main calculation off, as while the page holds changes).
         <Fact>
-        Public Sub J4_TheTanksFuelIsCommittedToTheFlight()
+        Public Sub TheTanksFuelIsCommittedToTheFlight()
             Dim page = EAircraftState.CreateNewAircraftState(CType(m_Controller.AircraftState, EAircraftState))
             page.TransactionController = Nothing
             Dim tanks = CType(page.Structure.FuelTankList, EFuelTankList).ToList()
@@ -125,9 +125,9 @@ Namespace MassAndBalance
             Assert.Null(m_Controller.FlightLog)
         End Sub
 
-        ' J6: the page hears of the flight through the controller's events by these names.
+        ' The page hears of the flight through the controller's events by these names.
         <Fact>
-        Public Sub J6_ThePageHearsOfTheFlightsChanges()
+        Public Sub ThePageHearsOfTheFlightsChanges()
             Dim heard As New List(Of String)
             Dim page As New Listener(heard)
             m_Controller.Subscribe(page, Nothing, False)
@@ -149,9 +149,9 @@ Namespace MassAndBalance
             End Sub
         End Class
 
-        ' J7: the flight guide is warned when the loaded masses pass the aircraft's limits.
+        ' The flight guide is warned when the loaded masses pass the aircraft's limits.
         <Fact>
-        Public Sub J7_MassesOverTheLimitsAreWarned()
+        Public Sub MassesOverTheLimitsAreWarned()
             Assert.True(m_Controller.AreAircraftMassesWithinLimits())
             m_Controller.SetTotalAdultPax(150)
             m_Controller.TotalLoad = Kg(5000)
@@ -160,11 +160,11 @@ Namespace MassAndBalance
     End Class
 
     Public Class MassAndBalanceViewTests
-        ' J1, J3, J4: WPF doesn't run here and Mono can't load the view model's type (a WPF field), so the view's
+        ' WPF doesn't run here and Mono can't load the view model's type (a WPF field), so the view's
         ' bindings are read from its XAML and the view model's properties from its source: each binding names one
         ' (the total cargo and fuel boxes had named members of no class).
         <Fact>
-        Public Sub J1_TheViewBindsTheViewModelsProperties()
+        Public Sub TheViewBindsTheViewModelsProperties()
             Dim part = Path.Combine(SqlServerStandIn.SqlServer.RepoRoot, "121_VBSelnoTixMassAndBalance", "src")
             Dim xaml = File.ReadAllText(Path.Combine(part, "View", "MassAndBalanceView.xaml"))
             Dim paths = Regex.Matches(xaml, "\{Binding ([\w.]+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()

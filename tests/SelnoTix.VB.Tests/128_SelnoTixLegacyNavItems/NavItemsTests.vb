@@ -4,7 +4,7 @@ Imports SelnoTix.Legacy.NavItems
 
 Namespace LegacyNavItems
     Public Class NavItemsTests
-        ' J1: an airport record; its ICAO region comes from the FIR.
+        ' An airport record; its ICAO region comes from the FIR.
         <Fact>
         Public Sub AirportHoldsPositionElevationAndRegion()
             Dim apt As New clsAPT("EDDF", 50.03, 8.57, 1, "Frankfurt", 364, 4000, "FRA", "EDGG", True, True)
@@ -14,7 +14,7 @@ Namespace LegacyNavItems
             Assert.Equal("", New clsAPT("X").Icao)
         End Sub
 
-        ' J2: an airway keeps one segment per position; its text names the first and last ICAO.
+        ' An airway keeps one segment per position; its text names the first and last ICAO.
         <Fact>
         Public Sub AirwayKeepsOneSegmentPerPosition()
             Dim awy As New clsAirWay("UL602")
@@ -30,7 +30,7 @@ Namespace LegacyNavItems
             Assert.IsAssignableFrom(Of clsNAVItem)(fix)
         End Sub
 
-        ' J3: SID distance along its points and its unique id.
+        ' SID distance along its points and its unique id.
         <Fact>
         Public Sub SidDistanceAndUniqueId()
             Dim sid As New clsSidData(12, "EDDF", "ABCD1A", "25C", 0)
@@ -47,7 +47,7 @@ Namespace LegacyNavItems
             Assert.Equal("S1", star.FirstPoint().ID)
         End Sub
 
-        ' J4: a CDR's state at a time, and a CRAM applied to its weekday.
+        ' A CDR's state at a time, and a CRAM applied to its weekday.
         <Fact>
         Public Sub ConditionalRouteStateFollowsCram()
             Dim hours As String = New String("1"c, 24)
@@ -63,7 +63,7 @@ Namespace LegacyNavItems
             Assert.Equal(hours, cdr.Clone().Monday.ToString())
         End Sub
 
-        ' J5: RAD airport/FIR lists; an exclusion wins over an inclusion.
+        ' RAD airport/FIR lists; an exclusion wins over an inclusion.
         <Fact>
         Public Sub RadListsIncludeAndExclude()
             Dim rad As New clsRADData(1, "A", "UL602", "AAA", "BBB", False, False, "100", "300", "/ED/", "", "", "", "", "", "", "", "")
@@ -74,7 +74,7 @@ Namespace LegacyNavItems
             Assert.Throws(Of Exception)(Function() rad.CheckIcao("ED", "EDGG", "/ED/", Nothing))
         End Sub
 
-        ' J6: a westbound PACOTS message gives the track id and its points.
+        ' A westbound PACOTS message gives the track id and its points.
         <Fact>
         Public Sub PacotsMessageGivesTrackAndPoints()
             Dim msg = "(TDM TRK C 2 JAN FEB KULUR KOKSU 41N170E 43N180E RTS/PAE ALPHA" & vbLf & "BRAVO CHARLIE RMK/X)"
@@ -88,7 +88,7 @@ Namespace LegacyNavItems
             Assert.Equal(2, New clsPACOTSData("(TDM TRK C 2 JAN FEB KULUR RTS/PAE ALPHA RTS/SEA BRAVO RMK/X)").Rts.Count)
         End Sub
 
-        ' J7: an AUSOTS TDM message gives the track, its points and side routes.
+        ' An AUSOTS TDM message gives the track, its points and side routes.
         <Fact>
         Public Sub AusotsMessageGivesTrackAndRoutes()
             Dim msg = "(TDM TRK MY15 2401 2402 2403 YPPH 3000S12000E TAMOS RTS/YPPH PH1 RMK/AUSOTS)"
@@ -101,7 +101,7 @@ Namespace LegacyNavItems
             Assert.Empty(New clsAUSOTSData("(TDM TRK MY15 2401 2402 2403 NO TRACK TODAY)").AUSOTSPoints)
         End Sub
 
-        ' J8: a passenger-info point gets its position from the given coordinates.
+        ' A passenger-info point gets its position from the given coordinates.
         <Fact>
         Public Sub PaxInfoPointHasPosition()
             Dim info As New clsPaxInfo(7, "V", "Volcano", "", 63.6, -19.6)
@@ -109,7 +109,7 @@ Namespace LegacyNavItems
             Assert.Equal(-19.6, info.Position.Longitude, 4)
         End Sub
 
-        ' J9: the nav item codes are the letters of the nav database.
+        ' The nav item codes are the letters of the nav database.
         <Fact>
         Public Sub NavItemTypesAreTheDatabaseLetters()
             Assert.Equal(AscW("V"c), CInt(NAVItemType.VOR))

@@ -38,7 +38,7 @@ Namespace RouteTesterTests
         Private Const Fpl As String = "(FPL-TST01-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S" & vbCrLf & "-EDDF0930" & vbCrLf & "-N0460F350 ANEKI UL975 TABUM" & vbCrLf &
                                       "-EDDM0115" & vbCrLf & "-DOF/240301" & vbCrLf & ")"
 
-        ' J1: the validation service finds the message valid; a route that ends on an airway, or an unknown account, is not.
+        ' The validation service finds the message valid; a route that ends on an airway, or an unknown account, is not.
         <Fact>
         Public Sub ServiceValidatesTheMessage()
             Dim reply = Validate(Fpl)
@@ -50,7 +50,7 @@ Namespace RouteTesterTests
             Assert.Equal("ACCOUNT", reply.InputValidationErrors.Single().Code)
         End Sub
 
-        ' J4: an ATC route read back into legacy route legs: the airway leg between its two points.
+        ' An ATC route read back into legacy route legs: the airway leg between its two points.
         <Fact>
         Public Sub AtcRouteBecomesRouteLegs()
             Dim validator As New LegacyRouteValidator(MapNav2.DataSet())
@@ -60,7 +60,7 @@ Namespace RouteTesterTests
             Assert.Contains("TABUM", rows)
         End Sub
 
-        ' J5: an elapsed time as the hhmm of item 16.
+        ' An elapsed time as the hhmm of item 16.
         <Fact>
         Public Sub ElapsedTimeAsHoursAndMinutes()
             Assert.Equal("0115", RouteTester.RouteTester.GetEET(New EDTOTime With {.Value = 75, .Unit = TimeUnit.Minute}))
@@ -94,7 +94,7 @@ Namespace RouteTesterTests
             Return New SelnoTix.Legacy.LegacyPPSUser(1, "LONanna", "pw", account, True)
         End Function
 
-        ' J2: the message from the flight's data: the destination is a user airport of the installed
+        ' The message from the flight's data: the destination is a user airport of the installed
         ' user-airport list, the departure is NAV2's; an airport found in neither gives no message.
         <Fact>
         Public Sub AtcFlightPlanNamesTheUserAirport()
@@ -180,7 +180,7 @@ Namespace RouteTesterTests
             Return shown
         End Function
 
-        ' J1: the window tests the flight's message, which the service finds valid.
+        ' The window tests the flight's message, which the service finds valid.
         <Fact>
         Public Sub TestRouteOpensTheWindowOnTheMessage()
             Dim shown = TestInWindow("ANEKI UL975 TABUM")
@@ -190,7 +190,7 @@ Namespace RouteTesterTests
             Assert.Equal("FPL validation succeeded", shown(1))
         End Sub
 
-        ' J3: a route that ends on an airway fails; the window's errors grid lists the service's error.
+        ' A route that ends on an airway fails; the window's errors grid lists the service's error.
         <Fact>
         Public Sub TestWindowListsTheErrors()
             Dim shown = TestInWindow("ANEKI UL975")

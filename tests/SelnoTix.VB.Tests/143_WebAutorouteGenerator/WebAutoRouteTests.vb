@@ -66,7 +66,7 @@ Namespace WebAutoroute
             Return data
         End Function
 
-        ' J1, J2, J3, J7: a route from EDDF to EDDM computed from the data set.
+        ' A route from EDDF to EDDM computed from the data set.
         <Fact>
         Public Sub WebAutoRouteFindsTheShortestRoute()
             Dim data = StartData()
@@ -85,7 +85,7 @@ Namespace WebAutoroute
             Assert.Equal(165.4, legs.Sum(Function(s) s.Dist), 1)
         End Sub
 
-        ' J3: a point on the not-via list is left out of the network: without ANEKI nothing leads on from
+        ' A point on the not-via list is left out of the network: without ANEKI nothing leads on from
         ' FFM, where the SID ends, and no route is found.
         <Fact>
         Public Sub NotViaPointIsAvoided()
@@ -97,7 +97,7 @@ Namespace WebAutoroute
             Assert.Contains("could not be generated", generator.ErrorString)
         End Sub
 
-        ' J8: with category 2 conditional routes taken as closed, the leg ANEKI-TABUM stays out of the network
+        ' With category 2 conditional routes taken as closed, the leg ANEKI-TABUM stays out of the network
         ' (the first test has it, open).
         <Fact>
         Public Sub ClosedConditionalRouteIsLeftOut()
@@ -109,7 +109,7 @@ Namespace WebAutoroute
             Assert.True(data.AutoRouteSegments.ContainsKey("FFM-ANEKI"))
         End Sub
 
-        ' J4, J5: the direct legs of NAV2 and the standard routes of the city pair join the network.
+        ' The direct legs of NAV2 and the standard routes of the city pair join the network.
         <Fact>
         Public Sub DirectLegsAndStandardRoutesJoinTheNetwork()
             Dim data = StartData(s_Nav2WithDirectAndStandardRoutes.Value)
@@ -121,7 +121,7 @@ Namespace WebAutoroute
             Assert.Equal((ASType.SRS, "1"), (data.AutoRouteSegments("FFM-MIQ").Type, data.AutoRouteSegments("FFM-MIQ").Airway))
         End Sub
 
-        ' J6: from a searched position, temporary legs lead to the waypoints of NAV2 around it.
+        ' From a searched position, temporary legs lead to the waypoints of NAV2 around it.
         <Fact>
         Public Sub SearchPointGetsLegsToTheWaypointsAround()
             Dim data = StartData()
@@ -131,7 +131,7 @@ Namespace WebAutoroute
             Assert.All(segments.Values, Sub(s) Assert.Equal(ASType.atAUTOROUTEWaypointTemp, s.Type))
         End Sub
 
-        ' J5: a PACOTS track ANEKI-TABUM, not to be joined or left on the way, takes out of the network the legs
+        ' A PACOTS track ANEKI-TABUM, not to be joined or left on the way, takes out of the network the legs
         ' that leave its first point or reach its last; a PACOTS route without points is passed over.
         <Fact>
         Public Sub PacotsTrackTakesOutTheLegsAtItsEnds()

@@ -7,7 +7,7 @@ Namespace WebAutoroute
     ' The parts of the auto-route engine that need no NAV2 data: the AUSOTS
     ' track file read from where it is given, and the segment shapes the engine tests for crossings.
     Public Class WebAutorouteGeneratorTests
-        ' J9: the AUSOTS file holds one TDM message per track; the name must be a full path.
+        ' The AUSOTS file holds one TDM message per track; the name must be a full path.
         <Fact>
         Public Sub AusotsTrackFileFromItsPath()
             Dim dir = Path.Combine(Path.GetTempPath(), "p143", Guid.NewGuid().ToString("N"))
@@ -23,7 +23,7 @@ Namespace WebAutoroute
             Assert.Contains("full path", ex.InnerException.Message)
         End Sub
 
-        ' J9: a segment's line and a map box as geography; a box without extent has no shape.
+        ' A segment's line and a map box as geography; a box without extent has no shape.
         <Fact>
         Public Sub SegmentAndBoxShapes()
             Dim seg As New clsAutoRouteSegment(SelnoTix.VB.Tests.LegacyAutorouteClasses.AutorouteClassesTests.Pt(1, "AAA", 50, 8),
