@@ -324,8 +324,8 @@ namespace SelnoTix.NavigationDatabase.Foundation
                            Type = sqlReader.GetString(iType),
                            Text1 = sqlReader.GetString(iText1),
                            Text2 = sqlReader.GetString(iText2),
-                           Lat = (double)sqlReader.GetInt32(iLat) / (double)PositionFactor,
-                           Lon = (double)sqlReader.GetInt32(iLon) / (double)PositionFactor
+                           Lat = (double)sqlReader.GetInt32(iLat) / PositionFactor,
+                           Lon = (double)sqlReader.GetInt32(iLon) / PositionFactor
 
                         };
                         PaxInfoElements.Add(ePaxInfoData);
