@@ -167,8 +167,8 @@ namespace SelnoTix.NavigationDataManager
                         // The reverse minimum level, falling back to the forward minimum, goes
                         // into the minimum slot, and the original forward minimum moves into the
                         // reverse slot.
-                        var tempAirwaySegment = new EAirwaySegment(segment.To, segment.From, GetReverseDirectionCode(segment.Direction), (int)segment.Level,
-                            segment.MaxFlightLevel, reverseMinFl, segment.MinFlightLevel, (short)segment.RouteType, segment.DescriptionCode,
+                        var tempAirwaySegment = new EAirwaySegment(segment.To, segment.From, GetReverseDirectionCode(segment.Direction), segment.Level,
+                            segment.MaxFlightLevel, reverseMinFl, segment.MinFlightLevel, segment.RouteType, segment.DescriptionCode,
                             order, segment.CruiseTable, referenceAirway);
                         retval.Add(tempAirwaySegment);
                     }
