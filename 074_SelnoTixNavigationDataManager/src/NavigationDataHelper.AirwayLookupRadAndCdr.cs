@@ -140,7 +140,7 @@ namespace SelnoTix.NavigationDataManager
 
             // The map item is wrapped as an EPoint carrying its number, position, id, ICAO code
             // and name so the IPoint overload can match it against airway segments.
-            var point = new EPoint(mapItem.Number, (double)mapItem.Position.Latitude, (double)mapItem.Position.Longitude, string.Empty, string.Empty, mapItem.Id, mapItem.Icao, string.Empty, string.Empty, mapItem.Name);
+            var point = new EPoint(mapItem.Number, mapItem.Position.Latitude, mapItem.Position.Longitude, string.Empty, string.Empty, mapItem.Id, mapItem.Icao, string.Empty, string.Empty, mapItem.Name);
             return FindReverseAirwayWithPoint(airwayIdentifier, point, flightlevel, useTacanRoutes);
         }
 
