@@ -320,13 +320,13 @@ namespace SelnoTix.NavigationDatabase.Foundation
         private string GetTerminalPointType(bool isTerminalNdbNavaid, bool isTerminalVhfNavaid, bool isTerminalWaypoint)
         {
             if (isTerminalNdbNavaid)
-                return "NDB Navaid";
+                return ETerminalPoint.TerminalNdbTypeString;
 
             if (isTerminalVhfNavaid)
-                return "VHF Navaid";
+                return ETerminalPoint.TerminalVhfTypeString;
 
             if (isTerminalWaypoint)
-                return "Waypoint";
+                return ETerminalPoint.TerminalWaypointTypeString;
 
             return string.Empty;
         }
