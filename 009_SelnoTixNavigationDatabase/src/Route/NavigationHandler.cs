@@ -80,7 +80,7 @@ namespace SelnoTix.NavigationDatabase.Route
             // A route whose trimmed text starts with "DCT" leaves the departure airport directly,
             // so no SID is selected. The check is case-sensitive here, while the STAR-side helpers
             // upper-case the route first.
-            if (!result.AtcRoute.Trim().StartsWith("DCT"))
+            if (!result.AtcRoute.Trim().StartsWith(Route.DCTString))
             {
                 string procedureSpecifierKey = GetProcedureSpecifierkey(result.DepartureAirport, result.DestinationAirport);
                 List<ISidStarWrapper> availableSids = GetProcedureSpecifier(procedureSpecifierKey).AvailableSids(result, departureRunwayIdentifier, noUseSids).ToList();
@@ -111,7 +111,7 @@ namespace SelnoTix.NavigationDatabase.Route
             }
             // Likewise, a route ending in "DCT" arrives directly, so no STAR or approach is
             // chosen.
-            if (!result.AtcRoute.Trim().EndsWith("DCT"))
+            if (!result.AtcRoute.Trim().EndsWith(Route.DCTString))
             {
                 
                 StarApproachWrapper starApproach = null;
@@ -310,7 +310,7 @@ namespace SelnoTix.NavigationDatabase.Route
                 return null;
             }
 
-            if (route.AtcRoute.ToUpperInvariant().Trim().EndsWith("DCT"))
+            if (route.AtcRoute.ToUpperInvariant().Trim().EndsWith(Route.DCTString))
             {
                 return null;
             }
@@ -454,7 +454,7 @@ namespace SelnoTix.NavigationDatabase.Route
                 return null;
             }
 
-            if (route.AtcRoute.ToUpperInvariant().Trim().EndsWith("DCT"))
+            if (route.AtcRoute.ToUpperInvariant().Trim().EndsWith(Route.DCTString))
             {
                 return null;
             }

@@ -471,7 +471,7 @@ namespace SelnoTix.NavigationDatabase.Route
         {
             // A leading "DCT" means the route starts with a direct leg, not a SID. At least two
             // parts are needed, one name and one fix.
-            if (parts == null || !parts.Any() || parts.First() == "DCT")
+            if (parts == null || !parts.Any() || parts.First() == Route.DCTString)
             {
                 return false;
             }
@@ -518,7 +518,7 @@ namespace SelnoTix.NavigationDatabase.Route
             }
             // A trailing "DCT" means the route ends with a direct leg. A STAR needs both a name
             // and a fix before it.
-            if(parts.Any() && parts.Last() == "DCT")
+            if(parts.Any() && parts.Last() == Route.DCTString)
             {
                 return false;
             }
