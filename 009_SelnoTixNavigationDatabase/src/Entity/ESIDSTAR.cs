@@ -897,8 +897,7 @@ namespace SelnoTix.NavigationDatabase.Entity
             List<ESIDSTARMultiPartPath> paths = this.GetCompletePaths(runway);
             if (this.Type == SIDSTARType.Approach && enroutePoint != null && paths.Any(path => path.FirstPoint().Identifier == enroutePoint.Identifier && path.FirstPoint().Id == enroutePoint.Id))
             {
-                ESIDSTARMultiPartPath specificPath = paths.First(path => path.FirstPoint().Identifier == enroutePoint.Identifier && path.FirstPoint().Id == enroutePoint.Id);
-                return specificPath;
+                return paths.First(path => path.FirstPoint().Identifier == enroutePoint.Identifier && path.FirstPoint().Id == enroutePoint.Id);
             }
             foreach (ESIDSTARMultiPartPath path in paths)
             {
