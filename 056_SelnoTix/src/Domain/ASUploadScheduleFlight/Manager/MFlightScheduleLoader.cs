@@ -818,20 +818,17 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
 
         private ASMass GetStandardCargoFromStandardAircraftConfiguration(EFlightSpecification flightSpec)
         {
-            ASMass cargo = EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardCargo(flightSpec, m_StandardACConfiguration);
-            return cargo;
+            return EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardCargo(flightSpec, m_StandardACConfiguration);
         }
 
         private ASMass GetStandardPayloadFromStandardAircraftConfiguration(EFlightSpecification flightSpec)
         {
-            ASMass payload = EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardPayload(flightSpec, m_StandardACConfiguration);
-            return payload;
+            return EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardPayload(flightSpec, m_StandardACConfiguration);
         }
 
         private int GetStandardPaxFromStandardAircraftConfiguration(EFlightSpecification flightSpec)
         {
-            int totalPax = EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardPax(m_StandardACConfiguration);
-            return totalPax;
+            return EApplication.UserInstance(m_user).FlightDefaultAircraftConfigurationManager.GetStandardPax(m_StandardACConfiguration);
         }
 
         public IEDefaultAircraftConfiguration GetDefaultAircraftConfiguration(EFlightSpecification flightSpec)
