@@ -646,9 +646,7 @@ namespace SelnoTix.NavigationDataManager
                 }
             }
 
-            var retVal = new clsMapItem(userWaypoint);
-
-            return retVal;
+            return new clsMapItem(userWaypoint);
         }
 
         private clsMapItem GetVHFNavaidItem(EVHFNavaid vhfNavaid)

@@ -104,8 +104,7 @@ namespace SelnoTix.NavigationDataManager
 
 		private clsSRSData.clsSRSPoint ConvertSRSPoint(ESRSRouteItem srsRouteItem)
 		{
-			var tmpSRSPoint = new clsSRSData.clsSRSPoint(srsRouteItem.Number, srsRouteItem.Point);
-			return tmpSRSPoint;
+			return new clsSRSData.clsSRSPoint(srsRouteItem.Number, srsRouteItem.Point);
 		}
 
         /// <summary>
@@ -297,8 +296,7 @@ namespace SelnoTix.NavigationDataManager
             if (srsData == null || srsData.SRSPoints == null || !srsData.SRSPoints.Any())
                 return null;
 
-            var item = new clsMapItem(srsData);
-            return item;
+            return new clsMapItem(srsData);
         }
 
         /// <summary>
