@@ -108,28 +108,28 @@ Partial Friend Class frmMain
 
             'Check Agent Service Group - must be valid
             If sARINCentry <> "" Then
-                ' The match ignores case. FUELPLANNING maps to 0, TAKEOFF to 1, and every other
-                ' known group to 2. An unknown group still gets 0, but the warning it adds blocks
-                ' the calculation.
+                ' The match ignores case. FUELPLANNING maps to None, TAKEOFF to Takeoff, and every
+                ' other known group to Destination. An unknown group still gets None, but the
+                ' warning it adds blocks the calculation.
                 Select Case sARINCentry.ToUpper()
                     Case "FUELPLANNING"
-                        fpcEr.AltType = 0
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.None
                     Case "TAKEOFF"
-                        fpcEr.AltType = 1
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Takeoff
                     Case "DECISION"
-                        fpcEr.AltType = 2
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Destination
                     Case "REDUCEDCONTINGENCY"
-                        fpcEr.AltType = 2
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Destination
                     Case "CONTROLLED"
-                        fpcEr.AltType = 2
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Destination
                     Case "ETOPS", "ENDURANCE"
-                        fpcEr.AltType = 2
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Destination
                     Case "AIRSPEED", "IGNORE"
-                        fpcEr.AltType = 2
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.Destination
                     Case Else
                         dbg.Log("Warning: Unsupported Service Group")
                         errsWarning.Add("Warning: Unsupported Service Group")
-                        fpcEr.AltType = 0
+                        fpcEr.AltType = EaglERInteropServices.AlternateTypes.None
                 End Select
             Else
                 dbg.Log("Warning: Unsupported Service Group")
@@ -137,7 +137,7 @@ Partial Friend Class frmMain
                 ' calculation, so a request with no ID attribute fails with no text naming the
                 ' cause.
                 errsWarning.Add("CALC")
-                fpcEr.AltType = 0
+                fpcEr.AltType = EaglERInteropServices.AlternateTypes.None
             End If
 
             'Check Agent Message Id - passed on as the request id

@@ -249,7 +249,7 @@ Partial Friend Class frmMain
             ' The alternate airport and type are cleared before every call, so a previous
             ' selection is not passed back in.
             fpcEr.ApCodeAlt = String.Empty
-            fpcEr.AltType = 0
+            fpcEr.AltType = EaglERInteropServices.AlternateTypes.None
 
             ' The cast between the two FormModes enums relies on their underlying values matching.
             errCode = fpcEr.GetEnrouteUserParms(CType(mode, EaglERInteropServices.FormModes))
