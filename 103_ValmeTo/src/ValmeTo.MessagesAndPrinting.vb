@@ -222,8 +222,7 @@ Partial Public Class ValmeTo
     Private Function GetSelectedMessageType() As String
         Try
             ' With no selected message this throws, shows the error and returns Nothing.
-            Dim Type As String = MessageGrid.SelectedItems(0).GetRow.Cells("Type").Value.ToString
-            Return Type
+            Return MessageGrid.SelectedItems(0).GetRow.Cells("Type").Value.ToString
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
@@ -231,8 +230,7 @@ Partial Public Class ValmeTo
     End Function
     Private Function GetSelectedMessageText() As String
         Try
-            Dim Text As String = MessageGrid.SelectedItems(0).GetRow.Cells("Text").Value.ToString
-            Return Text
+            Return MessageGrid.SelectedItems(0).GetRow.Cells("Text").Value.ToString
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
