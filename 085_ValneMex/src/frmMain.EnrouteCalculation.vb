@@ -436,11 +436,11 @@ Partial Friend Class frmMain
                             ' The text must parse as an Integer, and CInt rounds half to even.
                             ' Examples: 100 KPH times 0.539957 is 53.9957, giving 54 kt. 10 MPS
                             ' gives 19.4384, so 19. 1000 FPM gives 9.87, so 10.
-                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * CType(0.539957, Single)))
+                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * 0.539957F))
                         Case SpeedTypes.MPS
-                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * CType(1.94384, Single)))
+                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * 1.94384F))
                         Case SpeedTypes.FPM
-                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * CType(0.00987473, Single)))
+                            nodeInfo.InnerText = CStr(CInt(CType(nodeInfo.InnerText, Integer) * 0.00987473F))
                     End Select
 
                     If nodeNode2.GetElementsByTagName("C_WPOINTS").Count > 0 Then
@@ -448,11 +448,11 @@ Partial Friend Class frmMain
                         For Each nodeCWpoint As XmlElement In nodeWpoints.GetElementsByTagName("C_WPOINTNAME")
                             Select Case inboundSpeedType
                                 Case SpeedTypes.KPH
-                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * CType(0.539957, Single)))
+                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * 0.539957F))
                                 Case SpeedTypes.MPS
-                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * CType(1.94384, Single)))
+                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * 1.94384F))
                                 Case SpeedTypes.FPM
-                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * CType(0.00987473, Single)))
+                                    nodeCWpoint.InnerText = CStr(CInt(CType(nodeCWpoint.InnerText, Integer) * 0.00987473F))
                             End Select
                         Next
                     End If
