@@ -67,10 +67,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 EAirport deparatureAiport = null;
                 if (DepartureAirport != null)
                 {
-                    // The departure display item wraps an AirportValidator, and the underlying
-                    // airport is taken from it for sorting and distance. A departure item of any
-                    // other kind would fail this cast.
-                    deparatureAiport = (EAirport)((AirportValidator)DepartureAirport).Airport;
+                    // The departure display item's airport is taken for sorting and distance. An
+                    // airport of any other kind than EAirport would fail this cast.
+                    deparatureAiport = (EAirport)DepartureAirport.Airport;
                 }
 
                 //don't request full airport set -> reduce load of navdata controller

@@ -66,9 +66,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     // Routes to the old departure alternate are cleared before the airport is
                     // replaced, so nothing still points at the previous airport.
                     ClearRoutesConcerningDepartureAlternateAirport();
-                    // A null value clears the departure alternate; any other value must be an
-                    // AirportValidator wrapping an EAirport or the cast throws.
-                    FlightDataController.DALT = value != null ? (EAirport)((AirportValidator)value).Airport : null;
+                    // A null value clears the departure alternate; any other value must wrap an
+                    // EAirport or the cast throws.
+                    FlightDataController.DALT = value != null ? (EAirport)value.Airport : null;
                     // Runway analysis is reset after the new airport is stored, so it no longer
                     // rests on the old one.
                     ResetRunwayAnalysis();
@@ -354,7 +354,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 EAirport refAirport = null;
                 if (DestinationAirport != null)
                 {
-                    refAirport = (EAirport)((AirportValidator)DestinationAirport).Airport;
+                    refAirport = (EAirport)DestinationAirport.Airport;
                 }
 
                 m_log.Debug("PPS-4252 - Start getting ALT1 airports from AirportController");
@@ -374,9 +374,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // Both the search results and the standard alternate list are filtered, since both
                 // feed the display items and either could otherwise reshow a picked airport.
                 filterAirports(upAList, listOfSelectedAirport);
-                // Except compares the underlying airports, not display items, so selected airports
-                // must be unwrapped through AirportValidator first.
-                sAList = sAList.Except(listOfSelectedAirport.Select(disp => ((AirportValidator)disp).Airport)).ToList();
+                // Except compares the underlying airports, not display items, so the selected
+                // display items' airports are taken first.
+                sAList = sAList.Except(listOfSelectedAirport.Select(disp => disp.Airport)).ToList();
 
                 //Search as the user types
                 ASLength maxDistFromSearchHit = null; //No max since this may not be where the given Airport is
@@ -491,12 +491,12 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 EAirport alt1Airport = null;
                 if (DestinationAirport != null)
                 {
-                    refAirport = (EAirport)((AirportValidator)DestinationAirport).Airport;
+                    refAirport = (EAirport)DestinationAirport.Airport;
                 }
 
                 if (ALT1 != null)
                 {
-                    alt1Airport = (EAirport)((AirportValidator)ALT1).Airport;
+                    alt1Airport = (EAirport)ALT1.Airport;
                 }
 
                 m_log.Debug("PPS-4252 - Start getting ALT2 airports from AirportController");
@@ -517,7 +517,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                 // Standard alternates get the same exclusion so a picked airport does not return
                 // through that list.
-                sAList = sAList.Except(listOfSelectedAirport.Select(disp => ((AirportValidator)disp).Airport)).ToList();
+                sAList = sAList.Except(listOfSelectedAirport.Select(disp => disp.Airport)).ToList();
 
                 //Search as the user types
                 ASLength maxDistFromSearchHit = null; //No max since this may not be where the given Airport is

@@ -502,7 +502,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // Visible only when the user's configuration enables the commercial flight number.
                 // Without a controller it stays collapsed.
                 if (FlightDataController != null)
-                    if (ConfigurationHelper.GetConfiguration(((CDataController)FlightDataController).User).Features.CommercialFlightNoVisibleBool == true)
+                    if (ConfigurationHelper.GetConfiguration(FlightDataController.User).Features.CommercialFlightNoVisibleBool == true)
                         return Visibility.Visible;
                 return Visibility.Collapsed;
             }
@@ -515,7 +515,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // Read-only unless the user's configuration marks the commercial flight number as
                 // editable.
                 if (FlightDataController != null)
-                    if (ConfigurationHelper.GetConfiguration(((CDataController)FlightDataController).User).Features.CommercialFlightNoEditableBool == true)
+                    if (ConfigurationHelper.GetConfiguration(FlightDataController.User).Features.CommercialFlightNoEditableBool == true)
                         return false;
                 return true;
             }
