@@ -138,8 +138,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
                         int interpolationSteps = (int)(position.As2DCoordinate.CalcDistanceTo(previousposition.As2DCoordinate, false) / INTERPOLATION_DISTANCE);
                         if (interpolationSteps > INTERPOLATION_LOWER_LIMIT)
                         {
-                            ASPoint p1 = new ASPoint((ISphericalCoordinate)previousposition);
-                            ASPoint p2 = new ASPoint((ISphericalCoordinate)position);
+                            ASPoint p1 = new ASPoint(previousposition);
+                            ASPoint p2 = new ASPoint(position);
 
                             List<ISphericalCoordinate> extra_points = new ASSegment(p1, p2).CalculateGCIntermediatePoints(interpolationSteps).ToList();
                             foreach (ISphericalCoordinate coord in extra_points)
@@ -388,7 +388,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     {
                         RealLocation = navEvent.NAVPosition.Position,
                         PointLabel = navEvent.NAVPosition.WayPoint.Id,
-                        ToolTip = ((Measurement<ILengthUnit>)navEvent.AccumulatedDistance).ToString<NauticalMile>(0)
+                        ToolTip = navEvent.AccumulatedDistance.ToString<NauticalMile>(0)
                     };
 
                     var image = BitmapLoader.Instance.Load(WAYPOINT_IMAGE_NAME, ImageCategory.MapIcon);
