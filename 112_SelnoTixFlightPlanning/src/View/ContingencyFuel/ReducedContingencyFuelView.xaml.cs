@@ -44,9 +44,8 @@ namespace SelnoTix.FlightPlanning.View.ContingencyFuel
                 return;
             }
 
-            // This runs on every mouse move over a matching grid. The cast throws if the route
-            // point is not an IMapEnabledItem.
-            viewModel.DataController.AddTemporaryItem((IMapEnabledItem)rcfDecisionPoint.RoutePoint, false);
+            // This runs on every mouse move over a matching grid.
+            viewModel.DataController.AddTemporaryItem(rcfDecisionPoint.RoutePoint, false);
         }
     }
 }

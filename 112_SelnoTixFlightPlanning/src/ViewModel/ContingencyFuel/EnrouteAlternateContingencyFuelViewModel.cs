@@ -123,7 +123,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
             var flightLog = flightDataController.FlightLog;
 
             // Initialize an ERAHandler.
-            var eraHandler = new ERAHandler(spec as IEFlightSpecification, flightLog);
+            var eraHandler = new ERAHandler(spec, flightLog);
 
             // Get a list of the airports to be used in the airport selector.  This does not depend on the runway filter setting.
             var airports = eraHandler.GetERAAirports_NoRunwayLengthFilter(airportSearchText).ToList();

@@ -389,10 +389,10 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
                 }
 
                 // Choosing an alternate with the same identifier as the current one does nothing,
-                // which keeps an edited ALTATCRoute. Items are assumed to be AirportValidator.
+                // which keeps an edited ALTATCRoute.
                 if ((value != null) &&
                     (SelectedAlternateAirport != null) &&
-                    ((AirportValidator)value).Airport.Identifier == ((AirportValidator)SelectedAlternateAirport).Airport.Identifier)
+                    value.Airport.Identifier == SelectedAlternateAirport.Airport.Identifier)
                 {
                     return;
                 }
@@ -409,7 +409,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
                     // AlternateAirport must be set before the route, because resolving returns
                     // early while AlternateAirport is null. A new alternate always starts with a
                     // direct route.
-                    AlternateAirport = (EAirport)((AirportValidator)value).Airport;
+                    AlternateAirport = (EAirport)value.Airport;
                     ALTATCRoute = EFlightRoute.DCTString;
                 }
 
@@ -649,7 +649,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.ContingencyFuel
 
             // Takes the first valid entry, in the order produced by the display conversion, which
             // is given the priority airports.
-            AirportValidator rcfAirport = (AirportValidator)rcfAirports.FirstOrDefault(x => ((AirportValidator)x).SelectabilityStatus == AirportSelectabilityStatus.Valid);
+            AirportValidator rcfAirport = rcfAirports.FirstOrDefault(x => x.SelectabilityStatus == AirportSelectabilityStatus.Valid);
             return rcfAirport?.Airport;
         }
 
