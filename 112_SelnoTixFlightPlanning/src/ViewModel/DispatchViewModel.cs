@@ -1454,12 +1454,12 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     WhyCantIDispatch = ECanDispatchStatus.PDPRouteNotSet;
                     return false;
                 }
-                if (((EFlightRoute)m_FlightDataController.FlightSpec.PDPRoute).PDPFuelPackage == null)
+                if (m_FlightDataController.FlightSpec.PDPRoute.PDPFuelPackage == null)
                 {
                     WhyCantIDispatch = ECanDispatchStatus.PDPFuelPackageNotSet;
                     return false;
                 }
-                if (((EFlightRoute)m_FlightDataController.FlightSpec.PDPRoute).PDPTimePackage == null)
+                if (m_FlightDataController.FlightSpec.PDPRoute.PDPTimePackage == null)
                 {
                     WhyCantIDispatch = ECanDispatchStatus.PDPTimePackageNotSet;
                     return false;

@@ -232,7 +232,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
             m_LogAppender.AppendFormat("Calculating PDP for route: {0}-{1} - ATC route: {2}{3}",
                     newRoute.DepartureAirport.Airport.Identifier, newRoute.DestinationAirport.Airport.Identifier, newRoute.ATCRoute, Environment.NewLine);
 
-            if (!CalculatePDPPointCandidates(flightSpec, new List<EFlightRoute> { (EFlightRoute)newRoute }))
+            if (!CalculatePDPPointCandidates(flightSpec, new List<EFlightRoute> { newRoute }))
             {
                 string errorStr = "Error calculating PNR Point. Error calculating new flight route.";
                 m_LogAppender.AppendFormat("{0}{1}", errorStr, Environment.NewLine);
@@ -447,7 +447,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
                 m_LogAppender.AppendFormat("Route to new temp PNR Point created: {0}-{1} - ATC route: {2}, calculating...{3}",
                 newRoute.DepartureAirport.Airport.Identifier, newRoute.DestinationAirport.Airport.Identifier, newRoute.GetOriginalATCRoute(), Environment.NewLine);
 
-                if (!CalculatePDPPointCandidates(flightSpec, new List<EFlightRoute> { (EFlightRoute)newRoute }))
+                if (!CalculatePDPPointCandidates(flightSpec, new List<EFlightRoute> { newRoute }))
                 {
                     return new IntermediatePdpCalculationResult { PdpCalculationResult = new PdpCalculationResult { Status = PdpCalculationStatus.Failed, ErrorString = "Error calculating PNR Point. Error calculating new flight route." } };
                 }
