@@ -572,7 +572,7 @@ namespace SelnoTix.FlightPlanning.LoadManifest
 				// Creates the user's output directory if it is missing. Any failure is rethrown as
 				// a plain Exception whose message is the original's full text, so the inner
 				// exception is lost.
-				string strDir = ((ASPath)EApplication.UserInstance(m_Flight.User).UserSettings.GetUserFriendlyOutputDir()).Path;
+				string strDir = EApplication.UserInstance(m_Flight.User).UserSettings.GetUserFriendlyOutputDir().Path;
 				if (!Directory.Exists(strDir))
 				{
 					Directory.CreateDirectory(strDir);

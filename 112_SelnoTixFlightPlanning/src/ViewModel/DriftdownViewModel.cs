@@ -404,7 +404,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 {
                     // If this throws, result stays null, and the finally block below still writes
                     // that null onto the flight specification. That replaces any earlier report.
-                    result = new EnrouteTerrainAnalysisHandler().CalculateEnrouteTerrainAnalysis(m_Controller.FlightLog.Parrent as EFlightSpecification, m_Controller.FlightLog as IFlightLog);
+                    result = new EnrouteTerrainAnalysisHandler().CalculateEnrouteTerrainAnalysis(m_Controller.FlightLog.Parrent as EFlightSpecification, m_Controller.FlightLog);
 
                     // parse result
                     if (result.State.Equals(EnrouteTerrainAnalysisResultStateTypes.Error))
