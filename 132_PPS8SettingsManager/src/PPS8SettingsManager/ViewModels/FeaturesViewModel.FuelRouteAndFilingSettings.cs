@@ -436,9 +436,8 @@ namespace PPS8SettingsManager.ViewModels
         /// </summary>
         public SignatureSettings SignatureSetting
         {
-            // With no settings, this returns the enum's zero value cast directly. That value is
-            // used even if no named member has it.
-            get { return (m_Settings == null ? (SignatureSettings)0 : m_Settings.SignatureSetting); }
+            // With no settings, this returns the enum's zero value, Off.
+            get { return (m_Settings == null ? SignatureSettings.Off : m_Settings.SignatureSetting); }
             set
             {
                 if (value == SignatureSetting) return;
@@ -829,9 +828,9 @@ namespace PPS8SettingsManager.ViewModels
         /// </summary>
         public AutoLogInSettings AutoLogInSettings
         {
-            // With no settings, this returns the zero value of AutoLogInSettings, in the same way
-            // as SignatureSetting.
-            get { return (m_Settings == null ? (AutoLogInSettings)0 : m_Settings.AutoLogInSettings); }
+            // With no settings, this returns the zero value of AutoLogInSettings, AllowAutoLogIn,
+            // in the same way as SignatureSetting.
+            get { return (m_Settings == null ? AutoLogInSettings.AllowAutoLogIn : m_Settings.AutoLogInSettings); }
             set
             {
                 if (value == AutoLogInSettings) return;
