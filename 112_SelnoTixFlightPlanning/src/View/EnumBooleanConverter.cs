@@ -36,8 +36,7 @@ namespace SelnoTix.FlightPlanning.View
             {
                 try
                 {
-                    var valueNone = Enum.Parse(targetType, "0");
-                    return valueNone;
+                    return Enum.Parse(targetType, "0");
                 }
                 catch (Exception)
                 {
@@ -47,8 +46,7 @@ namespace SelnoTix.FlightPlanning.View
             else
             {
                 // Throws if the parameter does not name a member of the target enum.
-                var valueParam = Enum.Parse(targetType, parameterString);
-                return valueParam;
+                return Enum.Parse(targetType, parameterString);
             }
         }
     }

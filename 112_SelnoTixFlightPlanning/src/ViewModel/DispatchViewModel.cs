@@ -2365,9 +2365,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 return null;
             }
 
-            var viewModel = new AdequateAirportsSelectorViewModel(m_FlightDataController);
-        
-            return viewModel; 
+            return new AdequateAirportsSelectorViewModel(m_FlightDataController);
         }
 
         public AdequateAirportsSelectorViewModel AdequateAirportsSelectorViewModel
@@ -2466,8 +2464,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             {
                 if (m_FlightDataController != null)
                 {
-                    var spec = m_FlightDataController.FlightSpec;
-                    return spec;
+                    return m_FlightDataController.FlightSpec;
                 }
                 return null;
             }

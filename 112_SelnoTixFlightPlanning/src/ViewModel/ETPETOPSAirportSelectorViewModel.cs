@@ -1060,9 +1060,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
       // and keeps destination-area airports last. For example, an airport 100 NM from departure
       // and 900 from destination scores 1100. One 900 from departure and 100 from destination
       // scores 1900.
-      var retVal = airportList.OrderBy(a => a.Position.CalcDistanceTo(departureAirport.Position, false) * 2 + a.Position.CalcDistanceTo(destinationAirport.Position, false)).ToList();
-
-      return retVal;
+      return airportList.OrderBy(a => a.Position.CalcDistanceTo(departureAirport.Position, false) * 2 + a.Position.CalcDistanceTo(destinationAirport.Position, false)).ToList();
     }
 
     /// <summary>

@@ -911,9 +911,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
     {
       get
       {
-        bool doesErrorsWarningsExist = ErrorsAndWarnings != null && ErrorsAndWarnings.Any();
-
-        return doesErrorsWarningsExist;
+        return ErrorsAndWarnings != null && ErrorsAndWarnings.Any();
       }
     }
 

@@ -2871,9 +2871,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 return new List<ISidStarWrapper>();
             }
 
-            var availableSIDS = this.SelectProcedureViewModel.AvailableSIDs.Where(s => s.DepartureProcedure != null).Select(s => s.DepartureProcedure).ToList();
-
-            return availableSIDS;
+            return this.SelectProcedureViewModel.AvailableSIDs.Where(s => s.DepartureProcedure != null).Select(s => s.DepartureProcedure).ToList();
         }
 
         public List<ISidStarWrapper> GetAvailableStars()
@@ -2889,9 +2887,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 return new List<ISidStarWrapper>();
             }
 
-            var availableSTARs = this.SelectProcedureViewModel.AvailableSTARs.Where(s => s.STAR != null).Select(s => s.STAR).ToList();
-
-            return availableSTARs;
+            return this.SelectProcedureViewModel.AvailableSTARs.Where(s => s.STAR != null).Select(s => s.STAR).ToList();
         }
 
         public List<ApproachDisplayItem> GetAvailableApproachItems(EFlightRoute route)
@@ -2906,9 +2902,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 STAR = route.STAR,
             };
 
-            var availableApproaches = this.SelectProcedureViewModel?.GetAvailableApproaches(RouteDataController.DestinationAirport, route, starItem).ToList();
-
-            return availableApproaches;
+            return this.SelectProcedureViewModel?.GetAvailableApproaches(RouteDataController.DestinationAirport, route, starItem).ToList();
         }
 
         public ApproachDisplayItem GetApproach(IEnumerable<ApproachDisplayItem> availableApproaches, IESIDSTARCalculationSpecification sidstarCalculationOptions)

@@ -126,8 +126,7 @@ namespace SelnoTix.FlightPlanning.ViewModel.PDPPlanning
 
             EFlightSpecification flightSpec = m_FlightDataController.FlightSpec;
 
-            IFlightCalculator calculator = MFlightCalculatorFactory.Instance.CreateCalculator(FlightCalculatorType.BEST, flightSpec);
-            return calculator;
+            return MFlightCalculatorFactory.Instance.CreateCalculator(FlightCalculatorType.BEST, flightSpec);
         }
 
         public PdpCalculationResult CalculatePDPPoint()
