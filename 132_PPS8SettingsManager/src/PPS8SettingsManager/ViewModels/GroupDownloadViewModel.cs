@@ -177,9 +177,7 @@ namespace PPS8SettingsManager.ViewModels
 			}
 			// Returns a new collection sorted by Name rather than sorting in place; callers must
 			// assign it back through the property so the binding sees the new instance.
-			ObservableCollection<IAccount> observableCollection = new ObservableCollection<IAccount>(list.OrderBy((IAccount a) => a.Name));
-
-			return observableCollection;
+			return new ObservableCollection<IAccount>(list.OrderBy((IAccount a) => a.Name));
 		}
 
 		public GroupDownloadViewModel()

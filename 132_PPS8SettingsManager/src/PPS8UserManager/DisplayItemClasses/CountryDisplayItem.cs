@@ -16,8 +16,7 @@ namespace PPS8UserManager.DisplayItemClasses
         {
             get
             {
-                string combinedName = ISO3ICAO + " - " + Name;
-                return combinedName;
+                return ISO3ICAO + " - " + Name;
             }
         }
     }
