@@ -74,7 +74,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // the traffic load alone. For example, TotalLoad 20000 kg with DryOperatingMass
                 // 45000 kg gives 65000 kg. This block is repeated for flight-log changes below,
                 // and the two copies must stay identical.
-                if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == 3)
+                if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == (int)ELoadTypes.ZeroFuelMass)
                 {
                     // This writes the backing field, so no LoadValue setter logic runs here. The
                     // UI only learns of the new value from the LoadValue notification further
@@ -87,7 +87,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                     // With load type 1 and UseMaxCargo set, the recalculated load is kept as the
                     // last maximum cargo value.
-                    if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == 1 && UseMaxCargo)
+                    if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == (int)ELoadTypes.Cargo && UseMaxCargo)
                     {
                         m_LastMaxCargo = m_LoadValue;
                     }
@@ -134,14 +134,14 @@ namespace SelnoTix.FlightPlanning.ViewModel
             {
                 // Same load recalculation as for a spec change, because a new flight log can
                 // change TotalLoad.
-                if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == 3)
+                if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == (int)ELoadTypes.ZeroFuelMass)
                 {
                     m_LoadValue = FlightDataController.TotalLoad + DryOperatingMass;
                 }
                 else
                 {
                     m_LoadValue = FlightDataController.TotalLoad;
-                    if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == 1 && UseMaxCargo)
+                    if (FlightDataController.FlightSpec.SelectedLoadType.TypeId == (int)ELoadTypes.Cargo && UseMaxCargo)
                     {
                         m_LastMaxCargo = m_LoadValue;
                     }
