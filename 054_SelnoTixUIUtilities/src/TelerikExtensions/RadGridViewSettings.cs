@@ -91,7 +91,7 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
         public string GridIdentity { get; private set; }
 
         /// <summary>
-        /// PPS-3594 Added a defaultStateResourceXml path
+        /// Added a defaultStateResourceXml path
         /// </summary>
         /// <param name="userControl"></param>
         /// <param name="grid"></param>
@@ -196,7 +196,7 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
             }
         }
         /// <summary>
-        /// PPS-3573 GetDefaultGridSettingsVersion
+        /// GetDefaultGridSettingsVersion
         /// </summary>
         /// <returns>Default settings version</returns>
         private int GetDefaultGridSettingsVersion()
@@ -209,7 +209,7 @@ namespace SelnoTix.UIUtilities.TelerikExtensions
         }
 
         /// <summary>
-        /// PPS-3594 GetSettingsVersion
+        /// GetSettingsVersion
         /// </summary>
         /// <param name="settings"></param>
         /// <returns></returns>

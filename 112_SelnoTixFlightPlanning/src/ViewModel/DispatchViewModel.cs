@@ -158,7 +158,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
-        //PPS-9078
         private Visibility _tlReportValidationShow;
         public Visibility TlReportValidationShow
         {
@@ -239,7 +238,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             UniqueValuesNotChangedShowWarning = Visibility.Collapsed;
             ETPRequiredAdditionalFuelShowWarning = Visibility.Collapsed;
             GridMoraValidationShowWarning = Visibility.Collapsed;
-            SignatureValidationShow = Visibility.Collapsed; //PPS-5499
+            SignatureValidationShow = Visibility.Collapsed;
             InitializeDispatchViewModel();
         }
 
@@ -258,7 +257,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // When signatures are enabled, the flight starts in the not-ready sign-off state. With
             // Required, selecting upload-with-signature runs that setter, including its signature
             // file check.
-            if(features.SignatureSetting != SignatureSettings.Disabled) //PPS-5499
+            if(features.SignatureSetting != SignatureSettings.Disabled)
             {
                 // Signature is displayed and we are to default it in dispatch
                 SignatureValidationShow = Visibility.Visible;
@@ -468,7 +467,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             get { return m_SendToAmexsyTestCommand; }
         }
 
-        private RelayCommand m_CopyATCFlightplanToClipboardCommand;//PPS-6074
+        private RelayCommand m_CopyATCFlightplanToClipboardCommand;
         public RelayCommand CopyATCFlightplanToClipboardCommand
         {
             get
@@ -859,14 +858,14 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 // proxy, and only when AutoRefreshPDF is on.
                 if ((logToUse as EFlightLogProxy == null) && (logToUse != null))
                 {
-                    //PPS-3107 - Only update pdf if not a planning flight.
+                    //Only update pdf if not a planning flight.
                     if (AutoRefreshPDF)
                     {
                         PreviewItem.SignalNewDataAvailable();
                     }
                 }
 
-                // PPS-4483: Update AFTN only if flight log.
+                // Update AFTN only if flight log.
                 // (No need to update planning flight since we dont use them)
                 if (!m_ShouldOnlyFileToTestAddresses)
                 {
@@ -875,7 +874,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
 
                 RaisePropertyChanged(() => AFTNAddresses);
 
-                //PPS-3646
                 EFlightSpecification flightSpec = null;
                 if (logToUse != null)
                 {
@@ -894,7 +892,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 }
                 ATCViewModel.RaiseATCOtherInfoChanged();
                 RaisePropertyChanged(() => ATCFPLPreviewText);
-                //end PPS-3646  
 
                 DispatcherHelper.UIDispatcher.BeginInvoke(
                     new Action(
@@ -1420,7 +1417,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 return false; 
             }
 
-            //PPS-8653
             if (!m_FlightDataController.IsFlightRouteOATValid && !ShouldIgnoreInvalidOat)
             {
                 WhyCantIDispatch = ECanDispatchStatus.OutsideAirTemperatureWarning;
@@ -1485,7 +1481,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
             // ATC item 18 errors are raised as a notification every time this check fails.
             if(!FlightSpec.ATCItem18.IsValid)
             {
-                //PPS-8668
                 var validationError = FlightSpec.ATCItem18.GetValidationError();
 
                 //AFD-16600
@@ -1575,7 +1570,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             set { Set(() => SignatureValidationShow, ref _signatureValidationShow, value); }
         }
 
-        public bool ShouldIgnoreSignature //PPS-5499
+        public bool ShouldIgnoreSignature
         {
             get { return _shouldIgnoreSignature; }
             set
@@ -1589,7 +1584,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
-        public bool UploadWithSignature //PPS-5499
+        public bool UploadWithSignature
         {
             get { return _uploadWithSignature; }
             set
@@ -1601,7 +1596,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     CInfoErrorController.Instance.RemoveNotification(m_LastWarningMessageUploadWithSignature);
                     m_LastWarningMessageUploadWithSignature = Guid.Empty;
                 }
-                //PPS-5999 file.exist should be ok - PPSGIT-1510
+                //file.exist should be ok
                 string filename = m_FlightDataController.SignatureFileName;
                 // A missing signature file forces both options off and leaves the signature check
                 // failing, so dispatch stays blocked.
@@ -1637,7 +1632,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
-        public bool UploadWithoutSignature //PPS-5499
+        public bool UploadWithoutSignature
         {
             get { return _uploadWithoutSignature; }
             set
@@ -1842,7 +1837,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
             }
         }
 
-        //PPS-7685
         private bool CanExecuteEnrouteTerrainAnalysis()
         {
             return !m_DriftdownViewModel.IsCalculating;
@@ -1863,10 +1857,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     if (ConfigurationHelper.GetConfiguration(this.FlightSpec.User).Features.PerformTerrainAnalysisCheckBool &&
                         !this.ShouldIgnoreInvalidEnrouteTerrainAnalysisReport)
                     {
-                        // PPS-9062 TerrainAnalysis of type Warning will set
+                        // TerrainAnalysis of type Warning will set
                         // this.EnrouteTerrainAnalysisUploadToCBAllowed = false;
                         await this.m_DriftdownViewModel.ShowDefaultDriftdown().ConfigureAwait(false);
-                        //PPS-8245 Throws exception in order to halt the upload to aeroView if EnrouteTerrainAnalysis is not calculated with success.
+                        //Throws exception in order to halt the upload to aeroView if EnrouteTerrainAnalysis is not calculated with success.
                         if (!this.m_DriftdownViewModel.IsCalculatedWithSuccees)
                             throw new Exception("EnrouteTerrain Analysis failed");
                     }
@@ -1935,7 +1929,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                     {
                         EFlightValidationResult result =
                             MNMFlightValidationManager.Instance().ValidateFlight(this.FlightLog);
-                        if (!result.IsNMValid) //PPS-8867
+                        if (!result.IsNMValid)
                         {
                             // The field is set directly, so no property change is raised here; the
                             // commands are requeried explicitly.
@@ -2490,7 +2484,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             bool tlrValid = IsTLRValid();
             bool melValid = IsMelValid();
             bool oatValid = IsOATValid();
-            bool enterrValid = IsEnrouteTerrainAnalysisValid();//PPS-7685
+            bool enterrValid = IsEnrouteTerrainAnalysisValid();
             bool uniquevaluescheanged = IsUniqueValuesChanged();
             bool addtionalFuelIsValid = ETPRequiredAdditionalFuelNoWarning();
             bool gridMoraError = IsFlightBelowGridMora();
@@ -2511,7 +2505,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
             return ValidationState.Unset;
         }
 
-        //PPS-9078
         private bool IsTLRValid()
         {
             try
@@ -2539,7 +2532,6 @@ namespace SelnoTix.FlightPlanning.ViewModel
             return true;
         }
 
-        //PPS-7685
         private bool IsEnrouteTerrainAnalysisValid()
         {
             try
@@ -2720,12 +2712,12 @@ namespace SelnoTix.FlightPlanning.ViewModel
         private string m_PDFFlightLogPath;
         private string m_CustomAFTN;
 
-		private FlightEnvelopeViewModel m_FlightEnvelopeViewModel;  // PPS-1021 PDFExp
+		private FlightEnvelopeViewModel m_FlightEnvelopeViewModel;
 
         private bool m_ShouldRestartPdfGeneration = false;
 
-		private RelayCommand m_PrintLoadSheetCommand;  // PPS-1021 PDFExp
-		private RelayCommand m_UploadLoadSheetCommand;  // PPS-1021 PDFExp
+		private RelayCommand m_PrintLoadSheetCommand;
+		private RelayCommand m_UploadLoadSheetCommand;
 		private ATCInfoViewModel m_ATCViewModel;
         private AdequateAirportsSelectorViewModel m_AdequateAirportsSelectorViewModel;
         private RelayCommand m_ShowDefaultDriftdownCommand;

@@ -370,7 +370,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
             if (e != null && e.PropertyName == "WasUploadedToCrewbriefing")
             {
                 // IsDispatchedFlightModule need to be set based-on here because the banner needs to refresh to the Dispatched flight look
-                // The banner finds out if it the flight is dispatched or not by reacting to this prop being raised. (also see: PPS-2631)
+                // The banner finds out if it the flight is dispatched or not by reacting to this prop being raised.
                 RaisePropertyChanged(() => IsDepartureAirportEnabled);
                 RaisePropertyChanged(() => AreUniqueFieldsEnabled);
                 RaisePropertyChanged(() => IsDispatchedFlightModule);

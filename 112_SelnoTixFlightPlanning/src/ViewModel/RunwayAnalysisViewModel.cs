@@ -241,7 +241,7 @@ namespace SelnoTix.FlightPlanning.ViewModel
                 RunwayAnalysisSessionType.DAlt);
             // The alternate at departure is always analysed at maximum landing weight, whatever
             // the flight's planned landing mass.
-            DaltAnalysis.UseMaxLandingWeight = true; //Daltanalysis uses max landing weight, always (#648751)
+            DaltAnalysis.UseMaxLandingWeight = true; //Daltanalysis uses max landing weight, always
             DaltAnalysis.EnableTakeOffAdjustments = false;
             DaltAnalysis.RWACalculationCompleted += (object o, EventArgs e) => { OnRWACalculationCompleted(); };
 
