@@ -238,7 +238,7 @@ namespace PPS8SettingsManager.ViewModels
             RaisePropertyChanged(() => AlternateRouteSTARCollapsed);
             RaisePropertyChanged(() => TaxiFuelTimeSettings);
             RaisePropertyChanged(() => CommercialFlightNoSettings);
-            RaisePropertyChanged(() => FuelAndSpeedBitalraNor);
+            RaisePropertyChanged(() => FuelAndSpeedBiasSettings);
             RaisePropertyChanged(() => DryOperatingMassSettings);
             RaisePropertyChanged(() => AcConfigSettings);
             RaisePropertyChanged(() => AddInfoSettings);

@@ -275,7 +275,7 @@ namespace PPS8SettingsManager.ViewModels
             get => new ObservableCollection<HiddenVisibleEditableSettings>(Enum.GetValues(typeof(HiddenVisibleEditableSettings)).Cast<HiddenVisibleEditableSettings>());
         }
 
-        public HiddenVisibleEditableSettings FuelAndSpeedBitalraNor
+        public HiddenVisibleEditableSettings FuelAndSpeedBiasSettings
         {
             get
             {
@@ -303,7 +303,7 @@ namespace PPS8SettingsManager.ViewModels
             }
             set
             {
-                if (value != FuelAndSpeedBitalraNor)
+                if (value != FuelAndSpeedBiasSettings)
                 {
                     // Both flags are cleared first, so Hidden, or any value other than Visible or
                     // Editable, is stored as hidden and not editable.
@@ -321,7 +321,7 @@ namespace PPS8SettingsManager.ViewModels
                     }
 
                     IsChanged = true;
-                    RaisePropertyChanged(() => FuelAndSpeedBitalraNor);
+                    RaisePropertyChanged(() => FuelAndSpeedBiasSettings);
                 }
             }
         }
