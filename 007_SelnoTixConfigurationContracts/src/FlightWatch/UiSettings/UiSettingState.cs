@@ -28,8 +28,8 @@ namespace SelnoTix.Configuration.Contracts.FlightWatch.UiSettings
         public bool SwxTropopauseEnabled { get; set; }
         public bool SwxVtsEnabled { get; set; }
         public SwxLayerSettings SwxJetStreamsSettings { get; set; }
-        public SwxLayerSettings SwxCloudAretalraNor { get; set; }
-        public SwxLayerSettings SwxCatAretalraNor { get; set; }
+        public SwxLayerSettings SwxCloudAreasSettings { get; set; }
+        public SwxLayerSettings SwxCatAreasSettings { get; set; }
         public SwxLayerSettings SwxTropopauseSettings { get; set; }
         public SwxLayerSettings SwxVtsSettings { get; set; }
     }
