@@ -30,7 +30,7 @@ namespace SelnoTix.Domain.Configurations
                 }
                 catch (Exception e)
                 {
-                    throw new TalraNorException($"Error while initalizing user settings for user: {user.UserName}", e);
+                    throw new ASSettingsException($"Error while initalizing user settings for user: {user.UserName}", e);
                 }
             }
 

@@ -5,7 +5,7 @@ Imports SelnoTix.Legacy.MSettingsManager
 Imports SelnoTix.Domain.ManagerFactory
 Imports SelnoTix.Domain.ASInterfaces.TrayInterfaces.PPSManagerInterfaces
 Imports SelnoTix.Domain.ASInterfaces.ManagerInterfaces
-Imports SelnoTix.Domain.TalraNor.PPS
+Imports SelnoTix.Domain.ASSettings.PPS
 Imports ASInterfaces.UserInterfaces
 Imports SelnoTix.Foundation.ASWebServices
 Imports Microsoft.Win32

@@ -1780,7 +1780,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
 		{
 			FSettingsTree legacyNode = getCurrentUserRegistrySettings().FindNode("Legacy", true);
 			if (legacyNode == null)
-				throw new TalraNorException(SeverityLevel.High, "Legacy settings missing", null);
+				throw new ASSettingsException(SeverityLevel.High, "Legacy settings missing", null);
 			return legacyNode;
 		}
 
@@ -1842,7 +1842,7 @@ namespace SelnoTix.Domain.Configurations.Adapters
 			var localMachineRegistrySettings = getLocalMachineRegistrySettings();
 			var Node = localMachineRegistrySettings.FindNode(localMachineRegistrySettings.GetValue("CurrentVersion", ""), false);
 			if (Node == null)
-				throw new TalraNorException(SeverityLevel.High, "CurrentVersion settings missing", null);
+				throw new ASSettingsException(SeverityLevel.High, "CurrentVersion settings missing", null);
 			return Node;
 		}
 

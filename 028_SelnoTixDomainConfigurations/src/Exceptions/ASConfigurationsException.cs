@@ -31,27 +31,27 @@ namespace SelnoTix.Domain.Configurations.Exceptions
     /// Unlike its siblings, this defaults to Critical severity. The second constructor lets a
     /// caller lower or raise that.
     /// </summary>
-    public class TalraNorException : ASConfigurationsException
+    public class ASSettingsException : ASConfigurationsException
     {
         /// <summary>
         /// With no arguments the message is empty and there is no inner exception.
         /// </summary>
-        public TalraNorException(string errMsg = "", System.Exception ce = null) : base(SeverityLevel.Critical, errMsg, ce, null) { }
-        public TalraNorException(SeverityLevel level, string errMsg = "", System.Exception ce = null) : base(level, errMsg, ce, null) { }
+        public ASSettingsException(string errMsg = "", System.Exception ce = null) : base(SeverityLevel.Critical, errMsg, ce, null) { }
+        public ASSettingsException(SeverityLevel level, string errMsg = "", System.Exception ce = null) : base(level, errMsg, ce, null) { }
     }
 
     /// <summary>
-    /// Because it derives from TalraNorException, a missing database is reported as Critical. The
+    /// Because it derives from ASSettingsException, a missing database is reported as Critical. The
     /// message is built from the database name, and the name is also kept for callers.
     /// </summary>
-    public class ASMissingDatabaseException : TalraNorException
+    public class ASMissingDatabaseException : ASSettingsException
     {
         public ASMissingDatabaseException(string daatabaseName) : base(string.Format("The database file {0} was not found", daatabaseName)) { DatabaseName = daatabaseName; }
 
         public string DatabaseName { get; set; }
     }
 
-    public class ASInvalidConnectionStringException : TalraNorException
+    public class ASInvalidConnectionStringException : ASSettingsException
     {
         /// <summary>
         /// The connection string is kept on the exception but is left out of the message. Only the

@@ -776,7 +776,7 @@ namespace FlightPlanningSystem.ViewModel
             {
                 if (user == null)
                 {
-                    var exeption = new TalraNorException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, @"The user is missing. Please repair the application installation.", null);
+                    var exeption = new ASSettingsException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, @"The user is missing. Please repair the application installation.", null);
                     ASLogManager.Instance.GetLogger(typeof(MainViewModel)).CriticalError(@"CheckUserValidity resulted in a critical error", exeption);
 
                     if (sendCriticalError)
@@ -787,7 +787,7 @@ namespace FlightPlanningSystem.ViewModel
 
                 if (!user.IsValid)
                 {
-                    var exception = new TalraNorException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, string.Format(@"The user: {0} is invalid. Please use the PPS8SettingsManager to edit the user.", user.UserName), null);
+                    var exception = new ASSettingsException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, string.Format(@"The user: {0} is invalid. Please use the PPS8SettingsManager to edit the user.", user.UserName), null);
                     ASLogManager.Instance.GetLogger(typeof(MainViewModel)).CriticalError(@"CheckUserValidity resulted in a critical error", exception);
 
                     if (sendCriticalError)
@@ -801,7 +801,7 @@ namespace FlightPlanningSystem.ViewModel
                 var userCheck = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.CheckUserValidity(user, user.Password);
                 if (!userCheck.UserCheckSucceeded)
                 {
-                    var exception = new TalraNorException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, string.Format(@"The user: {0} is invalid. Please use the PPS8SettingsManager to edit the user. ({1})", user.UserName, userCheck.ErrorMessage), null);
+                    var exception = new ASSettingsException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, string.Format(@"The user: {0} is invalid. Please use the PPS8SettingsManager to edit the user. ({1})", user.UserName, userCheck.ErrorMessage), null);
                     ASLogManager.Instance.GetLogger(typeof(MainViewModel)).CriticalError(@"CheckUserValidity resulted in a critical error", exception);
 
                     if (sendCriticalError)
@@ -831,7 +831,7 @@ namespace FlightPlanningSystem.ViewModel
             var companyUsersDirectory = ASConfiguration.EApplication.GenericInstance.ApplicationSettings.GetSharedDataDir(directoryType, account);
             if (!companyUsersDirectory.Exists)
             {
-                var exception = new TalraNorException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, @"The Company Shared Data path: '" + companyUsersDirectory.Path + "' for Account: " + account.ICAO_ID + " - " + account.Name + " doesn't exist", null);
+                var exception = new ASSettingsException(SelnoTix.Utility.ASErrorHandling.SeverityLevel.Fatal, @"The Company Shared Data path: '" + companyUsersDirectory.Path + "' for Account: " + account.ICAO_ID + " - " + account.Name + " doesn't exist", null);
                 ASLogManager.Instance.GetLogger(typeof(MainViewModel)).CriticalError(@"Critical error occurred during startup", exception);
                 CInfoErrorController.Instance.SendMessage(CInfoErrorController.ErrorLevel.CriticalException, exception.Message);
                 ok = false;
