@@ -17,7 +17,7 @@ namespace SelnoTix.Foundation.ASWebServices
     public static class WebServiceFactoryFacade
     {
         // The binding reads TimeOut as milliseconds.
-        private const double DefaultTimeOutInMilliseconds = 60000;
+        internal const double DefaultTimeOutInMilliseconds = 60000;
 
         private static void Register<TFactoryInterface, TFactory>(string url, string appSettingKey, string serviceName)
             where TFactory : TFactoryInterface

@@ -17,7 +17,7 @@ namespace SelnoTix.Foundation.ASWebServices.WebServiceFactory
 
         public TelemetryServiceFactory(string url)
         {
-            WebServiceSpecification = new WebServiceSpecification.WebServiceSpecification { Url = url, TimeOut = 60000 };
+            WebServiceSpecification = new WebServiceSpecification.WebServiceSpecification { Url = url, TimeOut = WebServiceFactoryFacade.DefaultTimeOutInMilliseconds };
         }
 
         protected override ClientBase<ITelemetry> CreateSpecificClient(BasicHttpBinding binding, EndpointAddress endpoint)
