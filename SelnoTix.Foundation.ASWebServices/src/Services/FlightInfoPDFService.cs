@@ -10,13 +10,13 @@ namespace SelnoTix.Foundation.ASWebServices.Services
         {
         }
 
-        public byte[] GetNOTAMPDF(IFlightInfoPDFNOTAMRequest r)
-            => Client.GetNOTAMs_AdHocFlight_PDF(r.User.UserNameString, r.User.Password, r.FltName, r.STD, r.DepAPT, r.DestAPT, r.AlternAptICAOs, r.FIRICAOs, r.MinFL, r.MaxFL,
-                                                r.EXOPSAltAptICAOs, r.AdeqAptICAOs, r.boHideFIRNOTAMs, r.includeUsDomesticNotams, r.includeUsTFR);
+        public byte[] GetNOTAMPDF(IFlightInfoPDFNOTAMRequest request)
+            => Client.GetNOTAMs_AdHocFlight_PDF(request.User.UserNameString, request.User.Password, request.FltName, request.STD, request.DepAPT, request.DestAPT, request.AlternAptICAOs, request.FIRICAOs, request.MinFL, request.MaxFL,
+                                                request.EXOPSAltAptICAOs, request.AdeqAptICAOs, request.boHideFIRNOTAMs, request.includeUsDomesticNotams, request.includeUsTFR);
 
-        public byte[] GetWXPDF(IFlightInfoPDFWXRequest r)
-            => Client.GetWX_AdHocFlt_PDF(r.User.UserNameString, r.User.Password, r.FltName, r.STD, r.DepAPT, r.DestAPT, r.AlternAptICAOs, r.FIRICAOs, r.MinFL, r.MaxFL,
-                                         r.boHalfSizePages, r.EXOPSAltAptICAOs, r.AdeqAptICAOs);
+        public byte[] GetWXPDF(IFlightInfoPDFWXRequest request)
+            => Client.GetWX_AdHocFlt_PDF(request.User.UserNameString, request.User.Password, request.FltName, request.STD, request.DepAPT, request.DestAPT, request.AlternAptICAOs, request.FIRICAOs, request.MinFL, request.MaxFL,
+                                         request.boHalfSizePages, request.EXOPSAltAptICAOs, request.AdeqAptICAOs);
     }
 
     public class FlightInfoPDFRequest : IFlightInfoPDFRequest
