@@ -53,7 +53,7 @@ namespace SelnoTix.Foundation.ASWebServices.Services.WebConfigurations
             }
             catch (Exception ex)
             {
-                return new WebConfigurationChanges { IsError = true, Error = (ex.GetBaseException()).Message };
+                return new WebConfigurationChanges { IsError = true, Error = ex.GetBaseException().Message };
             }
         }
     }
