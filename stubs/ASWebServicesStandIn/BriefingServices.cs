@@ -94,7 +94,7 @@ namespace ASWebServicesStandIn
     [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
     public class RSChartsStandIn : IRSCharts
     {
-        // The charts each requested type gives, with their titles and flight level offset.
+        // The ids of the charts each requested type gives.
         private static readonly Dictionary<eChartType, string[]> s_ChartIds = new Dictionary<eChartType, string[]>
         {
             { eChartType.ActualFLChart, new[] { "RS_WT_DEFAULTFL" } },
