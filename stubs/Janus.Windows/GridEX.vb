@@ -464,11 +464,10 @@ Namespace Janus.Windows.GridEX
             End If
             Dim rows = items.Select(Function(o, i) New GridEXRow(RootTable, o, i)).ToList()
             For Each key In RootTable.SortKeys.Reverse()
-                Dim k = key
                 ' a key made before its column existed sorts nothing
-                If k.Column Is Nothing Then Continue For
-                Dim sorted = rows.OrderBy(Function(r) TryCast(r.Cells(k.Column.Key)?.Value, IComparable)).ToList()
-                If k.SortOrder = SortOrder.Descending Then sorted.Reverse()
+                If key.Column Is Nothing Then Continue For
+                Dim sorted = rows.OrderBy(Function(r) TryCast(r.Cells(key.Column.Key)?.Value, IComparable)).ToList()
+                If key.SortOrder = SortOrder.Descending Then sorted.Reverse()
                 rows = sorted
             Next
             m_Rows = rows.Select(Function(r, i) New GridEXRow(RootTable, r.DataRow, i)).ToList()
