@@ -44,10 +44,9 @@ namespace SelnoTix.Utilities.ASDesignPatterns.TransactionControl
         public ASAutoOperationTransaction(INotifyPropertyTransactionEnabledObject sender, ASDataChangedGroup group, string operationName)
             : base (sender)
         {
-            // The operation args get the default group from the ASDataChangedEventArgs constructor
-            // and carry no properties. On completion they show up only in the ended event's list
-            // and never raise PropertyChanged.
-            ASOperationEventArgs args = new ASOperationEventArgs(operationName);
+            // The operation args carry the given group and no properties. On completion they show
+            // up only in the ended event's list and never raise PropertyChanged.
+            ASOperationEventArgs args = new ASOperationEventArgs(operationName, group);
             // If the sender has no transaction controller, no part is created, and Commit and
             // Dispose do nothing.
             initializeTransactionPart(args);

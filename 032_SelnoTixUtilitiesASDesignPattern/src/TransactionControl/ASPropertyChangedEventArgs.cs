@@ -66,6 +66,12 @@ namespace SelnoTix.Utilities.ASDesignPatterns.TransactionControl
             m_OperationName = operationName;
         }
 
+        public ASOperationEventArgs(string operationName, ASDataChangedGroup group)
+            : this(operationName)
+        {
+            DataChangedGroup = group;
+        }
+
         public string OperationName
         {
             get { return m_OperationName; }

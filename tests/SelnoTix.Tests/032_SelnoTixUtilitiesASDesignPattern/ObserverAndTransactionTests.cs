@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Linq;
 using System.Threading;
 using SelnoTix.Utilities.ASDesignPatterns.ASObserverPattern;
 using SelnoTix.Utilities.ASDesignPatterns.Exceptions;
@@ -164,6 +165,23 @@ namespace SelnoTix.Tests.ASDesignPatterns
 
             Assert.Equal(new[] { "Route", "Level", "Fuel" }, changed);
             Assert.Equal(2, ended.NumberOfTransactionEvents);
+        }
+
+        class RouteGroup : ASDataChangedGroup { }
+
+        [Fact]
+        public void GroupedOperationTransactionEndsInItsGroup()
+        {
+            var controller = new ASTransactionController();
+            var entity = new Entity { TransactionController = controller };
+            var route = new RouteGroup();
+            ASTransactionEndedEventArgs ended = null;
+            controller.TransactionEnded += (s, e) => ended = e;
+
+            using (var transaction = ASAutoOperationTransaction.BeginTransaction(entity, route, "Reroute"))
+                transaction.Commit();
+
+            Assert.Same(route, ended.EventArgs.Single().DataChangedGroup);
         }
 
         [Fact]
