@@ -296,8 +296,8 @@ namespace SelnoTix.Utility.ASErrorHandling
 			// own logger name.
 			var logger = this.GetLogger(exception.GetType());
 
-			// Fatal and Error log at their own levels, Information is written as a warning, and
-			// Warning or Debug exceptions are not logged here.
+			// Fatal and Error log at their own levels, Information and Warning are written as a
+			// warning, and Debug exceptions are not logged here.
 			if (exception.SeverityLevel == SeverityLevel.Fatal)
 			{
 				logger.FatalError("Exception occurred", exception);
@@ -306,7 +306,7 @@ namespace SelnoTix.Utility.ASErrorHandling
 			{
 				logger.CriticalError("Exception occurred", exception);
 			}
-			else if (exception.SeverityLevel == SeverityLevel.Information)
+			else if (exception.SeverityLevel == SeverityLevel.Information || exception.SeverityLevel == SeverityLevel.Warning)
 			{
 
 				logger.Warning("Exception occurred", exception);

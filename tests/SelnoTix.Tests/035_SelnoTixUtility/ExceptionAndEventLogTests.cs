@@ -50,7 +50,7 @@ namespace SelnoTix.Tests.ErrorHandling
             }
             Assert.Equal("ERROR", Logged(SeverityLevel.HIGH));
             Assert.Equal("WARN", Logged(SeverityLevel.message));
-            Assert.Null(Logged(SeverityLevel.Warning));
+            Assert.Equal("WARN", Logged(SeverityLevel.Warning));
             Assert.Null(Logged(SeverityLevel.NONE));
         }
 
