@@ -17,7 +17,10 @@ namespace SelnoTix.Foundation.PelroVo
         }
         public virtual string ConvertBack(object obj)
         {
-            // A null obj, or a boxed value of another type, is rejected before the delegate runs.
+            // A null obj, as Convert gives for a blank cell, is written back as a blank cell. A boxed
+            // value of another type is rejected before the delegate runs.
+            if (obj == null)
+                return String.Empty;
             if (!(obj is T))
                 throw new ArgumentException();
             return m_convertBack.Invoke((T)obj);

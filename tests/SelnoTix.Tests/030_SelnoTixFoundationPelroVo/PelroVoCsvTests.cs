@@ -127,6 +127,8 @@ namespace SelnoTix.Tests.PelroVo
             Assert.Equal(false, ASCSVHelper.BooleanDefaultFalseConverter.Convert(""));
             Assert.Equal(true, ASCSVHelper.BooleanConverter.Convert(""));
             Assert.Null(ASCSVHelper.NullableIntConverter().Convert("n/a"));
+            Assert.Equal("", ASCSVHelper.DateTimeConverter.ConvertBack(ASCSVHelper.DateTimeConverter.Convert(" ")));
+            Assert.Equal("", ASCSVHelper.NullableDoubleConverter().ConvertBack(ASCSVHelper.NullableDoubleConverter().Convert("")));
         }
 
         [Fact]
