@@ -138,6 +138,20 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(box.Intersects(new ASBoundingBox(new ASSphereCoord2D(12, 175), new ASSphereCoord2D(18, 178))));
         }
 
+        [Fact] // cartesian corners: x grows to the right, y upwards
+        public void CartesianUpperLeftHasTheSmallerXAndTheLargerY()
+        {
+            ICoordinate upperLeft = new ASCoord2D<double>(1, 5).GetUpperLeft(new ASCoord2D<double>(3, 2));
+            ICoordinate lowerRight = new ASCoord2D<double>(1, 5).GetLowerRight(new ASCoord2D<double>(3, 2));
+            Assert.Equal((1.0, 5.0), (upperLeft.Vector2D.X, upperLeft.Vector2D.Y));
+            Assert.Equal((3.0, 2.0), (lowerRight.Vector2D.X, lowerRight.Vector2D.Y));
+
+            ICoordinate upperLeft3D = new ASCoord3D<double>(1, 5, 7).GetUpperLeft(new ASCoord3D<double>(3, 2, 4));
+            ICoordinate lowerRight3D = new ASCoord3D<double>(1, 5, 7).GetLowerRight(new ASCoord3D<double>(3, 2, 4));
+            Assert.Equal((1.0, 5.0, 7.0), (upperLeft3D.Vector3D.X, upperLeft3D.Vector3D.Y, upperLeft3D.Vector3D.Z));
+            Assert.Equal((3.0, 2.0, 4.0), (lowerRight3D.Vector3D.X, lowerRight3D.Vector3D.Y, lowerRight3D.Vector3D.Z));
+        }
+
         [Fact]
         public void GeographyLineStringImportsAsPolyline()
         {

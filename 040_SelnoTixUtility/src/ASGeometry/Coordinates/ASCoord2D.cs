@@ -324,8 +324,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 
         public ICoordinate GetUpperLeft(ICoordinate other)
         {
-            NumberSelector xsel = Math.Max;
-            NumberSelector ysel = Math.Min;
+            NumberSelector xsel = Math.Min;
+            NumberSelector ysel = Math.Max;
 
             if (!other.IsCartesian) { throw new ASGeometryException(); }
 
@@ -334,8 +334,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
 
         public ICoordinate GetLowerRight(ICoordinate other)
         {
-            NumberSelector xsel = Math.Min;
-            NumberSelector ysel = Math.Max;
+            NumberSelector xsel = Math.Max;
+            NumberSelector ysel = Math.Min;
 
             if (!other.IsCartesian) { throw new ASGeometryException(); }
 

@@ -317,13 +317,13 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         }
 
         /// <summary>
-        /// Z takes the minimum here, following Y.
+        /// Z takes the maximum here, following Y.
         /// </summary>
         public ICoordinate GetUpperLeft(ICoordinate other)
         {
-            NumberSelector xsel = Math.Max;
-            NumberSelector ysel = Math.Min;
-            NumberSelector zsel = Math.Min;
+            NumberSelector xsel = Math.Min;
+            NumberSelector ysel = Math.Max;
+            NumberSelector zsel = Math.Max;
 
 
             if (!other.IsCartesian) { throw new ASGeometryException(); }
@@ -332,13 +332,13 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         }
 
         /// <summary>
-        /// Z takes the maximum here, following Y.
+        /// Z takes the minimum here, following Y.
         /// </summary>
         public ICoordinate GetLowerRight(ICoordinate other)
         {
-            NumberSelector xsel = Math.Min;
-            NumberSelector ysel = Math.Max;
-            NumberSelector zsel = Math.Max;
+            NumberSelector xsel = Math.Max;
+            NumberSelector ysel = Math.Min;
+            NumberSelector zsel = Math.Min;
 
             if (!other.IsCartesian) { throw new ASGeometryException(); }
 
