@@ -138,6 +138,14 @@ namespace SelnoTix.Tests.Geometry
             Assert.True(box.Intersects(new ASBoundingBox(new ASSphereCoord2D(12, 175), new ASSphereCoord2D(18, 178))));
         }
 
+        [Fact] // setting the upper right
+        public void NewUpperRightBelowTheBoxKeepsTheOldBottomAsTop()
+        {
+            var box = new ASBoundingBox(new ASSphereCoord2D(10, 10), new ASSphereCoord2D(20, 20));
+            box.UpperRight = Geo(5, 30);
+            Assert.Equal((5.0, 10.0, 10.0, 30.0), (box.Bottom, box.Left, box.Top, box.Right));
+        }
+
         [Fact] // cartesian corners: x grows to the right, y upwards
         public void CartesianUpperLeftHasTheSmallerXAndTheLargerY()
         {

@@ -445,9 +445,9 @@ namespace SelnoTix.Utility.ASGeometry.Primitives
 			}
 			set
 			{
-				m_LowerLeft = ASPoint.GetLowerLeft( m_LowerLeft, value );
-				// This uses the lower left that was just updated, not the one from before.
+				// The upper right is taken from the lower left before that is updated.
 				m_UpperRight = ASPoint.GetUpperRight( m_LowerLeft, value );
+				m_LowerLeft = ASPoint.GetLowerLeft( m_LowerLeft, value );
 			}
 		}
 		/// <summary>
