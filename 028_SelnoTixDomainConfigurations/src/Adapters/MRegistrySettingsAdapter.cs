@@ -1910,12 +1910,11 @@ namespace SelnoTix.Domain.Configurations.Adapters
 			new FSettingsLeaf("AllowUnderfuel", settings.AutoUploadAllowUnderfuel, RegistryValueKind.DWord, uploadTree).PersistValue();
 			new FSettingsLeaf("AllowDCTRoutes", settings.AutoUploadAllowDCTRoutes, RegistryValueKind.DWord, uploadTree).PersistValue();
 			new FSettingsLeaf("AllowNonValidRoute", settings.AutoUploadAllowNonValidRoute, RegistryValueKind.DWord, uploadTree).PersistValue();
-			// The enum-typed settings are written as DWORD, while the readers accept only string
-			// names and fall back to defaults for other kinds.
-			new FSettingsLeaf("AllowRouteUploadType", settings.AutoUploadAllowRouteUploadType, RegistryValueKind.DWord, uploadTree).PersistValue();
-			new FSettingsLeaf("UseRouteFromType", settings.AutoUploadUseRouteFromType, RegistryValueKind.DWord, uploadTree).PersistValue();
-			new FSettingsLeaf("UseAlternateRouteFromType", settings.AutoUploadUseAlternateRouteFromType, RegistryValueKind.DWord, uploadTree).PersistValue();
-			new FSettingsLeaf("AutoUploadFilter", settings.AutoUploadFilter, RegistryValueKind.DWord, uploadTree).PersistValue();
+			// The enum-typed settings are written as their names, the string form the readers take.
+			new FSettingsLeaf("AllowRouteUploadType", settings.AutoUploadAllowRouteUploadType, RegistryValueKind.String, uploadTree).PersistValue();
+			new FSettingsLeaf("UseRouteFromType", settings.AutoUploadUseRouteFromType, RegistryValueKind.String, uploadTree).PersistValue();
+			new FSettingsLeaf("UseAlternateRouteFromType", settings.AutoUploadUseAlternateRouteFromType, RegistryValueKind.String, uploadTree).PersistValue();
+			new FSettingsLeaf("AutoUploadFilter", settings.AutoUploadFilter, RegistryValueKind.String, uploadTree).PersistValue();
 			// The time span is cast to int, which drops fractional minutes; 90.5 minutes is stored
 			// as 90.
 			new FSettingsLeaf("LatestUpdateMinutes", (int)settings.AutoUploadLatestUploadTimeBeforeSTD.In<Minute>(), RegistryValueKind.DWord, uploadTree).PersistValue();

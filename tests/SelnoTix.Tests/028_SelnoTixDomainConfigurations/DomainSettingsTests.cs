@@ -200,6 +200,25 @@ namespace SelnoTix.Tests.DomainConfigurations
             Assert.False(adapter.ReadRWAIsEnabled());
         }
 
+        // The auto upload choices saved through the settings are the ones read when the settings
+        // are built again.
+        [Fact]
+        public void SavedAutoUploadChoicesAreReadBack()
+        {
+            EDomainSettings settings = new MRegistrySettingsAdapter().CreateDomainSettings();
+            settings.AutoUploadAllowRouteUploadType = RouteUploadTypeSettings.FirstValidRoute;
+            settings.AutoUploadUseRouteFromType = UseRouteFromTypeSettings.DynamicIfNoCompany;
+            settings.AutoUploadUseAlternateRouteFromType = UseRouteFromTypeSettings.Company;
+            settings.AutoUploadFilter = UploadFilter.Exclude;
+            settings.SaveAutoUploadSettings();
+
+            EDomainSettings reread = new MRegistrySettingsAdapter().CreateDomainSettings();
+            Assert.Equal(RouteUploadTypeSettings.FirstValidRoute, reread.AutoUploadAllowRouteUploadType);
+            Assert.Equal(UseRouteFromTypeSettings.DynamicIfNoCompany, reread.AutoUploadUseRouteFromType);
+            Assert.Equal(UseRouteFromTypeSettings.Company, reread.AutoUploadUseAlternateRouteFromType);
+            Assert.Equal(UploadFilter.Exclude, reread.AutoUploadFilter);
+        }
+
         // The installation must name its version, and the version its border data.
         [Fact]
         public void AnIncompleteInstallationIsRefused()
