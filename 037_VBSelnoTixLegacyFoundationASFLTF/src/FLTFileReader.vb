@@ -1706,7 +1706,7 @@ Public Class FLTFileReader
                 End If
 
                 If LINE.StartsWith("FINALFUEL;") Then
-                    FLTFileReturn.AdditionalFuelInLbs = GetValueFromFLTLine("FINALFUEL;", LINE)
+                    FLTFileReturn.FinalFuelInLbs = GetValueFromFLTLine("FINALFUEL;", LINE)
                     GoTo endwhile
                 End If
 

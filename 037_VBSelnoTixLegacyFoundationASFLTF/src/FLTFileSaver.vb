@@ -228,6 +228,7 @@ Public Class FLTFileSaver
         WriteLine(text, "FUELPOLICYTXT;", flt.FuelPolicyComment)
         WriteLine(text, "FINALMIN;", flt.FinalFuelInMin)
         WriteLine(text, "ADDITIONALFUEL;", flt.AdditionalFuelInLbs)
+        WriteLine(text, "FINALFUEL;", flt.FinalFuelInLbs)
         WriteLine(text, "ADDFUELMIN;", flt.AdditionalFuelInMin)
         WriteLine(text, "HOLDINGTYPE;", flt.HoldingType)
         WriteLine(text, "HOLDINGSPECIFICATION;", flt.HoldingSpecification)

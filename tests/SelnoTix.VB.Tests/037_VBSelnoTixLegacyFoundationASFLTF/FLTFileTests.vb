@@ -62,6 +62,16 @@ Namespace LegacyFLTFile
             Assert.Equal({"0", "1", "7;8", "CP;FO"}, {back.EROPS, back.IsEropsEtops, back.CrewIdNumbers, back.CrewRoles})
         End Sub
 
+        ' The final fuel line goes into the final fuel and leaves the additional fuel as read; the saver
+        ' writes it so that it is read back.
+        <Fact>
+        Public Sub FinalFuelLineIsReadAndWrittenBack()
+            Dim flt = New FLTFileReader().GetFLTFileFromString("DEP;EKCH" & vbLf & "ADDITIONALFUEL;1500" & vbLf & "FINALFUEL;4200")
+            Assert.Equal({"1500", "4200"}, {flt.AdditionalFuelInLbs, flt.FinalFuelInLbs})
+            Dim back = New FLTFileReader().GetFLTFileFromString(New FLTFileSaver().GetFLTText(flt))
+            Assert.Equal({"1500", "4200"}, {back.AdditionalFuelInLbs, back.FinalFuelInLbs})
+        End Sub
+
         ' A file on disk is read; a missing path or file is reported.
         <Fact>
         Public Sub FileIsLoadedOrReported()
