@@ -10,6 +10,38 @@ Namespace My
             End Get
         End Property
 
+        ''' <summary>The SQL Server login of the SELNOTIX databases (all but FAX).</summary>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("SQLUSER")>
+        Public ReadOnly Property DataBaseUser As String
+            Get
+                Return CStr(Me("DataBaseUser"))
+            End Get
+        End Property
+
+        ''' <summary>The password of DataBaseUser on DataBaseServer.</summary>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("<db-password>")>
+        Public ReadOnly Property DataBasePassword As String
+            Get
+                Return CStr(Me("DataBasePassword"))
+            End Get
+        End Property
+
+        ''' <summary>The SQL Server login of the FAX database.</summary>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("FAXUSER")>
+        Public ReadOnly Property FaxDataBaseUser As String
+            Get
+                Return CStr(Me("FaxDataBaseUser"))
+            End Get
+        End Property
+
+        ''' <summary>The password of FaxDataBaseUser.</summary>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("<fax-db-password>")>
+        Public ReadOnly Property FaxDataBasePassword As String
+            Get
+                Return CStr(Me("FaxDataBasePassword"))
+            End Get
+        End Property
+
     End Class
 
 End Namespace

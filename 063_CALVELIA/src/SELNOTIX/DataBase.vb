@@ -69,21 +69,21 @@ Public Class DataBase
 
         Select Case DataBase
             Case DataBases.selnotix
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SELNOTIX;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SELNOTIX;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.crewbriefing
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=CREWBRIEFING;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=CREWBRIEFING;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.files
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FILES;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FILES;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.hotline
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=HOTLINE;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=HOTLINE;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.sms
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SMS;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=SMS;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.wx
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=WX;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=WX;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.ftplog
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FTPLOG;uid=SQLUSER;pwd=<db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FTPLOG;uid=" & My.Settings.DataBaseUser & ";pwd=" & My.Settings.DataBasePassword
             Case DataBases.Fax
-                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FAX;uid=FAXUSER;pwd=<fax-db-password>"
+                cn.ConnectionString = "server=" & My.Settings.DataBaseServer & ";database=FAX;uid=" & My.Settings.FaxDataBaseUser & ";pwd=" & My.Settings.FaxDataBasePassword
         End Select
 
         cn.Open()
@@ -129,11 +129,11 @@ Public Class DataBase
         End Select
 
         If DataBase = DataBases.Fax Then
-            cn.Properties("User ID").Value = "FAXUSER"
-            cn.Properties("Password").Value = "<fax-db-password>"
+            cn.Properties("User ID").Value = My.Settings.FaxDataBaseUser
+            cn.Properties("Password").Value = My.Settings.FaxDataBasePassword
         Else
-            cn.Properties("User ID").Value = "SQLUSER"
-            cn.Properties("Password").Value = "<db-password>"
+            cn.Properties("User ID").Value = My.Settings.DataBaseUser
+            cn.Properties("Password").Value = My.Settings.DataBasePassword
         End If
 
         cn.Open()
