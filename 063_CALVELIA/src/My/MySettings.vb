@@ -10,7 +10,7 @@ Namespace My
             End Get
         End Property
 
-        ''' <summary>The SQL Server login of the SELNOTIX databases (all but FAX).</summary>
+        ''' <summary>The SQL Server login of the SELNOTIX databases (all but FAX) and of FileIO's FILES helpers.</summary>
         <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("SQLUSER")>
         Public ReadOnly Property DataBaseUser As String
             Get
@@ -39,6 +39,14 @@ Namespace My
         Public ReadOnly Property FaxDataBasePassword As String
             Get
                 Return CStr(Me("FaxDataBasePassword"))
+            End Get
+        End Property
+
+        ''' <summary>The password of DataBaseUser with which FileIO's FILES helpers log on to localhost.</summary>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("YOUR_PASSWORD")>
+        Public ReadOnly Property FileIODataBasePassword As String
+            Get
+                Return CStr(Me("FileIODataBasePassword"))
             End Get
         End Property
 

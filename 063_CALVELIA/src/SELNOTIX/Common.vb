@@ -166,8 +166,8 @@ Namespace SELNOTIX
             conn.Provider = "sqloledb"
             conn.Properties("Data Source").Value = "localhost"
             conn.Properties("Initial Catalog").Value = "FILES"
-            conn.Properties("User ID").Value = "SQLUSER"
-            conn.Properties("Password").Value = "YOUR_PASSWORD"
+            conn.Properties("User ID").Value = My.Settings.DataBaseUser
+            conn.Properties("Password").Value = My.Settings.FileIODataBasePassword
             conn.Open()
             Dim rs As New ADODB.Recordset
             rs = conn.Execute("SELECT * FROM files WHERE FILEID='" & Replace(FileInfo.FileID, "'", "''") & "'")
@@ -191,8 +191,8 @@ Namespace SELNOTIX
             conn.Provider = "sqloledb"
             conn.Properties("Data Source").Value = "localhost"
             conn.Properties("Initial Catalog").Value = "FILES"
-            conn.Properties("User ID").Value = "SQLUSER"
-            conn.Properties("Password").Value = "YOUR_PASSWORD"
+            conn.Properties("User ID").Value = My.Settings.DataBaseUser
+            conn.Properties("Password").Value = My.Settings.FileIODataBasePassword
             conn.Open()
             Dim rs As New ADODB.Recordset
             rs = conn.Execute("SELECT FILEDATA FROM files WHERE FILEID='" & Replace(fileid, "'", "''") & "'")
@@ -214,8 +214,8 @@ Namespace SELNOTIX
             conn.Provider = "sqloledb"
             conn.Properties("Data Source").Value = "localhost"
             conn.Properties("Initial Catalog").Value = "FILES"
-            conn.Properties("User ID").Value = "SQLUSER"
-            conn.Properties("Password").Value = "YOUR_PASSWORD"
+            conn.Properties("User ID").Value = My.Settings.DataBaseUser
+            conn.Properties("Password").Value = My.Settings.FileIODataBasePassword
             conn.Open()
             Dim rs As New ADODB.Recordset
             rs.Open("Select * from FILES WHERE FILEID='" & Replace(FileInfo.FileID, "'", "''") & "'", conn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
