@@ -88,6 +88,36 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // A maximum-load request refills the payload to the type's maximum zero-fuel mass when the fuel changed since the
+        // last check (none recorded yet): the flight is then recalculated before the ramp, take-off and landing checks,
+        // through the calculator adapter, which stops at the program start in the test host.
+        [Fact]
+        public void AMaximumLoadRefillRecalculatesTheFlightBeforeItsMassChecks()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                flight.SelectedLoadType = new SelnoTix.Domain.ASFlight.Entity.FlightLoad.EPayloadType();
+                var log = CalculatedFlight.Calculate(flight, route);
+                var type = (SelnoTix.Domain.Aircraft.EAircraftType)flight.Aircraft.Type;
+                type.MaxZeroFuelMass = ASMass.Create<Pound>(20000);
+                type.MaxRampMass = ASMass.Create<Pound>(100000);
+                flight.TakeOffMassLimitStructural = ASMass.Create<Pound>(100000);
+                flight.LandingMassLimitStructural = ASMass.Create<Pound>(100000);
+                flight.FuelPolicy = new SelnoTix.Domain.ASFlight.Entity.EValueFuelPolicy(SelnoTix.Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.MaximumCapacityPolicy, ASMass.Create<Pound>(0));
+                flight.AllowCargoOffLoad = true;
+                flight.ShouldCarryMaxCargo = true;
+                var handler = new SelnoTix.Domain.ASFlight.Entity.LoadOffload.LoadOffloadHandler(
+                    EFlightCalculatorAdaptorFactory.GetAdapter(FlightCalculatorAdapterType.PPSFlightCalculatorAdapter, EFlightCalculationType.Main));
+
+                var refused = Assert.Throws<ApplicationException>(() => handler.TryToOffload_Payload(flight, route, log, EFlightCalculationType.Main));
+                Assert.Contains(SelnoTix.Domain.ASFlight.Ressources.Strings.ERR_PPS_WIN_PROGRAM_NOT_FOUND, refused.ToString());
+                Assert.Equal(20000, flight.PayLoad.In<Pound>(), 3);
+            }
+        }
+
 
         [Fact]
         public void AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()

@@ -55,7 +55,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 			// The order matters. The load is first refilled to the maximum, then cut by zero-fuel
 			// mass, fuel policy, ramp, takeoff and then landing limits. Each step may hand a null
 			// log to the next, which forces a recalculation.
-			TrySetMaxLoad(flightSpec, ELoadTypes.Cargo, flightlog, flightCalculationType);
+			flightlog = TrySetMaxLoad(flightSpec, ELoadTypes.Cargo, flightlog, flightCalculationType);
 			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.Cargo);
 			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
 			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Cargo);
@@ -93,7 +93,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				return flightlog;
 			}
 
-			TrySetMaxLoad(flightSpec, ELoadTypes.Payload, flightlog, flightCalculationType);
+			flightlog = TrySetMaxLoad(flightSpec, ELoadTypes.Payload, flightlog, flightCalculationType);
 			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.Payload);
 			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
 			flightlog = TryRampMassOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
@@ -106,7 +106,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 			return flightlog;
 		}
 
-		private void TrySetMaxLoad(EFlightSpecification flightSpec, ELoadTypes loadType, EFlightLog flightlog, EFlightCalculationType flightCalculationType)
+		private EFlightLog TrySetMaxLoad(EFlightSpecification flightSpec, ELoadTypes loadType, EFlightLog flightlog, EFlightCalculationType flightCalculationType)
 		{
 			if (flightSpec.ShouldCarryMaxCargo)
 			{
@@ -146,9 +146,13 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 					if (flightFigureChanged)
 					{
 						SetLoad(flightSpec, scheduleTotalCargoLoad, loadType);
+						// The log was calculated for the old load, so null makes the next steps
+						// recalculate before they check their limits.
+						return null;
 					}
 				}
 			}
+			return flightlog;
 		}
 
 		private EFlightLog TryZeroFuelMassOffloading(EFlightSpecification flightSpec, EFlightLog flightlog, ELoadTypes loadType)
