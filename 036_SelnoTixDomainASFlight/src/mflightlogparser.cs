@@ -151,7 +151,7 @@ namespace SelnoTix.Domain.ASFlight
             if (flightSpec.MelSpecification != null && flightSpec.MelSpecification.MaxFlightLevel != null)
             {
                 if (maxAllowedFL.Level > flightSpec.MelSpecification.MaxFlightLevel.Value.Value)
-                    maxAllowedFL.Level = flightSpec.MelSpecification.MaxFlightLevel.Value.Value;
+                    maxAllowedFL = new ASFeetFlightLevel(flightSpec.MelSpecification.MaxFlightLevel.Value.Value);
             }
 
             EFlightLevelOptimizationData optimizationData;

@@ -209,6 +209,27 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // The flight's calculation takes the lower MEL level as its limit; the flight's RAD level limit stays as it is
+        [Fact]
+        public void AnMelLevelBelowTheRadLimitLeavesTheRadLimitAsItIs()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var row = new string[27];
+                row[0] = "21-1"; row[1] = "Y"; row[4] = "OY-FBO"; row[5] = "250"; row[25] = "pack inop"; row[26] = "Air pack 1";
+                installed.WriteAccountFile("mel.csv", string.Join(";", Enumerable.Range(0, 27).Select(i => "C" + i)), string.Join(";", row));
+                var flight = CalculatedFlight.Flight(installed);
+                EApplication.DefaultUserInstance.MelManager.Recalculate(flight, false);
+                Assert.Equal(250, flight.MelSpecification.MaxFlightLevel.Value);
+                // as the level calculator sets it from a RAD entry of the city pair
+                flight.RADFlightLevelLimit = new SelnoTix.Domain.ASNAV.ERADFLLimit { Annex = "2B", DepList = "EDDF", DestList = "EDDM", Flightlevel = new SelnoTix.Utility.ASUnits.Pressure.ASFeetFlightLevel(300) };
+
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                CalculatedFlight.Calculate(flight, route);
+                Assert.Equal(300, flight.RADFlightLevelLimit.Flightlevel.Level);
+            }
+        }
+
         [Fact]
         public void StandardViaAndNotViaPointsOfTheCityPair()
         {
