@@ -308,12 +308,17 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             Task.Run(() =>
             {
                 // The flag is set before any runway is written, so other runway updates stay
-                // blocked for the whole pass. If either call throws, the reset below is skipped
-                // and the flag stays true.
+                // blocked for the whole pass. It is reset even if either call throws.
                 flightSpec.ShouldRunwayUpdatesBeBlocked = true;
-                GetPreferredRunways(flightSpec);
-                GetNoUseSidStars(flightSpec);
-                flightSpec.ShouldRunwayUpdatesBeBlocked = false;
+                try
+                {
+                    GetPreferredRunways(flightSpec);
+                    GetNoUseSidStars(flightSpec);
+                }
+                finally
+                {
+                    flightSpec.ShouldRunwayUpdatesBeBlocked = false;
+                }
             }).Wait();
         }
 

@@ -29,6 +29,27 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
     
+        // A recalculation that fails, here on a runway service that does not answer, leaves the flight's runway updates open
+        [Fact]
+        public void AFailedRunwayRecalculationLeavesRunwayUpdatesUnblocked()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                WebServiceFactoryFacade.RegisterRunwaySelectionService(StandIn.Url("NoRunwaySelectionService"));
+                try
+                {
+                    var flight = CalculatedFlight.Flight(installed);
+                    var manager = new SelnoTix.Domain.ASFlight.Mediator.MRunwaySelectionManager(installed.Installation.User);
+                    Assert.ThrowsAny<Exception>(() => manager.Recalculate(flight));
+                    Assert.False(flight.ShouldRunwayUpdatesBeBlocked);
+                }
+                finally
+                {
+                    WebServiceFactoryFacade.RegisterRunwaySelectionService(StandIn.Url("RunwaySelectionService"));
+                }
+            }
+        }
+
         [Fact]
         public void ACustomRouteIsCalculatedAndItsWaypointsGetARiskAssessment()
         {
