@@ -85,7 +85,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
             EAirport destAp = repository.Airports.FirstOrDefault(a => (a.Identifier == destinationAirport.Identifier));
 
             IEnumerable<ESIDSTAR> depSids = repository.GetSIDListForAirport(depAp, null, false);
-            IEnumerable<ESIDSTAR> arrStars = repository.GetSIDListForAirport(destAp, null, false);
+            IEnumerable<ESIDSTAR> arrStars = repository.GetSTARListForAirport(destAp, null);
 
             List<SelnoTix.Domain.ASInterfaces.EntityInterfaces.IESIDSTARAvailability> newAvailabilities = new List<SelnoTix.Domain.ASInterfaces.EntityInterfaces.IESIDSTARAvailability>();
             // Each point-based rule gets one copy for every procedure whose enroute points include

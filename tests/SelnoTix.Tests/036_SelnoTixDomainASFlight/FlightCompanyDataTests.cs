@@ -230,6 +230,21 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // A rule on a point at the destination applies to the destination's STARs through that point
+        [Fact]
+        public void APointRuleAtTheDestinationNamesTheStarsThroughThePoint()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.WriteAccountFile("FlightPlanDataset/sidstaravlb.csv", "TYPE;APT;PROC;POINT;AVAILABLE;FROMTO;RWY;DAYS;FROM;TO;REMARKS", "B737;EDDM;;TABUM;N;;;;;;TABUM closed");
+                var flight = installed.Flight();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                var rules = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.GetSIDSTARAvailability(flight).ToList();
+                Assert.Equal(new[] { "", "MIQ1A" }, rules.Select(r => r.ProcedureIdent));
+                Assert.All(rules, r => Assert.False(r.IsAvailable));
+            }
+        }
+
         [Fact]
         public void StandardViaAndNotViaPointsOfTheCityPair()
         {
