@@ -230,6 +230,27 @@ namespace SelnoTix.Tests.DomainASFlight
             }
         }
 
+        // Fuel statistics rows name aircraft types, which each adapter resolves against its own user's aircraft
+        [Fact]
+        public void FuelStatisticsResolveTheTypeAgainstTheirOwnUsersAircraft()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                installed.Aircraft();
+                installed.WriteAccountFile("fuelstat.csv", "ADEP;ADES;TYPE;FLIGHTS;P95;P99;NOTES", "EDDF;EDDM;B738;12;500;650;");
+                var mine = new SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics.MFuelStatisticsCsvAdapter(installed.AccountPath, installed.Installation.User);
+                // a user of another account, whose assets hold no aircraft
+                string other = System.IO.Path.Combine(installed.Installation.SharedPath, "LOWW");
+                System.IO.Directory.CreateDirectory(System.IO.Path.Combine(other, "Assets"));
+                var stranger = new SelnoTix.Domain.Users.EUser(2, new SelnoTix.Domain.Configurations.Entity.Users.EUserName("VIEanna"), "s3cret",
+                    new SelnoTix.Domain.Users.EAccount(2, "LOWW", "Vienna Air", new SelnoTix.Utility.ASIoUtility.ASDirectory(other), false));
+                new SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics.MFuelStatisticsCsvAdapter(other, stranger);
+
+                var statistic = Assert.Single(mine.GetFuelStatistics());
+                Assert.Equal(new[] { "B737" }, statistic.TypeOfAircraft.Select(a => a.Name));
+            }
+        }
+
         // A rule on a point at the destination applies to the destination's STARs through that point
         [Fact]
         public void APointRuleAtTheDestinationNamesTheStarsThroughThePoint()

@@ -34,15 +34,14 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
         private static ASLog Log = ASLogManager.Instance.GetLogger(typeof(MFuelStatisticsCsvAdapter));
         private readonly ASFileName csvPath;
 
-        private static IMAircraftRepository aircraftRepo;
+        private readonly IMAircraftRepository aircraftRepo;
         private List<IEFuelStatistic> fuelStatistics;
         private const string Filename = "fuelstat.csv";
 
         public event EventHandler DataChanged;
 
         public MFuelStatisticsCsvAdapter(string dirPath, global::ASInterfaces.UserInterfaces.IUser user) {
-            // The mapping reads this static repository, so it must be set before CreateCsvMapping
-            // runs, including from the static IntegrityCheck.
+            // The mapping resolves aircraft types against this user's repository.
             aircraftRepo = EApplication.UserInstance(user).AircraftManager.GetAircraftRepository();
             fuelStatistics = new List<IEFuelStatistic>();
             csvPath = new ASFileName(string.Format("{0}\\{1}", dirPath, Filename));
@@ -62,7 +61,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
             OnDataChanged(new EventArgs());
         }
 
-        private static CsvMapper<EFuelStatistic> CreateCsvMapping() {
+        private static CsvMapper<EFuelStatistic> CreateCsvMapping(IMAircraftRepository aircraftRepo) {
             var _mapper = new CsvMapper<EFuelStatistic>();
             _mapper.SetMapping(0, x => x.DepartureAirportIcaoCode);
 			_mapper.SetMapping(1, x => x.DestinationAirportIcaoCode);
@@ -90,7 +89,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
             // An empty result counts as not loaded, so a file with no data rows is read on every
             // call.
             if (csvPath.Exists && fuelStatistics.Count == 0) {
-                var _mapper = CreateCsvMapping();
+                var _mapper = CreateCsvMapping(aircraftRepo);
                 var mapLength = _mapper.GetHeaders().Length;
                 // Guards the mapper, not the file: it fails only if the seven mappings above
                 // change.
@@ -113,9 +112,8 @@ namespace SelnoTix.Domain.ASFlight.Mediator.Adapters.FuelStatistics {
             var filePathSource = Path.Combine(templateDir, fileName.FileName);
             var filePathConfig = Path.Combine(configurationDir, Path.ChangeExtension(fileName.FileName, "csc"));
 
-            // Runs with whatever repository the last constructed instance stored; before any
-            // instance exists it is null.
-            var _mapper = CreateCsvMapping();
+            // Only the column count is checked, so no aircraft repository is needed.
+            var _mapper = CreateCsvMapping(null);
 
             ASCSVHelper.IntegrityCheck(fileName.Name, filePathConfig, filePathSource, _mapper);
         }
