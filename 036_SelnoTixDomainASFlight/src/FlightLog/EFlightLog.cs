@@ -184,6 +184,8 @@ namespace SelnoTix.Domain.ASFlight.FlightLog
         if ( Route == null)
         {
           var spec = this.Parrent as EFlightSpecification; 
+          // Without a flight (a log built from a sequence alone) there is no route to create; the log keeps its sequence
+          if ( spec == null) return true;
           Route = spec.DestinationFlightRouteController.CreateFlightRoute( spec.FlightRules );
           Route.FlightRules = spec.FlightRules;
         }

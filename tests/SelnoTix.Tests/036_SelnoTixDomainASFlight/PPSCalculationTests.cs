@@ -61,6 +61,21 @@ namespace SelnoTix.Tests.DomainASFlight
         }
     
 
+        // A flight log built from a calculated sequence and trip alone, without a flight or route, keeps the sequence
+        [Fact]
+        public void AFlightLogBuiltFromASequenceWithoutAFlightKeepsItsEvents()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flightLog = CalculatedFlight.Calculate(installed);
+                var sequence = (SelnoTix.Domain.ASFlight.EBasicFlightSequence)flightLog.GetFlightSequence();
+                var copy = new SelnoTix.Domain.ASFlight.FlightLog.EFlightLog((SelnoTix.Domain.Aircraft.EAircraftState)flightLog.AircraftRampState, flightLog.DepartureTime, sequence, flightLog.TripPackage);
+                Assert.Same(sequence, copy.GetFlightSequence());
+                Assert.Equal(flightLog.NavEvents.Count(), copy.NavEvents.Count());
+                Assert.Null(copy.Route);
+            }
+        }
+
         // The PDF flight log of a calculated flight is the printed log of its main log (the log's PDF specification)
         [Fact]
         public void ThePDFFlightLogOfACalculatedFlightPrintsItsMainLog()
