@@ -18,7 +18,7 @@ namespace SelnoTix.Domain.ASFlight.FlightEvent
             ASSphereCoord3D<double, Int32> blockPosition,
             EFuelState blockFuelState,
             ICAOAirport airportID)
-            : base(eventTime, blockPosition, blockFuelState, FlightEventProcedure.Takeoff, new EFlightPhase(FlightPhaseCode.OnBlockPhase))
+            : base(eventTime, blockPosition, blockFuelState, FlightEventProcedure.Normal, new EFlightPhase(FlightPhaseCode.OnBlockPhase))
         {
 
             this.m_DestinationAirport = airportID;
