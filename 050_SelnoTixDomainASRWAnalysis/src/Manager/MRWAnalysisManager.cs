@@ -186,13 +186,13 @@ namespace SelnoTix.Domain.ASRWAnalysis.Manager
                             m_RunwayAnalysisGenerators.Add(tAccount, tGenerator);
                         }
                     }
-                }
 
-                // Null when neither provider is licensed. Nothing is stored in that case, so the
-                // licence is checked again on the next access.
-                if (m_RunwayAnalysisGenerators.ContainsKey(tAccount))
-                {
-                    return m_RunwayAnalysisGenerators[tAccount];
+                    // Null when neither provider is licensed. Nothing is stored in that case, so the
+                    // licence is checked again on the next access.
+                    if (m_RunwayAnalysisGenerators.ContainsKey(tAccount))
+                    {
+                        return m_RunwayAnalysisGenerators[tAccount];
+                    }
                 }
 
                 return null;
