@@ -138,5 +138,19 @@ namespace SelnoTix.Tests.BusinessConfiguration
             Assert.Equal("66", offline["Printing:Portrait:PageLengthLines"]);
             Assert.Empty(empty.AsEnumerable());
         }
+
+        [Fact]
+        public void WhenTheApiGivesNoSettingsTheOfflineCacheGivesTheLastSettings()
+        {
+            WebServiceFactoryFacade.RegisterTokenService(StandIn.Url("TokenService"));
+            var cache = TempFolder();
+
+            var online = new ConfigurationBuilder().AddWebApiPrinterConfigurations(Options("pilot1", "secret1", StandIn.Url("WebConfigurations"), cache)).Build();
+            var noContent = new ConfigurationBuilder().AddWebApiPrinterConfigurations(Options("dispatch1", "secret3", StandIn.Url("WebConfigurations"), cache)).Build();
+            foreach (var provider in new[] { online, noContent }.SelectMany(r => r.Providers).OfType<IDisposable>())
+                provider.Dispose();
+
+            Assert.Equal("66", noContent["Printing:Portrait:PageLengthLines"]);
+        }
     }
 }

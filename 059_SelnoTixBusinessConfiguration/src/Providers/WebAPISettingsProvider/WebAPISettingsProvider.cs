@@ -98,7 +98,7 @@ namespace SelnoTix.Business.Configuration.Providers.WebAPISettingsProvider
                 return false;
 
             // Result is safe here because WhenAny has already shown the task completed.
-            if (retrieveSettings.Result == UpdateCheckResult.CheckFailed)
+            if (retrieveSettings.Result != UpdateCheckResult.SettingsStillValid)
                 return false;
 
             return true;
