@@ -632,6 +632,7 @@ namespace SelnoTix.EtopsAreaManager
                 return true;
             }
             finally { 
+                m_BlockAreaSelection = false;
                 ASLoadHelper.LoadEnded(SavingAreaString, savingAreaProgressID);
                 if (saveFailed)
                 {
