@@ -3,8 +3,8 @@ using ASInterfaces.UserInterfaces;
 namespace SelnoTix.Domain.ASLocation.Location
 {
     /// <summary>
-    /// Location bound to one user account. It reports itself as a user location only, and is valid
-    /// only while an account is held.
+    /// Location bound to one user account. It reports itself as a configuration location only, and is
+    /// valid only while an account is held.
     /// </summary>
     public class MConfigurationLocation : MLocation
     {
@@ -29,7 +29,7 @@ namespace SelnoTix.Domain.ASLocation.Location
         }
         public override bool IsUserLocation
         {
-            get { return true; }
+            get { return false; }
         }
         public override bool IsSharedCorporateLocation
         {
@@ -43,13 +43,9 @@ namespace SelnoTix.Domain.ASLocation.Location
         {
             get { return false; }
         }
-        /// <summary>
-        /// Returns false despite the class name, so callers testing this flag will not treat it as
-        /// a configuration location.
-        /// </summary>
         public override bool IsConfigurationLocation
         {
-            get { return false; }
+            get { return true; }
         }
         public override bool IsValid
         {

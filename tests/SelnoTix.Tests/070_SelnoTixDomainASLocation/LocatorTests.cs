@@ -55,6 +55,15 @@ namespace SelnoTix.Tests.DomainASLocation
             Assert.Equal(Path.Combine(installation.AccountPath, "Assets", "B737"), PathOf(MCrewLocator.Instance.ResolveLocation(crewForAircraft)));
         }
 
+        // A configuration location is resolved as one: the email locator gives the account's email
+        // templates folder, as for the email default location.
+        [Fact]
+        public void ConfigurationLocationResolvesAsAConfigurationLocation()
+        {
+            var expected = MEmailLocator.Instance.ResolveLocation(MEmailDefaultLocation.Create(installation.Account));
+            Assert.Equal(PathOf(expected), PathOf(MEmailLocator.Instance.ResolveLocation(new MConfigurationLocation(installation.Account))));
+        }
+
         // Addresses check their own validity and refuse to give an invalid path.
         [Fact]
         public void AddressesReportTheirValidity()
