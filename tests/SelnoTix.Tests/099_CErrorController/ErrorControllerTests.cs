@@ -48,6 +48,30 @@ namespace SelnoTix.Tests.ErrorController
         }
 
         [Fact]
+        public void AnExceptionAddedWhileAnotherIsShownWaitsUntilThatOneIsFinished()
+        {
+            var view = new View();
+            ErrorHub.Instance.Subscribe(view, ErrorHub.HandledExceptionoccurred);
+            try
+            {
+                var first = new ASInvalidDataException("The aircraft file is damaged");
+                var second = new ASInvalidDataException("The crew file is damaged");
+                ErrorHub.Instance.AddException(first);
+                ErrorHub.Instance.AddException(second);
+                Assert.Same(first, Assert.IsType<ASExceptionEventArgs>(Assert.Single(view.Shown)).Exception);
+
+                ErrorHub.Instance.FinishedShowingException();
+                Assert.Equal(2, view.Shown.Count);
+                Assert.Same(second, Assert.IsType<ASExceptionEventArgs>(view.Shown[1]).Exception);
+                ErrorHub.Instance.FinishedShowingException();
+            }
+            finally
+            {
+                ErrorHub.Instance.Unsubscribe(view);
+            }
+        }
+
+        [Fact]
         public void EveryDataAccessTextIsInTheResource()
         {
             // The designer class is internal; its texts are read as its properties read them.

@@ -69,6 +69,11 @@ namespace SelnoTix.Controller.ErrorController
         private System.Collections.Generic.Queue<ASException> m_exceptions;
 
         /// <summary>
+        /// Set while an exception sent to the observers is being shown, until FinishedShowingException
+        /// </summary>
+        private bool m_showing;
+
+        /// <summary>
         /// Default constructor
         /// </summary>
         private CErrorController() : base()
@@ -116,12 +121,14 @@ namespace SelnoTix.Controller.ErrorController
         }
 
         /// <summary>
-        /// Sends available Exceptions to all observers; they stay queued while nobody observes
+        /// Sends the next available Exception to all observers; they stay queued while nobody observes
+        /// or while an earlier one is being shown
         /// </summary>
         private void sendAvailableExceptions()
         {
-            if (m_exceptions.Count > 0 && NumberOfObservers(HandledExceptionoccurred) > 0)
+            if (!m_showing && m_exceptions.Count > 0 && NumberOfObservers(HandledExceptionoccurred) > 0)
             {
+                m_showing = true;
                 ASException ex = m_exceptions.Dequeue();
 
                 //Get error text
@@ -137,6 +144,7 @@ namespace SelnoTix.Controller.ErrorController
         /// </summary>
         public void FinishedShowingException()
         {
+            m_showing = false;
             sendAvailableExceptions();
         }
 
