@@ -73,14 +73,15 @@ Public Class frmCreateUserDefinedWaypoint
             Else
 
                 ' The sign is dropped from the degrees. Hemisphere comes from the combos: N/S is
-                ' passed as text, and W is expressed by negating the longitude degrees only.
+                ' passed as text, and W negates the whole longitude, so 0 degrees west stays west.
                 Dim LatDeg As String = Me.LatDeg.Text.Replace("-", "")
                 Dim LonDeg As String = Me.LonDeg.Text.Replace("-", "")
                 If cmbEW.Text = "E" Then
                     Pos = New SelnoTix.Legacy.Navigation.clsPosition(CInt(LatDeg), CInt(LatMin.Text), CInt(LatSec.Text), CInt(LonDeg), CInt(LonMin.Text), CInt(LonSec.Text), cmbNS.Text)
                 Else
 
-                    Pos = New SelnoTix.Legacy.Navigation.clsPosition(CInt(LatDeg), CInt(LatMin.Text), CInt(LatSec.Text), -CInt(LonDeg), CInt(LonMin.Text), CInt(LonSec.Text), cmbNS.Text)
+                    Pos = New SelnoTix.Legacy.Navigation.clsPosition(CInt(LatDeg), CInt(LatMin.Text), CInt(LatSec.Text), CInt(LonDeg), CInt(LonMin.Text), CInt(LonSec.Text), cmbNS.Text)
+                    Pos.Longitude = -Pos.Longitude
                 End If
             End If
 

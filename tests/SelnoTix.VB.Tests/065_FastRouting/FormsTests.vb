@@ -58,6 +58,10 @@ Namespace FastRoutingTests
                 Click(frm, "btnOK")
                 Assert.Equal(47.5, frm.Pos.Latitude, 4)
                 Assert.Equal(-8.25, frm.Pos.Longitude, 4)
+                ' Zero degrees west is still west.
+                Find(Of TextBox)(frm, "LonDeg").Text = "000"
+                Click(frm, "btnOK")
+                Assert.Equal(-0.25, frm.Pos.Longitude, 4)
                 ' Negative minutes are out of range: the position stays as it was.
                 Find(Of TextBox)(frm, "LatMin").Text = "-30"
                 Click(frm, "btnOK")
