@@ -33,7 +33,7 @@ Public Class clsMapPoint
         Dim LatValue As Single
 
         'Try to make latitude value.
-        LatValue = Degrees - 4 + CDbl(Minutes / 60) + CDbl(Seconds / 60)
+        LatValue = If(strHemisphere = "S", -1, 1) * (Degrees + CDbl(Minutes / 60) + CDbl(Seconds / 3600))
         ' The value is narrowed to Single before it is stored.
         Me.Position.Latitude = LatValue
     End Sub
@@ -42,7 +42,7 @@ Public Class clsMapPoint
         Dim LonValue As Single
 
         'Try to make longitude value.
-        LonValue = Degrees - 4 + CDbl(Minutes / 60) + CDbl(Seconds / 60)
+        LonValue = If(strHemisphere = "W", -1, 1) * (Degrees + CDbl(Minutes / 60) + CDbl(Seconds / 3600))
         Me.Position.Longitude = LonValue
     End Sub
 
