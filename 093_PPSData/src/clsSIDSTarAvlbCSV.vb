@@ -16,12 +16,12 @@ Public Class clsSIDSTARAvlbCSV
             Dim SIDSTARClosureList As New List(Of Legacy.NavItems.clsSIDSTARClosure)
             Dim FullClosureList As New List(Of Legacy.NavItems.clsSIDSTARClosure)
             Dim strFileName As String = Legacy.MFileLocationsManager.Instance().GetCSVFilePath(m_CurrentUser, Legacy.MFileLocationsManager.Instance().SIDSTARAvlbFileName())
-            ' The template is written and then upgraded only when the file is missing. A file
-            ' that already exists is read as it is.
+            ' The template is written only when the file is missing. Any file, new or already
+            ' there, then gets the columns it lacks.
             If System.IO.File.Exists(strFileName) = False Then
                 CreateNewSIDSTARAvlbCSVFile()
-                UpdateSIDSTARAvlbCSVFile()
             End If
+            UpdateSIDSTARAvlbCSVFile()
             myCSVFile = New CSVFile
             myCSVFile.loadCSV(New System.IO.FileInfo(strFileName))
             Dim PointTypeId As String

@@ -52,6 +52,31 @@ Namespace FastroutingSharedData
             End Try
         End Sub
 
+        ' A closure CSV of an older installation, without the columns from FromToAPT on, gets them added
+        ' when it is loaded, and its closures are read.
+        <Fact>
+        Public Sub OlderSidStarCsvIsUpgradedOnLoad()
+            Dim config = SelnoTix.Legacy.MFileLocationsManager.Instance().ProgramDataConfigurationDir()
+            Directory.CreateDirectory(config)
+            Dim written As New List(Of String) From {Path.Combine(config, "PPS8CSV.csc"), Path.Combine(config, "PPS8CSV.CSV"), Path.Combine(config, "SIDSTARAvlb.csc")}
+            Try
+                File.WriteAllText(written(0), "CSVFile;Description")
+                File.WriteAllText(written(1), "SIDSTARAvlb.csv" & vbCrLf)
+                File.WriteAllText(written(2), "PointTypeId;PtId;SIDSTARId;AptId;Active")
+                Dim csv = SelnoTix.Legacy.MFileLocationsManager.Instance().GetCSVFilePath(User(), "SIDSTARAvlb.csv")
+                written.AddRange({csv, csv & ".old"})
+                File.WriteAllText(csv, "PointTypeId;PtId;SIDSTARId;AptId;Active" & vbCrLf & "SID;ANEKI;ANEK1A;EDDF;True" & vbCrLf)
+                Dim closures = New clsSIDSTARAvlbCSV(User()).Load()
+                Assert.Equal("ANEK1A", closures.Single().SIDSTARId)
+                Assert.False(closures(0).Open)
+                Assert.EndsWith(";Remarks", File.ReadAllLines(csv)(0))
+            Finally
+                For Each f In written
+                    File.Delete(f)
+                Next
+            End Try
+        End Sub
+
         ' A CSV file keeps its data when no column definition (.csc) stands beside it and it is saved
         ' and read again, and when a later row is as wide as the definition but the header is not.
         <Fact>
