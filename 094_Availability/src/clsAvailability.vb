@@ -123,12 +123,12 @@ Public Class clsAvailability
             DefaultAvail = avail
             Select Case Period
                 Case AvailPeriod.Minute
-                    PeriodStart = Refdate.Date.AddHours(Now.Hour).AddMinutes(Now.Minute)
+                    PeriodStart = Refdate.Date.AddHours(Refdate.Hour).AddMinutes(Refdate.Minute)
                     PeriodEnd = PeriodStart.AddMinutes(1)
                     ' 60 slots of one second each.
                     Length = 60
                 Case AvailPeriod.Hour
-                    PeriodStart = Refdate.Date.AddHours(Now.Hour)
+                    PeriodStart = Refdate.Date.AddHours(Refdate.Hour)
                     PeriodEnd = PeriodStart.AddHours(1)
                     ' 60 slots of one minute each.
                     Length = 60

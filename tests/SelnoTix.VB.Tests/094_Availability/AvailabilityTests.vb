@@ -17,6 +17,18 @@ Namespace AvailabilitySlots
             Assert.Equal(7, w.Length)
         End Sub
 
+        ' A minute or an hour is taken at the reference time of its day, whatever the time is now.
+        <Fact>
+        Public Sub MinuteAndHourStartAtTheReferenceTime()
+            Dim at = Day.AddHours((Now.Hour + 12) Mod 24).AddMinutes(37).AddSeconds(20)
+            Dim m As New clsAvailability(AvailPeriod.Minute, at)
+            Assert.Equal(at.AddSeconds(-20), m.PeriodStart)
+            Assert.Equal(at.AddSeconds(40), m.PeriodEnd)
+            Dim h As New clsAvailability(AvailPeriod.Hour, at)
+            Assert.Equal(at.AddMinutes(-37).AddSeconds(-20), h.PeriodStart)
+            Assert.Equal(60, h.Length)
+        End Sub
+
         ' A schedule string is read into slots and written back unchanged.
         <Fact>
         Public Sub ScheduleStringRoundTrips()
