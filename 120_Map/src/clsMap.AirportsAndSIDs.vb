@@ -477,6 +477,7 @@ Partial Public Class clsMap
                     If FastroutingData.DataLists.DepPoints.Contains(sidPoint.ID) = False Then FastroutingData.DataLists.DepPoints.Add(sidPoint.ID, sid)
                     Dim newMapItem As New clsMapItem(sidPoint)
                     newMapItem.Color = Colors.DepPointsColor
+                    labelpospix1 = itemPoints(i - 1)
 
                     If ViewHandler.DrawDepPoints Then
                         If labelpospix1.X <> 0 Then

@@ -183,6 +183,29 @@ Namespace MapTests
             Assert.True(clsMap.IsSIDAvailable(closures, New Date(2024, 3, 1), adep, dest, "TOBA2B", "TOBAK", "A320"))
         End Sub
 
+        ' A SID drawn with departure points shown labels its last point (DEP) beside that point.
+        <Fact>
+        Public Sub SidLabelsItsLastPoint()
+            Dim map = NewMap()
+            Dim water = map.Image.GetPixel(0, 0).ToArgb()
+            Dim nav = SelnoTix.NavigationDataManager.NavigationDataHelper.Instance(MapNav2.DataSet())
+            StartData.ADEP = nav.FindApt("EDDF")
+            StartData.DEST = nav.FindApt("EDDM")
+            StartData.STDDate = New Date(2024, 3, 1, 9, 30, 0)
+            StartData.ACFTType = "A320"
+            Dim sid = map.GetSIDFromId("EDDF", "ANEK1A")
+            ViewHandler.DrawDepPoints = True
+            DataLists.SIDSTARCSVList.Add(New clsSIDSTARClosure("STAR", "XXX", "XXX1A", "XXXX", True))
+            Try
+                GetType(clsMap).GetMethod("DrawSid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(map, {New clsMapItem(sid)})
+            Finally
+                DataLists.SIDSTARCSVList.Clear()
+            End Try
+            Dim p = MapData.NewMapPoint(sid.LastPoint().Position)
+            Dim drawn = Enumerable.Range(CInt(p.x), 60).Count(Function(x) Enumerable.Range(CInt(p.y) - 20, 30).Any(Function(y) map.Image.GetPixel(x, y).ToArgb() <> water))
+            Assert.True(drawn > 5, drawn & " columns right of ANEKI drawn")
+        End Sub
+
         Private Shared Sub Mouse(ByVal map As clsMap, ByVal name As String, ByVal button As Windows.Forms.MouseButtons, ByVal x As Integer, ByVal y As Integer)
             GetType(Windows.Forms.Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(map.PBox, {New Windows.Forms.MouseEventArgs(button, 1, x, y, 0)})
         End Sub
