@@ -218,9 +218,9 @@ namespace SelnoTix.FlightPlanning.ViewModel
             else if (!m_Controller.Aircraft.Equals(m_LastAircraft) || m_Controller.AircraftState.CurrentConfiguration != m_LastConfiguration)
             {
                 m_IsUpdating = true;
+                m_IsCrewDataAvailable = true;
                 Items = GenerateItems();
                 RaisePropertyChanged(() => AvailableCrew);
-                m_IsCrewDataAvailable = true;
                 m_LastAircraft = m_Controller.Aircraft;
                 m_LastConfiguration = m_Controller.AircraftState.CurrentConfiguration;
                 m_IsUpdating = false;

@@ -92,6 +92,26 @@ namespace SelnoTix.Tests.FlightPlanning
             }
         }
 
+        // A crew load that failed for one aircraft (its data set folder holds no crew) does not empty the seats of
+        // the next: once the flight changes to an aircraft of the account, its seats offer the account's crew.
+        [Fact]
+        public void CrewSeatsOfferTheCrewAgainAfterAFailedLoad()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var controller = Controller(installed);
+                var custom = LoadedAircraft();
+                custom.CustomDataSetFolder = Path.Combine(installed.Installation.AccountPath, "NoCrew");
+                controller.FlightSpec.AircraftState = custom.CreateStateObject();
+                var model = new CrewViewModel(controller);
+                Assert.Empty(model.Items[0].AvailableCrew);
+
+                controller.FlightSpec.AircraftState = LoadedAircraft().CreateStateObject();
+                model.Update(controller, CFlightDataController.FlightSpecificationChangedEvent);
+                Assert.Equal(new[] { "AB1", "JL2" }, model.Items[0].AvailableCrew.Select(c => c.CrewMemberID));
+            }
+        }
+
         // The load sheet of a calculated flight is a PDF in the user's output folder, which the controller
         // then offers for upload.
         [Fact]
