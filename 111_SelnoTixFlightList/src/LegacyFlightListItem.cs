@@ -75,8 +75,8 @@ namespace SelnoTix.FlightList
             set
             {
                 pSchTimeDep = value;
-                // SetSTDGroup only assigns STDGroup on matched cases and never resets it first, so
-                // a later assignment that matches no case keeps the previous group.
+                // SetSTDGroup resets STDGroup first, so a later assignment that matches no case
+                // leaves 0 rather than the previous group.
                 SetSTDGroup(value);
             }
         }
@@ -296,13 +296,14 @@ namespace SelnoTix.FlightList
         /// calendar week: groups 7 to 16, chosen by today's weekday (0 = Sunday) and the day
         /// offset. Up to three weeks either side: 4 to 6 before, 17 to 19 after. Otherwise the
         /// month and year decide: 1 for past, 21 for next month this year, 22 for later. Any
-        /// combination with no case leaves STDGroup unchanged.
+        /// combination with no case leaves STDGroup at 0.
         /// </summary>
         private void SetSTDGroup(DateTime STD)
         {
             int intToday;
             int staWeek;
             int todayWeek;
+            STDGroup = 0;
             intToday = DayOfWeek(System.DateTime.UtcNow);
             // Week numbers use FirstFullWeek with Monday as first day, while DayOfWeek counts
             // Sunday as 0, so a Sunday is the last day of its week; this is why the
@@ -541,8 +542,8 @@ namespace SelnoTix.FlightList
                         STDGroup = 19;
                         break;
                 }
-                // Zero only when the week offset matched nothing and no earlier value was kept,
-                // because STDGroup starts at 0 and is never reset.
+                // Zero only when the week offset matched nothing, because STDGroup is reset to 0
+                // above.
                 if (STDGroup == 0)
                 {
                     // The month difference also ignores the year, which is why the branches below
