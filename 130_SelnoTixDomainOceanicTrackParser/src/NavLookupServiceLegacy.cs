@@ -89,9 +89,9 @@ namespace SelnoTix.Domain.OceanicTrackParser
             {
                 foreach (var airway in airways)
                 {
-                    var _points = new List<IATCRoutePoint>();
                     foreach (var routePath in airway.DirectedRoutePortions)
                     {
+                        var _points = new List<IATCRoutePoint>();
                         if (routePath.ConnectedPoints != null && routePath.ConnectedPoints.Any())
                         {
                             foreach (var point in routePath.ConnectedPoints)

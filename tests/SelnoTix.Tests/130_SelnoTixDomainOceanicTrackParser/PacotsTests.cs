@@ -56,7 +56,8 @@ namespace SelnoTix.Tests.OceanicTrackParser
                 Assert.Equal(NavPointType.Airport, lookup.GetAirport("EDDF").Type);
                 Assert.Equal(49.9, lookup.GetNavPoint("ANEKI").Single().Lat, 6);
                 Assert.True(lookup.IsAirway("UL975"));
-                Assert.NotEmpty(lookup.GetAirway("UL975"));
+                // one airway per directed portion, each with only its own points
+                Assert.Equal(new[] { "FFM ANEKI TABUM MIQ", "MIQ TABUM ANEKI FFM" }, lookup.GetAirway("UL975").Select(a => string.Join(" ", a.Points.Select(p => p.Identifier))));
                 Assert.True(lookup.IsUserDefinedWaypoint("MYWP1"));
                 Assert.Equal(8.95, lookup.GetUserDefinedWaypoint("MYWP1").Single().Lon, 6);
             }
