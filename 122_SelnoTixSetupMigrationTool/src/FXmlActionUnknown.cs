@@ -3,10 +3,9 @@ using System.Xml;
 namespace SelnoTix.Setup.MigrationTool
 {
     /// <summary>
-    /// Placeholder for an action name the loader did not recognise. It only logs and never runs
-    /// SQL, even though it inherits from the SQL action.
+    /// Placeholder for an action name the loader did not recognise. It only logs.
     /// </summary>
-    public class FXmlActionUnknown : FXmlActionSql
+    public class FXmlActionUnknown : FXmlAction
     {
         private bool m_ignoreUnknownAction;
         private string m_originalAction;
@@ -38,6 +37,8 @@ namespace SelnoTix.Setup.MigrationTool
         {
             logCompleted(string.Format("Unknown action '{0}' was ignored.", m_originalAction));
         }
+
+        public override string Type => GetType().ToString();
 
         #endregion
     }

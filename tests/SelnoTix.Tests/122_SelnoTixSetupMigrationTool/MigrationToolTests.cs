@@ -143,6 +143,19 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.Contains("Rollback completed", Log);
         }
 
+        // An action of a type the tool does not know, marked to be ignored, is passed over
+        // and the actions after it run.
+        [Fact]
+        public void IgnoredUnknownActionIsPassedOver()
+        {
+            string script = Script("unknown.xml", "",
+                Action("NoSuchAction", "IgnoreUnknownAction", "true") +
+                Action("CopyFiles", "FromFilename", folder + "/src/a.txt", "ToDirectory", folder + "/dst"));
+            Assert.Equal(0, Run(script));
+            Assert.True(File.Exists(In("dst", "a.txt")));
+            Assert.Contains("NoSuchAction' was ignored.", Log);
+        }
+
         // Registry values, copies and removals in HKCU/HKLM; the old crew-briefing
         // credentials move to the installed accounts and users.
         [Fact]
