@@ -53,8 +53,8 @@ namespace SelnoTix.Business.Logic.Aviation.Route
 
         /// <summary>
         /// Returns the level part of a leading speed/level block, e.g. "N0450F350 ABC" gives
-        /// "F350". Mach and metric checks run in turn, the later match overwriting the earlier; the
-        /// metric branch keeps the whole block from "K".
+        /// "F350" and "K0830S1130 ABC" gives "S1130". Mach and metric checks run in turn, the later
+        /// match overwriting the earlier.
         /// </summary>
         public static string GetInitialFlightlevelFromATCString(string atcString)
         {
@@ -80,7 +80,7 @@ namespace SelnoTix.Business.Logic.Aviation.Route
             matches = Regex.Matches(atcString, InitialMetricSpeedFlightlevelBlockPattern);
             if (matches.Count == 1)
             {
-                retVal = matches[0].Value.Substring(matches[0].Value.IndexOf("K", System.StringComparison.Ordinal));
+                retVal = matches[0].Groups[2].Value;
             }
 
             return retVal;

@@ -32,7 +32,7 @@ namespace SelnoTix.Tests.AviationRoute
         [Theory]
         [InlineData("N0450F350 ABC UL9 DEF", "F350")]
         [InlineData("M082F370 ABC", "F370")]
-        [InlineData("K0830S1130 ABC", "K0830S1130")]
+        [InlineData("K0830S1130 ABC", "S1130")]
         [InlineData("ABC N0450F350", "")]
         [InlineData("N0450VFR ABC", "")]
         public void GetInitialFlightlevelFromATCString_ReadsTheLeadingGroup(string atc, string expected)
