@@ -42,7 +42,7 @@ namespace NavLookup.Converter
         }
 
         /// <summary>
-        /// The domain Navaid type is split back into Vor, Ndb or plain Navaid only when the point
+        /// The domain Navaid type is split back into Vor or plain Navaid only when the point
         /// is an EVHFNavaid; any other Navaid point becomes Undefined.
         /// </summary>
         internal static PointType GetNavPointType(IATCRoutePoint atcRoutePoint)
@@ -54,11 +54,11 @@ namespace NavLookup.Converter
                 case NavPointType.Navaid:
                     if (atcRoutePoint is EVHFNavaid navaid)
                     {
-                        // Vor needs both the VHF type and the isVOR flag; isVOR alone gives Ndb.
+                        // The isVOR flag gives Vor, whatever the VHF type.
                         if (navaid.Type == EVHFNavaid.VHFType.VOR && navaid.isVOR)
                             return PointType.VOR;
                         if (navaid.isVOR)
-                            return PointType.NDB;
+                            return PointType.VOR;
                         return PointType.Navaid;
                     }
                     return PointType.Unknown;
