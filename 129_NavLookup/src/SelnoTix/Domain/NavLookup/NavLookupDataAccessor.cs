@@ -23,7 +23,7 @@ namespace SelnoTix.Domain.NavLookup
         public static NavLookupCommonData GetCommonDataInstance(String connectionString)
         {
             // The lock keeps two threads from both creating and adding an instance for the same
-            // key.
+            // key, and a read from meeting another thread's add.
             lock (s_LockObject)
             {
                 if (s_CommonDataInstances == null)
@@ -37,8 +37,8 @@ namespace SelnoTix.Domain.NavLookup
                     NavLookupCommonData d = new NavLookupCommonData(connectionString);
                     s_CommonDataInstances.Add(connectionString, d);
                 }
+                return s_CommonDataInstances[connectionString];
             }
-            return s_CommonDataInstances[connectionString];
         }
         public static NavLookupUserData GetUserDataInstance(IUser user)
         {
