@@ -15,7 +15,7 @@ Public Class CustomFilesCalculator
     ''' <summary>
     ''' Values per unit; every offset and buffer size is a multiple of it.
     ''' </summary>
-    Public Shared GRIDPointsNumber As Integer = 3447    'for DMI GRIDS, 73x47=3431
+    Public Shared GRIDPointsNumber As Integer = 3447    'for DMI GRIDS: 73 rows thinned towards the poles (GridSystem.GridRow)
 
     ''' <summary>
     ''' The list order is the order of the units inside a level, so unit positions and offsets

@@ -111,8 +111,8 @@ namespace PPS8SettingsManager.ViewModels
         #region DefaultFuelCheckCommand
 
         /// <summary>
-        /// The default must lie in both ranges below: 400 is within 50 to 1000 nautical miles but
-        /// above the 180 minute limit.
+        /// The default is in nautical miles, as SetDefaultFuelCheck sets that type first: 400 is
+        /// within 50 to 1000 nautical miles, though above the 180 minute limit.
         /// </summary>
         public const int DefaultValueToFuelCheck = 400;
         public const int MinimumValueToFuelCheckNM = 50; // nm
