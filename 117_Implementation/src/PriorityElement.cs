@@ -10,8 +10,10 @@ namespace Implementation
     public class PriorityElement : IComparable<PriorityElement>
     {
         /// <summary>
-        /// Static and shared by all instances, so it must be set before any element is compared.
+        /// Static and shared by all instances of one thread, so it must be set before any element is
+        /// compared; a run on another thread keeps its own.
         /// </summary>
+        [ThreadStatic]
         private static Dictionary<IVertex, double> shortestPathEstimate;
 
         public IVertex Vertex { get; set; }

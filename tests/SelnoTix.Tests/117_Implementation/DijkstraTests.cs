@@ -60,5 +60,37 @@ namespace SelnoTix.Tests.Dijkstra
 
             Assert.Throws<InvalidOperationException>(() => new Implementation.Dijkstra(graph).Run(a));
         }
+
+        // The network's graph, which runs a whole other search on another thread when the first
+        // vertex's edges are asked for, i.e. in the middle of this search.
+        class InterruptedGraph : IGraph
+        {
+            public Graph Inner;
+            public Action Interrupt;
+            public IGraph AddEdge(IVertex i, IVertex j, double w) => Inner.AddEdge(i, j, w);
+            public IVertex AddVertex(IVertex v) => Inner.AddVertex(v);
+            public List<IVertex> GetListOfVertices() => Inner.GetListOfVertices();
+            public double GetWeight(IVertex i, IVertex j) => Inner.GetWeight(i, j);
+            public LinkedList<IEdge> GetListOfEdges(IVertex vertex)
+            {
+                var interrupt = Interrupt;
+                Interrupt = null;
+                interrupt?.Invoke();
+                return Inner.GetListOfEdges(vertex);
+            }
+        }
+
+        [Fact]
+        public void ASearchOnAnotherThreadLeavesThisSearchsEstimates()
+        {
+            var (graph, v) = Network();
+            var (other, w) = Network();
+            var interrupted = new InterruptedGraph { Inner = graph };
+            interrupted.Interrupt = () => { var t = new System.Threading.Thread(() => new Implementation.Dijkstra(other).Run(w[0])); t.Start(); t.Join(); };
+
+            var dijkstra = new Implementation.Dijkstra(interrupted).Run(v[0]);
+
+            Assert.Equal(new double[] { 0, 8, 9, 5, 7, int.MaxValue }, v.Select(dijkstra.GetShortestPathTo));
+        }
     }
 }
