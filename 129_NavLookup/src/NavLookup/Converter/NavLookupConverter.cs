@@ -55,8 +55,6 @@ namespace NavLookup.Converter
                     if (atcRoutePoint is EVHFNavaid navaid)
                     {
                         // The isVOR flag gives Vor, whatever the VHF type.
-                        if (navaid.Type == EVHFNavaid.VHFType.VOR && navaid.isVOR)
-                            return PointType.VOR;
                         if (navaid.isVOR)
                             return PointType.VOR;
                         return PointType.Navaid;
