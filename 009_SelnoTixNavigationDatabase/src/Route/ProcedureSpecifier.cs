@@ -270,13 +270,12 @@ namespace SelnoTix.NavigationDatabase.Route
             {
                 return false;
             }
-            // Only the first entry that applies decides the result. With no runway given, that is
-            // the first key in the dictionary, and the remaining keys are never checked.
+            // With no runway given, every key applies, so a SID listed under any runway counts.
             foreach (var noUseSid in noUseSids)
             {
-                if (string.IsNullOrEmpty(departureRunwayIdentifier) || noUseSid.Key == departureRunwayIdentifier)
+                if ((string.IsNullOrEmpty(departureRunwayIdentifier) || noUseSid.Key == departureRunwayIdentifier) && noUseSid.Value.Any(s => s == sidIdentifier))
                 {
-                    return noUseSid.Value.Any(s => s == sidIdentifier);
+                    return true;
                 }
             }
             return false;
@@ -288,8 +287,8 @@ namespace SelnoTix.NavigationDatabase.Route
             {
                 return false;
             }
-            // As with SIDs, the first applicable runway entry decides the result. With a blank
-            // runway only the first key's list is consulted.
+            // As with SIDs, a blank runway lets every key apply, so a STAR listed under any runway
+            // counts.
             foreach (var noUseStar in noUseStars)
             {
                 if (string.IsNullOrEmpty(destinationRunwayIdentifier) || noUseStar.Key == destinationRunwayIdentifier)

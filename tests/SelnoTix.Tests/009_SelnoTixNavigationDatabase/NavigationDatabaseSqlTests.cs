@@ -147,6 +147,19 @@ namespace SelnoTix.Tests.NavigationDatabase
         }
 
         [Fact]
+        public void ABlankRunwayLeavesOutProceduresExcludedForAnyRunway()
+        {
+            NavigationRepository repository = s_Manager.Value.Repository;
+            var specifier = new ProcedureSpecifier(repository);
+            specifier.SetSidCollection(repository.GetSIDListForAirport("EDDF").SelectMany(s => s.GetAllSidStarWrappers()).ToList());
+            var route = new Route("ANEKI UL975 TABUM", "EDDF", "EDDM");
+
+            // ANEK1A is excluded for RW25C, the second key.
+            var noUseSids = new Dictionary<string, List<string>> { { "RW07C", new List<string>() }, { "RW25C", new List<string> { "ANEK1A" } } };
+            Assert.Empty(specifier.AvailableSids(route, "", noUseSids));
+        }
+
+        [Fact]
         public void ProceduresThatShareAPartEachGetItsPoints()
         {
             var sids = s_Manager.Value.Repository.GetSIDListForAirport("EDDF").ToList();
