@@ -291,9 +291,9 @@ namespace SelnoTix.NavigationDatabase.Route
             // counts.
             foreach (var noUseStar in noUseStars)
             {
-                if (string.IsNullOrEmpty(destinationRunwayIdentifier) || noUseStar.Key == destinationRunwayIdentifier)
+                if ((string.IsNullOrEmpty(destinationRunwayIdentifier) || noUseStar.Key == destinationRunwayIdentifier) && noUseStar.Value.Any(s => s == starIdentifier))
                 {
-                    return noUseStar.Value.Any(s => s == starIdentifier);
+                    return true;
                 }
             }
             return false;

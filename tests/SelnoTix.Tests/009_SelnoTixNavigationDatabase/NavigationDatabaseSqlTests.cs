@@ -157,6 +157,11 @@ namespace SelnoTix.Tests.NavigationDatabase
             // ANEK1A is excluded for RW25C, the second key.
             var noUseSids = new Dictionary<string, List<string>> { { "RW07C", new List<string>() }, { "RW25C", new List<string> { "ANEK1A" } } };
             Assert.Empty(specifier.AvailableSids(route, "", noUseSids));
+
+            // MIQ1A is excluded for RW26R, the second key.
+            specifier.SetStarCollection(repository.GetSTARListForAirport("EDDM").SelectMany(s => s.GetAllSidStarWrappers()).ToList());
+            var noUseStars = new Dictionary<string, List<string>> { { "RW08L", new List<string>() }, { "RW26R", new List<string> { "MIQ1A" } } };
+            Assert.Empty(specifier.AvailableStars(route, "", noUseStars));
         }
 
         [Fact]
