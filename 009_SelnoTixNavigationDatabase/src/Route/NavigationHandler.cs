@@ -320,7 +320,7 @@ namespace SelnoTix.NavigationDatabase.Route
 
             // Only when no STAR has a same-runway approach is every STAR paired with every
             // approach for the destination runway, regardless of connection. If any STAR already
-            // has an approach, the list is left as built.
+            // has an approach, or no approach is found, the list is left as built.
             if (shouldAlwaysConnectApproachesToStars)
             {
                 if (starApproachList.All(sa => sa.Approach == null))
@@ -357,10 +357,10 @@ namespace SelnoTix.NavigationDatabase.Route
                     if (connectedStars != null && connectedStars.Any())
                     {
                         starApproachList.AddRange(connectedStars);
-                    }
 
-                    //Remove all star aproaches with star and without an approach
-                    starApproachList.RemoveAll(sa => sa.Star != null && sa.Approach == null);
+                        //Remove all star aproaches with star and without an approach
+                        starApproachList.RemoveAll(sa => sa.Star != null && sa.Approach == null);
+                    }
                 }
             }
 

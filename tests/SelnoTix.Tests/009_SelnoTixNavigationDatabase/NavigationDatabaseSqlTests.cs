@@ -4,8 +4,10 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Linq;
 using Microsoft.SqlServer.Types;
+using Moq;
 using SelnoTix.NavigationDatabase.Entity;
 using SelnoTix.NavigationDatabase.Foundation;
+using SelnoTix.NavigationDatabase.Interfaces;
 using SelnoTix.NavigationDatabase.Route;
 using SelnoTix.Tests.SqlServerStandIn;
 using Xunit;
@@ -162,6 +164,20 @@ namespace SelnoTix.Tests.NavigationDatabase
             specifier.SetStarCollection(repository.GetSTARListForAirport("EDDM").SelectMany(s => s.GetAllSidStarWrappers()).ToList());
             var noUseStars = new Dictionary<string, List<string>> { { "RW08L", new List<string>() }, { "RW26R", new List<string> { "MIQ1A" } } };
             Assert.Empty(specifier.AvailableStars(route, "", noUseStars));
+        }
+
+        [Fact]
+        public void AlwaysConnectingKeepsTheStarsWhenTheRunwayHasNoApproach()
+        {
+            NavigationRepository repository = s_Manager.Value.Repository;
+            var handler = new NavigationHandler(repository);
+            handler.SetStarCollection("EDDF", "EDDM", repository.GetSTARListForAirport("EDDM").SelectMany(s => s.GetAllSidStarWrappers()).ToList());
+            var spec = Mock.Of<IESIDSTARCalculationSpecification>(s => s.UseShortestSIDSTAR && s.ShouldAlwaysConnectApproachesToStars);
+
+            // EDDM has no approach, so MIQ1A is chosen without one.
+            Route route = handler.CreateRoute("ANEKI UL975 TABUM", "EDDF", "EDDM", null, new Dictionary<string, List<string>>(), spec);
+            Assert.Equal("MIQ1A", route.Star?.Identifier);
+            Assert.Null(route.Approach);
         }
 
         [Fact]
