@@ -16,6 +16,7 @@ namespace SelnoTix.Tests.ErrorHandling
         class FileConfigured { }
         class ConsoleConfigured { }
         class EventLogConfigured { }
+        class NormalConfigured { }
 
         static XmlElement Xml(string xml)
         {
@@ -79,6 +80,21 @@ namespace SelnoTix.Tests.ErrorHandling
             try { log.CriticalError(msg); }
             finally { Console.SetError(old); }
             Assert.Contains(msg, err.ToString());
+        }
+
+        [Fact]
+        public void NormalPresetWritesWarningsButNotInfo()
+        {
+            EventLogs.UseLocalStore();
+            var log = ASLogManager.Instance.CreateLog(typeof(NormalConfigured), ASLogConfiguration.Create(Xml("<Logging LogLevel='Normal'/>")));
+            string warn = LogFile.Unique("warn"), info = LogFile.Unique("info");
+            var err = new StringWriter();
+            var old = Console.Error;
+            Console.SetError(err);
+            try { log.Warning(warn); log.Info(info); }
+            finally { Console.SetError(old); }
+            Assert.Contains(warn, err.ToString());
+            Assert.DoesNotContain(info, err.ToString());
         }
 
         [Fact]

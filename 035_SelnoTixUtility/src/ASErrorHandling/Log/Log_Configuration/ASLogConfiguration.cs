@@ -129,8 +129,8 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
         public static ASLogConfiguration DefaultConfiguration => s_DefaultConfiguration ?? (s_DefaultConfiguration = new ASLogConfiguration());
 
         /// <summary>
-        /// Only one level is written, and Debug is checked first, so enabling Debug gives "DEBUG"
-        /// whatever the other flags are. Info is never checked, so Info alone gives "NONE".
+        /// Only one level is written, the least severe enabled one, so every enabled category
+        /// passes the logger; enabling Debug gives "DEBUG" whatever the other flags are.
         /// </summary>
         private string GetLogLevel()
         {
@@ -138,12 +138,14 @@ namespace SelnoTix.Utility.ASErrorHandling.Log.Log_Configuration
 
             if (m_Debug.IsEnabled)
                 result = "DEBUG";
-            else if (m_Fatal.IsEnabled)
-                result = "FATAL";
+            else if (m_Info.IsEnabled)
+                result = "INFO";
+            else if (m_Warning.IsEnabled)
+                result = "WARN";
             else if (m_Error.IsEnabled)
                 result = "ERROR";
-            else if (m_Warning.IsEnabled)
-                result = "WARNING";
+            else if (m_Fatal.IsEnabled)
+                result = "FATAL";
 
             return result;
         }
