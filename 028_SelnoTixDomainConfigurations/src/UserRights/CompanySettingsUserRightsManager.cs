@@ -37,9 +37,9 @@ namespace SelnoTix.Domain.Configurations.UserRights
         public static MUserRightsManager Instance { get { return lazy.Value; } }
 
         /// <summary>
-        /// The first call for a key queries the service, and the result is cached even when it is
-        /// all false after a failed call. Nothing in this class removes entries, so that answer
-        /// persists for the instance's lifetime.
+        /// The first call for a key queries the service, and the result is cached. A failed call
+        /// gives no rights and is not cached, so the next call asks again. Nothing in this class
+        /// removes entries, so an answer persists for the instance's lifetime.
         /// </summary>
         public bool IsRight(string userName, string passWord, EUserRightType right) {
             var isRight = false;
@@ -48,7 +48,8 @@ namespace SelnoTix.Domain.Configurations.UserRights
             lock (userRights) {
             if (!userRights.ContainsKey(key)) {
                 EUserRightsResult result = m_Adapter.GetUserRights(userName, passWord);                
-                userRights.Add(key, result.UserRights);
+                if (result.UserRights != null)
+                    userRights.Add(key, result.UserRights);
             }
 
             if (userRights.ContainsKey(key)) {

@@ -9,9 +9,9 @@ namespace SelnoTix.Domain.Configurations.UserRights
         private static ASLog s_Log = ASLogManager.Instance.GetLogger(typeof(MUserRightsAdapter));
 
         /// <summary>
-        /// Never throws on a service failure; the exception is only logged. Failure and a null user
-        /// give the same result: both rights false and an empty Message. "Ok" is set only when a
-        /// user comes back.
+        /// Never throws on a service failure; the exception is logged and UserRights is null, so the
+        /// failure is not taken for the user's rights. A null user gives both rights false and an
+        /// empty Message. "Ok" is set only when a user comes back.
         /// </summary>
         public EUserRightsResult GetUserRights(string userName, string passWord) {
             var rights  = new EUserRights() { AdminRights = false, CompanySettingsAdminRights = false };
@@ -21,6 +21,7 @@ namespace SelnoTix.Domain.Configurations.UserRights
                 user = WebServiceFactoryFacade.GetCrewBriefingUserService().GetCBUser(userName, passWord);
             } catch (Exception ex) {
                 s_Log.Warning("Error while loading user rights", ex);
+                result.UserRights = null;
             }
 
             if (user !=null) {            

@@ -131,11 +131,14 @@ namespace SelnoTix.Tests.DomainConfigurations
         }
 
         // Rights come from the crew briefing user service; the modules' editing rights are the administrator's;
-        // a user it does not know gets none.
+        // a user it does not know gets none; a call that fails is asked again.
         [Fact]
         public void UserRightsComeFromTheCrewBriefingUserService()
         {
+            WebServiceFactoryFacade.RegisterCrewBriefingUserService("http://127.0.0.1:1/CrewBriefingUserService");
+            Assert.False(MUserRightsManager.Instance.IsRight("ADMIN1", "secret2", EUserRightType.AdminRights));
             WebServiceFactoryFacade.RegisterCrewBriefingUserService(ASWebServices.StandIn.Url("CrewBriefingUserService"));
+            Assert.True(MUserRightsManager.Instance.IsRight("ADMIN1", "secret2", EUserRightType.AdminRights));
             Assert.False(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.AdminRights));
             Assert.True(MUserRightsManager.Instance.IsRight("dispatch1", "secret3", EUserRightType.CompanySettingsAdminRights));
             var editing = new[] { EUserRightType.ScpuEditor, EUserRightType.eChangeAircraftConfiguration, EUserRightType.UR_CHG_BASE_DATA, EUserRightType.GenericEditor, EUserRightType.FlightLogLayout };
