@@ -59,8 +59,9 @@ namespace SelnoTix.Domain.ASNAV.Entity
                 }
             }
 
-            // With a non-empty start path and no route path, the start path is returned as it is.
-            if (routePath == null)
+            // With a non-empty start path and no or an empty route path, the start path is returned
+            // as it is.
+            if (routePath == null || !routePath.Any())
             {
                 return StartPath;
             }

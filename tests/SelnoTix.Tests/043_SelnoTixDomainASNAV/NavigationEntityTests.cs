@@ -88,6 +88,9 @@ namespace SelnoTix.Tests.DomainASNAV
             Assert.Equal(new[] { "AAA", "CCC" }, route.FullPath.Select(s => s.FromPoint.Identifier));
             Assert.Equal(2, route.RoutePath.Count);
             Assert.Equal(RouteConnectionType.SRSConnection, route.RoutePath[1].Clone().ConnectionType);
+            // an empty route path leaves the start path alone
+            route.RoutePath = new List<AutorouteSegment>();
+            Assert.Equal(new[] { "AAA" }, route.FullPath.Select(s => s.FromPoint.Identifier));
         }
 
         private static ESIDSTAR Procedure(EAirport airport, ERunway runway, ESIDSTAR.SIDSTARType type, params EPoint[] points)
