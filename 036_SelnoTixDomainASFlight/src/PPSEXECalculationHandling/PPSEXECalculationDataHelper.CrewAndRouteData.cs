@@ -661,9 +661,8 @@ namespace SelnoTix.Domain.ASFlight.PPSEXECalculationHandling
             if (flightSpec.TaxiSpecification != null)
             {
                 var culture = CultureInfo.CreateSpecificCulture("en-GB");
-                // Taxi-in fuel is expressed in the aircraft type's weight unit, while taxi-out
-                // fuel is in pounds. Both are rounded to whole numbers.
-                retval.TaxiInFuel = flightSpec.TaxiSpecification.FuelIn.In(flightSpec.Aircraft.Type.WeightUnit, 0)
+                // Taxi-in and taxi-out fuel are in pounds, rounded to whole numbers.
+                retval.TaxiInFuel = flightSpec.TaxiSpecification.FuelIn.In<Pound>(0)
                     .ToString(culture);
                 retval.TaxiOutFuel = flightSpec.TaxiSpecification.FuelOut.In<Pound>(0)
                     .ToString(culture);

@@ -51,6 +51,18 @@ namespace SelnoTix.Tests.DomainASFlight
                 // Two inputs of one flight differ only by their ids, which sanitizing drops (the performer's reuse)
                 var again = helper.GetFLTFileData(flight, null, EFlightCalculationType.ForceCalculation, Guid.NewGuid());
                 Assert.Equal(helper.SanitizeFLTDataAsText(flt), helper.SanitizeFLTDataAsText(again));
+
+                // Taxi fuel is written in pounds, in and out alike, also for a type that weighs in kilograms: the account's
+                // B737 with the FBO's configuration and climb and descent profiles
+                var type = (SelnoTix.Domain.Aircraft.EAircraftType)installed.Aircraft().Type;
+                type.ConfigurationList.Add(((SelnoTix.Domain.Aircraft.EAircraftType)new SelnoTix.Domain.Aircraft.Entity.EFBOAircraft().Type).ConfigurationList.Single());
+                type.ClimbProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftClimbProfile { Name = "CLB250", IsDefault = true });
+                type.DescendProfileList.Add(new SelnoTix.Domain.Aircraft.EAircraftDescendProfile { Name = "DES280", IsDefault = true });
+                type.WeightUnit = new Kilogram();
+                flight.AircraftState = installed.Aircraft().CreateStateObject();
+                flight.TaxiSpecification = new SelnoTix.Domain.ASFlight.Entity.FlightTaxi.ETaxiSpecification { FuelIn = ASMass.Create<Pound>(220), FuelOut = ASMass.Create<Pound>(300) };
+                var taxi = helper.GetFLTFileData(flight, null, EFlightCalculationType.Main, Guid.NewGuid());
+                Assert.Equal(new[] { "220", "300" }, new[] { taxi.TaxiInFuel, taxi.TaxiOutFuel });
             }
         }
 
