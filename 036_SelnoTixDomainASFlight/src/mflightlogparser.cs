@@ -144,13 +144,13 @@ namespace SelnoTix.Domain.ASFlight
 
             if (flightSpec.RADFlightLevelLimit != null && !(flightSpec.RADFlightLevelLimit.Flightlevel == null))
             {
-                if (flightSpec.RADFlightLevelLimit.Flightlevel < maxAllowedFL)
+                if (maxAllowedFL == null || flightSpec.RADFlightLevelLimit.Flightlevel < maxAllowedFL)
                     maxAllowedFL = flightSpec.RADFlightLevelLimit.Flightlevel;
             }
 
             if (flightSpec.MelSpecification != null && flightSpec.MelSpecification.MaxFlightLevel != null)
             {
-                if (maxAllowedFL.Level > flightSpec.MelSpecification.MaxFlightLevel.Value.Value)
+                if (maxAllowedFL == null || maxAllowedFL.Level > flightSpec.MelSpecification.MaxFlightLevel.Value.Value)
                     maxAllowedFL = new ASFeetFlightLevel(flightSpec.MelSpecification.MaxFlightLevel.Value.Value);
             }
 

@@ -225,8 +225,14 @@ namespace SelnoTix.Tests.DomainASFlight
                 flight.RADFlightLevelLimit = new SelnoTix.Domain.ASNAV.ERADFLLimit { Annex = "2B", DepList = "EDDF", DestList = "EDDM", Flightlevel = new SelnoTix.Utility.ASUnits.Pressure.ASFeetFlightLevel(300) };
 
                 var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
-                CalculatedFlight.Calculate(flight, route);
+                var log = CalculatedFlight.Calculate(flight, route);
                 Assert.Equal(300, flight.RADFlightLevelLimit.Flightlevel.Level);
+
+                // a type without a maximum level (no default cruise profile, none set) takes the calculation as well
+                var type = (SelnoTix.Domain.Aircraft.EAircraftType)flight.Aircraft.Type;
+                type.CruiseProfileList.RemoveProfile(type.CruiseProfileList[1]);
+                type.MaxFlightLevel = null;
+                Assert.True(new SelnoTix.Domain.ASFlight.MFlightLogParser().DoParse(log.MainLogContent.MainlogFileContent, flight, route, out _));
             }
         }
 
