@@ -85,12 +85,12 @@ namespace ASRaimPrediction.Mediator
         }
 
         /// <summary>
-        /// This requires an adapter. m_Adapter is null when settings could not be read or the
+        /// Null without an adapter. m_Adapter is null when settings could not be read or the
         /// provider is unrecognised.
         /// </summary>
         public ERaimPredictionResult? GetRaimPrediction(ERaimPredictionRequest request)
         {
-            return m_Adapter.GetRaimPrediction(request);
+            return m_Adapter?.GetRaimPrediction(request);
         }
 
         public bool IsEnabled(string? ppsName)

@@ -48,6 +48,17 @@ namespace SelnoTix.Tests.RaimPrediction
             }
         }
 
+        // Without a provider in the account's settings the manager has no adapter, and a request is answered with nothing.
+        [Fact]
+        public void WithoutAProviderTheRequestIsAnsweredWithNothing()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var user = installed.Installation.User;
+                Assert.Null(MRaimPredictionManager.Instance(user).GetRaimPrediction(new ERaimPredictionRequest(user, Receiver("FDE"), "SKY123", "OYKAA", null, null, null)));
+            }
+        }
+
         // The request that would be sent for a calculated flight: the account's provider login, receiver and
         // algorithm, the destination route from the departure airport, and the airports with their times and RNP.
         [Fact]
