@@ -577,6 +577,10 @@ namespace SelnoTix.Domain.ASRoute
                         row["PPSRouteName"] = String.Format("{0}{1}{2}", route.Name.Substring(0, 10), route.RouteType.Substring(0, 1), route.RouteVariant.Substring(0, 1));
 
                         row["Remarks"] = route.Remarks ?? String.Empty;
+                        row["UniqueId"] = route.RouteUniqueId;
+                        row["UseSpecifiedATCRoutingForFiling"] = route.UseSpecifiedATCRoutingForFiling == null ? " " : ((bool)route.UseSpecifiedATCRoutingForFiling ? "1" : "0");
+                        row["SIDIdent"] = route.SIDIdent;
+                        row["STARIdent"] = route.STARIdent;
 
                         outputTable.Rows.Add(row);
                     }

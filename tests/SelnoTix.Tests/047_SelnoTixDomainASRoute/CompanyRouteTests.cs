@@ -52,6 +52,29 @@ namespace SelnoTix.Tests.DomainASRoute
             }
         }
 
+        // Deleting a route rewrites the others with their ids, filing flags, SIDs and STARs.
+        [Fact]
+        public void DeletingARouteKeepsTheOtherRoutesIds()
+        {
+            using (var installation = Nav2.Install())
+            {
+                var folder = installation.AccountPath;
+                var repository = NewRepository(installation, folder);
+                var kept = repository.CreateRoute(new ClsRouteListItem { Adep = "EDDF", Dest = "LFPG", RouteName = "FRAPAR", Flightlevel = "300", Route = "DCT" });
+                var deleted = repository.CreateRoute(new ClsRouteListItem { Adep = "EDDF", Dest = "LIRF", RouteName = "FRAROM", Flightlevel = "300", Route = "DCT" });
+                var item = repository.GetClsRouteListItem(kept);
+                item.SIDIdent = "ANEK1A";
+                item.STARIdent = "TABU2B";
+                item.UseSpecifiedATCRoutingForFiling = true;
+                repository.UpdateRoute(item);
+
+                Assert.True(repository.DeleteRoute(deleted));
+
+                var read = NewRepository(installation, folder).GetAllClsRouteListItem(true).Single();
+                Assert.Equal(new object[] { kept, "ANEK1A", "TABU2B", true }, new object[] { read.RouteUniqueId, read.SIDIdent, read.STARIdent, read.UseSpecifiedATCRoutingForFiling });
+            }
+        }
+
         [Fact]
         public void BackupsRotateThroughNumberedCopies()
         {
