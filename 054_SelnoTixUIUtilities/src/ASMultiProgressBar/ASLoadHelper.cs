@@ -18,7 +18,7 @@ namespace SelnoTix.UIUtilities.ASMultiProgressBar {
 			get { return items; }
 		}
 
-        private readonly object m_itemsLock = new object();
+        internal readonly object m_itemsLock = new object();
         private static readonly ASLoadHelper m_instance = new ASLoadHelper();
 
 		private ASLoadHelper() {

@@ -120,8 +120,12 @@ namespace SelnoTix.UIUtilities.ASMultiProgressBar {
                     Visibility = Visibility.Collapsed;
                     return;
                 }
-                // A snapshot, so the source can change while the queue is filled.
-                var itemsSource = ItemsSource.ToList();
+                // A snapshot, so the source can change while the queue is filled. Loads are added and
+                // removed from other threads under the load helper's lock, so it is taken under it too.
+                System.Collections.Generic.List<ASProgressItem> itemsSource;
+                lock (ASLoadHelper.Instance.m_itemsLock) {
+                    itemsSource = ItemsSource.ToList();
+                }
                 if (itemsSource.Any() == false) {
                     CurrentProgressItem = null;
                     Visibility = Visibility.Collapsed;
