@@ -320,7 +320,7 @@ namespace SelnoTix.Domain.ASUploadScheduleFlight.Manager
                 if (flightRoute != null)
                 {
                     // Must be set (again) since creating a FlightRoute (also) changes the FlightRules.
-                    flightRoute.FlightRules = EFlightRule.GetFlightRules(SpecificRouteType.DestinationAlternateRoute, flightSpec);
+                    flightRoute.FlightRules = EFlightRule.GetFlightRules(SpecificRouteType.Destination, flightSpec);
                 }
 
                 flightSpec.FlightRoute = flightRoute;
