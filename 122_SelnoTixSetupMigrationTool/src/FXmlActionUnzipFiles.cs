@@ -78,15 +78,15 @@ namespace SelnoTix.Setup.MigrationTool
             try
             {
                 zf = new ZipFile(File.OpenRead(archiveFilename));
+                if (!String.IsNullOrEmpty(password))
+                {
+                    zf.Password = password;          // AES encrypted entries are handled automatically
+                }
                 // TestArchive reads every entry, so large archives are read twice when CRCCheck is
                 // on.
                 if (crcTest && !zf.TestArchive(true))
                 {
                     throw new Exception(String.Format("CRC check on '{0}' failed.", archiveFilename));
-                }
-                if (!String.IsNullOrEmpty(password))
-                {
-                    zf.Password = password;          // AES encrypted entries are handled automatically
                 }
                 foreach (ZipEntry zipEntry in zf)
                 {

@@ -156,6 +156,21 @@ namespace SelnoTix.Tests.SetupMigrationTool
             Assert.Contains("NoSuchAction' was ignored.", Log);
         }
 
+        // A password-protected archive is unzipped with its password, the CRC check on as by default.
+        [Fact]
+        public void PasswordProtectedArchiveIsUnzipped()
+        {
+            using (var zip = new ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(In("pack.zip"))) { Password = "secret" })
+            {
+                zip.PutNextEntry(new ICSharpCode.SharpZipLib.Zip.ZipEntry("c.txt"));
+                var bytes = System.Text.Encoding.ASCII.GetBytes("gamma");
+                zip.Write(bytes, 0, bytes.Length);
+            }
+            string script = Script("unzip.xml", "", Action("UnzipFiles", "FromFilename", In("pack.zip"), "ToDirectory", In("dst"), "Password", "secret"));
+            Assert.Equal(0, Run(script));
+            Assert.Equal("gamma", File.ReadAllText(In("dst", "c.txt")));
+        }
+
         // Registry values, copies and removals in HKCU/HKLM; the old crew-briefing
         // credentials move to the installed accounts and users.
         [Fact]
