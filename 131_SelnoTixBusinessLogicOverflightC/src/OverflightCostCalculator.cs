@@ -57,10 +57,10 @@ namespace SelnoTix.BusinessLogic.OverflightCost
         private IFlightCostResult CalculateCost(string dep, string dest, string aircraftType, int mtowLbs, ICurrencyUnit currency, OverflightCostSegment[] segments)
         {
             // Any currency other than Dollar is requested as EUR, so the calculator only ever
-            // receives "USD" or "EUR".
+            // receives "USD" or "EUR", and the costs are labelled with the currency used.
             var resultSet = calculator.Calculate(mtowLbs, aircraftType, dep, dest, currency is Dollar ? "USD" : "EUR", segments);
 
-           return MapOverflightCost(resultSet, currency);
+           return MapOverflightCost(resultSet, currency is Dollar ? currency : new Euro());
         }
 
         private IFlightCostResult MapOverflightCost(OverflightCostCalculationResultSet resultSet, ICurrencyUnit currency)

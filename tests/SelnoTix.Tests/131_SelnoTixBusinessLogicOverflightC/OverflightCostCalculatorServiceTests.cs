@@ -88,6 +88,10 @@ namespace SelnoTix.Tests.OverflightCost
             Assert.Equal(2.5 * langen.Distance + 10, langen.Cost.BaseValue, 1);
             Assert.Equal("DE", langen.FirCountryCode);
             Assert.Equal(200, result.TerminalChargeCost.BaseValue, 6);
+            // a currency other than dollar or euro is priced in euros, and the costs say so
+            var other = calculator.CalculateOverflightCost("EDDF", "EDDM", 350, "ANEKI UL975 TABUM", "A320", 110000, new Moq.Mock<SelnoTix.Utility.ASUnits.Currency.ICurrencyUnit>().Object);
+            Assert.IsType<SelnoTix.Utility.ASUnits.Currency.Euro>(other.TotalFlightCost.Unit);
+            Assert.IsType<SelnoTix.Utility.ASUnits.Currency.Euro>(other.OverflightCosts.First().Cost.Unit);
 
             var failed = calculator.CalculateOverflightCost("EDDF", "EDDM", 350, "ANEKI XQZ99 TABUM", "A320", 110000, new SelnoTix.Utility.ASUnits.Currency.Euro());
             Assert.False(string.IsNullOrEmpty(failed.RouteErrorMessage));
