@@ -18,10 +18,8 @@ namespace SelnoTix.FlightPlanning.ViewModel
         {
             get
             {
-                // Counts as success only when both lists are null or both are empty; one null list
-                // with one empty list counts as a failure.
-                if ((InputErrors == null && ValidationErrors == null) ||
-                    (InputErrors != null && !InputErrors.Any() && ValidationErrors != null && !ValidationErrors.Any()))
+                // Counts as success when neither list holds an error; a null list counts as empty.
+                if ((InputErrors == null || !InputErrors.Any()) && (ValidationErrors == null || !ValidationErrors.Any()))
                     return "FPL validation succeeded";
 
                 // A ROUTE152 error takes over the whole message and is shown as its description
@@ -113,11 +111,10 @@ namespace SelnoTix.FlightPlanning.ViewModel
         {
             get
             {
-                // Same success rule as ValidationMessage: both lists null, or both non-null and
-                // empty.
-                var result = (ValidationErrors == null && InputErrors == null) ||
-                        (ValidationErrors != null && !ValidationErrors.Any() &&
-                        InputErrors != null && !InputErrors.Any());
+                // Same success rule as ValidationMessage: neither list holds an error, a null list
+                // counting as empty.
+                var result = (ValidationErrors == null || !ValidationErrors.Any()) &&
+                        (InputErrors == null || !InputErrors.Any());
 
                 // A ROUTE152 error counts as valid even when other errors are present.
                 if (DoesValidationErrorsContainRoute152Error()) return true;
