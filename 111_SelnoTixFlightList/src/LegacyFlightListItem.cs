@@ -321,7 +321,7 @@ namespace SelnoTix.FlightList
                             switch (DayOfWeek(STD) - intToday)
                             {
                                 case -1:
-                                    STDGroup = 7;
+                                    STDGroup = 16;
                                     break;
                                 case 0:
                                     STDGroup = 8;
