@@ -340,6 +340,7 @@ Partial Public Class clsMap
                 LastAWS = Nothing
             End If
         Catch ex As Exception
+            Throw New Exception("Map - clsMap", ex)
         End Try
     End Sub
 

@@ -127,6 +127,25 @@ Namespace MapTests
             Assert.Equal(0, drawn(pts(1), pts(2)))
         End Sub
 
+        ' A segment whose check fails (here, no departure airport set) is reported, not left out of
+        ' the airway without a word.
+        <Fact>
+        Public Sub FailedAirwayCheckIsReported()
+            Dim map = NewMap()
+            Dim awy As New clsAirWay("UZ2")
+            awy.AddSegment(New clsAirWaySegment("UZ2", "Q1", "", 100, 460, "", 90, "", "ED", 47, 5, "", "EDGG"))
+            awy.AddSegment(New clsAirWaySegment("UZ2", "Q2", "", 100, 460, "", 90, "", "ED", 47, 6, "", "EDGG"))
+            Dim mode = StartData.StartUpMode
+            StartData.StartUpMode = PPSData.FastroutingMode.Fastrouting
+            StartData.ADEP = Nothing
+            ViewHandler.DrawAirway = True
+            Try
+                Assert.ThrowsAny(Of Exception)(Function() map.DrawAirWay(awy, Nothing))
+            Finally
+                StartData.StartUpMode = mode
+            End Try
+        End Sub
+
         ' A bull's eye is kept with the user graphics and drawn at its position.
         <Fact>
         Public Sub BullsEyeIsKeptAndDrawn()
