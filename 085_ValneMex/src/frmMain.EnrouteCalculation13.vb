@@ -301,7 +301,7 @@ Partial Friend Class frmMain
 									For Each unitNode In unitsNode.GetElementsByTagName("UNIT")
 										sAttName = unitNode.GetAttribute("unitType")
 										If sAttName = "WeightUnit" Then
-											unitNode.InnerText = "KG"
+											unitNode.InnerText = "LB"
 											Exit For
 										End If
 									Next
@@ -319,7 +319,7 @@ Partial Friend Class frmMain
 									For Each unitNode In unitsNode.GetElementsByTagName("UNIT")
 										sAttName = unitNode.GetAttribute("unitType")
 										If sAttName = "WeightUnit" Then
-											unitNode.InnerText = "LB"
+											unitNode.InnerText = "KG"
 											Exit For
 										End If
 									Next

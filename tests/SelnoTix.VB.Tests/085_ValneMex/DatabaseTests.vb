@@ -140,6 +140,24 @@ Namespace ValneMexTests
             Assert.Equal(0, reply.GetElementsByTagName("Units").Count)
         End Sub
 
+        ' An en-route request in kilograms for an aircraft that the database keeps in pounds reaches
+        ' the engine with its weights in pounds and its weight unit saying so.
+        <Fact>
+        Public Sub EnrouteWeightsReachTheEngineInTheDatabaseUnit()
+            SqlServer.Execute("PULSAR", "INSERT INTO AircraftCodes (aircraft_code, configuration, airframe, engine, aircraft, WeightType) VALUES ('X7', 'B737', 'A320', 'CFM', 'DABCD', 2)")
+            IO.Directory.CreateDirectory(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "PELVAREX", "bin"))
+            ValneMexTests.WriteInverted(IO.Path.Combine("PELVAREX", "bin", "pelvarex.sys"), "sciman1@127.0.0.1?1")
+            Try
+                basMain.xmlRequest = ValneMexTests.Xml("<PelvaRexRequest briefingpackageid=""bp7"" unitType=""FUEL5""><atc>X7</atc><System>b737</System><ACid>DABCD</ACid>" &
+                    "<ACTYP>A320</ACTYP><ENGTYP>CFM</ENGTYP><UNITS><UNIT unitType=""WeightUnit"">KG</UNIT></UNITS><ZFW>1000</ZFW><TankerFuels/></PelvaRexRequest>")
+                basMain.fMain.ECalcIn_13()
+                Assert.Equal(2204.62, CDbl(basMain.xmlRequest.GetElementsByTagName("ZFW")(0).InnerText), 2)
+                Assert.Equal("LB", basMain.xmlRequest.GetElementsByTagName("UNIT")(0).InnerText)
+            Finally
+                IO.Directory.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "PELVAREX"), True)
+            End Try
+        End Sub
+
         ' With the MEL/CDL option 12 of ATRIFA.dat, a takeoff request of revision 16 or later has
         ' its MEL items named "M" + item + original category, its CDL items "C" + item + category.
         <Fact>
