@@ -45,7 +45,7 @@ Public Class EGroupMetaData
 
         Dim files As New List(Of String)
         files = My.Computer.FileSystem.GetFiles(GroupZip.TempDir.Path, FileIO.SearchOption.SearchAllSubDirectories, "*").ToList()
-        FileCount = files.Count - 1 'subtract the group.info file it contains
+        FileCount = files.Count
         info += "File Count:" + FileCount.ToString & System.Environment.NewLine
         Dim filesToAppend As New List(Of String)
         For Each file In files
