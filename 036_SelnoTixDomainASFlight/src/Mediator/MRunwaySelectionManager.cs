@@ -447,9 +447,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 return string.Empty;
             }
 
-            // This reads Airport without a null check. A selection with no airport throws while it
-            // is being logged.
-            var ident = runwaySelection.Airport.Identifier;
+            var ident = runwaySelection.Airport == null ? string.Empty : runwaySelection.Airport.Identifier;
             var pref = runwaySelection.PreferredRunway == null ? string.Empty : runwaySelection.PreferredRunway.Identifier;
             return
                 $"Runway selection for: {ident}{Environment.NewLine}PreferredRunway:{pref}{Environment.NewLine}Report:{Environment.NewLine}{runwaySelection.RunwaySelectionReport}";
