@@ -381,7 +381,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
                 {
                     // This only checks the selection type, not the airport. A selection of the
                     // right type for another airport still counts as found.
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Departure))
+                    if (runwaySelections.All(s => s == null || s.RunwaySelectionType != RunwaySelectionTypes.Departure))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for departure airport"); 
                     }
@@ -389,7 +389,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.DestinationAirport != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Destination))
+                    if (runwaySelections.All(s => s == null || s.RunwaySelectionType != RunwaySelectionTypes.Destination))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for destination airport");
                     }
@@ -397,7 +397,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.ALT1 != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alternate1))
+                    if (runwaySelections.All(s => s == null || s.RunwaySelectionType != RunwaySelectionTypes.Alternate1))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for alternate1 airport");
                     }
@@ -405,7 +405,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.ALT2 != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.Alternate2))
+                    if (runwaySelections.All(s => s == null || s.RunwaySelectionType != RunwaySelectionTypes.Alternate2))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for alternate2 airport");
                     }
@@ -413,7 +413,7 @@ namespace SelnoTix.Domain.ASFlight.Mediator
 
                 if (flightSpec.DALT != null)
                 {
-                    if (runwaySelections.All(s => s.RunwaySelectionType != RunwaySelectionTypes.TakeOffAlternate))
+                    if (runwaySelections.All(s => s == null || s.RunwaySelectionType != RunwaySelectionTypes.TakeOffAlternate))
                     {
                         MRunwaySelectionLogManager.Instance.Debug("No runway selection found for takeoff alternate airport");
                     }
