@@ -65,9 +65,9 @@ namespace SelnoTix.Domain.ASRoute
             }
         }
         /// <summary>
-        /// Runs when the reload strategy reports a change to the route file. The stored-route cache
-        /// is emptied rather than set to null, so LoadAllRoutes sees an empty cache, clears the
-        /// checksum and re-reads the file.
+        /// Runs when the reload strategy reports a change to the route file. Both caches are
+        /// emptied rather than set to null and the checksum is cleared, so the next load, forced
+        /// or not, re-reads the file.
         /// </summary>
         private void ReloadStrategy_DataChanged(object sender, EventArgs e)
         {
@@ -76,6 +76,11 @@ namespace SelnoTix.Domain.ASRoute
             {
                 m_CompanyRoutes = Enumerable.Empty<clsStoredRoute>();
             }
+            if (m_CompanyRoutes1 != null)
+            {
+                m_CompanyRoutes1 = Enumerable.Empty<ClsRouteListItem>();
+            }
+            checksum = string.Empty;
             OnDataChanged(new EventArgs());
         }
         /// <summary>

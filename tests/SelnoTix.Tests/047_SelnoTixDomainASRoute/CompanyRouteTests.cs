@@ -39,7 +39,8 @@ namespace SelnoTix.Tests.DomainASRoute
                 Assert.Equal("EDDF EGLL FRALON    A1", line.Substring(0, 22));
                 Assert.Equal(id, line.Substring(167, 36));
 
-                var read = NewRepository(installation, folder).GetAllClsRouteListItem(true).Single();
+                var reader = new MCompanyRouteAdapter(folder, installation.User);
+                var read = new MCompanyRouteRepository(reader).GetAllClsRouteListItem(true).Single();
                 Assert.Equal(id, read.RouteUniqueId);
                 Assert.Equal("EGLL", read.Dest);
                 Assert.Equal("DCT KERAX DCT", read.Route);
@@ -49,6 +50,12 @@ namespace SelnoTix.Tests.DomainASRoute
                 Assert.Equal("350", stored.FL);
                 Assert.True(repository.DoesCityPairRouteExist("EDDF", "EGLL"));
                 Assert.False(repository.DoesCityPairRouteExist("EGLL", "EDDF"));
+
+                // A change to the file makes the reader's next plain load read it again.
+                repository.CreateRoute(new ClsRouteListItem { Adep = "EGLL", Dest = "EDDF", RouteName = "LONFRA", Flightlevel = "360", Route = "DCT" });
+                var deadline = DateTime.Now.AddSeconds(20);
+                while (reader.GetAllClsStoredRoute().Count() != 2 && DateTime.Now < deadline) System.Threading.Thread.Sleep(200);
+                Assert.Equal(2, reader.GetAllClsStoredRoute().Count());
             }
         }
 
