@@ -131,6 +131,40 @@ namespace SelnoTix.Tests.DomainASFlight
         }
 
 
+        // A handler that kept the luggage of a flight with passengers and standard luggage, called again once standard
+        // luggage is off, offloads cargo and luggage together: the zero-fuel mass cut leaves standard luggage off.
+        [Fact]
+        public void AReusedCargoHandlerOffloadsLuggageOnceStandardLuggageIsOff()
+        {
+            using (var installed = new InstalledFlight())
+            {
+                var flight = CalculatedFlight.Flight(installed);
+                var type = (SelnoTix.Domain.Aircraft.EAircraftType)flight.Aircraft.Type;
+                type.ConfigurationList.Single().StructureSpecification.AddCargoSpecification(
+                    new SelnoTix.Domain.Aircraft.ECargoCompartmentSpecification { MaxCargoWeight = ASMass.Create<Pound>(10000) });
+                flight.AircraftState = flight.Aircraft.CreateStateObject();
+                var paxList = flight.AircraftState.Structure.PaxCompartmentList;
+                paxList.SetPax(2, SelnoTix.Domain.ASInterfaces.EntityInterfaces.PaxTypes.Adult);
+                paxList.StandardLuggageEnabled = true;
+                flight.AircraftState.Structure.CargoCompartmentList.SetWeight(ASMass.Create<Pound>(500), SelnoTix.Domain.ASInterfaces.EntityInterfaces.CargoType.Cargo);
+                var route = SelnoTix.Domain.ASFlight.ExtensionMethods.FlightRouteExtensionMethods.CreateCustomFlightRoute(flight, "FFM UL975 TABUM", null, null, null, "Custom 1", null, "", "Custom");
+                flight.FlightRoute = route;
+                var log = CalculatedFlight.Calculate(flight, route);
+                type.MaxZeroFuelMass = type.MaxRampMass = flight.TakeOffMassLimitStructural = flight.LandingMassLimitStructural = ASMass.Create<Pound>(100000);
+                flight.FuelPolicy = new SelnoTix.Domain.ASFlight.Entity.EValueFuelPolicy(SelnoTix.Domain.ASInterfaces.EntityInterfaces.FuelLoadPolicyType.MaximumCapacityPolicy, ASMass.Create<Pound>(0));
+                flight.AllowCargoOffLoad = true;
+                var handler = new SelnoTix.Domain.ASFlight.Entity.LoadOffload.LoadOffloadHandler(
+                    EFlightCalculatorAdaptorFactory.GetAdapter(FlightCalculatorAdapterType.PPSFlightCalculatorAdapter, EFlightCalculationType.Main));
+                Assert.Same(log, handler.TryToOffload_CARGO(flight, route, log, EFlightCalculationType.Main));
+
+                paxList.StandardLuggageEnabled = false;
+                type.MaxZeroFuelMass = ASMass.Create<Pound>(100);
+                Assert.Throws<ApplicationException>(() => handler.TryToOffload_CARGO(flight, route, log, EFlightCalculationType.Main));
+                Assert.False(paxList.StandardLuggageEnabled);
+                Assert.Equal(100, flight.AircraftState.Structure.CargoCompartmentList.TotalCargoLuggageWeight().In<Pound>(), 3);
+            }
+        }
+
         [Fact]
         public void AQueuedMainCalculationOfAnUnchangedFlightReusesThePreviousResult()
         {

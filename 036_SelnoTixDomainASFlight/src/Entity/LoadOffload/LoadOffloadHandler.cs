@@ -11,7 +11,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 	{
 		private IFlightCalculatorAdapter FlightCalculatorAdapter { get; }
 		/// <summary>
-		/// This is instance state that can persist across calls on the same handler.
+		/// Set afresh by each offload call, so an earlier call on the same handler leaves no trace.
 		/// </summary>
 		private bool TryCargoOffLoadFirst { get; set; }
 		public LoadOffloadHandler(IFlightCalculatorAdapter flightCalculatorAdapter)
@@ -40,6 +40,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				return flightlog;
 			}
 
+			TryCargoOffLoadFirst = false;
 			if (flightSpec.AircraftState.Structure.PaxCompartmentList.StandardLuggageEnabled &&
 				flightSpec.AircraftState.Structure.PaxCompartmentList.TotalNumberOfPax() > 0)
 			{
@@ -93,6 +94,7 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 				return flightlog;
 			}
 
+			TryCargoOffLoadFirst = false;
 			flightlog = TrySetMaxLoad(flightSpec, ELoadTypes.Payload, flightlog, flightCalculationType);
 			flightlog = TryZeroFuelMassOffloading(flightSpec, flightlog, ELoadTypes.Payload);
 			flightlog = TryFuelOffloading(flightSpec, flightRoute, flightCalculationType, flightlog, ELoadTypes.Payload);
@@ -412,8 +414,8 @@ namespace SelnoTix.Domain.ASFlight.Entity.LoadOffload
 		{
 			var totalScheduledLoad = GetScheduledLoad(flightSpec, loadType, TryCargoOffLoadFirst);
 			// When cargo is offloaded before luggage and the excess is larger than the cargo
-			// alone, this switches for good to offloading cargo and luggage together. The flag
-			// stays cleared for the rest of this handler's life, including later calls.
+			// alone, this switches to offloading cargo and luggage together. The flag stays
+			// cleared for the rest of this call.
 			if (TryCargoOffLoadFirst && limitExceedance > totalScheduledLoad)
 			{
 				TryCargoOffLoadFirst = false;
