@@ -744,6 +744,7 @@ namespace SelnoTix.Domain.ASFlight.FlightSpecification
                     {
                         m_FuelPolicy = new EValueFuelPolicy(FuelLoadPolicyType.ManuallySpecifiedPolicy, value);
                     }
+                    aTransaction.Commit();
                 }
             }
         }
