@@ -37,13 +37,14 @@ namespace SelnoTix.Tests.DomainASFlight
                 Assert.Equal(Strings.Flight_Error_FLTNumerContainsInvalidCharacters, flight.GetValidationError("FLTNumber"));
                 Assert.StartsWith("EDDF - EDDM - 20240301 - 1200 [", flight.CreateDefaultFilename());
 
-                // a manual fuel value is told to the flight's listeners
+                // a manual fuel value is told to the flight's listeners, and a load type names its kind
                 flight.AircraftState = new SelnoTix.Domain.Aircraft.Entity.EFBOAircraft().CreateStateObject();
                 flight.TransactionController = new SelnoTix.Utilities.ASDesignPatterns.TransactionControl.ASInotifyEnabledTransactionController();
                 var changed = new System.Collections.Generic.List<string>();
                 flight.PropertyChanged += (s, e) => changed.Add(e.PropertyName);
                 flight.ManualFuel = SelnoTix.Utility.ASUnits.ASMass.ASMass.Create<SelnoTix.Utility.ASUnits.ASMass.Pound>(5000);
                 Assert.Equal(new[] { "ManualFuel" }, changed);
+                Assert.Equal(ELoadTypes.Payload, new SelnoTix.Domain.ASFlight.Entity.FlightLoad.EPayloadType().Type());
             }
         }
 

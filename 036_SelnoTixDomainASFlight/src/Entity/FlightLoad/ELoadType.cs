@@ -35,12 +35,11 @@ namespace SelnoTix.Domain.ASFlight.Entity.FlightLoad
         }
 
         /// <summary>
-        /// Parses ToString(), which is the type name unless it is overridden. Enum.Parse throws if
-        /// that name is not an ELoadTypes member.
+        /// The ELoadTypes member whose value is TypeId.
         /// </summary>
         public ELoadTypes Type()
         {
-            return (ELoadTypes)Enum.Parse(typeof(ELoadTypes), this.ToString());
+            return (ELoadTypes)TypeId;
         }
         #endregion
     }
