@@ -431,6 +431,7 @@ Friend Class clsSql
 
                             Return t1
                         Else
+                            _dbConnection = Nothing
                             If _activeServer = String.Empty Then
                                 Throw New Exception("Cannot connect to any server, a subset of the active servers, started with: " & _servers(q))
                             Else
@@ -440,11 +441,12 @@ Friend Class clsSql
                     Catch ex As Exception
                         LastError = ex.Message
 
-                        ' Unlike RunQuery, a command that fails after connecting closes the
-                        ' connection and falls through to failover, so the same text may be
-                        ' executed on the next server.
+                        ' Still open here means the server answered and the command itself failed.
+                        ' As in RunQuery this returns at once with no failover, so the command is
+                        ' not run again on another server, and LastError keeps the server's error.
                         If _dbConnection IsNot Nothing AndAlso _dbConnection.State = ConnectionState.Open Then
                             _dbConnection.Close()
+                            Return 0
                         End If
 
                         If _activeServer <> String.Empty Then
