@@ -511,6 +511,7 @@ Friend Class clsSql
 
                             Return t1
                         Else
+                            _dbConnection = Nothing
                             If _activeServer = String.Empty Then
                                 Throw New Exception("Cannot connect to any server, a subset of the active servers, started with: " & _servers(q))
                             Else
@@ -522,6 +523,7 @@ Friend Class clsSql
 
                         If _dbConnection IsNot Nothing AndAlso _dbConnection.State = ConnectionState.Open Then
                             _dbConnection.Close()
+                            Return 0
                         End If
 
                         If _activeServer <> String.Empty Then

@@ -110,16 +110,17 @@ Namespace ValneMexTests
             Assert.Equal(Environment.MachineName, SqlServer.Scalar("PULSAR", "SELECT ResultComputerHost FROM oew_queue WHERE SEQ = @Seq", "@Seq", 53))
         End Sub
 
-        ' A command passes an unreachable server over to the one that answers; a command that then fails
-        ' there (its second statement breaks a NOT NULL column) is not run again by failover: its first
-        ' row is written once, the server stays active and the error is not "All servers are down".
+        ' A command passes an unreachable server over to the one that answers; a command, text or command
+        ' object, that then fails there (its second statement breaks a NOT NULL column) is not run again by
+        ' failover: its first row is written once, the server stays active and the error is not "All servers are down".
         <Fact>
         Public Sub FailedCommandIsNotRunAgainOnFailover()
             Dim sql As New clsSql(New List(Of String) From {"127.0.0.9", "127.0.0.1"})
             Dim text = "INSERT INTO AircraftCodes (aircraft_code, configuration, airframe) VALUES ('Q97', 'B737', 'A320'); INSERT INTO tblEventLog (SEQ) VALUES (NULL)"
             Assert.Equal(1, sql.RunCommand("INSERT INTO tblEventLog (SEQ) VALUES (97)"))
             Assert.Equal(0, sql.RunCommand(text))
-            Assert.Equal(1, CInt(SqlServer.Scalar("PULSAR", "SELECT COUNT(*) FROM AircraftCodes WHERE aircraft_code = 'Q97'")))
+            Assert.Equal(0, sql.RunCommand(New SqlClient.SqlCommand(text.Replace("Q97", "Q100"))))
+            Assert.Equal(2, CInt(SqlServer.Scalar("PULSAR", "SELECT COUNT(*) FROM AircraftCodes WHERE aircraft_code IN ('Q97', 'Q100')")))
             Assert.False(sql.AllServersDown)
             Assert.Equal("127.0.0.1", sql.ActiveServer(False))
         End Sub
