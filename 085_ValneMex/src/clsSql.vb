@@ -592,6 +592,7 @@ Friend Class clsSql
                             Return String.Empty
                         End If
                     Else
+                        _dbConnection = Nothing
                         If _activeServer = String.Empty Then
                             Throw New Exception("Cannot connect to any server, a subset of the active servers, started with: " & _servers(q))
                         Else
@@ -603,6 +604,7 @@ Friend Class clsSql
 
                     If _dbConnection IsNot Nothing AndAlso _dbConnection.State = ConnectionState.Open Then
                         _dbConnection.Close()
+                        Return String.Empty
                     End If
 
                     If _activeServer <> String.Empty Then
@@ -666,6 +668,7 @@ Friend Class clsSql
                             Return String.Empty
                         End If
                     Else
+                        _dbConnection = Nothing
                         If _activeServer = String.Empty Then
                             Throw New Exception("Cannot connect to any server, a subset of the active servers, started with: " & _servers(q))
                         Else
@@ -677,6 +680,7 @@ Friend Class clsSql
 
                     If _dbConnection IsNot Nothing AndAlso _dbConnection.State = ConnectionState.Open Then
                         _dbConnection.Close()
+                        Return String.Empty
                     End If
 
                     If _activeServer <> String.Empty Then

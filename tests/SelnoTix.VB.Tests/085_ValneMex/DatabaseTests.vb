@@ -112,7 +112,8 @@ Namespace ValneMexTests
 
         ' A command passes an unreachable server over to the one that answers; a command, text or command
         ' object, that then fails there (its second statement breaks a NOT NULL column) is not run again by
-        ' failover: its first row is written once, the server stays active and the error is not "All servers are down".
+        ' failover: its first row is written once. After it and a failed look-up the server stays active
+        ' and the error is not "All servers are down".
         <Fact>
         Public Sub FailedCommandIsNotRunAgainOnFailover()
             Dim sql As New clsSql(New List(Of String) From {"127.0.0.9", "127.0.0.1"})
@@ -121,6 +122,7 @@ Namespace ValneMexTests
             Assert.Equal(0, sql.RunCommand(text))
             Assert.Equal(0, sql.RunCommand(New SqlClient.SqlCommand(text.Replace("Q97", "Q100"))))
             Assert.Equal(2, CInt(SqlServer.Scalar("PULSAR", "SELECT COUNT(*) FROM AircraftCodes WHERE aircraft_code IN ('Q97', 'Q100')")))
+            Assert.Equal(String.Empty, sql.GetColumn("SELECT WeightType FROM NoSuchTable"))
             Assert.False(sql.AllServersDown)
             Assert.Equal("127.0.0.1", sql.ActiveServer(False))
         End Sub
