@@ -30,6 +30,9 @@ namespace SelnoTix.Tests.Geometry
             var c = new ASSphereCoord2D(50.5, -8.75);
             Assert.Equal(('N', 50, 30), (c.LatitudeSymbol, c.LatitudeDegrees, c.LatitudeMinutes));
             Assert.Equal(('W', -8, -45), (c.LongitudeSymbol, c.LongitudeDegrees, c.LongitudeMinutes));
+            c.Lat = 0;
+            c.LongitudeAsDouble = 0;
+            Assert.Equal(0, c.CalcEquirectangularDistance(new ASSphereCoord2D(0, 0)), 9);
             Assert.Equal(13.0, new ASCoord2D<double>(0, 0).CalcDistanceTo(new ASCoord3D<double>(3, 4, 12)), 9);
         }
 

@@ -42,8 +42,8 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         {
             m_Latitude = lat;
             m_Longitude = lon;
-            // These radian caches are filled only here. Lat, Lon and the other setters do not
-            // refresh them.
+            // These radian caches are filled here and refreshed by Lat and Lon, through which the
+            // other setters go.
             m_CachedLatRadian = Latitude * (Math.PI / 180);
             m_CachedLonRadian = Longitude * (Math.PI / 180);            
         }
@@ -93,13 +93,13 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         public Type Lat
         {
             get { return m_Latitude; }
-            set { m_Latitude = value; }
+            set { m_Latitude = value; m_CachedLatRadian = Latitude * (Math.PI / 180); }
         }
 
         public Type Lon
         {
             get { return m_Longitude; }
-            set { m_Longitude = value; }
+            set { m_Longitude = value; m_CachedLonRadian = Longitude * (Math.PI / 180); }
         }
 
         public long Latitude_i => Convert.ToInt64(m_Latitude);
@@ -117,13 +117,13 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         public Type TypeSafeLongitude
         {
             get { return m_Longitude; }
-            set { m_Longitude = value; }
+            set { Lon = value; }
         }
 
         public Type TypeSafeLatitude
         {
             get { return m_Latitude; }
-            set { m_Latitude = value; }
+            set { Lat = value; }
         }
 
         public double CalcDistanceTo(ICoordinate other, bool b2DDistance = false)
@@ -614,7 +614,7 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         /// <summary>
         /// This is a flat-earth approximation that scales the longitude difference by the cosine of
         /// the mean latitude. It is accurate only for short distances, and the result is in
-        /// nautical miles. It reads the cached radians, not the current Lat and Lon.
+        /// nautical miles. It reads the cached radians, which the setters keep current.
         /// </summary>
         public double CalcEquirectangularDistance(ISphericalCoordinate coord)
         {
@@ -688,13 +688,13 @@ namespace SelnoTix.Utility.ASGeometry.Coordinates
         public double LongitudeAsDouble
         {
             get { return m_Longitude; }
-            set { m_Longitude = value; }
+            set { Lon = value; }
         }
 
         public double LatitudeAsDouble
         {
             get { return m_Latitude; }
-            set { m_Latitude = value; }
+            set { Lat = value; }
         }
 
         public override bool Equals(object obj)
