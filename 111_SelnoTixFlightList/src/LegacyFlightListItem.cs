@@ -233,7 +233,7 @@ namespace SelnoTix.FlightList
         public double ZeroFuelMass { get; set; }
 
         /// <summary>
-        /// Shared by the week, day, month and year helpers so every STDGroup calculation uses the
+        /// Shared by the day, month and year helpers so every STDGroup calculation uses the
         /// same calendar settings.
         /// </summary>
         System.Globalization.GregorianCalendar gCalendar = new System.Globalization.GregorianCalendar();
@@ -295,8 +295,7 @@ namespace SelnoTix.FlightList
         /// Sorts a departure time into a numbered display group relative to now (UTC). Same
         /// calendar week: groups 7 to 16, chosen by today's weekday (0 = Sunday) and the day
         /// offset. Up to three weeks either side: 4 to 6 before, 17 to 19 after. Otherwise the
-        /// month and year decide: 1 for past, 21 for next month this year, 22 for later. Any
-        /// combination with no case leaves STDGroup at 0.
+        /// month and year decide: 1 for past, 21 for next month this year, 22 for later.
         /// </summary>
         private void SetSTDGroup(DateTime STD)
         {
@@ -305,12 +304,10 @@ namespace SelnoTix.FlightList
             int todayWeek;
             STDGroup = 0;
             intToday = DayOfWeek(System.DateTime.UtcNow);
-            // Week numbers use FirstFullWeek with Monday as first day, while DayOfWeek counts
-            // Sunday as 0, so a Sunday is the last day of its week; this is why the
-            // today-is-Sunday case only has zero or positive offsets.
+            // Weeks run from Monday, while DayOfWeek counts Sunday as 0, so a Sunday is the last
+            // day of its week; this is why the today-is-Sunday case only has zero or positive
+            // offsets.
             todayWeek = weekNumber(System.DateTime.UtcNow);
-            // Week numbers restart each year, so a date in the same week number of another year
-            // lands in the same-week branch.
             staWeek = weekNumber(STD);
             if (staWeek == todayWeek)
             {
@@ -519,8 +516,8 @@ namespace SelnoTix.FlightList
             }
             else
             {
-                // The difference in week numbers ignores the year; for example week 1 against week
-                // 52 gives -51, which matches no case here and falls through to the month check.
+                // Week numbers run on across years, so the difference counts whole weeks also over
+                // New Year; beyond three weeks it falls through to the month check.
                 switch (staWeek - todayWeek)
                 {
                     case -3:
@@ -570,7 +567,7 @@ namespace SelnoTix.FlightList
                                 STDGroup = 22;
                             break;
                         default:
-                            if (GetMonth(STD) - GetMonth(System.DateTime.UtcNow) < -1)
+                            if (GetMonth(STD) - GetMonth(System.DateTime.UtcNow) < 1)
                             {
                                 if (STD < System.DateTime.UtcNow)
                                     STDGroup = 1;
@@ -594,13 +591,13 @@ namespace SelnoTix.FlightList
 
 
         /// <summary>
-        /// Week of year by the shared Gregorian calendar, for example 1 to 53.
+        /// Weeks since Monday 1 January 0001, so that week numbers run on across years.
         /// </summary>
         private int weekNumber(DateTime d)
         {
             int w;
 
-            w = gCalendar.GetWeekOfYear(d, System.Globalization.CalendarWeekRule.FirstFullWeek, System.DayOfWeek.Monday);
+            w = (d.Date - DateTime.MinValue).Days / 7;
             return w;
         }
 

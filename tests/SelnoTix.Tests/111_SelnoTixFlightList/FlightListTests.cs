@@ -95,13 +95,15 @@ namespace SelnoTix.Tests.FlightList
             Assert.Equal(new[] { "FL;350", "FLA1;120" }, lines.Where(l => l.StartsWith("FL;") || l.StartsWith("FLA1;")));
         }
 
-        // A departure moved from today to three months ahead is grouped as later, like a flight made for that date.
+        // A departure moved from today to three months ahead is grouped as later, like a flight made for that date; one moved a year back, to the same week number, as past.
         [Fact]
         public void AMovedDepartureIsRegrouped()
         {
             var flight = new LegacyFlightListItem("OY-DEM", DateTime.UtcNow, "EKCH", "ESSA", "ESGG", "", "", "", 350);
             flight.SchTimeDep = DateTime.UtcNow.AddMonths(3);
             Assert.Equal(22, flight.STDGroup);
+            flight.SchTimeDep = DateTime.UtcNow.AddDays(-364);
+            Assert.Equal(1, flight.STDGroup);
         }
 
         // The crew-briefing fuel policy code and value of a flight row; a zero value falls back to the alternate.
