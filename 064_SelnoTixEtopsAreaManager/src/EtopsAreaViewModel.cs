@@ -434,7 +434,11 @@ namespace SelnoTix.EtopsAreaManager
 
         private void LoadAirportsCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            if (e.Result is EtopsArea)
+            if (e.Error != null)
+            {
+                ShowEtopsError();
+            }
+            else if (e.Result is EtopsArea)
             {
                 var loadedArea = (EtopsArea)e.Result;
 
