@@ -147,9 +147,8 @@ Public Class RouteTester
 
             Dim ATCFPL As String
 
-            ' The plan is built from FL as passed in, not from OrigFlightLevel; the derived level
-            ' above only feeds the speed lookup.
-            ATCFPL = GetATCFPL(User, airCraft, Adep.Id, Dest.Id, FL, Route, STD, EET, "", FlightRules)
+            ' The plan is built from OrigFlightLevel, the level passed in or the one derived above.
+            ATCFPL = GetATCFPL(User, airCraft, Adep.Id, Dest.Id, OrigFlightLevel, Route, STD, EET, "", FlightRules)
 
             ' WaitForResult is False, so the window opens without blocking and strRet stays empty;
             ' the result is seen only in that window.

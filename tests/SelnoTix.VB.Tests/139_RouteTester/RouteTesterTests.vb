@@ -132,7 +132,7 @@ Namespace RouteTesterTests
         ' the test window with it, without waiting (so it returns an empty text); the window's Test button
         ' has the service validate it. The window runs on a thread of its own, which pumps its messages and
         ' closes it. Gives the message, the response and the codes of the errors grid's rows.
-        Private Function TestInWindow(ByVal route As String) As String()
+        Private Function TestInWindow(ByVal route As String, Optional ByVal level As Integer = 350) As String()
             ValneMexTests.Display.Ensure()
             WebServiceFactoryFacade.RegisterFlightPlanValidationService(m_BackEnd.Url("FlightPlanValidationService"))
             SelnoTix.Legacy.Connectivity.Network.IsConnected = True
@@ -144,7 +144,7 @@ Namespace RouteTesterTests
                 Sub()
                     Try
                         Using New InstalledUserAirports(user)
-                            Assert.Equal("", RouteTester.RouteTester.Instance(MapNav2.DataSet()).TestRoute(user, "A320", 350, RouteTesterTests.Apt("EDDF"), RouteTesterTests.Apt("EDDM"),
+                            Assert.Equal("", RouteTester.RouteTester.Instance(MapNav2.DataSet()).TestRoute(user, "A320", level, RouteTesterTests.Apt("EDDF"), RouteTesterTests.Apt("EDDM"),
                                 route, New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), EDTOATCFlightRules.I))
                         End Using
                         Using window = Application.OpenForms.OfType(Of WebTestRoute)().Single()
@@ -180,10 +180,10 @@ Namespace RouteTesterTests
             Return shown
         End Function
 
-        ' The window tests the flight's message, which the service finds valid.
+        ' The window tests the flight's message, which the service finds valid; level 0 takes the aircraft's FL350.
         <Fact>
         Public Sub TestRouteOpensTheWindowOnTheMessage()
-            Dim shown = TestInWindow("ANEKI UL975 TABUM")
+            Dim shown = TestInWindow("ANEKI UL975 TABUM", 0)
 
             Assert.Contains("(FPL-A320-IS" & vbCrLf & "-A320/M-SDFGHIRWY/S", shown(0))
             Assert.Contains("-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-EDDM0115", shown(0))
