@@ -795,7 +795,8 @@ Public Class RouteTester
             ssrBuilder.Append("V2")
         End If
 
-        If (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS.ModeSCapable = True) AndAlso
+        If (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS IsNot Nothing) AndAlso
+                (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS.ModeSCapable = True) AndAlso
                 (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS.AircraftIdentification = False) AndAlso
                 (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS.PressureAltitude = False) AndAlso
                 (aircraft.AircraftATCInfo.AircraftEquipment.SurveillanceEquipment.ModeS.ExtendedSquitterADSB = False) AndAlso
