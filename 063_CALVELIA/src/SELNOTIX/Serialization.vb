@@ -93,8 +93,8 @@ Public Class Serialization
             sqlcmd.Parameters.AddWithValue("@APPNAME", If(AppName, ""))
             sqlcmd.Parameters.AddWithValue("@OBJECTNAME", If(ObjectName, ""))
             dr = sqlcmd.ExecuteReader()
-            ' Jump to first (and only) record
-            dr.Read()
+            ' Jump to first (and only) record; with none, Nothing is returned
+            If Not dr.Read() Then Return Nothing
 
             mydata = dr("OBJECT")
         Finally

@@ -44,7 +44,8 @@ Namespace CalveliaWindTests
         End Sub
 
         ' Settings are saved and read back through ADODB (a second save replaces the first, an unknown key gives
-        ' the default), objects are saved with sp_UpdateObject and loaded back (SOAP), and an airport is read from WX.
+        ' the default), objects are saved with sp_UpdateObject and loaded back (SOAP; an unknown name gives Nothing),
+        ' and an airport is read from WX.
         <Fact>
         Public Sub SettingsObjectsAndAirportsAreKeptInTheDatabases()
             UseStandIn()
@@ -56,6 +57,7 @@ Namespace CalveliaWindTests
             CALVELIA.SELNOTIX.Serialization.SaveObjectToDatabase(New ArrayList From {"EKCH", 42}, "PPS", "Recent")
             CALVELIA.SELNOTIX.Serialization.SaveObjectToDatabase(New ArrayList From {"ENGM"}, "PPS", "Recent")
             Assert.Equal(New Object() {"ENGM"}, CType(CALVELIA.SELNOTIX.Serialization.LoadObjectFromDatabase("PPS", "Recent"), ArrayList).ToArray())
+            Assert.Null(CALVELIA.SELNOTIX.Serialization.LoadObjectFromDatabase("PPS", "Missing"))
 
             Dim airport As New CALVELIA.SELNOTIX.Airport("EKCH")
             Assert.Equal("KASTRUP", airport.Name)
