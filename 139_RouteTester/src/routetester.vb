@@ -666,11 +666,13 @@ Public Class RouteTester
             Return (String.Empty)
         End If
 
-        ' The value is rounded to a whole number before formatting, so Mach takes three digits
-        ' after M, and km/h or knots take four, e.g. 450 kt gives "N0450". A missing speed returns
-        ' "", so the item then starts directly with the level.
+        ' A fractional Mach is taken in hundredths and the value rounded to a whole number, so Mach
+        ' takes three digits after M (0.78 and 78 both give "M078"), and km/h or knots take four,
+        ' e.g. 450 kt gives "N0450". A missing speed returns "", so the item then starts directly
+        ' with the level.
         Dim speed As Integer = CInt(Math.Round(aircraft.TrueAirSpeed.Value, 0))
         If (aircraft.TrueAirSpeed.Unit = SpeedUnit.MachNumber) Then
+            If (aircraft.TrueAirSpeed.Value Mod 1 <> 0) Then speed = CInt(Math.Round(aircraft.TrueAirSpeed.Value * 100, 0))
             Return ("M" & speed.ToString("D3"))
         ElseIf (aircraft.TrueAirSpeed.Unit = SpeedUnit.KilometersPerHour) Then
             Return ("K" & speed.ToString("D4"))

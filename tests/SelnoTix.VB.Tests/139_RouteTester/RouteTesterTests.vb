@@ -111,7 +111,7 @@ Namespace RouteTesterTests
                     Assert.Null(RouteTester.RouteTester.Instance(MapNav2.DataSet()).GetATCFPL(user, aircraft, "EDDF", "XNON", 350, "ANEKI UL975 TABUM",
                                                                                               New Date(2024, 3, 1, 9, 30, 0), TimeSpan.FromMinutes(75), "TST01", EDTOATCFlightRules.I))
 
-                    ' From a flight log: the SSR letters without Mode S data.
+                    ' From a flight log: the SSR letters without Mode S data, and a Mach speed in hundredths.
                     Dim log As New EDTOFlightLog With {
                         .FlightSpecification = New EDTOFlightSpecification With {
                             .ATCCallsign = "TST01", .DepartureTime = New Date(2024, 3, 1, 9, 30, 0), .Flightlevel = 350,
@@ -119,14 +119,14 @@ Namespace RouteTesterTests
                             .FlightRoute = New EDTORoute With {.ATCRoute = "ANEKI UL975 TABUM"},
                             .ATCData = New EDTOFlightATCData With {.ATCOtherItemFieldList = New EDTOATCOtherItemFieldList()},
                             .Aircraft = New EDTOAircraft With {
-                                .TrueAirSpeed = New EDTOSpeed With {.Value = 460, .Unit = SpeedUnit.Knots},
+                                .TrueAirSpeed = New EDTOSpeed With {.Value = 0.78, .Unit = SpeedUnit.MachNumber},
                                 .AircraftTypeSpecification = New EDTOAircraftTypeSpecification With {.AircraftType = New EDTOAircraftType With {.AircraftICAOId = "A320"}},
                                 .AircraftATCInfo = New EDTOAircraftATCInfo With {.AircraftEquipment = New EDTOAircraftEquipment With {
                                     .RadioAndNavEquipment = New EDTORadioAndNavigationEquipment With {.StandardEquipment = True, .ACARSEquipment = New EDTOACARSEquipment(),
                                                                                                      .CPDLCEquipment = New EDTOCPDLCEquipment(), .RTFEquipment = New EDTORTFEquipment()},
                                     .SurveillanceEquipment = New EDTOSSREquipment With {.ModeAC = True, .ADSCapabilities = New EDTOADSCapabilities()}}}}},
                         .FlightTimes = New EDTOFlightTimes With {.ActualTime = New EDTOTime With {.Value = 75, .Unit = TimeUnit.Minute}}}
-                    Assert.Contains("-S/C" & vbCrLf & "-EDDF0930" & vbCrLf & "-N0460F350 ANEKI UL975 TABUM" & vbCrLf & "-XUSR0115",
+                    Assert.Contains("-S/C" & vbCrLf & "-EDDF0930" & vbCrLf & "-M078F350 ANEKI UL975 TABUM" & vbCrLf & "-XUSR0115",
                                     RouteTester.RouteTester.Instance(MapNav2.DataSet()).GetATCFPL(user, log))
                 End Using
             Finally
