@@ -183,6 +183,7 @@ namespace SelnoTix
 		}
 		private clsPosition m_From;
         private clsPosition m_To;
-		private static double m_Epsilon = 5e-323;
+		// Above the rounding of the Single coordinates, so touching and parallel checks allow for it.
+		private static double m_Epsilon = 1e-4;
 	}
 }

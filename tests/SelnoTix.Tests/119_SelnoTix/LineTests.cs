@@ -54,6 +54,8 @@ namespace SelnoTix.Tests.Line119
             // On one line: they meet where they overlap, not across a gap.
             Assert.True(L(0, 0, 2, 2).Intersects(L(1, 1, 3, 3)));
             Assert.False(L(0, 0, 1, 1).Intersects(L(2, 2, 3, 3)));
+            // An end on the segment up to the rounding of its coordinates.
+            Assert.True(L(0, 0, 0.3, 0.9).Intersects(L(0.1, 0.3, -0.9, 0.8)));
         }
 
         // Colinear means on the same line, in either direction.
