@@ -58,7 +58,7 @@ namespace SelnoTix.Tests.PPS8SettingsManager
         }
 
         // A "NONE" placeholder beside a real account is dropped and the account stays enabled; an interval of 0
-        // is saved as the default of 10 minutes.
+        // is saved as the default of 10 minutes; other users' profiles stay.
         [Fact]
         public void GroupDownloadKeepsStoredAccountsAndSavesTheDefaultInterval()
         {
@@ -71,7 +71,8 @@ namespace SelnoTix.Tests.PPS8SettingsManager
                 {
                     manager.SaveGroupDownloadSettings(new EGroupDownloadSettings { TimerIntervalMinutes = 15, Users = new List<EGroupDownloadUserSettings> {
                         new EGroupDownloadUserSettings { Name = "All", Accounts = new List<EGroupDownloadAccountSettings> {
-                            new EGroupDownloadAccountSettings { Name = "None" }, new EGroupDownloadAccountSettings { Name = "EDDF", PerformDownload = true } } } } });
+                            new EGroupDownloadAccountSettings { Name = "None" }, new EGroupDownloadAccountSettings { Name = "EDDF", PerformDownload = true } } },
+                        new EGroupDownloadUserSettings { Name = "other", Accounts = new List<EGroupDownloadAccountSettings>() } } });
                     var groupDownload = new GroupDownloadViewModel();
                     Assert.Equal("EDDF", groupDownload.GroupDownloadEnabledAccounts.Single().ICAO_ID);
 
@@ -79,7 +80,9 @@ namespace SelnoTix.Tests.PPS8SettingsManager
                     groupDownload.SaveCommand.Execute(null);
                     EGroupDownloadSettings saved = manager.LoadGroupDownloadSettings();
                     Assert.Equal(10, saved.TimerIntervalMinutes);
-                    Assert.Equal("EDDF", saved.Users.Single().Accounts.Single().Name);
+                    Assert.Equal("EDDF", saved.Users.Single(u => u.Name == "All").Accounts.Single().Name);
+                    // Another Windows user's profile is kept.
+                    Assert.Contains(saved.Users, u => u.Name == "other");
                 }
                 finally
                 {

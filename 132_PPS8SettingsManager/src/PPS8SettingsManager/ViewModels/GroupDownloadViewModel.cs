@@ -533,7 +533,7 @@ namespace PPS8SettingsManager.ViewModels
 				BaseURL = m_Settings.BaseURL,
 				DownloadTimeoutSeconds = m_Settings.DownloadTimeoutSeconds,
 				TimerIntervalMinutes = GroupDownloadInterval,
-				Users = m_UserProfileSettings.Values.ToList()
+				Users = m_UserProfileSettings.Values.Concat(m_Settings.Users.Except(m_UserProfileSettings.Values)).ToList()
 			};
 
 			MGroupDownloadSettingsManager.Instance().SaveGroupDownloadSettings(settings);
