@@ -175,9 +175,9 @@ namespace Infrastructure.EnviromenteCheck
             }
             catch ( SqlException sex )
             {
-              // An ErrorCode of -2 is treated as a timeout. Only timeouts are retried, and an
+              // An error Number of -2 is a timeout. Only timeouts are retried, and an
               // entry is added only after the third attempt fails.
-              if ( sex.ErrorCode == ( -2 ) )
+              if ( sex.Number == ( -2 ) )
               {
                 s_Log.Warning( "SQL timeout encountered", sex );
                 if ( i + 1 == iRetryAttempts )
